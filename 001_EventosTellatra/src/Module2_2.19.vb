@@ -1,0 +1,29 @@
+Imports System.Data.SqlClient
+Imports ADODB
+
+Partial Module Module2_2
+    ''' <summary>
+    ''' Packs the event's thirteen fields into one positional array for hist_dat_id. Callers never
+    ''' get an exception back.
+    ''' </summary>
+    Private Sub re_hist_dat_id(ByVal cuenta_m2 As String, ByVal num_part_m2 As String, ByVal codigo_m2 As String, _
+          ByVal tipo_m2 As String, ByVal prioridad_m2 As Integer, ByVal descripcion_m2 As String, _
+          ByVal nom_cuenta_m2 As String, ByVal particion_m2 As String, ByVal hora_d_m2 As Date, ByVal fecha_d_m2 As Date, ByVal comentario_m2 As String, ByVal receptor_m2 As String, ByVal linea_m2 As String)
+
+        Try
+
+            ' The element order is what hist_dat_id relies on. CStr formats the priority and both
+            ' dates in the current culture, and a fourteenth Nothing slot ends the array.
+            hist_dat_id(New String() {cuenta_m2, num_part_m2, codigo_m2, tipo_m2, CStr(prioridad_m2), descripcion_m2, nom_cuenta_m2, particion_m2, CStr(hora_d_m2), CStr(fecha_d_m2), comentario_m2, receptor_m2, linea_m2, Nothing})
+
+        Catch ex As Exception
+            ' Resets the VB Err object so no leftover error state outlives the caught exception.
+            Err.Clear()
+            ' The log entry omits time, date, receiver and line.
+            errors_log(ex.Message, "Servicio Eventos - Module2.2 - re-hist_dat_id -  " & cuenta_m2 & " - " & nom_cuenta_m2 & " num_part: " & num_part_m2 & " codigo: " & codigo_m2 & " particion:" & particion_m2 & " descrip: " & descripcion_m2)
+
+        End Try
+
+    End Sub
+
+End Module

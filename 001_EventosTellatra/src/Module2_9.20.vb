@@ -1,0 +1,20 @@
+Partial Module Module2_9
+    'MODULO 2.9_ CICLO DE LA REVISION DE LOS EQUIPOS USUARIOS. final
+
+    Private Sub re_hist_dat_id(ByVal cuenta_m9 As String, ByVal num_part_m9 As String, ByVal codigo_m9 As String, ByVal tipo_m9 As String, ByVal prioridad_m9 As Integer, ByVal descripcion_m9 As String, ByVal nom_cuenta_m9 As String, ByVal particion_m9 As String, ByVal hora_d_m9 As Date, ByVal fecha_d_m9 As Date, ByVal comentario_m9 As String, ByVal receptor_m9 As String, ByVal linea_m9 As String)
+        ' Any exception from building the array or from hist_dat_id is caught here, so it never
+        ' reaches the caller.
+        Try
+            ' The order of the fourteen slots is positional: priority and both dates become text
+            ' through CStr (culture-dependent format), and the last slot is always Nothing.
+            hist_dat_id(New String() {cuenta_m9, num_part_m9, codigo_m9, tipo_m9, CStr(prioridad_m9), descripcion_m9, nom_cuenta_m9, particion_m9, CStr(hora_d_m9), CStr(fecha_d_m9), comentario_m9, receptor_m9, linea_m9, Nothing})
+        Catch ex As Exception
+            ' Clears the VB Err object so no error state stays set after the exception is handled.
+            Err.Clear()
+            ' The log line identifies the event by account, account name, partition number, code,
+            ' partition and description only.
+            errors_log(ex.Message, "Servicio Eventos - Module2.9 - re-hist_dat_id -  " & cuenta_m9 & " - " & nom_cuenta_m9 & " num_part: " & num_part_m9 & " codigo: " & codigo_m9 & " particion:" & particion_m9 & " descrip: " & descripcion_m9)
+        End Try
+    End Sub
+
+End Module
