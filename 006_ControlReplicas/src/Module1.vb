@@ -220,8 +220,8 @@ Module Module1
 
     Private Function valida_isservices(ByVal servicio As String) As Boolean
         Try
-            Dim servicios As System.ServiceProcess.ServiceController() = System.ServiceProcess.ServiceController.GetServices
-            For Each srvce As System.ServiceProcess.ServiceController In servicios
+            Dim servicios As ServiceController() = ServiceController.GetServices
+            For Each srvce As ServiceController In servicios
                 ' The installed name is upper-cased before comparing, so the argument must already
                 ' be upper case.
                 If StrConv(srvce.ServiceName, vbUpperCase) = servicio Then

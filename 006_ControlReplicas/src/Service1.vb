@@ -175,7 +175,7 @@ Public Class Service1
         ' capturar errores
 
         Try
-            Dim sc As System.ServiceProcess.ServiceController
+            Dim sc As ServiceController
 
             While True
                 'Ingreso a rev y ver.
@@ -203,12 +203,12 @@ Public Class Service1
                         'cierre de servicios
                         Try
                             eventlog_replica.WriteEntry("Reincia Replica - Inicia Cierre de Servicios Tellatra")
-                            sc = New System.ServiceProcess.ServiceController("Tellatra Control")
+                            sc = New ServiceController("Tellatra Control")
 
                             ' Stop order matters: the suite's services are stopped first and Mysql
                             ' last. This is mirrored on start-up, where Mysql comes first and the
                             ' suite's services follow.
-                            If Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
+                            If Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) And Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                                 sc.Stop()
                                 ' ServiceController.Status is cached until Refresh is called, so
                                 ' without Refresh this loop would never see the change. There is
@@ -235,9 +235,9 @@ Public Class Service1
                         End Try
 
                         Try
-                            sc = New System.ServiceProcess.ServiceController("Tellatra Mail")
+                            sc = New ServiceController("Tellatra Mail")
 
-                            If Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
+                            If Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) And Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                                 sc.Stop()
                                 While Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped)
                                     sc.Refresh()
@@ -255,9 +255,9 @@ Public Class Service1
                         End Try
 
                         Try
-                            sc = New System.ServiceProcess.ServiceController("Tellatra Receiber")
+                            sc = New ServiceController("Tellatra Receiber")
 
-                            If Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
+                            If Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) And Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                                 sc.Stop()
                                 While Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped)
                                     sc.Refresh()
@@ -277,9 +277,9 @@ Public Class Service1
                         End Try
 
                         Try
-                            sc = New System.ServiceProcess.ServiceController("Tellatra Receiber IP GPS")
+                            sc = New ServiceController("Tellatra Receiber IP GPS")
 
-                            If Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
+                            If Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) And Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                                 sc.Stop()
                                 While Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped)
                                     sc.Refresh()
@@ -299,9 +299,9 @@ Public Class Service1
                         End Try
 
                         Try
-                            sc = New System.ServiceProcess.ServiceController("Tellatra SMS")
+                            sc = New ServiceController("Tellatra SMS")
 
-                            If Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
+                            If Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) And Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                                 sc.Stop()
                                 While Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped)
                                     sc.Refresh()
@@ -319,9 +319,9 @@ Public Class Service1
                         End Try
 
                         Try
-                            sc = New System.ServiceProcess.ServiceController("Tellatra Telegram")
+                            sc = New ServiceController("Tellatra Telegram")
 
-                            If Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
+                            If Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) And Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                                 sc.Stop()
                                 While Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped)
                                     sc.Refresh()
@@ -339,9 +339,9 @@ Public Class Service1
                         End Try
 
                         Try
-                            sc = New System.ServiceProcess.ServiceController("Mysql")
+                            sc = New ServiceController("Mysql")
 
-                            If Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
+                            If Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) And Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                                 sc.Stop()
                                 While Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped)
                                     sc.Refresh()
@@ -361,7 +361,7 @@ Public Class Service1
 
                         'inicio de servicios
                         Try
-                            sc = New System.ServiceProcess.ServiceController("Mysql")
+                            sc = New ServiceController("Mysql")
                             ' Start is called only when the service is Stopped or StopPending. A
                             ' service that is already running is left as it is.
                             If sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
@@ -394,7 +394,7 @@ Public Class Service1
 
                         'inicio de servicios
                         Try
-                            sc = New System.ServiceProcess.ServiceController("Tellatra Control")
+                            sc = New ServiceController("Tellatra Control")
                             ' Each of the suite's services is started only after Mysql and the
                             ' databases have been reopened, in the same order they were stopped.
                             If sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
@@ -415,7 +415,7 @@ Public Class Service1
                         End Try
 
                         Try
-                            sc = New System.ServiceProcess.ServiceController("Tellatra Mail")
+                            sc = New ServiceController("Tellatra Mail")
                             If sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                                 sc.Start()
                                 While Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Running)
@@ -434,7 +434,7 @@ Public Class Service1
                         End Try
 
                         Try
-                            sc = New System.ServiceProcess.ServiceController("Tellatra Receiber")
+                            sc = New ServiceController("Tellatra Receiber")
                             If sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                                 sc.Start()
                                 While Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Running)
@@ -453,7 +453,7 @@ Public Class Service1
                         End Try
 
                         Try
-                            sc = New System.ServiceProcess.ServiceController("Tellatra Receiber IP GPS")
+                            sc = New ServiceController("Tellatra Receiber IP GPS")
                             If sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                                 sc.Start()
                                 While Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Running)
@@ -472,7 +472,7 @@ Public Class Service1
                         End Try
 
                         Try
-                            sc = New System.ServiceProcess.ServiceController("Tellatra SMS")
+                            sc = New ServiceController("Tellatra SMS")
                             If sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                                 sc.Start()
                                 While Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Running)
@@ -491,7 +491,7 @@ Public Class Service1
                         End Try
 
                         Try
-                            sc = New System.ServiceProcess.ServiceController("Tellatra Telegram")
+                            sc = New ServiceController("Tellatra Telegram")
                             If sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or sc.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                                 sc.Start()
                                 While Not sc.Status.Equals(ServiceProcess.ServiceControllerStatus.Running)

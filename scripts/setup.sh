@@ -1,0 +1,27 @@
+#!/usr/bin/env bash
+# Readies this machine for the programs and their tests; safe to run twice.
+# Debian packages, MariaDB's ODBC driver under the name the code uses, MariaDB with the programs' user,
+# the settings file %ProgramData%\tellatra\server.dll (an SQLite database standing in for the Jet file)
+# and the schema under db/.
+set -euo pipefail
+cd "$(dirname "$0")/.."
+packages="mono-complete xvfb xauth mariadb-server odbc-mariadb unixodbc libsqliteodbc sqlite3 python3-aiosmtpd"
+if ! dpkg -s $packages >/dev/null 2>&1; then
+  apt-get update -qq
+  DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $packages >/dev/null
+fi
+if ! grep -q '^\[mysql odbc 8.0 unicode driver\]' /etc/odbcinst.ini; then
+  printf '\n[mysql odbc 8.0 unicode driver]\nDescription=MariaDB Connector/ODBC\nDriver=%s\n' \
+    "$(dpkg -L odbc-mariadb | grep '/libmaodbc.so$' | head -1)" >> /etc/odbcinst.ini
+fi
+mysqladmin ping >/dev/null 2>&1 || service mariadb start >/dev/null
+mysql -e "CREATE USER IF NOT EXISTS 'tellatra'@'localhost' IDENTIFIED BY 'tellatra';
+          CREATE USER IF NOT EXISTS 'tellatra'@'%' IDENTIFIED BY 'tellatra';
+          GRANT ALL ON *.* TO 'tellatra'@'localhost'; GRANT ALL ON *.* TO 'tellatra'@'%';"
+for f in db/*.sql; do mysql < "$f"; done
+settings=/usr/share/tellatra/server.dll
+mkdir -p /usr/share/tellatra
+sqlite3 "$settings" "CREATE TABLE IF NOT EXISTS serv_com (campo_srv VARCHAR(255), campo_port VARCHAR(255),
+  campo_usr VARCHAR(255), campo_psw VARCHAR(255), lenguaje VARCHAR(255), replica VARCHAR(10), serie_esclavo VARCHAR(255));
+  INSERT INTO serv_com SELECT '127.0.0.1', '3306', 'tellatra', 'tellatra', 'Español', 'False', ''
+  WHERE NOT EXISTS (SELECT 1 FROM serv_com);"

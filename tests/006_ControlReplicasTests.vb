@@ -1,0 +1,53 @@
+Imports System.Reflection
+Imports System.ServiceProcess
+
+Public Class ControlReplicasTests
+    ' The job: replicador.reinicia = 'True' (estado '0') makes the running service stop the Tellatra services and MySQL,
+    ' start them again and reset the row.
+    <Fact>
+    Public Sub RestartRequestRestartsMysqlAndResetsTheRow()
+        Db.Exec("delete from replicador")
+        Db.Exec("insert into replicador (inicia, reinicia, estado) values ('False', 'False', '1')")
+        Dim service As New ServiceController("TellatraCtrRep")
+        service.Start()
+        Try
+            Dim uptime As Long = CLng(Db.Scalar("select variable_value from information_schema.global_status where variable_name = 'Uptime'"))
+            Dim asked As Date = Now
+            Db.Exec("update replicador set reinicia = 'True', estado = '0'")
+            Assert.True(Db.WaitFor(Function() Db.Scalar("select concat(reinicia, estado, reinicia1, estado1) from replicador") = "False1True0", 120))
+            Dim after As Long = CLng(Db.Scalar("select variable_value from information_schema.global_status where variable_name = 'Uptime'"))
+            Assert.True(after < uptime + (Now - asked).TotalSeconds - 1, "MySQL was not restarted")
+            service.Refresh()
+            Assert.Equal(ServiceControllerStatus.Running, service.Status)
+        Finally
+            service.Stop()
+            Db.WaitFor(Function()
+                           service.Refresh()
+                           Return service.Status = ServiceControllerStatus.Stopped
+                       End Function, 30)
+        End Try
+    End Sub
+
+    ' base_dat reads the settings from the Jet file (the SQLite stand-in) through Existe and OpenSchema.
+    <Fact>
+    Public Sub SettingsComeFromTheJetFile()
+        Dim svc As New Control_Replica_s.Service1
+        Control_Replica_s.Module1.server_rst = New ADODB.Recordset
+        Dim ok As Boolean = CBool(GetType(Control_Replica_s.Service1).GetMethod("base_dat", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(svc, Nothing))
+        Assert.True(ok)
+        Assert.Equal("127.0.0.1", Control_Replica_s.Module1.server_rst.Fields("campo_srv").Value.ToString)
+        Assert.False(Control_Replica_s.Module1.Existe(Control_Replica_s.Module1.serv_cn, "no_such_table"))
+    End Sub
+
+    ' errors_log writes through a parameterised Command, after valida_textbox has removed the characters it strips.
+    <Fact>
+    Public Sub ErrorsAreLoggedWithoutStrippedCharacters()
+        Dim svc As New Control_Replica_s.Service1
+        Control_Replica_s.Module1.server_rst = New ADODB.Recordset
+        GetType(Control_Replica_s.Service1).GetMethod("base_dat", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(svc, Nothing)
+        Control_Replica_s.Module1.base_datver()
+        Dim tag As String = "t006-" & Guid.NewGuid.ToString("N")
+        Control_Replica_s.Module1.errors_log("a\b[c]{d}|e ""f"" & 'g'", tag)
+        Assert.Equal("abcde f  'g'", Db.Scalar("select mensaje from errors_hst where evento = '" & tag & "'", "errors_log"))
+    End Sub
+End Class
