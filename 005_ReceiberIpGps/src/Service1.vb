@@ -141,10 +141,9 @@ End Sub
                             If rst_rec_ip_ebs.Fields("puerto_ebs").Value.ToString <> "" Then
 
                                 ' Each pass sleeps about 1 s, so the alarm fires after at least 31
-                                ' passes. This loop never resets contador_gps, so once it is past
-                                ' 30, every later pass records another alarm and restarts the
-                                ' listener.
+                                ' passes without data; the count then starts again.
                                 If contador_gps > 30 Then
+                                    contador_gps = 0
                                     registra_falla_grps("GPS EBS")
                                     receiber_ebs.reiniciar_conexion_rcb_ebs()
                                 Else
@@ -164,6 +163,7 @@ End Sub
                             If rst_rec_ip_ebs.Fields("puerto_sky").Value.ToString <> "" Then
                                 ' Same rule as the EBS port, using contador_sky and puerto_sky.
                                 If contador_sky > 30 Then
+                                    contador_sky = 0
                                     registra_falla_grps("GPS SKY")
                                     receiber_sky.reiniciar_conexion_rcb_sky()
                                 Else
@@ -232,7 +232,6 @@ End Sub
         Try
             ' Clearing the thread fields does not stop the loops. They are foreground threads and
             ' end only with the Kill below.
-            System.Windows.Forms.Application.ExitThread()
             thread_carga_ip = Nothing
             thread_contador = Nothing
 
@@ -249,7 +248,6 @@ End Sub
 
                 rst_rec_ip_ebs = Nothing
             End If
-            System.Windows.Forms.Application.ExitThread()
 
             Threading.Thread.Sleep(500)
             ' Ends the whole process at once, so nothing placed after this line in OnStop runs.
@@ -369,7 +367,7 @@ End Sub
                  & "','" & "RECEIVER" _
                 & "','" & "FAILURE RECEPTION PORT" _
                & "','" & "1" _
-              & "','" & "FRPI" _
+              & "','" & "FPRI" _
              & "','" & "FAILURE " & texto_sql(tipo_port) & "  RECEPTION PORT" _
              & "','" & "001" _
             & "','" & "0" _

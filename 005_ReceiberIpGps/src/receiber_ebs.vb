@@ -76,17 +76,16 @@ Module receiber_ebs
                             procesa_mensaje(Mid(trama_xml, posicion_Inicio + 4, posicion_Fin - (posicion_Inicio + 4)))
                         End If
 
-                        While InStr(posicion_Fin + 3, trama_xml, "<msg") > 0
-                            posicion_Inicio = InStr(posicion_Fin + 3, trama_xml, "<msg")
+                        While InStr(posicion_Fin + 2, trama_xml, "<msg") > 0
+                            posicion_Inicio = InStr(posicion_Fin + 2, trama_xml, "<msg")
                             posicion_Fin = InStr(posicion_Inicio + 4, trama_xml, "/>")
                             procesa_mensaje(Mid(trama_xml, posicion_Inicio + 4, posicion_Fin - (posicion_Inicio + 4)))
-                            posicion_Fin = posicion_Fin + 3
                         End While
 
 
                         If Not Server_ebs Is Nothing Then
                             If ServerOn_ebs = True Then
-                                Dim clave As String = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "UTF-8" & Chr(34) & Chr(34) & Chr(63) & ">" & "<xml_al>" & "<msg command=" & Chr(34) & "commit" & Chr(34) & " sq=" & Chr(34) & sq & Chr(34) & "/></xml_al>"
+                                Dim clave As String = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "UTF-8" & Chr(34) & Chr(63) & ">" & "<xml_al>" & "<msg command=" & Chr(34) & "commit" & Chr(34) & " sq=" & Chr(34) & sq & Chr(34) & "/></xml_al>"
                                 Server_ebs.Send(Sock, clave)
                             End If
                         End If
@@ -250,7 +249,8 @@ Module receiber_ebs
                 End If
             End If
         Catch ex As Exception
-            MsgBox(ex.Message)
+            eventlog_Ip_Gps.WriteEntry("Servicios Receiber IP Gps EBS - escuchar - " & ex.Message)
+            errors_log(ex.Message, "Servicios Receiber IP Gps EBS - escuchar")
             Err.Clear()
         End Try
     End Sub

@@ -182,10 +182,10 @@ Module receiber_sky
         Try
 
             If Not Directory.Exists(Environ("homedrive") & "\tellatra_temp\hst_receiber_sky") Then
-                Directory.CreateDirectory(Environ("homedrive") & "\tellatra_temp\hst_receiber_ebs")
+                Directory.CreateDirectory(Environ("homedrive") & "\tellatra_temp\hst_receiber_sky")
             End If
 
-            Dim strFichero As String = Environ("homedrive") & "\tellatra_temp\hst_receiber_ebs\" & Format(Now.ToUniversalTime.ToLocalTime, "ddMMyyyy") & ".txt"
+            Dim strFichero As String = Environ("homedrive") & "\tellatra_temp\hst_receiber_sky\" & Format(Now.ToUniversalTime.ToLocalTime, "ddMMyyyy") & ".txt"
             Dim objEscribir As StreamWriter = New StreamWriter(strFichero, True)
 
             objEscribir.WriteLine(Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & " " & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & " " & mensaje)
@@ -207,7 +207,7 @@ Module receiber_sky
         ' running.
         Try
 
-            dbs.Execute("update puerto_ip_sky set estado_ebs = 'False'")
+            dbs.Execute("update puerto_ip_gps set estado_sky = 'False'")
             rst_rec_ip_ebs.Requery()
 
             If Not rst_rec_ip_ebs.EOF Then
@@ -247,7 +247,7 @@ Module receiber_sky
                     ReDim InUse_sky(63)
                     ' Pending Connections, Port
                     Server_sky.Listen(64, CInt(rst_rec_ip_ebs.Fields("puerto_sky").Value.ToString), Nothing)
-                    dbs.Execute("update puerto_ip_gps set estado_ebs = 'True'")
+                    dbs.Execute("update puerto_ip_gps set estado_sky = 'True'")
 
                     eventlog_Ip_Gps.WriteEntry("Now serving.")
                 End If

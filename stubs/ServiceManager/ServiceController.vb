@@ -56,6 +56,8 @@ Public Class ServiceController
             Run("service", "mariadb start")
         ElseIf RunningPid() = 0 Then
             If Not IO.File.Exists(ProgramPath(ServiceName)) Then Throw New InvalidOperationException("Cannot start service " & ServiceName)
+            ' mono-service does not start while its lock file exists; a service that ended by Kill leaves it behind.
+            IO.File.Delete(LockPath())
             Run("mono-service", "-l:" & LockPath() & " -d:" & IO.Path.GetDirectoryName(ProgramPath(ServiceName)) & " " & ProgramPath(ServiceName))
         End If
     End Sub
