@@ -23,5 +23,5 @@ settings=/usr/share/tellatra/server.dll
 mkdir -p /usr/share/tellatra
 sqlite3 "$settings" "CREATE TABLE IF NOT EXISTS serv_com (campo_srv VARCHAR(255), campo_port VARCHAR(255),
   campo_usr VARCHAR(255), campo_psw VARCHAR(255), lenguaje VARCHAR(255), replica VARCHAR(10), serie_esclavo VARCHAR(255));
-  INSERT INTO serv_com SELECT '127.0.0.1', '3306', 'tellatra', 'tellatra', 'Español', 'False', ''
+  INSERT INTO serv_com (campo_srv, campo_port, campo_usr, campo_psw, lenguaje, replica, serie_esclavo) SELECT '127.0.0.1', '3306', 'tellatra', 'tellatra', 'Español', 'False', ''
   WHERE NOT EXISTS (SELECT 1 FROM serv_com);"
