@@ -5,7 +5,7 @@
 # and the schema under db/.
 set -euo pipefail
 cd "$(dirname "$0")/.."
-packages="mono-complete xvfb xauth mariadb-server odbc-mariadb unixodbc libsqliteodbc sqlite3 python3-aiosmtpd"
+packages="mono-complete xvfb xauth mariadb-server odbc-mariadb unixodbc libsqliteodbc sqlite3 python3-aiosmtpd openssl ca-certificates-mono"
 if ! dpkg -s $packages >/dev/null 2>&1; then
   apt-get update -qq
   DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $packages >/dev/null
@@ -25,3 +25,12 @@ sqlite3 "$settings" "CREATE TABLE IF NOT EXISTS serv_com (campo_srv VARCHAR(255)
   campo_usr VARCHAR(255), campo_psw VARCHAR(255), lenguaje VARCHAR(255), replica VARCHAR(10), serie_esclavo VARCHAR(255));
   INSERT INTO serv_com (campo_srv, campo_port, campo_usr, campo_psw, lenguaje, replica, serie_esclavo) SELECT '127.0.0.1', '3306', 'tellatra', 'tellatra', 'Español', 'False', ''
   WHERE NOT EXISTS (SELECT 1 FROM serv_com);"
+# The certificate of the SMTP stand-in (stubs/Smtp), trusted by Mono through the system store.
+if [ ! -f /etc/tellatra/smtp-cert.pem ]; then
+  mkdir -p /etc/tellatra
+  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=127.0.0.1" \
+    -addext "subjectAltName=IP:127.0.0.1,DNS:127.0.0.1,DNS:localhost" -addext "basicConstraints=critical,CA:TRUE" \
+    -keyout /etc/tellatra/smtp-key.pem -out /etc/tellatra/smtp-cert.pem 2>/dev/null
+  cp /etc/tellatra/smtp-cert.pem /usr/local/share/ca-certificates/tellatra-smtp.crt
+  update-ca-certificates >/dev/null
+fi

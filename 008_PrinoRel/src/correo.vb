@@ -521,7 +521,7 @@ Public Class correo
                                                        rst_correo.Fields("mensaje").Value.ToString, word_fecha, fecha_emp, word_hora, _
                                                        hora_emp, word_account, acc_emp, word_nom_cuenta, nom_account_emp, word_num_part, _
                                                        num_part_emp, word_part, part_emp, word_tipo_even, tipo_emp, word_zon_user, desc_emp, word_url, _
-                                                       url_emp, word_url_cam, "", rst_correo.Fields("ssl_1").Value.ToString, rst_correo.Fields("correo").Value.ToString, _
+                                                       url_emp, word_url_cam, url_cam_emp, rst_correo.Fields("ssl_1").Value.ToString, rst_correo.Fields("correo").Value.ToString, _
                                                        rst_correo.Fields("Usuario").Value.ToString, rst_correo.Fields("clave").Value.ToString) Then
 
                                         End If
@@ -530,7 +530,7 @@ Public Class correo
                                                      word_fecha, fecha_emp, word_hora, _
                                                    hora_emp, word_account, acc_emp, word_nom_cuenta, nom_account_emp, word_num_part, _
                                                    num_part_emp, word_part, part_emp, word_tipo_even, tipo_emp, word_zon_user, desc_emp, word_url, _
-                                                   url_emp, word_url_cam, "", array_correo(2), array_correo(5), _
+                                                   url_emp, word_url_cam, url_cam_emp, array_correo(2), array_correo(5), _
                                                    array_correo(3), array_correo(4))
                                     End If
                                 Catch ex As Exception
@@ -544,6 +544,9 @@ Public Class correo
                                         carga_hst_db(Format(Now().ToUniversalTime().ToLocalTime(), "yyyy-MM-dd"), FormatDateTime(Now().ToUniversalTime().ToLocalTime(), DateFormat.ShortTime), "Correo Enviado Dirección(s): " + dir_mail_job)
                                     End If
                                 End Try
+                            Else
+                                ' A row without an account is dropped so it cannot hold up the queue.
+                                ejecuta_con_parametros(dbs, "delete from correos where id = ?", correos_query.Fields("id").Value)
                             End If
                         Else
                             ' An empty queue gets a placeholder row with cuenta '@'; the next pass
@@ -588,7 +591,7 @@ siguiente_ciclo:
                         rst_logs = Nothing
                     End If
                 End Try
-
+                Thread.Sleep(1000)
             End While
         Catch ex As Exception
             eventlog_mail.WriteEntry("Error Envio mail " + ex.Message)
