@@ -16,7 +16,7 @@ if [ -z "${DISPLAY:-}" ]; then
 fi
 # The SMTP stand-in, unless one already listens.
 if ! (exec 3<>/dev/tcp/127.0.0.1/2525) 2>/dev/null; then
-  python3 -W ignore stubs/Smtp/serve.py >/tmp/tellatra_smtp.log 2>&1 & smtp=$!
+  /usr/bin/python3 -W ignore stubs/Smtp/serve.py >/tmp/tellatra_smtp.log 2>&1 & smtp=$!
 fi
 cd bin
 mono "$runner" Tests.dll -parallel none -noshadow -xml "$root/bin/results.xml" "$@"
