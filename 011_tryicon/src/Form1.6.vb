@@ -14,7 +14,7 @@ Partial Public Class Form1
         Try
             ' The constructor does not check that the service exists. An unknown name surfaces
             ' when Status is first read, and the catch turns it into the error balloon.
-            Dim switch_service = New System.ServiceProcess.ServiceController("Tellatra Receiber IP GPS")
+            Dim switch_service = New ServiceController("Tellatra Receiber IP GPS")
             If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                 switch_service.Start()
                 If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Running) Then
@@ -38,7 +38,7 @@ Partial Public Class Form1
 
     Private Sub stop_receiber_click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
-            Dim switch_service = New System.ServiceProcess.ServiceController("Tellatra Receiber")
+            Dim switch_service = New ServiceController("Tellatra Receiber")
             If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
                 switch_service.Stop()
                 ' Status is a cached value, so Refresh has to run on every pass; without it the
@@ -60,7 +60,7 @@ Partial Public Class Form1
             End If
             ' Tellatra Eventos is only reached after Tellatra Receiber has been read as Stopped.
             ' If anything for Receiber throws, the catch runs and Eventos is left as it was.
-            Dim switch_service1 = New System.ServiceProcess.ServiceController("Tellatra Eventos")
+            Dim switch_service1 = New ServiceController("Tellatra Eventos")
             If switch_service1.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False Or switch_service1.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
                 switch_service1.Stop()
                 ' There is no wait loop for Eventos, so StopPending is accepted as well. The
@@ -83,7 +83,9 @@ Partial Public Class Form1
 #End Region
 
     Private Sub salir_menu_click(ByVal sender As Object, ByVal e As System.EventArgs)
-        ' Closing this form is the exit path from the tray menu.
+        ' Closing this form is the exit path from the tray menu. Mono ignores Close on a disabled
+        ' form (the designer sets Enabled = False), so the form is enabled first.
+        Me.Enabled = True
         Me.Close()
     End Sub
 
@@ -93,7 +95,7 @@ Partial Public Class Form1
 
     Private Sub start_control_click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
-            Dim switch_service = New System.ServiceProcess.ServiceController("Tellatra Control")
+            Dim switch_service = New ServiceController("Tellatra Control")
             If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                 switch_service.Start()
                 Do Until switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Running)
@@ -111,7 +113,7 @@ Partial Public Class Form1
             ' TellatraCtrRep is handled only after Tellatra Control, in the same Try, so an error
             ' on Control means it is never attempted. It is started only from Stopped, not from
             ' StopPending, and success gives no balloon.
-            switch_service = New System.ServiceProcess.ServiceController("TellatraCtrRep")
+            switch_service = New ServiceController("TellatraCtrRep")
             If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Then
                 switch_service.Start()
                 Do Until switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Running)
@@ -131,7 +133,7 @@ Partial Public Class Form1
 
     Private Sub stop_control_click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
-            Dim switch_service = New System.ServiceProcess.ServiceController("Tellatra Control")
+            Dim switch_service = New ServiceController("Tellatra Control")
             If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
                 switch_service.Stop()
                 Do Until switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped)
@@ -157,7 +159,7 @@ Partial Public Class Form1
 
     Private Sub hst_telegram_click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
-            Dim switch_service = New System.ServiceProcess.ServiceController("Tellatra Telegram")
+            Dim switch_service = New ServiceController("Tellatra Telegram")
             If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
                 ' The Telegram history form opens from the same service check that guards the
                 ' other Telegram actions. Errors are shown in a message box instead of a balloon.
@@ -176,7 +178,7 @@ Partial Public Class Form1
 
     Private Sub rec_telegram_click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
-            Dim switch_service = New System.ServiceProcess.ServiceController("Tellatra Telegram")
+            Dim switch_service = New ServiceController("Tellatra Telegram")
             If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
                 Dim rs As New ADODB.Recordset
                 ' Only the first row of whats_cfg is read. A missing row, a null password or an
@@ -216,7 +218,7 @@ Partial Public Class Form1
 
     Private Sub start_telegram_click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
-            Dim switch_service = New System.ServiceProcess.ServiceController("Tellatra Telegram")
+            Dim switch_service = New ServiceController("Tellatra Telegram")
             If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                 switch_service.Start()
                 Do Until switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Running)
@@ -239,7 +241,7 @@ Partial Public Class Form1
 
     Private Sub stop_telegram_click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
-            Dim switch_service = New System.ServiceProcess.ServiceController("Tellatra Telegram")
+            Dim switch_service = New ServiceController("Tellatra Telegram")
             If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
                 switch_service.Stop()
                 Do Until switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped)
@@ -283,7 +285,7 @@ Partial Public Class Form1
 
     Private Sub hst_correo_click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
-            Dim switch_service = New System.ServiceProcess.ServiceController("Tellatra Mail")
+            Dim switch_service = New ServiceController("Tellatra Mail")
             If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
                 ' The mail history form is opened the same way as the Telegram one, guarded by the
                 ' status of Tellatra Mail.
@@ -300,7 +302,7 @@ Partial Public Class Form1
 
     Private Sub start_correo_click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
-            Dim switch_service = New System.ServiceProcess.ServiceController("Tellatra Mail")
+            Dim switch_service = New ServiceController("Tellatra Mail")
             If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                 switch_service.Start()
                 ' The same unbounded Refresh and DoEvents wait as the other start handlers. It
@@ -326,7 +328,7 @@ Partial Public Class Form1
 
     Private Sub stop_correo_click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
-            Dim switch_service = New System.ServiceProcess.ServiceController("Tellatra Mail")
+            Dim switch_service = New ServiceController("Tellatra Mail")
             If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
                 switch_service.Stop()
                 Do Until switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped)
@@ -352,7 +354,7 @@ Partial Public Class Form1
 
     Private Sub stop_receiber_gps_click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
-            Dim switch_service = New System.ServiceProcess.ServiceController("Tellatra Receiber IP GPS")
+            Dim switch_service = New ServiceController("Tellatra Receiber IP GPS")
             If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
                 switch_service.Stop()
                 ' Stopping the GPS receiver waits for Stopped before showing the balloon. The

@@ -750,7 +750,7 @@ Partial Public Class Form1
 
                 ' There is no WHERE clause, so every row of puerto_ip gets the flag. The value is
                 ' the string 'True'. The update runs on dbs while recordx is still open read-only.
-                dbs.Execute("Update puerto_ip set conectar = 'True'")
+                dbs.Execute("Update puerto_ip set conectar_ip1 = 'True'")
 
             End If
 

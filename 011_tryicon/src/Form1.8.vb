@@ -47,7 +47,7 @@ Partial Public Class Form1
         Try
             server_rst.Open("select * from puerto_ip", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If server_rst.EOF = False Then
-                dbs.Execute("Update puerto_ip set conectar1 = 'True'")
+                dbs.Execute("Update puerto_ip set conectar_ip2 = 'True'")
             End If
             server_rst.Close()
             server_rst = Nothing
@@ -63,7 +63,7 @@ Partial Public Class Form1
         Try
             server_rst.Open("select * from puerto_ip", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If server_rst.EOF = False Then
-                dbs.Execute("Update puerto_ip set conectar2 = 'True'")
+                dbs.Execute("Update puerto_ip set conectar_ip3 = 'True'")
             End If
             server_rst.Close()
             server_rst = Nothing

@@ -7,7 +7,6 @@ Partial Public Class Form1
   Inherits System.Windows.Forms.Form
 
   Dim serv_cn As ADODB.Connection
-  Dim idioma As String
   Private thread_conexion As Thread
 
   Dim mensaje_tmp As String
@@ -23,6 +22,32 @@ Partial Public Class Form1
 
   Friend WithEvents NotifyIcon1 As System.Windows.Forms.NotifyIcon
   Friend WithEvents ContextMenuStrip1 As System.Windows.Forms.ContextMenuStrip
+  ' Tray menu items, created in code by crear_menus and the crear_menu_* routines.
+  Dim menu_salir, menu_conf_web As ToolStripMenuItem
+  Dim menu_control, menu_control_start, menu_control_stop, menu_control_status As ToolStripMenuItem
+  Dim menu_receiber_gps, menu_receiber_gps_start, menu_receiber_gps_stop, menu_receiber_gps_status, menu_receiber_gps_ebs, menu_receiber_gps_ebs_status, menu_receiber_gps_ebs_start, menu_receiber_gps_sky, menu_receiber_gps_sky_status, menu_receiber_gps_sky_start, menu_receiber_gps_sky_AccTable As ToolStripMenuItem
+  Dim menu_correo, menu_correo_start, menu_correo_stop, menu_correo_status, menu_correo_hst As ToolStripMenuItem
+  Dim menu_telegram, menu_telegram_start, menu_telegram_stop, menu_telegram_status, menu_telegram_hst, menu_telegram_rec As ToolStripMenuItem
+  Dim menu_receiber_start, menu_receiber_stop, menu_receiber_status, menu_receiber_serial As ToolStripMenuItem
+  Dim menu_receiber_ip1, menu_receiber_ip1_status, menu_receiber_ip1_start, menu_receiber_ip1_mensaje, menu_receiber_ip1_revisar As ToolStripMenuItem
+  Dim menu_receiber_ip2, menu_receiber_ip2_status, menu_receiber_ip2_start, menu_receiber_ip2_mensaje, menu_receiber_ip2_revisar As ToolStripMenuItem
+  Dim menu_receiber_ip3, menu_receiber_ip3_status, menu_receiber_ip3_start, menu_receiber_ip3_mensaje, menu_receiber_ip3_revisar As ToolStripMenuItem
+  Dim menu_receiber_risco, menu_receiber_risco_status, menu_receiber_risco_start, menu_receiber_risco_mensaje, menu_receiber_risco_revisar As ToolStripMenuItem
+  Dim menu_receiber_sia, menu_receiber_sia_status, menu_receiber_sia_start, menu_receiber_sia_mensaje, menu_receiber_sia_revisar As ToolStripMenuItem
+  Dim menu_receiber_netio, menu_receiber_netio_status, menu_receiber_netio_start, menu_receiber_netio_mensaje, menu_receiber_netio_revisar As ToolStripMenuItem
+  Dim menu_receiber_ajax, menu_receiber_ajax_status, menu_receiber_ajax_start, menu_receiber_ajax_mensaje, menu_receiber_ajax_revisar As ToolStripMenuItem
+  Dim menu_receiber_ademco_ip, menu_receiber_ademco_ip_status, menu_receiber_ademco_ip_start, menu_receiber_ademco_ip_mensaje, menu_receiber_ademco_ip_revisar As ToolStripMenuItem
+  Dim menu_receiber_ademco_listen, menu_receiber_ademco_listen_status, menu_receiber_ademco_listen_start, menu_receiber_ademco_listen_mensaje, menu_receiber_ademco_listen_revisar As ToolStripMenuItem
+  Dim menu_receiber_pm, menu_receiber_pm_status, menu_receiber_pm_start, menu_receiber_pm_mensaje, menu_receiber_pm_revisar As ToolStripMenuItem
+  Dim menu_receiber_serial1, menu_receiber_serial1_status, menu_receiber_serial1_start, menu_receiber_serial1_mensaje, menu_receiber_serial1_revisar As ToolStripMenuItem
+  Dim menu_receiber_serial2, menu_receiber_serial2_status, menu_receiber_serial2_start, menu_receiber_serial2_mensaje, menu_receiber_serial2_revisar As ToolStripMenuItem
+  Dim menu_receiber_serial3, menu_receiber_serial3_status, menu_receiber_serial3_start, menu_receiber_serial3_mensaje, menu_receiber_serial3_revisar As ToolStripMenuItem
+  Dim menu_receiber_serial4, menu_receiber_serial4_status, menu_receiber_serial4_start, menu_receiber_serial4_mensaje, menu_receiber_serial4_revisar As ToolStripMenuItem
+  Dim menu_receiber_serial5, menu_receiber_serial5_status, menu_receiber_serial5_start, menu_receiber_serial5_mensaje, menu_receiber_serial5_revisar As ToolStripMenuItem
+  Dim menu_receiber_serial6, menu_receiber_serial6_status, menu_receiber_serial6_start, menu_receiber_serial6_mensaje, menu_receiber_serial6_revisar As ToolStripMenuItem
+  Dim menu_receiber_serial7, menu_receiber_serial7_status, menu_receiber_serial7_start, menu_receiber_serial7_mensaje, menu_receiber_serial7_revisar As ToolStripMenuItem
+  Dim menu_receiber_serial8, menu_receiber_serial8_status, menu_receiber_serial8_start, menu_receiber_serial8_mensaje, menu_receiber_serial8_revisar As ToolStripMenuItem
+  Dim menu_sms1_status, menu_sms2_status, menu_sms3_status, menu_sms4_status, menu_sms_Web1_status, menu_sms_Web2_status, menu_sms_start, menu_sms_stop, menu_sms_hst As ToolStripMenuItem
 
 
   Public Sub New()
