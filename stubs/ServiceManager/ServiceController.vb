@@ -69,14 +69,16 @@ Public Class ServiceController
         End If
         Dim pid As Integer = RunningPid()
         If pid = 0 Then Return
+        ' mono-service runs OnStop on TERM; a service whose threads outlive it for 10 s is ended as the service manager would.
         Run("kill", "-TERM " & pid)
-        ' A service whose OnStop does not end within 20 s is ended as the service manager would.
-        Dim killer As New Threading.Thread(Sub()
-                                               Threading.Thread.Sleep(20000)
-                                               If RunningPid() = pid Then Run("kill", "-KILL " & pid)
-                                           End Sub)
-        killer.IsBackground = True
-        killer.Start()
+        For i As Integer = 1 To 100
+            If Not Alive(pid) Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        If Alive(pid) Then Run("kill", "-KILL " & pid)
+        While Alive(pid)
+            Threading.Thread.Sleep(100)
+        End While
     End Sub
 
     Private Shared Function IsMysql(name As String) As Boolean
@@ -94,10 +96,20 @@ Public Class ServiceController
     Private Function RunningPid() As Integer
         Dim pid As Integer
         Try
-            If Integer.TryParse(IO.File.ReadAllText(LockPath()).Trim(), pid) AndAlso IO.Directory.Exists("/proc/" & pid) Then Return pid
+            If Integer.TryParse(IO.File.ReadAllText(LockPath()).Trim(), pid) AndAlso Alive(pid) Then Return pid
         Catch ex As IO.IOException
         End Try
         Return 0
+    End Function
+
+    ' A process that has ended but is not yet reaped (state Z) counts as ended.
+    Private Shared Function Alive(pid As Integer) As Boolean
+        Try
+            Dim stat As String = IO.File.ReadAllText("/proc/" & pid & "/stat")
+            Return stat.Substring(stat.LastIndexOf(")"c) + 2, 1) <> "Z"
+        Catch ex As IO.IOException
+            Return False
+        End Try
     End Function
 
     Private Shared Function MysqlAnswers() As Boolean
