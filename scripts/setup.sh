@@ -14,6 +14,11 @@ if ! grep -q '^\[mysql odbc 8.0 unicode driver\]' /etc/odbcinst.ini; then
   printf '\n[mysql odbc 8.0 unicode driver]\nDescription=MariaDB Connector/ODBC\nDriver=%s\n' \
     "$(dpkg -L odbc-mariadb | grep '/libmaodbc.so$' | head -1)" >> /etc/odbcinst.ini
 fi
+# Table names are case-insensitive, as on the Windows servers the code was written for.
+if [ ! -f /etc/mysql/mariadb.conf.d/99-tellatra.cnf ]; then
+  printf '[mysqld]\nlower_case_table_names=1\n' > /etc/mysql/mariadb.conf.d/99-tellatra.cnf
+  service mariadb stop >/dev/null 2>&1 || true
+fi
 mysqladmin ping >/dev/null 2>&1 || service mariadb start >/dev/null
 mysql -e "CREATE USER IF NOT EXISTS 'tellatra'@'localhost' IDENTIFIED BY 'tellatra';
           CREATE USER IF NOT EXISTS 'tellatra'@'%' IDENTIFIED BY 'tellatra';
@@ -22,9 +27,10 @@ for f in db/*.sql; do mysql < "$f"; done
 settings=/usr/share/tellatra/server.dll
 mkdir -p /usr/share/tellatra
 sqlite3 "$settings" "CREATE TABLE IF NOT EXISTS serv_com (campo_srv VARCHAR(255), campo_port VARCHAR(255),
-  campo_usr VARCHAR(255), campo_psw VARCHAR(255), lenguaje VARCHAR(255), replica VARCHAR(10), serie_esclavo VARCHAR(255));
+  campo_usr VARCHAR(255), campo_psw VARCHAR(255), lenguaje VARCHAR(255), replica VARCHAR(10), serie_esclavo VARCHAR(255), justphone VARCHAR(10));
   INSERT INTO serv_com (campo_srv, campo_port, campo_usr, campo_psw, lenguaje, replica, serie_esclavo) SELECT '127.0.0.1', '3306', 'tellatra', 'tellatra', 'Español', 'False', ''
   WHERE NOT EXISTS (SELECT 1 FROM serv_com);"
+cp 012_Tellatra/sounds/s*.wav /usr/share/tellatra/
 # The certificate of the SMTP stand-in (stubs/Smtp), trusted by Mono through the system store.
 if [ ! -f /etc/tellatra/smtp-cert.pem ]; then
   mkdir -p /etc/tellatra

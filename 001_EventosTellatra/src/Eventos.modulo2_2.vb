@@ -9,7 +9,7 @@ Partial Module Module2_2
     ''' record goes through temp_dat_id_m2 or hist_dat_id, depending on whether the device has a row
     ''' in deshabilita_est, and then starts a notification thread.
     ''' </summary>
-    Private Sub apertura_CID(array_apertura_m2() As Object)
+    Friend Sub apertura_CID(array_apertura_m2() As Object)
 
         '************************************
         'Procedimiento recibe el evento 401

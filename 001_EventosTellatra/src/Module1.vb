@@ -145,7 +145,7 @@ Module Module1
                 End If
             Else
                 If idioma = "English" Then
-                    If hist_dat(cuenta, num_part, codigo, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", "NO FOUND", "NO FOUND", FormatDateTime(Now.ToUniversalTime.ToLocalTime, DateFormat.LongTime), FormatDateTime(Now.ToUniversalTime.ToLocalTime, DateFormat.LongTime), "Despacho Automático del Sistema", receptor, linea) = True Then
+                    If hist_dat(cuenta, num_part, codigo, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", "NO FOUND", "NO FOUND", FormatDateTime(Now.ToUniversalTime.ToLocalTime, DateFormat.LongTime), FormatDateTime(Now.ToUniversalTime.ToLocalTime, DateFormat.LongTime), "Automatic Dispatch System", receptor, linea) = True Then
 
                     End If
                 Else
@@ -286,7 +286,7 @@ Module Module1
     ''' sent as an empty string, and the size is at least 1 so an empty string still gets a valid
     ''' parameter size.
     ''' </summary>
-    Private Function comando_sql(conexion As ADODB.Connection, sql As String, ParamArray valores() As Object) As ADODB.Command
+    Friend Function comando_sql(conexion As ADODB.Connection, sql As String, ParamArray valores() As Object) As ADODB.Command
         Dim comando As New ADODB.Command
         comando.ActiveConnection = conexion
         comando.CommandText = sql

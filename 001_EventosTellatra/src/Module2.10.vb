@@ -10,7 +10,7 @@ Partial Module Module2
     ''' fallback pass labels it with the zone or partition description instead. Each pass picks a
     ''' label in a fixed order: after-hours, then past-schedule, then the event's own description.
     ''' </summary>
-    Private Sub apertura_CID(array_apertura_m0 As Object())
+    Friend Sub apertura_CID(array_apertura_m0 As Object())
 
         ' Values are read only by position, so the caller must fill all sixteen slots (0 to 15) in
         ' exactly this order; a shifted slot would silently put, for example, the time into the

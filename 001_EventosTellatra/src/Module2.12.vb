@@ -8,7 +8,7 @@ Partial Module Module2
     ''' instead. Either pass writes one history entry and starts one notification thread. Both
     ''' passes pick the outcome in the same order: after-hours first, then late, then normal.
     ''' </summary>
-    Private Sub apertura_NT(array_apertura_m0_nt_m0_m0 As Object())
+    Friend Sub apertura_NT(array_apertura_m0_nt_m0_m0 As Object())
         ' The caller packs fifteen positional values, and nothing here checks them by name, so the
         ' index order below must match how the array was built.
         Dim cta_m As Object = array_apertura_m0_nt_m0_m0(0)

@@ -12,7 +12,7 @@ Partial Module Module2
     ''' SMS/e-mail check on its own thread. The caller must pass at least twelve elements, read by
     ''' position from index 0 to 11.
     ''' </summary>
-    Private Sub autotest_CID(array_test_m0 As Object())
+    Friend Sub autotest_CID(array_test_m0 As Object())
 
         Dim cuentamst As Object = array_test_m0(0)
         Dim num_part As Object = array_test_m0(1)

@@ -13,7 +13,7 @@ Partial Module Module2
     ''' closing tasks run, and a notification thread is started. Errors inside the Try blocks are
     ''' logged and not rethrown, so the caller gets no result or failure signal from those parts.
     ''' </summary>
-    Private Sub cierre_CID(ByVal array_cierre_cid_m0 As Object())
+    Friend Sub cierre_CID(ByVal array_cierre_cid_m0 As Object())
 
         Dim cuenta_m_cid_m0 As Object = array_cierre_cid_m0(0)
         Dim num_part_m_cid_m0 As Object = array_cierre_cid_m0(1)

@@ -11,7 +11,7 @@ Partial Module Module2
     ''' no user is recorded, it falls back to recording under the event's own text. Either way it
     ''' runs the follow-up closing tasks and starts a notification thread.
     ''' </summary>
-    Private Sub cierre_NT(array_cierre_NT_m0 As Object())
+    Friend Sub cierre_NT(array_cierre_NT_m0 As Object())
 
         ' Slots 0 to 13 are read by position, so callers must fill the array in exactly this order
         ' and with at least 14 elements.

@@ -46,9 +46,9 @@ Partial Module Module2
                         arr(0) = cuenta_desh_m0
                         arr(1) = num_part_m0_desh
                         arr(2) = codigo_m0_desh
-                        arr(3) = "cuenta_Cta_desh_m0 DESHABILITADA"
+                        arr(3) = "CUENTA DESHABILITADA"
                         arr(4) = "9"
-                        arr(5) = "cuenta_Cta_desh_m0 DESHABILITADA"
+                        arr(5) = "CUENTA DESHABILITADA"
                         arr(6) = ADOR_m0_desh.Fields("nom_cuenta").Value.ToString
                         arr(7) = ADOR_m0_desh.Fields("particion").Value.ToString
                         arr(8) = Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss")
@@ -80,9 +80,9 @@ Partial Module Module2
                         arr(0) = cuenta_desh_m0
                         arr(1) = num_part_m0_desh
                         arr(2) = codigo_m0_desh
-                        arr(3) = "cuenta_Cta_desh_m0 DESHABILITADA"
+                        arr(3) = "CUENTA DESHABILITADA"
                         arr(4) = "9"
-                        arr(5) = "cuenta_Cta_desh_m0 DESHABILITADA"
+                        arr(5) = "CUENTA DESHABILITADA"
                         arr(6) = "NO ENCONTRADO"
                         arr(7) = "NO ENCONTRADO"
                         arr(8) = Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss")
@@ -137,7 +137,7 @@ Partial Module Module2
         End Try
     End Sub
 
-    Private Function event_call(ByVal cuenta_evt_call0 As String, ByVal num_part_evt_call0 As String, ByVal codigo_evt_call0 As String, ByVal us_zn_evt_call0 As String, ByVal canal_evt_call0 As String, ByVal receptor_evt_call0 As String, ByVal linea_evt_call0 As String) As Boolean
+    Friend Function event_call(ByVal cuenta_evt_call0 As String, ByVal num_part_evt_call0 As String, ByVal codigo_evt_call0 As String, ByVal us_zn_evt_call0 As String, ByVal canal_evt_call0 As String, ByVal receptor_evt_call0 As String, ByVal linea_evt_call0 As String) As Boolean
         Dim estab_call_m0 As String
         Dim num_part_evt_call0_int As Integer
         Dim ADOR_estab_call_m0 As Recordset

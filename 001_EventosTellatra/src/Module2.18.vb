@@ -76,7 +76,7 @@ Partial Module Module2
   ''' updates the history, then stores the event in temporales, and then hands the new row's id to a
   ''' background thread that may forward the event.
   ''' </summary>
-  Private Sub temp_dat_id_m0(ByVal array_temp_dat_id_m0 As Object())
+  Private Sub temp_dat_id_m0(ByVal ParamArray array_temp_dat_id_m0() As Object)
     Dim cuenta_mst_x As Object = array_temp_dat_id_m0(0)
     Dim nom_cuenta_x As Object = array_temp_dat_id_m0(1)
     Dim particion_x As Object = array_temp_dat_id_m0(2)

@@ -16,7 +16,7 @@ Partial Module Module2
     ''' a single step is logged and the remaining steps still run. A failure outside those steps
     ''' closes dblogs, logs the error and hands the event to re_hist_dat_id for retry.
     ''' </summary>
-    Private Sub hist_dat_id_m0(ByVal array_id_m0 As Object())
+    Private Sub hist_dat_id_m0(ByVal ParamArray array_id_m0() As Object)
 
         ' Array positions are fixed by the caller: 0 is the account, 12 the line, and every
         ' element stays typed as Object until it is turned into text for the insert.

@@ -20,7 +20,7 @@ Partial Module Module2
         ' parameter with a positive size.
         cmd_m0.Parameters.Append(cmd_m0.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, valor_txt.Length), valor_txt))
     End Sub
-    Private Function hist_dat_gps(ByVal array_hist_dat_gps_m0() As Object) As Boolean
+    Private Function hist_dat_gps(ByVal ParamArray array_hist_dat_gps_m0() As Object) As Boolean
         ' The caller must fill positions 0 to 14 in exactly this order. Each slot is read only by
         ' its index, and a shifted array would store values in the wrong columns.
         Dim cta_event = array_hist_dat_gps_m0(0)

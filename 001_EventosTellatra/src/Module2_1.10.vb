@@ -7,7 +7,7 @@ Partial Module Module2_1
     ''' as the person's text. In each stage, an after-hours opening (fuera_apert) takes precedence
     ''' over a late one (pasada_apert), and any other opening uses param1 and param2 as given.
     ''' </summary>
-    Private Sub apertura_CID(ByVal array_apertura_m1() As Object)
+    Friend Sub apertura_CID(ByVal array_apertura_m1() As Object)
 
         ' The event arrives as a positional array of at least 16 elements. Each index has a fixed
         ' meaning here, so callers must fill the slots in exactly this order; a shorter array

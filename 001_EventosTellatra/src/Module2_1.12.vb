@@ -8,7 +8,7 @@ Partial Module Module2_1
     ''' that user. If no user is named, it writes the record with the panel's description instead.
     ''' Each path calls varios_apertura and starts a background notification thread, in that order.
     ''' </summary>
-    Private Sub apertura_NT(ByVal array_apertura_m1_nt_m1_m1 As Object())
+    Friend Sub apertura_NT(ByVal array_apertura_m1_nt_m1_m1 As Object())
         ' The caller must supply at least fifteen elements in this fixed order. These reads sit
         ' outside every Try, so a shorter array throws IndexOutOfRangeException straight to the
         ' caller, with nothing logged here.

@@ -6,7 +6,7 @@ Partial Module Module2_1
     ''' history, calls elim_tmp, then starts the notification thread. Any failure outside the inner
     ''' Try blocks skips all the remaining steps.
     ''' </summary>
-    Private Sub autotest_CID(ByVal array_test_m1() As Object)
+    Friend Sub autotest_CID(ByVal array_test_m1() As Object)
         Dim cuenta_mst As Object = array_test_m1(0)
         Dim num_part As Object = array_test_m1(1)
         Dim codigo As Object = array_test_m1(2)

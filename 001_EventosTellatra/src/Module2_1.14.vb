@@ -6,7 +6,7 @@ Partial Module Module2_1
     ''' either way it registers the event once, runs varios_cierre and starts one notification
     ''' thread.
     ''' </summary>
-    Private Sub cierre_CID(ByVal array_cierre_cid_m1() As Object)
+    Friend Sub cierre_CID(ByVal array_cierre_cid_m1() As Object)
 
         Dim rs_1 As ADODB.Recordset
         Dim cuenta_mst As Object = array_cierre_cid_m1(0)

@@ -7,7 +7,7 @@ Partial Module Module2_1
     ''' entry carries that user's name. In every other case it carries descrip. Failures in each
     ''' step are logged and do not stop the later steps.
     ''' </summary>
-    Private Sub cierre_NT(array_cierre_NT_m1 As Object())
+    Friend Sub cierre_NT(array_cierre_NT_m1 As Object())
         ' Indices 0 to 13 are read by position, so callers must keep this exact order; a shorter
         ' array throws before the Try and escapes this method.
         Dim cuenta_mst As Object = array_cierre_NT_m1(0)

@@ -68,13 +68,13 @@ Partial Module Module2_1
                     If idioma = "English" Then
                         hist_dat_id(cuenta, particion, cod_rx, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", rs_evt_.Fields("nom_cuenta").Value.ToString, rs_evt_.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", receptor_rx, linea_rx, Nothing)
                     Else
-                        hist_dat_id(cuenta, particion, cod_rx, "cuenta_Cta_desh_m1 DESHABILITADA", "9", "cuenta_Cta_desh_m1 DESHABILITADA", rs_evt_.Fields("nom_cuenta").Value.ToString, rs_evt_.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_rx, linea_rx, Nothing)
+                        hist_dat_id(cuenta, particion, cod_rx, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", rs_evt_.Fields("nom_cuenta").Value.ToString, rs_evt_.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_rx, linea_rx, Nothing)
                     End If
                 Else
                     If idioma = "English" Then
                         hist_dat_id(cuenta, particion, cod_rx, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", "NO FOUND", "NO FOUND", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", receptor_rx, linea_rx, Nothing)
                     Else
-                        hist_dat_id(cuenta, particion, cod_rx, "cuenta_Cta_desh_m1 DESHABILITADA", "9", "cuenta_Cta_desh_m1 DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_rx, linea_rx, Nothing)
+                        hist_dat_id(cuenta, particion, cod_rx, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_rx, linea_rx, Nothing)
                     End If
                 End If
                 ' Closing and setting to Nothing here lets the outer handler skip recordsets
@@ -135,7 +135,7 @@ Partial Module Module2_1
     ''' the account is disabled and the work passes to cuenta_desh. Failures anywhere are logged and
     ''' swallowed, so callers never receive an exception.
     ''' </summary>
-    Private Function event_call(ByVal cuenta_evt_call0 As String, ByVal num_part_evt_call0 As String, ByVal codigo_evt_call0 As String, ByVal us_zn_evt_call0 As String, ByVal canal_evt_call0 As String, ByVal receptor_evt_call0 As String, ByVal linea_evt_call0 As String) As Boolean
+    Friend Function event_call(ByVal cuenta_evt_call0 As String, ByVal num_part_evt_call0 As String, ByVal codigo_evt_call0 As String, ByVal us_zn_evt_call0 As String, ByVal canal_evt_call0 As String, ByVal receptor_evt_call0 As String, ByVal linea_evt_call0 As String) As Boolean
 
         Dim testr_call1 As New ADODB.Recordset
         Dim deshabilitada_call1 As New ADODB.Recordset

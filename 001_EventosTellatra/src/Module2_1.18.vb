@@ -76,7 +76,7 @@ Partial Module Module2_1
     ''' forwarding. The array needs at least 14 slots in the order read below. A shorter array
     ''' throws before the Try and reaches the caller.
     ''' </summary>
-    Private Sub temp_dat_id_m1(ByVal array_temp_dat_id_m1 As Object())
+    Private Sub temp_dat_id_m1(ByVal ParamArray array_temp_dat_id_m1() As Object)
         Dim cuenta_mst_tmp As Object = array_temp_dat_id_m1(0)
         Dim nom_cuenta_tmp As Object = array_temp_dat_id_m1(1)
         Dim particion_tmp As Object = array_temp_dat_id_m1(2)

@@ -10,7 +10,7 @@ Partial Module Module2_1
     ''' outside those inner blocks reaches the outer Catch, which closes the connection and hands
     ''' the event to re_hist_dat_id.
     ''' </summary>
-    Private Sub hist_dat_id(ByVal array_id() As Object)
+    Private Sub hist_dat_id(ByVal ParamArray array_id() As Object)
         Dim id_cuenta = array_id(0)
         Dim num_part = array_id(1)
         Dim cod = array_id(2)

@@ -11,7 +11,7 @@ Partial Module Module2_1
         Return CStr(valor).Replace("\", "\\").Replace("'", "''")
     End Function
 
-    Private Function hist_dat_gps(ByVal array_hist_dat_gps_m1() As Object) As Boolean
+    Private Function hist_dat_gps(ByVal ParamArray array_hist_dat_gps_m1() As Object) As Boolean
         Dim cuenta_mst As Object
         Dim num_part As Object
         Dim codigo As Object

@@ -9,7 +9,7 @@ Partial Module Module2_2
     ''' as the description. In both blocks fuera_apert is tested before pasada_apert, and idioma
     ''' picks English or Spanish text.
     ''' </summary>
-    Private Sub apertura_NT(ByVal array_apertura_m2_nt_m2_m2 As Object())
+    Friend Sub apertura_NT(ByVal array_apertura_m2_nt_m2_m2 As Object())
         Dim cuenta As Object = array_apertura_m2_nt_m2_m2(0)
         Dim num_part As Object = array_apertura_m2_nt_m2_m2(1)
         Dim codigo As Object = array_apertura_m2_nt_m2_m2(2)

@@ -13,7 +13,7 @@ Partial Module Module2_2
     ''' account and partition, writes a history entry, clears temporary records tagged ATNR, then
     ''' starts notification on a background thread.
     ''' </summary>
-    Private Sub autotest_CID(ByVal array_test_m2() As Object)
+    Friend Sub autotest_CID(ByVal array_test_m2() As Object)
         Dim cuenta_mst As Object = array_test_m2(0)
         Dim num_part As Object = array_test_m2(1)
         Dim codigo As Object = array_test_m2(2)

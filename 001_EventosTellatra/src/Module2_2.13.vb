@@ -9,7 +9,7 @@ Partial Module Module2_2
     ''' matching block throws, control falls through to a second block that does the same work using
     ''' usuario_sr from the report instead of a table name.
     ''' </summary>
-    Private Sub cierre_CID(ByVal array_cierre_cid_m2 As Object())
+    Friend Sub cierre_CID(ByVal array_cierre_cid_m2 As Object())
 
         ' Each local takes the element at a fixed index and is inferred as Object, so later
         ' comparisons and concatenations are late-bound; a shorter array raises IndexOutOfRange,

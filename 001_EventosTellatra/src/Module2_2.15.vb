@@ -5,7 +5,7 @@ Partial Module Module2_2
     ''' writes one history entry, runs the follow-up closing tasks and starts a notification thread.
     ''' The array is read by position, so callers must fill all fourteen slots in this order.
     ''' </summary>
-    Private Sub cierre_NT(array_cierre_NT_m2 As Object())
+    Friend Sub cierre_NT(array_cierre_NT_m2 As Object())
 
         Dim codigo_SIA_CI_NT_m2 As Object = array_cierre_NT_m2(0)
         Dim num_part_CENT_m2 As Object = array_cierre_NT_m2(1)

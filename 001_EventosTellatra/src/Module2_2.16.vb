@@ -45,13 +45,13 @@ Partial Module Module2_2
                         ' unchanged.
                         hist_dat_id({cuenta_desh_m2, num_part_desh_m2, codigo_desh_m2, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", rs_part_desh_m2.Fields("nom_cuenta").Value.ToString, rs_part_desh_m2.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", receptor_desh_m2, linea_desh_m2, Nothing})
                     Else
-                        hist_dat_id({cuenta_desh_m2, num_part_desh_m2, codigo_desh_m2, "cuenta_Cta_desh_m2 DESHABILITADA", "9", "cuenta_Cta_desh_m2 DESHABILITADA", rs_part_desh_m2.Fields("nom_cuenta").Value.ToString, rs_part_desh_m2.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh_m2, linea_desh_m2, Nothing})
+                        hist_dat_id({cuenta_desh_m2, num_part_desh_m2, codigo_desh_m2, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", rs_part_desh_m2.Fields("nom_cuenta").Value.ToString, rs_part_desh_m2.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh_m2, linea_desh_m2, Nothing})
                     End If
                 Else
                     If idioma = "English" Then
                         hist_dat_id({cuenta_desh_m2, num_part_desh_m2, codigo_desh_m2, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", "NO FOUND", "NO FOUND", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", receptor_desh_m2, linea_desh_m2, Nothing})
                     Else
-                        hist_dat_id({cuenta_desh_m2, num_part_desh_m2, codigo_desh_m2, "cuenta_Cta_desh_m2 DESHABILITADA", "9", "cuenta_Cta_desh_m2 DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh_m2, linea_desh_m2, Nothing})
+                        hist_dat_id({cuenta_desh_m2, num_part_desh_m2, codigo_desh_m2, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh_m2, linea_desh_m2, Nothing})
                     End If
                 End If
                 ' Setting the variable to Nothing after closing it lets the outer Catch skip it.
@@ -110,7 +110,7 @@ Partial Module Module2_2
     ''' other events are either queued through temp_dat_id_m2 or written straight to history with
     ''' hist_dat_id, depending on whether the station appears in deshabilita_est.
     ''' </summary>
-    Private Function event_call(ByVal cuenta_evt_call0 As String, ByVal num_part_evt_call0 As String, ByVal codigo_evt_call0 As String, ByVal us_zn_evt_call0 As String, ByVal canal_evt_call0 As String, ByVal receptor_evt_call0 As String, ByVal linea_evt_call0 As String) As Boolean
+    Friend Function event_call(ByVal cuenta_evt_call0 As String, ByVal num_part_evt_call0 As String, ByVal codigo_evt_call0 As String, ByVal us_zn_evt_call0 As String, ByVal canal_evt_call0 As String, ByVal receptor_evt_call0 As String, ByVal linea_evt_call0 As String) As Boolean
         Dim estacion_evt_call_m2 As String
         Dim int_part_call_m2 As Integer
         Dim rs_cuenta_call_m2 As New Recordset

@@ -84,7 +84,7 @@ Partial Module Module2_2
     ''' needs at least 14 entries, indices 0 to 13, in the order unpacked below. The date and time
     ''' come from the module-level fecha_mon and hora_mon, not from the array.
     ''' </summary>
-    Private Sub temp_dat_id_m2(ByVal array_temp_dat_id_m2 As Object())
+    Private Sub temp_dat_id_m2(ByVal ParamArray array_temp_dat_id_m2() As Object)
         Dim cuenta_mst_tmp1 As Object = array_temp_dat_id_m2(0)
         Dim nom_cuenta_tmp1 As Object = array_temp_dat_id_m2(1)
         Dim particion_tmp1 As Object = array_temp_dat_id_m2(2)

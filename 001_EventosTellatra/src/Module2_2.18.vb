@@ -9,7 +9,7 @@ Partial Module Module2_2
     ''' table when missing and adding newer columns; the fixed positions 0 to 12 of array_id hold
     ''' the fields, and a shorter array throws before any Try, so the exception reaches the caller.
     ''' </summary>
-    Private Sub hist_dat_id(ByVal array_id() As Object)
+    Private Sub hist_dat_id(ByVal ParamArray array_id() As Object)
         Dim id As Object = array_id(0)
         Dim num_part As Object = array_id(1)
         Dim codigo As Object = array_id(2)

@@ -3,12 +3,19 @@ Imports ADODB
 
 Partial Module Module2_2
     ''' <summary>
+    ''' Set while this thread runs a retry, so a retry that fails again is not retried once more.
+    ''' </summary>
+    <ThreadStatic> Private reintento_hist As Boolean
+
+    ''' <summary>
     ''' Packs the event's thirteen fields into one positional array for hist_dat_id. Callers never
     ''' get an exception back.
     ''' </summary>
     Private Sub re_hist_dat_id(ByVal cuenta_m2 As String, ByVal num_part_m2 As String, ByVal codigo_m2 As String, _
           ByVal tipo_m2 As String, ByVal prioridad_m2 As Integer, ByVal descripcion_m2 As String, _
           ByVal nom_cuenta_m2 As String, ByVal particion_m2 As String, ByVal hora_d_m2 As Date, ByVal fecha_d_m2 As Date, ByVal comentario_m2 As String, ByVal receptor_m2 As String, ByVal linea_m2 As String)
+        If reintento_hist Then Exit Sub
+        reintento_hist = True
 
         Try
 
@@ -24,6 +31,7 @@ Partial Module Module2_2
 
         End Try
 
+        reintento_hist = False
     End Sub
 
 End Module

@@ -55,7 +55,7 @@ Partial Module Module2_2
     ''' failure is logged with the event's account, partition and code, and none is raised to the
     ''' caller.
     ''' </summary>
-    Private Function hist_dat_gps(array_hist_dat_gps_m2 As Object()) As Boolean
+    Private Function hist_dat_gps(ByVal ParamArray array_hist_dat_gps_m2() As Object) As Boolean
         Dim cta_gps_m2 As Object
         Dim tda_gps_m2 As Object
         Dim tdd_gps_m2 As Object

@@ -7,7 +7,7 @@ Partial Module Module2_3
     ''' hours, past schedule or normal, filed through temp_dat_id_m3 or hist_dat_id, and a
     ''' notification thread is started.
     ''' </summary>
-    Private Sub apertura_CID(array_apertura_m3 As Object())
+    Friend Sub apertura_CID(array_apertura_m3 As Object())
         ' The caller must pass at least 16 elements in this fixed order. These reads sit outside
         ' the Try, so a shorter array throws to the caller instead of being logged here.
         Dim cuenta_ser As Object = array_apertura_m3(0)

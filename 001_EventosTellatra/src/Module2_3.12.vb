@@ -7,7 +7,7 @@ Partial Module Module2_3
     ''' description instead. Each recorded opening is then followed by varios_apertura and a
     ''' notification thread.
     ''' </summary>
-    Private Sub apertura_NT(ByVal array_apertura_m3_nt_m3_m3 As Object())
+    Friend Sub apertura_NT(ByVal array_apertura_m3_nt_m3_m3 As Object())
         ' Slots 0 and 1 (account and num_part) are the key of the user lookup and of every history
         ' and notification call below.
         Dim codigo_SIA_ap_nt_m3 As Object = array_apertura_m3_nt_m3_m3(0)

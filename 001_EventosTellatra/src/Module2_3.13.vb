@@ -6,7 +6,7 @@ Partial Module Module2_3
     ''' cuenta_mst and num_part, writes a history entry, calls elim_tmp, then hands the data to
     ''' verifica_group_sms_mail_notify on a new thread.
     ''' </summary>
-    Private Sub autotest_CID(ByVal array_test_m3() As Object)
+    Friend Sub autotest_CID(ByVal array_test_m3() As Object)
         ' These reads sit outside the Try, so an array shorter than 12 elements throws to the
         ' caller before any database work.
         Dim cuenta_mst = array_test_m3(0)

@@ -3,7 +3,7 @@ Imports System.Threading
 
 Partial Module Module2_3
 
-    Private Sub cierre_CID(ByVal array_cierre_cid_m3() As Object)
+    Friend Sub cierre_CID(ByVal array_cierre_cid_m3() As Object)
 
         ' The caller passes one Object array with at least 16 slots, read here by fixed position
         ' (0 to 15). These reads sit outside the Try, so a shorter array throws out of the method

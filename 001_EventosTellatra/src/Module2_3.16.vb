@@ -7,7 +7,7 @@ Partial Module Module2_3
     ''' it. Otherwise a fallback path runs that labels the entry with codigo_mat. The array is read
     ''' positionally from index 0 to 13, so callers must keep that order.
     ''' </summary>
-    Private Sub cierre_NT(ByVal array_cierre_NT_m3 As Object())
+    Friend Sub cierre_NT(ByVal array_cierre_NT_m3 As Object())
 
         Dim usuarios As ADODB.Recordset = New ADODB.Recordset
         Dim codigo_SIA_CI_NT_m3 = array_cierre_NT_m3(0)

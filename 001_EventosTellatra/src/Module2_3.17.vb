@@ -33,7 +33,7 @@ Partial Module Module2_3
                                         Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", _
                                         receptor_desh_m3, linea_desh_m3, Nothing, Nothing})
                     Else
-                        hist_dat_id({cta_desh_m3, part_desh_m3, cod_desh_m3, "cuenta_Cta_desh_m3 DESHABILITADA", "9", "cuenta_Cta_desh_m3 DESHABILITADA", _
+                        hist_dat_id({cta_desh_m3, part_desh_m3, cod_desh_m3, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", _
                                         rs3_desh_m3.Fields("nom_cuenta").Value.ToString, rs3_desh_m3.Fields("particion").Value.ToString, _
                                         Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", _
                                         receptor_desh_m3, linea_desh_m3, Nothing, Nothing})
@@ -46,7 +46,7 @@ Partial Module Module2_3
                                         "NO FOUND", "NO FOUND", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", _
                                         receptor_desh_m3, linea_desh_m3, Nothing, Nothing})
                     Else
-                        hist_dat_id({cta_desh_m3, part_desh_m3, cod_desh_m3, "cuenta_Cta_desh_m3 DESHABILITADA", "9", "cuenta_Cta_desh_m3 DESHABILITADA", _
+                        hist_dat_id({cta_desh_m3, part_desh_m3, cod_desh_m3, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", _
                                         "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", _
                                         receptor_desh_m3, linea_desh_m3, Nothing, Nothing})
                     End If
@@ -109,7 +109,7 @@ Partial Module Module2_3
 
     End Sub
 
-    Private Function event_call(ByVal cuenta_evt_call0 As String, ByVal num_part_evt_call0 As String, _
+    Friend Function event_call(ByVal cuenta_evt_call0 As String, ByVal num_part_evt_call0 As String, _
                                 ByVal codigo_evt_call0 As String, ByVal us_zn_evt_call0 As String, ByVal canal_evt_call0 As String, _
                                 ByVal receptor_evt_call0 As String, ByVal linea_evt_call0 As String) As Boolean
         Dim estacion_evt_call0 As String

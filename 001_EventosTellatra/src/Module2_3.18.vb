@@ -111,7 +111,7 @@ Partial Module Module2_3
     ''' thread that forwards the event. Index 0 is the account, stored as cuenta_mst, and fecha_mon
     ''' and hora_mon stamp every row.
     ''' </summary>
-    Private Sub temp_dat_id_m3(ByVal array_temp_dat_id_m3 As Object())
+    Private Sub temp_dat_id_m3(ByVal ParamArray array_temp_dat_id_m3() As Object)
 
         Dim linea_temp_dat_id_m3 = array_temp_dat_id_m3(0)
         Dim nom_cuenta_temp_dat_id_m3 = array_temp_dat_id_m3(1)

@@ -2,7 +2,7 @@ Imports ADODB
 
 Partial Module Module2_3
 
-    Private Sub hist_dat_id(array_id As Object())
+    Private Sub hist_dat_id(ByVal ParamArray array_id() As Object)
         Dim cuenta_mst As Object = array_id(0)
         Dim num_part As Object = array_id(1)
         Dim codigo As Object = array_id(2)

@@ -15,7 +15,7 @@ Partial Module Module2_3
     ''' device id. It makes sure the hst_gps schema and its historia table exist, then inserts one
     ''' row.
     ''' </summary>
-    Private Function hist_dat_gps(ByVal array_hist_dat_gps_m3 As Object()) As Boolean
+    Private Function hist_dat_gps(ByVal ParamArray array_hist_dat_gps_m3() As Object) As Boolean
 
         Dim cuenta_hist_gps As Object = array_hist_dat_gps_m3(0)
         Dim num_part_hist_gps As Object = array_hist_dat_gps_m3(1)

@@ -10,7 +10,7 @@ Partial Module Module2_4
     ''' path calls hist_dat_id, then varios_apertura, then starts verifica_group_sms_mail_notify on
     ''' a new thread.
     ''' </summary>
-    Private Sub apertura_NT(
+    Friend Sub apertura_NT(
                             array_apertura_m4_nt_m4_m4 As Object())
         ' The slots are read by position, so a caller must fill all 15 in this order; slot 14 only
         ' serves as a fallback for the opening user in slot 3.

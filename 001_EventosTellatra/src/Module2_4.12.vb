@@ -6,7 +6,7 @@ Partial Module Module2_4
     ''' event state, language, description, user name, partition, client id, group and subgroup.
     ''' These reads sit outside the Try, so a shorter array throws to the caller.
     ''' </summary>
-    Private Sub autotest_CID(ByVal array_test_m4 As Object())
+    Friend Sub autotest_CID(ByVal array_test_m4 As Object())
         Dim cuenta_mst = array_test_m4(0)
         Dim num_part = array_test_m4(1)
         Dim codigo = array_test_m4(2)

@@ -8,7 +8,7 @@ Partial Module Module2_4
     ''' hist_dat_id with an automatic-dispatch note when it has one. Afterwards varios_cierre runs
     ''' and a notification thread is started.
     ''' </summary>
-    Private Sub cierre_CID(ByVal array_cierre_cid_m4() As Object)
+    Friend Sub cierre_CID(ByVal array_cierre_cid_m4() As Object)
         Dim cliente As Object = array_cierre_cid_m4(0)
         Dim num_part As Object = array_cierre_cid_m4(1)
         Dim cod_master As Object = array_cierre_cid_m4(2)

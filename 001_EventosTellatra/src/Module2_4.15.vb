@@ -10,7 +10,7 @@ Partial Module Module2_4
     ''' once with descrip in place of the user's name. Each step has its own Try, so one failure is
     ''' logged and the remaining steps still run.
     ''' </summary>
-    Private Sub cierre_NT(ByVal array_cierre_NT_m4 As Object())
+    Friend Sub cierre_NT(ByVal array_cierre_NT_m4 As Object())
         ' The caller passes at least fourteen positional values, indexes 0 to 13. These reads sit
         ' outside any Try, so a shorter array throws out of the method.
         Dim codigo_SIA_CI_NT_m4 = array_cierre_NT_m4(0)

@@ -40,7 +40,7 @@ Partial Module Module2_4
                                     Nothing})
                     Else
                         ' Same slot layout as the English branch; only the texts differ.
-                        hist_dat_id({codigo_desh_m4, num_part_desh_m4, evento_dats_desh_m4, "cuenta_Cta_desh_m4 DESHABILITADA", "9", "cuenta_Cta_desh_m4 DESHABILITADA", rs_particiones_desh_m4.Fields("nom_cuenta").Value.ToString, rs_particiones_desh_m4.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh_m4, linea_desh_m4,
+                        hist_dat_id({codigo_desh_m4, num_part_desh_m4, evento_dats_desh_m4, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", rs_particiones_desh_m4.Fields("nom_cuenta").Value.ToString, rs_particiones_desh_m4.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh_m4, linea_desh_m4,
                                     Nothing})
                     End If
                 Else
@@ -48,7 +48,7 @@ Partial Module Module2_4
                         hist_dat_id({codigo_desh_m4, num_part_desh_m4, evento_dats_desh_m4, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", "NO FOUND", "NO FOUND", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", receptor_desh_m4, linea_desh_m4,
                                     Nothing})
                     Else
-                        hist_dat_id({codigo_desh_m4, num_part_desh_m4, evento_dats_desh_m4, "cuenta_Cta_desh_m4 DESHABILITADA", "9", "cuenta_Cta_desh_m4 DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh_m4, linea_desh_m4,
+                        hist_dat_id({codigo_desh_m4, num_part_desh_m4, evento_dats_desh_m4, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh_m4, linea_desh_m4,
                                     Nothing})
                     End If
                 End If
@@ -109,7 +109,7 @@ Partial Module Module2_4
     ''' row in deshabilita_est for the station sends the event straight to history through
     ''' hist_dat_id; no row queues it through array_temp_dat_id_m4.
     ''' </summary>
-    Private Function event_call(cuenta_evt_call0 As String, num_part_evt_call0 As String, codigo_evt_call0 As String, us_zn_evt_call0 As String, canal_evt_call0 As String, receptor_evt_call0 As String,
+    Friend Function event_call(cuenta_evt_call0 As String, num_part_evt_call0 As String, codigo_evt_call0 As String, us_zn_evt_call0 As String, canal_evt_call0 As String, receptor_evt_call0 As String,
                              linea_evt_call0 As String) As Boolean
 
         Dim rs_cliente_evt_call0 As New ADODB.Recordset

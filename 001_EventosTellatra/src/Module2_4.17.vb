@@ -82,7 +82,7 @@ Partial Module Module2_4
     ''' priority, code, description, partition number, station, state, procedure, receiver, line and
     ''' pop-up id. Values are read late-bound as Object.
     ''' </summary>
-    Private Sub array_temp_dat_id_m4(ByVal array_temp_dat_id_m4 As Object())
+    Private Sub array_temp_dat_id_m4(ByVal ParamArray array_temp_dat_id_m4() As Object)
         Dim cuenta_mst_m4 = array_temp_dat_id_m4(0)
         Dim nom_cuenta_m4 = array_temp_dat_id_m4(1)
         Dim rcv_particion_mrq_m4 = array_temp_dat_id_m4(2)

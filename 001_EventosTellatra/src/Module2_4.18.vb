@@ -8,7 +8,7 @@ Partial Module Module2_4
     ''' the cost centre, then insert. A failure that no inner handler catches is logged and passed
     ''' to re_hist_dat_id.
     ''' </summary>
-    Private Sub hist_dat_id(ByVal array_id As Object())
+    Private Sub hist_dat_id(ByVal ParamArray array_id() As Object)
         ' array_id needs at least 13 elements in this fixed order, from the account at index 0 to
         ' the receptor at index 12. These reads sit outside any Try, so a shorter array raises
         ' straight to the caller.

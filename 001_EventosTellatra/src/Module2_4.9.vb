@@ -9,7 +9,7 @@ Partial Module Module2_4
     ''' first, then past-hours, then the event's own description. The first check that returns True
     ''' wins, so an event never gets two of these labels.
     ''' </summary>
-    Private Sub apertura_CID(ByVal array_apertura_m4 As Object())
+    Friend Sub apertura_CID(ByVal array_apertura_m4 As Object())
 
             ' The caller must supply at least 16 elements in this order; every value stays a
             ' late-bound Object, so comparisons and concatenations below follow Visual Basic's

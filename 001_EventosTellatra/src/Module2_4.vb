@@ -34,7 +34,7 @@ Partial Module Module2_4
     ''' below must match that order. Every database failure is logged or swallowed here, so the
     ''' caller is never told about it.
     ''' </summary>
-    Private Function hist_dat_gps(ByVal array_hist_dat_gps_m4 As Object()) As Boolean
+    Private Function hist_dat_gps(ByVal ParamArray array_hist_dat_gps_m4() As Object) As Boolean
 
 
         Dim cuentaSistema As Object = array_hist_dat_gps_m4(0)

@@ -8,7 +8,7 @@ Partial Module Module2_5
     ''' is stored as pending or as history, varios_apertura is called, and a notification thread is
     ''' started. Every path reaches fin_apertura, where the usuarios recordset is closed.
     ''' </summary>
-    Private Sub apertura_CID(ByVal array_apertura_m5() As Object)
+    Friend Sub apertura_CID(ByVal array_apertura_m5() As Object)
 
         ' The unpacking runs before any Try, so the caller must pass at least 16 elements, indexes
         ' 0 to 15. A shorter array throws out of this method instead of being logged here. Index

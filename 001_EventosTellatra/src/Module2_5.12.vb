@@ -12,7 +12,7 @@ Partial Module Module2_5
     ''' hist_dat_id, calls varios_apertura and starts a verifica_group_sms_mail_notify thread. Each
     ''' block logs its own failures through errors_log, and the recordset is closed at the end.
     ''' </summary>
-    Private Sub apertura_NT(ByVal array_apertura_m5_nt_m5_m5 As Object())
+    Friend Sub apertura_NT(ByVal array_apertura_m5_nt_m5_m5 As Object())
         ' Slots are read by fixed position before any Try, so callers must supply at least 15
         ' elements in exactly this order; a shorter array throws IndexOutOfRangeException out of
         ' this method uncaught.

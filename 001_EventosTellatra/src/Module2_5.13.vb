@@ -8,7 +8,7 @@ Partial Module Module2_5
     ''' a background thread. array_test_m5 is read by position, indexes 0 to 11; index 3 is the
     ''' alternate phone and 8 is the partition text.
     ''' </summary>
-    Private Sub autotest_CID(ByVal array_test_m5() As Object)
+    Friend Sub autotest_CID(ByVal array_test_m5() As Object)
         Dim cuenta As Object, num_part As Object, codigo As Object, descrip As Object, tipo As Object, cliente As Object, telf_alt As Object, part As Object, zona As Object, contacto As Object, observaciones As Object, nombre_master As Object
         cuenta = array_test_m5(0)
         num_part = array_test_m5(1)

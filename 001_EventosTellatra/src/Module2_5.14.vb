@@ -8,7 +8,7 @@ Partial Module Module2_5
     ''' that order. Indexing happens before the outer Try, so a shorter array raises
     ''' IndexOutOfRangeException to the caller.
     ''' </summary>
-    Private Sub cierre_CID(ByVal array_cierre_cid_m5 As Object())
+    Friend Sub cierre_CID(ByVal array_cierre_cid_m5 As Object())
         Dim cuenta_m5 As Object = array_cierre_cid_m5(0)
         Dim num_part_1_m5 As Object = array_cierre_cid_m5(1)
         Dim codigo_1_m5 As Object = array_cierre_cid_m5(2)

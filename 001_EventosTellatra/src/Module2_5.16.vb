@@ -5,7 +5,7 @@ Imports System.Threading
 
 Partial Module Module2_5
 
-    Private Sub cierre_NT(array_cierre_NT_m5 As Object())
+    Friend Sub cierre_NT(array_cierre_NT_m5 As Object())
 
         ' The fourteen positions of the array are read before the Try, so an array shorter than
         ' fourteen elements throws to the caller instead of being logged by the Catch at the end.

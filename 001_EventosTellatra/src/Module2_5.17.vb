@@ -56,13 +56,13 @@ Partial Module Module2_5
                     If idioma = "English" Then
                         hist_dat_id(cuenta_desh_m5, num_part_desh_m5, codigo_desh_m5, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", rec_cta_desh_m5.Fields("nom_cuenta").Value.ToString, rec_cta_desh_m5.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", receptor_desh_m5, linea_desh_m5, Nothing)
                     Else
-                        hist_dat_id(cuenta_desh_m5, num_part_desh_m5, codigo_desh_m5, "cuenta_Cta_desh_m5 DESHABILITADA", "9", "cuenta_Cta_desh_m5 DESHABILITADA", rec_cta_desh_m5.Fields("nom_cuenta").Value.ToString, rec_cta_desh_m5.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh_m5, linea_desh_m5, Nothing)
+                        hist_dat_id(cuenta_desh_m5, num_part_desh_m5, codigo_desh_m5, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", rec_cta_desh_m5.Fields("nom_cuenta").Value.ToString, rec_cta_desh_m5.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh_m5, linea_desh_m5, Nothing)
                     End If
                 Else
                     If idioma = "English" Then
                         hist_dat_id(cuenta_desh_m5, num_part_desh_m5, codigo_desh_m5, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", "NO FOUND", "NO FOUND", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", receptor_desh_m5, linea_desh_m5, Nothing)
                     Else
-                        hist_dat_id(cuenta_desh_m5, num_part_desh_m5, codigo_desh_m5, "cuenta_Cta_desh_m5 DESHABILITADA", "9", "cuenta_Cta_desh_m5 DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh_m5, linea_desh_m5, Nothing)
+                        hist_dat_id(cuenta_desh_m5, num_part_desh_m5, codigo_desh_m5, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh_m5, linea_desh_m5, Nothing)
                     End If
                 End If
                 rec_cta_desh_m5.Close()
@@ -121,7 +121,7 @@ Partial Module Module2_5
     ''' the call either to the pending list through temp_dat_id_m5 or straight to history, depending
     ''' on the station.
     ''' </summary>
-    Private Function event_call(cuenta_evt_call0 As String, num_part_evt_call0 As String, codigo_evt_call0 As String, us_zn_evt_call0 As String, canal_evt_call0 As String, receptor_evt_call0 As String, linea_evt_call0 As String) As Boolean
+    Friend Function event_call(cuenta_evt_call0 As String, num_part_evt_call0 As String, codigo_evt_call0 As String, us_zn_evt_call0 As String, canal_evt_call0 As String, receptor_evt_call0 As String, linea_evt_call0 As String) As Boolean
         Dim rec_cta_evt_call0 As New Recordset
         Dim rec_dhb_call As New Recordset
         Dim rec_ptc_call As New Recordset

@@ -73,7 +73,7 @@ Partial Module Module2_5
     ''' per-partition history, and inserts a pending row into temporales. It then hands the data to
     ''' a background thread for external notification.
     ''' </summary>
-    Private Sub temp_dat_id_m5(ByVal array_temp_dat_id_m5 As Object())
+    Private Sub temp_dat_id_m5(ByVal ParamArray array_temp_dat_id_m5() As Object)
         Dim cuenta_mst20 As Object = array_temp_dat_id_m5(0)
         Dim nom_cuenta20 As Object = array_temp_dat_id_m5(1)
         Dim particion20 As Object = array_temp_dat_id_m5(2)

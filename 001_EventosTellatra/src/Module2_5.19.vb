@@ -8,7 +8,7 @@ Partial Module Module2_5
     ''' reaches the outer catch, which closes the connection, logs the error and passes the fields
     ''' to re_hist_dat_id.
     ''' </summary>
-    Private Sub hist_dat_id(array_id() As Object)
+    Private Sub hist_dat_id(ByVal ParamArray array_id() As Object)
         Dim cuenta_mst As Object = array_id(0)
         Dim num_part As Object = array_id(1)
         Dim codigo As Object = array_id(2)

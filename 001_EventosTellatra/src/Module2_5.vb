@@ -21,7 +21,7 @@ Partial Module Module2_5
     ''' partition, event time, event date, latitude, longitude, code, type, description, priority,
     ''' receiver, line and device id.
     ''' </summary>
-    Private Function hist_dat_gps(ByVal array_hist_dat_gps_m5 As Object()) As Boolean
+    Private Function hist_dat_gps(ByVal ParamArray array_hist_dat_gps_m5() As Object) As Boolean
 
 
         ' With fewer than 15 elements, the unpacking throws before the Try starts, so nothing is

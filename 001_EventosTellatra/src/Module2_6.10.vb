@@ -18,7 +18,7 @@ Partial Module Module2_6
     ''' event, and starts a notification thread. Exceptions are logged and not thrown, apart from
     ''' the array reads below, which sit outside every Try.
     ''' </summary>
-    Private Sub apertura_CID(array_apertura_m6 As Object())
+    Friend Sub apertura_CID(array_apertura_m6 As Object())
 
         ' The array needs at least 16 elements, indexes 0 to 15. A shorter array throws an
         ' IndexOutOfRangeException on these reads, which come before any Try, so the exception

@@ -13,7 +13,7 @@ Partial Module Module2_6
     ''' description instead. The idioma setting picks English or Spanish text, and the module field
     ''' thread_sms_whats is reassigned for every notification.
     ''' </summary>
-    Private Sub apertura_NT(ByVal array_apertura_m6_nt_m6_m6 As Object())
+    Friend Sub apertura_NT(ByVal array_apertura_m6_nt_m6_m6 As Object())
         ' Positions in the array are fixed from 0 to 14 and read into the locals below in order.
         ' An array with fewer than fifteen elements throws IndexOutOfRangeException here, before
         ' any Try, so the error reaches the caller.

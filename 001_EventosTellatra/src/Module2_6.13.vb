@@ -4,7 +4,7 @@ Partial Module Module2_6
     ''' The caller must fill the array in this fixed order, indexes 0 to 11. Steps run in order:
     ''' upsert the test row, write history, clear timers, then notify.
     ''' </summary>
-    Private Sub autotest_CID(ByVal array_test_m6 As Object())
+    Friend Sub autotest_CID(ByVal array_test_m6 As Object())
         Dim cuentamst = array_test_m6(0)
         Dim num_part = array_test_m6(1)
         Dim codigo = array_test_m6(2)

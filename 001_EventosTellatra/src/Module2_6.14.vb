@@ -8,7 +8,7 @@ Partial Module Module2_6
     ''' outside any Try, so an array shorter than 16 slots throws to the caller. Errors inside the
     ''' Try blocks are logged and swallowed.
     ''' </summary>
-    Private Sub cierre_CID(ByVal array_cierre_cid_m6() As Object)
+    Friend Sub cierre_CID(ByVal array_cierre_cid_m6() As Object)
         Dim cuenta As Object = array_cierre_cid_m6(0)
         Dim num_part As Object = array_cierre_cid_m6(1)
         Dim codigo As Object = array_cierre_cid_m6(2)

@@ -11,7 +11,7 @@ Partial Module Module2_6
     ''' the fallback path below does it with descrip. Each step has its own Try, so a failure in one
     ''' step still lets the next one run.
     ''' </summary>
-    Private Sub cierre_NT(ByVal array_cierre_NT_m6 As Object())
+    Friend Sub cierre_NT(ByVal array_cierre_NT_m6 As Object())
 
 
         ' Index 0 is the account code: it is matched against cuenta_mst and passed first to every

@@ -42,7 +42,7 @@ Partial Module Module2_6
                         ' HH:mm:ss and dd/MM/yyyy strings in local time.
                         hist_dat_id({cuenta_desh_m6, num_particion_m6, codigo_m6, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", rs_deshm6.Fields("nom_cuenta").Value.ToString, rs_deshm6.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", receptor_m6, linea_m6, Nothing})
                     Else
-                        hist_dat_id({cuenta_desh_m6, num_particion_m6, codigo_m6, "cuenta_Cta_desh_m6 DESHABILITADA", "9", "cuenta_Cta_desh_m6 DESHABILITADA", rs_deshm6.Fields("nom_cuenta").Value.ToString, rs_deshm6.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_m6, linea_m6, Nothing})
+                        hist_dat_id({cuenta_desh_m6, num_particion_m6, codigo_m6, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", rs_deshm6.Fields("nom_cuenta").Value.ToString, rs_deshm6.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_m6, linea_m6, Nothing})
                     End If
                 Else
                     If idioma = "English" Then
@@ -50,7 +50,7 @@ Partial Module Module2_6
                         ' placeholder, so the history record is still written.
                         hist_dat_id({cuenta_desh_m6, num_particion_m6, codigo_m6, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", "NO FOUND", "NO FOUND", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", receptor_m6, linea_m6, Nothing})
                     Else
-                        hist_dat_id({cuenta_desh_m6, num_particion_m6, codigo_m6, "cuenta_Cta_desh_m6 DESHABILITADA", "9", "cuenta_Cta_desh_m6 DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_m6, linea_m6, Nothing})
+                        hist_dat_id({cuenta_desh_m6, num_particion_m6, codigo_m6, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_m6, linea_m6, Nothing})
                     End If
                 End If
                 ' The recordset is closed and cleared here, so the outer Catch only closes it if
@@ -117,7 +117,7 @@ Partial Module Module2_6
     ''' call. The record goes to temp_dat_id_m6 as pending, or to hist_dat_id as history when
     ''' deshabilita_est has a row for the station.
     ''' </summary>
-    Private Function event_call(ByVal cuenta_evt_call0 As String, ByVal num_part_evt_call0 As String, ByVal codigo_evt_call0 As String, ByVal us_zn_evt_call0 As String, ByVal canal_evt_call0 As String, ByVal receptor_evt_call0 As String, ByVal linea_evt_call0 As String) As Boolean
+    Friend Function event_call(ByVal cuenta_evt_call0 As String, ByVal num_part_evt_call0 As String, ByVal codigo_evt_call0 As String, ByVal us_zn_evt_call0 As String, ByVal canal_evt_call0 As String, ByVal receptor_evt_call0 As String, ByVal linea_evt_call0 As String) As Boolean
         Dim rs_est_cl_call0 As New Recordset
         Dim estac_call0 As String
         Dim rs_desh_call0 As New Recordset

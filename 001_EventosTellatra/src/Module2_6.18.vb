@@ -90,7 +90,7 @@ Partial Module Module2_6
     ''' a background thread for external notification. fecha_mon and hora_mon are read from shared
     ''' state at call time, so they stamp both tables with the same date and time.
     ''' </summary>
-    Private Sub temp_dat_id_m6(ByVal array_temp_dat_id_m6 As Object())
+    Private Sub temp_dat_id_m6(ByVal ParamArray array_temp_dat_id_m6() As Object)
 
         Dim variable_cuenta_mst_nom_id_m6 = array_temp_dat_id_m6(0)
         Dim variable_nom_cuenta_id_m6 = array_temp_dat_id_m6(1)

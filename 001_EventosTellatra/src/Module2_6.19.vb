@@ -22,7 +22,7 @@ Partial Module Module2_6
         Return "`t_" & (id & "").Replace("`", "``") & "historia`"
     End Function
 
-    Private Sub hist_dat_id(array_id() As Object)
+    Private Sub hist_dat_id(ByVal ParamArray array_id() As Object)
         ' The array must hold at least 13 elements in this fixed order; these reads sit outside
         ' any Try, so a shorter array throws straight to the caller.
         Dim id As Object = array_id(0)

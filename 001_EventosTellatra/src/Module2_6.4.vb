@@ -381,12 +381,4 @@ Partial Module Module2_6
 
     End Sub
 
-    ''' <summary>
-    ''' Prepares any value for a single-quoted SQL literal. Convert.ToString turns Nothing and
-    ''' DBNull into an empty string, and each quote is doubled, so it's becomes it''s.
-    ''' </summary>
-    Private Function texto_sql_m6(valor As Object) As String
-        Return Replace(Convert.ToString(valor), "'", "''")
-    End Function
-
 End Module

@@ -47,7 +47,7 @@ Partial Module Module2_6
 
     End Function
 
-    Private Function hist_dat_gps(ByVal array_hist_dat_gps_m6 As Object()) As Boolean
+    Private Function hist_dat_gps(ByVal ParamArray array_hist_dat_gps_m6() As Object) As Boolean
 
 
         ' The caller's array must hold at least fifteen items in this fixed order; index 4 is the

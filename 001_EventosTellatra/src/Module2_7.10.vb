@@ -10,7 +10,7 @@ Partial Module Module2_7
     ''' pending or as historical, calls varios_apertura, and starts a background notification
     ''' thread. Errors are logged and never rethrown.
     ''' </summary>
-    Private Sub apertura_CID(ByVal array_apertura_m7() As Object)
+    Friend Sub apertura_CID(ByVal array_apertura_m7() As Object)
 
         ' Unpacks the positional input array, indexes 0 to 15. These reads sit outside every Try,
         ' so an array with fewer than 16 elements throws to the caller instead of being logged

@@ -7,7 +7,7 @@ Partial Module Module2_7
     ''' the method jumps to the exit. With no match, no rows, unmet preconditions or an error in
     ''' that pass, a fallback pass runs and labels the event with str_nom_usu instead.
     ''' </summary>
-    Private Sub apertura_NT(ByVal array_apertura_m7_nt_m7_m7 As Object())
+    Friend Sub apertura_NT(ByVal array_apertura_m7_nt_m7_m7 As Object())
         Dim str_cta_central As Object = array_apertura_m7_nt_m7_m7(0)
         Dim str_num_part As Object = array_apertura_m7_nt_m7_m7(1)
         Dim str_codigo As Object = array_apertura_m7_nt_m7_m7(2)

@@ -10,7 +10,7 @@ Partial Module Module2_7
     ''' throws while they are read, outside the Try, so that exception reaches the caller instead of
     ''' being logged here.
     ''' </summary>
-    Private Sub autotest_CID(ByVal array_test_m7 As Object())
+    Friend Sub autotest_CID(ByVal array_test_m7 As Object())
         Dim cuenta_mst As Object = array_test_m7(0)
         Dim num_part As Object = array_test_m7(1)
         Dim codigo As Object = array_test_m7(2)

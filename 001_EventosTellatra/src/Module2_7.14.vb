@@ -11,7 +11,7 @@ Partial Module Module2_7
     ''' runs the same steps: the deshabilita_est lookup, the late-closing check, varios_cierre and
     ''' the notification thread.
     ''' </summary>
-    Private Sub cierre_CID(ByVal array_cierre_cid_m7 As Object())
+    Friend Sub cierre_CID(ByVal array_cierre_cid_m7 As Object())
     ' Description: A type of event is received in CID format
     ' to be ensured that the system in which periods of inhibition. This
     ' for clients using this functionality.

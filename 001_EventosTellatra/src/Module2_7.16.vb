@@ -15,7 +15,7 @@ Partial Module Module2_7
     ''' description. Each step has its own Try, so a failed history write still lets the closing
     ''' routines and the notification run.
     ''' </summary>
-    Private Sub cierre_NT(ByVal array_cierre_NT_m7 As Object())
+    Friend Sub cierre_NT(ByVal array_cierre_NT_m7 As Object())
         ' Items are read by position only, so callers must keep this order of fourteen values
         ' (indexes 0 to 13).
         Dim codigo_SIA_CI_NT_m7 As Object = array_cierre_NT_m7(0)

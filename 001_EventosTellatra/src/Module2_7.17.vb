@@ -56,7 +56,7 @@ Partial Module Module2_7
 
                     Else
 
-                        Dim args() As String = {Cuenta, Num_part, Codigo, "cuenta_Cta_desh_m7 DESHABILITADA", "9", "cuenta_Cta_desh_m7 DESHABILITADA", rs_def_m7.Fields("nom_cuenta").Value.ToString, rs_def_m7.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", canal, Linea, Nothing}
+                        Dim args() As String = {Cuenta, Num_part, Codigo, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", rs_def_m7.Fields("nom_cuenta").Value.ToString, rs_def_m7.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", canal, Linea, Nothing}
                         hist_dat_id(args)
 
                     End If
@@ -76,7 +76,7 @@ Partial Module Module2_7
 
                     Else
 
-                        Dim args() As String = {Cuenta, Num_part, Codigo, "cuenta_Cta_desh_m7 DESHABILITADA", "9", "cuenta_Cta_desh_m7 DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", canal, Linea, Nothing}
+                        Dim args() As String = {Cuenta, Num_part, Codigo, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", canal, Linea, Nothing}
                         hist_dat_id(args)
 
                     End If
@@ -179,7 +179,7 @@ Partial Module Module2_7
     ''' call. Records go to temp_dat_id_m7 for operators unless the station appears in
     ''' deshabilita_est, in which case they are written straight to history as auto-dispatched.
     ''' </summary>
-    Private Function event_call(ByVal cuenta_evt_call0 As String, num_part_evt_call0 As String, ByVal codigo_evt_call0 As String, us_zn_evt_call0 As String, ByVal canal_evt_call0 As String, ByVal receptor_evt_call0 As String, ByVal linea_evt_call0 As String) As Boolean
+    Friend Function event_call(ByVal cuenta_evt_call0 As String, num_part_evt_call0 As String, ByVal codigo_evt_call0 As String, us_zn_evt_call0 As String, ByVal canal_evt_call0 As String, ByVal receptor_evt_call0 As String, ByVal linea_evt_call0 As String) As Boolean
 
         Dim estacion_call As String
         Dim num_part_int_evt_call0 As Integer

@@ -86,7 +86,7 @@ Partial Module Module2_7
     ''' Expects 14 values in this order: account, account name, partition, type, priority, code,
     ''' description, partition number, color, state, procedure, receiver, line and pop-up id.
     ''' </summary>
-    Private Sub temp_dat_id_m7(ByVal array_temp_dat_id_m7 As Object())
+    Private Sub temp_dat_id_m7(ByVal ParamArray array_temp_dat_id_m7() As Object)
         Dim c_m4_5 = array_temp_dat_id_m7(0)
         Dim c_m4_6 = array_temp_dat_id_m7(1)
         Dim c_m4_7 = array_temp_dat_id_m7(2)

@@ -11,7 +11,7 @@ Partial Module Module2_7
     ''' on, while any failure that reaches the outer handler closes the connection and passes the
     ''' event to re_hist_dat_id. The array must hold the thirteen values in the order read below.
     ''' </summary>
-    Private Sub hist_dat_id(array_id As Object())
+    Private Sub hist_dat_id(ByVal ParamArray array_id() As Object)
         Dim cuenta_mst = array_id(0)
         Dim num_part = array_id(1)
         Dim codigo = array_id(2)

@@ -1,14 +1,5 @@
 Imports ADODB
 Partial Module Module2_7
-    ''' <summary>
-    ''' Turns the value into text for a single-quoted SQL literal: concatenating with "" makes
-    ''' Nothing or DBNull an empty string, and each quote is doubled, so O'Brien becomes O''Brien.
-    ''' Every value placed into the SQL below passes through here.
-    ''' </summary>
-    Private Function texto_sql(ByVal valor As Object) As String
-        Dim texto As String = CStr("" & valor)
-        Return texto.Replace("'", "''")
-    End Function
 
     ''' <summary>
     ''' Handles one alarm event given as a 14-element array (indexes 0 to 13: account, account name,

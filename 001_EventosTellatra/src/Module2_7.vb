@@ -27,7 +27,7 @@ Partial Module Module2_7
     ''' below run before the Try, so a short array or an unparsable date or time throws to the
     ''' caller. Every later failure is logged and swallowed.
     ''' </summary>
-    Private Function hist_dat_gps(array_hist_dat_gps_m7 As Object()) As Boolean
+    Private Function hist_dat_gps(ByVal ParamArray array_hist_dat_gps_m7() As Object) As Boolean
         Dim cuenta_mst_1 = array_hist_dat_gps_m7(0)
         Dim num_part = array_hist_dat_gps_m7(1)
         Dim descp = array_hist_dat_gps_m7(2)

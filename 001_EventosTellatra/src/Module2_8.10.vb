@@ -14,7 +14,7 @@ Partial Module Module2_8
     ''' starts a notification thread, and exceptions are caught and logged here rather than passed
     ''' to the caller.
     ''' </summary>
-    Private Sub apertura_CID(ByVal array_apertura_m8() As Object)
+    Friend Sub apertura_CID(ByVal array_apertura_m8() As Object)
 
         ' Slots are read purely by position, so a caller must build the array in exactly this
         ' order; values stay Object, so the comparisons and concatenations below are late-bound.

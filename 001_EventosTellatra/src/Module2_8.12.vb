@@ -9,7 +9,7 @@ Partial Module Module2_8
     ''' hist_dat_id_m8, runs varios_apertura and starts verifica_group_sms_mail_notify on the shared
     ''' thread_sms_whats field.
     ''' </summary>
-    Private Sub apertura_NT(array_apertura_m8_nt_m8_m8 As Object())
+    Friend Sub apertura_NT(array_apertura_m8_nt_m8_m8 As Object())
 
         ' Positions are fixed by the caller: 0 account, 1 partition, 2 event code, 3 zone, 4 event
         ' type, 5 subsystem, 6 description, 13 schedule, 14 reg_limit_spam. These reads sit before

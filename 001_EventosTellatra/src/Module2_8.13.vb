@@ -1,6 +1,6 @@
 Partial Module Module2_8
 
-    Private Sub autotest_CID(ByVal array_test_m8 As Object())
+    Friend Sub autotest_CID(ByVal array_test_m8 As Object())
         ' The twelve reads happen before the Try, so an array shorter than twelve elements throws
         ' to the caller instead of being logged here.
         Dim cuenta_mst = array_test_m8(0)
@@ -67,7 +67,7 @@ Partial Module Module2_8
             ' Runs even when the database write or the history call failed, because those failures
             ' are caught locally. It clears pending "ATNR" entries for this account, partition and
             ' subscriber.
-            elim_tmp(cuenta_mst, num_part, particion, abonado, "ATNR")
+            elim_tmp(cuenta_mst, num_part, particion, abonado, "ATNR", "", "")
             ' Fifteen slots: 0 to 13 are filled in this fixed order, slots 9 and 10 hold empty
             ' strings, and slot 14 stays Nothing.
             Dim mensaje_id_m8(14) As String

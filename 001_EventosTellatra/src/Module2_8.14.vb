@@ -10,7 +10,7 @@ Partial Module Module2_8
     ''' event with the generic descrip text instead. Either way it writes one pending or history
     ''' row, calls varios_cierre and starts a notification thread.
     ''' </summary>
-    Private Sub cierre_CID(ByVal array_cierre_cid_m8() As Object)
+    Friend Sub cierre_CID(ByVal array_cierre_cid_m8() As Object)
         Dim cuenta_pas As Object = array_cierre_cid_m8(0)
         Dim num_part As Object = array_cierre_cid_m8(1)
         Dim cod_evento As Object = array_cierre_cid_m8(2)

@@ -8,7 +8,7 @@ Partial Module Module2_8
     ''' picks the late-closing description, idioma picks English or Spanish text, and each step logs
     ''' its own errors so later steps still run.
     ''' </summary>
-    Private Sub cierre_NT(ByVal array_cierre_NT_m8 As Object())
+    Friend Sub cierre_NT(ByVal array_cierre_NT_m8 As Object())
         Dim cuenta_SIA = array_cierre_NT_m8(0)
         Dim num_part = array_cierre_NT_m8(1)
         Dim codigo_SIA = array_cierre_NT_m8(2)

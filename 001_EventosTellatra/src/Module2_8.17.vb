@@ -39,13 +39,13 @@ Partial Module Module2_8
                         ' made exactly at midnight could pair a time with the following date.
                         hist_dat_id_m8({cuenta_desh_m8, num_part_desh, codigo_desh, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", rs_part_desh.Fields("nom_cuenta").Value.ToString, rs_part_desh.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", receptor_desh, linea_desh, Nothing})
                     Else
-                        hist_dat_id_m8({cuenta_desh_m8, num_part_desh, codigo_desh, "cuenta_Cta_desh_m8 DESHABILITADA", "9", "cuenta_Cta_desh_m8 DESHABILITADA", rs_part_desh.Fields("nom_cuenta").Value.ToString, rs_part_desh.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh, linea_desh, Nothing})
+                        hist_dat_id_m8({cuenta_desh_m8, num_part_desh, codigo_desh, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", rs_part_desh.Fields("nom_cuenta").Value.ToString, rs_part_desh.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh, linea_desh, Nothing})
                     End If
                 Else
                     If idioma = "English" Then
                         hist_dat_id_m8({cuenta_desh_m8, num_part_desh, codigo_desh, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", "NO FOUND", "NO FOUND", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", receptor_desh, linea_desh, Nothing})
                     Else
-                        hist_dat_id_m8({cuenta_desh_m8, num_part_desh, codigo_desh, "cuenta_Cta_desh_m8 DESHABILITADA", "9", "cuenta_Cta_desh_m8 DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh, linea_desh, Nothing})
+                        hist_dat_id_m8({cuenta_desh_m8, num_part_desh, codigo_desh, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh, linea_desh, Nothing})
                     End If
 
                 End If
@@ -111,7 +111,7 @@ Partial Module Module2_8
     ''' temp_dat_id_m8 and filing it through hist_dat_id_m8, depending on whether the station is
     ''' listed in deshabilita_est.
     ''' </summary>
-    Private Function event_call(ByVal cuenta_evt_call0 As String, ByVal num_part_evt_call0 As String, ByVal codigo_evt_call0 As String, ByVal us_zn_evt_call0 As String, ByVal canal_evt_call0 As String, ByVal receptor_evt_call0 As String, ByVal linea_evt_call0 As String) As Boolean
+    Friend Function event_call(ByVal cuenta_evt_call0 As String, ByVal num_part_evt_call0 As String, ByVal codigo_evt_call0 As String, ByVal us_zn_evt_call0 As String, ByVal canal_evt_call0 As String, ByVal receptor_evt_call0 As String, ByVal linea_evt_call0 As String) As Boolean
         Dim estacion_evt_call As String
         Dim num_part_int_evt_call As Integer
         Dim rs_evt_call As New Recordset

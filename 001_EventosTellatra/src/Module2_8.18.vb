@@ -80,29 +80,6 @@ Partial Module Module2_8
 
     End Function
 
-    ''' <summary>
-    ''' Builds, but does not run, a parameterised text command on the given connection. Each value
-    ''' fills the next ? in order, so callers must pass exactly as many values as placeholders.
-    ''' Callers either Execute it or pass it as the source of Recordset.Open.
-    ''' </summary>
-    Private Function comando_m8(ByVal conexion As ADODB.Connection, ByVal sql As String, ByVal ParamArray valores() As Object) As ADODB.Command
-
-        Dim cmd As New ADODB.Command
-        cmd.ActiveConnection = conexion
-        cmd.CommandType = ADODB.CommandTypeEnum.adCmdText
-        cmd.CommandText = sql
-        For Each valor As Object In valores
-            ' Concatenating with "" turns Nothing into an empty string and numbers into their
-            ' text, so every parameter is sent as a string.
-            Dim texto As String = "" & valor
-            ' The size is the text length but never less than 1: an empty value gets size 1 and
-            ' "1234" gets size 4, so no variable-length parameter is declared with size zero.
-            cmd.Parameters.Append(cmd.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(texto.Length, 1), texto))
-        Next
-        Return cmd
-
-    End Function
-
 #Region "CONFIRMACION EVENTOS CION DMP EXTENCION PARA LOS DMP QUE PIDAN UN CONTROL POSTERIOR DE EVENTOS metodo MLM8"
 
     ''' <summary>
@@ -110,7 +87,7 @@ Partial Module Module2_8
     ''' reads the new row's id. It then hands everything to a background thread that may record and
     ''' post it. Expects an array of at least 14 items.
     ''' </summary>
-    Private Sub temp_dat_id_m8(ByVal array_temp_dat_id_m8 As Object())
+    Private Sub temp_dat_id_m8(ByVal ParamArray array_temp_dat_id_m8() As Object)
 
         ' The slots are not read in order: num_part comes from index 7, while prioridad, codigo
         ' and descripcion come from 4 to 6.

@@ -9,7 +9,7 @@ Partial Module Module2_8
     ''' goes to the caller. Errors from each stage are logged and the method moves on, except where
     ''' a step fails outside its own Try, which sends the event to re_hist_dat_id.
     ''' </summary>
-    Private Sub hist_dat_id_m8(ByVal array_id_m8 As Object())
+    Private Sub hist_dat_id_m8(ByVal ParamArray array_id_m8() As Object)
         Dim cuenta, num_part, codigo, tipo, prioridad, descripcion, nombre, particion, hora, fecha, comentario, receptor, linea As Object
         cuenta = array_id_m8(0)
         num_part = array_id_m8(1)

@@ -42,7 +42,7 @@ Partial Module Module2_8
     ''' value. It logs the account through hist_cuenta, makes sure the hst_gps database, the
     ''' historia table and its later columns exist, inserts one row, then closes the connection.
     ''' </summary>
-    Private Function hist_dat_gps(array_hist_dat_gps_m8 As Object()) As Boolean
+    Private Function hist_dat_gps(ByVal ParamArray array_hist_dat_gps_m8() As Object) As Boolean
 
         Dim cuenta_mst_x, descrip_x, num_part_x, codigo_x, hr_x, fc_x, part_x, opr_x, receptor_x, linea_x, lat_x, lon_x, speed_x, head_x, alti_x As Object
         Dim infor_x, type_x As String

@@ -44,7 +44,7 @@ Partial Module Module2_9
     ''' such user is found does it fall back to the subscriber name from the input array.
     ''' array_apertura_m9 must hold at least 16 items, read by position 0 to 15.
     ''' </summary>
-    Private Sub apertura_CID(ByVal array_apertura_m9() As Object)
+    Friend Sub apertura_CID(ByVal array_apertura_m9() As Object)
         Dim evt As Object
         Dim numparticion As Object
         Dim codigo As Object

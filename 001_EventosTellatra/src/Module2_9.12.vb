@@ -12,7 +12,7 @@ Partial Module Module2_9
     ''' argument must hold at least 15 items in the order unpacked below. A shorter array throws
     ''' here, before the outer Try, so that exception reaches the caller and is not logged.
     ''' </summary>
-    Private Sub apertura_NT(ByVal array_apertura_m9_nt_m9_m9 As Object())
+    Friend Sub apertura_NT(ByVal array_apertura_m9_nt_m9_m9 As Object())
 
         ' Items keep their Object type and are late-bound in the string joins and comparisons
         ' below. The account code (item 0) and the partition number (item 1) key both the user

@@ -26,7 +26,7 @@ Partial Module Module2_9
     ''' array_test_m9 needs at least 12 elements. These reads run before the Try, so a shorter array
     ''' throws to the caller.
     ''' </summary>
-    Private Sub autotest_CID(ByVal array_test_m9 As Object())
+    Friend Sub autotest_CID(ByVal array_test_m9 As Object())
         Dim codigo As Object = array_test_m9(0)
         Dim num_part As Object = array_test_m9(1)
         Dim cod_event As Object = array_test_m9(2)

@@ -6,7 +6,7 @@ Partial Module Module2_9
     ''' first user of the partition who matches, or at partition level using descrip. varios_cierre
     ''' then runs, and a notice is started on a new thread.
     ''' </summary>
-    Private Sub cierre_CID(ByVal array_cierre_cid_m9() As Object)
+    Friend Sub cierre_CID(ByVal array_cierre_cid_m9() As Object)
         Dim cuenta = array_cierre_cid_m9(0)
         Dim num_part = array_cierre_cid_m9(1)
         Dim codigo = array_cierre_cid_m9(2)

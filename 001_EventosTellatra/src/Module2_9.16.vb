@@ -8,7 +8,7 @@ Partial Module Module2_9
     ''' it writes a history row naming that user, runs varios_cierre and starts a notification
     ''' thread. Otherwise, it does the same three steps labelled with the event description.
     ''' </summary>
-    Private Sub cierre_NT(ByVal array_cierre_NT_m9 As Object())
+    Friend Sub cierre_NT(ByVal array_cierre_NT_m9 As Object())
         ' These reads sit outside the Try, so an array shorter than 14 elements throws to the
         ' caller instead of being logged here.
         Dim Cod_Cuenta_mst = array_cierre_NT_m9(0)

@@ -46,14 +46,14 @@ Partial Module Module2_9
                         hist_dat_id(nombre_cuenta_m9, particion_cuenta_m9, cod_evento_m9, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", rs_cuentadesh_m9.Fields("nom_cuenta").Value.ToString, rs_cuentadesh_m9.Fields("particion").Value.ToString, Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss"), Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System",
                             tddp_cuenta, inst_cuenta, Nothing)
                     Else
-                        hist_dat_id(nombre_cuenta_m9, particion_cuenta_m9, cod_evento_m9, "cuenta_Cta_desh_m9 DESHABILITADA", "9", "cuenta_Cta_desh_m9 DESHABILITADA", rs_cuentadesh_m9.Fields("nom_cuenta").Value.ToString, rs_cuentadesh_m9.Fields("particion").Value.ToString, Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss"), Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema",
+                        hist_dat_id(nombre_cuenta_m9, particion_cuenta_m9, cod_evento_m9, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", rs_cuentadesh_m9.Fields("nom_cuenta").Value.ToString, rs_cuentadesh_m9.Fields("particion").Value.ToString, Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss"), Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema",
                             tddp_cuenta, inst_cuenta, Nothing)
                     End If
                 Else
                     If idioma = "English" Then
                         hist_dat_id(nombre_cuenta_m9, particion_cuenta_m9, cod_evento_m9, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", "NO FOUND", "NO FOUND", Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss"), Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", tddp_cuenta, inst_cuenta, Nothing)
                     Else
-                        hist_dat_id(nombre_cuenta_m9, particion_cuenta_m9, cod_evento_m9, "cuenta_Cta_desh_m9 DESHABILITADA", "9", "cuenta_Cta_desh_m9 DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss"), Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", tddp_cuenta, inst_cuenta, Nothing)
+                        hist_dat_id(nombre_cuenta_m9, particion_cuenta_m9, cod_evento_m9, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss"), Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", tddp_cuenta, inst_cuenta, Nothing)
                     End If
                 End If
                 rs_cuentadesh_m9.Close()
@@ -118,7 +118,7 @@ Partial Module Module2_9
     ''' events go to temp_dat_id_m9 or hist_dat_id, depending on whether the station is listed in
     ''' deshabilita_est. Any exception is logged and swallowed.
     ''' </summary>
-    Private Function event_call(ByVal cuenta_evt_call0 As String, ByVal num_part_evt_call0 As String, ByVal codigo_evt_call0 As String, ByVal us_zn_evt_call0 As String, ByVal canal_evt_call0 As String, ByVal receptor_evt_call0 As String, ByVal linea_evt_call0 As String) As Boolean
+    Friend Function event_call(ByVal cuenta_evt_call0 As String, ByVal num_part_evt_call0 As String, ByVal codigo_evt_call0 As String, ByVal us_zn_evt_call0 As String, ByVal canal_evt_call0 As String, ByVal receptor_evt_call0 As String, ByVal linea_evt_call0 As String) As Boolean
         Dim cuenta_est As String
         Dim num_part_i As Integer
         Dim rs_callid As New Recordset

@@ -82,7 +82,7 @@ Partial Module Module2_9
     ''' in temporales, reads back the new row id, and hands everything to a worker thread that
     ''' does the notification and the web post.
     ''' </summary>
-    Private Sub temp_dat_id_m9(ByVal array_temp_dat_id_m9 As Object())
+    Private Sub temp_dat_id_m9(ByVal ParamArray array_temp_dat_id_m9() As Object)
 
         Dim cta_centralizadora_temp_dat_id_m9 As Object = array_temp_dat_id_m9(0)
         Dim cuenta_abonado_temp_dat_id_m9 As Object = array_temp_dat_id_m9(1)

@@ -4,7 +4,7 @@ Partial Module Module2_9
 
 #Region "Historia"
 
-    Private Sub hist_dat_id(ByVal array_id() As Object)
+    Private Sub hist_dat_id(ByVal ParamArray array_id() As Object)
 
         Dim cuenta = array_id(0)
         Dim num_part = array_id(1)

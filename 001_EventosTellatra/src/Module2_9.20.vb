@@ -1,7 +1,14 @@
 Partial Module Module2_9
     'MODULO 2.9_ CICLO DE LA REVISION DE LOS EQUIPOS USUARIOS. final
 
+    ''' <summary>
+    ''' Set while this thread runs a retry, so a retry that fails again is not retried once more.
+    ''' </summary>
+    <ThreadStatic> Private reintento_hist As Boolean
+
     Private Sub re_hist_dat_id(ByVal cuenta_m9 As String, ByVal num_part_m9 As String, ByVal codigo_m9 As String, ByVal tipo_m9 As String, ByVal prioridad_m9 As Integer, ByVal descripcion_m9 As String, ByVal nom_cuenta_m9 As String, ByVal particion_m9 As String, ByVal hora_d_m9 As Date, ByVal fecha_d_m9 As Date, ByVal comentario_m9 As String, ByVal receptor_m9 As String, ByVal linea_m9 As String)
+        If reintento_hist Then Exit Sub
+        reintento_hist = True
         ' Any exception from building the array or from hist_dat_id is caught here, so it never
         ' reaches the caller.
         Try
@@ -15,6 +22,7 @@ Partial Module Module2_9
             ' partition and description only.
             errors_log(ex.Message, "Servicio Eventos - Module2.9 - re-hist_dat_id -  " & cuenta_m9 & " - " & nom_cuenta_m9 & " num_part: " & num_part_m9 & " codigo: " & codigo_m9 & " particion:" & particion_m9 & " descrip: " & descripcion_m9)
         End Try
+        reintento_hist = False
     End Sub
 
 End Module

@@ -13,16 +13,6 @@ Imports Microsoft.VisualBasic
 Partial Module Module2_9
 
     ''' <summary>
-    ''' Turns a field value into text for a quoted SQL literal: Nothing or DBNull becomes an empty
-    ''' string, and every single quote is doubled, so O'Brien is written as O''Brien and stays
-    ''' inside the surrounding quotes of the statements below.
-    ''' </summary>
-    Private Function texto_sql_m9(valor As Object) As String
-        If valor Is Nothing OrElse IsDBNull(valor) Then Return ""
-        Return CStr(valor).Replace("'", "''")
-    End Function
-
-    ''' <summary>
     ''' The argument is untyped and read by position: 0 account, 1 partition number, 2 account name,
     ''' 3 tag, 4 and 5 latitude and longitude, 6 speed limit, 7 speed, 8 event type, 9 priority, 10
     ''' code, 11 description, 12 partition, 13 priority description, 14 code description. It needs

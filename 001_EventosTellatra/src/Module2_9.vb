@@ -32,7 +32,7 @@ Partial Module Module2_9
         Return cmd
     End Function
 
-    Private Function hist_dat_gps(ByVal array_hist_dat_gps_m9() As Object) As Boolean
+    Private Function hist_dat_gps(ByVal ParamArray array_hist_dat_gps_m9() As Object) As Boolean
         ' The array layout is fixed by position, 0 to 14. An array with fewer than 15 elements
         ' throws here, before any Try, and the exception reaches the caller.
         Dim cuenta_mst_m9 As Object = array_hist_dat_gps_m9(0)

@@ -171,7 +171,6 @@ Partial Public Class Telegram
                     ' Messages of type "test-telegram" get no success entry in history.
                     If tipo_msg0 <> "test-telegram" Then
                         If carga_hst_db(Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), FormatDateTime(Now.ToUniversalTime.ToLocalTime, DateFormat.ShortTime), "Send Whatsapp Server Message - " & numero_msg0 & " - " & text_messaje_msg0 & "-" & myWebResponse) = True Then
-                            myWebResponse = ""
 
                         End If
                     End If

@@ -255,7 +255,7 @@ Partial Public Class Telegram
                         thread_whats_dist = New Thread(AddressOf distribuir_whats)
                         thread_whats_dist.Start(arrParam)
                         contador_whats4 += 1
-                        If contador_whats4 > 0 Then
+                        If contador_whats4 > 30 Then
                             If verifica_whats_chk = True Then
                                 thread_regis_fault_whats = New Thread(AddressOf registra_falla_Whatsapp)
                                 thread_regis_fault_whats.Start(whats_svr_snd3)
@@ -378,7 +378,7 @@ Partial Public Class Telegram
                         thread_whats_dist = New Thread(AddressOf distribuir_whats)
                         thread_whats_dist.Start(arrParam)
                         contador_whats5 += 1
-                        If contador_whats5 > 0 Then
+                        If contador_whats5 > 30 Then
                             If verifica_whats_chk = True Then
                                 thread_regis_fault_whats = New Thread(AddressOf registra_falla_Whatsapp)
                                 thread_regis_fault_whats.Start(whats_svr_snd4)
@@ -403,7 +403,6 @@ Partial Public Class Telegram
                     ' Se ejecutará incondicionalmente, igual falle o no la petición web
                     If tipo4 <> "test-telegram" Then
                         If carga_hst_db(Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), FormatDateTime(Now.ToUniversalTime.ToLocalTime, DateFormat.ShortTime), "Send Whatsapp Server Message - " & numero4 & " - " & text_messaje4 & "-" & respuesta_whats) Then
-                            respuesta_whats = ""
                         End If
                     End If
 

@@ -177,7 +177,6 @@ Partial Public Class Telegram
                         fechaact6 = fechaact6.ToUniversalTime
                         Dim result_msg As Boolean = carga_hst_db(fecha_hst, FormatDateTime(fechaact6.ToLocalTime, DateFormat.ShortTime), "Send Whatsapp Server Message - " & numero5 & " - " & text_messaje5 & "-" & message)
                         If result_msg = True Then
-                            message = ""
                         End If
                     End If
 
@@ -539,7 +538,6 @@ Partial Public Class Telegram
                         fechaact6 = fechaact6.ToUniversalTime
                         Dim result_msg As Boolean = carga_hst_db(fecha_hst, FormatDateTime(fechaact6.ToLocalTime, DateFormat.ShortTime), "Send Whatsapp Server Message - " & numero7 & " - " & text_messaje7 & "-" & message)
                         If result_msg = True Then
-                            message = ""
                         End If
 
                     End If

@@ -21,6 +21,8 @@ Partial Public Class Telegram
     Private whats_svr7 As String = ""
     Private whats_svr_api As String = ""
     Private nm_template_api As String = ""
+    ' Base address of the Telegram Bot API (App.config, https://api.telegram.org).
+    Private telegram_api As String = System.Configuration.ConfigurationManager.AppSettings("telegram_api")
     Private verifica_whats_chk As Boolean = False
 
     Private count_whats As Integer = 0
@@ -133,7 +135,7 @@ Partial Public Class Telegram
                                         ' the completion cannot be missed.
                                         AddHandler webClient.DownloadStringCompleted, AddressOf GetMe
 
-                                        Dim getMeUrl As String = String.Format("https://api.telegram.org/bot{0}/getme", _TOKEN)
+                                        Dim getMeUrl As String = String.Format(telegram_api & "/bot{0}/getme", _TOKEN)
                                         ' Returns at once; GetMe runs when the reply arrives and
                                         ' may overwrite the mensaje written just below.
                                         webClient.DownloadStringAsync(New Uri(getMeUrl))
@@ -377,7 +379,7 @@ Partial Public Class Telegram
             Dim user As New User
             user.Map(responseObj.result)
 
-            If user IsNot Nothing Then
+            If user.id <> 0 Then
                 dbs.Execute("update whats_cfg set estado = 'True', mensaje = 'Telegram en línea'")
 
                 eventlog_siss.WriteEntry("Telegram en Línea")

@@ -166,7 +166,7 @@ siguiente:
             End While
         Catch ex As Exception
             ' Any error that escapes the loop ends this thread. After logging and closing the
-            ' recordset, inicia_telegram starts telegram_ini on a new thread.
+            ' recordset, inicia_whats_api starts whats_api_send on a new thread.
             eventlog_siss.WriteEntry("Error Envio mensaje_whats_api mensaje_whats_api - " & ex.Message)
             carga_hst_db(Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), FormatDateTime(Now.ToUniversalTime.ToLocalTime, DateFormat.ShortTime), "Error mensaje_whats_api  - " & ex.Message)
             If Not rs_whats_api_env Is Nothing Then
@@ -175,7 +175,7 @@ siguiente:
             End If
             Err.Clear()
             Thread.Sleep(500)
-            inicia_telegram()
+            inicia_whats_api()
         End Try
 
     End Sub

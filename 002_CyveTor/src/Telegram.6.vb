@@ -287,14 +287,14 @@ Partial Public Class Telegram
                 url_api = "URL "
                 url_cam_api = "CAM URL "
             Else
-                cadena_evento = "evento_telgr "
-                cadena_cuenta = " cuenta_telgr "
+                cadena_evento = "evento "
+                cadena_cuenta = " cuenta "
                 cadena_fecha = " Fecha "
                 cadena_hora = " Hora "
-                cadena_nombre_cuenta = " Nombre de cuenta_telgr "
+                cadena_nombre_cuenta = " Nombre de cuenta "
                 cadena_particion = " Partición "
                 cadena_numero_particion = " Número de Partición "
-                cadena_tipo_evento = " tipo_telgr de evento_telgr "
+                cadena_tipo_evento = " tipo de evento "
                 cadena_descripcion = "Descripción de Zona y/o Usuario "
                 url_api = "URL "
                 url_cam_api = "CAM URL "
@@ -327,7 +327,7 @@ Partial Public Class Telegram
 
                                 ' The chat action uses the bot token carried in the event (index
                                 ' 12).
-                                Dim chatActionUrl As String = String.Format("https://api.telegram.org/bot{0}/sendChatAction?chat_id={1}&action={2}", token_bot, numero, "typing")
+                                Dim chatActionUrl As String = String.Format(telegram_api & "/bot{0}/sendChatAction?chat_id={1}&action={2}", token_bot, numero, "typing")
                                 client.DownloadStringAsync(New Uri(chatActionUrl))
 
                                 ' Crear una nueva instancia de WebClient para enviar texto
@@ -335,7 +335,7 @@ Partial Public Class Telegram
                                 AddHandler sendTextClient.DownloadStringCompleted, AddressOf SendText ' Agrega el manejador de eventos SendText
 
                                 ' Enviar el texto original
-                                Dim textUrl As String = String.Format("https://api.telegram.org/bot{0}/sendMessage?chat_id={1}&text={2}", _TOKEN, numero, message)
+                                Dim textUrl As String = String.Format(telegram_api & "/bot{0}/sendMessage?chat_id={1}&text={2}", token_bot, numero, Uri.EscapeDataString(message))
                                 ' Only errors raised while starting the request (for example an
                                 ' invalid Uri) reach the Catch below. Delivery failures show up in
                                 ' SendText.

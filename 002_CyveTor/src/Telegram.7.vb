@@ -239,10 +239,10 @@ Partial Public Class Telegram
             Dim CustomField6 As String = mensaje_whats(18).ToString()
             Dim CustomField7 As String = mensaje_whats(19).ToString()
 
-            ' mensaje_diferente gets image_path twice, as its second and its last argument. A
+            ' mensaje_diferente gets the camera path second and the event link (slot 9) last. A
             ' non-empty result is used as the message text.
             Dim mensaje_whats1 As String = mensaje_diferente(event_date, image_path, account, event_type, event_name, account_name, zone_partition, zone_no, partition_no, partition_name, _
-                                                        image_path)
+                                                        event_time)
 
             If mensaje_whats1 <> "" Then
                 ' An upper bound of 12 gives 13 slots. 0 is CustomField1, 1 is numero, 2–7 are

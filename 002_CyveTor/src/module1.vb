@@ -41,7 +41,7 @@ Module Module1
     ''' <summary>
     ''' Values bind to the ? placeholders in order, all as adVarWChar input parameters.
     ''' </summary>
-    Private Sub ejecuta_con_parametros(ByVal conexion As Connection, ByVal sql As String, ByVal ParamArray valores() As Object)
+    Friend Sub ejecuta_con_parametros(ByVal conexion As Connection, ByVal sql As String, ByVal ParamArray valores() As Object)
         Dim cmd As New ADODB.Command
         cmd.ActiveConnection = conexion
         cmd.CommandText = sql
@@ -66,7 +66,7 @@ Module Module1
             re_st_log.Open("select schema_name from schemata WHERE schema_name = 'errors_log'", base_ver)
             If re_st_log.EOF = False Then
                 If carga_db(conn_hist, "errors_log") Then
-                    ejecuta_con_parametros(conn_hist, "insert into errors_hst (fecha,hora,mensaje,evento) values (?,?,?,?)", Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), valida_textbox(msg_error), campo_err)
+                    ejecuta_con_parametros(conn_hist, "insert into errors_hst (fecha,hora,mensaje,evento) values (?,?,?,?)", Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), valida_textbox(msg_error), campo_err)
 
                 End If
             Else
@@ -75,7 +75,7 @@ Module Module1
                         ' The table is created only in this branch. The other branch relies on
                         ' errors_hst already existing.
                         conn_hist.Execute("CREATE TABLE if not exists errors_hst (fecha  VARCHAR(255)  NULL,hora  VARCHAR(255)  NULL,mensaje  text  NULL,evento  VARCHAR(255)  NULL,id serial,temp3  VARCHAR(255)  NULL,temp1  VARCHAR(255)  NULL,temp2  VARCHAR(255)  NULL,temp4  VARCHAR(255)  NULL)")
-                        ejecuta_con_parametros(conn_hist, "insert into errors_hst (fecha,hora,mensaje,evento) values (?,?,?,?)", Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), valida_textbox(msg_error), campo_err)
+                        ejecuta_con_parametros(conn_hist, "insert into errors_hst (fecha,hora,mensaje,evento) values (?,?,?,?)", Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), valida_textbox(msg_error), campo_err)
                     End If
                 End If
             End If

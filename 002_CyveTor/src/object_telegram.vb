@@ -41,7 +41,7 @@ End Class
 ''' </summary>
 Public Class User
 
-    Public Property id As Int32
+    Public Property id As Int64
     Public Property first_name As String
     Public Property last_name As String
     Public Property username As String

@@ -112,9 +112,12 @@ Module Module1
         Catch e As Exception
             carga_db = False
             ' Writes to the Windows event log first, because the database insert that follows may
-            ' fail for the same reason.
+            ' fail for the same reason; that failure is not passed on.
             eventlog_sms.WriteEntry("error cargadb - " & e.Message)
-            ejecuta_parametros(dbs, "insert into errors_log (fecha,hora,mensaje,evento) values (?,?,?,?)", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), CStr(valida_textbox(e.Message)), "Servicio Mensajes_SMS - Module1 - carga_db")
+            Try
+                ejecuta_parametros(dbs, "insert into errors_log.errors_hst (fecha,hora,mensaje,evento) values (?,?,?,?)", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), CStr(valida_textbox(e.Message)), "Servicio Mensajes_SMS - Module1 - carga_db")
+            Catch ex As Exception
+            End Try
             Err.Clear()
         End Try
     End Function
@@ -175,6 +178,8 @@ Module Module1
 
         Try
             carga_hst_db = False
+            ' Callers pass the date as hora; the TIME column gets the time of the call.
+            hora = Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss")
             Dim current_db As New ADODB.Connection
 
             Dim rs_current As New ADODB.Recordset
@@ -183,7 +188,7 @@ Module Module1
             If rs_current.EOF Then
                 If crear_basdat(base_ver, "sms_msj_hst") Then
                     If (carga_db(current_db, "sms_msj_hst")) Then
-                        current_db.Execute("CREATE TABLE if not exists sms_msj_hst (modem  VARCHAR(10)  NULL,fecha  DATE  NULL,hora  TIME  NULL,mensaje  text  NULL,temp1  VARCHAR(255)  NULL,id  serial,temp2  VARCHAR(255)  NULL)")
+                        current_db.Execute("CREATE TABLE if not exists sms_msj_hst (modem  VARCHAR(255)  NULL,fecha  DATE  NULL,hora  TIME  NULL,mensaje  text  NULL,temp1  VARCHAR(255)  NULL,id  serial,temp2  VARCHAR(255)  NULL)")
                         ' fecha and hora are sent as text, so they must be in a form MySQL accepts
                         ' for its DATE and TIME columns.
                         ejecuta_parametros(current_db, "insert into sms_msj_hst (modem,fecha,hora,mensaje) values (?,?,?,?)", modem, fecha, hora, mensaje)
@@ -195,7 +200,7 @@ Module Module1
                 If (carga_db(current_db, "sms_msj_hst")) Then
                     ' The table is created even when the database already exists, so a database
                     ' without the table still gets one.
-                    current_db.Execute("CREATE TABLE if not exists sms_msj_hst (modem  VARCHAR(10)  NULL,fecha  DATE  NULL,hora  TIME  NULL,mensaje  text  NULL,temp1  VARCHAR(255)  NULL,id  serial,temp2  VARCHAR(255)  NULL)")
+                    current_db.Execute("CREATE TABLE if not exists sms_msj_hst (modem  VARCHAR(255)  NULL,fecha  DATE  NULL,hora  TIME  NULL,mensaje  text  NULL,temp1  VARCHAR(255)  NULL,id  serial,temp2  VARCHAR(255)  NULL)")
                     ejecuta_parametros(current_db, "insert into sms_msj_hst (modem,fecha,hora,mensaje) values (?,?,?,?)", modem, fecha, hora, mensaje)
                     carga_hst_db = True
                 End If
@@ -236,6 +241,18 @@ Module Module1
         Next
         cmd.Execute(afectados)
     End Sub
+    ''' <summary>
+    ''' Replaces each space with "+", for the text of the web gateway URL.
+    ''' </summary>
+    Public Function borra_space(ByVal texto As String) As String
+        For a = 1 To Len(texto)
+            If Mid(texto, a, 1) = " " Then
+                borra_space = borra_space & "+"
+            Else
+                borra_space = borra_space & Mid(texto, a, 1)
+            End If
+        Next
+    End Function
     ''' <summary>
     ''' Checks MYSQL first and MYSQL8 only when MYSQL is not installed. If MYSQL is installed but
     ''' stopped, the result is False.

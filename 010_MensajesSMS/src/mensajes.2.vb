@@ -15,6 +15,8 @@ Partial Public Class mensajes
 
         Dim pos_msj As Double
 
+        ' OnStop does not end this loop: as a background thread it ends with the service's process.
+        Thread.CurrentThread.IsBackground = True
         Try
             ' With no network the queue is left untouched and the pass only logs.
             If My.Computer.Network.IsAvailable = True Then
@@ -166,6 +168,8 @@ Partial Public Class mensajes
 
         Dim pos_msj As Double
 
+        ' OnStop does not end this loop: as a background thread it ends with the service's process.
+        Thread.CurrentThread.IsBackground = True
         Try
             If My.Computer.Network.IsAvailable = True Then
                 If rst_sms_conf.EOF = True Then
@@ -364,6 +368,8 @@ Partial Public Class mensajes
 
         Dim app As JustRemotePhone.RemotePhoneService.Application
 
+        ' OnStop does not end this loop: as a background thread it ends with the service's process.
+        Thread.CurrentThread.IsBackground = True
         Try
             While True
 
@@ -514,10 +520,10 @@ Partial Public Class mensajes
 
 
     ''' <summary>
-    ''' With binary string comparison, this keeps only '-', '/', space, digits, ':', '(', ')' and
-    ''' unaccented ASCII letters; everything else is dropped. For example, "Sala-1 (Ñ), 10:30"
-    ''' becomes "Sala-1 () 10:30". Empty input returns Nothing, which the &amp; concatenations treat
-    ''' as an empty string.
+    ''' With binary string comparison, this keeps only '-', '/', space, digits, ':', '(', ')',
+    ''' unaccented ASCII letters and the '. ? = &amp; %' of a map link; everything else is dropped.
+    ''' For example, "Sala-1 (Ñ), 10:30" becomes "Sala-1 () 10:30". Empty input returns Nothing,
+    ''' which the &amp; concatenations treat as an empty string.
     ''' </summary>
     Private Function lea_text(ByVal text As String) As String
         Dim lee_tex As Integer
@@ -541,6 +547,8 @@ Partial Public Class mensajes
             ElseIf tex > "@" And tex < "[" Then
                 texto_pasar = texto_pasar & tex
             ElseIf tex > "`" And tex < "{" Then
+                texto_pasar = texto_pasar & tex
+            ElseIf InStr(".?=&%", tex) > 0 Then
                 texto_pasar = texto_pasar & tex
             End If
 

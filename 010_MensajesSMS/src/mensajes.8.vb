@@ -448,6 +448,8 @@ Partial Public Class mensajes
 
         Dim rst_msgs_2 As ADODB.Recordset = Nothing
 
+        ' OnStop does not end this loop: as a background thread it ends with the service's process.
+        Thread.CurrentThread.IsBackground = True
         Try  ' Esto siempre debe quedar asi
 
             Do While 1
@@ -566,6 +568,8 @@ Partial Public Class mensajes
                     End If
                 End Try
             Loop
+        Catch ex As ThreadAbortException
+            ' An Abort (reset_modem, the end of the process) ends this loop instead of restarting it.
         Catch ex As Exception
             ' Any other exception ends the pass. The recordset is closed and the error logged,
             ' then after 1 second the loop restarts by calling puerto_2 again from inside the

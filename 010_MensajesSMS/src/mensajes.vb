@@ -146,6 +146,8 @@ Partial Public Class mensajes
     ''' serie, estado is ignored and the product stays valid.
     ''' </summary>
     Private Sub registro()
+        ' OnStop does not end this loop: as a background thread it ends with the service's process.
+        Thread.CurrentThread.IsBackground = True
         Try
             Do
                 rst_registro.Requery()
@@ -175,6 +177,8 @@ Partial Public Class mensajes
                 Thread.Sleep(60000)
             Loop
 
+        Catch ex As ThreadAbortException
+            ' An Abort (the end of the process) ends this check instead of restarting it.
         Catch ex As Exception
             EventLog.WriteEntry(ex.Message, "Servicio Mensajes_SMS - mensajes - registro")
             errors_log(ex.Message, "Servicio Mensajes_SMS - mensajes - registro")
@@ -377,6 +381,8 @@ Partial Public Class mensajes
         Dim id As Double, la_cuenta, nom_cuenta, num_part, particion, tipo, descripcion, fecha, hora, url As String, num_sms_1 As String
         Dim mensaje As String
         Dim rs_sms_msj1 As ADODB.Recordset
+        ' OnStop does not end this loop: as a background thread it ends with the service's process.
+        Thread.CurrentThread.IsBackground = True
         Try
             Do
                 ' While blocked, the queue is left untouched and the blocked status is
@@ -510,6 +516,8 @@ Partial Public Class mensajes
                 End Try
             Loop
 
+        Catch ex As ThreadAbortException
+            ' An Abort (reset_modem, the end of the process) ends this loop instead of restarting it.
         Catch ex As Exception
             If Not rs_sms_msj1 Is Nothing Then
                 If rs_sms_msj1.State > 0 Then

@@ -34,9 +34,11 @@ Public Class Frm_web1
             ' address list is not shown again.
             webbrowser_1.Navigate("about:Blank")
             Me.Controls.Remove(webbrowser_1)
+#If Frm_lst_IP Then
             If Frm_lst_IP.Visible = False Then
                 Call Frm_lst_IP.Show()
             End If
+#End If
 
         Catch ex As Exception
             Err.Clear()

@@ -145,7 +145,7 @@ Partial Public Class Frmmon
                             Else
                                 ' Removes the request and its window registrations together, so a
                                 ' later pass cannot find either one.
-                                dbs.Execute("delete from pop_up_cam where id_pop_up = '" & id_pop_up & "'")
+                                dbs.Execute("delete from pop_up_cam where id = '" & id_pop_up & "'")
                                 dbs.Execute("delete from vt_pop_up where id_pop_up_vt = '" & id_pop_up & "'")
                             End If
                             rst1.Close()
@@ -253,7 +253,7 @@ Partial Public Class Frmmon
                 Dim valor_usuario As Integer = Valor_usr(px9)
                 If val_frm = valor_usuario Then
                     If True = (nav = "vlc_player") Then
-                        Delegates_pop_up_cam.pop_up_cam_frm2.Container_pop_up.appendtext(Frm_pop_web2, var)
+                        Delegates_pop_up_cam.pop_up_cam_frm2.Container_pop_up.appendtext(Me, var)
                         abre_formulario = True
                     ElseIf True = (nav = "iexplorer") Then
                         ' Credentials go into the URL only when both user and password are
@@ -261,20 +261,20 @@ Partial Public Class Frmmon
                         If Not px6 = "" Then
                             If Not px7 = "" Then
                                 Dim var1(5) As String
-                                ' User U, password P and address A give "http:  //U:P@A".
-                                var1(0) = "http:  //" & px6 & ":" & px7 & "@" & px4
+                                ' User U, password P and address A give "http://U:P@A".
+                                var1(0) = "http://" & px6 & ":" & px7 & "@" & px4
                                 var1(1) = px10
                                 var1(2) = px11
                                 var1(3) = px5
                                 var1(4) = px12
-                                Delegates_pop_up_cam.pop_up_cam_frm1.Container_pop_up.appendtext(New Frm_web1, var1)
+                                Delegates_pop_up_cam.pop_up_cam_frm1.Container_pop_up.appendtext(Me, var1)
                                 abre_formulario = True
                             Else
-                                Delegates_pop_up_cam.pop_up_cam_frm1.Container_pop_up.appendtext(New Frm_web1, var)
+                                Delegates_pop_up_cam.pop_up_cam_frm1.Container_pop_up.appendtext(Me, var)
                                 abre_formulario = True
                             End If
                         Else
-                            Delegates_pop_up_cam.pop_up_cam_frm1.Container_pop_up.appendtext(New Frm_web1, var)
+                            Delegates_pop_up_cam.pop_up_cam_frm1.Container_pop_up.appendtext(Me, var)
                             abre_formulario = True
                         End If
                     End If
@@ -283,25 +283,25 @@ Partial Public Class Frmmon
                 ' When no zona is set, a window opens only when the grabador flag is "True".
                 If px8 = "True" Then
                     If True = (nav = "vlc_player") Then
-                        Delegates_pop_up_cam.pop_up_cam_frm2.Container_pop_up.appendtext(New Frm_web2, var)
+                        Delegates_pop_up_cam.pop_up_cam_frm2.Container_pop_up.appendtext(Me, var)
                         abre_formulario = True
                     ElseIf True = (nav = "iexplorer") Then
                         If Not px6 = "" Then
                             If Not px7 = "" Then
                                 Dim var1(5) As String
-                                var1(0) = "http:  //" & px6 & ":" & px7 & "@" & px4
+                                var1(0) = "http://" & px6 & ":" & px7 & "@" & px4
                                 var1(1) = px10
                                 var1(2) = px11
                                 var1(3) = px5
                                 var1(4) = px12
-                                Delegates_pop_up_cam.pop_up_cam_frm1.Container_pop_up.appendtext(New Frm_web1, var1)
+                                Delegates_pop_up_cam.pop_up_cam_frm1.Container_pop_up.appendtext(Me, var1)
                                 abre_formulario = True
                             Else
-                                Delegates_pop_up_cam.pop_up_cam_frm1.Container_pop_up.appendtext(New Frm_web1, var)
+                                Delegates_pop_up_cam.pop_up_cam_frm1.Container_pop_up.appendtext(Me, var)
                                 abre_formulario = True
                             End If
                         Else
-                            Delegates_pop_up_cam.pop_up_cam_frm1.Container_pop_up.appendtext(New Frm_web1, var)
+                            Delegates_pop_up_cam.pop_up_cam_frm1.Container_pop_up.appendtext(Me, var)
                             abre_formulario = True
                         End If
                     End If

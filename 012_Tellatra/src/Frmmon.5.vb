@@ -25,23 +25,23 @@ Partial Public Class Frmmon
                     If idioma = "English" Then
                         ' Date.Parse throws if hora_mon or fecha_mon cannot be parsed. The Catch
                         ' block then exits the app without running any of the cleanup below.
-                        If hist_dat("0000", "001", "CIOP", "CLOSE OPERATOR", "9", Label3.Text & " - " & Label4.Text, "MONITORING SYSTEM", "MAINTENANCE", Date.Parse(hora_mon), Date.Parse(fecha_mon), hora_mon & " - " & operador_trn & " -    Automatic Registration System", "0", "0", "", Nothing) Then
+                        If hist_dat({"0000", "001", "CIOP", "CLOSE OPERATOR", "9", Label3.Text & " - " & Label4.Text, "MONITORING SYSTEM", "MAINTENANCE", Date.Parse(hora_mon), Date.Parse(fecha_mon), hora_mon & " - " & operador_trn & " -    Automatic Registration System", "0", "0", "", Nothing}) Then
                         End If
 
                     Else
 
-                        If hist_dat("0000", "001", "CIOP", "CIERRE DE OPERADOR", "9", Label3.Text & " - " & Label4.Text, "SISTEMA DE MONITOREO", "MANTENIMIENTO", Date.Parse(hora_mon), Date.Parse(fecha_mon), hora_mon & " - " & operador_trn & " -    Registro Automático del Sistema", "0", "0", "", Nothing) Then
+                        If hist_dat({"0000", "001", "CIOP", "CIERRE DE OPERADOR", "9", Label3.Text & " - " & Label4.Text, "SISTEMA DE MONITOREO", "MANTENIMIENTO", Date.Parse(hora_mon), Date.Parse(fecha_mon), hora_mon & " - " & operador_trn & " -    Registro Automático del Sistema", "0", "0", "", Nothing}) Then
                         End If
                     End If
 
                 Else
                     If idioma = "English" Then
-                        If hist_dat(rst12.Fields("cuenta_mst").Value.ToString, rst12.Fields("num_part").Value.ToString, "CIOP", "CLOSE OPERATOR", "9", Label3.Text & " - " & Label4.Text, rst12.Fields("nom_cuenta").Value.ToString, rst12.Fields("particion").Value.ToString, Date.Parse(hora_mon), Date.Parse(fecha_mon), hora_mon & " - " & operador_trn & " -    Automatic Registration System", "0", "0", "", Nothing) Then
+                        If hist_dat({rst12.Fields("cuenta_mst").Value.ToString, rst12.Fields("num_part").Value.ToString, "CIOP", "CLOSE OPERATOR", "9", Label3.Text & " - " & Label4.Text, rst12.Fields("nom_cuenta").Value.ToString, rst12.Fields("particion").Value.ToString, Date.Parse(hora_mon), Date.Parse(fecha_mon), hora_mon & " - " & operador_trn & " -    Automatic Registration System", "0", "0", "", Nothing}) Then
                         End If
 
                     Else
 
-                        hist_dat(rst12.Fields("cuenta_mst").Value.ToString, rst12.Fields("num_part").Value.ToString, "CIOP", "CIERRE DE OPERADOR", "9", Label3.Text & " - " & Label4.Text, rst12.Fields("nom_cuenta").Value.ToString, rst12.Fields("particion").Value.ToString, Date.Parse(hora_mon), Date.Parse(fecha_mon), hora_mon & " - " & operador_trn & " -   Registro Automático del Sistema", "0", "0", "", Nothing)
+                        hist_dat({rst12.Fields("cuenta_mst").Value.ToString, rst12.Fields("num_part").Value.ToString, "CIOP", "CIERRE DE OPERADOR", "9", Label3.Text & " - " & Label4.Text, rst12.Fields("nom_cuenta").Value.ToString, rst12.Fields("particion").Value.ToString, Date.Parse(hora_mon), Date.Parse(fecha_mon), hora_mon & " - " & operador_trn & " -   Registro Automático del Sistema", "0", "0", "", Nothing})
 
                     End If
                 End If
@@ -141,7 +141,7 @@ Partial Public Class Frmmon
                 ' Helper programs are stopped before Application.Exit. End then ends the process
                 ' at once.
                 cerrar_app("conf_web")
-                cerrar_app("Rastreador GPS Gmap Tellatra")
+                cerrar_app("Rastreador_GPS_Gmap_Tellatra")
                 Application.Exit()
                 End
             End If
@@ -290,6 +290,7 @@ Partial Public Class Frmmon
 
     End Sub
 
+#If frm_bscUsr Then
     Private Sub BuscarUsuariosToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles BuscarUsuariosToolStripMenuItem.Click
         Try
             frm_bscUsr.ShowDialog()
@@ -301,7 +302,9 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
+#End If
 
+#If frm_opclient Then
     Private Sub AdministrarCuentasToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AdministrarCuentasToolStripMenuItem.Click
         Try
             frm_opclient.TopLevel = True
@@ -312,7 +315,9 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
+#End If
 
+#If frm_misc Then
     Private Sub MiscelaneasToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles MiscelaneasToolStripMenuItem.Click
         Try
             frm_misc.TopLevel = True
@@ -323,7 +328,9 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
+#End If
 
+#If frm_rep_bit Then
     Private Sub ReportesDeBitácoraToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ReportesDeBitácoraToolStripMenuItem.Click
         Try
             frm_rep_bit.TopLevel = True
@@ -334,6 +341,7 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
+#End If
 
     Private Sub DesactivarCuentasToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DesactivarCuentasToolStripMenuItem.Click
         Try

@@ -5,7 +5,6 @@ Imports RemoteHandset
 Imports System.IO.Ports
 Imports System.IO.File
 Imports System.Runtime.InteropServices
-Imports Interop.TAPI
 Imports System.Security.Cryptography
 
 Partial Public Class Frmmon
@@ -391,10 +390,10 @@ Partial Public Class Frmmon
 
                     Dim _usar_replica As String = "False"
                     If replica = True Then
-                        _usar_replica = "False"
+                        _usar_replica = "True"
                     End If
 
-                    dbs.Execute("insert into receiber_serial (trama,tipo,canal) values ('@','" + CStr(4) + "','S1','" + _usar_replica + "')")
+                    dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('@','" + CStr(4) + "','S1','" + _usar_replica + "')")
 
                 End If
             End If
@@ -459,6 +458,7 @@ Partial Public Class Frmmon
 
     End Sub
 
+#If frm_Bitacora Then
     Private Sub BitácoraDeNovedadesToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BitácoraDeNovedadesToolStripMenuItem.Click
         Try
             frm_Bitacora.Show()
@@ -471,6 +471,7 @@ Partial Public Class Frmmon
 
         End Try
     End Sub
+#End If
 
     Private Sub TablasDeEventosToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TablasDeEventosToolStripMenuItem.Click
         Try
@@ -485,6 +486,7 @@ Partial Public Class Frmmon
         End Try
     End Sub
 
+#If frm_opr Then
     Private Sub OToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OToolStripMenuItem.Click
         Try
             frm_opr.TopLevel = True
@@ -497,7 +499,9 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
+#End If
 
+#If frm_repf Then
     Private Sub MonitoreoDeAlarmasToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MonitoreoDeAlarmasToolStripMenuItem.Click
         Try
             frm_repf.Show()
@@ -507,18 +511,23 @@ Partial Public Class Frmmon
 
         End Try
     End Sub
+#End If
 
+#If frm_conf_rec_ip Then
     Private Sub ConfReceiberIpToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         frm_conf_rec_ip.TopLevel = True
         frm_conf_rec_ip.ShowDialog()
 
     End Sub
+#End If
 
+#If frm_conf_rec_gprs Then
     Private Sub ConfReceiberGPRSToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         frm_conf_rec_gprs.TopLevel = True
         frm_conf_rec_gprs.ShowDialog()
 
     End Sub
+#End If
 
     Private Sub PuertrodeToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PuertrodeToolStripMenuItem.Click
     End Sub
@@ -537,6 +546,7 @@ Partial Public Class Frmmon
         End Try
     End Sub
 
+#If Frm_averia Then
     Private Sub PizarraDigitalToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PizarraDigitalToolStripMenuItem.Click
         Try
             Frm_averia.TopLevel = True
@@ -550,7 +560,9 @@ Partial Public Class Frmmon
 
         End Try
     End Sub
+#End If
 
+#If Frm_est_hst Then
     Private Sub UltimosHistoricosDeLasCuentasToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UltimosHistoricosDeLasCuentasToolStripMenuItem.Click
         Try
             Frm_est_hst.TopLevel = True
@@ -564,6 +576,7 @@ Partial Public Class Frmmon
 
         End Try
     End Sub
+#End If
 
 
     Private Sub CorreoElectronicotoolstripmenuitem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CorreoElectronicotoolstripmenuitem.Click

@@ -19,11 +19,14 @@ Partial Public Class Frmmon
         rst.Open(cmd, , CursorTypeEnum.adOpenDynamic, bloqueo)
     End Sub
 
+#If frm_conf_rec_gprs Then
     Private Sub ReceiberGprsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         frm_conf_rec_gprs.TopLevel = True
         frm_conf_rec_gprs.ShowDialog()
     End Sub
+#End If
 
+#If frm_conf_ser Then
     Private Sub ReceiberSerialToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ReceiberSerialToolStripMenuItem1.Click
         Try
             frm_conf_ser.TopLevel = True
@@ -38,7 +41,9 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
+#End If
 
+#If frm_conf_internet Then
     Private Sub ReceiberInternetToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
             frm_conf_internet.TopLevel = True
@@ -49,7 +54,9 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
+#End If
 
+#If frm_conf_rec_ip Then
     Private Sub ReceiberIPToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ReceiberIPToolStripMenuItem1.Click
         Try
             frm_conf_rec_ip.TopLevel = True
@@ -60,7 +67,9 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
+#End If
 
+#If frm_conf_internet Then
     Private Sub ReceiberInternetToolStripMenuItem1_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
             frm_conf_internet.TopLevel = True
@@ -71,6 +80,7 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
+#End If
 
 
     Private Sub Timer6_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer6.Tick
@@ -78,6 +88,7 @@ Partial Public Class Frmmon
 
     End Sub
 
+#If frm_conf_sms Then
     Private Sub MensajesSMSToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MensajesSMSToolStripMenuItem.Click
         Try
             frm_conf_sms.TopLevel = True
@@ -88,6 +99,7 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
+#End If
 
     Private Sub Timer5_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer5.Tick
     End Sub
@@ -252,8 +264,10 @@ Partial Public Class Frmmon
             estpart = "Estado de Particiones"
         End If
         Select Case e.ClickedItem.Text.ToString
+#If frm_opclient Then
             Case agrecta
                 frm_opclient.crear_cli(Me.ListView1.FocusedItem.SubItems(2).Text)
+#End If
             Case historia
                 ' Column 5 of the focused row is the partition number matched against num_part.
                 abrir_parametrizado(rst, "select cuenta_mst,num_part,nom_cuenta,particion from particiones where cuenta_mst = ? and num_part = ?", LockTypeEnum.adLockReadOnly, Me.ListView1.FocusedItem.SubItems(2).Text, Me.ListView1.FocusedItem.SubItems(5).Text)
@@ -275,9 +289,11 @@ Partial Public Class Frmmon
                 End If
 
                 rst.Close()
+#If frm_opclient Then
             Case modifcta
                 If frm_opclient.modif_cli(Me.ListView1.FocusedItem.SubItems(2).Text) = True Then
                 End If
+#End If
             Case usuarios
                 abrir_parametrizado(rst, "select cuenta_mst,num_part,nom_cuenta,particion from particiones where cuenta_mst = ? and num_part = ?", LockTypeEnum.adLockReadOnly, Me.ListView1.FocusedItem.SubItems(2).Text, Me.ListView1.FocusedItem.SubItems(5).Text)
                 If rst.EOF = False Then
@@ -320,8 +336,10 @@ Partial Public Class Frmmon
             Case cams_ip
                 abrir_parametrizado(rst, "select cuenta_mst,num_part,nom_cuenta,particion from particiones where cuenta_mst = ? and num_part = ?", LockTypeEnum.adLockReadOnly, Me.ListView1.FocusedItem.SubItems(2).Text, Me.ListView1.FocusedItem.SubItems(5).Text)
                 If rst.EOF = False Then
+#If Frm_lst_IP Then
                     ' carga_IP is called alone here, with no ShowDialog after it.
                     Frm_lst_IP.carga_IP(Me.ListView1.FocusedItem.SubItems(2).Text, Me.ListView1.FocusedItem.SubItems(5).Text, Boolean.Parse("False"))
+#End If
                 End If
                 rst.Close()
             Case estpart
@@ -338,24 +356,31 @@ Partial Public Class Frmmon
         rst = Nothing
     End Sub
 
+#If frm_polling Then
     Private Sub PollingDeREDToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PollingDeREDToolStripMenuItem.Click
         frm_polling.TopLevel = True
         frm_polling.ShowDialog()
     End Sub
+#End If
 
     Private Sub ConfiguraciónToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ConfiguraciónToolStripMenuItem.Click
 
     End Sub
 
+#If frm_conf_whats Then
     Private Sub WathsappToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles WathsappToolStripMenuItem.Click
         frm_conf_whats.TopLevel = True
         frm_conf_whats.ShowDialog()
     End Sub
+#End If
 
+#If frm_estaciones Then
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         frm_estaciones.ShowDialog()
     End Sub
+#End If
 
+#If Frm_gps_conf Then
     Private Sub ReceiberGPSToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ReceiberGPSToolStripMenuItem.Click
         Try
             Frm_gps_conf.TopLevel = True
@@ -364,6 +389,7 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
+#End If
     ''' <summary>
     ''' Fills both filter combos. Each starts with an empty entry, which means "no selection".
     ''' </summary>
@@ -506,18 +532,23 @@ Partial Public Class Frmmon
         Frm_state.Show()
     End Sub
 
+#If frm_batones Then
     Private Sub BastonesGPRSEBSToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BastonesGPRSEBSToolStripMenuItem.Click
         frm_batones.TopLevel = True
         frm_batones.ShowDialog()
     End Sub
+#End If
 
+#If Frm_mantenimiento_list Then
     Private Sub AuditoriaMantenimientosToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AuditoriaMantenimientosToolStripMenuItem.Click
         Try
             Frm_mantenimiento_list.Show()
         Catch ex As Exception
         End Try
     End Sub
+#End If
 
+#If Frm_Vig_Registros Then
     Private Sub ControlVigilanciaToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ControlVigilanciaToolStripMenuItem.Click
         Try
             Frm_Vig_Registros.Show()
@@ -526,6 +557,7 @@ Partial Public Class Frmmon
             MsgBox(ex.Message)
         End Try
     End Sub
+#End If
 
 
     ''' <summary>

@@ -52,6 +52,7 @@ Partial Public Class Frmmon
 
     End Sub
 
+#If Frm_empresas Then
     Private Sub EmpresasToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles EmpresasToolStripMenuItem.Click
         Try
             ' ShowDialog throws on a form that is not top-level, so this is set before each modal
@@ -63,7 +64,9 @@ Partial Public Class Frmmon
             MsgBox(ex.Message)
         End Try
     End Sub
+#End If
 
+#If frm_equipos Then
     Private Sub RegistroEquiposToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RegistroEquiposToolStripMenuItem.Click
         Try
             frm_equipos.TopLevel = True
@@ -73,6 +76,7 @@ Partial Public Class Frmmon
             MsgBox(ex.Message)
         End Try
     End Sub
+#End If
 
     Private Sub PruebasToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PruebasToolStripMenuItem.Click
         Try
@@ -84,6 +88,7 @@ Partial Public Class Frmmon
 
     End Sub
 
+#If Frm_app_ext Then
     Private Sub AppExternaToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AppExternaToolStripMenuItem.Click
         Try
             Frm_app_ext.TopLevel = True
@@ -93,6 +98,7 @@ Partial Public Class Frmmon
             MsgBox(ex.Message)
         End Try
     End Sub
+#End If
 
     Private Sub LogoTellatraToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles LogoTellatraToolStripMenuItem.Click
         Try

@@ -186,9 +186,11 @@ Public Class frm_events
         ' closes it.
         If Label21.Text = "1" Then
             If procedimiento_evt <> "" Then
+#If Frm_procedimiento_evt Then
                 Frm_procedimiento_evt.carga_procedimeinto(procedimiento_evt)
                 Frm_procedimiento_evt.TopLevel = True
                 Frm_procedimiento_evt.ShowDialog()
+#End If
             End If
         End If
 
@@ -498,10 +500,12 @@ Public Class frm_events
 
     Private Sub Button10_Click(sender As Object, e As EventArgs) Handles Button10.Click
         Try
+#If Frm_lst_IP Then
             Frm_lst_IP.carga_IP(Label2.Text, Label3.Text, Boolean.Parse("True"))
             ' Opened with Show rather than ShowDialog, so the camera list stays open alongside
             ' this form.
             Frm_lst_IP.Show()
+#End If
         Catch ex As Exception
             Err.Clear()
         End Try
@@ -579,10 +583,12 @@ Public Class frm_events
 
     Private Sub frm_events_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         ' Runs after the form is visible, so the reminders dialog appears on top of it.
+#If Frm_Recordatorios1 Then
         If Frmmon.frm_rec = 1 Then
             Frm_Recordatorios1.TopLevel = True
             Frm_Recordatorios1.ShowDialog()
         End If
+#End If
     End Sub
     Private Sub label45_Click(sender As Object, e As EventArgs) Handles label45.Click
 
@@ -641,12 +647,14 @@ Public Class frm_events
         End Try
     End Sub
 
+#If Frm_procedimiento_evt Then
     Private Sub Button14_Click(sender As Object, e As EventArgs) Handles Button14.Click
         ' Shows the procedure dialog even when procedimiento_evt is empty.
         Frm_procedimiento_evt.carga_procedimeinto(procedimiento_evt)
         Frm_procedimiento_evt.TopLevel = True
         Frm_procedimiento_evt.ShowDialog()
     End Sub
+#End If
     Private Sub TextBox1_TextChanged(sender As Object, e As EventArgs)
         TextBox1.Text = valida_textbox(TextBox1.Text)
 

@@ -17,7 +17,7 @@ Partial Public Class frmpass
     Friend WithEvents TextBox2 As System.Windows.Forms.TextBox
     Friend WithEvents TextBox1 As System.Windows.Forms.TextBox
 
-    Dim lengua As lenguaje
+    Dim lengua As New lenguaje
     Dim rst_pass As ADODB.Recordset
     Dim e As Object
 #Region "Recorremos el menu y leemos permisos"
@@ -70,7 +70,7 @@ Partial Public Class frmpass
 
             If procesosInstancias.Length > 1 Then
                 'valida que no sea una instancia de la aplicacion lo que se está ejecutando
-                If idioma = "Enlish" Then
+                If idioma = "English" Then
                     MsgBox("The application is already in use", vbCritical, "Error")
                 Else
                     MsgBox("La Aplicación ya está en uso", vbCritical, "Error")
@@ -181,6 +181,57 @@ Partial Public Class frmpass
             Err.Clear()
             End
 
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Signs in the operator whose number (operador.indice) and password match, applies the
+    ''' operator's rights to the monitor's menus and opens the monitor.
+    ''' </summary>
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+        Try
+            Dim cmd_pass As New ADODB.Command
+            cmd_pass.ActiveConnection = dbs
+            cmd_pass.CommandText = "select * from operador where indice = ?"
+            cmd_pass.Parameters.Append(cmd_pass.CreateParameter("indice", ADODB.DataTypeEnum.adInteger, ADODB.ParameterDirectionEnum.adParamInput, 4, CInt(Val(TextBox1.Text))))
+            rst_pass = New ADODB.Recordset
+            rst_pass.Open(cmd_pass, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
+
+            If rst_pass.EOF OrElse IsDBNull(rst_pass.Fields("pasword").Value) OrElse rst_pass.Fields("pasword").Value.ToString <> TextBox2.Text Then
+                rst_pass.Close()
+                If idioma = "English" Then
+                    MsgBox("Wrong user or password", vbExclamation, "TellaTra")
+                Else
+                    MsgBox("Usuario o contraseña incorrectos", vbExclamation, "TellaTra")
+                End If
+                TextBox2.Text = ""
+                TextBox1.Focus()
+                Exit Sub
+            End If
+
+            operador_trn = rst_pass.Fields("nombre").Value.ToString
+            Frmmon.Label3.Text = operador_trn
+            Frmmon.Label4.Text = rst_pass.Fields("indice").Value.ToString
+
+            ' Rights a, b, c, d and h of operador are the Configuración, Bitácora, Reportes,
+            ' Administrador de Clientes and Desactivar Cuentas check boxes of frm_opr; e, f and g are
+            ' read by the monitor's account menu when it opens.
+            recorrerSubmenu(Frmmon.MenuStrip1.Items, "ConfiguraciónToolStripMenuItem", rst_pass.Fields("a").Value.ToString)
+            recorrerSubmenu(Frmmon.MenuStrip1.Items, "BitácoraToolStripMenuItem", rst_pass.Fields("b").Value.ToString)
+            recorrerSubmenu(Frmmon.MenuStrip1.Items, "ReportesToolStripMenuItem", rst_pass.Fields("c").Value.ToString)
+            recorrerSubmenu(Frmmon.MenuStrip1.Items, "AdministradorDeClientesToolStripMenuItem", rst_pass.Fields("d").Value.ToString)
+            recorrerSubmenu(Frmmon.AdministradorDeClientesToolStripMenuItem.DropDownItems, "DesactivarCuentasToolStripMenuItem", rst_pass.Fields("h").Value.ToString)
+            rst_pass.Close()
+
+            TextBox1.Text = ""
+            TextBox2.Text = ""
+            Me.Hide()
+            Frmmon.Show()
+            Frmmon.in_opr()
+
+        Catch ex As Exception
+            Err.Clear()
+            MsgBox(ex.Message)
         End Try
     End Sub
 

@@ -7,6 +7,7 @@
 ''' a line for it is added here.
 ''' </summary>
 Public Class lenguaje
+#If frm_admin Then
     Public Sub lgj_frm_admin()
         ' If idioma is Nothing or empty, this comparison is False, as it is for any value other
         ' than "English". The screen then keeps the text it already has, and no control is
@@ -18,6 +19,7 @@ Public Class lenguaje
             frm_admin.Text = "Administration"
         End If
     End Sub
+#End If
     Public Sub lgj_frm_seguimiento()
         If idioma = "English" Then
             frm_seguimiento.SalirToolStripMenuItem.Text = "Exit"
@@ -41,6 +43,7 @@ Public Class lenguaje
             frm_cam_list.ListView1.Columns.Item(2).Text = "File Location"
         End If
     End Sub
+#If frm_report_eq Then
     Public Sub lgj_frm_report_equ()
         If idioma = "English" Then
             frm_report_eq.SalirToolStripMenuItem.Text = "Exit"
@@ -49,6 +52,8 @@ Public Class lenguaje
             frm_report_eq.CheckBox1.Text = "Excel Export"
         End If
     End Sub
+#End If
+#If Frm_system Then
     Public Sub lgj_frm_system_equ()
         If idioma = "English" Then
             Frm_system.SalirToolStripMenuItem.Text = "Exit"
@@ -61,6 +66,8 @@ Public Class lenguaje
             Frm_system.ListView1.Columns.Item(0).Text = "Equipment Name"
         End If
     End Sub
+#End If
+#If frm_equipos Then
     Public Sub lgj_frm_equip_gen()
         If idioma = "English" Then
             frm_equipos.ReportesToolStripMenuItem.Text = "Reports"
@@ -91,6 +98,8 @@ Public Class lenguaje
             frm_equipos.Button1.Text = "Equipment"
         End If
     End Sub
+#End If
+#If frm_device Then
     Public Sub lgj_frm_equip_dev()
         If idioma = "English" Then
             frm_device.SalirToolStripMenuItem.Text = "Reports"
@@ -132,6 +141,7 @@ Public Class lenguaje
             frm_device.Button2.Text = "Delete"
         End If
     End Sub
+#End If
     Public Sub lgj_frm_state()
         If idioma = "English" Then
             Frm_state.Text = "Partition State"
@@ -141,6 +151,7 @@ Public Class lenguaje
             Frm_state.CheckBox3.Text = "Closing Tolerance"
         End If
     End Sub
+#If Frm_averia Then
     Public Sub lgj_frm_averia()
         If idioma = "English" Then
             Frm_averia.Text = "Digital Board"
@@ -162,6 +173,8 @@ Public Class lenguaje
             Frm_averia.Text = "Digital Board"
         End If
     End Sub
+#End If
+#If Frm_panel Then
     Public Sub lgj_frm_panel()
         If idioma = "English" Then
             Frm_panel.SalirToolStripMenuItem.Text = "Exit"
@@ -181,6 +194,7 @@ Public Class lenguaje
             Frm_panel.Text = "Information Alarm Panel"
         End If
     End Sub
+#End If
     Public Sub lgj_frm_pass()
         If idioma = "English" Then
             frmpass.ConfiguraciónToolStripMenuItem.Text = "Configuration"
@@ -193,6 +207,7 @@ Public Class lenguaje
             frmpass.Text = "Tellatra 2.0 (User Authentication)"
         End If
     End Sub
+#If frm_batones Then
     Public Sub lgj_frm_bastones()
         If idioma = "English" Then
 
@@ -210,6 +225,8 @@ Public Class lenguaje
             frm_batones.Text = "Tags Configuration"
         End If
     End Sub
+#End If
+#If frm_Bitacora Then
     Public Sub lgj_frm_bitacora()
         If idioma = "English" Then
             frm_Bitacora.SalirToolStripMenuItem.Text = "Exit"
@@ -232,6 +249,8 @@ Public Class lenguaje
             frm_Bitacora.Button9.Text = "Las"
         End If
     End Sub
+#End If
+#If frm_bscUsr Then
     Public Sub lgj_frm_bscusr()
         If idioma = "English" Then
             frm_bscUsr.Text = " Search Alarm Delegates"
@@ -248,6 +267,8 @@ Public Class lenguaje
             frm_bscUsr.Button2.Text = "Next"
         End If
     End Sub
+#End If
+#If Frm_Cam_IP Then
     Public Sub lgj_frm_camara_ip()
         If idioma = "English" Then
             Frm_Cam_IP.SalirToolStripMenuItem.Text = "Exit"
@@ -262,6 +283,8 @@ Public Class lenguaje
             Frm_Cam_IP.Button2.Text = "Delete"
         End If
     End Sub
+#End If
+#If frm_chpass Then
     Public Sub lgj_frm_chpass()
         If idioma = "English" Then
             frm_chpass.Label1.Text = "Previous Password"
@@ -271,6 +294,8 @@ Public Class lenguaje
             frm_chpass.Button2.Text = "Cancel"
         End If
     End Sub
+#End If
+#If frm_client Then
     Public Sub lgj_frm_client()
         If idioma = "English" Then
             frm_client.SalirToolStripMenuItem.Text = "Exit"
@@ -314,6 +339,7 @@ Public Class lenguaje
             frm_client.Text = "Client Data"
         End If
     End Sub
+#End If
     Public Sub lgj_frm_coment()
         If idioma = "English" Then
             ' The "(F12)" is caption text only. Assigning Text does not bind a key, so the caption
@@ -325,6 +351,7 @@ Public Class lenguaje
             frm_coment.Text = "Comments"
         End If
     End Sub
+#If frm_comentarios Then
     Public Sub lgj_frm_comentario()
         If idioma = "English" Then
             frm_comentarios.SalirToolStripMenuItem.Text = "Exit"
@@ -334,6 +361,8 @@ Public Class lenguaje
             frm_comentarios.Button2.Text = "Delete"
         End If
     End Sub
+#End If
+#If frm_conf_rec_gprs Then
     Public Sub lgj_frm_conf_rec_gprs()
         If idioma = "English" Then
             frm_conf_rec_gprs.SalirToolStripMenuItem.Text = "Exit"
@@ -359,6 +388,8 @@ Public Class lenguaje
             frm_conf_rec_gprs.RadioButton2.Text = "Reply ACK Event"
         End If
     End Sub
+#End If
+#If frm_conf_rec_ip Then
     Public Sub lgj_frm_conf_rec_ip()
         If idioma = "English" Then
             frm_conf_rec_ip.SalirToolStripMenuItem.Text = "Exit"
@@ -368,13 +399,17 @@ Public Class lenguaje
             frm_conf_rec_ip.Label4.Text = "Port"
         End If
     End Sub
+#End If
 
+#If frm_conf_internet Then
     Public Sub lgj_frm_conf_internet()
         If idioma = "English" Then
             frm_conf_internet.SalirToolStripMenuItem.Text = "Exit"
             frm_conf_internet.Label2.Text = "Port"
         End If
     End Sub
+#End If
+#If frm_conf_ser Then
     Public Sub lgj_frm_conf_ser()
         If idioma = "English" Then
             frm_conf_ser.Text = "Serial Receiver Configuration"
@@ -396,6 +431,8 @@ Public Class lenguaje
             frm_conf_ser.SalirToolStripMenuItem.Text = "Exit"
         End If
     End Sub
+#End If
+#If frm_conf_sms Then
     Public Sub lgj_frm_conf_sms()
         If idioma = "English" Then
             frm_conf_sms.SalirToolStripMenuItem.Text = "Exit"
@@ -408,6 +445,7 @@ Public Class lenguaje
             frm_conf_sms.Label6.Text = "Secutiry PING"
         End If
     End Sub
+#End If
     Public Sub lgj_frm_correos()
         If idioma = "English" Then
             frm_correos.SalirToolStripMenuItem.Text = "Exit"
@@ -421,6 +459,7 @@ Public Class lenguaje
             frm_correos.Label4.Text = "Reference"
         End If
     End Sub
+#If frm_correos_group Then
     Public Sub lgj_frm_correos_group()
         If idioma = "English" Then
             frm_correos_group.SalirToolStripMenuItem.Text = "Exit"
@@ -432,6 +471,7 @@ Public Class lenguaje
             frm_correos.Label4.Text = "Reference"
         End If
     End Sub
+#End If
 
 
     Public Sub lgj_frm_correos_tag_gprs()
@@ -492,6 +532,7 @@ Public Class lenguaje
             Frm_enlace.DesmarcarTodoToolStripMenuItem.Text = "Unmark All"
         End If
     End Sub
+#If Frm_est_hst Then
     Public Sub lgj_frm_est_hst()
         If idioma = "English" Then
             Frm_est_hst.SalirToolStripMenuItem.Text = "Exit"
@@ -500,6 +541,7 @@ Public Class lenguaje
             Frm_est_hst.Label1.Text = "Delayed Historical"
         End If
     End Sub
+#End If
     Public Sub lgj_frm_events()
         If idioma = "English" Then
             frm_events.Label1.Text = "Account"
@@ -547,6 +589,7 @@ Public Class lenguaje
             frm_events.Label54.Text = "Line"
         End If
     End Sub
+#If frm_emergentes Then
     Public Sub lgj_frm_emergente()
         If idioma = "English" Then
             frm_emergentes.Text = "Emergent Numbres of Support"
@@ -565,6 +608,8 @@ Public Class lenguaje
             frm_emergentes.Label4.Text = "Observations"
         End If
     End Sub
+#End If
+#If Frm_grupo Then
     Public Sub lgj_frm_grupo()
         If idioma = "English" Then
             Frm_grupo.Text = "Client Groups"
@@ -580,6 +625,7 @@ Public Class lenguaje
             Frm_grupo.ListView1.Columns.Item(2).Text = "Index"
         End If
     End Sub
+#End If
     Public Sub lgj_frm_hist()
         If idioma = "English" Then
             frm_hist.Text = "Client Information"
@@ -603,6 +649,7 @@ Public Class lenguaje
             frm_hist.Label4.Text = "Name"
         End If
     End Sub
+#If frm_horarios Then
     Public Sub lgj_frm_horario()
         If idioma = "English" Then
             frm_horarios.Text = "Schedule"
@@ -630,6 +677,7 @@ Public Class lenguaje
             frm_horarios.CheckBox3.Text = "Active"
         End If
     End Sub
+#End If
     Public Sub lgj_frm_img()
         If idioma = "English" Then
             frm_img.Text = "Images"
@@ -637,6 +685,7 @@ Public Class lenguaje
             frm_img.MapaToolStripMenuItem.Text = "Maps"
         End If
     End Sub
+#If frm_img1 Then
     Public Sub lgj_frm_img1()
         If idioma = "English" Then
             frm_img1.Text = "Store Images"
@@ -661,6 +710,8 @@ Public Class lenguaje
             frm_img1.SalirToolStripMenuItem.Text = "Exit"
         End If
     End Sub
+#End If
+#If Frm_lst_IP Then
     Public Sub lgj_frm_lst_ip()
         If idioma = "English" Then
             Frm_lst_IP.Text = "IP Cameras List"
@@ -668,6 +719,8 @@ Public Class lenguaje
             Frm_lst_IP.Label3.Text = "Client"
         End If
     End Sub
+#End If
+#If frm_misc Then
     Public Sub lgj_frm_misc()
         If idioma = "English" Then
             frm_misc.Text = "Miscellaneous Settings"
@@ -743,6 +796,8 @@ Public Class lenguaje
 
         End If
     End Sub
+#End If
+#If frm_opclient Then
     Public Sub lgj_frm_opclient()
         If idioma = "English" Then
             frm_opclient.Text = "Add / Edit / Remove / List"
@@ -790,6 +845,8 @@ Public Class lenguaje
             frm_opclient.ListView2.Columns.Item(1).Text = "Partitions"
         End If
     End Sub
+#End If
+#If frm_opr Then
     Public Sub lgj_frm_opr()
         If idioma = "English" Then
             frm_opr.Text = "Operators settings"
@@ -810,6 +867,8 @@ Public Class lenguaje
             frm_opr.CheckBox8.Text = "Disabling Accounts"
         End If
     End Sub
+#End If
+#If frm_polling Then
     Public Sub lgj_frm_polling()
         If idioma = "English" Then
             frm_polling.Text = "Monitoring List IP Address"
@@ -822,11 +881,15 @@ Public Class lenguaje
 
         End If
     End Sub
+#End If
+#If Frm_procedimiento_evt Then
     Public Sub lgj_frm_procedimiento()
         If idioma = "English" Then
             Frm_procedimiento_evt.SalirToolStripMenuItem.Text = "Exit"
         End If
     End Sub
+#End If
+#If Frm_Recordatorios Then
     Public Sub lgj_frm_recordatprios()
         If idioma = "English" Then
             Frm_Recordatorios.SalirToolStripMenuItem.Text = "Exit"
@@ -842,11 +905,14 @@ Public Class lenguaje
             Frm_Recordatorios.ListView1.Columns.Item(3).Text = "Reminder"
         End If
     End Sub
+#End If
+#If Frm_Recordatorios1 Then
     Public Sub lgj_frm_recordatprios1()
         If idioma = "English" Then
             Frm_Recordatorios1.SalirToolStripMenuItem.Text = "Exit"
         End If
     End Sub
+#End If
     Public Sub lgj_frm_registro()
         If idioma = "English" Then
             frm_reg.Text = "Register System"
@@ -856,6 +922,7 @@ Public Class lenguaje
             frm_reg.Label3.Text = "The Register Belongs to:"
         End If
     End Sub
+#If Frm_rep_averia Then
     Public Sub lgj_frm_rep_averia()
         If idioma = "English" Then
             Frm_rep_averia.Text = "Reports from Digital Board"
@@ -867,6 +934,8 @@ Public Class lenguaje
             Frm_rep_averia.SalirToolStripMenuItem.Text = "Exit"
         End If
     End Sub
+#End If
+#If frm_rep_bit Then
     Public Sub lgj_frm_rep_bit()
         If idioma = "English" Then
             frm_rep_bit.Text = "Binnacle Reports"
@@ -879,6 +948,8 @@ Public Class lenguaje
             frm_rep_bit.SalirToolStripMenuItem.Text = "Exit"
         End If
     End Sub
+#End If
+#If Frm_rep_log Then
     Public Sub lgj_frm_rep_log()
         If idioma = "English" Then
             Frm_rep_log.Text = "Operators Log Report"
@@ -891,6 +962,8 @@ Public Class lenguaje
             Frm_rep_log.Button1.Text = "Accept"
         End If
     End Sub
+#End If
+#If frm_repf Then
     Public Sub lgj_frm_repf()
         If idioma = "English" Then
             frm_repf.Text = "Alarm Event Report"
@@ -909,6 +982,7 @@ Public Class lenguaje
             frm_repf.Button1.Text = "Accept"
         End If
     End Sub
+#End If
     Public Sub lgj_frm_server()
         If idioma = "English" Then
             Frm_server.Text = "Mysql Server Settings"
@@ -944,6 +1018,7 @@ Public Class lenguaje
         End If
     End Sub
 
+#If Frm_App_Ext_Tipo Then
     Public Sub lgj_frm_app_ext_tipo()
         If idioma = "English" Then
             Frm_App_Ext_Tipo.Text = "Management App External Types"
@@ -952,7 +1027,9 @@ Public Class lenguaje
 
         End If
     End Sub
+#End If
 
+#If Frm_app_ext Then
     Public Sub lgj_frm_app_ext()
         If idioma = "English" Then
             Frm_app_ext.Text = "Management App External"
@@ -960,6 +1037,7 @@ Public Class lenguaje
             Frm_app_ext.SalirToolStripMenuItem.Text = "Exit"
         End If
     End Sub
+#End If
 
     Public Sub lgj_frm_sms_group()
         If idioma = "English" Then
@@ -1035,6 +1113,7 @@ Public Class lenguaje
             frm_tabla.Button2.Text = "Delete"
         End If
     End Sub
+#If Frm_tecnicos Then
     Public Sub lgj_frm_tecnicos()
         If idioma = "English" Then
             Frm_tecnicos.Text = "Technical"
@@ -1052,6 +1131,8 @@ Public Class lenguaje
             Frm_tecnicos.ListView1.Columns.Item(4).Text = "Id"
         End If
     End Sub
+#End If
+#If frm_usr Then
     Public Sub lgj_frm_usr()
         If idioma = "English" Then
             frm_usr.Text = "Users"
@@ -1071,6 +1152,8 @@ Public Class lenguaje
             frm_usr.Button2.Text = "Delete"
         End If
     End Sub
+#End If
+#If frm_zonas Then
     Public Sub lgj_frm_zonas()
         If idioma = "English" Then
             frm_zonas.Text = "Zones"
@@ -1082,6 +1165,7 @@ Public Class lenguaje
             frm_zonas.Button2.Text = "Delete"
         End If
     End Sub
+#End If
     Public Sub lgj_frmmon()
         If idioma = "English" Then
             ' Main monitoring window. Only the menu items listed here change. Any other item in
