@@ -8,6 +8,10 @@ Public Class ControlReplicasTests
     Public Sub RestartRequestRestartsMysqlAndResetsTheRow()
         Db.Exec("delete from replicador")
         Db.Exec("insert into replicador (inicia, reinicia, estado) values ('False', 'False', '1')")
+        Dim mail As New ServiceController("Tellatra Mail")
+        mail.Start()
+        Db.WaitFor(Function() IO.File.Exists("/tmp/PrinoRel.lock"), 30)
+        Dim mailPid As String = IO.File.ReadAllText("/tmp/PrinoRel.lock")
         Dim service As New ServiceController("TellatraCtrRep")
         service.Start()
         Try
@@ -17,14 +21,16 @@ Public Class ControlReplicasTests
             Assert.True(Db.WaitFor(Function() Db.Scalar("select concat(reinicia, estado, reinicia1, estado1) from replicador") = "False1True0", 120))
             Dim after As Long = CLng(Db.Scalar("select variable_value from information_schema.global_status where variable_name = 'Uptime'"))
             Assert.True(after < uptime + (Now - asked).TotalSeconds - 1, "MySQL was not restarted")
-            service.Refresh()
-            Assert.Equal(ServiceControllerStatus.Running, service.Status)
+            mail.Refresh()
+            Assert.Equal(ServiceControllerStatus.Running, mail.Status)
+            Assert.NotEqual(mailPid, IO.File.ReadAllText("/tmp/PrinoRel.lock"))
         Finally
             service.Stop()
-            Db.WaitFor(Function()
-                           service.Refresh()
-                           Return service.Status = ServiceControllerStatus.Stopped
-                       End Function, 30)
+            ' The job starts every Tellatra service again: stop them, so that the other tests find them stopped.
+            For Each name As String In {"Tellatra Control", "Tellatra Mail", "Tellatra Receiber", "Tellatra Receiber IP GPS", "Tellatra SMS", "Tellatra Telegram"}
+                Dim started As New ServiceController(name)
+                started.Stop()
+            Next
         End Try
     End Sub
 

@@ -940,7 +940,7 @@ Module Module1
     ''' Appends one event to the account's own history table in database hst_Tellatra. The database
     ''' and table are created on first use.
     ''' </summary>
-    Public Function hist_dat(ByVal cuenta As String, num_part As String, codigo As String, tipo As String, prioridad As Integer, descripcion As String, nom_cuenta As String, particion As String, hora_d As Date, fecha_d As Date, comentario As String, receptor As String, linea As String) As Boolean
+    Public Function hist_dat(ByVal cuenta As String, num_part As String, codigo As String, tipo As String, prioridad As Integer, descripcion As String, nom_cuenta As String, particion As String, hora_d As Date, fecha_d As Date, comentario As String, receptor As String, linea As String, Optional reintento As Boolean = False) As Boolean
         Dim hist_fecha As String
         ' This runs before the Try, so a failure here reaches the caller. Format writes the
         ' current culture's date separator in place of '/'. ParseExact with the invariant culture
@@ -1122,9 +1122,9 @@ Module Module1
                 baseDat = Nothing
             End If
 
-            ' A failure passes the same arguments to re_hist_dat, which calls hist_dat again
-            ' before this error is logged.
-            re_hist_dat(cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea)
+            ' A first failure passes the same arguments to re_hist_dat, which calls hist_dat
+            ' once more before this error is logged; a failed retry is only logged.
+            If Not reintento Then re_hist_dat(cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea)
             errors_log(ex.Message, "Servicio Control - Module1 - hist_dat")
 
             Err.Clear()
@@ -1132,11 +1132,11 @@ Module Module1
     End Function
 
     ''' <summary>
-    ''' Calls hist_dat with unchanged arguments. hist_dat calls this from its own Catch, so every
-    ''' failed insert triggers another complete attempt.
+    ''' Calls hist_dat with unchanged arguments as its one retry. hist_dat calls this from its own
+    ''' Catch, so a failed insert triggers one more complete attempt.
     ''' </summary>
     Private Sub re_hist_dat(ByVal cuenta As String, num_part As String, codigo As String, tipo As String, prioridad As Integer, descripcion As String, nom_cuenta As String, particion As String, hora_d As Date, fecha_d As Date, comentario As String, receptor As String, linea As String)
-        hist_dat(cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea)
+        hist_dat(cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea, True)
     End Sub
 
     ''' <summary>
@@ -1436,10 +1436,10 @@ Module Module1
     ''' </summary>
     Public Function valida_service() As Boolean
         Try
-            Dim control As ServiceProcess.ServiceController
+            Dim control As ServiceController
 
             If valida_isservices("MYSQL") Then
-                control = New ServiceProcess.ServiceController("mysql")
+                control = New ServiceController("mysql")
 
                 If Not control.Status.Equals(ServiceProcess.ServiceControllerStatus.Running) Then
                     Return False
@@ -1450,7 +1450,7 @@ Module Module1
                     Return True
                 End If
             ElseIf valida_isservices("MYSQL8") Then
-                control = New ServiceProcess.ServiceController("mysql8")
+                control = New ServiceController("mysql8")
 
                 If control.Status.Equals(ServiceProcess.ServiceControllerStatus.Running) Then
                     If Not control Is Nothing Then
@@ -1473,9 +1473,9 @@ Module Module1
     ''' </summary>
     Private Function valida_isservices(ByVal servicio As String) As Boolean
         Try
-            Dim myservice As ServiceProcess.ServiceController() =
-            System.ServiceProcess.ServiceController.GetServices()
-            For Each srv As ServiceProcess.ServiceController In myservice
+            Dim myservice As ServiceController() =
+            ServiceController.GetServices()
+            For Each srv As ServiceController In myservice
                 If StrConv(srv.ServiceName, VbStrConv.Uppercase) = servicio Then
                     Return True
                 End If

@@ -309,8 +309,9 @@ Partial Module control
     Private Function backup(ByVal archivo As String) As Boolean
         Try
             Dim myp As Process = New Process()
-            ' Redirect the output stream of the child process.
-            myp.StartInfo.FileName = Environ("public") & "\tellatra_temp\" & archivo
+            ' Redirect the output stream of the child process. The .bat runs in the command shell.
+            myp.StartInfo.FileName = "cmd.exe"
+            myp.StartInfo.Arguments = "/c """ & Environ("public") & "\tellatra_temp\" & archivo & """"
             myp.StartInfo.UseShellExecute = False
             myp.StartInfo.RedirectStandardError = True
             myp.StartInfo.RedirectStandardInput = False

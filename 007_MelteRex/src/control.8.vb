@@ -99,11 +99,11 @@ Partial Module control
 
                         Else
                             If idioma = "English" Then
-                                If hist_dat(part, num_part, "ATNR", "AUTOTEST Not RECEIVED", "3", "AUTOTEST Not RECEIVED", part, final_dialer, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System - No Procedure Selected Event", "0", "0") Then
+                                If hist_dat(cuenta, num_part, "ATNR", "AUTOTEST Not RECEIVED", "3", "AUTOTEST Not RECEIVED", part, final_dialer, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System - No Procedure Selected Event", "0", "0") Then
 
                                 End If
                             Else
-                                hist_dat(part, num_part, "ATNR", "AUTOTEST NO RECIBIDO", "3", "AUTOTEST NO RECIBIDO", part, final_dialer, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", "0", "0")
+                                hist_dat(cuenta, num_part, "ATNR", "AUTOTEST NO RECIBIDO", "3", "AUTOTEST NO RECIBIDO", part, final_dialer, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", "0", "0")
                             End If
 
                         End If
@@ -195,11 +195,11 @@ Partial Module control
 
                         Else
                             If idioma = "English" Then
-                                If hist_dat(part, num_part, "ATNR", "AUTOTEST Not RECEIVED", "3", "AUTOTEST Not RECEIVED", part, final_dialer, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System - No Procedure Selected Event", "0", "0") Then
+                                If hist_dat(cuenta, num_part, "ATNR", "AUTOTEST Not RECEIVED", "3", "AUTOTEST Not RECEIVED", part, final_dialer, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System - No Procedure Selected Event", "0", "0") Then
 
                                 End If
                             Else
-                                hist_dat(part, num_part, "ATNR", "AUTOTEST NO RECIBIDO", "3", "AUTOTEST NO RECIBIDO", part, final_dialer, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", "0", "0")
+                                hist_dat(cuenta, num_part, "ATNR", "AUTOTEST NO RECIBIDO", "3", "AUTOTEST NO RECIBIDO", part, final_dialer, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", "0", "0")
                             End If
 
                         End If

@@ -2,12 +2,12 @@ Imports ADODB
 Partial Module control
 	Dim thread_sin_ap_glg As Threading.Thread
 	Friend Sub vig_ctr_ing()
-		' With Monday as first day, 1 is Monday and 7 is Sunday, matching the lunes to domingo
-		' columns below. Computed once per call, not per pass.
-		Dim day_week As Integer = Weekday(Now, FirstDayOfWeek.Monday)
 		Dim rs_vig As Recordset
 		Try
 			While (1)
+				' With Monday as first day, 1 is Monday and 7 is Sunday, matching the lunes to domingo
+				' columns below. Computed on every pass.
+				Dim day_week As Integer = Weekday(Now, FirstDayOfWeek.Monday)
 				rs_vig = New Recordset
 				rs_vig.Open("select * from control_ingreso", dbs_vigilancia, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
 				While Not rs_vig.EOF
@@ -171,8 +171,8 @@ Partial Module control
 		Try
 			' Compares dates as "yyyy-MM-dd" text against today's local date; anything else is
 			' deleted.
-			dbs_vigilancia.Execute("delete from ingreso where date_format(fecha, @%Y-%m-%d@) != '" & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & "'")
-			dbs_vigilancia.Execute("delete from no_ingreso where date_format(fecha,@ %Y-%m-%d@) != '" & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & "'")
+			dbs_vigilancia.Execute("delete from ingreso where date_format(fecha, '%Y-%m-%d') != '" & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & "'")
+			dbs_vigilancia.Execute("delete from no_ingreso where date_format(str_to_date(fecha, '%d-%m-%Y %H:%i:%s'), '%Y-%m-%d') != '" & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & "'")
 		Catch ex As Exception
 			Err.Clear()
 			errors_log(ex.Message, "Control de Eventos - control - vig_crt_ing _limpiar_vig")

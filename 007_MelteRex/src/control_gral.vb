@@ -209,7 +209,7 @@ Partial Module control
             Dim interval_vig As String = sumar_horas_rp_vig(intervalo, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"))
 
             If Format(fecha_vig, "dd-MM-yyyy") = Format(Now, "dd-MM-yyyy") Then
-                If Format(Date.Parse((rs_vig_ctr.Fields("hora").Value.ToString)), "HH:mm:ss") < Format(Date.Parse(interval_vig, "HH:mm:ss"), "") And Format(Date.Parse(interval_vig, "HH:mm:ss"), "") < Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") Then
+                If Format(Date.Parse((rs_vig_ctr.Fields("hora").Value.ToString)), "HH:mm:ss") < Format(Date.Parse(interval_vig), "HH:mm:ss") And Format(Date.Parse(interval_vig), "HH:mm:ss") < Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") Then
                     ' hora is written before the alert thread starts, so the next 500 ms pass
                     ' compares against the new value.
                     comando_sql(dbs_vigilancia, "update reportes_vig set hora = ? where cuenta_mst = ? and puesto = ?", interval_vig, cuenta_mst, puesto).Execute()
@@ -227,7 +227,7 @@ Partial Module control
                 Else
                     If Format(fecha_vig, "dd-MM-yyyy") < Format(Now, "dd-MM-yyyy") Then
 
-                        If Format(Date.Parse((rs_vig_ctr.Fields("hora").Value.ToString)), "HH:mm:ss") > Format(Date.Parse(interval_vig, "HH:mm:ss"), "") And Format((Now.ToUniversalTime.ToLocalTime), "HH:mm:ss") > Format(Date.Parse("00:00:01"), "HH:mm:ss") Then
+                        If Format(Date.Parse((rs_vig_ctr.Fields("hora").Value.ToString)), "HH:mm:ss") > Format(Date.Parse(interval_vig), "HH:mm:ss") And Format((Now.ToUniversalTime.ToLocalTime), "HH:mm:ss") > Format(Date.Parse("00:00:01"), "HH:mm:ss") Then
                             comando_sql(dbs_vigilancia, "update reportes_vig set hora = ? where cuenta_mst = ? and puesto = ?", interval_vig, cuenta_mst, puesto).Execute()
                             Dim array_datos_rep_vig_e2(6) As String
                             array_datos_rep_vig_e2(0) = cuenta_mst
@@ -288,7 +288,7 @@ Partial Module control
 
             Else
                 interval_newe = sumar_horas_tst(inetrvalo, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"))
-                comando_sql(dbs_vigilancia, "Update no_reportes set inervalo = ? where cuenta_mst = ? and puesto =?", interval_newe, cuenta_mst, puesto).Execute()
+                comando_sql(dbs_vigilancia, "Update no_reportes set intervalo = ? where cuenta_mst = ? and puesto =?", interval_newe, cuenta_mst, puesto).Execute()
             End If
 
             rs_n_vig_c.Close()

@@ -3,6 +3,7 @@
 '   api.telegram.org does ({"ok":...}; 401 for a token that is not "<bot id>:<secret>", 400 for missing fields);
 ' - WhatsApp relay servers: form POST numero, mensaje, tipo, path_file, answered "Test Mensaje" (tipo
 '   test-telegram), "Mensaje Enviado", or "Falla Envio" (no number or text, or a send-media file that is missing);
+' - requests sent through it as an HTTP proxy (004's internet check) are answered "OK" like any other path;
 ' - WhatsApp Cloud API: JSON body with messaging_product, Bearer token required, answered as graph.facebook.com;
 ' - SMS web gateways and anything else: "OK".
 ' Usage: HttpGateway.exe <port> <record file>. Each request is appended to the record file as one JSON line
@@ -20,7 +21,7 @@ Module HttpGateway
     Sub Main(args As String())
         record_file = args(1)
         Dim listener As New HttpListener
-        listener.Prefixes.Add("http://127.0.0.1:" & args(0) & "/")
+        listener.Prefixes.Add("http://*:" & args(0) & "/")
         listener.Start()
         While True
             Dim context As HttpListenerContext = listener.GetContext()

@@ -1,0 +1,10 @@
+-- Database vigilancia, read and written by 007's guard check-in and report workers; the tables as 012 creates them
+-- (Frmmon.8.vb), for the ones 007 uses.
+CREATE DATABASE IF NOT EXISTS vigilancia;
+USE vigilancia;
+CREATE TABLE IF NOT EXISTS control_ingreso (id  serial,hora  VARCHAR(25)  NULL,hora_sal  VARCHAR(25)  NULL,cuenta_mst  VARCHAR(25)  NULL,cliente  VARCHAR(255)  NULL,empresa  VARCHAR(255)  NULL,turno  VARCHAR(100)  NULL,puestos  VARCHAR(100)  NULL,lunes  VARCHAR(10)  NULL,martes  VARCHAR(10)  NULL,miercoles  VARCHAR(10)  NULL,jueves  VARCHAR(10)  NULL,viernes  VARCHAR(10)  NULL,sabado  VARCHAR(10)  NULL,domingo  VARCHAR(10)  NULL, estacion varchar(25) null, id_emp varchar(25) null);
+CREATE TABLE IF NOT EXISTS control_reportes (id  serial,cuenta_mst  VARCHAR(25)  NULL,cliente  VARCHAR(255)  NULL,hora_ini  VARCHAR(25)  NULL,hora_fin  VARCHAR(25)  NULL,intervalo  VARCHAR(25)  NULL,puesto  VARCHAR(100)  NULL,empresa  VARCHAR(255)  NULL, id_emp varchar(25) null, estacion varchar(25) null);
+CREATE TABLE IF NOT EXISTS no_reportes (id  serial,cuenta_mst  VARCHAR(25)  NULL,cliente  VARCHAR(255)  NULL,intervalo  VARCHAR(25)  NULL,puesto  VARCHAR(100)  NULL,empresa  VARCHAR(255)  NULL, id_emp varchar(15) null, estacion varchar(25) null);
+CREATE TABLE IF NOT EXISTS reportes_vig (id  serial,cuenta_mst  VARCHAR(25)  NULL,cliente  VARCHAR(255)  NULL,hora  VARCHAR(25)  NULL,fecha  VARCHAR(25)  NULL,puesto  VARCHAR(100)  NULL,empresa  VARCHAR(255)  NULL, id_emp varchar(25) null, estacion varchar(25) null);
+CREATE TABLE IF NOT EXISTS ingreso (id  serial,cuenta_mst  VARCHAR(25)  NULL,cliente  VARCHAR(255)  NULL,vigilante  VARCHAR(255)  NULL,empresa  VARCHAR(255)  NULL,fecha  VARCHAR(25)  NULL,turno  VARCHAR(100)  NULL,puestos  VARCHAR(100)  NULL, id_emp varchar(25) null, estacion varchar(25) null, evento varchar(30) null);
+CREATE TABLE IF NOT EXISTS no_ingreso (id  serial,cuenta_mst  VARCHAR(25)  NULL,cliente  VARCHAR(255)  NULL,fecha  VARCHAR(25)  NULL,turno  VARCHAR(100)  NULL,puesto  VARCHAR(100)  NULL,empresa  VARCHAR(25)  NULL, id_emp varchar(25) null, estacion varchar(25) null);
