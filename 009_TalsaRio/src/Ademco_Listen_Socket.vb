@@ -12,7 +12,7 @@ Public Class Ademco_Listen_Socket
     Dim Ademco_Listen_threaf_reg_arch As Thread
     Dim Ademco_Listen_tread_proceso As Thread
     Dim contador_local_ademco_listen As Integer = 0
-    Private listener_ademco_Listen As TcpListener
+    Private Shared listener_ademco_Listen As TcpListener
 
     Private Sub registra_fich_Ademco_Listen(ByVal data As Object)
         receiber_log(valida_code_Ademco_Listen(data), "Receiver_Ademco_listen")
@@ -75,7 +75,7 @@ Public Class Ademco_Listen_Socket
         Dim valores_Ademco_Listenprocesa As String = CType(valores_Ademco_Listen, String)
         Dim replicatxt As String = "False"
         If replica = True Then
-            replicatxt = "False"
+            replicatxt = "True"
         End If
         Try
 
@@ -122,6 +122,7 @@ Public Class Ademco_Listen_Socket
     Public Sub desconectar()
         Try
             If listener_ademco_Listen IsNot Nothing Then
+                listener_ademco_Listen.Stop()
                 listener_ademco_Listen = Nothing
             End If
         Catch ex As Exception
@@ -145,6 +146,7 @@ Public Class Ademco_Listen_Socket
         Try
             ' Iniciar el TcpListener
             listener_ademco_Listen = New TcpListener(IPAddress.Any, puerto)
+            Dim escucha_ademco_Listen As TcpListener = listener_ademco_Listen
             listener_ademco_Listen.Start()
 
             ' Crear un hilo para registrar el archivo
@@ -154,7 +156,7 @@ Public Class Ademco_Listen_Socket
             Try
                 While True
                     ' Aceptar un cliente de forma asíncrona
-                    Dim socket_Ademco_Listen As Socket = Await listener_ademco_Listen.AcceptSocketAsync()
+                    Dim socket_Ademco_Listen As Socket = Await escucha_ademco_Listen.AcceptSocketAsync()
 
                     ' Llamar a AtenderClienteAsync de forma asíncrona
                     AtenderClienteAsync_Ademco_Listen(socket_Ademco_Listen)
@@ -165,7 +167,7 @@ Public Class Ademco_Listen_Socket
                 ' Crear un hilo para registrar el archivo
                 Ademco_Listen_threaf_reg_arch = New Thread(AddressOf registra_fich_Ademco_Listen)
                 Ademco_Listen_threaf_reg_arch.Start("receiber_Ademco_Listen - " & Format(Now(), "yyyy-MM-dd") & " - " & Format(Now(), "HH:mm:ss") & " - Servidor  Ademco Listen Desconectado")
-                reiniciar_conexion_rcb_socked_Ademco_Listen(puerto)
+                If escucha_ademco_Listen Is listener_ademco_Listen Then reiniciar_conexion_rcb_socked_Ademco_Listen(puerto)
             End Try
 
         Catch ex As Exception
@@ -213,7 +215,7 @@ Public Class Ademco_Listen_Socket
                         If contador_local_ademco_listen > 10 Then
                             Dim replicatxt As String = "False"
                             If replica = True Then
-                                replicatxt = "False"
+                                replicatxt = "True"
                             End If
                             dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('" & "@" & "','" & 1 & "','ADEMCO LISTEN','" & replicatxt & "')")
                             contador_local_ademco_listen = 0

@@ -21,7 +21,7 @@ Public Class DSC_Listen_Socket
     Dim DSC_Listen_threaf_reg_arch As Thread  'GRABA EN FICHERO STRING RECIBIDO
     Dim DSC_Listen_tread_proceso As Thread
     Dim contador_local_dsc_listen As Integer = 0
-    Dim listener_DSC_Listen As TcpListener
+    Shared listener_DSC_Listen As TcpListener
 
     ''' <summary>
     ''' The log line passes through the same character filter as the stored frames, so the log shows
@@ -105,7 +105,7 @@ Public Class DSC_Listen_Socket
         cmd_update.ActiveConnection = dbs
         ' There is no WHERE clause, so every row of puerto_ip gets the latest IP3 frame and
         ' status.
-        cmd_update.CommandText = "update puerto_ip set estado_ip3 = 'True', mensaje_ip3 = ?, conecta_ip3 = 'False'"
+        cmd_update.CommandText = "update puerto_ip set estado_ip3 = 'True', mensaje_ip3 = ?, conectar_ip3 = 'False'"
         cmd_update.Parameters.Append(cmd_update.CreateParameter("mensaje", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Max(trama.Length, 1), trama))
         cmd_update.Execute()
     End Sub
@@ -175,6 +175,7 @@ Public Class DSC_Listen_Socket
     Public Sub desconectar()
         Try
             If Not listener_DSC_Listen Is Nothing Then
+                listener_DSC_Listen.Stop()
                 listener_DSC_Listen = Nothing
             End If
         Catch ex As Exception
@@ -202,12 +203,13 @@ Public Class DSC_Listen_Socket
             ' If Start fails, for example because the port is taken, the outer handler logs the
             ' error and no restart is tried.
             listener_DSC_Listen = New TcpListener(IPAddress.Any, puerto)
+            Dim escucha_DSC_Listen As TcpListener = listener_DSC_Listen
             listener_DSC_Listen.Start()
             DSC_Listen_threaf_reg_arch = New Thread(AddressOf registra_fich_DSC_Listen)
             DSC_Listen_threaf_reg_arch.Start("receiber_IP3 - " & Format(Now(), "yyyy-MM-dd") & " - " & Format(Now(), "HH:mm:ss") & " - Servidor escuchando")
             Try
                 Do
-                    Dim socket_DSC_Listen = Await listener_DSC_Listen.AcceptSocketAsync()
+                    Dim socket_DSC_Listen = Await escucha_DSC_Listen.AcceptSocketAsync()
                     ' This call is not awaited, so each client is served on its own while the loop
                     ' goes straight back to accepting.
                     AtenderClienteAsync_DSC_Listen(socket_DSC_Listen)
@@ -217,8 +219,8 @@ Public Class DSC_Listen_Socket
                 DSC_Listen_threaf_reg_arch = New Thread(AddressOf registra_fich_DSC_Listen)
                 DSC_Listen_threaf_reg_arch.Start("receiber_IP3 - " & Format(Now(), "yyyy-MM-dd") & " - " & Format(Now(), "HH:mm:ss") & " - Servidor Desconectado")
                 ' If accepting fails, the listener is rebuilt on the same port through
-                ' reiniciar_rcb_socked_DSC_Listen.
-                reiniciar_rcb_socked_DSC_Listen(puerto)
+                ' reiniciar_rcb_socked_DSC_Listen, unless desconectar stopped it.
+                If escucha_DSC_Listen Is listener_DSC_Listen Then reiniciar_rcb_socked_DSC_Listen(puerto)
             End Try
         Catch ex As Exception
             Err.Clear()
@@ -262,7 +264,7 @@ Public Class DSC_Listen_Socket
                     If contador_local_dsc_listen > 10 Then
                         Dim replica = "False"
                         If Module1.replica = True Then
-                            replica = "False"
+                            replica = "True"
                         End If
                         dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('@','" & 1 & "','SIA','" & replica & "')")
                         contador_local_dsc_listen = 0

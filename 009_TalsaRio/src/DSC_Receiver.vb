@@ -18,7 +18,7 @@ Module DSC_Receiver
     Dim udpServer_dsc As UdpClient
     Private Const tram_blank As String = "@    " & Chr(20)
 
-    Dim ep_tmp As New IPEndPoint(Net.IPAddress.Parse("203.0.113.10"), 3061)
+    Dim ep_tmp As New IPEndPoint(Net.IPAddress.Parse(System.Configuration.ConfigurationManager.AppSettings("dsc_relay_ip")), System.Configuration.ConfigurationManager.AppSettings("dsc_relay_puerto"))
     Dim id_registro_DSC As Double = 0
 
     Dim dsc_tram_ini As String = "01001"
@@ -53,7 +53,7 @@ Module DSC_Receiver
                     ' Each datagram gets two threads: enviaDSC_evt relays the raw bytes to the
                     ' central receiver, and procesa_evt_DSC builds the frame, stores it and logs
                     ' it.
-                    thread_procesa_evt_DSC = New Thread(AddressOf enviaDSC_evt)
+                    thread_procesa_evt_DSC = New Thread(AddressOf enviaDSC_evt) With {.IsBackground = True}
                     thread_procesa_evt_DSC.Start(hilo)
 
                     Dim data As String = Encoding.UTF8.GetString(full_data)
@@ -135,7 +135,7 @@ Module DSC_Receiver
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub NewInitialize()
-        thread_receiver_dsc = New Thread(AddressOf ReceiveMessages)
+        thread_receiver_dsc = New Thread(AddressOf ReceiveMessages) With {.IsBackground = True}
         thread_receiver_dsc.Start()
     End Sub
 
@@ -224,7 +224,7 @@ Module DSC_Receiver
                         ' Val turns a non-numeric port into 0.
                         SocketNO_dsc = CInt(Val(rs_tmp.Fields("puerto_dsc_ck").Value.ToString))
 
-                        thread_receiver_dsc = New Thread(AddressOf ReceiveMessages)
+                        thread_receiver_dsc = New Thread(AddressOf ReceiveMessages) With {.IsBackground = True}
                         thread_receiver_dsc.Start()
 
                         eventlog_receiber.WriteEntry("Se Inicio conecte_DSC")
@@ -347,7 +347,7 @@ Module DSC_Receiver
         Dim replica_str As String = "False"
 
         If replica Then
-            replica_str = "False"
+            replica_str = "True"
         End If
 
         Dim codigo_dsc As String = ""
@@ -390,12 +390,10 @@ Module DSC_Receiver
                 Dim tmp_ As String
 
                 codigo_dsc = cod_evt.Substring(cod_evt.Length - 16)
-                codigo_dsc = Hex(codigo_dsc)
 
-                ' The fields come from fixed positions in codigo_dsc: characters 0–3 follow
-                ' "5000000", character 6 selects E (when "1") or R, 7–9 are the zone, 10–11 the
-                ' event and 12–14 the partition. A value shorter than 15 characters raises an
-                ' error and the event is dropped.
+                ' The fields come from fixed positions of the last 16 characters (Contact ID
+                ' digits): characters 0–3 follow "5000000", character 6 selects E (when "1") or R,
+                ' 7–9 are the zone, 10–11 the event and 12–14 the partition.
                 tmp_ = "5000000" + codigo_dsc.Substring(0, 4)
 
                 Dim p_ As String = codigo_dsc.Substring(6, 1)

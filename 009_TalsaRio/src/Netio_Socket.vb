@@ -12,10 +12,11 @@ Public Class Netio_Socket
     Private Netio_threaf_reg_arch As Thread
     Private Netio_tread_proceso As Thread
     Dim contador_local_Netio As Integer = 0
-    Private listener_Netio As TcpListener
+    Private Shared listener_Netio As TcpListener
     Public Sub desconectar()
         Try
             If Not (listener_Netio Is Nothing) Then
+                listener_Netio.Stop()
                 listener_Netio = Nothing
             End If
         Catch ex As Exception
@@ -31,7 +32,7 @@ Public Class Netio_Socket
     Private Sub procesa_evt_netio(array_datos As Object)
         Dim replica As String = "False"
         If Module1.replica = True Then
-            replica = "False"
+            replica = "True"
         End If
 
         Dim cadena_datos As String = array_datos 'recuperamos el array de datos  
@@ -149,6 +150,7 @@ Public Class Netio_Socket
     Public Async Function IniciarServidorAsync_pm_Netio(puerto As Integer) As Task
         Try
             listener_Netio = New TcpListener(IPAddress.Any, puerto)
+            Dim escucha_Netio As TcpListener = listener_Netio
             listener_Netio.Start()
 
             Netio_threaf_reg_arch = New Thread(AddressOf registra_fich_netio)
@@ -156,7 +158,7 @@ Public Class Netio_Socket
 
             Try
                 Do While True
-                    Dim socket_Netio As Socket = Await listener_Netio.AcceptSocketAsync()
+                    Dim socket_Netio As Socket = Await escucha_Netio.AcceptSocketAsync()
                     AtenderClienteAsync_Netio(socket_Netio)
                 Loop
             Catch ex As Exception
@@ -164,7 +166,7 @@ Public Class Netio_Socket
                 Err.Clear()
                 Netio_threaf_reg_arch = New Thread(AddressOf registra_fich_netio)
                 Netio_threaf_reg_arch.Start("receiber_Netio - " & Format(Now(), "yyyy-MM-dd") & " - " & Format(Now(), "HH:mm:ss") & " - " & "Servidor Netio Desconectado")
-                reiniciar_conexion_rcb_socked_Netio(puerto)
+                If escucha_Netio Is listener_Netio Then reiniciar_conexion_rcb_socked_Netio(puerto)
             End Try
         Catch errr As Exception
             Err.Clear()
@@ -183,7 +185,7 @@ Public Class Netio_Socket
         Try
 
             Dim tcpClient As New TcpClient()
-            Await tcpClient.ConnectAsync("relay1.example", "8335")
+            Await tcpClient.ConnectAsync(System.Configuration.ConfigurationManager.AppSettings("netio_relay_host"), System.Configuration.ConfigurationManager.AppSettings("netio_relay_puerto"))
             Dim stream As NetworkStream = tcpClient.GetStream()
             Dim dataBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(data)
             Await stream.WriteAsync(dataBytes, 0, dataBytes.Length)
@@ -199,7 +201,7 @@ Public Class Netio_Socket
             If contador_local_Netio > 10 Then
                 Dim replica As String = "False"
                 If Module1.replica = True Then
-                    replica = "False"
+                    replica = "True"
                 End If
 
                 dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('@','16','NETIO','" & replica & "')")

@@ -138,8 +138,6 @@ Partial Public Class Receiber_Tellatra
                     receiber_serial.conf_puerto8()
             End Select
 
-            receiber_serial.conf_puerto2()
-
         Catch ex As Exception
             rset = Nothing
             eventlog_receiber.WriteEntry("Error " & valida_textbox(ex.Message) & " - Registra Evento Falla Serial " & puerto)

@@ -11,7 +11,7 @@ Partial Public Class Receiber_Tellatra
 
         Try
 
-            thread_carga_ip = New System.Threading.Thread(AddressOf carga_ip)
+            thread_carga_ip = New System.Threading.Thread(AddressOf carga_ip) With {.IsBackground = True}
             thread_carga_ip.Start()
 
         Catch ex As Exception
@@ -19,7 +19,7 @@ Partial Public Class Receiber_Tellatra
             ' A failed start is retried once; a second failure is not caught here and goes to the
             ' caller.
             Err.Clear()
-            thread_carga_ip = New System.Threading.Thread(AddressOf carga_ip)
+            thread_carga_ip = New System.Threading.Thread(AddressOf carga_ip) With {.IsBackground = True}
             thread_carga_ip.Start()
 
         End Try

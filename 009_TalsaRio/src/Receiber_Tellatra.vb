@@ -92,16 +92,12 @@ Partial Public Class Receiber_Tellatra : Inherits ServiceBase
 
                         ' carga_ip runs on its own thread so OnStart can return while the links
                         ' are loaded.
-                        thread_conexiones = New System.Threading.Thread(AddressOf carga_ip)
+                        thread_conexiones = New System.Threading.Thread(AddressOf carga_ip) With {.IsBackground = True}
                         thread_conexiones.Start()
 
                         eventlog_receiber.WriteEntry("Thread Comunicaciones Cargado")
                         eventlog_receiber.WriteEntry("Treads Polling Iniciado")
                         eventlog_receiber.WriteEntry("Base Datos Tellatra Cargada")
-
-                        'Carga Thread Bosch
-
-                        Receiber_SIA_Bosch.start_bosch_sia()
 
                         Exit While
                     End If

@@ -25,7 +25,7 @@ Partial Module receiber_serial
         Try
             replica = "False"
 
-            If Module1.replica Then replica = "False"
+            If Module1.replica Then replica = "True"
 
             ' When registration is not valid, the line is marked blocked and nothing is read.
             ' Received bytes stay in the port buffer.

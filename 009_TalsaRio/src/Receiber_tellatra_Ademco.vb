@@ -469,4 +469,12 @@ Partial Public Class Receiber_Tellatra
         End Try
     End Function
 
+    ''' <summary>
+    ''' Starts the Ademco IP client towards the panel at ip:puerto; tcp_Ademco keeps reading and reconnects by itself.
+    ''' </summary>
+    Private Sub carga_tcp_ademco(ByVal ip As String, ByVal puerto As Integer)
+        Dim ademco_ip As New tcp_Ademco
+        ademco_ip.ConectarYEscuchar(ip, puerto)
+    End Sub
+
 End Class

@@ -7,7 +7,7 @@ Public Class pm_Socket
     Private pm_threaf_reg_arch As Threading.Thread 'hilo de registro de eventos de archivo
     Private pm_tread_proceso As Threading.Thread 'hilo para validar el eventos
     Private contador_local_pm As Integer = 0 'contador de Actividad del receiber sia
-    Private listener_pm As TcpListener
+    Private Shared listener_pm As TcpListener
 
     ''' <summary>
     ''' Takes Object because it is a Thread start routine. The argument is converted to String for
@@ -149,6 +149,7 @@ Public Class pm_Socket
     Public Sub desconectar()
         Try
             If Not listener_pm Is Nothing Then
+                listener_pm.Stop()
                 listener_pm = Nothing
             End If
         Catch ex As Exception
@@ -178,12 +179,13 @@ Public Class pm_Socket
         Try
             Dim cliente As Socket
             listener_pm = New TcpListener(IPAddress.Any, puerto)
+            Dim escucha_pm As TcpListener = listener_pm
             listener_pm.Start()
             pm_threaf_reg_arch = New Threading.Thread(AddressOf registra_fich_pm)
             pm_threaf_reg_arch.Start("Rcb-pm - " & Format(Now(), "yyyy-MM-dd") & " - " & Format(Now, "HH:mm:ss") & " - Servidor escuchando")
             Try
                 While True
-                    cliente = Await listener_pm.AcceptSocketAsync()
+                    cliente = Await escucha_pm.AcceptSocketAsync()
                     ' Not awaited, so the accept loop keeps taking new clients while this one is
                     ' served. Errors are handled inside the handler.
                     AtenderClienteAsync_pm(cliente)
@@ -194,7 +196,7 @@ Public Class pm_Socket
                 pm_threaf_reg_arch.Start("Rcb-pm - " & Format(Now(), "yyyy-MM-dd") & " - " & Format(Now, "HH:mm:ss") & " - Servidor Desconectado")
                 ' After an accept failure, this stops the old listener and listens again on the
                 ' same port.
-                reiniciar_conexion_rcb_PM_socked(puerto)
+                If escucha_pm Is listener_pm Then reiniciar_conexion_rcb_PM_socked(puerto)
             End Try
         Catch ex As Exception
             Err.Clear()
@@ -232,7 +234,7 @@ Public Class pm_Socket
                     contador_local_pm += 1
                     If contador_local_pm > 10 Then
                         Dim replica_local As String = "False"
-                        If replica = True Then replica_local = "False"
+                        If replica = True Then replica_local = "True"
                         dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('" & "@" & "','" & 1 & "','" & "SIA" & "','" & replica_local & "')")
                         contador_local_pm = 0
                     End If

@@ -44,7 +44,7 @@ Partial Module receiber_serial
         Return par_aux
     End Function
     'Funcao que valida a trama, limpando e retornado somente valores vÃ¡lidos (ASCII)
-    Private Function valida_code_s1(ByVal trama As String) As String
+    Friend Function valida_code_s1(ByVal trama As String) As String
         ' Keeps only whitelisted characters, in their original order, and drops all others without
         ' notice. For example, "ZONA;01$*" becomes "ZONA01*". An empty frame gives an empty
         ' result.

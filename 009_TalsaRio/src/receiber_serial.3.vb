@@ -20,7 +20,7 @@ Partial Module receiber_serial
 
         If replica = True Then
 
-            replica_txt = "False"
+            replica_txt = "True"
 
         End If
 

@@ -9,7 +9,7 @@ Partial Module receiber_serial
     ''' "[" at 17 and "]" at 18 gives 1, so True; "[#1234|NFA01]" gives 12, so False. With no
     ''' brackets both positions stay 0 and the result is also True.
     ''' </summary>
-    Private Function trama_sia(ByVal trama As String) As Boolean
+    Friend Function trama_sia(ByVal trama As String) As Boolean
         Dim Inicial_sia As Integer
         Dim Final_sia As Integer
 
@@ -27,7 +27,7 @@ Partial Module receiber_serial
     ''' Builds the SIA reply from the first 16 characters of the frame plus an empty "[]" block and
     ''' the Chr(19) terminator. It is sent for both heartbeats and events.
     ''' </summary>
-    Private Function trama_sia1(ByVal trama As String) As String
+    Friend Function trama_sia1(ByVal trama As String) As String
         Dim trama_sal As String
         trama_sal = Mid(trama, 1, 16) & "[]" & Chr(19)
         Return trama_sal
@@ -66,7 +66,7 @@ Partial Module receiber_serial
         Try
             replica = "False"
             If Module1.replica = True Then
-                replica = "False"
+                replica = "True"
             End If
             ' When validation fails, the port is marked blocked and nothing is read. The pending
             ' bytes stay in the port buffer.

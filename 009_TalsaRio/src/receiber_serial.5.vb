@@ -19,7 +19,7 @@ Partial Module receiber_serial
 
             replic = "False"
             If replica = True Then
-                replic = "False"
+                replic = "True"
             End If
             ' When the registration check fails, the line status is set and nothing is read.
             ' Waiting bytes stay in the port buffer for a later event.

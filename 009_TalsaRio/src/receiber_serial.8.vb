@@ -31,7 +31,7 @@ Partial Module receiber_serial
 
             replica_txt = "False"
             If replica = True Then
-                replica_txt = "False"
+                replica_txt = "True"
             End If
 
 
@@ -134,7 +134,7 @@ DacRa:
                                 trama = trama & Chr(serialport7.ReadChar)
                                 ' Waits 20 ms per character so slower senders keep up within one
                                 ' pass.
-                                Sleep(20)
+                                Thread.Sleep(20)
                                 If InStr(trama, vbCr, vbBinaryCompare) > 0 Then Exit For
                                 If Len(trama) > 500 Then GoTo FinRa
                             Next cont_loc
@@ -356,7 +356,7 @@ DacR5:
                                 End If
 
                                 trama = trama & variab
-                                Sleep(20)
+                                Thread.Sleep(20)
                                 If InStr(trama, vbCr, vbBinaryCompare) > 0 Then Exit For
                                 If Len(trama) > 500 Then GoTo FinR5
                             Next cont_loc

@@ -24,7 +24,7 @@ Partial Module receiber_serial
         Try
             rep = "False"
             If replica = True Then
-                rep = "False"
+                rep = "True"
             End If
             ' When registration is not valid, the line is marked blocked and nothing is read. Any
             ' received bytes stay in the port buffer.

@@ -87,7 +87,7 @@ Public Class tcp_Ademco
         Dim trama As String
         Dim replica As String = "False"
         If Module1.replica = True Then
-            replica = "False"
+            replica = "True"
         End If
 
         Try
@@ -109,17 +109,17 @@ Public Class tcp_Ademco
                 'Si viene dos Racks(comprobar que ya no tenga otro "R") o viene el Rack y un frame(comprobar que ya no tenga otro "R")
                 'siempre procesar el Rack y el frame
                 If Not InStr(posicionador_final + 1, data, vbCr) Then
-                    ' Only the last frame of the chunk also updates the puerto row. Earlier frames
+                    ' Only the last frame of the chunk also updates the puerto_ip row. Earlier frames
                     ' are only inserted.
                     trama = Mid(data, posicionador, (posicionador_final + 1) - posicionador)
                     trama = valida_code_ademco(trama)
                     dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('" & trama & "','" & CInt(2) & "','ADEMCO IP1','" & replica & "')")
-                    dbs.Execute("update puerto set estado_ademco_ip1 = 'True', mensaje_ademco_ip1 = '" & trama & "', conectar_ademco_ip1 = 'False'")
+                    dbs.Execute("update puerto_ip set estado_ademco_ip1 = 'True', mensaje_ademco_ip1 = '" & trama & "', conectar_ademco_ip1 = 'False'")
                 Else
                     'Se actualiza la base de datos con el Rack - Informacion del puerto
                     trama = valida_code_ademco(trama)
                     dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('" & trama & "','" & CInt(2) & "','ADEMCO IP1','" & replica & "')")
-                    dbs.Execute("update puerto set estado_ademco_ip1 = 'True', mensaje_ademco_ip1 = '" & trama & "', conectar_ademco_ip1 = 'False'")
+                    dbs.Execute("update puerto_ip set estado_ademco_ip1 = 'True', mensaje_ademco_ip1 = '" & trama & "', conectar_ademco_ip1 = 'False'")
                 End If
             End If
 
