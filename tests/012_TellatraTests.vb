@@ -292,4 +292,22 @@ Public Class TellatraTests
             Db.Exec("delete from temporales where cuenta_mst = 'T13E'")
         End Try
     End Sub
+    ' The settings dialog writes the server row back into the settings file (the Jet stand-in) through server_rst.
+    <Fact>
+    Public Sub SettingsDialogWritesTheServerRowBack()
+        Dim jet As New ADODB.Connection
+        jet.Open("Provider = Microsoft.Jet.OLEDB.4.0; data source=" & Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\tellatra\server.dll;Jet OLEDB:Database Password=x")
+        Try
+            En(Sub()
+                   Dim dialogo = Tellatra.My.MyProject.Forms.Frm_server
+                   dialogo.Show()
+                   dialogo.ComboBox1.Text = "English"
+                   Llama(dialogo, "SalirToolStripMenuItem_Click", dialogo, EventArgs.Empty)
+               End Sub)
+            Assert.Equal("English|127.0.0.1", jet.Execute("select lenguaje || '|' || campo_srv from serv_com").Fields(0).Value.ToString)
+        Finally
+            jet.Execute("update serv_com set lenguaje = 'Español'")
+            jet.Close()
+        End Try
+    End Sub
 End Class
