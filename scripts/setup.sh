@@ -14,9 +14,11 @@ if ! grep -q '^\[mysql odbc 8.0 unicode driver\]' /etc/odbcinst.ini; then
   printf '\n[mysql odbc 8.0 unicode driver]\nDescription=MariaDB Connector/ODBC\nDriver=%s\n' \
     "$(dpkg -L odbc-mariadb | grep '/libmaodbc.so$' | head -1)" >> /etc/odbcinst.ini
 fi
-# Table names are case-insensitive, as on the Windows servers the code was written for.
-if [ ! -f /etc/mysql/mariadb.conf.d/99-tellatra.cnf ]; then
-  printf '[mysqld]\nlower_case_table_names=1\n' > /etc/mysql/mariadb.conf.d/99-tellatra.cnf
+# Table names are case-insensitive and a wide table's row size is checked as MySQL does, as on the Windows servers
+# the code was written for (MariaDB's strict InnoDB check refuses 012's own ALTERs of cliente).
+cnf='[mysqld]\nlower_case_table_names=1\ninnodb_strict_mode=0\n'
+if [ "$(cat /etc/mysql/mariadb.conf.d/99-tellatra.cnf 2>/dev/null)" != "$(printf "$cnf")" ]; then
+  printf "$cnf" > /etc/mysql/mariadb.conf.d/99-tellatra.cnf
   service mariadb stop >/dev/null 2>&1 || true
 fi
 mysqladmin ping >/dev/null 2>&1 || service mariadb start >/dev/null
