@@ -31,14 +31,12 @@ Public Class Frm_web1
         Try
 
             ' If cargar_web never ran, webbrowser_1 is Nothing. The error is swallowed and the
-            ' address list is not shown again.
+            ' address list is not shown again. A camera pop-up (named ..._pop_up_frm) does not show it.
             webbrowser_1.Navigate("about:Blank")
             Me.Controls.Remove(webbrowser_1)
-#If Frm_lst_IP Then
-            If Frm_lst_IP.Visible = False Then
+            If Frm_lst_IP.Visible = False And InStr(Me.Name, "pop_up_frm") = 0 Then
                 Call Frm_lst_IP.Show()
             End If
-#End If
 
         Catch ex As Exception
             Err.Clear()

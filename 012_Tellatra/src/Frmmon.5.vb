@@ -290,7 +290,6 @@ Partial Public Class Frmmon
 
     End Sub
 
-#If frm_bscUsr Then
     Private Sub BuscarUsuariosToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles BuscarUsuariosToolStripMenuItem.Click
         Try
             frm_bscUsr.ShowDialog()
@@ -302,7 +301,6 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
-#End If
 
 #If frm_opclient Then
     Private Sub AdministrarCuentasToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AdministrarCuentasToolStripMenuItem.Click

@@ -26,7 +26,6 @@ Partial Public Class Frmmon
     End Sub
 #End If
 
-#If frm_conf_ser Then
     Private Sub ReceiberSerialToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ReceiberSerialToolStripMenuItem1.Click
         Try
             frm_conf_ser.TopLevel = True
@@ -41,7 +40,6 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
-#End If
 
 #If frm_conf_internet Then
     Private Sub ReceiberInternetToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -88,7 +86,6 @@ Partial Public Class Frmmon
 
     End Sub
 
-#If frm_conf_sms Then
     Private Sub MensajesSMSToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MensajesSMSToolStripMenuItem.Click
         Try
             frm_conf_sms.TopLevel = True
@@ -99,7 +96,6 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
-#End If
 
     Private Sub Timer5_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer5.Tick
     End Sub
@@ -336,10 +332,8 @@ Partial Public Class Frmmon
             Case cams_ip
                 abrir_parametrizado(rst, "select cuenta_mst,num_part,nom_cuenta,particion from particiones where cuenta_mst = ? and num_part = ?", LockTypeEnum.adLockReadOnly, Me.ListView1.FocusedItem.SubItems(2).Text, Me.ListView1.FocusedItem.SubItems(5).Text)
                 If rst.EOF = False Then
-#If Frm_lst_IP Then
                     ' carga_IP is called alone here, with no ShowDialog after it.
                     Frm_lst_IP.carga_IP(Me.ListView1.FocusedItem.SubItems(2).Text, Me.ListView1.FocusedItem.SubItems(5).Text, Boolean.Parse("False"))
-#End If
                 End If
                 rst.Close()
             Case estpart
@@ -356,31 +350,24 @@ Partial Public Class Frmmon
         rst = Nothing
     End Sub
 
-#If frm_polling Then
     Private Sub PollingDeREDToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PollingDeREDToolStripMenuItem.Click
         frm_polling.TopLevel = True
         frm_polling.ShowDialog()
     End Sub
-#End If
 
     Private Sub ConfiguraciónToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ConfiguraciónToolStripMenuItem.Click
 
     End Sub
 
-#If frm_conf_whats Then
     Private Sub WathsappToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles WathsappToolStripMenuItem.Click
         frm_conf_whats.TopLevel = True
         frm_conf_whats.ShowDialog()
     End Sub
-#End If
 
-#If frm_estaciones Then
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         frm_estaciones.ShowDialog()
     End Sub
-#End If
 
-#If Frm_gps_conf Then
     Private Sub ReceiberGPSToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ReceiberGPSToolStripMenuItem.Click
         Try
             Frm_gps_conf.TopLevel = True
@@ -389,7 +376,6 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
-#End If
     ''' <summary>
     ''' Fills both filter combos. Each starts with an empty entry, which means "no selection".
     ''' </summary>

@@ -52,7 +52,6 @@ Partial Public Class Frmmon
 
     End Sub
 
-#If Frm_empresas Then
     Private Sub EmpresasToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles EmpresasToolStripMenuItem.Click
         Try
             ' ShowDialog throws on a form that is not top-level, so this is set before each modal
@@ -64,7 +63,6 @@ Partial Public Class Frmmon
             MsgBox(ex.Message)
         End Try
     End Sub
-#End If
 
 #If frm_equipos Then
     Private Sub RegistroEquiposToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RegistroEquiposToolStripMenuItem.Click
@@ -88,7 +86,6 @@ Partial Public Class Frmmon
 
     End Sub
 
-#If Frm_app_ext Then
     Private Sub AppExternaToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AppExternaToolStripMenuItem.Click
         Try
             Frm_app_ext.TopLevel = True
@@ -98,7 +95,6 @@ Partial Public Class Frmmon
             MsgBox(ex.Message)
         End Try
     End Sub
-#End If
 
     Private Sub LogoTellatraToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles LogoTellatraToolStripMenuItem.Click
         Try

@@ -29,7 +29,7 @@ Public Class frm_coment
         Dim ANSI As String
         Dim objWord As Object
         Try
-            If e.Handled = Keys.F7 Then
+            If e.KeyCode = Keys.F7 Then
                 Dim texto As String
                 'Cuando TextBox1tiene el Foco
 
@@ -50,9 +50,8 @@ Public Class frm_coment
 
                 'Guardamos El Contenido Sin Formato de la Variable de Documento a Variable String
                 texto = objWord.WordBasic.GetDocumentVar("MyVar")
-                ANSI = ANSI.Substring(8, 9)
                 'Pasamos la Variable String a nuestro cuadro de texto
-                TextBox1.Text = ANSI(Microsoft.VisualBasic.Left(texto, Len(texto) - 1))
+                TextBox1.Text = Microsoft.VisualBasic.Left(texto, Len(texto) - 1)
 
 
                 'Salimos sin Guardar el Documento Word y Cerramos la Aplicación de Word

@@ -500,12 +500,10 @@ Public Class frm_events
 
     Private Sub Button10_Click(sender As Object, e As EventArgs) Handles Button10.Click
         Try
-#If Frm_lst_IP Then
             Frm_lst_IP.carga_IP(Label2.Text, Label3.Text, Boolean.Parse("True"))
             ' Opened with Show rather than ShowDialog, so the camera list stays open alongside
             ' this form.
             Frm_lst_IP.Show()
-#End If
         Catch ex As Exception
             Err.Clear()
         End Try

@@ -272,9 +272,7 @@ Public Class frm_hist
                 rst_hst_clientes.Requery()
                 rst_hst_clientes.Find("cuenta = '" & Microsoft.VisualBasic.Right(ComboBox1.Text, 4) & "'")
                 If rst_hst_clientes.EOF = False Then
-#If Frm_lst_IP Then
                     Frm_lst_IP.carga_IP(rst_hst_clientes.Fields("cuenta").Value.ToString(), rst_hst_clientes.Fields("nombre").Value.ToString(), Boolean.Parse("False"))
-#End If
                 End If
             Else
                 If idioma = "English" Then

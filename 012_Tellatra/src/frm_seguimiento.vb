@@ -133,7 +133,7 @@ Public Class frm_seguimiento
         Dim strArray1 As String
         Dim MyRes As String
         Try
-            If e.Handled = 118 Then
+            If e.KeyCode = Keys.F7 Then
                 objWord = CreateObject("Word.Application")
                 objWord.WordBasic.FileNew()
                 objWord.WordBasic.Insert(
@@ -143,8 +143,7 @@ Public Class frm_seguimiento
                 objWord.WordBasic.SetDocumentVar("MyVar", objWord.WordBasic.Selection)
                 objWord.Visible = False
                 MyRes = objWord.WordBasic.GetDocumentVar("MyVar")
-                strArray1 = strArray1.Substring(8, 9)
-                TextBox1.Text = strArray1(Strings.Left(MyRes, Len(MyRes) - 1))
+                TextBox1.Text = Strings.Left(MyRes, Len(MyRes) - 1)
                 objWord.Documents.Close(0)
                 objWord.Quit()
                 objWord = Nothing

@@ -250,7 +250,6 @@ Public Class lenguaje
         End If
     End Sub
 #End If
-#If frm_bscUsr Then
     Public Sub lgj_frm_bscusr()
         If idioma = "English" Then
             frm_bscUsr.Text = " Search Alarm Delegates"
@@ -267,7 +266,6 @@ Public Class lenguaje
             frm_bscUsr.Button2.Text = "Next"
         End If
     End Sub
-#End If
 #If Frm_Cam_IP Then
     Public Sub lgj_frm_camara_ip()
         If idioma = "English" Then
@@ -284,7 +282,6 @@ Public Class lenguaje
         End If
     End Sub
 #End If
-#If frm_chpass Then
     Public Sub lgj_frm_chpass()
         If idioma = "English" Then
             frm_chpass.Label1.Text = "Previous Password"
@@ -294,7 +291,6 @@ Public Class lenguaje
             frm_chpass.Button2.Text = "Cancel"
         End If
     End Sub
-#End If
 #If frm_client Then
     Public Sub lgj_frm_client()
         If idioma = "English" Then
@@ -409,7 +405,6 @@ Public Class lenguaje
         End If
     End Sub
 #End If
-#If frm_conf_ser Then
     Public Sub lgj_frm_conf_ser()
         If idioma = "English" Then
             frm_conf_ser.Text = "Serial Receiver Configuration"
@@ -431,8 +426,6 @@ Public Class lenguaje
             frm_conf_ser.SalirToolStripMenuItem.Text = "Exit"
         End If
     End Sub
-#End If
-#If frm_conf_sms Then
     Public Sub lgj_frm_conf_sms()
         If idioma = "English" Then
             frm_conf_sms.SalirToolStripMenuItem.Text = "Exit"
@@ -445,7 +438,6 @@ Public Class lenguaje
             frm_conf_sms.Label6.Text = "Secutiry PING"
         End If
     End Sub
-#End If
     Public Sub lgj_frm_correos()
         If idioma = "English" Then
             frm_correos.SalirToolStripMenuItem.Text = "Exit"
@@ -711,7 +703,6 @@ Public Class lenguaje
         End If
     End Sub
 #End If
-#If Frm_lst_IP Then
     Public Sub lgj_frm_lst_ip()
         If idioma = "English" Then
             Frm_lst_IP.Text = "IP Cameras List"
@@ -719,7 +710,6 @@ Public Class lenguaje
             Frm_lst_IP.Label3.Text = "Client"
         End If
     End Sub
-#End If
 #If frm_misc Then
     Public Sub lgj_frm_misc()
         If idioma = "English" Then
@@ -868,7 +858,6 @@ Public Class lenguaje
         End If
     End Sub
 #End If
-#If frm_polling Then
     Public Sub lgj_frm_polling()
         If idioma = "English" Then
             frm_polling.Text = "Monitoring List IP Address"
@@ -881,7 +870,6 @@ Public Class lenguaje
 
         End If
     End Sub
-#End If
 #If Frm_procedimiento_evt Then
     Public Sub lgj_frm_procedimiento()
         If idioma = "English" Then
@@ -1029,7 +1017,6 @@ Public Class lenguaje
     End Sub
 #End If
 
-#If Frm_app_ext Then
     Public Sub lgj_frm_app_ext()
         If idioma = "English" Then
             Frm_app_ext.Text = "Management App External"
@@ -1037,7 +1024,6 @@ Public Class lenguaje
             Frm_app_ext.SalirToolStripMenuItem.Text = "Exit"
         End If
     End Sub
-#End If
 
     Public Sub lgj_frm_sms_group()
         If idioma = "English" Then
