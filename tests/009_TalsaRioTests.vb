@@ -77,7 +77,7 @@ Public Class TalsaRioTests
 
     ' Sends text to a TCP receiver and returns what it answers within a second ("" for no answer, Nothing when no
     ' connection is taken).
-    Private Shared Function Envia(puerto As Integer, texto As String) As String
+    Private Shared Function Envia(puerto As Integer, texto As String, Optional intentos As Integer = 20) As String
         Try
             Using cliente As New TcpClient("127.0.0.1", puerto)
                 Dim flujo As NetworkStream = cliente.GetStream()
@@ -92,7 +92,10 @@ Public Class TalsaRioTests
                 End Try
             End Using
         Catch ex As SocketException
-            Return Nothing
+            ' A listener that the service is restarting answers again within seconds.
+            If intentos = 0 Then Return Nothing
+            Threading.Thread.Sleep(500)
+            Return Envia(puerto, texto, intentos - 1)
         End Try
     End Function
 
