@@ -19,6 +19,7 @@ if ! (exec 3<>/dev/tcp/127.0.0.1/2525) 2>/dev/null; then
   /usr/bin/python3 -W ignore stubs/Smtp/serve.py >/tmp/tellatra_smtp.log 2>&1 & smtp=$!
 fi
 cd bin
+rm -f "$root/bin/results.xml"
 mono "$runner" Tests.dll -parallel none -noshadow -xml "$root/bin/results.xml" "$@"
 status=$?
 [ -n "${xvfb:-}" ] && kill "$xvfb"
