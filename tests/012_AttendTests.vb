@@ -8,22 +8,13 @@ Imports System.Windows.Forms
 ' message boxes are answered OK.
 Public Class AttendTests
     Implements IDisposable
-    Private Shared ReadOnly Ui As Form = IniciaUi()
-    Private Shared Avisos As Integer
 
     Public Sub New()
         Db.Exec("delete from operador where indice = 918")
         Db.Exec("insert into operador (indice, nombre, pasword, a, b, c, d, e, f, g, h) values (918, 'T18 OPERADOR', 'CLAVE18', 'False', 'True', 'True', 'True', 'True', 'True', 'True', 'False')")
-        En(Sub() Llama(Tellatra.My.MyProject.Forms.frmpass, "base_dat"))
-        If Not Lee(Function() Monitor.Visible) Then
-            En(Sub()
-                   Dim pass = Tellatra.My.MyProject.Forms.frmpass
-                   Llama(pass, "frmpass_Activated", pass, EventArgs.Empty)
-                   pass.TextBox1.Text = "918"
-                   pass.TextBox2.Text = "CLAVE18"
-                   Llama(pass, "Button1_Click", pass, EventArgs.Empty)
-               End Sub)
-        End If
+        Prepara()
+        Cierra.Clear()
+        If Not Lee(Function() Monitor.Visible) Then Entra("918", "CLAVE18")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -49,52 +40,6 @@ Public Class AttendTests
             Db.Exec("delete from historia where cuenta_mst = 'T18A'", "bit_Tellatra")
         End If
     End Sub
-
-    Private Shared Function IniciaUi() As Form
-        Dim listo As New ManualResetEvent(False)
-        Dim f As Form = Nothing
-        Dim t As New Thread(Sub()
-                               f = New Form()
-                               f.CreateControl()
-                               Dim h = f.Handle
-                               Dim responde As New System.Windows.Forms.Timer With {.Interval = 300}
-                               AddHandler responde.Tick, Sub()
-                                                             For Each m As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList()
-                                                                 Avisos += 1
-                                                                 m.Close()
-                                                             Next
-                                                         End Sub
-                               responde.Start()
-                               listo.Set()
-                               Application.Run()
-                           End Sub) With {.IsBackground = True}
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        listo.WaitOne()
-        Return f
-    End Function
-
-    ' The program reads its dates as dd/MM/yyyy, in es-ES, the culture of the operators' machines.
-    Private Shared Sub En(accion As Action)
-        Ui.Invoke(Sub()
-                      Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
-                      accion()
-                  End Sub)
-    End Sub
-
-    Private Shared Function Lee(Of T)(valor As Func(Of T)) As T
-        Return CType(Ui.Invoke(valor), T)
-    End Function
-
-    Private Shared Function Llama(target As Object, name As String, ParamArray args As Object()) As Object
-        Return target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(target, args)
-    End Function
-
-    Private Shared ReadOnly Property Monitor As Tellatra.Frmmon
-        Get
-            Return Tellatra.My.MyProject.Forms.Frmmon
-        End Get
-    End Property
 
     Private Shared ReadOnly Property Eventos As Tellatra.frm_events
         Get

@@ -6,77 +6,18 @@ Imports System.Windows.Forms
 ' frmpass_Load runs after the check, then each screen's own handlers on a thread with a message loop, where the
 ' program's default form instances live).
 Public Class MenuScreensTests
-    Private Shared ReadOnly Ui As Form = IniciaUi()
-
     Public Sub New()
-        ' Once per process (TellatraTests may have done it already).
-        If Tellatra.Module1.dbs Is Nothing OrElse Tellatra.Module1.dbs.State = 0 Then En(Sub() Llama(Tellatra.My.MyProject.Forms.frmpass, "base_dat"))
+        Prepara()
+        Cierra.Clear()
     End Sub
-
-    Private Shared Function IniciaUi() As Form
-        Dim listo As New ManualResetEvent(False)
-        Dim f As Form = Nothing
-        Dim t As New Thread(Sub()
-                               f = New Form()
-                               f.CreateControl()
-                               Dim h = f.Handle
-                               Dim responde As New System.Windows.Forms.Timer With {.Interval = 300}
-                               AddHandler responde.Tick, AddressOf Responde_Dialogos
-                               responde.Start()
-                               listo.Set()
-                               Application.Run()
-                           End Sub) With {.IsBackground = True}
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        listo.WaitOne()
-        Return f
-    End Function
-
-    ' Message boxes get OK, as an operator answers them.
-    Private Shared Sub Responde_Dialogos(sender As Object, e As EventArgs)
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If f.GetType().Name = "MessageBoxForm" Then f.Close()
-        Next
-    End Sub
-
-    Private Shared Sub En(accion As Action)
-        Ui.Invoke(Sub()
-                      Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
-                      accion()
-                  End Sub)
-    End Sub
-
-    Private Shared Function Llama(target As Object, name As String, ParamArray args As Object()) As Object
-        Return target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(target, args)
-    End Function
 
     ' Opens the screen from the monitor's menu (its own handler, a modal dialog); once it shows, the test fills it
     ' and presses the button, as the operator does.
     Private Shared Sub DesdeMenu(Of T As Form)(menu As String, llena As Action(Of T), boton As String)
-        Dim fallo As Exception = Nothing
-        Dim hecho As Boolean = False
-        En(Sub()
-               Dim reloj As New System.Windows.Forms.Timer With {.Interval = 200}
-               AddHandler reloj.Tick, Sub()
-                                          Dim f As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
-                                          If hecho OrElse f Is Nothing OrElse Not f.Visible Then Return
-                                          hecho = True
-                                          reloj.Stop()
-                                          Try
-                                              llena(f)
-                                              If boton IsNot Nothing Then Llama(f, boton, f, EventArgs.Empty)
-                                          Catch ex As Exception
-                                              fallo = ex
-                                          Finally
-                                              If Not f.IsDisposed AndAlso f.Visible Then f.Close()
-                                          End Try
-                                      End Sub
-               reloj.Start()
-               Llama(Tellatra.My.MyProject.Forms.Frmmon, menu, Tellatra.My.MyProject.Forms.Frmmon, EventArgs.Empty)
-               reloj.Dispose()
-           End Sub)
-        If fallo IsNot Nothing Then Throw New Exception(fallo.Message, fallo)
-        Assert.True(hecho)
+        Modal(Of T)(Monitor, menu, Sub(f)
+                                       llena(f)
+                                       If boton IsNot Nothing Then Llama(f, boton, f, EventArgs.Empty)
+                                   End Sub)
     End Sub
 
     ' frm_chpass has no menu entry: it is shown as a form.

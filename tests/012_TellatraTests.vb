@@ -8,16 +8,14 @@ Imports System.Windows.Forms
 ' message boxes the program shows are answered as an operator would.
 Public Class TellatraTests
     Implements IDisposable
-    Private Shared ReadOnly Ui As Form = IniciaUi()
-
-    Private Shared Preparado As Boolean
-
     ' What frmpass_Load runs after the licence check, once; and the operator the tests log in with.
     Public Sub New()
         Db.Exec("delete from operador where indice = 913")
         Db.Exec("insert into operador (indice, nombre, pasword, a, b, c, d, e, f, g, h) values (913, 'T13 OPERADOR', 'CLAVE13', 'False', 'True', 'True', 'True', 'True', 'True', 'True', 'False')")
-        If Not Preparado Then En(Sub() Llama(Tellatra.My.MyProject.Forms.frmpass, "base_dat"))
-        Preparado = True
+        Prepara()
+        ' The event screen frm_events, shown modally when an event is taken, is closed.
+        Cierra.Clear()
+        Cierra.Add("frm_events")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -25,66 +23,6 @@ Public Class TellatraTests
         If Db.Scalar("select count(*) from information_schema.tables where table_schema = 'hst_Tellatra' and table_name = 't_0000historia'") = "1" Then
             Db.Exec("delete from t_0000historia where descripcion = 'T13 OPERADOR - 913'", "hst_Tellatra")
         End If
-    End Sub
-
-    Private Shared Function IniciaUi() As Form
-        Dim listo As New ManualResetEvent(False)
-        Dim f As Form = Nothing
-        Dim t As New Thread(Sub()
-                               f = New Form()
-                               f.CreateControl()
-                               Dim h = f.Handle
-                               Dim responde As New System.Windows.Forms.Timer With {.Interval = 300}
-                               AddHandler responde.Tick, AddressOf Responde_Dialogos
-                               responde.Start()
-                               listo.Set()
-                               Application.Run()
-                           End Sub) With {.IsBackground = True}
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        listo.WaitOne()
-        Return f
-    End Function
-
-    ' Message boxes get OK; the event screen frm_events, shown modally when an event is taken, is closed.
-    Private Shared Sub Responde_Dialogos(sender As Object, e As EventArgs)
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If f.GetType().Name = "MessageBoxForm" OrElse f.Name = "frm_events" Then f.Close()
-        Next
-    End Sub
-
-    ' The program reads its dates as dd/MM/yyyy: frmpass_Load gives its threads es-ES, the culture of the
-    ' operators' machines (an Invoke runs in the caller's culture, so it is set there).
-    Private Shared Sub En(accion As Action)
-        Ui.Invoke(Sub()
-                      Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
-                      accion()
-                  End Sub)
-    End Sub
-
-    Private Shared Function Lee(Of T)(valor As Func(Of T)) As T
-        Return CType(Ui.Invoke(valor), T)
-    End Function
-
-    Private Shared Function Llama(target As Object, name As String, ParamArray args As Object()) As Object
-        Return target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(target, args)
-    End Function
-
-    Private Shared ReadOnly Property Monitor As Tellatra.Frmmon
-        Get
-            Return Tellatra.My.MyProject.Forms.Frmmon
-        End Get
-    End Property
-
-    ' The operator logs in on frmpass; Activated (which Xvfb without a window manager does not raise) sets the clock.
-    Private Shared Sub Entra(indice As String, clave As String)
-        En(Sub()
-               Dim pass = Tellatra.My.MyProject.Forms.frmpass
-               Llama(pass, "frmpass_Activated", pass, EventArgs.Empty)
-               pass.TextBox1.Text = indice
-               pass.TextBox2.Text = clave
-               Llama(pass, "Button1_Click", pass, EventArgs.Empty)
-           End Sub)
     End Sub
 
     Private Shared Sub EnMonitor()

@@ -1,0 +1,110 @@
+Imports System.Reflection
+Imports System.Threading
+Imports System.Windows.Forms
+
+' Shared by the 012 test classes: 012 runs behind its licence check (Mono has no WMI, so the check never passes here);
+' the tests run what frmpass_Load does after it (base_dat) and drive the screens through their own handlers, all on
+' one thread with a message loop, where the program's default form instances live. Message boxes are answered OK
+' (and counted); forms named in Cierra are closed when they show.
+Public Module TellatraUi
+    Public ReadOnly Ui As Form = IniciaUi()
+    Public Avisos As Integer
+    Public ReadOnly Cierra As New List(Of String)
+
+    Private Function IniciaUi() As Form
+        Dim listo As New ManualResetEvent(False)
+        Dim f As Form = Nothing
+        Dim t As New Thread(Sub()
+                               f = New Form()
+                               f.CreateControl()
+                               Dim h = f.Handle
+                               Dim responde As New System.Windows.Forms.Timer With {.Interval = 300}
+                               AddHandler responde.Tick, AddressOf Responde_Dialogos
+                               responde.Start()
+                               listo.Set()
+                               Application.Run()
+                           End Sub) With {.IsBackground = True}
+        t.SetApartmentState(ApartmentState.STA)
+        t.Start()
+        listo.WaitOne()
+        Return f
+    End Function
+
+    Private Sub Responde_Dialogos(sender As Object, e As EventArgs)
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If f.GetType().Name = "MessageBoxForm" Then
+                Avisos += 1
+                f.Close()
+            ElseIf f.Visible AndAlso Cierra.Contains(f.Name) Then
+                f.Close()
+            End If
+        Next
+    End Sub
+
+    ' The program reads its dates as dd/MM/yyyy: frmpass_Load gives its threads es-ES, the culture of the
+    ' operators' machines (an Invoke runs in the caller's culture, so it is set there).
+    Public Sub En(accion As Action)
+        Ui.Invoke(Sub()
+                      Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+                      accion()
+                  End Sub)
+    End Sub
+
+    Public Function Lee(Of T)(valor As Func(Of T)) As T
+        Return CType(Ui.Invoke(valor), T)
+    End Function
+
+    Public Function Llama(target As Object, name As String, ParamArray args As Object()) As Object
+        Return target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(target, args)
+    End Function
+
+    Public ReadOnly Property Monitor As Tellatra.Frmmon
+        Get
+            Return Tellatra.My.MyProject.Forms.Frmmon
+        End Get
+    End Property
+
+    ' What frmpass_Load runs after the licence check, once per process.
+    Public Sub Prepara()
+        If Tellatra.Module1.dbs Is Nothing OrElse Tellatra.Module1.dbs.State = 0 Then En(Sub() Llama(Tellatra.My.MyProject.Forms.frmpass, "base_dat"))
+    End Sub
+
+    ' The operator logs in on frmpass; Activated (which Xvfb without a window manager does not raise) sets the clock.
+    Public Sub Entra(indice As String, clave As String)
+        En(Sub()
+               Dim pass = Tellatra.My.MyProject.Forms.frmpass
+               Llama(pass, "frmpass_Activated", pass, EventArgs.Empty)
+               pass.TextBox1.Text = indice
+               pass.TextBox2.Text = clave
+               Llama(pass, "Button1_Click", pass, EventArgs.Empty)
+           End Sub)
+    End Sub
+
+    ' Opens a modal screen through a handler of the opener (a menu item, a button); once it shows, llena fills it and
+    ' presses what the operator presses, then the screen is closed if it is still open.
+    Public Sub Modal(Of T As Form)(opener As Object, handler As String, llena As Action(Of T))
+        Dim fallo As Exception = Nothing
+        Dim hecho As Boolean = False
+        En(Sub()
+               Dim reloj As New System.Windows.Forms.Timer With {.Interval = 200}
+               AddHandler reloj.Tick, Sub()
+                                          Dim f As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
+                                          If hecho OrElse f Is Nothing OrElse Not f.Visible Then Return
+                                          hecho = True
+                                          reloj.Stop()
+                                          Try
+                                              llena(f)
+                                          Catch ex As Exception
+                                              fallo = ex
+                                          Finally
+                                              If Not f.IsDisposed AndAlso f.Visible Then f.Close()
+                                          End Try
+                                      End Sub
+               reloj.Start()
+               Llama(opener, handler, opener, EventArgs.Empty)
+               reloj.Dispose()
+           End Sub)
+        If fallo IsNot Nothing Then Throw New Exception(fallo.Message, fallo)
+        Assert.True(hecho)
+    End Sub
+End Module
