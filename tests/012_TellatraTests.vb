@@ -26,7 +26,7 @@ Public Class TellatraTests
     End Sub
 
     Private Shared Sub EnMonitor()
-        If Not Lee(Function() Monitor.Visible) Then Entra("913", "CLAVE13")
+        If Not Lee(Function() Monitor.Visible AndAlso Monitor.Label4.Text = "913") Then Entra("913", "CLAVE13")
     End Sub
 
     Private Shared Function Evento(cuenta As String, tipo As String, prioridad As String, Optional codigo As String = "E130", Optional id_pop_up As String = "") As String
