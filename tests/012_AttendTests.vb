@@ -14,7 +14,7 @@ Public Class AttendTests
         Db.Exec("insert into operador (indice, nombre, pasword, a, b, c, d, e, f, g, h) values (918, 'T18 OPERADOR', 'CLAVE18', 'False', 'True', 'True', 'True', 'True', 'True', 'True', 'False')")
         Prepara()
         Cierra.Clear()
-        If Not Lee(Function() Monitor.Visible) Then Entra("918", "CLAVE18")
+        If Not Lee(Function() Monitor.Visible AndAlso Monitor.Label4.Text = "918") Then Entra("918", "CLAVE18")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -167,7 +167,7 @@ Public Class Frm_Vig_Registros
     ''' </summary>
     Private Sub ingreso_vig()
         Try
-            While 1
+            While Not Me.IsDisposed
                 delegates_vigilancia.lv_ingreso.agrega_lv.appendtext_agr_lv(Me, ListView1, ComboBox1)
                 delegates_vigilancia.lv_ingreso.elimina_lv.apendtext_elimina_lv(Me, ListView1, ComboBox1)
                 delegates_vigilancia.lv_faltos.lv_faltos_agr.appendtext_agr_lv(Me, ListView2, ComboBox1)
@@ -339,8 +339,7 @@ Public Class Frm_Vig_Registros
 #Region "Cerrar Form"
     Private Sub Frm_Vig_Registros_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
         Try
-            ' Pauses the refresh loop before the vigilancia connection is closed.
-            thr_listview.Suspend()
+            ' The refresh loop ends by itself once the form is disposed.
             thr_listview = Nothing
             Try
                 If dbs_vigilancia IsNot Nothing Then

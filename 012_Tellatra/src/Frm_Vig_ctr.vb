@@ -174,15 +174,15 @@ Public Class Frm_Vig_ctr
         End Try
     End Sub
     ''' <summary>
-    ''' The turnos.cliente value is matched against the full client combo text, not just the
-    ''' account.
+    ''' Shifts are matched by the account (the last four characters of the client combo text), as
+    ''' in Frm_Vig_Registros.
     ''' </summary>
     Private Sub cb_turnos(ByVal cliente As String)
         Try
             ComboBox2.Items.Clear()
             ComboBox2.Items.Add("")
             Dim rs As New ADODB.Recordset
-            rs.Open("select turno,cliente from turnos where cliente = '" & sql_txt(cliente) & "' order by turno asc", dbs_vigilancia, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
+            rs.Open("select turno,cliente from turnos where cuenta_mst = '" & sql_txt(Microsoft.VisualBasic.Right(cliente, 4)) & "' order by turno asc", dbs_vigilancia, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             Do Until rs.EOF = True
                 ComboBox2.Items.Add(rs.Fields("turno").Value.ToString)
                 rs.MoveNext()
@@ -199,7 +199,7 @@ Public Class Frm_Vig_ctr
             ComboBox3.Items.Clear()
             ComboBox3.Items.Add("")
             Dim rs As New ADODB.Recordset
-            rs.Open("select puesto,cliente from puestos where cliente = '" & sql_txt(cliente) & "' order by puesto asc", dbs_vigilancia, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
+            rs.Open("select puesto,cliente from puestos where cuenta_mst = '" & sql_txt(Microsoft.VisualBasic.Right(cliente, 4)) & "' order by puesto asc", dbs_vigilancia, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             Do Until rs.EOF = True
                 ComboBox3.Items.Add(rs.Fields("puesto").Value.ToString)
                 rs.MoveNext()

@@ -454,7 +454,7 @@ salida:
         Dim libro As String
         Dim valor_r As String
         Try
-            If e.Handled = Keys.F7 Then
+            If e.KeyCode = Keys.F7 Then
                 Dim wordApp As Object
                 wordApp = CreateObject("Word.Application")
                 wordApp.WordBasic.FileNew()
@@ -464,8 +464,7 @@ salida:
                 wordApp.WordBasic.SetDocumentVar("MyVar", wordApp.WordBasic.Selection)
                 wordApp.Visible = False
                 valor_r = wordApp.WordBasic.GetDocumentVar("MyVar")
-                libro = libro.Substring(8, 9)
-                TextBox1.Text = libro(Microsoft.VisualBasic.Left(valor_r, Len(valor_r) - 1))
+                TextBox1.Text = Microsoft.VisualBasic.Left(valor_r, Len(valor_r) - 1)
                 wordApp.Documents.Close(0)
                 wordApp.Quit()
                 wordApp = Nothing

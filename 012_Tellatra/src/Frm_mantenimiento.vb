@@ -263,7 +263,7 @@ Public Class Frm_mantenimiento
                     ' The log row ties the operator to both the account in Label19 and the record
                     ' id in Label21. carga_opr_reg reads it back by id_cli.
                     crear_comando(db_mantenimiento, "insert into log_opr(operador,fecha,hora,cuenta_mst,id_cli)" & _
-                    "values(?,?,?,?,?)", ComboBox3.Text, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), Label19.Text, Label21.Text).Execute()
+                    "values(?,?,?,?,?)", ComboBox3.Text, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Label19.Text, Label21.Text).Execute()
                     carga_opr_reg()
                 End If
             Else
@@ -550,8 +550,10 @@ Public Class Frm_mantenimiento
             If ComboBox4.Text <> "" Then
                 ' The zone editor receives the account and the three-character partition number.
                 ' The zones are resynced once the dialog closes.
+#If frm_zonas Then
                 frm_zonas.cargar_zonas(Label19.Text, Strings.Right(ComboBox4.Text, 3))
                 frm_zonas.ShowDialog()
+#End If
                 actualizar_zonas()
             Else
                 If idioma = "English" Then

@@ -152,7 +152,7 @@ Public Class Frm_mantenimiento_list
                 rst = Nothing
                 ' The audit entry is written only after the record and its zones have been
                 ' inserted.
-                hist_aud(frm_client.Label1.Text, frm_client.ComboBox3.Text, "AGREGA REGISTRO", "AGREGA MANTENIMIENTO", hora_mon & " - " & operador_trn & " -  Registro Automático del Sistema", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
+                hist_aud(cuenta, "001", "AGREGA REGISTRO", "AGREGA MANTENIMIENTO", hora_mon & " - " & operador_trn & " -  Registro Automático del Sistema", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
                 ' Frm_mantenimiento receives the maintenance connection before it is shown.
                 ' ShowDialog blocks this form until it closes.
                 Frm_mantenimiento.carga_db(dbs_mantenimiento)
@@ -181,10 +181,11 @@ Public Class Frm_mantenimiento_list
                 End If
                 ' 6 is the Yes answer of MsgBox.
                 If msgbx = 6 Then
+                    Dim cuenta As String = ListView1.FocusedItem.Text
                     ejecuta_sql("delete from registros where id = ?", ListView1.FocusedItem.SubItems.Item(5).Text)
                     actualiza_lv("")
                     ' The audit entry is written after the delete and the list refresh.
-                    hist_aud(frm_client.Label1.Text, frm_client.ComboBox3.Text, "ELIMINA REGISTRO", "ELIMINA MANTENIMIENTO", hora_mon & " - " & operador_trn & " -  Registro Automático del Sistema", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
+                    hist_aud(cuenta, "001", "ELIMINA REGISTRO", "ELIMINA MANTENIMIENTO", hora_mon & " - " & operador_trn & " -  Registro Automático del Sistema", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
                 End If
             Else
                 If idioma = "English" Then

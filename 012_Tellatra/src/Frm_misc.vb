@@ -13,6 +13,162 @@ Partial Public Class frm_misc
     Friend WithEvents ListView2 As System.Windows.Forms.ListView
     Friend WithEvents TextBox12 As System.Windows.Forms.TextBox
     Friend WithEvents TextBox11 As System.Windows.Forms.TextBox
+    Dim lengua As New lenguaje
+
+    ''' <summary>
+    ''' Opens rst_bck (the backup settings row) and rst_est (the disabled stations) and fills every
+    ''' list of the screen.
+    ''' </summary>
+    Private Sub frm_misc_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        lengua.lgj_frm_misc()
+        Try
+            rst_bck = New ADODB.Recordset
+            rst_bck.Open("select * from backup", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+            If Not rst_bck.EOF Then
+                ComboBox1.Text = rst_bck.Fields("intervalo").Value.ToString
+                Label14.Text = rst_bck.Fields("ubicacion_back").Value.ToString
+            End If
+            rst_est = New ADODB.Recordset
+            rst_est.Open("select * from deshabilita_est", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+            actualiza_lv5()
+            actualiza_lv14()
+            actualiza_lv2()
+            actualiza_lv6()
+            lv7_upt()
+            Dim rst As New ADODB.Recordset
+            rst.Open("select cuenta, nombre from cliente order by nombre", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
+            While Not rst.EOF
+                ComboBox3.Items.Add(rst.Fields("nombre").Value.ToString & " - " & rst.Fields("cuenta").Value.ToString)
+                rst.MoveNext()
+            End While
+            rst.Close()
+            rst.Open("select nombre from tipos order by nombre", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
+            While Not rst.EOF
+                ComboBox4.Items.Add(rst.Fields("nombre").Value.ToString)
+                rst.MoveNext()
+            End While
+            rst.Close()
+            rst.Open("select obligatorio from clacifi_obl", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
+            If Not rst.EOF Then CheckBox1.Checked = (rst.Fields("obligatorio").Value.ToString = "True")
+            rst.Close()
+        Catch ex As Exception
+            MsgBox(ex.Message)
+            Err.Clear()
+        End Try
+    End Sub
+
+    Private Sub frm_misc_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        If rst_bck IsNot Nothing AndAlso rst_bck.State > 0 Then rst_bck.Close()
+        If rst_est IsNot Nothing AndAlso rst_est.State > 0 Then rst_est.Close()
+    End Sub
+
+    Private Function cmd_grupo(ByVal sql As String, ByVal ParamArray valores() As String) As ADODB.Command
+        Dim cmd As New ADODB.Command
+        cmd.ActiveConnection = dbs
+        cmd.CommandText = sql
+        For Each valor As String In valores
+            cmd.Parameters.Append(cmd.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, valor))
+        Next
+        Return cmd
+    End Function
+
+    ''' <summary>
+    ''' The groups (grupos) whose contacts Button18/19/25 edit; the group name is their key.
+    ''' </summary>
+    Private Sub actualiza_lv2()
+        ListView2.Items.Clear()
+        Dim rst As New ADODB.Recordset
+        rst.Open("select * from grupos order by nombre", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
+        While Not rst.EOF
+            With ListView2.Items.Add(rst.Fields("nombre").Value.ToString)
+                .SubItems.Add(rst.Fields("descripcion").Value.ToString)
+                .Tag = rst.Fields("id").Value.ToString
+            End With
+            rst.MoveNext()
+        End While
+        rst.Close()
+    End Sub
+
+    Private Sub ListView2_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ListView2.SelectedIndexChanged
+        If ListView2.SelectedItems.Count > 0 Then
+            TextBox11.Text = ListView2.FocusedItem.Text
+            TextBox12.Text = ListView2.FocusedItem.SubItems(1).Text
+        End If
+    End Sub
+
+    Private Sub Button6_Click(sender As Object, e As EventArgs) Handles Button6.Click, Button10.Click
+        ListView2.SelectedItems.Clear()
+        TextBox11.Text = ""
+        TextBox12.Text = ""
+    End Sub
+
+    Private Sub Button7_Click(sender As Object, e As EventArgs) Handles Button7.Click
+        Try
+            If TextBox11.Text = "" Then
+                If idioma = "English" Then
+                    MsgBox("Enter the Group Name", MsgBoxStyle.Critical, "Error")
+                Else
+                    MsgBox("Ingrese el Nombre del Grupo", MsgBoxStyle.Critical, "Error")
+                End If
+                Exit Sub
+            End If
+            For Each item As ListViewItem In ListView2.Items
+                If item.Text = TextBox11.Text Then
+                    If idioma = "English" Then
+                        MsgBox("The Group Already Exists", MsgBoxStyle.Critical, "Error")
+                    Else
+                        MsgBox("El Grupo ya Existe", MsgBoxStyle.Critical, "Error")
+                    End If
+                    Exit Sub
+                End If
+            Next
+            cmd_grupo("insert into grupos (nombre, descripcion) values (?, ?)", TextBox11.Text, TextBox12.Text).Execute()
+            If idioma = "English" Then
+                hist_aud("0000", "001", "CONFIGURATION CHANGE", "ADD GROUP " & TextBox11.Text, hora_mon & " - " & operador_trn & " -  Automatic Registration System", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
+            Else
+                hist_aud("0000", "001", "CAMBIO CONFIGURACION", "CREACION GRUPO " & TextBox11.Text, hora_mon & " - " & operador_trn & " -  Registro Automático del Sistema", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
+            End If
+            actualiza_lv2()
+        Catch ex As Exception
+            MsgBox(ex.Message)
+            Err.Clear()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Changes the description of the selected group; its name is the key of its contacts.
+    ''' </summary>
+    Private Sub Button8_Click(sender As Object, e As EventArgs) Handles Button8.Click
+        Try
+            If ListView2.SelectedItems.Count = 0 Then Exit Sub
+            cmd_grupo("update grupos set descripcion = ? where id = ?", TextBox12.Text, ListView2.FocusedItem.Tag).Execute()
+            actualiza_lv2()
+        Catch ex As Exception
+            MsgBox(ex.Message)
+            Err.Clear()
+        End Try
+    End Sub
+
+    Private Sub Button9_Click(sender As Object, e As EventArgs) Handles Button9.Click
+        Try
+            If ListView2.SelectedItems.Count = 0 Then Exit Sub
+            If MsgBox(If(idioma = "English", "Want to Delete the Record...?", "Desea Eliminar el Registro...?"), MsgBoxStyle.YesNo, MsgBoxStyle.Question) = vbYes Then
+                cmd_grupo("delete from grupos1 where id_grupo = ?", ListView2.FocusedItem.Tag).Execute()
+                cmd_grupo("delete from grupos where id = ?", ListView2.FocusedItem.Tag).Execute()
+                If idioma = "English" Then
+                    hist_aud("0000", "001", "CONFIGURATION CHANGE", "REMOVE GROUP " & ListView2.FocusedItem.Text, hora_mon & " - " & operador_trn & " -  Automatic Registration System", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
+                Else
+                    hist_aud("0000", "001", "CAMBIO CONFIGURACION", "ELIMINACION GRUPO " & ListView2.FocusedItem.Text, hora_mon & " - " & operador_trn & " -  Registro Automático del Sistema", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
+                End If
+                TextBox11.Text = ""
+                TextBox12.Text = ""
+                actualiza_lv2()
+            End If
+        Catch ex As Exception
+            MsgBox(ex.Message)
+            Err.Clear()
+        End Try
+    End Sub
 
     ''' <summary>
     ''' Accepts digits, control keys such as backspace, and spaces. Letters and symbols such as + or
@@ -205,10 +361,10 @@ Partial Public Class frm_misc
                 Next
 
 
-                ' fecha is the day of the change as dd/MM/yyyy text, and fecha_fer is written in
-                ' the machine's short date format. Doubling apostrophes keeps a pasted apostrophe
-                ' from ending the SQL string literal.
-                dbs.Execute("insert into feriado (fecha,fecha_fer,motivo) values ('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & FormatDateTime(Me.DateTimePicker1.Value, DateFormat.ShortDate) & "','" & Replace(TextBox14.Text, "'", "''") & "')")
+                ' fecha is the day of the change and fecha_fer the holiday, both as dd/MM/yyyy
+                ' text, as the edit below writes them. Doubling apostrophes keeps a pasted
+                ' apostrophe from ending the SQL string literal.
+                dbs.Execute("insert into feriado (fecha,fecha_fer,motivo) values ('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Me.DateTimePicker1.Value, "dd/MM/yyyy") & "','" & Replace(TextBox14.Text, "'", "''") & "')")
 
                 If idioma = "English" Then
                     hist_aud("0000", "001", "CONFIGURATION CHANGE", "ADD / EDIT HOLIDAY" & TextBox14.Text, hora_mon & " - " & operador_trn & " -  Automatic Registration System", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
@@ -434,7 +590,7 @@ Partial Public Class frm_misc
             Else
                 FolderBrowserDialog1.Description = "Buscar Carpeta para Alojar Backups Tellatra"
             End If
-            FolderBrowserDialog1.SelectedPath = 17
+            FolderBrowserDialog1.RootFolder = Environment.SpecialFolder.MyComputer
             FolderBrowserDialog1.ShowDialog()
             Label14.Text = valida_path(FolderBrowserDialog1.SelectedPath.ToString)
         End If
@@ -451,6 +607,7 @@ Partial Public Class frm_misc
         Else
             dbs.Execute("update backup set intervalo = '" & Replace(ComboBox1.Text, "'", "''") & "',  ubicacion_back = '" & Replace(Label14.Text, "'", "''") & "', fecha = '" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "'")
         End If
+        rst_bck.Requery()
     End Sub
 
     ''' <summary>

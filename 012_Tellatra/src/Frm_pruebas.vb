@@ -7,7 +7,7 @@ Imports ADODB
 ''' </summary>
 Public Class Frm_pruebas
     Dim threaf_reg_arch As Thread
-    Private modem_serial1 As System.IO.Ports.SerialPort
+    Private modem_serial1 As SerialPort
     ''' <summary>
     ''' tiempo counts HoraSistema ticks while a call is up; every received character resets it to 0.
     ''' </summary>
@@ -182,6 +182,12 @@ Public Class Frm_pruebas
         End Try
     End Sub
     ''' <summary>
+    ''' Opens the modem of table puerto when the screen opens, so the sample call is answered on it.
+    ''' </summary>
+    Private Sub Frm_pruebas_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        conf_puerto1()
+    End Sub
+    ''' <summary>
     ''' Feeds the sample as if the modem had sent it. Nothing elements make linea.IndexOf throw, and
     ''' the per-line Catch skips them.
     ''' </summary>
@@ -244,7 +250,7 @@ Public Class Frm_pruebas
             If rsreceiber.EOF = False Then
                 If IsDBNull(rsreceiber.Fields("modem_port").Value) = False Then
                     If rsreceiber.Fields("modem_port").Value.ToString <> "" Then
-                        modem_serial1 = New IO.Ports.SerialPort
+                        modem_serial1 = New SerialPort
                         modem_serial1.PortName = rsreceiber.Fields("modem_port").Value.ToString
                         ' 115200 baud, 8 data bits, no parity, one stop bit, RTS/CTS flow control.
                         modem_serial1.BaudRate = 115200

@@ -63,9 +63,9 @@ Partial Class Frm_state
         '
         Me.ImageList1.ImageStream = CType(resources.GetObject("ImageList1.ImageStream"), System.Windows.Forms.ImageListStreamer)
         Me.ImageList1.TransparentColor = System.Drawing.Color.Transparent
-        Me.ImageList1.Images.SetKeyName(0, "verde_on.png")
-        Me.ImageList1.Images.SetKeyName(1, "modem_off.png")
-        Me.ImageList1.Images.SetKeyName(2, "boton rojo 1.png")
+        Me.ImageList1.Images.Add("verde_on.png", New System.Drawing.Bitmap(16, 16))
+        Me.ImageList1.Images.Add("modem_off.png", New System.Drawing.Bitmap(16, 16))
+        Me.ImageList1.Images.Add("boton rojo 1.png", New System.Drawing.Bitmap(16, 16))
         '
         'ListView1
         '

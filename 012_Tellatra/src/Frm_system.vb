@@ -106,7 +106,7 @@ Public Class Frm_system
                 End If
 
                 ' Genera Auditoria de Movimientos
-                hist_aud(frm_client.Label1.Text, frm_client.ComboBox3.Text, "EDITA / AGREGA REGISTRO", "EDITA / AGREGA SISTEMA - EQUIPOS", hora_mon & " - " & operador_trn & " -  Registro Automático del Sistema", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
+                hist_aud(Label2.Text, "001", "EDITA / AGREGA REGISTRO", "EDITA / AGREGA SISTEMA - EQUIPOS", hora_mon & " - " & operador_trn & " -  Registro Automático del Sistema", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
                 ' Actualizamos el LV
                 actualiza_lv1()
 
@@ -304,7 +304,7 @@ Public Class Frm_system
                         dbs_reg_equipos.Execute("delete from sistemas where id = " & ListView1.FocusedItem.SubItems.Item(1).Text)
 
                         ' Genera Auditoria de Movimientos
-                        hist_aud(frm_client.Label1.Text, frm_client.ComboBox3.Text, "ELIMINA REGISTRO", "ELIMINA SISTEMA - EQUIPOS", hora_mon & " - " & operador_trn & " -  Registro Automático del Sistema", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
+                        hist_aud(Label2.Text, "001", "ELIMINA REGISTRO", "ELIMINA SISTEMA - EQUIPOS", hora_mon & " - " & operador_trn & " -  Registro Automático del Sistema", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
                         ' Actualizamos el LV
                         actualiza_lv1()
                         TextBox1.Text = ""

@@ -208,7 +208,7 @@ Public Class Frm_vig_repo
             ComboBox3.Items.Clear()
             ComboBox3.Items.Add("")
             Dim rs As ADODB.Recordset = New ADODB.Recordset
-            rs.Open("select puesto from puestos where cliente = '" & sql_txt(cliente) & "' order by puesto asc", dbs_vigilancia, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
+            rs.Open("select puesto from puestos where cuenta_mst = '" & sql_txt(Microsoft.VisualBasic.Right(cliente, 4)) & "' order by puesto asc", dbs_vigilancia, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not rs.EOF
                 ComboBox3.Items.Add(rs.Fields("puesto").Value.ToString)
                 rs.MoveNext()

@@ -248,26 +248,22 @@ Partial Public Class Frmmon
                             "      -   Fecha Fin : " & rst_recordatorio.Fields("fecha_fin").Value.ToString & vbCrLf & _
                             " Mensaje : " & rst_recordatorio.Fields("mensaje").Value.ToString & vbCrLf & vbCrLf
 
-#If Frm_Recordatorios1 Then
                             Frm_Recordatorios1.Text = "Recordatorio " & nom_cuenta
                             ' Because the box is emptied before each append, after the loop it
                             ' holds only the last reminder that was due.
                             Frm_Recordatorios1.TextBox1.Text = ""
                             Frm_Recordatorios1.TextBox1.Text = Frm_Recordatorios1.TextBox1.Text & mensaje_rec
-#End If
                         End If
                         rst_recordatorio.MoveNext()
                     Loop
                     ' frm_rec tells callers whether the reminder form has text to show. The form
                     ' is closed when nothing was due.
-#If Frm_Recordatorios1 Then
                     If Frm_Recordatorios1.TextBox1.Text <> "" Then
                         frm_rec = 1
                     Else
                         frm_rec = 0
                         Frm_Recordatorios1.Close()
                     End If
-#End If
                 Else
                     frm_rec = 0
                 End If

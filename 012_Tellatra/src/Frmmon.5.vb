@@ -315,7 +315,6 @@ Partial Public Class Frmmon
     End Sub
 #End If
 
-#If frm_misc Then
     Private Sub MiscelaneasToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles MiscelaneasToolStripMenuItem.Click
         Try
             frm_misc.TopLevel = True
@@ -326,9 +325,7 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
-#End If
 
-#If frm_rep_bit Then
     Private Sub ReportesDeBitácoraToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ReportesDeBitácoraToolStripMenuItem.Click
         Try
             frm_rep_bit.TopLevel = True
@@ -339,7 +336,6 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
-#End If
 
     Private Sub DesactivarCuentasToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DesactivarCuentasToolStripMenuItem.Click
         Try

@@ -458,7 +458,6 @@ Partial Public Class Frmmon
 
     End Sub
 
-#If frm_Bitacora Then
     Private Sub BitácoraDeNovedadesToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BitácoraDeNovedadesToolStripMenuItem.Click
         Try
             frm_Bitacora.Show()
@@ -471,7 +470,6 @@ Partial Public Class Frmmon
 
         End Try
     End Sub
-#End If
 
     Private Sub TablasDeEventosToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TablasDeEventosToolStripMenuItem.Click
         Try
@@ -486,7 +484,6 @@ Partial Public Class Frmmon
         End Try
     End Sub
 
-#If frm_opr Then
     Private Sub OToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OToolStripMenuItem.Click
         Try
             frm_opr.TopLevel = True
@@ -499,9 +496,7 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
-#End If
 
-#If frm_repf Then
     Private Sub MonitoreoDeAlarmasToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MonitoreoDeAlarmasToolStripMenuItem.Click
         Try
             frm_repf.Show()
@@ -511,23 +506,18 @@ Partial Public Class Frmmon
 
         End Try
     End Sub
-#End If
 
-#If frm_conf_rec_ip Then
     Private Sub ConfReceiberIpToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         frm_conf_rec_ip.TopLevel = True
         frm_conf_rec_ip.ShowDialog()
 
     End Sub
-#End If
 
-#If frm_conf_rec_gprs Then
     Private Sub ConfReceiberGPRSToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         frm_conf_rec_gprs.TopLevel = True
         frm_conf_rec_gprs.ShowDialog()
 
     End Sub
-#End If
 
     Private Sub PuertrodeToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PuertrodeToolStripMenuItem.Click
     End Sub
@@ -546,7 +536,6 @@ Partial Public Class Frmmon
         End Try
     End Sub
 
-#If Frm_averia Then
     Private Sub PizarraDigitalToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PizarraDigitalToolStripMenuItem.Click
         Try
             Frm_averia.TopLevel = True
@@ -560,9 +549,7 @@ Partial Public Class Frmmon
 
         End Try
     End Sub
-#End If
 
-#If Frm_est_hst Then
     Private Sub UltimosHistoricosDeLasCuentasToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UltimosHistoricosDeLasCuentasToolStripMenuItem.Click
         Try
             Frm_est_hst.TopLevel = True
@@ -576,7 +563,6 @@ Partial Public Class Frmmon
 
         End Try
     End Sub
-#End If
 
 
     Private Sub CorreoElectronicotoolstripmenuitem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CorreoElectronicotoolstripmenuitem.Click

@@ -19,12 +19,10 @@ Partial Public Class Frmmon
         rst.Open(cmd, , CursorTypeEnum.adOpenDynamic, bloqueo)
     End Sub
 
-#If frm_conf_rec_gprs Then
     Private Sub ReceiberGprsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         frm_conf_rec_gprs.TopLevel = True
         frm_conf_rec_gprs.ShowDialog()
     End Sub
-#End If
 
     Private Sub ReceiberSerialToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ReceiberSerialToolStripMenuItem1.Click
         Try
@@ -41,7 +39,6 @@ Partial Public Class Frmmon
         End Try
     End Sub
 
-#If frm_conf_internet Then
     Private Sub ReceiberInternetToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
             frm_conf_internet.TopLevel = True
@@ -52,9 +49,7 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
-#End If
 
-#If frm_conf_rec_ip Then
     Private Sub ReceiberIPToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ReceiberIPToolStripMenuItem1.Click
         Try
             frm_conf_rec_ip.TopLevel = True
@@ -65,9 +60,7 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
-#End If
 
-#If frm_conf_internet Then
     Private Sub ReceiberInternetToolStripMenuItem1_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
             frm_conf_internet.TopLevel = True
@@ -78,7 +71,6 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
-#End If
 
 
     Private Sub Timer6_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer6.Tick
@@ -518,23 +510,18 @@ Partial Public Class Frmmon
         Frm_state.Show()
     End Sub
 
-#If frm_batones Then
     Private Sub BastonesGPRSEBSToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BastonesGPRSEBSToolStripMenuItem.Click
         frm_batones.TopLevel = True
         frm_batones.ShowDialog()
     End Sub
-#End If
 
-#If Frm_mantenimiento_list Then
     Private Sub AuditoriaMantenimientosToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AuditoriaMantenimientosToolStripMenuItem.Click
         Try
             Frm_mantenimiento_list.Show()
         Catch ex As Exception
         End Try
     End Sub
-#End If
 
-#If Frm_Vig_Registros Then
     Private Sub ControlVigilanciaToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ControlVigilanciaToolStripMenuItem.Click
         Try
             Frm_Vig_Registros.Show()
@@ -543,7 +530,6 @@ Partial Public Class Frmmon
             MsgBox(ex.Message)
         End Try
     End Sub
-#End If
 
 
     ''' <summary>

@@ -64,7 +64,6 @@ Partial Public Class Frmmon
         End Try
     End Sub
 
-#If frm_equipos Then
     Private Sub RegistroEquiposToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RegistroEquiposToolStripMenuItem.Click
         Try
             frm_equipos.TopLevel = True
@@ -74,11 +73,11 @@ Partial Public Class Frmmon
             MsgBox(ex.Message)
         End Try
     End Sub
-#End If
 
     Private Sub PruebasToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PruebasToolStripMenuItem.Click
         Try
-
+            Frm_pruebas.TopLevel = True
+            Frm_pruebas.ShowDialog()
         Catch ex As Exception
             Err.Clear()
             MsgBox(ex.Message)

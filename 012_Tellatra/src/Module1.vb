@@ -95,7 +95,6 @@ Module Module1
         Next i
         Return streing23
     End Function
-#If reportviewer Then
     ''' <summary>
     ''' Makes sure schema db_img exists, opens it, and copies the logo bytes of the first
     ''' enabled row into the report's logo_tellatra table. Returns False when no row is enabled
@@ -183,7 +182,6 @@ Module Module1
         End Try
 
     End Function
-#End If
     ''' <summary>
     ''' Drops " &amp; / \ { } [ ] | &lt; and &gt;. For example "a&lt;b&gt;/c" gives "abc".
     ''' </summary>

@@ -292,13 +292,13 @@ Public Class frm_aplicar_horarios
                             If frm_client.CheckBox1.Checked = False Then
                                 rst82.Delete()
                             Else
-                                dbs.Execute("Update autotest SET hor_ini = '" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "', intervalo = '" & Format(frm_client.DateTimePicker1.Value, "HH:mm:ss") & "',nom_cuenta = '" & texto_sql(ListView1.Items(i).SubItems(1).Text) & "', particion = '" & texto_sql(ListView1.Items(i).SubItems(3).Text) & "',temp1 = '0',temp2 = '" & tem2 & "',sincronico = '" & frm_client.CheckBox2.Checked & "',fecha = '" & texto_sql(fecha_mon) & "' where cuenta_mst = '" & texto_sql(ListView1.Items(i).Text) & "' and num_part = '" & texto_sql(ListView1.Items(i).SubItems(2).Text) & "'")
+                                dbs.Execute("Update autotest SET hor_ini = '" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "', intervalo = '" & Format(frm_client.DateTimePicker1.Value, "HH:mm:ss") & "',nom_cuenta = '" & texto_sql(ListView1.Items(i).SubItems(1).Text) & "', particion = '" & texto_sql(ListView1.Items(i).SubItems(3).Text) & "',temp1 = '0',temp2 = '" & tem2 & "',sincronico = '" & frm_client.CheckBox2.Checked & "',fecha = '" & texto_sql(fecha_mon) & "' where cuenta_mst = '" & texto_sql(ListView1.Items(i).Text) & "' and num_part = '" & texto_sql(ListView1.Items(i).SubItems(2).Text) & "'")
                             End If
                         Else
                             ' With no autotest row and the test switched off, nothing is written
                             ' beyond particiones.
                             If frm_client.CheckBox1.Checked = True Then
-                                dbs.Execute("insert into autotest (hor_ini,intervalo,temp1,temp2,nom_cuenta,particion,num_part,cuenta_mst,sincronico,fecha) VALUES ('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(frm_client.DateTimePicker1.Value, "HH:mm:ss") & "','0','" & tem2 & "','" & texto_sql(ListView1.Items(i).SubItems(1).Text) & "','" & texto_sql(ListView1.Items(i).SubItems(3).Text) & "','" & texto_sql(ListView1.Items(i).SubItems(2).Text) & "','" & texto_sql(ListView1.Items(i).Text) & "','" & frm_client.CheckBox2.Checked & "','" & texto_sql(fecha_mon) & "')")
+                                dbs.Execute("insert into autotest (hor_ini,intervalo,temp1,temp2,nom_cuenta,particion,num_part,cuenta_mst,sincronico,fecha) VALUES ('" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','" & Format(frm_client.DateTimePicker1.Value, "HH:mm:ss") & "','0','" & tem2 & "','" & texto_sql(ListView1.Items(i).SubItems(1).Text) & "','" & texto_sql(ListView1.Items(i).SubItems(3).Text) & "','" & texto_sql(ListView1.Items(i).SubItems(2).Text) & "','" & texto_sql(ListView1.Items(i).Text) & "','" & frm_client.CheckBox2.Checked & "','" & texto_sql(fecha_mon) & "')")
                             End If
                         End If
                         ' The filter is cleared after every row and again in Catch, so rst82 is

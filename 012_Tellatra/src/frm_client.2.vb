@@ -67,7 +67,7 @@ Partial Public Class frm_client
             Err.Clear()
         End Try
     End Sub
-    Private Sub CheckBox1_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CheckBox1_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox1.Click
         If CheckBox1.Checked = True And ComboBox3.Text = "" Then
             If idioma = "English" Then
                 MsgBox("Choose or Create a Partition", MsgBoxStyle.Exclamation)
@@ -172,9 +172,9 @@ Partial Public Class frm_client
                     ' min becomes "01:30:00", and each checkbox is stored as "True" or "False".
                     comando_sql("UPDATE particiones Set particion = ?, tabla = ?, nom_cuenta = ?, test = ?, intervalo = ?, telefono1 = ?, telefono2 = ?, sincronico = ?, telefono3 = ?,inactividad = ?, llamada = ?, ctr_apertura = ? WHERE cuenta_mst = ? and num_part = ?", TextBox4.Text, ComboBox4.Text, TextBox1.Text, CStr(CheckBox1.Checked), Format(DateTimePicker1.Value, "HH:mm:ss"), TextBox5.Text, TextBox6.Text, CStr(CheckBox2.Checked), TextBox7.Text, ComboBox5.Text, CStr(CheckBox3.Checked), CStr(CheckBox4.Checked), Label1.Text, ComboBox3.Text).Execute()
                     If idioma = "English" Then
-                        hist_aud(Label1.Text, ComboBox3.Text, "CONFIGURATION CHANGE", "CHANGE DATA PARTITION", hora_mon & " - " & operador_trn & " -  Automatic Registration System", Frmmon.Label3.Text & " - " & Frmmon.Label3.Text)
+                        hist_aud(Label1.Text, ComboBox3.Text, "CONFIGURATION CHANGE", "CHANGE DATA PARTITION", hora_mon & " - " & operador_trn & " -  Automatic Registration System", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
                     Else
-                        hist_aud(Label1.Text, ComboBox3.Text, "CAMBIO CONFIGURACION", "CAMBIO DATOS PARTICION", hora_mon & " - " & operador_trn & " -  Registro Automático del Sistema", Frmmon.Label3.Text & " - " & Frmmon.Label3.Text)
+                        hist_aud(Label1.Text, ComboBox3.Text, "CAMBIO CONFIGURACION", "CAMBIO DATOS PARTICION", hora_mon & " - " & operador_trn & " -  Registro Automático del Sistema", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
                     End If
                 ElseIf rst91.EOF = True Then
                     ' The INSERT column order differs from the UPDATE above (num_part first,

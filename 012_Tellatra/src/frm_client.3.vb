@@ -9,7 +9,7 @@ Partial Public Class frm_client
     ''' carry over. Each combo gets a blank first item so that "nothing chosen" can be selected.
     ''' </summary>
     Private Sub frm_client_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        lgj_frm_client()
+        lengua.lgj_frm_client()
         Try
             ComboBox1.Items.Clear()
             ComboBox3.Items.Clear()

@@ -186,11 +186,9 @@ Public Class frm_events
         ' closes it.
         If Label21.Text = "1" Then
             If procedimiento_evt <> "" Then
-#If Frm_procedimiento_evt Then
                 Frm_procedimiento_evt.carga_procedimeinto(procedimiento_evt)
                 Frm_procedimiento_evt.TopLevel = True
                 Frm_procedimiento_evt.ShowDialog()
-#End If
             End If
         End If
 
@@ -581,12 +579,10 @@ Public Class frm_events
 
     Private Sub frm_events_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         ' Runs after the form is visible, so the reminders dialog appears on top of it.
-#If Frm_Recordatorios1 Then
         If Frmmon.frm_rec = 1 Then
             Frm_Recordatorios1.TopLevel = True
             Frm_Recordatorios1.ShowDialog()
         End If
-#End If
     End Sub
     Private Sub label45_Click(sender As Object, e As EventArgs) Handles label45.Click
 
@@ -645,14 +641,12 @@ Public Class frm_events
         End Try
     End Sub
 
-#If Frm_procedimiento_evt Then
     Private Sub Button14_Click(sender As Object, e As EventArgs) Handles Button14.Click
         ' Shows the procedure dialog even when procedimiento_evt is empty.
         Frm_procedimiento_evt.carga_procedimeinto(procedimiento_evt)
         Frm_procedimiento_evt.TopLevel = True
         Frm_procedimiento_evt.ShowDialog()
     End Sub
-#End If
     Private Sub TextBox1_TextChanged(sender As Object, e As EventArgs)
         TextBox1.Text = valida_textbox(TextBox1.Text)
 

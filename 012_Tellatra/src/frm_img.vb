@@ -498,10 +498,8 @@ Public Class frm_img
                     If rst_gmap.Fields("maps_google").Value.ToString <> "" Then
                         Dim map_a As String = borra_space(rst_gmap.Fields("maps_google").Value.ToString)
                         Dim google_a As String = "https://www.google.com/maps?q=" + map_a
-#If Frm_web Then
                         Frm_web.cargar_mapa(google_a, cuenta_img, nom_cuenta_img, rst_gmap.Fields("maps_google").Value.ToString)
                         Frm_web.Show()
-#End If
                     End If
                 End If
             End If

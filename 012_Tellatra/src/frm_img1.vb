@@ -80,7 +80,7 @@ Public Class frm_img1
                 ' When no row exists for the account, nothing is written, yet the picture is still
                 ' shown below and the audit entry is still recorded.
                 If Not rst_img.EOF Then
-                    rst_img.Fields.Item("nombre1").Value = OpenFileDialog1.Title
+                    rst_img.Fields.Item("nombre1").Value = OpenFileDialog1.SafeFileName
                     rst_img.Fields.Item("ubicacion1").Value = arrImage
                     rst_img.Update()
                 End If
@@ -162,7 +162,7 @@ Public Class frm_img1
                 Dim arrimg() As Byte = ms.GetBuffer()
                 rst_img.Open(cmd_imagenes("select cuenta_mst,nombre2,ubicacion2 from imagenes where cuenta_mst = ?", frm_client.Label1.Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Not rst_img.EOF Then
-                    rst_img.Fields.Item("nombre2").Value = OpenFileDialog1.Title
+                    rst_img.Fields.Item("nombre2").Value = OpenFileDialog1.SafeFileName
                     rst_img.Fields.Item("ubicacion2").Value = arrimg
                     rst_img.Update()
                 End If
@@ -241,7 +241,7 @@ Public Class frm_img1
                 Dim arrimg() As Byte = ms.GetBuffer()
                 rst_img.Open(cmd_imagenes("select cuenta_mst,nombre3,ubicacion3 from imagenes where cuenta_mst = ?", frm_client.Label1.Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Not rst_img.EOF Then
-                    rst_img.Fields.Item("nombre3").Value = OpenFileDialog1.Title
+                    rst_img.Fields.Item("nombre3").Value = OpenFileDialog1.SafeFileName
                     rst_img.Fields.Item("ubicacion3").Value = arrimg
                     rst_img.Update()
                 End If
@@ -316,7 +316,7 @@ Public Class frm_img1
                 Dim arrImage() As Byte = ms.GetBuffer()
                 rst_img.Open(cmd_imagenes("select cuenta_mst,nombre4,ubicacion4 from imagenes where cuenta_mst = ?", frm_client.Label1.Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Not rst_img.EOF Then
-                    rst_img.Fields.Item("nombre4").Value = OpenFileDialog1.Title
+                    rst_img.Fields.Item("nombre4").Value = OpenFileDialog1.SafeFileName
                     rst_img.Fields.Item("ubicacion4").Value = arrImage
                     rst_img.Update()
                 End If
@@ -391,7 +391,7 @@ Public Class frm_img1
                 Dim arrImage() As Byte = ms.GetBuffer()
                 rst_img.Open(cmd_imagenes("select cuenta_mst,nombre5,ubicacion5 from imagenes where cuenta_mst = ?", frm_client.Label1.Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Not rst_img.EOF Then
-                    rst_img.Fields.Item("nombre5").Value = OpenFileDialog1.Title
+                    rst_img.Fields.Item("nombre5").Value = OpenFileDialog1.SafeFileName
                     rst_img.Fields.Item("ubicacion5").Value = arrImage
                     rst_img.Update()
                 End If
@@ -466,7 +466,7 @@ Public Class frm_img1
                 Dim arrImage() As Byte = ms.GetBuffer()
                 rst_img.Open(cmd_imagenes("select cuenta_mst,nombre6,ubicacion6 from imagenes where cuenta_mst = ?", frm_client.Label1.Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Not rst_img.EOF Then
-                    rst_img.Fields.Item("nombre6").Value = OpenFileDialog1.Title
+                    rst_img.Fields.Item("nombre6").Value = OpenFileDialog1.SafeFileName
                     rst_img.Fields.Item("ubicacion6").Value = arrImage
                     rst_img.Update()
                 End If
@@ -541,7 +541,7 @@ Public Class frm_img1
                 Dim arrImage() As Byte = ms.GetBuffer()
                 rst_img.Open(cmd_imagenes("select cuenta_mst,nombre7,ubicacion7 from imagenes where cuenta_mst = ?", frm_client.Label1.Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Not rst_img.EOF Then
-                    rst_img.Fields.Item("nombre7").Value = OpenFileDialog1.Title
+                    rst_img.Fields.Item("nombre7").Value = OpenFileDialog1.SafeFileName
                     rst_img.Fields.Item("ubicacion7").Value = arrImage
                     rst_img.Update()
                 End If
@@ -616,7 +616,7 @@ Public Class frm_img1
                 Dim arrImage() As Byte = ms.GetBuffer()
                 rst_img.Open(cmd_imagenes("select cuenta_mst,nombre8,ubicacion8 from imagenes where cuenta_mst = ?", frm_client.Label1.Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Not rst_img.EOF Then
-                    rst_img.Fields.Item("nombre8").Value = OpenFileDialog1.Title
+                    rst_img.Fields.Item("nombre8").Value = OpenFileDialog1.SafeFileName
                     rst_img.Fields.Item("ubicacion8").Value = arrImage
                     rst_img.Update()
                 End If

@@ -193,7 +193,7 @@ Partial Public Class frm_misc
 
     Private Sub TextBox15_KeyDown(sender As Object, e As KeyEventArgs) Handles TextBox15.KeyDown
         If e.KeyCode = Keys.Enter Then
-            Call Button1_Click((sender), e)
+            Call Button26_Click((sender), e)
         End If
     End Sub
 

@@ -61,7 +61,7 @@ Partial Public Class frm_misc
             End If
             cmd_param_misc("insert into tiempo_temp ( tipo,tiempo) values (?,?)", ComboBox4.Text, FormatDateTime(DateTimePicker2.Value, DateFormat.ShortTime)).Execute()
             ComboBox4.Text = ""
-            DateTimePicker2.Text = FormatDateTime("00:00:00", DateFormat.LongTime)
+            DateTimePicker2.Value = Today
             actualiza_lv6()
         Catch ex As Exception
 
@@ -122,11 +122,11 @@ Partial Public Class frm_misc
 
     End Sub
 
-    Private Sub TextBox16_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub TextBox16_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox16.TextChanged
 
     End Sub
 
-    Private Sub TextBox16_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub TextBox16_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox16.KeyPress
         If Char.IsLetterOrDigit(e.KeyChar) Then
             e.Handled = False
             If Char.IsLower(e.KeyChar) Then
@@ -148,7 +148,7 @@ Partial Public Class frm_misc
         End If
     End Sub
 
-    Private Sub Button32_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button32_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button32.Click
         Button32.Enabled = False
         Button31.Enabled = True
         TextBox16.Enabled = True
@@ -156,7 +156,7 @@ Partial Public Class frm_misc
         TextBox16.Focus()
     End Sub
 
-    Private Sub Button31_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button31_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button31.Click
         Try
             Button32.Enabled = True
             Button31.Enabled = False
@@ -214,7 +214,7 @@ Partial Public Class frm_misc
         End Try
     End Sub
 
-    Private Sub ListView7_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ListView7_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListView7.SelectedIndexChanged
         Try
             If ListView7.Items.Count > 0 Then
                 If ListView7.SelectedItems.Count > 0 Then
@@ -231,7 +231,7 @@ Partial Public Class frm_misc
         End Try
     End Sub
 
-    Private Sub ListView7_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ListView7_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListView7.DoubleClick
         Try
             If ListView7.Items.Count > 0 Then
                 If ListView7.SelectedItems.Count > 0 Then
@@ -248,7 +248,7 @@ Partial Public Class frm_misc
         End Try
     End Sub
 
-    Private Sub CheckBox1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CheckBox1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox1.CheckedChanged
         Try
             Dim rs_cl_ob As New Recordset
             rs_cl_ob.Open("select obligatorio from clacifi_obl", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)

@@ -357,7 +357,7 @@ Partial Public Class frm_opclient
     ''' <summary>
     ''' Closes each form-level recordset only if it is open (State &gt; 0) before releasing it.
     ''' </summary>
-    Private Sub frm_opclient_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs)
+    Private Sub frm_opclient_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         If Not rst_clientes Is Nothing Then
             If (rst_clientes.State > 0) Then
                 rst_clientes.Close()

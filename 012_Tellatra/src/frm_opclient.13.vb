@@ -4,7 +4,7 @@ Imports System.Windows.Forms.ListViewItem
 Partial Public Class frm_opclient
     Inherits System.Windows.Forms.Form
 
-    Dim lengua As lenguaje
+    Dim lengua As New lenguaje
     
     Friend WithEvents Button1 As System.Windows.Forms.Button
     Friend WithEvents Button2 As System.Windows.Forms.Button
@@ -220,7 +220,7 @@ Partial Public Class frm_opclient
         End Try
     End Sub
 
-    Private Sub frm_opclient_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub frm_opclient_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         lengua.lgj_frm_opclient()
         Try
 

@@ -242,7 +242,7 @@ Public Class frm_rep_mant
                                                         t_hi = Format(DateTime.Parse("00:00:01"), "HH:mm:ss")
                                                         t_hf = Format(DateTime.Parse("23:59:00"), "HH:mm:ss")
 
-                                                        rst_ado_t.Open(comando(dbs_ado_t, "select fecha,hora,cuenta_mst,num_part,tipo,nombre,particion,codigo,descripcion,comentario,opr,linea,receptor,prioridad from  " & cuenta_tabla(rst_ado.Fields.Item("cuenta").Value.ToString) & "historia where cuenta_mst = ? and concat(fecha,' ',hora) between concat(?,' ',?) and concat(?,' ',?) order by fecha, hora, cuenta_mst, num_part asc", rst_ado.Fields.Item("cuenta").Value.ToString, t_fi, t_hi, t_ff, t_hf), System.Reflection.Missing.Value, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockReadOnly)
+                                                        rst_ado_t.Open(comando(dbs_ado_t, "select fecha,hora,cuenta_mst,num_part,tipo,nombre,particion,codigo,descripcion,comentario,opr,linea,receptor,prioridad from  t_" & cuenta_tabla(rst_ado.Fields.Item("cuenta").Value.ToString) & "historia where cuenta_mst = ? and concat(fecha,' ',hora) between concat(?,' ',?) and concat(?,' ',?) order by fecha, hora, cuenta_mst, num_part asc", rst_ado.Fields.Item("cuenta").Value.ToString, t_fi, t_hi, t_ff, t_hf), System.Reflection.Missing.Value, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockReadOnly)
                                                         If rst_ado_t.EOF = False Then
 
                                                             i_t = rst_ado_t.Fields.Count
@@ -552,7 +552,7 @@ Public Class frm_rep_mant
                                                         t_hi = Format(DateTime.Parse("00:00:01"), "HH:mm:ss")
                                                         t_hf = Format(DateTime.Parse("23:59:00"), "HH:mm:ss")
 
-                                                        rst_ado_t.Open(comando(dbs_ado_t, "select fecha,hora,cuenta_mst,num_part,tipo,nombre,particion,codigo,descripcion,comentario,opr,linea,receptor,prioridad from  " & cuenta_tabla(rst_ado.Fields.Item("cuenta").Value.ToString) & "historia where cuenta_mst = ? and concat(fecha,' ',hora) between concat(?,' ',?) and concat(?,' ',?) order by fecha, hora, cuenta_mst, num_part asc", rst_ado.Fields.Item("cuenta").Value.ToString, t_fi, t_hi, t_ff, t_hf), System.Reflection.Missing.Value, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockReadOnly)
+                                                        rst_ado_t.Open(comando(dbs_ado_t, "select fecha,hora,cuenta_mst,num_part,tipo,nombre,particion,codigo,descripcion,comentario,opr,linea,receptor,prioridad from  t_" & cuenta_tabla(rst_ado.Fields.Item("cuenta").Value.ToString) & "historia where cuenta_mst = ? and concat(fecha,' ',hora) between concat(?,' ',?) and concat(?,' ',?) order by fecha, hora, cuenta_mst, num_part asc", rst_ado.Fields.Item("cuenta").Value.ToString, t_fi, t_hi, t_ff, t_hf), System.Reflection.Missing.Value, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockReadOnly)
                                                         If rst_ado_t.EOF = False Then
 
                                                             i_t = rst_ado_t.Fields.Count

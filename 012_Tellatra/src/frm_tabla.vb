@@ -585,6 +585,7 @@ Public Class frm_tabla
                         End If
                         rst_tablas.Fields("nombre").Value = tablas_num
                         rst_tablas.Update()
+                        Label7.Text = tablas_num
                         ' The table name is also written into every code row of that table. The
                         ' copy routine stores it there too.
                         dbs.Execute("update tabla set nombre = '" & sql_txt(tablas_num) & "' where tabla = '" & sql_txt(ComboBox1.Text) & "'")

@@ -7,7 +7,6 @@
 ''' a line for it is added here.
 ''' </summary>
 Public Class lenguaje
-#If frm_admin Then
     Public Sub lgj_frm_admin()
         ' If idioma is Nothing or empty, this comparison is False, as it is for any value other
         ' than "English". The screen then keeps the text it already has, and no control is
@@ -19,7 +18,6 @@ Public Class lenguaje
             frm_admin.Text = "Administration"
         End If
     End Sub
-#End If
     Public Sub lgj_frm_seguimiento()
         If idioma = "English" Then
             frm_seguimiento.SalirToolStripMenuItem.Text = "Exit"
@@ -43,7 +41,6 @@ Public Class lenguaje
             frm_cam_list.ListView1.Columns.Item(2).Text = "File Location"
         End If
     End Sub
-#If frm_report_eq Then
     Public Sub lgj_frm_report_equ()
         If idioma = "English" Then
             frm_report_eq.SalirToolStripMenuItem.Text = "Exit"
@@ -52,8 +49,6 @@ Public Class lenguaje
             frm_report_eq.CheckBox1.Text = "Excel Export"
         End If
     End Sub
-#End If
-#If Frm_system Then
     Public Sub lgj_frm_system_equ()
         If idioma = "English" Then
             Frm_system.SalirToolStripMenuItem.Text = "Exit"
@@ -66,8 +61,6 @@ Public Class lenguaje
             Frm_system.ListView1.Columns.Item(0).Text = "Equipment Name"
         End If
     End Sub
-#End If
-#If frm_equipos Then
     Public Sub lgj_frm_equip_gen()
         If idioma = "English" Then
             frm_equipos.ReportesToolStripMenuItem.Text = "Reports"
@@ -98,8 +91,6 @@ Public Class lenguaje
             frm_equipos.Button1.Text = "Equipment"
         End If
     End Sub
-#End If
-#If frm_device Then
     Public Sub lgj_frm_equip_dev()
         If idioma = "English" Then
             frm_device.SalirToolStripMenuItem.Text = "Reports"
@@ -141,7 +132,6 @@ Public Class lenguaje
             frm_device.Button2.Text = "Delete"
         End If
     End Sub
-#End If
     Public Sub lgj_frm_state()
         If idioma = "English" Then
             Frm_state.Text = "Partition State"
@@ -151,7 +141,6 @@ Public Class lenguaje
             Frm_state.CheckBox3.Text = "Closing Tolerance"
         End If
     End Sub
-#If Frm_averia Then
     Public Sub lgj_frm_averia()
         If idioma = "English" Then
             Frm_averia.Text = "Digital Board"
@@ -173,8 +162,6 @@ Public Class lenguaje
             Frm_averia.Text = "Digital Board"
         End If
     End Sub
-#End If
-#If Frm_panel Then
     Public Sub lgj_frm_panel()
         If idioma = "English" Then
             Frm_panel.SalirToolStripMenuItem.Text = "Exit"
@@ -194,7 +181,6 @@ Public Class lenguaje
             Frm_panel.Text = "Information Alarm Panel"
         End If
     End Sub
-#End If
     Public Sub lgj_frm_pass()
         If idioma = "English" Then
             frmpass.ConfiguraciónToolStripMenuItem.Text = "Configuration"
@@ -207,7 +193,6 @@ Public Class lenguaje
             frmpass.Text = "Tellatra 2.0 (User Authentication)"
         End If
     End Sub
-#If frm_batones Then
     Public Sub lgj_frm_bastones()
         If idioma = "English" Then
 
@@ -225,8 +210,6 @@ Public Class lenguaje
             frm_batones.Text = "Tags Configuration"
         End If
     End Sub
-#End If
-#If frm_Bitacora Then
     Public Sub lgj_frm_bitacora()
         If idioma = "English" Then
             frm_Bitacora.SalirToolStripMenuItem.Text = "Exit"
@@ -249,7 +232,6 @@ Public Class lenguaje
             frm_Bitacora.Button9.Text = "Las"
         End If
     End Sub
-#End If
     Public Sub lgj_frm_bscusr()
         If idioma = "English" Then
             frm_bscUsr.Text = " Search Alarm Delegates"
@@ -266,7 +248,6 @@ Public Class lenguaje
             frm_bscUsr.Button2.Text = "Next"
         End If
     End Sub
-#If Frm_Cam_IP Then
     Public Sub lgj_frm_camara_ip()
         If idioma = "English" Then
             Frm_Cam_IP.SalirToolStripMenuItem.Text = "Exit"
@@ -281,7 +262,6 @@ Public Class lenguaje
             Frm_Cam_IP.Button2.Text = "Delete"
         End If
     End Sub
-#End If
     Public Sub lgj_frm_chpass()
         If idioma = "English" Then
             frm_chpass.Label1.Text = "Previous Password"
@@ -347,7 +327,6 @@ Public Class lenguaje
             frm_coment.Text = "Comments"
         End If
     End Sub
-#If frm_comentarios Then
     Public Sub lgj_frm_comentario()
         If idioma = "English" Then
             frm_comentarios.SalirToolStripMenuItem.Text = "Exit"
@@ -357,8 +336,6 @@ Public Class lenguaje
             frm_comentarios.Button2.Text = "Delete"
         End If
     End Sub
-#End If
-#If frm_conf_rec_gprs Then
     Public Sub lgj_frm_conf_rec_gprs()
         If idioma = "English" Then
             frm_conf_rec_gprs.SalirToolStripMenuItem.Text = "Exit"
@@ -384,8 +361,6 @@ Public Class lenguaje
             frm_conf_rec_gprs.RadioButton2.Text = "Reply ACK Event"
         End If
     End Sub
-#End If
-#If frm_conf_rec_ip Then
     Public Sub lgj_frm_conf_rec_ip()
         If idioma = "English" Then
             frm_conf_rec_ip.SalirToolStripMenuItem.Text = "Exit"
@@ -395,16 +370,13 @@ Public Class lenguaje
             frm_conf_rec_ip.Label4.Text = "Port"
         End If
     End Sub
-#End If
 
-#If frm_conf_internet Then
     Public Sub lgj_frm_conf_internet()
         If idioma = "English" Then
             frm_conf_internet.SalirToolStripMenuItem.Text = "Exit"
             frm_conf_internet.Label2.Text = "Port"
         End If
     End Sub
-#End If
     Public Sub lgj_frm_conf_ser()
         If idioma = "English" Then
             frm_conf_ser.Text = "Serial Receiver Configuration"
@@ -451,7 +423,6 @@ Public Class lenguaje
             frm_correos.Label4.Text = "Reference"
         End If
     End Sub
-#If frm_correos_group Then
     Public Sub lgj_frm_correos_group()
         If idioma = "English" Then
             frm_correos_group.SalirToolStripMenuItem.Text = "Exit"
@@ -463,7 +434,6 @@ Public Class lenguaje
             frm_correos.Label4.Text = "Reference"
         End If
     End Sub
-#End If
 
 
     Public Sub lgj_frm_correos_tag_gprs()
@@ -524,7 +494,6 @@ Public Class lenguaje
             Frm_enlace.DesmarcarTodoToolStripMenuItem.Text = "Unmark All"
         End If
     End Sub
-#If Frm_est_hst Then
     Public Sub lgj_frm_est_hst()
         If idioma = "English" Then
             Frm_est_hst.SalirToolStripMenuItem.Text = "Exit"
@@ -533,7 +502,6 @@ Public Class lenguaje
             Frm_est_hst.Label1.Text = "Delayed Historical"
         End If
     End Sub
-#End If
     Public Sub lgj_frm_events()
         If idioma = "English" Then
             frm_events.Label1.Text = "Account"
@@ -601,7 +569,6 @@ Public Class lenguaje
         End If
     End Sub
 #End If
-#If Frm_grupo Then
     Public Sub lgj_frm_grupo()
         If idioma = "English" Then
             Frm_grupo.Text = "Client Groups"
@@ -617,7 +584,6 @@ Public Class lenguaje
             Frm_grupo.ListView1.Columns.Item(2).Text = "Index"
         End If
     End Sub
-#End If
     Public Sub lgj_frm_hist()
         If idioma = "English" Then
             frm_hist.Text = "Client Information"
@@ -710,7 +676,6 @@ Public Class lenguaje
             Frm_lst_IP.Label3.Text = "Client"
         End If
     End Sub
-#If frm_misc Then
     Public Sub lgj_frm_misc()
         If idioma = "English" Then
             frm_misc.Text = "Miscellaneous Settings"
@@ -786,7 +751,6 @@ Public Class lenguaje
 
         End If
     End Sub
-#End If
 #If frm_opclient Then
     Public Sub lgj_frm_opclient()
         If idioma = "English" Then
@@ -836,7 +800,6 @@ Public Class lenguaje
         End If
     End Sub
 #End If
-#If frm_opr Then
     Public Sub lgj_frm_opr()
         If idioma = "English" Then
             frm_opr.Text = "Operators settings"
@@ -857,7 +820,6 @@ Public Class lenguaje
             frm_opr.CheckBox8.Text = "Disabling Accounts"
         End If
     End Sub
-#End If
     Public Sub lgj_frm_polling()
         If idioma = "English" Then
             frm_polling.Text = "Monitoring List IP Address"
@@ -870,14 +832,11 @@ Public Class lenguaje
 
         End If
     End Sub
-#If Frm_procedimiento_evt Then
     Public Sub lgj_frm_procedimiento()
         If idioma = "English" Then
             Frm_procedimiento_evt.SalirToolStripMenuItem.Text = "Exit"
         End If
     End Sub
-#End If
-#If Frm_Recordatorios Then
     Public Sub lgj_frm_recordatprios()
         If idioma = "English" Then
             Frm_Recordatorios.SalirToolStripMenuItem.Text = "Exit"
@@ -893,14 +852,11 @@ Public Class lenguaje
             Frm_Recordatorios.ListView1.Columns.Item(3).Text = "Reminder"
         End If
     End Sub
-#End If
-#If Frm_Recordatorios1 Then
     Public Sub lgj_frm_recordatprios1()
         If idioma = "English" Then
             Frm_Recordatorios1.SalirToolStripMenuItem.Text = "Exit"
         End If
     End Sub
-#End If
     Public Sub lgj_frm_registro()
         If idioma = "English" Then
             frm_reg.Text = "Register System"
@@ -910,7 +866,6 @@ Public Class lenguaje
             frm_reg.Label3.Text = "The Register Belongs to:"
         End If
     End Sub
-#If Frm_rep_averia Then
     Public Sub lgj_frm_rep_averia()
         If idioma = "English" Then
             Frm_rep_averia.Text = "Reports from Digital Board"
@@ -922,8 +877,6 @@ Public Class lenguaje
             Frm_rep_averia.SalirToolStripMenuItem.Text = "Exit"
         End If
     End Sub
-#End If
-#If frm_rep_bit Then
     Public Sub lgj_frm_rep_bit()
         If idioma = "English" Then
             frm_rep_bit.Text = "Binnacle Reports"
@@ -936,8 +889,6 @@ Public Class lenguaje
             frm_rep_bit.SalirToolStripMenuItem.Text = "Exit"
         End If
     End Sub
-#End If
-#If Frm_rep_log Then
     Public Sub lgj_frm_rep_log()
         If idioma = "English" Then
             Frm_rep_log.Text = "Operators Log Report"
@@ -950,8 +901,6 @@ Public Class lenguaje
             Frm_rep_log.Button1.Text = "Accept"
         End If
     End Sub
-#End If
-#If frm_repf Then
     Public Sub lgj_frm_repf()
         If idioma = "English" Then
             frm_repf.Text = "Alarm Event Report"
@@ -970,7 +919,6 @@ Public Class lenguaje
             frm_repf.Button1.Text = "Accept"
         End If
     End Sub
-#End If
     Public Sub lgj_frm_server()
         If idioma = "English" Then
             Frm_server.Text = "Mysql Server Settings"
@@ -1006,7 +954,6 @@ Public Class lenguaje
         End If
     End Sub
 
-#If Frm_App_Ext_Tipo Then
     Public Sub lgj_frm_app_ext_tipo()
         If idioma = "English" Then
             Frm_App_Ext_Tipo.Text = "Management App External Types"
@@ -1015,7 +962,6 @@ Public Class lenguaje
 
         End If
     End Sub
-#End If
 
     Public Sub lgj_frm_app_ext()
         If idioma = "English" Then
@@ -1099,7 +1045,6 @@ Public Class lenguaje
             frm_tabla.Button2.Text = "Delete"
         End If
     End Sub
-#If Frm_tecnicos Then
     Public Sub lgj_frm_tecnicos()
         If idioma = "English" Then
             Frm_tecnicos.Text = "Technical"
@@ -1117,7 +1062,6 @@ Public Class lenguaje
             Frm_tecnicos.ListView1.Columns.Item(4).Text = "Id"
         End If
     End Sub
-#End If
 #If frm_usr Then
     Public Sub lgj_frm_usr()
         If idioma = "English" Then

@@ -456,17 +456,22 @@ Public Module Container_hst
                             Try
 
                                 Dim dt As DataTable
-                                Dim da As New OleDb.OleDbDataAdapter
                                 ' reportviewer is used as a DataSet; it is passed to DataReport as
-                                ' one. carga_logo runs before Fill so the logo data sits in the
+                                ' one. carga_logo runs before the rows are copied so the logo data sits in the
                                 ' same DataSet.
                                 Dim avisos As New reportviewer
                                 carga_logo(avisos)
-                                ' The OleDbDataAdapter overload for an ADO recordset copies its
-                                ' rows into the "rpt_historia" table, which is the name read back
-                                ' on the next line.
-                                da.Fill(avisos, rs2, "rpt_historia")
+                                ' The rows of reporte_hst go into the rpt_historia table by column name (what
+                                ' OleDbDataAdapter.Fill does with an ADO recordset under Windows).
                                 dt = avisos.Tables("rpt_historia")
+                                Do While rs2.EOF = False
+                                    Dim fila As DataRow = dt.NewRow
+                                    For Each columna As DataColumn In dt.Columns
+                                        fila(columna.ColumnName) = rs2.Fields(columna.ColumnName).Value
+                                    Next
+                                    dt.Rows.Add(fila)
+                                    rs2.MoveNext()
+                                Loop
                                 Call DataReport(avisos, dt, detalle, checkbox1, ComboBox1)
                             Catch ex As Exception
                                 Err.Clear()
