@@ -97,7 +97,7 @@ Public Class ReceiberIpGpsTests
                                 Assert.Empty(Pide(tracker, latin1.GetBytes(Chr(0) & Chr(9) & "garbled!!")))
                             End Using
                             Dim trama As String = Db.Scalar("select trama from receiber_serial where tipo = '9' and canal = 'SKY' and trama like 'S011[#" & cuenta & "|%'")
-                            Assert.Matches("^S011\[#" & cuenta & "\|Nda\d\d-\d\d-\d\dti\d\d:\d\d:\d\d\(20240506 \d\d/\d\d/\d{4} 10\.480600 -66\.903600\)/pi001\]\x14$", trama)
+                            Assert.Matches("^S011\[#" & cuenta & "\|Nda\d\d-\d\d-\d\dti\d\d:\d\d:\d\d\(20240506 \d\d:\d\d:\d\d 10\.480600 -66\.903600\)/pi001\]\x14$", trama)
                             Assert.Equal("True", Db.Scalar("select estado_sky from puerto_ip_gps"))
                         End Sub)
         Finally

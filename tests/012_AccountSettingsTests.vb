@@ -70,18 +70,19 @@ Public Class AccountSettingsTests
         tipos.Items.Cast(Of ListViewItem).First(Function(i) i.Text = tipo).Checked = True
     End Sub
 
-    ' A contact screen opened as its opener does (its cargar_ entry point, then shown).
-    Private Shared Sub Contactos(Of T As Form)(forma As Func(Of T), carga As String, clave As String, llena As Action(Of T))
+    ' A screen frm_client opens for the account it shows (T15B, loaded as frm_opclient loads it), through the handler
+    ' of frm_client that opens it.
+    Private Shared Sub DesdeCliente(Of T As Form)(handler As String, llena As Action(Of T))
+        If Db.Scalar("select count(*) from cliente where cuenta = 'T15B'") = "0" Then Db.Exec("insert into cliente (cuenta, nombre) values ('T15B', 'CLIENTE T15B')")
         En(Sub()
-               Dim f As T = forma()
-               Llama(f, carga, clave, "CLIENTE " & clave)
-               f.Show()
-               Try
-                   llena(f)
-               Finally
-                   If Not f.IsDisposed Then f.Close()
-               End Try
+               Tellatra.My.MyProject.Forms.frm_client.carga_cta("T15B")
+               Tellatra.My.MyProject.Forms.frm_client.Show()
            End Sub)
+        Try
+            Modal(Of T)(Lee(Function() Tellatra.My.MyProject.Forms.frm_client), handler, llena)
+        Finally
+            En(Sub() Tellatra.My.MyProject.Forms.frm_client.Close())
+        End Try
     End Sub
 
     <Fact>
@@ -263,20 +264,20 @@ Public Class AccountSettingsTests
 
     <Fact>
     Public Sub T15B_AccountSmsMailAndWhatsAppContactsGetTheirTypes()
-        Contactos(Function() Tellatra.My.MyProject.Forms.frm_sms, "cargar_sms", "T15B", Sub(c)
+        DesdeCliente(Of Tellatra.frm_sms)("Button6_Click", Sub(c)
                                                                                           c.TextBox1.Text = "0991518"
                                                                                           c.RadioButton1.Checked = True
                                                                                           Llama(c, "Button1_Click", c, EventArgs.Empty)
                                                                                           Elige(c.ListView1, "0991518", 1)
                                                                                           Marca(c.ListView2, "T15B TIPO")
                                                                                       End Sub)
-        Contactos(Function() Tellatra.My.MyProject.Forms.frm_correos, "cargar_correo", "T15B", Sub(c)
+        DesdeCliente(Of Tellatra.frm_correos)("Button7_Click", Sub(c)
                                                                                                   c.TextBox1.Text = "c15@correo.example"
                                                                                                   Llama(c, "Button1_Click", c, EventArgs.Empty)
                                                                                                   Elige(c.ListView1, "c15@correo.example", 1)
                                                                                                   Marca(c.ListView2, "T15B TIPO")
                                                                                               End Sub)
-        Contactos(Function() Tellatra.My.MyProject.Forms.frm_whats, "cargar_sms", "T15B", Sub(c)
+        DesdeCliente(Of Tellatra.frm_whats)("Button10_Click", Sub(c)
                                                                                             c.TextBox1.Text = "0991519"
                                                                                             c.RadioButton2.Checked = True
                                                                                             Llama(c, "Button1_Click", c, EventArgs.Empty)
@@ -290,9 +291,9 @@ Public Class AccountSettingsTests
 
     <Fact>
     Public Sub T15B_ExternalAppTypesAreTickedPerAccount()
-        Contactos(Function() Tellatra.My.MyProject.Forms.Frm_App_Ext_Tipo, "cargar_app_ext", "T15B", Sub(c) Marca(c.ListView2, "T15B TIPO"))
+        DesdeCliente(Of Tellatra.Frm_App_Ext_Tipo)("Button14_Click", Sub(c) Marca(c.ListView2, "T15B TIPO"))
         Assert.Equal("1", Db.Scalar("select count(*) from app_ext_web_tipo where cuenta = 'T15B' and tipo = 'T15B TIPO'"))
-        Contactos(Function() Tellatra.My.MyProject.Forms.Frm_App_Ext_Tipo, "cargar_app_ext", "T15B", Sub(c)
+        DesdeCliente(Of Tellatra.Frm_App_Ext_Tipo)("Button14_Click", Sub(c)
                                                                                                          Dim item = c.ListView2.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "T15B TIPO")
                                                                                                          Assert.True(item.Checked)
                                                                                                          item.Checked = False
@@ -300,33 +301,17 @@ Public Class AccountSettingsTests
         Assert.Equal("0", Db.Scalar("select count(*) from app_ext_web_tipo where cuenta = 'T15B'"))
     End Sub
 
-    ' The screens frm_client opens for its account (Label1 account, TextBox1 name).
-    Private Shared Sub DelCliente(Of T As Form)(forma As Func(Of T), llena As Action(Of T))
-        En(Sub()
-               Dim f As T = forma()
-               f.Show()
-               Try
-                   llena(f)
-               Finally
-                   If Not f.IsDisposed Then f.Close()
-               End Try
-           End Sub)
-    End Sub
-
     <Fact>
     Public Sub T15B_AccountJoinsAndLeavesAGroup()
         Db.Exec("insert into grupos (nombre, descripcion) values ('T15B GRUPO', 'BANCOS')")
-        DelCliente(Function() Tellatra.My.MyProject.Forms.Frm_grupo, Sub(f)
-                                                                         f.Label1.Text = "T15B"
+        DesdeCliente(Of Tellatra.Frm_grupo)("Button8_Click", Sub(f)
                                                                          f.ComboBox1.SelectedItem = "T15B GRUPO"
                                                                          Assert.Equal("BANCOS", f.Label3.Text)
                                                                          Llama(f, "Button1_Click", f, EventArgs.Empty)
                                                                          Llama(f, "Button1_Click", f, EventArgs.Empty)
                                                                      End Sub)
         Assert.Equal("1", Db.Scalar("select count(*) from grupos g, grupos1 m where m.cuenta_mst = 'T15B' and m.id_grupo = g.id and g.nombre = 'T15B GRUPO'"))
-        DelCliente(Function() Tellatra.My.MyProject.Forms.Frm_grupo, Sub(f)
-                                                                         f.Label1.Text = "T15B"
-                                                                         Llama(f, "actualiza_lv1")
+        DesdeCliente(Of Tellatra.Frm_grupo)("Button8_Click", Sub(f)
                                                                          Elige(f.ListView1, "T15B GRUPO")
                                                                          Llama(f, "Button2_Click", f, EventArgs.Empty)
                                                                      End Sub)
@@ -335,9 +320,7 @@ Public Class AccountSettingsTests
 
     <Fact>
     Public Sub T15B_PanelDataIsSavedOnLeavingTheScreen()
-        DelCliente(Function() Tellatra.My.MyProject.Forms.Frm_panel, Sub(f)
-                                                                         f.Label9.Text = "T15B"
-                                                                         f.Label10.Text = "CLIENTE T15B"
+        DesdeCliente(Of Tellatra.Frm_panel)("ToolStripMenuItem1_Click", Sub(f)
                                                                          f.TextBox1.Text = "DSC"
                                                                          f.TextBox2.Text = "PC1864"
                                                                          f.TextBox11.Text = "127.0.0.1"
@@ -345,13 +328,16 @@ Public Class AccountSettingsTests
                                                                          Llama(f, "SalirToolStripMenuItem_Click", f, EventArgs.Empty)
                                                                      End Sub)
         Assert.Equal("1 DSC PC1864 127.0.0.1 15/03/2024", Db.Scalar("select concat(count(*), ' ', max(marca), ' ', max(modelo), ' ', max(direccion_ip), ' ', max(fecha_inst)) from panel where cuenta_mst = 'T15B'"))
+        DesdeCliente(Of Tellatra.Frm_panel)("ToolStripMenuItem1_Click", Sub(f)
+                                                                            Assert.Equal("DSC CLIENTE T15B", f.TextBox1.Text & " " & f.Label10.Text)
+                                                                            Assert.Equal(New Date(2024, 3, 15), f.DateTimePicker1.Value.Date)
+                                                                        End Sub)
+        Assert.Equal("1", Db.Scalar("select count(*) from panel where cuenta_mst = 'T15B'"))
     End Sub
 
     <Fact>
     Public Sub T15B_IpCameraIsAddedEditedAndDeleted()
-        DelCliente(Function() Tellatra.My.MyProject.Forms.Frm_Cam_IP, Sub(f)
-                                                                          f.Label2.Text = "T15B"
-                                                                          f.Label4.Text = "CLIENTE T15B"
+        DesdeCliente(Of Tellatra.Frm_Cam_IP)("CámarasIPToolStripMenuItem_Click", Sub(f)
                                                                           Llama(f, "Button1_Click", f, EventArgs.Empty)
                                                                           f.TextBox1.Text = "127.0.0.1:8015"
                                                                           f.TextBox2.Text = "PATIO"
@@ -365,9 +351,7 @@ Public Class AccountSettingsTests
                                                                           Llama(f, "Button1_Click", f, EventArgs.Empty)
                                                                       End Sub)
         Assert.Equal("1 BODEGA 127.0.0.1:8015 003 True", Db.Scalar("select concat(count(*), ' ', max(area), ' ', max(direccion_IP), ' ', max(zona), ' ', max(vlc_player)) from camaraIP where cuenta_mst = 'T15B'"))
-        DelCliente(Function() Tellatra.My.MyProject.Forms.Frm_Cam_IP, Sub(f)
-                                                                          f.Label2.Text = "T15B"
-                                                                          Llama(f, "actualiza_lv1")
+        DesdeCliente(Of Tellatra.Frm_Cam_IP)("CámarasIPToolStripMenuItem_Click", Sub(f)
                                                                           Elige(f.ListView1, "BODEGA")
                                                                           Llama(f, "Button2_Click", f, EventArgs.Empty)
                                                                       End Sub)

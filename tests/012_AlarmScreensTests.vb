@@ -8,7 +8,7 @@ Imports System.Windows.Forms
 Public Class AlarmScreensTests
     Implements IDisposable
 
-    Private Shared ReadOnly Ventanas As String() = {"Frm_web", "frm_cam_list", "frm_img", "Frm_procedimiento_evt", "Frm_Recordatorios1", "Frm_Recordatorios", "frm_seguimiento", "Frm_enlace", "frm_dat_ev", "frm_hist", "frm_Bitacora"}
+    Private Shared ReadOnly Ventanas As String() = {"Frm_web1", "Frm_lst_IP", "Frm_web", "frm_cam_list", "frm_img", "Frm_procedimiento_evt", "Frm_Recordatorios1", "Frm_Recordatorios", "frm_seguimiento", "Frm_enlace", "frm_dat_ev", "frm_hist", "frm_Bitacora"}
 
     Public Sub New()
         Db.Exec("delete from operador where indice = 919")
@@ -18,8 +18,11 @@ Public Class AlarmScreensTests
         Db.Exec("insert into particiones (cuenta_mst, num_part, nom_cuenta, particion) values ('T18B', '001', 'T18 CLIENTE B', 'T18 OFICINA')")
         Prepara()
         Cierra.Clear()
-        If Not Lee(Function() Monitor.Visible) Then Entra("919", "CLAVE18B")
-        Assert.True(Db.WaitFor(Function() Lee(Function() Monitor.Visible AndAlso Tellatra.Module1.rst12 IsNot Nothing), 20))
+        If Not Lee(Function() Monitor.Visible) Then
+            Entra("919", "CLAVE18B")
+            ' The monitor's first timer passes run after the login; an event opened before them fails.
+            Thread.Sleep(5000)
+        End If
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -46,6 +49,7 @@ Public Class AlarmScreensTests
         Db.Exec("delete from images_hst where cuenta_mst = 'T18B'", "images_log")
         Db.Exec("delete from historia where cuenta_mst like 'T17%' or cuenta_mst = 'T18B'", "bit_Tellatra")
         Db.Exec("drop table if exists t_T18Bhistoria", "hst_Tellatra")
+        Db.Exec("delete from historia where cuenta_mst = 'T18B' or (cuenta_mst = '0000' and descripcion in ('MODIFICA RECEIBER IP', 'MODIFICA RECEIBER GPRS', 'MODIFICA RECEIBER INTERNET'))", "aud_Tellatra")
     End Sub
 
     Private Shared ReadOnly Property Eventos As Tellatra.frm_events
@@ -172,25 +176,26 @@ Public Class AlarmScreensTests
         Assert.Equal("T18 LLAMAR AL GERENTE", filas(1)(filas(0).IndexOf("detalle")))
     End Sub
 
-    ' A reminder added in Frm_Recordatorios (spell-checked with F7) shows in Frm_Recordatorios1 when an event of the
+    ' A reminder added in Frm_Recordatorios (from the client's menu; spell-checked with F7) shows in Frm_Recordatorios1 when an event of the
     ' account is opened on a day it covers.
     <Fact>
     Public Sub T18_ReminderIsStoredAndShownWhenTheAccountsEventOpens()
         Dim avisos_antes As Integer = Avisos
+        Dim cliente = Lee(Function() Tellatra.My.MyProject.Forms.frm_client)
         En(Sub()
-               Dim f = Tellatra.My.MyProject.Forms.Frm_Recordatorios
-               f.Show()
-               f.Label5.Text = "T18B"
-               f.Label6.Text = "T18 CLIENTE B"
-               f.DateTimePicker1.Value = Today
-               f.DateTimePicker2.Value = Today.AddDays(1)
-               f.TextBox1.Text = "T18 REVISAR SIRENA"
-               Llama(f, "TextBox1_KeyDown", f.TextBox1, New KeyEventArgs(Keys.F7))
-               Llama(f, "Button1_Click", f.Button1, EventArgs.Empty)
-               f.Close()
+               cliente.Label1.Text = "T18B"
+               cliente.TextBox1.Text = "T18 CLIENTE B"
            End Sub)
+        Modal(Of Tellatra.Frm_Recordatorios)(cliente, "RecordatoriosToolStripMenuItem_Click", Sub(f)
+                                                                                              f.DateTimePicker1.Value = Today
+                                                                                              f.DateTimePicker2.Value = Today.AddDays(1)
+                                                                                              f.TextBox1.Text = "T18 REVISAR SIRENA"
+                                                                                              Llama(f, "TextBox1_KeyDown", f.TextBox1, New KeyEventArgs(Keys.F7))
+                                                                                              Llama(f, "Button1_Click", f.Button1, EventArgs.Empty)
+                                                                                          End Sub)
         Assert.Equal(avisos_antes, Avisos)
         Assert.Equal(Today.ToString("dd/MM/yyyy") & " T18 REVISAR SIRENA", Db.Scalar("select concat(fecha_ini, ' ', mensaje) from recordatorio where cuenta_mst = 'T18B'"))
+        Assert.Equal("1", Db.Scalar("select count(*) from historia where cuenta_mst = 'T18B' and descripcion = 'AGREGA / MODIFICA RECORDATORIO'", "aud_Tellatra"))
         Dim indice As String = Evento("E330")
         Dim aviso = Muestra(Of Tellatra.Frm_Recordatorios1)(Sub() DobleClic(indice))
         Dim texto As String = Lee(Function() aviso.Text & " | " & aviso.TextBox1.Text)
@@ -348,5 +353,24 @@ Public Class AlarmScreensTests
            End Sub)
         Assert.Equal(avisos_antes + 1, Avisos)
         Assert.Equal("1 T17 GARITA RONDA T17 PUERTA CERRADA " & Lee(Function() Monitor.Label3.Text), Db.Scalar("select concat_ws(' ', count(*), max(nombre), max(tipo), max(comentario), max(opr)) from historia where cuenta_mst = 'T17B'", "bit_Tellatra"))
+    End Sub
+    ' Browser cameras (Frm_web1): one opened from the camera list gets the address with the camera's credentials and shows
+    ' the list again when closed; an alarm pop-up (named <n>_pop_up_frm) closes without bringing the list up.
+    <Fact>
+    Public Sub T18_BrowserCameraShowsTheListAgainOnlyWhenOpenedFromIt()
+        Dim resultado As String = Lee(Function()
+                                          Dim lista = Tellatra.My.MyProject.Forms.Frm_lst_IP
+                                          Tellatra.Delegates_pop_up_cam.pop_up_cam_frm1.Container_pop_up.appendtext(Monitor, {"http://127.0.0.1:8081/", "T18B", "T18 CLIENTE B", "T18 PUERTA", "9018_pop_up_frm"})
+                                          Dim emergente = Application.OpenForms.OfType(Of Tellatra.Frm_web1)().Single(Function(f) f.Name = "9018_pop_up_frm")
+                                          emergente.Close()
+                                          Dim tras_emergente As Boolean = lista.Visible
+                                          Dim camara As New Tellatra.Frm_web1
+                                          camara.cargar_web("http://admin:clave@127.0.0.1:8081", "T18B", "T18 CLIENTE B", "T18 PATIO")
+                                          camara.Show()
+                                          Dim direccion As String = CType(camara.Controls(0), WebBrowser).Url.ToString()
+                                          camara.Close()
+                                          Return tras_emergente & " " & direccion & " " & lista.Visible
+                                      End Function)
+        Assert.Equal("False http://admin:clave@127.0.0.1:8081/ True", resultado)
     End Sub
 End Class

@@ -10,11 +10,11 @@ Public Class SettingsScreensTests
     Implements IDisposable
 
     Public Sub New()
-        Db.Exec("delete from operador where indice in (919, 929)")
-        Db.Exec("insert into operador (indice, nombre, pasword, a, b, c, d, e, f, g, h, i, j) values (919, 'T19S OPERADOR', 'CLAVE19', 'True', 'True', 'True', 'True', 'True', 'True', 'True', 'True', 'True', 'True')")
+        Db.Exec("delete from operador where indice in (1907, 977)")
+        Db.Exec("insert into operador (indice, nombre, pasword, a, b, c, d, e, f, g, h, i, j) values (1907, 'T19S OPERADOR', 'CLAVE1907', 'True', 'True', 'True', 'True', 'True', 'True', 'True', 'True', 'True', 'True')")
         Prepara()
         Cierra.Clear()
-        If Not Lee(Function() Monitor.Visible) Then Entra("919", "CLAVE19")
+        If Not Lee(Function() Monitor.Visible) Then Entra("1907", "CLAVE1907")
     End Sub
 
     ' The dialogs a screen raised stay owned by it; the screens are disposed here, on the UI thread, so that the
@@ -25,7 +25,7 @@ Public Class SettingsScreensTests
                    f.Dispose()
                Next
            End Sub)
-        Db.Exec("delete from operador where indice in (919, 929)")
+        Db.Exec("delete from operador where indice in (1907, 977)")
         Db.Exec("delete from historia where cuenta_mst = 'T19S' or descripcion like '%T19S%' or descripcion like '%TABLA 97 - %'", "aud_tellatra")
     End Sub
 
@@ -112,18 +112,18 @@ Public Class SettingsScreensTests
         Try
             Dim listado As Boolean
             DesdeMenu(Of Tellatra.frm_opr)("OToolStripMenuItem_Click", Sub(f)
-                                                                       f.ComboBox1.SelectedItem = "929"
+                                                                       f.ComboBox1.SelectedItem = "977"
                                                                        f.TextBox2.Text = "T19S NUEVO"
                                                                        f.TextBox3.Text = "2"
                                                                        f.CheckBox1.Checked = True
                                                                        f.CheckBox4.Checked = True
                                                                        Llama(f, "Button2_Click", f.Button2, EventArgs.Empty)
-                                                                       listado = f.ListView1.Items.Cast(Of ListViewItem).Any(Function(i) i.Text = "929" AndAlso i.SubItems(1).Text = "T19S NUEVO")
+                                                                       listado = f.ListView1.Items.Cast(Of ListViewItem).Any(Function(i) i.Text = "977" AndAlso i.SubItems(1).Text = "T19S NUEVO")
                                                                    End Sub)
-            Assert.Equal("T19S NUEVO 2 True False False True False", Db.Scalar("select concat(nombre, ' ', estacion, ' ', a, ' ', b, ' ', c, ' ', d, ' ', j) from operador where indice = 929"))
+            Assert.Equal("T19S NUEVO 2 True False False True False", Db.Scalar("select concat(nombre, ' ', estacion, ' ', a, ' ', b, ' ', c, ' ', d, ' ', j) from operador where indice = 977"))
             Assert.True(listado)
         Finally
-            Db.Exec("delete from operador where indice = 929")
+            Db.Exec("delete from operador where indice = 977")
         End Try
     End Sub
 
@@ -234,6 +234,28 @@ Public Class SettingsScreensTests
             Db.Exec("delete from " & tabla & " where cuenta = 'T19S'")
         Next
         Db.Exec("drop table if exists t_T19Shistoria", "hst_Tellatra")
+    End Sub
+
+    ' The station numbers of the account open in frm_client (the screen is opened by nothing; it is shown as is).
+    <Fact>
+    Public Sub T19SStationNumbersScreenAddsANumberToTheAccount()
+        Db.Exec("delete from estaciones_cli where cuenta_mst = 'T19S'")
+        Try
+            Dim listado As Boolean
+            En(Sub()
+                   Tellatra.My.MyProject.Forms.frm_client.Label1.Text = "T19S"
+                   Dim f As Tellatra.Frm_estacion = Tellatra.My.MyProject.Forms.Frm_estacion
+                   f.Show()
+                   f.ComboBox2.SelectedItem = "7"
+                   Llama(f, "Button1_Click", f.Button1, EventArgs.Empty)
+                   listado = f.ListView1.Items.Cast(Of ListViewItem).Any(Function(i) i.SubItems(1).Text = "7")
+                   f.Close()
+               End Sub)
+            Assert.True(listado)
+            Assert.Equal("1 7", Db.Scalar("select concat(count(*), ' ', max(numero)) from estaciones_cli where cuenta_mst = 'T19S'"))
+        Finally
+            Db.Exec("delete from estaciones_cli where cuenta_mst = 'T19S'")
+        End Try
     End Sub
 
     ' The licence stays in force: a serial that is not this machine's is refused and nothing is registered.

@@ -234,6 +234,9 @@ Public Class TechniciansTests
                                                  zona.Selected = True
                                                  f.ListView2.FocusedItem = zona
                                                  f.CheckBox1.Checked = True
+                                                 ' (Another test class may have emptied operador for a moment meanwhile: the list is read again.)
+                                                 Db.Exec("insert into operador (indice, nombre) select 919, 'T19T OPERADOR' from dual where not exists (select 1 from operador where indice = 919)")
+                                                 If f.ComboBox3.FindStringExact("T19T OPERADOR") < 0 Then f.actualiza_cb3()
                                                  f.ComboBox3.SelectedItem = "T19T OPERADOR"
                                                  Responde(Sub() Llama(f, "Button1_Click", f.Button1, EventArgs.Empty))
                                              End Sub)

@@ -36,7 +36,7 @@ Partial Module Module2
             Dim tag_rs_gprs As New ADODB.Recordset
             ' Single quotes are doubled so the tag can sit inside the SQL literal. Cursor type 2
             ' and lock type 1 are adOpenDynamic and adLockReadOnly.
-            tag_rs_gprs.Open("select * from tag_gprs where  tag_gprs = '" + Replace(tag_gprs_m0, "'", "''") + "'", dbs, 2, 1)
+            tag_rs_gprs.Open("select * from tag_gprs where  tag = '" + Replace(tag_gprs_m0, "'", "''") + "'", dbs, 2, 1)
             If tag_rs_gprs.EOF = False Then
 
                 ' A tag row whose name is null or empty does nothing at all: no queue entry, no

@@ -30,7 +30,7 @@ Partial Module Module2_1
             '************************************************************************************************
             Dim tag_gprs_rs As New ADODB.Recordset
             'Busca id asignado a tag_gprs
-            tag_gprs_rs.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m1, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
+            tag_gprs_rs.Open("select * from tag_gprs where  tag = '" & Replace(tag_gprs_m1, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' A tag with no row in tag_gprs goes to the Else branch, which still queues the event
             ' but without a tag name.
             If Not tag_gprs_rs.EOF Then

@@ -24,7 +24,7 @@ Partial Module Module2_2
             Dim bmtags1_m2 As New ADODB.Recordset
             ' Single quotes are doubled before being placed in the SQL, so a tag AB'C is searched
             ' as 'AB''C'.
-            bmtags1_m2.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m2, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
+            bmtags1_m2.Open("select * from tag_gprs where  tag = '" & Replace(tag_gprs_m2, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If bmtags1_m2.EOF Then
             Else
                 ' Both tests must pass, so a tag whose nombre is null or blank takes the unnamed

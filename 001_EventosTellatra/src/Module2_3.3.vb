@@ -19,7 +19,7 @@ Partial Module Module2_3
 
             ' Looks up the device tag. Single quotes are doubled so the value stays inside the SQL
             ' literal, for example O'Neil becomes O''Neil.
-            MLR_1.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m3, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
+            MLR_1.Open("select * from tag_gprs where  tag = '" & Replace(tag_gprs_m3, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' A tag with no matching row goes to the Else branch and is queued without a name.
             If Not MLR_1.EOF Then

@@ -22,7 +22,7 @@ Partial Module Module2_4
             rec_tagp_gprs = New Recordset
             ' Doubling single quotes keeps a tag value inside the SQL literal, so O'Neil becomes
             ' 'O''Neil'.
-            rec_tagp_gprs.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m4, "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
+            rec_tagp_gprs.Open("select * from tag_gprs where  tag = '" & Replace(tag_gprs_m4, "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             If rec_tagp_gprs.EOF = False Then
                 Dim rec_desd_gprs_update As Recordset
                 ' A known tag whose nombre is null or empty gets neither a queue entry nor a

@@ -22,7 +22,7 @@ Partial Module Module2_5
 
             ' Looks up the device tag, with single quotes doubled. Mode 2 and lock 1 are the ADODB
             ' dynamic cursor and read-only lock.
-            rs_tag_gprs_baston_gprs_m5.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m5, "'", "''") & "'", dbs, 2, 1)
+            rs_tag_gprs_baston_gprs_m5.Open("select * from tag_gprs where  tag = '" & Replace(tag_gprs_m5, "'", "''") & "'", dbs, 2, 1)
             If Not rs_tag_gprs_baston_gprs_m5.EOF Then
                 ' A tag row with an empty or null name matches no branch below. Such an event is
                 ' neither queued nor recorded in history.

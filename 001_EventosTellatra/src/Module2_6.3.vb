@@ -18,7 +18,7 @@ Partial Module Module2_6
             rec_tag = New Recordset 'crea recordset
             ' Doubling single quotes keeps the tag inside the SQL string literal; the read-only
             ' cursor is only used to test for a row and read its nombre.
-            rec_tag.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m6, "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly) 'asigna valor a recordset
+            rec_tag.Open("select * from tag_gprs where  tag = '" & Replace(tag_gprs_m6, "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly) 'asigna valor a recordset
 
             If rec_tag.EOF = False Then
 

@@ -26,7 +26,7 @@ Partial Module Module2_7
             Dim rect_est_d As ADODB.Recordset
             ' Single quotes are doubled so a tag such as O'B becomes O''B inside the SQL literal;
             ' the station number below gets the same treatment.
-            rec_tag.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m7, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
+            rec_tag.Open("select * from tag_gprs where  tag = '" & Replace(tag_gprs_m7, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rec_tag.EOF = False Then
                 ' A tag row with a null or empty name is neither queued nor recorded in history;
                 ' DBNull converts to an empty string, so evaluating both sides of And does not

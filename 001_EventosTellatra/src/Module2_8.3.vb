@@ -29,7 +29,7 @@ Partial Module Module2_8
             Dim rs_tags_gprs As New Recordset
             ' Doubling single quotes keeps the tag inside the SQL literal; for example, O'Brien
             ' becomes 'O''Brien'.
-            rs_tags_gprs.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m8, "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
+            rs_tags_gprs.Open("select * from tag_gprs where  tag = '" & Replace(tag_gprs_m8, "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             If rs_tags_gprs.EOF = False Then
                 ' VB's And evaluates both sides, but DBNull.ToString gives an empty string, so a
                 ' null name does not throw.

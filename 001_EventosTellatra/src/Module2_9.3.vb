@@ -29,7 +29,7 @@ Partial Module Module2_9
             rs_buscar_tag = New ADODB.Recordset
             ' Single quotes are doubled so the tag stays inside the SQL literal, e.g. O'Brien
             ' becomes O''Brien; the station query below does the same.
-            rs_buscar_tag.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m9, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+            rs_buscar_tag.Open("select * from tag_gprs where  tag = '" & Replace(tag_gprs_m9, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs_buscar_tag.EOF = False Then
                 ' If the tag row has no name, the event is neither queued nor logged; only the
                 ' recordsets are closed.

@@ -68,6 +68,8 @@ Partial Public Module Receiber
     ''' salida (closing), nin_tra (no operator work: straight to history), no_busca_zona (no zone
     ''' lookup). An unknown account, partition or code goes to event_call, which writes it as it
     ''' stands. The station (cliente.estacion, when it is in estaciones, else "0") goes with it.
+    ''' A GPRS baton's report (canal SKY, written by 005 under its tag's account) carries the
+    ''' account's tag_gprs tag as abonado, which alarm_CID hands to baston_gprs.
     ''' </summary>
     Friend Sub reparte_cid(cuenta As String, num_part As String, codigo As String, zona As String, tipo As String, prioridad As String, descrip As String, canal As String, receptor As String, linea As String, abonado As String, longitud As String, latitud As String, id_disp_gps As String, bosch_p1 As String, bosch_p2 As String, bosch_p3 As String, bosch_p4 As String, bosch_p5 As String, bosch_p6 As String, bosch_p7 As String, bosch_p8 As String, bosch_p9 As String, bosch_p10 As String, bosch_p11 As String, text_mens_voz As String)
         Dim rs_part As New ADODB.Recordset
@@ -77,6 +79,11 @@ Partial Public Module Receiber
             If Val(num_part) = 0 Then num_part = "1"
             num_part = Format(Val(num_part), "000")
             If cuenta_deshabilita(cuenta, num_part, codigo, zona, canal, receptor, linea) Then Exit Sub
+            If abonado = "" AndAlso canal = "SKY" Then
+                rs_part.Open(comando_sql(dbs, "select tag from tag_gprs where cuenta_mst = ?", cuenta), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
+                If rs_part.EOF = False Then abonado = rs_part.Fields("tag").Value.ToString
+                rs_part.Close()
+            End If
             copia = copia_evento
             copia_evento = (copia_evento + 1) Mod 10
             rs_part.Open(comando_sql(dbs, "select nom_cuenta,particion,tabla from particiones where cuenta_mst = ? and num_part = ?", cuenta, num_part), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)

@@ -122,7 +122,7 @@ Module receiber_sky
                         trama_sky = trama_sky & Fecha_Venezuela & "ti" & Hora_Venezuela
 
                         Fecha = Format(envio_registro.Fecha, "yyyyMMdd")
-                        Hora = Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy")
+                        Hora = Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss")
                         Latitud = envio_registro.Latitud.a
                         Longitud = envio_registro.Longitud.a
 

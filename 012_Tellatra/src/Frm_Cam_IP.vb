@@ -20,10 +20,8 @@ Public Class Frm_Cam_IP
 
     Private Sub Frm_Cam_IP_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         lengua.lgj_frm_camara_ip()
-#If frm_client Then
         Label2.Text = frm_client.Label1.Text
         Label4.Text = frm_client.TextBox1.Text
-#End If
         Try
             limpia()
             ComboBox1.Items.Clear()

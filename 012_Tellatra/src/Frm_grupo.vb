@@ -18,10 +18,8 @@ Public Class Frm_grupo
 
     Private Sub Frm_grupo_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         lengua.lgj_frm_grupo()
-#If frm_client Then
         Label1.Text = frm_client.Label1.Text
         Label2.Text = frm_client.TextBox1.Text
-#End If
         Label3.Text = ""
         Try
             ComboBox1.Items.Clear()

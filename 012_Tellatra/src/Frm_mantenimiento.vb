@@ -550,10 +550,8 @@ Public Class Frm_mantenimiento
             If ComboBox4.Text <> "" Then
                 ' The zone editor receives the account and the three-character partition number.
                 ' The zones are resynced once the dialog closes.
-#If frm_zonas Then
                 frm_zonas.cargar_zonas(Label19.Text, Strings.Right(ComboBox4.Text, 3))
                 frm_zonas.ShowDialog()
-#End If
                 actualizar_zonas()
             Else
                 If idioma = "English" Then

@@ -18,10 +18,8 @@ Public Class Frm_panel
 
     Private Sub Frm_panel_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         lengua.lgj_frm_panel()
-#If frm_client Then
         Label9.Text = frm_client.Label1.Text
         Label10.Text = frm_client.TextBox1.Text
-#End If
         For Each caja As TextBox In {TextBox1, TextBox2, TextBox3, TextBox4, TextBox5, TextBox7, TextBox8, TextBox11, TextBox12, TextBox13, TextBox14, TextBox15, TextBox16}
             caja.Text = ""
         Next

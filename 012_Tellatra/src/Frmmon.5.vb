@@ -302,7 +302,6 @@ Partial Public Class Frmmon
         End Try
     End Sub
 
-#If frm_opclient Then
     Private Sub AdministrarCuentasToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AdministrarCuentasToolStripMenuItem.Click
         Try
             frm_opclient.TopLevel = True
@@ -313,7 +312,6 @@ Partial Public Class Frmmon
             Err.Clear()
         End Try
     End Sub
-#End If
 
     Private Sub MiscelaneasToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles MiscelaneasToolStripMenuItem.Click
         Try

@@ -252,10 +252,8 @@ Partial Public Class Frmmon
             estpart = "Estado de Particiones"
         End If
         Select Case e.ClickedItem.Text.ToString
-#If frm_opclient Then
             Case agrecta
                 frm_opclient.crear_cli(Me.ListView1.FocusedItem.SubItems(2).Text)
-#End If
             Case historia
                 ' Column 5 of the focused row is the partition number matched against num_part.
                 abrir_parametrizado(rst, "select cuenta_mst,num_part,nom_cuenta,particion from particiones where cuenta_mst = ? and num_part = ?", LockTypeEnum.adLockReadOnly, Me.ListView1.FocusedItem.SubItems(2).Text, Me.ListView1.FocusedItem.SubItems(5).Text)
@@ -277,11 +275,9 @@ Partial Public Class Frmmon
                 End If
 
                 rst.Close()
-#If frm_opclient Then
             Case modifcta
                 If frm_opclient.modif_cli(Me.ListView1.FocusedItem.SubItems(2).Text) = True Then
                 End If
-#End If
             Case usuarios
                 abrir_parametrizado(rst, "select cuenta_mst,num_part,nom_cuenta,particion from particiones where cuenta_mst = ? and num_part = ?", LockTypeEnum.adLockReadOnly, Me.ListView1.FocusedItem.SubItems(2).Text, Me.ListView1.FocusedItem.SubItems(5).Text)
                 If rst.EOF = False Then

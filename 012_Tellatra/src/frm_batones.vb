@@ -138,13 +138,11 @@ Public Class frm_batones
     End Sub
 
     Private Sub Button5_Click(sender As Object, e As EventArgs) Handles Button5.Click
-#If frm_aplicar_horarios Then
         If elegido() Then
             frm_aplicar_horarios.cargar_evento("bastones")
             frm_aplicar_horarios.TopLevel = True
             frm_aplicar_horarios.ShowDialog()
         End If
-#End If
     End Sub
 
     Private Sub ListView1_DoubleClick(sender As Object, e As EventArgs) Handles ListView1.DoubleClick

@@ -409,47 +409,47 @@ Partial Class frm_client
         '
         Me.Button6.Name = "Button6"
         Me.Button6.Location = New System.Drawing.Point(12, 555)
-        Me.Button6.Size = New System.Drawing.Size(64, 26)
+        Me.Button6.Size = New System.Drawing.Size(60, 26)
         Me.Button6.Text = "SMS"
         Me.Controls.Add(Me.Button6)
         '
         'Button7
         '
         Me.Button7.Name = "Button7"
-        Me.Button7.Location = New System.Drawing.Point(80, 555)
-        Me.Button7.Size = New System.Drawing.Size(64, 26)
+        Me.Button7.Location = New System.Drawing.Point(76, 555)
+        Me.Button7.Size = New System.Drawing.Size(70, 26)
         Me.Button7.Text = "Correo"
         Me.Controls.Add(Me.Button7)
         '
         'Button10
         '
         Me.Button10.Name = "Button10"
-        Me.Button10.Location = New System.Drawing.Point(148, 555)
-        Me.Button10.Size = New System.Drawing.Size(64, 26)
+        Me.Button10.Location = New System.Drawing.Point(150, 555)
+        Me.Button10.Size = New System.Drawing.Size(80, 26)
         Me.Button10.Text = "WhatsApp"
         Me.Controls.Add(Me.Button10)
         '
         'Button8
         '
         Me.Button8.Name = "Button8"
-        Me.Button8.Location = New System.Drawing.Point(232, 555)
-        Me.Button8.Size = New System.Drawing.Size(64, 26)
+        Me.Button8.Location = New System.Drawing.Point(234, 555)
+        Me.Button8.Size = New System.Drawing.Size(70, 26)
         Me.Button8.Text = "Grupos"
         Me.Controls.Add(Me.Button8)
         '
         'Button12
         '
         Me.Button12.Name = "Button12"
-        Me.Button12.Location = New System.Drawing.Point(300, 555)
-        Me.Button12.Size = New System.Drawing.Size(130, 26)
+        Me.Button12.Location = New System.Drawing.Point(308, 555)
+        Me.Button12.Size = New System.Drawing.Size(140, 26)
         Me.Button12.Text = "Números Emergentes"
         Me.Controls.Add(Me.Button12)
         '
         'Button14
         '
         Me.Button14.Name = "Button14"
-        Me.Button14.Location = New System.Drawing.Point(435, 555)
-        Me.Button14.Size = New System.Drawing.Size(130, 26)
+        Me.Button14.Location = New System.Drawing.Point(452, 555)
+        Me.Button14.Size = New System.Drawing.Size(140, 26)
         Me.Button14.Text = "Aplicación Externa"
         Me.Controls.Add(Me.Button14)
         '

@@ -101,7 +101,7 @@ Public Class frm_correos_tag_gprs
             End If
             ' The id is not sent; the reload below reads it from the database and shows it in
             ' column 0.
-            dbs.Execute("Insert into correos_tag_gprs_conf(tag,mail,referencia)values('" + texto_sql(Label1.Text) + "','" + texto_sql(TextBox1.Text) + "','" + texto_sql(TextBox2.Text) + "')")
+            dbs.Execute("Insert into correos_tag_gprs_conf(tag,cuenta,mail,referencia)values('" + texto_sql(Label1.Text) + "',(select cuenta_mst from tag_gprs where tag = '" + texto_sql(Label1.Text) + "'),'" + texto_sql(TextBox1.Text) + "','" + texto_sql(TextBox2.Text) + "')")
             TextBox1.Text = ""
             TextBox2.Text = ""
             actualiza_lv1(Label1.Text)

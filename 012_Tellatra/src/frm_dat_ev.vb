@@ -1145,11 +1145,9 @@ Public Class frm_dat_ev
                     busca_val = 0
                     Me.Close()
                     ' Uses the account in the first column of the focused row.
-#If frm_client Then
                     frm_client.carga_cta(ListView1.FocusedItem.Text)
                     frm_client.TopLevel = True
                     frm_client.ShowDialog()
-#End If
                 End If
             End If
         End If

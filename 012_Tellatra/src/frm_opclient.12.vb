@@ -275,8 +275,6 @@ Partial Public Class frm_opclient
                     End Try
 
 
-                    act_lv1()
-
                     Dim rst_administra As ADODB.Recordset
                     rst_administra = New ADODB.Recordset
                     ' An error from this point on still leaves the account deleted. It jumps
@@ -335,6 +333,9 @@ Partial Public Class frm_opclient
                     Else
                         hist_aud(TextBox2.Text, "001", "ELIMINA CLIENTE", "ELIMINA CLIENTE", hora_mon & " - " & operador_trn & " -  Registro Automático del Sistema", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
                     End If
+
+                    ' The list is reloaded after the notices, which read the client's name from rst_clientes.
+                    act_lv1()
 
                     ' The account box is cleared only after a successful removal.
                     TextBox2.Text = ""

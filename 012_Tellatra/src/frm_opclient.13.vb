@@ -495,10 +495,8 @@ Partial Public Class frm_opclient
                         If Not rst_clientes.EOF Then
                             Dim myitem As ListViewItem
                             Dim codigo As String = rst_clientes.Fields("cuenta").Value.ToString
-                            ' Val turns the account into a number, so leading zeros are dropped:
-                            ' "0123" is searched as "123". FindItemWithText matches items whose
-                            ' text begins with that string.
-                            myitem = ListView1.FindItemWithText(Val(codigo))
+                            ' FindItemWithText matches items whose text begins with the account.
+                            myitem = ListView1.FindItemWithText(codigo)
                             If Not myitem Is Nothing Then
                                 ListView1.Focus()
 
@@ -536,7 +534,7 @@ Partial Public Class frm_opclient
                         If Not rst_clientes.EOF Then
                             Dim myitem As ListViewItem
                             Dim codigo As String = rst_clientes.Fields("cuenta").Value.ToString
-                            myitem = ListView1.FindItemWithText(Val(codigo))
+                            myitem = ListView1.FindItemWithText(codigo)
                             If Not myitem Is Nothing Then
                                 ListView1.Focus()
 

@@ -46,13 +46,11 @@ Public Class Frm_Recordatorios
                             'registrar
                             ejecuta_sql("insert into recordatorio (cuenta_mst,nom_cuenta,fecha_ini,fecha_fin,mensaje) VALUES (?,?,?,?,?)", Label5.Text, Label6.Text, fini, ffin, TextBox1.Text)
                             Call actualiza_lv1()
-#If frm_client Then
                             If idioma = "English" Then
                                 hist_aud(frm_client.Label1.Text, frm_client.ComboBox3.Text, "CONFIGURATION CHANGED", "ADD / EDIT REMINDER", hora_mon & " - " & operador_trn & " -  Automatic Registration System", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
                             Else
                                 hist_aud(frm_client.Label1.Text, frm_client.ComboBox3.Text, "CAMBIA CONFIGURACION", "AGREGA / MODIFICA RECORDATORIO", hora_mon & " - " & operador_trn & " -  Registro Automático del Sistema", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
                             End If
-#End If
 
                             DateTimePicker1.Value = fecha_mon
                             DateTimePicker2.Value = fecha_mon
@@ -63,13 +61,11 @@ Public Class Frm_Recordatorios
                         'registrar
                         ejecuta_sql("insert into recordatorio (cuenta_mst,nom_cuenta,fecha_ini,fecha_fin,mensaje) VALUES (?,?,?,?,?)", Label5.Text, Label6.Text, fini, ffin, TextBox1.Text)
                         Call actualiza_lv1()
-#If frm_client Then
                         If idioma = "English" Then
                             hist_aud(frm_client.Label1.Text, frm_client.ComboBox3.Text, "CONFIGURATION CHANGED", "ADD / EDIT REMINDER", hora_mon & " - " & operador_trn & " -  Automatic Registration System", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
                         Else
                             hist_aud(frm_client.Label1.Text, frm_client.ComboBox3.Text, "CAMBIA CONFIGURACION", "AGREGA / MODIFICA RECORDATORIO", hora_mon & " - " & operador_trn & " -  Registro Automático del Sistema", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
                         End If
-#End If
 
                         DateTimePicker1.Value = fecha_mon
                         DateTimePicker2.Value = fecha_mon
@@ -79,14 +75,12 @@ Public Class Frm_Recordatorios
                     'registrar
                     ejecuta_sql("insert into recordatorio (cuenta_mst,nom_cuenta,fecha_ini,fecha_fin,mensaje) VALUES (?,?,?,?,?)", Label5.Text, Label6.Text, fini, ffin, TextBox1.Text)
                     Call actualiza_lv1()
-#If frm_client Then
                     If idioma = "English" Then
 
                         hist_aud(frm_client.Label1.Text, frm_client.ComboBox3.Text, "CONFIGURATION CHANGED", "ADD / EDIT REMINDER", hora_mon & " - " & operador_trn & " -  Automatic Registration System", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
                     Else
                         hist_aud(frm_client.Label1.Text, frm_client.ComboBox3.Text, "CAMBIA CONFIGURACION", "AGREGA / MODIFICA RECORDATORIO", hora_mon & " - " & operador_trn & " -  Registro Automático del Sistema", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
                     End If
-#End If
 
                     DateTimePicker1.Value = fecha_mon
                     DateTimePicker2.Value = fecha_mon
@@ -112,14 +106,12 @@ Public Class Frm_Recordatorios
                     If msg = vbYes Then
                         ejecuta_sql("DELETE from recordatorio where cuenta_mst = ? and indice = ?", Label5.Text, CInt(ListView1.FocusedItem.Text))
                         actualiza_lv1()
-#If frm_client Then
                         If idioma = "English" Then
 
                             hist_aud(frm_client.Label1.Text, frm_client.ComboBox3.Text, "CONFIGURATION CHANGED", "REMOVE REMINDER", hora_mon & " - " & operador_trn & " -  Automatic Registration System", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
                         Else
                             hist_aud(frm_client.Label1.Text, frm_client.ComboBox3.Text, "CAMBIA CONFIGURACION", "ELIMINA RECORDATORIO", hora_mon & " - " & operador_trn & " -  Registro Automático del Sistema", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
                         End If
-#End If
                         DateTimePicker1.Value = fecha_mon
                         DateTimePicker2.Value = fecha_mon
                         TextBox1.Text = ""
@@ -153,10 +145,8 @@ Public Class Frm_Recordatorios
         Try
             TextBox1.Text = ""
             rst_recordatorio = New ADODB.Recordset
-#If frm_client Then
             Label5.Text = frm_client.Label1.Text
             Label6.Text = frm_client.TextBox1.Text
-#End If
             ListView1.Items.Clear()
 
             DateTimePicker1.Value = fecha_mon

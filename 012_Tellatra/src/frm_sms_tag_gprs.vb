@@ -81,22 +81,22 @@ Public Class frm_sms_tag_gprs
             ' RadioButtonN stores puerto N (1 to 7). ListView1_SelectedIndexChanged reads the same
             ' mapping back, so both places must change together.
             If RadioButton1.Checked = True Then
-                ejecutar_sql("Insert into sms_msj_tag_gprs_conf(tag,num_sms,puerto,referencia)values(?,?,'1',?)", Label1.Text, TextBox1.Text, TextBox2.Text)
+                ejecutar_sql("Insert into sms_msj_tag_gprs_conf(tag,cuenta,num_sms,puerto,referencia)values(?,(select cuenta_mst from tag_gprs where tag = ?),?,'1',?)", Label1.Text, Label1.Text, TextBox1.Text, TextBox2.Text)
             ElseIf RadioButton2.Checked = True Then
-                ejecutar_sql("Insert into sms_msj_tag_gprs_conf(tag,num_sms,puerto,referencia)values(?,?,'2',?)", Label1.Text, TextBox1.Text, TextBox2.Text)
+                ejecutar_sql("Insert into sms_msj_tag_gprs_conf(tag,cuenta,num_sms,puerto,referencia)values(?,(select cuenta_mst from tag_gprs where tag = ?),?,'2',?)", Label1.Text, Label1.Text, TextBox1.Text, TextBox2.Text)
 
             ElseIf RadioButton3.Checked = True Then
-                ejecutar_sql("Insert into sms_msj_tag_gprs_conf(tag,num_sms,puerto,referencia)values(?,?,'3',?)", Label1.Text, TextBox1.Text, TextBox2.Text)
+                ejecutar_sql("Insert into sms_msj_tag_gprs_conf(tag,cuenta,num_sms,puerto,referencia)values(?,(select cuenta_mst from tag_gprs where tag = ?),?,'3',?)", Label1.Text, Label1.Text, TextBox1.Text, TextBox2.Text)
 
             ElseIf RadioButton4.Checked = True Then
 
-                ejecutar_sql("Insert into sms_msj_tag_gprs_conf(tag,num_sms,puerto,referencia)values(?,?,'4',?)", Label1.Text, TextBox1.Text, TextBox2.Text)
+                ejecutar_sql("Insert into sms_msj_tag_gprs_conf(tag,cuenta,num_sms,puerto,referencia)values(?,(select cuenta_mst from tag_gprs where tag = ?),?,'4',?)", Label1.Text, Label1.Text, TextBox1.Text, TextBox2.Text)
             ElseIf RadioButton5.Checked = True Then
-                ejecutar_sql("Insert into sms_msj_tag_gprs_conf(tag,num_sms,puerto,referencia)values(?,?,'5',?)", Label1.Text, TextBox1.Text, TextBox2.Text)
+                ejecutar_sql("Insert into sms_msj_tag_gprs_conf(tag,cuenta,num_sms,puerto,referencia)values(?,(select cuenta_mst from tag_gprs where tag = ?),?,'5',?)", Label1.Text, Label1.Text, TextBox1.Text, TextBox2.Text)
             ElseIf RadioButton6.Checked = True Then
-                ejecutar_sql("Insert into sms_msj_tag_gprs_conf(tag,num_sms,puerto,referencia)values(?,?,'6',?)", Label1.Text, TextBox1.Text, TextBox2.Text)
+                ejecutar_sql("Insert into sms_msj_tag_gprs_conf(tag,cuenta,num_sms,puerto,referencia)values(?,(select cuenta_mst from tag_gprs where tag = ?),?,'6',?)", Label1.Text, Label1.Text, TextBox1.Text, TextBox2.Text)
             ElseIf RadioButton7.Checked = True Then
-                ejecutar_sql("Insert into sms_msj_tag_gprs_conf(tag,num_sms,puerto,referencia)values(?,?,'7',?)", Label1.Text, TextBox1.Text, TextBox2.Text)
+                ejecutar_sql("Insert into sms_msj_tag_gprs_conf(tag,cuenta,num_sms,puerto,referencia)values(?,(select cuenta_mst from tag_gprs where tag = ?),?,'7',?)", Label1.Text, Label1.Text, TextBox1.Text, TextBox2.Text)
 
             End If
             ' The inputs are cleared only after a successful insert. On an exception they keep

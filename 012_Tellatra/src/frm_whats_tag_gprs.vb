@@ -88,7 +88,7 @@ Public Class frm_whats_tag_gprs
 
             ' Both flags are stored as the text "True" or "False", which the selection handler
             ' turns back into booleans with CBool.
-            consulta("Insert into whats_msj_tag_gprs_conf(tag,num_sms,referencia,send_telegram,send_whatsapp)values(?,?,?,?,?)", Label1.Text, TextBox1.Text, TextBox2.Text, RadioButton1.Checked.ToString, RadioButton2.Checked.ToString).Execute()
+            consulta("Insert into whats_msj_tag_gprs_conf(tag,cuenta,num_sms,referencia,send_telegram,send_whatsapp)values(?,(select cuenta_mst from tag_gprs where tag = ?),?,?,?,?)", Label1.Text, Label1.Text, TextBox1.Text, TextBox2.Text, RadioButton1.Checked.ToString, RadioButton2.Checked.ToString).Execute()
             TextBox1.Text = ""
             TextBox2.Text = ""
             ' Both services are cleared so the next save needs a fresh choice.

@@ -271,7 +271,6 @@ Public Class lenguaje
             frm_chpass.Button2.Text = "Cancel"
         End If
     End Sub
-#If frm_client Then
     Public Sub lgj_frm_client()
         If idioma = "English" Then
             frm_client.SalirToolStripMenuItem.Text = "Exit"
@@ -315,7 +314,6 @@ Public Class lenguaje
             frm_client.Text = "Client Data"
         End If
     End Sub
-#End If
     Public Sub lgj_frm_coment()
         If idioma = "English" Then
             ' The "(F12)" is caption text only. Assigning Text does not bind a key, so the caption
@@ -430,8 +428,8 @@ Public Class lenguaje
             frm_correos_group.Button2.Text = "Delete"
             frm_correos_group.ListView1.Columns.Item(1).Text = "Mail"
             frm_correos_group.ListView2.Columns.Item(0).Text = "Type"
-            frm_correos.Label3.Text = "Email Address"
-            frm_correos.Label4.Text = "Reference"
+            frm_correos_group.Label3.Text = "Email Address"
+            frm_correos_group.Label4.Text = "Reference"
         End If
     End Sub
 
@@ -549,7 +547,6 @@ Public Class lenguaje
             frm_events.Label54.Text = "Line"
         End If
     End Sub
-#If frm_emergentes Then
     Public Sub lgj_frm_emergente()
         If idioma = "English" Then
             frm_emergentes.Text = "Emergent Numbres of Support"
@@ -568,7 +565,6 @@ Public Class lenguaje
             frm_emergentes.Label4.Text = "Observations"
         End If
     End Sub
-#End If
     Public Sub lgj_frm_grupo()
         If idioma = "English" Then
             Frm_grupo.Text = "Client Groups"
@@ -607,7 +603,6 @@ Public Class lenguaje
             frm_hist.Label4.Text = "Name"
         End If
     End Sub
-#If frm_horarios Then
     Public Sub lgj_frm_horario()
         If idioma = "English" Then
             frm_horarios.Text = "Schedule"
@@ -635,7 +630,6 @@ Public Class lenguaje
             frm_horarios.CheckBox3.Text = "Active"
         End If
     End Sub
-#End If
     Public Sub lgj_frm_img()
         If idioma = "English" Then
             frm_img.Text = "Images"
@@ -643,7 +637,6 @@ Public Class lenguaje
             frm_img.MapaToolStripMenuItem.Text = "Maps"
         End If
     End Sub
-#If frm_img1 Then
     Public Sub lgj_frm_img1()
         If idioma = "English" Then
             frm_img1.Text = "Store Images"
@@ -668,7 +661,6 @@ Public Class lenguaje
             frm_img1.SalirToolStripMenuItem.Text = "Exit"
         End If
     End Sub
-#End If
     Public Sub lgj_frm_lst_ip()
         If idioma = "English" Then
             Frm_lst_IP.Text = "IP Cameras List"
@@ -751,7 +743,6 @@ Public Class lenguaje
 
         End If
     End Sub
-#If frm_opclient Then
     Public Sub lgj_frm_opclient()
         If idioma = "English" Then
             frm_opclient.Text = "Add / Edit / Remove / List"
@@ -799,7 +790,6 @@ Public Class lenguaje
             frm_opclient.ListView2.Columns.Item(1).Text = "Partitions"
         End If
     End Sub
-#End If
     Public Sub lgj_frm_opr()
         If idioma = "English" Then
             frm_opr.Text = "Operators settings"
@@ -1062,7 +1052,6 @@ Public Class lenguaje
             Frm_tecnicos.ListView1.Columns.Item(4).Text = "Id"
         End If
     End Sub
-#If frm_usr Then
     Public Sub lgj_frm_usr()
         If idioma = "English" Then
             frm_usr.Text = "Users"
@@ -1082,8 +1071,6 @@ Public Class lenguaje
             frm_usr.Button2.Text = "Delete"
         End If
     End Sub
-#End If
-#If frm_zonas Then
     Public Sub lgj_frm_zonas()
         If idioma = "English" Then
             frm_zonas.Text = "Zones"
@@ -1095,7 +1082,6 @@ Public Class lenguaje
             frm_zonas.Button2.Text = "Delete"
         End If
     End Sub
-#End If
     Public Sub lgj_frmmon()
         If idioma = "English" Then
             ' Main monitoring window. Only the menu items listed here change. Any other item in
