@@ -22,6 +22,8 @@ Public Class AccountsTests
         ' The monitor is open (its Load opens the shared recordsets the screens use); the operator is 915.
         If Not Lee(Function() Monitor.Visible) Then Entra("915", "CLAVE15")
         En(Sub()
+               Application.RemoveMessageFilter(Filtro)
+               Application.AddMessageFilter(Filtro)
                Monitor.Label4.Text = "915"
                ' A monitor closed earlier in the run (Frmmon_FormClosed) drops the shared recordsets its Load opened.
                If Tellatra.Module1.rst83 Is Nothing Then Tellatra.Module1.database()
@@ -31,6 +33,7 @@ Public Class AccountsTests
     Private ReadOnly admin As String
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        En(Sub() Application.RemoveMessageFilter(Filtro))
         If admin IsNot Nothing Then
             Dim a = admin.Split("|"c)
             Db.Exec("update administracion set correo = '" & a(1) & "', telegram = '" & a(2) & "' where id = " & a(0))
@@ -52,12 +55,39 @@ Public Class AccountsTests
         Llama(f, handler, f, EventArgs.Empty)
     End Sub
 
-    ' A modal screen opened through its opener's handler and worked (TellatraUi.Modal); then its default instance is
-    ' dropped, so the next opening gets a new one (Mono runs no timers in the modal loop of a form instance shown
-    ' modally a second time).
+    ' A modal screen opened through its opener's handler: a message posted before the handler runs, and posted again
+    ' until the screen shows, is taken by the screen's modal loop, which works it (llena) and closes it (no timer: Mono
+    ' may run no timers in a modal loop once a modal form was closed from a timer). Then the screen's default instance
+    ' is dropped, so the next opening gets a new one, as Mono does not show a closed modal form again.
     Private Shared Sub Abre(Of T As Form)(opener As Object, handler As String, llena As Action(Of T))
-        Modal(Of T)(opener, handler, llena)
-        En(Sub() Tellatra.My.MyProject.Forms.GetType().GetProperty(GetType(T).Name).SetValue(Tellatra.My.MyProject.Forms, Nothing))
+        Dim fallo As Exception = Nothing
+        Dim hecho As Boolean = False
+        Dim vueltas As Integer = 0
+        Dim mira As Action = Nothing
+        mira = Sub()
+                   Dim f As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible)
+                   If f Is Nothing Then
+                       vueltas += 1
+                       If vueltas < 200000 Then Ui.BeginInvoke(mira)
+                       Return
+                   End If
+                   hecho = True
+                   Try
+                       llena(f)
+                   Catch ex As Exception
+                       fallo = ex
+                   Finally
+                       If Not f.IsDisposed AndAlso f.Visible Then f.Close()
+                   End Try
+               End Sub
+        En(Sub()
+               Ui.BeginInvoke(mira)
+               Llama(opener, handler, opener, EventArgs.Empty)
+               vueltas = 200000
+               Tellatra.My.MyProject.Forms.GetType().GetProperty(GetType(T).Name).SetValue(Tellatra.My.MyProject.Forms, Nothing)
+           End Sub)
+        If fallo IsNot Nothing Then Throw New Exception(fallo.Message, fallo)
+        Assert.True(hecho)
     End Sub
 
     ' frm_opclient opened from the monitor's menu (Administrar Cuentas).
@@ -65,24 +95,30 @@ Public Class AccountsTests
         Abre(Of Tellatra.frm_opclient)(Monitor, "AdministrarCuentasToolStripMenuItem_Click", llena)
     End Sub
 
-    ' Runs accion (on the UI thread) answering Yes to the confirmation boxes it shows: a message filter sees the box's
-    ' first messages, before the shared timer that answers the other boxes.
+    ' The message boxes are answered from a message filter on the UI thread (it sees a box's first messages): OK, or
+    ' Yes inside ConSi; Cajas counts them.
+    Private Shared Cajas As Integer
+    Private Shared ContestaSi As Boolean
+    Private Shared ReadOnly Filtro As New Contesta()
+    Private Shared ReadOnly Contestadas As New HashSet(Of Form)
+
     Private Shared Sub ConSi(accion As Action)
-        Dim si As New Si()
-        Application.AddMessageFilter(si)
+        ContestaSi = True
         Try
             accion()
         Finally
-            Application.RemoveMessageFilter(si)
+            ContestaSi = False
         End Try
     End Sub
 
-    Private Class Si
+    Private Class Contesta
         Implements IMessageFilter
 
         Public Function PreFilterMessage(ByRef m As Message) As Boolean Implements IMessageFilter.PreFilterMessage
-            For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name = "MessageBoxForm" AndAlso x.Visible).ToList()
-                If f.Controls.OfType(Of Button)().Any(Function(b) b.Text = "Yes") Then f.DialogResult = DialogResult.Yes
+            For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name = "MessageBoxForm" AndAlso x.Visible AndAlso Not Contestadas.Contains(x)).ToList()
+                Cajas += 1
+                Contestadas.Add(f)
+                f.DialogResult = If(ContestaSi AndAlso f.Controls.OfType(Of Button)().Any(Function(b) b.Text = "Yes"), DialogResult.Yes, DialogResult.OK)
             Next
             Return False
         End Function
@@ -137,7 +173,7 @@ Public Class AccountsTests
 
     <Fact>
     Public Sub RefusesAnEmptyOrShortAccountNumber()
-        Dim antes As Integer = Avisos
+        Dim antes As Integer = Cajas
         Dim clientes As String = Db.Scalar("select count(*) from cliente")
         Cuentas(Sub(op)
                     op.TextBox1.Text = ""
@@ -146,7 +182,7 @@ Public Class AccountsTests
                     Pulsa(op, "Button1_Click")
                 End Sub)
         Assert.Equal(clientes, Db.Scalar("select count(*) from cliente"))
-        Assert.True(Avisos >= antes + 2)
+        Assert.Equal(antes + 2, Cajas)
     End Sub
 
     <Fact>

@@ -186,13 +186,18 @@ Public Class AlarmScreensTests
                cliente.Label1.Text = "T18B"
                cliente.TextBox1.Text = "T18 CLIENTE B"
            End Sub)
-        Modal(Of Tellatra.Frm_Recordatorios)(cliente, "RecordatoriosToolStripMenuItem_Click", Sub(f)
-                                                                                              f.DateTimePicker1.Value = Today
-                                                                                              f.DateTimePicker2.Value = Today.AddDays(1)
-                                                                                              f.TextBox1.Text = "T18 REVISAR SIRENA"
-                                                                                              Llama(f, "TextBox1_KeyDown", f.TextBox1, New KeyEventArgs(Keys.F7))
-                                                                                              Llama(f, "Button1_Click", f.Button1, EventArgs.Empty)
-                                                                                          End Sub)
+        Try
+            Modal(Of Tellatra.Frm_Recordatorios)(cliente, "RecordatoriosToolStripMenuItem_Click", Sub(f)
+                                                                                                  f.DateTimePicker1.Value = Today
+                                                                                                  f.DateTimePicker2.Value = Today.AddDays(1)
+                                                                                                  f.TextBox1.Text = "T18 REVISAR SIRENA"
+                                                                                                  Llama(f, "TextBox1_KeyDown", f.TextBox1, New KeyEventArgs(Keys.F7))
+                                                                                                  Llama(f, "Button1_Click", f.Button1, EventArgs.Empty)
+                                                                                              End Sub)
+        Finally
+            ' The client screen's default instance was only borrowed as the opener: it goes, so the account screens start afresh.
+            En(Sub() Tellatra.My.MyProject.Forms.frm_client = Nothing)
+        End Try
         Assert.Equal(avisos_antes, Avisos)
         Assert.Equal(Today.ToString("dd/MM/yyyy") & " T18 REVISAR SIRENA", Db.Scalar("select concat(fecha_ini, ' ', mensaje) from recordatorio where cuenta_mst = 'T18B'"))
         Assert.Equal("1", Db.Scalar("select count(*) from historia where cuenta_mst = 'T18B' and descripcion = 'AGREGA / MODIFICA RECORDATORIO'", "aud_Tellatra"))

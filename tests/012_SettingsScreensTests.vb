@@ -250,6 +250,7 @@ Public Class SettingsScreensTests
                    Llama(f, "Button1_Click", f.Button1, EventArgs.Empty)
                    listado = f.ListView1.Items.Cast(Of ListViewItem).Any(Function(i) i.SubItems(1).Text = "7")
                    f.Close()
+                   Tellatra.My.MyProject.Forms.frm_client.Dispose()
                End Sub)
             Assert.True(listado)
             Assert.Equal("1 7", Db.Scalar("select concat(count(*), ' ', max(numero)) from estaciones_cli where cuenta_mst = 'T19S'"))
