@@ -19,17 +19,31 @@ if ! (exec 3<>/dev/tcp/127.0.0.1/2525) 2>/dev/null; then
   /usr/bin/python3 -W ignore stubs/Smtp/serve.py >/tmp/tellatra_smtp.log 2>&1 & smtp=$!
 fi
 cd bin
-rm -f "$root/bin/results.xml"
-mono "$runner" Tests.dll -parallel none -noshadow -xml "$root/bin/results.xml" "$@"
-status=$?
+rm -rf "$root/bin/results" && mkdir -p "$root/bin/results"
+status=0
+if [ $# -gt 0 ]; then
+  mono "$runner" Tests.dll -parallel none -noshadow -xml "$root/bin/results/run.xml" "$@" || status=1
+else
+  # One runner process per test class: the 012 classes drive the screens on a thread with a message loop, and Mono's
+  # WinForms keeps the state of one class's dialogs for the next; a class that hangs is ended and counts as failed.
+  for class in $(sed -n 's/^Public Class \([A-Za-z0-9_]*\).*/\1/p' "$root"/tests/*.vb); do
+    timeout 900 mono "$runner" Tests.dll -parallel none -noshadow -class "$class" -xml "$root/bin/results/$class.xml" || status=1
+    [ -s "$root/bin/results/$class.xml" ] || echo "$class: no results (ended or crashed)"
+  done
+fi
 [ -n "${xvfb:-}" ] && kill "$xvfb"
 [ -n "${smtp:-}" ] && kill "$smtp"
-python3 - "$root/bin/results.xml" <<'PY'
-import sys, xml.etree.ElementTree as ET
-try:
-    a = ET.parse(sys.argv[1]).getroot().find("assembly")
-    print(f"{a.get('passed')} passed, {a.get('failed')} failed")
-except Exception as e:
-    print("0 passed, 1 failed")
+python3 - "$root"/tests/*.vb <<'PY'
+import sys, re, os, xml.etree.ElementTree as ET
+passed = failed = 0
+classes = [m for f in sys.argv[1:] for m in re.findall(r"^Public Class (\w+)", open(f, encoding="utf-8-sig").read(), re.M)]
+files = ["results/run.xml"] if os.path.exists("results/run.xml") else ["results/%s.xml" % c for c in classes]
+for f in files:
+    try:
+        a = ET.parse(f).getroot().find("assembly")
+        passed += int(a.get("passed")); failed += int(a.get("failed"))
+    except Exception:
+        failed += 1
+print(f"{passed} passed, {failed} failed")
 PY
 exit $status

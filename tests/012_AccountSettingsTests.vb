@@ -71,17 +71,24 @@ Public Class AccountSettingsTests
     End Sub
 
     ' A screen frm_client opens for the account it shows (T15B, loaded as frm_opclient loads it), through the handler
-    ' of frm_client that opens it.
+    ' of frm_client that opens it. The screen is disposed before frm_client, its owner, closes.
     Private Shared Sub DesdeCliente(Of T As Form)(handler As String, llena As Action(Of T))
         If Db.Scalar("select count(*) from cliente where cuenta = 'T15B'") = "0" Then Db.Exec("insert into cliente (cuenta, nombre) values ('T15B', 'CLIENTE T15B')")
         En(Sub()
                Tellatra.My.MyProject.Forms.frm_client.carga_cta("T15B")
                Tellatra.My.MyProject.Forms.frm_client.Show()
            End Sub)
+        Dim abierta As T = Nothing
         Try
-            Modal(Of T)(Lee(Function() Tellatra.My.MyProject.Forms.frm_client), handler, llena)
+            Modal(Of T)(Lee(Function() Tellatra.My.MyProject.Forms.frm_client), handler, Sub(f)
+                                                                                           abierta = f
+                                                                                           llena(f)
+                                                                                       End Sub)
         Finally
-            En(Sub() Tellatra.My.MyProject.Forms.frm_client.Close())
+            En(Sub()
+                   If abierta IsNot Nothing Then abierta.Dispose()
+                   Tellatra.My.MyProject.Forms.frm_client.Close()
+               End Sub)
         End Try
     End Sub
 
