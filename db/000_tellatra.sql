@@ -139,3 +139,7 @@ CREATE TABLE IF NOT EXISTS list_rec_risco(trama varchar(255) null,id serial);
 CREATE TABLE IF NOT EXISTS list_rec_sia(trama varchar(255) null,id serial);
 CREATE TABLE IF NOT EXISTS list_rec_serial(trama varchar(255) null,numero varchar(10) null,id serial);
 CREATE TABLE IF NOT EXISTS tiempo_temp(tipo varchar(100) null,tiempo time null,id serial);
+-- 001's group notices name the baton by its contact row's nombre.
+ALTER TABLE correos_tag_gprs_conf ADD COLUMN IF NOT EXISTS nombre VARCHAR(255) NULL;
+ALTER TABLE sms_msj_tag_gprs_conf ADD COLUMN IF NOT EXISTS nombre VARCHAR(255) NULL;
+ALTER TABLE whats_msj_tag_gprs_conf ADD COLUMN IF NOT EXISTS nombre VARCHAR(255) NULL;

@@ -33,6 +33,8 @@ sqlite3 "$settings" "CREATE TABLE IF NOT EXISTS serv_com (campo_srv VARCHAR(255)
   INSERT INTO serv_com (campo_srv, campo_port, campo_usr, campo_psw, lenguaje, replica, serie_esclavo) SELECT '127.0.0.1', '3306', 'tellatra', 'tellatra', 'Español', 'False', ''
   WHERE NOT EXISTS (SELECT 1 FROM serv_com);"
 cp 012_Tellatra/sounds/s*.wav /usr/share/tellatra/
+# Mono's file dialogs open in the user's Desktop folder and refuse every name while it is missing.
+mkdir -p "$HOME/Desktop"
 # 012 starts the GPS map program from %ProgramData%\tellatra.
 for f in Rastreador_GPS_Gmap_Tellatra.exe Rastreador_GPS_Gmap_Tellatra.exe.config ADODB.dll GMap.NET.WindowsForms.dll System.Resources.Extensions.dll; do
   ln -sf "$(pwd)/bin/$f" /usr/share/tellatra/

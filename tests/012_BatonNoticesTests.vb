@@ -3,7 +3,8 @@ Imports System.Windows.Forms
 
 ' A GPRS baton end to end: the operator sets it up in 012 (frm_batones and its mail and Telegram contact screens), the
 ' tag is given to account TB81 as frm_aplicar_horarios writes it, 005 writes the baton's SkyPatrol report into
-' receiber_serial under that account, and 001 ("Tellatra Eventos") queues the notices to the tag's contacts.
+' receiber_serial under that account, and 001 ("Tellatra Eventos") queues the notices to the tag's contacts and to
+' the account's group.
 Public Class BatonNoticesTests
     Implements IDisposable
 
@@ -14,6 +15,11 @@ Public Class BatonNoticesTests
         Db.Exec("insert into particiones (cuenta_mst,num_part,nom_cuenta,particion,tabla) values ('TB81','001','TB8 CLIENTE','TB8 RONDA','TB8')")
         Db.Exec("insert into tabla (tabla,nombre,codigo,descripcion,tipo,prioridad,procedimiento,autotest,entrada,salida,nin_tra,no_busca_zona) values ('TB8','PRUEBA','pi()','PANICO DE BASTON','TB8 PANICO',1,'','False','False','False','False','False')")
         Db.Exec("insert into tipos (nombre) values ('TB8 PANICO')")
+        ' Account TB81 is in group TB8 GRUPO, whose mail contact takes TB8 PANICO events.
+        Db.Exec("insert into grupos (nombre) values ('TB8 GRUPO')")
+        Db.Exec("insert into grupos1 (id_grupo, cuenta_mst) select id, 'TB81' from grupos where nombre = 'TB8 GRUPO'")
+        Db.Exec("insert into correos_group_conf (grupo, mail) values ('TB8 GRUPO', 'grupo.tb8@example.com')")
+        Db.Exec("insert into correos_group_tipo (grupo, tipo, id_mail) select 'TB8 GRUPO', 'TB8 PANICO', id from correos_group_conf where grupo = 'TB8 GRUPO'")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -32,6 +38,10 @@ Public Class BatonNoticesTests
             Db.Exec("delete from " & t & " where cuenta_mst = 'TB81'")
         Next
         Db.Exec("delete from tabla where tabla = 'TB8'")
+        Db.Exec("delete from grupos1 where cuenta_mst = 'TB81'")
+        For Each t In {"grupos where nombre", "correos_group_conf where grupo", "correos_group_tipo where grupo"}
+            Db.Exec("delete from " & t & " = 'TB8 GRUPO'")
+        Next
         Db.Exec("delete from tipos where nombre = 'TB8 PANICO'")
         Db.Exec("delete from receiber_serial where trama like '%#TB81|%'")
     End Sub
@@ -76,6 +86,7 @@ Public Class BatonNoticesTests
                     "(" & Format(Now, "yyyyMMdd") & " " & Format(Now, "dd/MM/yyyy") & " 10.480600 -66.903600)/pi001]',char(20)),'9','SKY','False')")
             Assert.True(Db.WaitFor(Function() Db.Scalar("select count(*) from correos where cuenta = 'TB81' and mail = 'tb8@example.com' and tipo = 'TB8 PANICO'") <> "0", 20), "no mail queued")
             Assert.True(Db.WaitFor(Function() Db.Scalar("select count(*) from whats_msj where cuenta = 'TB81' and num_sms1 = '0999008008' and service = 'Telegram'") <> "0", 20), "no Telegram message queued")
+            Assert.True(Db.WaitFor(Function() Db.Scalar("select count(*) from correos where cuenta = 'TB81' and mail = 'grupo.tb8@example.com'") <> "0", 20), "no mail queued to the group")
         Finally
             eventos.Stop()
         End Try

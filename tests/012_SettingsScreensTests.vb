@@ -172,7 +172,7 @@ Public Class SettingsScreensTests
         End Try
     End Sub
 
-    <Fact(Skip:="Mono's open-file dialog is not answered when the class runs alone: to be mended")>
+    <Fact>
     Public Sub T19SLogoScreenStoresThePictureChosenAsJpeg()
         Db.Exec("create database if not exists db_img")
         Db.Exec("create table if not exists logo_tellatra (id serial, enable varchar(10) null, logo LONGBLOB)", "db_img")
@@ -259,17 +259,16 @@ Public Class SettingsScreensTests
         End Try
     End Sub
 
-    ' The licence stays in force: a serial that is not this machine's is refused and nothing is registered.
+    ' The licence stays in force: a serial that is not this machine's is refused and nothing is registered
+    ' (frm_reg from frm_misc's Registro menu).
     <Fact>
     Public Sub T19SRegistrationRefusesASerialThatIsNotThisMachines()
         Dim empresa As String = Nothing
-        En(Sub()
-               Dim f As Tellatra.frm_reg = Tellatra.My.MyProject.Forms.frm_reg
-               f.Show()
-               Pregunta(Sub() Llama(f, "RegistroToolStripMenuItem_Click", f, EventArgs.Empty), "Yes", "T19S EMPRESA", "T19S-SERIE")
-               empresa = f.Label4.Text
-               f.Close()
-           End Sub)
+        DesdeMenu(Of Tellatra.frm_misc)("MiscelaneasToolStripMenuItem_Click",
+                  Sub(m) Modal(Of Tellatra.frm_reg)(m, "RegistroToolStripMenuItem_Click", Sub(f)
+                                                                                             Pregunta(Sub() Llama(f, "RegistroToolStripMenuItem_Click", f, EventArgs.Empty), "Yes", "T19S EMPRESA", "T19S-SERIE")
+                                                                                             empresa = f.Label4.Text
+                                                                                         End Sub))
         Assert.NotEqual("T19S EMPRESA", empresa)
         Assert.Equal("0", Db.Scalar("select count(*) from registro where serie = 'T19S-SERIE' or empresa = 'T19S EMPRESA'"))
     End Sub

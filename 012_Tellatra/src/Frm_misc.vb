@@ -534,6 +534,11 @@ Partial Public Class frm_misc
         frm_admin.ShowDialog()
     End Sub
 
+    Private Sub RegistroToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RegistroToolStripMenuItem.Click
+        frm_reg.TopLevel = True
+        frm_reg.ShowDialog()
+    End Sub
+
     ''' <summary>
     ''' A row in ListView2 must be selected, but the dialog receives only the TextBox11 and
     ''' TextBox12 text.
