@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 ' 012 Tellatra, the account screens, behind the licence check (the tests run what frmpass_Load does after it): the
 ' operator opens frm_opclient from the monitor's menu and works it and the screens it opens (frm_client, frm_horarios,
 ' frm_zonas, frm_usr, frm_emergentes, frm_aplicar_horarios) through their own handlers, as modal dialogs on the one
-' UI thread. Confirmation boxes (Yes/No) are answered Yes by a quick timer; the other boxes are answered OK.
+' UI thread. Confirmation boxes (Yes/No) are answered Yes (TellatraUi.Pregunta); the other boxes are answered OK.
 Public Class AccountsTests
     Implements IDisposable
 
@@ -22,8 +22,6 @@ Public Class AccountsTests
         ' The monitor is open (its Load opens the shared recordsets the screens use); the operator is 915.
         If Not Lee(Function() Monitor.Visible) Then Entra("915", "CLAVE15")
         En(Sub()
-               Application.RemoveMessageFilter(Filtro)
-               Application.AddMessageFilter(Filtro)
                Monitor.Label4.Text = "915"
                ' A monitor closed earlier in the run (Frmmon_FormClosed) drops the shared recordsets its Load opened.
                If Tellatra.Module1.rst83 Is Nothing Then Tellatra.Module1.database()
@@ -33,7 +31,6 @@ Public Class AccountsTests
     Private ReadOnly admin As String
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        En(Sub() Application.RemoveMessageFilter(Filtro))
         If admin IsNot Nothing Then
             Dim a = admin.Split("|"c)
             Db.Exec("update administracion set correo = '" & a(1) & "', telegram = '" & a(2) & "' where id = " & a(0))
@@ -55,76 +52,16 @@ Public Class AccountsTests
         Llama(f, handler, f, EventArgs.Empty)
     End Sub
 
-    ' A modal screen opened through its opener's handler (as TellatraUi.Modal): once it shows, llena works it, then it
-    ' is closed if still open. Mono may stop running WinForms timers in a later modal loop, so a thread timer also posts
-    ' the same work every 2 s. Then the screen's default instance is dropped, so the next opening gets a new one.
+    ' TellatraUi.Modal, then the screen's default instance is dropped, so the next opening gets a new one.
     Private Shared Sub Abre(Of T As Form)(opener As Object, handler As String, llena As Action(Of T))
-        Dim fallo As Exception = Nothing
-        Dim hecho As Boolean = False
-        Dim trabaja As Action = Sub()
-                                    Dim f As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible)
-                                    If hecho OrElse f Is Nothing Then Return
-                                    hecho = True
-                                    Try
-                                        llena(f)
-                                    Catch ex As Exception
-                                        fallo = ex
-                                    Finally
-                                        If Not f.IsDisposed AndAlso f.Visible Then f.Close()
-                                    End Try
-                                End Sub
-        Using respaldo As New Threading.Timer(Sub() Ui.BeginInvoke(trabaja), Nothing, 2000, 2000)
-            En(Sub()
-                   Dim reloj As New Timer With {.Interval = 200}
-                   AddHandler reloj.Tick, Sub() trabaja()
-                   reloj.Start()
-                   Llama(opener, handler, opener, EventArgs.Empty)
-                   reloj.Dispose()
-                   Tellatra.My.MyProject.Forms.GetType().GetProperty(GetType(T).Name).SetValue(Tellatra.My.MyProject.Forms, Nothing)
-               End Sub)
-        End Using
-        If fallo IsNot Nothing Then Throw New Exception(fallo.Message, fallo)
-        Assert.True(hecho)
+        Modal(opener, handler, llena)
+        En(Sub() Tellatra.My.MyProject.Forms.GetType().GetProperty(GetType(T).Name).SetValue(Tellatra.My.MyProject.Forms, Nothing))
     End Sub
 
     ' frm_opclient opened from the monitor's menu (Administrar Cuentas).
     Private Shared Sub Cuentas(llena As Action(Of Tellatra.frm_opclient))
         Abre(Of Tellatra.frm_opclient)(Monitor, "AdministrarCuentasToolStripMenuItem_Click", llena)
     End Sub
-
-    ' The message boxes are answered from a message filter on the UI thread (it sees a box's first messages): OK, or
-    ' Yes inside ConSi; Cajas counts them.
-    Private Shared Cajas As Integer
-    Private Shared ContestaSi As Boolean
-    Private Shared ReadOnly Filtro As New Contesta()
-    Private Shared ReadOnly Contestadas As New HashSet(Of Form)
-
-    ' Runs accion answering Yes to its confirmations, until hecho holds (at most 3 times: the shared timer that answers
-    ' the other boxes may close a confirmation before its first message reaches the filter).
-    Private Shared Sub ConSi(accion As Action, hecho As Func(Of Boolean))
-        ContestaSi = True
-        Try
-            For intento As Integer = 1 To 3
-                accion()
-                If hecho() Then Exit For
-            Next
-        Finally
-            ContestaSi = False
-        End Try
-    End Sub
-
-    Private Class Contesta
-        Implements IMessageFilter
-
-        Public Function PreFilterMessage(ByRef m As Message) As Boolean Implements IMessageFilter.PreFilterMessage
-            For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name = "MessageBoxForm" AndAlso x.Visible AndAlso Not Contestadas.Contains(x)).ToList()
-                Cajas += 1
-                Contestadas.Add(f)
-                f.DialogResult = If(ContestaSi AndAlso f.Controls.OfType(Of Button)().Any(Function(b) b.Text = "Yes"), DialogResult.Yes, DialogResult.OK)
-            Next
-            Return False
-        End Function
-    End Class
 
     ' Types the account in the Add tab and presses Add: crear_cli opens frm_client, where the client gets a name and
     ' address, partition 001 (table 001) is saved, a zone is added in frm_zonas, a schedule (Monday 08:00-18:00) in
@@ -175,7 +112,7 @@ Public Class AccountsTests
 
     <Fact>
     Public Sub RefusesAnEmptyOrShortAccountNumber()
-        Dim antes As Integer = Cajas + Avisos
+        Dim antes As Integer = Avisos
         Dim clientes As String = Db.Scalar("select count(*) from cliente")
         Cuentas(Sub(op)
                     op.TextBox1.Text = ""
@@ -184,8 +121,8 @@ Public Class AccountsTests
                     Pulsa(op, "Button1_Click")
                 End Sub)
         Assert.Equal(clientes, Db.Scalar("select count(*) from cliente"))
-        ' Each refusal shows its message (answered by the filter or by the shared timer).
-        Assert.True(Cajas + Avisos >= antes + 2)
+        ' Each refusal shows its message.
+        Assert.True(Avisos >= antes + 2)
     End Sub
 
     <Fact>
@@ -245,7 +182,7 @@ Public Class AccountsTests
         Cuentas(Sub(op) CreaCuenta(op, "T15A", Nothing))
         Cuentas(Sub(op)
                     op.TextBox2.Text = "T15A"
-                    ConSi(Sub() Pulsa(op, "Button2_Click"), Function() Db.Scalar("select count(*) from cliente where cuenta = 'T15A'") = "0")
+                    Pregunta(Sub() Pulsa(op, "Button2_Click"), "Yes")
                     Assert.DoesNotContain("T15A", op.ListView1.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
                 End Sub)
         For Each t In {"cliente where cuenta", "particiones where cuenta_mst", "zonas where cuenta_mst", "horario where cuenta_mst"}
@@ -258,7 +195,7 @@ Public Class AccountsTests
     Public Sub DeletesAPartitionWithItsTables()
         Cuentas(Sub(op) CreaCuenta(op, "T15A", Sub(cl)
                                                     cl.ComboBox3.Text = "001"
-                                                    ConSi(Sub() Pulsa(cl, "Button5_Click"), Function() Db.Scalar("select count(*) from particiones where cuenta_mst = 'T15A'") = "0")
+                                                    Pregunta(Sub() Pulsa(cl, "Button5_Click"), "Yes")
                                                 End Sub))
         For Each t In {"particiones", "zonas", "horario"}
             Assert.Equal("0", Db.Scalar("select count(*) from " & t & " where cuenta_mst = 'T15A'"))
@@ -275,12 +212,12 @@ Public Class AccountsTests
                                                Abre(Of Tellatra.frm_horarios)(cl, "Button1_Click", Sub(h)
                                                                                                         h.DateTimePicker1.Value = Today.AddHours(7)
                                                                                                         h.DateTimePicker8.Value = Today.AddHours(19)
-                                                                                                        AplicaT15B(h, "AplicarHorariosAToolStripMenuItem_Click", "select lun_ap1 from horario where cuenta_mst = 'T15B'", "07:00:00")
+                                                                                                        AplicaT15B(h, "AplicarHorariosAToolStripMenuItem_Click")
                                                                                                     End Sub)
                                                ' Autotest every 2 hours applied from frm_client to T15B.
                                                cl.CheckBox1.Checked = True
                                                cl.DateTimePicker1.Value = Today.AddHours(2)
-                                               AplicaT15B(cl, "Button13_Click", "select test from particiones where cuenta_mst = 'T15B'", "True")
+                                               AplicaT15B(cl, "Button13_Click")
                                            End Sub)
                 End Sub)
         Assert.Equal("07:00:00|19:00:00", Db.Scalar("select concat(lun_ap1, '|', lun_ci1) from horario where cuenta_mst = 'T15B'"))
@@ -297,20 +234,20 @@ Public Class AccountsTests
                                                Abre(Of Tellatra.frm_zonas)(cl, "Button3_Click", Sub(z)
                                                                                                     z.ComboBox1.Text = "002"
                                                                                                     z.TextBox1.Text = "VENTANA"
-                                                                                                    AplicaT15B(z, "Button9_Click", "select count(*) from zonas where cuenta_mst = 'T15B' and zona = '002'", "1")
+                                                                                                    AplicaT15B(z, "Button9_Click")
                                                                                                 End Sub)
                                                Abre(Of Tellatra.frm_usr)(cl, "Button2_Click", Sub(u)
                                                                                                   u.ComboBox1.Text = "005"
                                                                                                   u.TextBox1.Text = "GERENTE"
                                                                                                   u.TextBox8.Text = "1234"
-                                                                                                  AplicaT15B(u, "Button9_Click", "select count(*) from usuarios where cuenta_mst = 'T15B' and usr = '005'", "1")
+                                                                                                  AplicaT15B(u, "Button9_Click")
                                                                                               End Sub)
                                                Abre(Of Tellatra.frm_emergentes)(cl, "Button12_Click", Sub(em)
                                                                                                           em.TextBox1.Text = "0993333333"
                                                                                                           em.TextBox2.Text = "HERMANO"
                                                                                                           Pulsa(em, "Button1_Click")
                                                                                                           em.ListView1.FocusedItem = em.ListView1.Items(0)
-                                                                                                          AplicaT15B(em, "AplicarToolStripMenuItem_Click", "select count(*) from emergentes where cuenta_mst = 'T15B'", "1")
+                                                                                                          AplicaT15B(em, "AplicarToolStripMenuItem_Click")
                                                                                                       End Sub)
                                            End Sub)
                 End Sub)
@@ -333,21 +270,12 @@ Public Class AccountsTests
         Assert.Equal("1", Db.Scalar("select count(*) from imagenes where cuenta_mst = 'T15A'", "db_img"))
     End Sub
 
-    ' Opens frm_aplicar_horarios through the opener and applies to T15B's partition; again (at most 3 times, as in
-    ' ConSi) until the check query gives the value.
-    Private Shared Sub AplicaT15B(opener As Object, handler As String, consulta As String, valor As String)
-        For intento As Integer = 1 To 3
-            Abre(Of Tellatra.frm_aplicar_horarios)(opener, handler, AddressOf MarcaT15B)
-            If Db.Scalar(consulta) = valor Then Exit For
-        Next
-    End Sub
-
-    ' In frm_aplicar_horarios: ticks T15B's partition and leaves with Salir, answering Yes.
-    Private Shared Sub MarcaT15B(ap As Tellatra.frm_aplicar_horarios)
-        ap.ListView1.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "T15B").Checked = True
-        ContestaSi = True
-        Pulsa(ap, "SalirToolStripMenuItem_Click")
-        ContestaSi = False
+    ' Opens frm_aplicar_horarios through the opener, ticks T15B's partition and leaves with Salir, answering Yes.
+    Private Shared Sub AplicaT15B(opener As Object, handler As String)
+        Abre(Of Tellatra.frm_aplicar_horarios)(opener, handler, Sub(ap)
+                                                                   ap.ListView1.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "T15B").Checked = True
+                                                                   Pregunta(Sub() Pulsa(ap, "SalirToolStripMenuItem_Click"), "Yes")
+                                                               End Sub)
     End Sub
 
     <Fact>

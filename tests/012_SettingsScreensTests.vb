@@ -29,48 +29,13 @@ Public Class SettingsScreensTests
         Db.Exec("delete from historia where cuenta_mst = 'T19S' or descripcion like '%T19S%' or descripcion like '%TABLA 97 - %'", "aud_tellatra")
     End Sub
 
-    Private Shared Sub DesdeMenu(Of T As Form)(menu As String, llena As Action(Of T))
-        Modal(Of T)(Monitor, menu, llena)
-    End Sub
-
-    ' The operator answers the dialogs the action raises, in order: a message box by the button named, a file
-    ' dialog by the path, an input box by the text. The shared responder closes message boxes every 300 ms, so the
-    ' action starts right after it has closed one of ours. Every answer must have been asked for.
-    Private Shared Sub Pregunta(accion As Action, ParamArray respuestas As String())
-        MsgBox("T19S")
-        Dim pendientes As New Queue(Of String)(respuestas)
-        Dim t As New Thread(Sub()
-                                Dim hasta As Date = Now.AddSeconds(30)
-                                While pendientes.Count > 0 AndAlso Now < hasta
-                                    Thread.Sleep(10)
-                                    Ui.Invoke(Sub()
-                                                  Dim f As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso x.Modal AndAlso (x.GetType() Is GetType(Form) OrElse {"MessageBoxForm", "DialogForm"}.Contains(x.GetType().Name)))
-                                                  If f Is Nothing Then Return
-                                                  Dim r As String = pendientes.Dequeue()
-                                                  If f.GetType().Name = "MessageBoxForm" Then
-                                                      f.Controls.OfType(Of Button).First(Function(b) b.Text = r).PerformClick()
-                                                  ElseIf f.GetType().Name = "DialogForm" Then
-                                                      f.Controls.OfType(Of ComboBox).First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = r
-                                                      f.AcceptButton.PerformClick()
-                                                  Else
-                                                      f.Controls.OfType(Of TextBox).First().Text = r
-                                                      f.AcceptButton.PerformClick()
-                                                  End If
-                                              End Sub)
-                                End While
-                            End Sub) With {.IsBackground = True}
-        t.Start()
-        accion()
-        Assert.Empty(pendientes)
-    End Sub
-
     <Fact>
     Public Sub T19SCodeTableScreenCreatesATableAndSavesACode()
         Db.Exec("delete from tablas where tabla = '97'")
         Db.Exec("delete from tabla where tabla = '97'")
         Db.Exec("insert into tipos (nombre) values ('T19S TIPO')")
         Try
-            DesdeMenu(Of Tellatra.frm_tabla)("TablasDeEventosToolStripMenuItem_Click", Sub(f)
+            Modal(Of Tellatra.frm_tabla)(Monitor, "TablasDeEventosToolStripMenuItem_Click", Sub(f)
                                                                                    f.ComboBox1.Text = "97"
                                                                                    Pregunta(Sub() Llama(f, "ComboBox1_Leave", f.ComboBox1, EventArgs.Empty), "Yes", "T19S TABLA")
                                                                                    f.ComboBox2.Text = "E130"
@@ -95,7 +60,7 @@ Public Class SettingsScreensTests
         Db.Exec("insert into tablas (tabla) values ('97')")
         Try
             Dim etiqueta As String = Nothing
-            DesdeMenu(Of Tellatra.frm_tabla)("TablasDeEventosToolStripMenuItem_Click", Sub(f)
+            Modal(Of Tellatra.frm_tabla)(Monitor, "TablasDeEventosToolStripMenuItem_Click", Sub(f)
                                                                                    Pregunta(Sub() f.ComboBox1.SelectedItem = "97", "Yes", "T19S NOMBRE")
                                                                                    etiqueta = f.Label7.Text
                                                                                End Sub)
@@ -111,7 +76,7 @@ Public Class SettingsScreensTests
     Public Sub T19SOperatorScreenAddsAnOperatorWithHisRights()
         Try
             Dim listado As Boolean
-            DesdeMenu(Of Tellatra.frm_opr)("OToolStripMenuItem_Click", Sub(f)
+            Modal(Of Tellatra.frm_opr)(Monitor, "OToolStripMenuItem_Click", Sub(f)
                                                                        f.ComboBox1.SelectedItem = "977"
                                                                        f.TextBox2.Text = "T19S NUEVO"
                                                                        f.TextBox3.Text = "2"
@@ -134,7 +99,7 @@ Public Class SettingsScreensTests
         Db.Exec("delete from tabla where tabla = '97'")
         Db.Exec("insert into tablas (tabla, nombre) values ('97', 'T19S TABLA')")
         Try
-            DesdeMenu(Of Tellatra.frm_tabla)("TablasDeEventosToolStripMenuItem_Click", Sub(f)
+            Modal(Of Tellatra.frm_tabla)(Monitor, "TablasDeEventosToolStripMenuItem_Click", Sub(f)
                                                                                    f.ComboBox1.SelectedItem = "97"
                                                                                    f.ComboBox2.Text = "E131"
                                                                                    f.TextBox2.Text = "T19S SIN TIPO"
@@ -153,7 +118,7 @@ Public Class SettingsScreensTests
         Db.Exec("drop table if exists smtp_t19s")
         Db.Exec("create table smtp_t19s as select * from smtp")
         Try
-            DesdeMenu(Of Tellatra.Frm_smtp)("CorreoElectronicotoolstripmenuitem_Click", Sub(f)
+            Modal(Of Tellatra.Frm_smtp)(Monitor, "CorreoElectronicotoolstripmenuitem_Click", Sub(f)
                                                                                    f.TextBox1.Text = "127.0.0.1"
                                                                                    f.TextBox2.Text = "2525"
                                                                                    f.TextBox3.Text = "central"
@@ -184,7 +149,7 @@ Public Class SettingsScreensTests
         End Using
         Try
             Dim mostrado As Boolean
-            DesdeMenu(Of Tellatra.Frm_img_logo)("LogoTellatraToolStripMenuItem_Click", Sub(f)
+            Modal(Of Tellatra.Frm_img_logo)(Monitor, "LogoTellatraToolStripMenuItem_Click", Sub(f)
                                                                                    Pregunta(Sub() Llama(f, "Button1_Click", f.Button1, EventArgs.Empty), archivo)
                                                                                    mostrado = f.PictureBox1.Image IsNot Nothing
                                                                                End Sub)
@@ -206,7 +171,7 @@ Public Class SettingsScreensTests
         Db.Exec("insert into polling (cuenta, activo) values ('T19S', 'True')")
         Try
             Dim listado As Boolean
-            DesdeMenu(Of Tellatra.frm_desh)("DesactivarCuentasToolStripMenuItem_Click", Sub(f)
+            Modal(Of Tellatra.frm_desh)(Monitor, "DesactivarCuentasToolStripMenuItem_Click", Sub(f)
                                                                                     f.TextBox1.Text = "T19S"
                                                                                     Llama(f, "Button1_Click", f.Button1, EventArgs.Empty)
                                                                                     listado = f.ListView1.Items.Cast(Of ListViewItem).Any(Function(i) i.SubItems(2).Text = "T19S" AndAlso i.SubItems(3).Text = "T19S CASA")
@@ -214,7 +179,7 @@ Public Class SettingsScreensTests
             Assert.True(listado)
             Assert.Equal("1 T19S CASA", Db.Scalar("select concat(count(*), ' ', max(nom_cuenta)) from deshabilitada where cuenta_mst = 'T19S'"))
             Assert.Equal("False", Db.Scalar("select activo from polling where cuenta = 'T19S'"))
-            DesdeMenu(Of Tellatra.frm_desh)("DesactivarCuentasToolStripMenuItem_Click", Sub(f)
+            Modal(Of Tellatra.frm_desh)(Monitor, "DesactivarCuentasToolStripMenuItem_Click", Sub(f)
                                                                                     Dim item As ListViewItem = f.ListView1.Items.Cast(Of ListViewItem).First(Function(i) i.SubItems(2).Text = "T19S")
                                                                                     item.Selected = True
                                                                                     f.ListView1.FocusedItem = item
@@ -264,7 +229,7 @@ Public Class SettingsScreensTests
     <Fact>
     Public Sub T19SRegistrationRefusesASerialThatIsNotThisMachines()
         Dim empresa As String = Nothing
-        DesdeMenu(Of Tellatra.frm_misc)("MiscelaneasToolStripMenuItem_Click",
+        Modal(Of Tellatra.frm_misc)(Monitor, "MiscelaneasToolStripMenuItem_Click",
                   Sub(m) Modal(Of Tellatra.frm_reg)(m, "RegistroToolStripMenuItem_Click", Sub(f)
                                                                                              Pregunta(Sub() Llama(f, "RegistroToolStripMenuItem_Click", f, EventArgs.Empty), "Yes", "T19S EMPRESA", "T19S-SERIE")
                                                                                              empresa = f.Label4.Text
@@ -302,7 +267,7 @@ Public Class SettingsScreensTests
                                  End Sub) With {.IsBackground = True}
         lector.Start()
         Try
-            DesdeMenu(Of Tellatra.Frm_pruebas)("PruebasToolStripMenuItem_Click", Sub(f) Llama(f, "Button1_Click", f.Button1, EventArgs.Empty))
+            Modal(Of Tellatra.Frm_pruebas)(Monitor, "PruebasToolStripMenuItem_Click", Sub(f) Llama(f, "Button1_Click", f.Button1, EventArgs.Empty))
             Assert.Equal("True Conectado", Db.Scalar("select concat(modem_estado, ' ', modem_mensaje) from puerto"))
             Assert.Equal("4 50000000078E13400001", Db.Scalar("select concat(count(*), ' ', max(left(trama, 20))) from receiber_serial where id > " & ultimo & " and canal = 'S-MODEM' and tipo = '1'"))
             Assert.True(Db.WaitFor(Function()

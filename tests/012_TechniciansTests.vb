@@ -47,60 +47,6 @@ Public Class TechniciansTests
         End If
     End Sub
 
-    ' Modal of TellatraUi for an opener called with other arguments than (sender, EventArgs).
-    Private Shared Sub Abre(Of T As Form)(accion As Action, llena As Action(Of T))
-        Dim fallo As Exception = Nothing
-        Dim hecho As Boolean = False
-        En(Sub()
-               Dim reloj As New System.Windows.Forms.Timer With {.Interval = 200}
-               AddHandler reloj.Tick, Sub()
-                                          Dim f As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
-                                          If hecho OrElse f Is Nothing OrElse Not f.Visible Then Return
-                                          hecho = True
-                                          reloj.Stop()
-                                          Try
-                                              llena(f)
-                                          Catch ex As Exception
-                                              fallo = ex
-                                          Finally
-                                              If Not f.IsDisposed AndAlso f.Visible Then f.Close()
-                                          End Try
-                                      End Sub
-               reloj.Start()
-               accion()
-               reloj.Dispose()
-           End Sub)
-        If fallo IsNot Nothing Then Throw New Exception(fallo.Message, fallo)
-        Assert.True(hecho)
-    End Sub
-
-    ' The operator answers the next question box (MsgBox Yes/No, InputBox) while accion runs: Yes, or the text.
-    Private Shared Sub Responde(accion As Action, Optional texto As String = Nothing)
-        ' (Before TellatraUi's answerer, which closes message boxes every 300 ms, answers it with OK.)
-        Dim reloj As New System.Windows.Forms.Timer With {.Interval = 10}
-        AddHandler reloj.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) (x.Visible OrElse x.GetType().Name = "MessageBoxForm") AndAlso Not x.GetType().FullName.StartsWith("Tellatra.")).ToList()
-                                       Dim controles = f.Controls.Cast(Of Control)().ToList()
-                                       If texto IsNot Nothing Then
-                                           Dim caja = controles.OfType(Of TextBox)().FirstOrDefault()
-                                           If caja Is Nothing OrElse f.AcceptButton Is Nothing Then Continue For
-                                           caja.Text = texto
-                                           CType(f.AcceptButton, Button).PerformClick()
-                                       Else
-                                           If f.GetType().Name <> "MessageBoxForm" OrElse Not controles.OfType(Of Button)().Any(Function(b) b.Text = "Yes") Then Continue For
-                                           f.DialogResult = DialogResult.Yes
-                                       End If
-                                       reloj.Stop()
-                                   Next
-                               End Sub
-        reloj.Start()
-        Try
-            accion()
-        Finally
-            reloj.Dispose()
-        End Try
-    End Sub
-
     ' The operator leaves the save dialog (once it has read its folder) with the file name the screen put in it.
     Private Shared Sub Guarda(accion As Action)
         Dim visto As Date = Date.MaxValue
@@ -124,7 +70,7 @@ Public Class TechniciansTests
 
     Private Shared Sub Tecnico(f As Tellatra.Frm_averia)
         ' The board's Technicians menu opens Frm_tecnicos; the technician saved there is offered on close.
-        Abre(Of Tellatra.Frm_tecnicos)(Sub() Llama(f, "ToolStripMenuItem1_Click", f, EventArgs.Empty),
+        Modal(Of Tellatra.Frm_tecnicos)(Sub() Llama(f, "ToolStripMenuItem1_Click", f, EventArgs.Empty),
                                        Sub(t)
                                            t.TextBox1.Text = "T19T TECNICO"
                                            t.TextBox2.Text = "0990000019"
@@ -190,9 +136,9 @@ Public Class TechniciansTests
                                           f.ListView1.FocusedItem = item
                                           Llama(f, "ListView1_DoubleClick", f.ListView1, EventArgs.Empty)
                                           Assert.Equal("CAMBIAR BATERIA", f.TextBox1.Text)
-                                          Responde(Sub() Llama(f, "Button2_Click", f.Button2, EventArgs.Empty), "BATERIA CAMBIADA")
+                                          Pregunta(Sub() Llama(f, "Button2_Click", f.Button2, EventArgs.Empty), "BATERIA CAMBIADA")
                                           ' The board's report: archived tasks of today for the client, to Excel.
-                                          Abre(Of Tellatra.Frm_rep_averia)(Sub() Llama(f, "ReportesToolStripMenuItem_Click", f, EventArgs.Empty),
+                                          Modal(Of Tellatra.Frm_rep_averia)(Sub() Llama(f, "ReportesToolStripMenuItem_Click", f, EventArgs.Empty),
                                                                            Sub(r)
                                                                                r.ComboBox1.SelectedItem = Cliente
                                                                                r.CheckBox1.Checked = True
@@ -200,7 +146,7 @@ Public Class TechniciansTests
                                                                                Guarda(Sub() Llama(r, "Button1_Click", r.Button1, EventArgs.Empty))
                                                                            End Sub)
                                           ' Without Excel, the same rows go to the reporte_averia report.
-                                          Abre(Of Tellatra.Frm_rep_averia)(Sub() Llama(f, "ReportesToolStripMenuItem_Click", f, EventArgs.Empty),
+                                          Modal(Of Tellatra.Frm_rep_averia)(Sub() Llama(f, "ReportesToolStripMenuItem_Click", f, EventArgs.Empty),
                                                                            Sub(r)
                                                                                r.ComboBox1.SelectedItem = Cliente
                                                                                r.CheckBox1.Checked = False
@@ -238,7 +184,7 @@ Public Class TechniciansTests
                                                  Db.Exec("insert into operador (indice, nombre) select 919, 'T19T OPERADOR' from dual where not exists (select 1 from operador where indice = 919)")
                                                  If f.ComboBox3.FindStringExact("T19T OPERADOR") < 0 Then f.actualiza_cb3()
                                                  f.ComboBox3.SelectedItem = "T19T OPERADOR"
-                                                 Responde(Sub() Llama(f, "Button1_Click", f.Button1, EventArgs.Empty))
+                                                 Pregunta(Sub() Llama(f, "Button1_Click", f.Button1, EventArgs.Empty), "Yes")
                                              End Sub)
         Assert.Equal("CLIENTE T19T True", Db.Scalar("select concat(nombre, ' ', falla_ac_r) from registros where cuenta = 'T19T'", "mantenimiento"))
         Assert.Equal("001 True", Db.Scalar("select concat(zona, ' ', prueba_r) from zonas where cuenta_mst = 'T19T'", "mantenimiento"))
@@ -249,7 +195,7 @@ Public Class TechniciansTests
                Dim item = lista.ListView1.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "T19T")
                item.Selected = True
                lista.ListView1.FocusedItem = item
-               Responde(Sub() Llama(lista, "Button2_Click", lista.Button2, EventArgs.Empty))
+               Pregunta(Sub() Llama(lista, "Button2_Click", lista.Button2, EventArgs.Empty), "Yes")
            End Sub)
         Assert.Equal("0", Db.Scalar("select count(*) from registros where cuenta = 'T19T'", "mantenimiento"))
     End Sub
@@ -266,7 +212,7 @@ Public Class TechniciansTests
                                                                              Dim item = sy.ListView1.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "T19T CENTRAL")
                                                                              item.Selected = True
                                                                              sy.ListView1.FocusedItem = item
-                                                                             Abre(Of Tellatra.frm_device)(Sub() Llama(sy, "ContextMenuStrip1_ItemClicked", sy.ContextMenuStrip1, New ToolStripItemClickedEventArgs(New ToolStripMenuItem("Dispositivos"))),
+                                                                             Modal(Of Tellatra.frm_device)(Sub() Llama(sy, "ContextMenuStrip1_ItemClicked", sy.ContextMenuStrip1, New ToolStripItemClickedEventArgs(New ToolStripMenuItem("Dispositivos"))),
                                                                                                           Sub(dv)
                                                                                                               dv.TextBox1.Text = "T19T CAMARA"
                                                                                                               dv.TextBox2.Text = "HIK"

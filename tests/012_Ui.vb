@@ -83,28 +83,67 @@ Public Module TellatraUi
     ' Opens a modal screen through a handler of the opener (a menu item, a button); once it shows, llena fills it and
     ' presses what the operator presses, then the screen is closed if it is still open.
     Public Sub Modal(Of T As Form)(opener As Object, handler As String, llena As Action(Of T))
+        Modal(Sub() Llama(opener, handler, opener, EventArgs.Empty), llena)
+    End Sub
+
+    ' The same for an opener called with other arguments. Mono may stop running WinForms timers in a later modal loop,
+    ' so a thread timer also posts the work every 2 s.
+    Public Sub Modal(Of T As Form)(abre As Action, llena As Action(Of T))
         Dim fallo As Exception = Nothing
         Dim hecho As Boolean = False
-        En(Sub()
-               Dim reloj As New System.Windows.Forms.Timer With {.Interval = 200}
-               AddHandler reloj.Tick, Sub()
-                                          Dim f As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
-                                          If hecho OrElse f Is Nothing OrElse Not f.Visible Then Return
-                                          hecho = True
-                                          reloj.Stop()
-                                          Try
-                                              llena(f)
-                                          Catch ex As Exception
-                                              fallo = ex
-                                          Finally
-                                              If Not f.IsDisposed AndAlso f.Visible Then f.Close()
-                                          End Try
-                                      End Sub
-               reloj.Start()
-               Llama(opener, handler, opener, EventArgs.Empty)
-               reloj.Dispose()
-           End Sub)
+        Dim trabaja As Action = Sub()
+                                    Dim f As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible)
+                                    If hecho OrElse f Is Nothing Then Return
+                                    hecho = True
+                                    Try
+                                        llena(f)
+                                    Catch ex As Exception
+                                        fallo = ex
+                                    Finally
+                                        If Not f.IsDisposed AndAlso f.Visible Then f.Close()
+                                    End Try
+                                End Sub
+        Using respaldo As New Threading.Timer(Sub() Ui.BeginInvoke(trabaja), Nothing, 2000, 2000)
+            En(Sub()
+                   Dim reloj As New System.Windows.Forms.Timer With {.Interval = 200}
+                   AddHandler reloj.Tick, Sub() trabaja()
+                   reloj.Start()
+                   abre()
+                   reloj.Dispose()
+               End Sub)
+        End Using
         If fallo IsNot Nothing Then Throw New Exception(fallo.Message, fallo)
         Assert.True(hecho)
+    End Sub
+
+    ' The operator answers the dialogs the action raises, in order: a message box by the button named, a file
+    ' dialog by the path, an input box by the text. The shared responder closes message boxes every 300 ms, so the
+    ' action starts right after it has closed one of ours. Every answer must have been asked for.
+    Public Sub Pregunta(accion As Action, ParamArray respuestas As String())
+        MsgBox("T19S")
+        Dim pendientes As New Queue(Of String)(respuestas)
+        Dim t As New Thread(Sub()
+                                Dim hasta As Date = Now.AddSeconds(30)
+                                While pendientes.Count > 0 AndAlso Now < hasta
+                                    Thread.Sleep(10)
+                                    Ui.Invoke(Sub()
+                                                  Dim f As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso x.Modal AndAlso (x.GetType() Is GetType(Form) OrElse {"MessageBoxForm", "DialogForm"}.Contains(x.GetType().Name)))
+                                                  If f Is Nothing Then Return
+                                                  Dim r As String = pendientes.Dequeue()
+                                                  If f.GetType().Name = "MessageBoxForm" Then
+                                                      f.Controls.OfType(Of Button).First(Function(b) b.Text = r).PerformClick()
+                                                  ElseIf f.GetType().Name = "DialogForm" Then
+                                                      f.Controls.OfType(Of ComboBox).First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = r
+                                                      f.AcceptButton.PerformClick()
+                                                  Else
+                                                      f.Controls.OfType(Of TextBox).First().Text = r
+                                                      f.AcceptButton.PerformClick()
+                                                  End If
+                                              End Sub)
+                                End While
+                            End Sub) With {.IsBackground = True}
+        t.Start()
+        accion()
+        Assert.Empty(pendientes)
     End Sub
 End Module
