@@ -35,11 +35,20 @@ Public Module TellatraUi
             If f.GetType().Name = "MessageBoxForm" Then
                 Avisos += 1
                 f.Close()
-            ElseIf f.Visible AndAlso Cierra.Contains(f.Name) Then
+            ElseIf f.Visible AndAlso Cierra.Contains(f.Name) AndAlso Leido(f) Then
                 f.Close()
             End If
         Next
     End Sub
+
+    ' A file dialog reads its folder on a worker thread, which fails the process if the dialog is gone before it ends:
+    ' a form counts as read once it has shown for 2 s.
+    Private ReadOnly Vistos As New Dictionary(Of Form, Date)
+
+    Private Function Leido(f As Form) As Boolean
+        If Not Vistos.ContainsKey(f) Then Vistos(f) = Now
+        Return Now >= Vistos(f).AddSeconds(2)
+    End Function
 
     ' The program reads its dates as dd/MM/yyyy: frmpass_Load gives its threads es-ES, the culture of the
     ' operators' machines (an Invoke runs in the caller's culture, so it is set there).
@@ -128,7 +137,7 @@ Public Module TellatraUi
                                     Thread.Sleep(10)
                                     Ui.Invoke(Sub()
                                                   Dim f As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso x.Modal AndAlso (x.GetType() Is GetType(Form) OrElse {"MessageBoxForm", "DialogForm"}.Contains(x.GetType().Name)))
-                                                  If f Is Nothing Then Return
+                                                  If f Is Nothing OrElse (f.GetType().Name = "DialogForm" AndAlso Not Leido(f)) Then Return
                                                   Dim r As String = pendientes.Dequeue()
                                                   If f.GetType().Name = "MessageBoxForm" Then
                                                       f.Controls.OfType(Of Button).First(Function(b) b.Text = r).PerformClick()
