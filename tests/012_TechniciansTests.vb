@@ -47,27 +47,6 @@ Public Class TechniciansTests
         End If
     End Sub
 
-    ' The operator leaves the save dialog (once it has read its folder) with the file name the screen put in it.
-    Private Shared Sub Guarda(accion As Action)
-        Dim visto As Date = Date.MaxValue
-        Dim reloj As New System.Windows.Forms.Timer With {.Interval = 200}
-        AddHandler reloj.Tick, Sub()
-                                   Dim f = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso Not x.GetType().FullName.StartsWith("Tellatra."))
-                                   If f Is Nothing Then Return
-                                   If visto = Date.MaxValue Then visto = Now
-                                   If Now < visto.AddSeconds(2) Then Return
-                                   reloj.Stop()
-                                   Dim cancela = f.Controls.Cast(Of Control).SelectMany(Function(c) c.Controls.Cast(Of Control)().Concat({c})).OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "Cancel")
-                                   If cancela IsNot Nothing Then cancela.PerformClick() Else f.Close()
-                               End Sub
-        reloj.Start()
-        Try
-            accion()
-        Finally
-            reloj.Dispose()
-        End Try
-    End Sub
-
     Private Shared Sub Tecnico(f As Tellatra.Frm_averia)
         ' The board's Technicians menu opens Frm_tecnicos; the technician saved there is offered on close.
         Modal(Of Tellatra.Frm_tecnicos)(Sub() Llama(f, "ToolStripMenuItem1_Click", f, EventArgs.Empty),
@@ -143,7 +122,9 @@ Public Class TechniciansTests
                                                                                r.ComboBox1.SelectedItem = Cliente
                                                                                r.CheckBox1.Checked = True
                                                                                r.SaveFileDialog1.FileName = archivo
-                                                                               Guarda(Sub() Llama(r, "Button1_Click", r.Button1, EventArgs.Empty))
+                                                                               ' The operator leaves the save dialog with the file name the screen put in it.
+                                                                               Cierra.Add("")
+                                                                               Llama(r, "Button1_Click", r.Button1, EventArgs.Empty)
                                                                            End Sub)
                                           ' Without Excel, the same rows go to the reporte_averia report.
                                           Modal(Of Tellatra.Frm_rep_averia)(Sub() Llama(f, "ReportesToolStripMenuItem_Click", f, EventArgs.Empty),
