@@ -35,6 +35,8 @@ sqlite3 "$settings" "CREATE TABLE IF NOT EXISTS serv_com (campo_srv VARCHAR(255)
 cp 012_Tellatra/sounds/s*.wav /usr/share/tellatra/
 # Mono's file dialogs open in the user's Desktop folder and refuse every name while it is missing.
 mkdir -p "$HOME/Desktop"
+# 001 saves the zone cameras' snapshots in %SystemDrive%/sitios/tellatra/images (the system drive is / here).
+mkdir -p /sitios/tellatra/images
 # 012 starts the GPS map program from %ProgramData%\tellatra.
 for f in Rastreador_GPS_Gmap_Tellatra.exe Rastreador_GPS_Gmap_Tellatra.exe.config ADODB.dll GMap.NET.WindowsForms.dll System.Resources.Extensions.dll; do
   ln -sf "$(pwd)/bin/$f" /usr/share/tellatra/

@@ -89,14 +89,46 @@ Public Class EventosTellatraTests
         Db.Exec("insert into horario (cuenta_mst,num_part,activo1,activo2" & columnas & ") values ('9E01','001','True','False'" & valores & ")")
     End Sub
 
+    ' With the mobile app's schema (db_app, as 012's carga_db_app creates it) and a camera on the zone, served by the
+    ' photo server stand-in: the notice also writes the app's row and saves the snapshot in the station's images folder.
     <Fact>
     Public Sub Alarma_con_zona_queda_pendiente_y_avisa()
-        Trama("5011 189E01E13001003")
-        Assert.True(Llega("select count(*) from temporales where cuenta_mst = '9E01'"))
-        Assert.Equal("CLIENTE PRUEBA|OFICINA|ROBO|1|E130 - (S1)|PUERTA PRINCIPAL - (3)|A|901|LLAMAR A LA POLICIA|01|1|001",
-                     Fila("select concat_ws('|',nom_cuenta,particion,tipo,prioridad,codigo,descripcion,estado,color,procedimiento,receptor,linea,num_part) from temporales where cuenta_mst = '9E01'"))
-        Assert.True(Llega("select count(*) from correos where cuenta = '9E01' and mail = 'dueno@example.com' and tipo = 'ROBO'"))
-        Assert.True(Llega("select count(*) from whats_msj where cuenta = '9E01' and num_sms1 = '5550001' and service = 'Whatsapp'"))
+        Db.Exec("create database if not exists db_app")
+        Db.Exec("CREATE TABLE if not exists eventos_reportados (id  serial,codigo  VARCHAR(100)  NULL,descripcion  text  NULL,fecha_reporte  VARCHAR(20)  NULL,particion VARCHAR(100)  NULL,tipo VARCHAR(100)  NULL,num_part VARCHAR(10)  NULL,hora_reporte time,cuenta  VARCHAR(100)  NULL,fecha_creacion  datetime,id_evento  int(11)  NULL,nom_cuenta  varchar(150)  NULL,tabla  varchar(150)  NULL)", "db_app")
+        Db.Exec("delete from eventos_reportados where cuenta like '9E%'", "db_app")
+        Dim imagenes As String = "/sitios/tellatra/images"
+        For Each viejo As String In IO.Directory.GetFiles(imagenes, "9E01-*.jpg")
+            IO.File.Delete(viejo)
+        Next
+        Dim camara As String = IO.Path.Combine(IO.Path.GetTempPath(), "camara_9E01")
+        Dim foto As Byte() = {&HFF, &HD8, &HFF, &HE0, 1, 2, 3, &HFF, &HD9}
+        IO.Directory.CreateDirectory(camara)
+        IO.File.WriteAllBytes(IO.Path.Combine(camara, "snapshot.jpg"), foto)
+        Dim servidor As Process = Process.Start(New ProcessStartInfo("mono", """" & IO.Path.Combine(IO.Path.GetDirectoryName(GetType(EventosTellatraTests).Assembly.Location), "ImageServer.exe") & """ 18001 " & camara) With {.UseShellExecute = False})
+        Db.Exec("update zonas set url_cam = 'http://127.0.0.1:18001/images/snapshot.jpg', url_user = 'admin', url_pass = 'clave' where cuenta_mst = '9E01'")
+        Try
+            Db.WaitFor(Function()
+                           Using cliente As New Net.Sockets.TcpClient()
+                               cliente.Connect("127.0.0.1", 18001)
+                               Return True
+                           End Using
+                       End Function, 10)
+            Trama("5011 189E01E13001003")
+            Assert.True(Llega("select count(*) from temporales where cuenta_mst = '9E01'"))
+            Assert.Equal("CLIENTE PRUEBA|OFICINA|ROBO|1|E130 - (S1)|PUERTA PRINCIPAL - (3)|A|901|LLAMAR A LA POLICIA|01|1|001",
+                         Fila("select concat_ws('|',nom_cuenta,particion,tipo,prioridad,codigo,descripcion,estado,color,procedimiento,receptor,linea,num_part) from temporales where cuenta_mst = '9E01'"))
+            Assert.True(Llega("select count(*) from correos where cuenta = '9E01' and mail = 'dueno@example.com' and tipo = 'ROBO'"))
+            Assert.True(Llega("select count(*) from whats_msj where cuenta = '9E01' and num_sms1 = '5550001' and service = 'Whatsapp'"))
+            Assert.True(Llega("select count(*) from eventos_reportados where cuenta = '9E01' and codigo = 'E130' and tipo = 'ROBO' and date(fecha_creacion) = curdate()", "db_app"))
+            ' The mail's image link (/images/<file>) names the snapshot saved in the images folder.
+            Dim enlace As String = Fila("select url_cam from correos where cuenta = '9E01'")
+            Assert.StartsWith("/images/9E01-" & Format(Now, "yyyy-MM-dd"), enlace)
+            Assert.True(Db.WaitFor(Function() IO.File.ReadAllBytes(imagenes & enlace.Substring("/images".Length)).SequenceEqual(foto), 20))
+        Finally
+            servidor.Kill()
+            servidor.WaitForExit()
+            Db.Exec("update zonas set url_cam = null, url_user = null, url_pass = null where cuenta_mst = '9E01'")
+        End Try
     End Sub
 
     <Fact>

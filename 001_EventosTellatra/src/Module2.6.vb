@@ -18,11 +18,11 @@ Partial Module Module2
                 ' carga_db receives the new, unopened connection object and the schema name, and
                 ' the insert runs only when it reports True. The ten values passed below fill the
                 ' placeholders strictly by position, with the date as yyyy-MM-dd, the time as
-                ' HH:mm:ss and fecha_creacion as dd-MM-yyyy HH:mm:ss.
+                ' HH:mm:ss and fecha_creacion as yyyy-MM-dd HH:mm:ss.
                 If carga_db(scnn, "db_app") = True Then
                     'carga todos los eventos en tabla eventos reportados, 
                     'la tabla eventos reportados para la db_app se vacia constantemente en la consulta de estados de alarma db_universal,
-                    ejecuta_insert(scnn, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m0, descripcion_CDB_m0, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), cuenta_CDB_m0, Format(Now.ToUniversalTime.ToLocalTime, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m0, num_part_CDB_m0, particion_CDB_m0, tipo_CDB_m0)
+                    ejecuta_insert(scnn, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m0, descripcion_CDB_m0, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), cuenta_CDB_m0, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd HH:mm:ss"), nom_cuenta_CDB_m0, num_part_CDB_m0, particion_CDB_m0, tipo_CDB_m0)
                 End If
             End If
             ' A State above zero means the object is still open. In a single-line If, the

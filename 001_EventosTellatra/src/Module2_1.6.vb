@@ -23,9 +23,9 @@ Partial Module Module2_1
                 If carga_db(dbs_app, "db_app") Then
                     ' The ten question marks are bound in order to the ten values that follow, so
                     ' the column list and the argument list must stay aligned. fecha_reporte is
-                    ' year-month-day and fecha_creacion is day-month-year with the time appended,
-                    ' so the two columns are not in the same text format.
-                    ejecuta_con_parametros(dbs_app, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m1, descripcion_CDB_m1, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), cuenta_CDB_m1, Format(Now.ToUniversalTime.ToLocalTime, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m1, num_part_CDB_m1, particion_CDB_m1, tipo_CDB_m1)
+                    ' year-month-day and fecha_creacion is year-month-day with the time appended,
+                    ' the form a datetime column takes.
+                    ejecuta_con_parametros(dbs_app, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m1, descripcion_CDB_m1, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), cuenta_CDB_m1, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd HH:mm:ss"), nom_cuenta_CDB_m1, num_part_CDB_m1, particion_CDB_m1, tipo_CDB_m1)
                 End If
 
             End If

@@ -20,9 +20,9 @@ Module Module2_2
                 If carga_db(dbs_MVIA_E_CDB_m2, "db_app") = True Then
                     ' Ten values fill the ten placeholders from left to right. The report date is
                     ' formatted yyyy-MM-dd and the time HH:mm:ss. The fecha_creacion value holds
-                    ' both in dd-MM-yyyy HH:mm:ss order. All of them come from the local clock at
+                    ' both in yyyy-MM-dd HH:mm:ss order. All of them come from the local clock at
                     ' the moment of the call.
-                    ejecuta_sql_param(dbs_MVIA_E_CDB_m2, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m2, descripcion_CDB_m2, Format(Now.ToUniversalTime.ToLocalTime(), "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), cuenta_CDB_m2, Format(Now.ToUniversalTime.ToLocalTime(), "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m2, num_part_CDB_m2, particion_CDB_m2, tipo_CDB_m2)
+                    ejecuta_sql_param(dbs_MVIA_E_CDB_m2, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m2, descripcion_CDB_m2, Format(Now.ToUniversalTime.ToLocalTime(), "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), cuenta_CDB_m2, Format(Now.ToUniversalTime.ToLocalTime(), "yyyy-MM-dd HH:mm:ss"), nom_cuenta_CDB_m2, num_part_CDB_m2, particion_CDB_m2, tipo_CDB_m2)
                 End If
             End If
 

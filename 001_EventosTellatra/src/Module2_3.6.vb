@@ -29,7 +29,7 @@ Module Module2_3
                     ' Ten values fill the ten "?" placeholders in column order. The three time
                     ' stamps come from Now converted to UTC and back, which gives the local clock.
                     ' fecha_reporte is year-month-day with dashes, hora_reporte is 24-hour
-                    ' HH:mm:ss, and fecha_creacion puts day first and then the time, in one
+                    ' HH:mm:ss, and fecha_creacion puts year first and then the time, in one
                     ' string.
                     ejecuta_insert_param(conn, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)",
                                  codigo_CDB_m3,
@@ -37,7 +37,7 @@ Module Module2_3
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
                                  Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  cuenta_CDB_m3,
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd-MM-yyyy HH:mm:ss"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd HH:mm:ss"),
                                  nom_cuenta_CDB_m3,
                                  num_part_CDB_m3,
                                  particion_CDB_m3,
