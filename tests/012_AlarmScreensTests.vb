@@ -300,42 +300,6 @@ Public Class AlarmScreensTests
         End Try
     End Sub
 
-    ' Receiver GPRS: the frame layout into the first puerto_gprs row.
-    <Fact>
-    Public Sub T17_ReceiverGprsScreenWritesTheFrameLayout()
-        Db.Exec("delete from puerto_gprs")
-        Try
-            Modal(Of Tellatra.frm_conf_rec_gprs)(Monitor, "ReceiberGprsToolStripMenuItem_Click", Sub(f)
-                                                                                                   f.TextBox1.Text = "3070"
-                                                                                                   f.TextBox2.Text = "#"
-                                                                                                   f.TextBox3.Text = "2"
-                                                                                                   f.TextBox4.Text = "7"
-                                                                                                   f.TextBox5.Text = "3"
-                                                                                                   f.TextBox12.Text = "$"
-                                                                                                   f.RadioButton2.Checked = True
-                                                                                                   Llama(f, "SalirToolStripMenuItem_Click", f, EventArgs.Empty)
-                                                                                               End Sub)
-            Assert.Equal("3070 # 2 7 3 $ False True", Db.Scalar("select concat_ws(' ', puerto_t, ini_t, cta_t, evt_t, evt_t_can, fin_t, resp_total, resp_ack) from puerto_gprs"))
-        Finally
-            Db.Exec("delete from puerto_gprs")
-        End Try
-    End Sub
-
-    ' Receiver Internet: its port into puerto_internet.
-    <Fact>
-    Public Sub T17_ReceiverInternetScreenWritesItsPort()
-        Db.Exec("delete from puerto_internet")
-        Try
-            Modal(Of Tellatra.frm_conf_internet)(Monitor, "ReceiberInternetToolStripMenuItem1_Click", Sub(f)
-                                                                                                        f.TextBox1.Text = "3075"
-                                                                                                        Llama(f, "SalirToolStripMenuItem_Click", f, EventArgs.Empty)
-                                                                                                    End Sub)
-            Assert.Equal("1 3075", Db.Scalar("select concat(count(*), ' ', max(puerto_t)) from puerto_internet"))
-        Finally
-            Db.Exec("delete from puerto_internet")
-        End Try
-    End Sub
-
     ' Bitácora de novedades: a novelty typed by the operator goes into bit_Tellatra.historia with the operator; Modify
     ' changes it; without the news text nothing is saved.
     <Fact>

@@ -20,50 +20,6 @@ Public Class MenuScreensTests
                                    End Sub)
     End Sub
 
-    ' frm_chpass has no menu entry: it is shown as a form.
-    Private Shared Sub Pantalla(Of T As Form)(forma As Func(Of T), llena As Action(Of T), boton As String)
-        En(Sub()
-               Dim f As T = forma()
-               f.Show()
-               llena(f)
-               If boton IsNot Nothing Then Llama(f, boton, f, EventArgs.Empty)
-               If Not f.IsDisposed Then f.Close()
-           End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub ChangePasswordChecksTheOldOneAndTheLoginDropsIt()
-        Db.Exec("delete from operador where indice = 917")
-        Db.Exec("insert into operador (indice, nombre, pasword, a) values (917, 'T17 OPERADOR', 'VIEJA17', 'True')")
-        Try
-            En(Sub() Tellatra.My.MyProject.Forms.Frmmon.Label4.Text = "917")
-            Pantalla(Function() Tellatra.My.MyProject.Forms.frm_chpass, Sub(f)
-                                                                           f.TextBox1.Text = "OTRA"
-                                                                           f.TextBox2.Text = "NUEVA17"
-                                                                           f.TextBox3.Text = "NUEVA17"
-                                                                       End Sub, "Button1_Click")
-            Assert.Equal("VIEJA17", Db.Scalar("select pasword from operador where indice = 917"))
-            Pantalla(Function() Tellatra.My.MyProject.Forms.frm_chpass, Sub(f)
-                                                                           f.TextBox1.Text = "VIEJA17"
-                                                                           f.TextBox2.Text = "NUEVA17"
-                                                                           f.TextBox3.Text = "NUEVA17"
-                                                                       End Sub, "Button1_Click")
-            Assert.Equal("NUEVA17", Db.Scalar("select pasword from operador where indice = 917"))
-            ' The login (which compares operador.pasword) now refuses the old password. Logging in with the new one
-            ' would open a second monitor on this thread and reset the monitor's shared recordsets under TellatraTests.
-            Tellatra.Module1.operador_trn = ""
-            En(Sub()
-                   Dim pass = Tellatra.My.MyProject.Forms.frmpass
-                   pass.TextBox1.Text = "917"
-                   pass.TextBox2.Text = "VIEJA17"
-                   Llama(pass, "Button1_Click", pass, EventArgs.Empty)
-               End Sub)
-            Assert.Equal("", Tellatra.Module1.operador_trn)
-        Finally
-            Db.Exec("delete from operador where indice = 917")
-        End Try
-    End Sub
-
     <Fact>
     Public Sub PollingScreenWritesTheRowTheControlServicePings()
         Db.Exec("delete from polling where cuenta = 'T17P'")

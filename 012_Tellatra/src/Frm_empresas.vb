@@ -62,9 +62,9 @@ Public Class Frm_empresas
             Dim cmd As New ADODB.Command
             cmd.ActiveConnection = dbs
             If id_empresa = "" Then
-                cmd.CommandText = "insert into empresas (" & String.Join(", ", columnas) & ", tls_mail_emp) values (" & String.Join(", ", Enumerable.Repeat("?", columnas.Length + 1)) & ")"
+                cmd.CommandText = "insert into empresas (nombre,correo,telefono,cta_ini,cta_fin,forwarding,whats_emp,tk_telegram_emp,mail_add_emp,mail_port_emp,user_mail_emp,pass_mail_emp,account_mail_emp,nm_emp_mail_emp,msj_txt_mail_emp,tls_mail_emp) values (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)"
             Else
-                cmd.CommandText = "update empresas set " & String.Join(" = ?, ", columnas) & " = ?, tls_mail_emp = ? where id = ?"
+                cmd.CommandText = "update empresas set nombre = ?, correo = ?, telefono = ?, cta_ini = ?, cta_fin = ?, forwarding = ?, whats_emp = ?, tk_telegram_emp = ?, mail_add_emp = ?, mail_port_emp = ?, user_mail_emp = ?, pass_mail_emp = ?, account_mail_emp = ?, nm_emp_mail_emp = ?, msj_txt_mail_emp = ?, tls_mail_emp = ? where id = ?"
             End If
             For i As Integer = 0 To columnas.Length - 1
                 cmd.Parameters.Append(cmd.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(caja(i).Text)), caja(i).Text))

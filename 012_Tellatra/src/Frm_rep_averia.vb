@@ -40,7 +40,11 @@ Public Class Frm_rep_averia
             If carga_errors_db("pizarra_hst") = False Then Exit Sub
             Dim cmd As New ADODB.Command
             cmd.ActiveConnection = dbs_err
-            cmd.CommandText = "select cliente,idtecnico,detalle,fecha,hora,fecha_r,hora_r,comentario from regis_piz where fecha_r between ? and ?" & If(ComboBox1.Text <> "", " and cliente = ?", "") & " order by fecha_r"
+            If ComboBox1.Text <> "" Then
+                cmd.CommandText = "select cliente,idtecnico,detalle,fecha,hora,fecha_r,hora_r,comentario from regis_piz where fecha_r between ? and ? and cliente = ? order by fecha_r"
+            Else
+                cmd.CommandText = "select cliente,idtecnico,detalle,fecha,hora,fecha_r,hora_r,comentario from regis_piz where fecha_r between ? and ? order by fecha_r"
+            End If
             cmd.Parameters.Append(cmd.CreateParameter("", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, 255, Format(DateTimePicker1.Value, "yyyy-MM-dd")))
             cmd.Parameters.Append(cmd.CreateParameter("", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, 255, Format(DateTimePicker2.Value, "yyyy-MM-dd")))
             If ComboBox1.Text <> "" Then cmd.Parameters.Append(cmd.CreateParameter("", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, 255, ComboBox1.Text))

@@ -141,9 +141,16 @@ Public Class Frm_vigilantes
         Try
             ListView1.Items.Clear()
             Dim rRs As New ADODB.Recordset
-            ' An empty argument lists every guard; vigilantes.empresa holds the company combo text as saved.
+            Dim empr As String = ""
+            If InStr(empresa, "-") > 0 Then
+                Dim pos As Integer = InStr(empresa, "-")
+                empr = Trim(Mid$(empresa, 1, pos - 1))
+            Else
+                empr = empresa
+            End If
+            ' An empty argument lists every guard. Rows hold the combo text "name - id" as saved, compared by its name.
             If empresa <> "" Then
-                rRs.Open(crea_comando(dbs_vigilancia, "select * from vigilantes where empresa = ?", empresa), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
+                rRs.Open(crea_comando(dbs_vigilancia, "select * from vigilantes where trim(substring_index(empresa, '-', 1)) = ?", empr), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Else
                 rRs.Open("select * from vigilantes", dbs_vigilancia, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             End If

@@ -29,7 +29,7 @@ Public Class frm_conf_rec_ip
             rst.Close()
             Dim cmd As New ADODB.Command
             cmd.ActiveConnection = dbs
-            cmd.CommandText = "update puerto_ip set " & String.Join(" = ?, ", columnas) & " = ?"
+            cmd.CommandText = "update puerto_ip set ip1 = ?, ip2 = ?, ip3 = ?, ip4 = ?, puerto = ?, ip5 = ?, ip6 = ?, ip7 = ?, ip8 = ?, puerto1 = ?"
             For i As Integer = 0 To 9
                 Dim valor As String = Me.Controls("TextBox" & (i + 1)).Text
                 cmd.Parameters.Append(cmd.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(valor)), valor))

@@ -34,9 +34,9 @@ Public Class frm_conf_whats
             Dim cmd As New ADODB.Command
             cmd.ActiveConnection = dbs
             If vacia Then
-                cmd.CommandText = "insert into whats_cfg (" & String.Join(", ", columnas) & ") values (" & String.Join(", ", Enumerable.Repeat("?", columnas.Length)) & ")"
+                cmd.CommandText = "insert into whats_cfg (empresa,password,url_cam,url_svr,url_svr1,url_svr2,url_svr3,url_svr4,url_svr5,url_svr6,url_svr7,url_svr_api,token_whats,nm_template_api) values (?,?,?,?,?,?,?,?,?,?,?,?,?,?)"
             Else
-                cmd.CommandText = "update whats_cfg set " & String.Join(" = ?, ", columnas) & " = ?"
+                cmd.CommandText = "update whats_cfg set empresa = ?, password = ?, url_cam = ?, url_svr = ?, url_svr1 = ?, url_svr2 = ?, url_svr3 = ?, url_svr4 = ?, url_svr5 = ?, url_svr6 = ?, url_svr7 = ?, url_svr_api = ?, token_whats = ?, nm_template_api = ?"
             End If
             For i As Integer = 0 To columnas.Length - 1
                 cmd.Parameters.Append(cmd.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(caja(i).Text)), caja(i).Text))

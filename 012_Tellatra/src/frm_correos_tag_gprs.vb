@@ -101,7 +101,13 @@ Public Class frm_correos_tag_gprs
             End If
             ' The id is not sent; the reload below reads it from the database and shows it in
             ' column 0.
-            dbs.Execute("Insert into correos_tag_gprs_conf(tag,cuenta,mail,referencia)values('" + texto_sql(Label1.Text) + "',(select cuenta_mst from tag_gprs where tag = '" + texto_sql(Label1.Text) + "'),'" + texto_sql(TextBox1.Text) + "','" + texto_sql(TextBox2.Text) + "')")
+            Dim cmd As New ADODB.Command
+            cmd.ActiveConnection = dbs
+            cmd.CommandText = "Insert into correos_tag_gprs_conf(tag,cuenta,mail,referencia)values(?,(select cuenta_mst from tag_gprs where tag = ?),?,?)"
+            For Each valor As String In {Label1.Text, Label1.Text, TextBox1.Text, TextBox2.Text}
+                cmd.Parameters.Append(cmd.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(valor)), valor))
+            Next
+            cmd.Execute()
             TextBox1.Text = ""
             TextBox2.Text = ""
             actualiza_lv1(Label1.Text)
