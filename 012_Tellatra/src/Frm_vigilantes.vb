@@ -148,9 +148,9 @@ Public Class Frm_vigilantes
             Else
                 empr = empresa
             End If
-            ' An empty argument lists every guard. Rows hold the combo text "name - id" as saved, compared by its name.
+            ' An empty argument lists every guard. Rows hold the whole combo text "name - id" as saved, so that is what is compared.
             If empresa <> "" Then
-                rRs.Open(crea_comando(dbs_vigilancia, "select * from vigilantes where trim(substring_index(empresa, '-', 1)) = ?", empr), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
+                rRs.Open(crea_comando(dbs_vigilancia, "select * from vigilantes where empresa = ?", empresa), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Else
                 rRs.Open("select * from vigilantes", dbs_vigilancia, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             End If
