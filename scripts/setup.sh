@@ -36,7 +36,8 @@ cp 012_Tellatra/sounds/s*.wav /usr/share/tellatra/
 # Mono's file dialogs open in the user's Desktop folder and refuse every name while it is missing.
 mkdir -p "$HOME/Desktop"
 # 012 starts the GPS map program from %ProgramData%\tellatra.
-for f in Rastreador_GPS_Gmap_Tellatra.exe Rastreador_GPS_Gmap_Tellatra.exe.config ADODB.dll GMap.NET.WindowsForms.dll System.Resources.Extensions.dll; do
+for f in Rastreador_GPS_Gmap_Tellatra.exe Rastreador_GPS_Gmap_Tellatra.exe.config ADODB.dll GMap.NET.WindowsForms.dll System.Resources.Extensions.dll \
+  System.Memory.dll System.Buffers.dll System.Runtime.CompilerServices.Unsafe.dll System.Numerics.Vectors.dll; do
   ln -sf "$(pwd)/bin/$f" /usr/share/tellatra/
 done
 # The certificate of the SMTP stand-in (stubs/Smtp), trusted by Mono through the system store.

@@ -248,4 +248,48 @@ Public Class TellatraTests
             jet.Close()
         End Try
     End Sub
+
+    ' The monitor's minute loop (sms_msj) starts the GPS map program (004) from %ProgramData%\tellatra while gps_reg
+    ' has rows; its next pass finds the copy running and starts none. Closing the monitor (cerrar_app) ends it.
+    <Fact>
+    Public Sub MinuteLoopStartsTheMapProgramOnceAndClosingEndsIt()
+        EnMonitor()
+        Dim exe As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "tellatra", "Rastreador_GPS_Gmap_Tellatra.exe")
+        ' The map programs running, found by the .exe their command line runs (Mono runs each as mono-sgen).
+        Dim mapas As Func(Of Process()) = Function() Process.GetProcesses().Where(Function(p)
+                                                                                       Try
+                                                                                           Return IO.File.ReadAllText("/proc/" & p.Id & "/cmdline").Split(ChrW(0)).ElementAtOrDefault(1) = exe
+                                                                                       Catch ex As Exception
+                                                                                           Return False
+                                                                                       End Try
+                                                                                   End Function).ToArray()
+        Db.Exec("insert into gps_reg (cuenta_mst, fecha) values ('T24', '18/12/2025')")
+        Dim m As Tellatra.Frmmon = Lee(Function() Monitor)
+        Dim lazo As New Thread(Sub() Llama(m, "sms_msj")) With {.IsBackground = True}
+        Try
+            lazo.Start()
+            Assert.True(Db.WaitFor(Function() mapas().Length = 1, 30))
+            ' Each pass, after the map's start, deletes the rep_usr rows of other days: a row put in after the
+            ' first pass goes when the second has run.
+            Thread.Sleep(5000)
+            Db.Exec("insert into rep_usr (cliente, fecha) values ('T24', '01/01/2000')")
+            Assert.True(Db.WaitFor(Function() Db.Scalar("select count(*) from rep_usr where cliente = 'T24'") = "0", 90))
+            Thread.Sleep(5000)
+            Assert.Equal(1, mapas().Length)
+            Db.Exec("delete from gps_reg where cuenta_mst = 'T24'")
+            Llama(m, "cerrar_app", "Rastreador_GPS_Gmap_Tellatra")
+            Assert.True(Db.WaitFor(Function() mapas().Length = 0, 10))
+        Finally
+            ' The loop never returns: it is aborted, and its error path's minute wait is interrupted before it
+            ' starts another loop.
+            lazo.Abort()
+            Thread.Sleep(500)
+            lazo.Interrupt()
+            For Each p In mapas()
+                p.Kill()
+            Next
+            Db.Exec("delete from gps_reg where cuenta_mst = 'T24'")
+            Db.Exec("delete from rep_usr where cliente = 'T24'")
+        End Try
+    End Sub
 End Class

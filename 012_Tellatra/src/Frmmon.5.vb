@@ -153,8 +153,13 @@ Partial Public Class Frmmon
             End
         End Try
     End Sub
+    ' On Mono every managed program runs as mono-sgen: its name is that of the .exe its command line runs.
+    Private Function nombre_proceso(p As Process) As String
+        If p.ProcessName = "mono-sgen" Then Return IO.Path.GetFileNameWithoutExtension(IO.File.ReadAllText("/proc/" & p.Id & "/cmdline").Split(ChrW(0)).ElementAtOrDefault(1))
+        Return p.ProcessName
+    End Function
     ''' <summary>
-    ''' Kills the first running process whose ProcessName equals proceso exactly. ProcessName has no
+    ''' Kills the first running process whose name (nombre_proceso) equals proceso exactly. The name has no
     ''' ".exe" suffix, and the comparison is case-sensitive. Other instances with the same name keep
     ''' running. Failures to kill are ignored.
     ''' </summary>
@@ -165,7 +170,7 @@ Partial Public Class Frmmon
         For Each p In MyProcesses
 
             If Not p Is Nothing Then
-                If p.ProcessName.ToString = proceso Then
+                If nombre_proceso(p) = proceso Then
                     Try
                         p.Kill()
                     Catch ex As Exception

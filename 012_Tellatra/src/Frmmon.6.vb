@@ -413,9 +413,9 @@ Partial Public Class Frmmon
                 rss.Open("select cuenta_mst from gps_reg", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                 If rss.EOF = False Then
                     ' The tracker starts only when at least one vehicle is in gps_reg and no
-                    ' process with this name is running, so a running copy is not started twice.
-                    If (Process.GetProcessesByName("Rastreador_GPS_Gmap_Tellatra").Length = 0) Then
-                        Process.Start(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + "\tellatra\Rastreador_GPS_Gmap_Tellatra.exe", CStr(6))
+                    ' process runs this program, so a running copy is not started twice.
+                    If (Array.FindAll(Process.GetProcesses(), Function(p) nombre_proceso(p) = "Rastreador_GPS_Gmap_Tellatra").Length = 0) Then
+                        Process.Start(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "tellatra", "Rastreador_GPS_Gmap_Tellatra.exe"), CStr(6))
                     End If
                 End If
                 rss.Close()
