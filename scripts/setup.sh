@@ -38,7 +38,8 @@ mkdir -p "$HOME/Desktop"
 # 001 saves the zone cameras' snapshots in %SystemDrive%/sitios/tellatra/images (the system drive is / here).
 mkdir -p /sitios/tellatra/images
 # 012 starts the GPS map program from %ProgramData%\tellatra.
-for f in Rastreador_GPS_Gmap_Tellatra.exe Rastreador_GPS_Gmap_Tellatra.exe.config ADODB.dll GMap.NET.WindowsForms.dll System.Resources.Extensions.dll; do
+for f in Rastreador_GPS_Gmap_Tellatra.exe Rastreador_GPS_Gmap_Tellatra.exe.config ADODB.dll GMap.NET.WindowsForms.dll System.Resources.Extensions.dll \
+  System.Memory.dll System.Buffers.dll System.Runtime.CompilerServices.Unsafe.dll System.Numerics.Vectors.dll; do
   ln -sf "$(pwd)/bin/$f" /usr/share/tellatra/
 done
 # The certificate of the SMTP stand-in (stubs/Smtp), trusted by Mono through the system store.
