@@ -158,9 +158,12 @@ Public Class TechniciansTests
                                                  f.CheckBox3.Checked = True
                                                  Dim zona = f.ListView2.Items(0)
                                                  Assert.Equal("PUERTA PRINCIPAL", zona.SubItems(1).Text)
+                                                 ' Selecting the zone reads its checks (the zone selected, not yet focused), without a message.
+                                                 Dim antes = Avisos
                                                  zona.Selected = True
                                                  f.ListView2.FocusedItem = zona
                                                  f.CheckBox1.Checked = True
+                                                 Assert.Equal(antes, Avisos)
                                                  ' (Another test class may have emptied operador for a moment meanwhile: the list is read again.)
                                                  Db.Exec("insert into operador (indice, nombre) select 919, 'T19T OPERADOR' from dual where not exists (select 1 from operador where indice = 919)")
                                                  If f.ComboBox3.FindStringExact("T19T OPERADOR") < 0 Then f.actualiza_cb3()

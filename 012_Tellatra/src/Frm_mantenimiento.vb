@@ -502,7 +502,7 @@ Public Class Frm_mantenimiento
         Try
             If ListView2.Items.Count > 0 And ListView2.SelectedItems.Count > 0 Then
                 Dim rs As New Recordset
-                rs.Open(crear_comando(db_mantenimiento, "select * from zonas where id = ?", ListView2.FocusedItem.SubItems(3).Text), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
+                rs.Open(crear_comando(db_mantenimiento, "select * from zonas where id = ?", e.Item.SubItems(3).Text), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                 If rs.EOF = False Then
                     If IsDBNull(rs.Fields("prueba_r").Value) = False Then
                         If rs.Fields("prueba_r").Value.ToString <> "" Then
