@@ -404,13 +404,13 @@ Partial Class Frmmon
         Me.Label4.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
         Me.Label4.Location = New System.Drawing.Point(236, 30)
         Me.Label4.Name = "Label4"
-        Me.Label4.Size = New System.Drawing.Size(26, 18)
+        Me.Label4.Size = New System.Drawing.Size(36, 18)
         Me.Label4.Text = ""
         Me.Label4.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
         'Label8
         '
-        Me.Label8.Location = New System.Drawing.Point(267, 30)
+        Me.Label8.Location = New System.Drawing.Point(275, 30)
         Me.Label8.Name = "Label8"
         Me.Label8.Size = New System.Drawing.Size(46, 18)
         Me.Label8.Text = "Nombre"
@@ -419,15 +419,15 @@ Partial Class Frmmon
         'Label3
         '
         Me.Label3.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
-        Me.Label3.Location = New System.Drawing.Point(316, 30)
+        Me.Label3.Location = New System.Drawing.Point(324, 30)
         Me.Label3.Name = "Label3"
-        Me.Label3.Size = New System.Drawing.Size(80, 18)
+        Me.Label3.Size = New System.Drawing.Size(112, 18)
         Me.Label3.Text = ""
         Me.Label3.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
         'Label9
         '
-        Me.Label9.Location = New System.Drawing.Point(401, 30)
+        Me.Label9.Location = New System.Drawing.Point(439, 30)
         Me.Label9.Name = "Label9"
         Me.Label9.Size = New System.Drawing.Size(112, 18)
         Me.Label9.Text = "Eventos Pendientes"
@@ -436,15 +436,15 @@ Partial Class Frmmon
         'Label10
         '
         Me.Label10.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
-        Me.Label10.Location = New System.Drawing.Point(516, 30)
+        Me.Label10.Location = New System.Drawing.Point(554, 30)
         Me.Label10.Name = "Label10"
-        Me.Label10.Size = New System.Drawing.Size(30, 18)
+        Me.Label10.Size = New System.Drawing.Size(26, 18)
         Me.Label10.Text = "0"
         Me.Label10.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
         'Button1
         '
-        Me.Button1.Location = New System.Drawing.Point(551, 27)
+        Me.Button1.Location = New System.Drawing.Point(583, 27)
         Me.Button1.Name = "Button1"
         Me.Button1.Size = New System.Drawing.Size(86, 24)
         Me.Button1.Text = "Vista Mosaico"
@@ -452,7 +452,7 @@ Partial Class Frmmon
         '
         'Button2
         '
-        Me.Button2.Location = New System.Drawing.Point(642, 27)
+        Me.Button2.Location = New System.Drawing.Point(672, 27)
         Me.Button2.Name = "Button2"
         Me.Button2.Size = New System.Drawing.Size(112, 24)
         Me.Button2.Text = "Ocultar Estaciones"
@@ -460,31 +460,31 @@ Partial Class Frmmon
         '
         'Button4
         '
-        Me.Button4.Location = New System.Drawing.Point(759, 27)
+        Me.Button4.Location = New System.Drawing.Point(787, 27)
         Me.Button4.Name = "Button4"
-        Me.Button4.Size = New System.Drawing.Size(54, 24)
+        Me.Button4.Size = New System.Drawing.Size(48, 24)
         Me.Button4.Text = "Filtrar"
         Me.Button4.UseVisualStyleBackColor = True
         '
         'Button8
         '
-        Me.Button8.Location = New System.Drawing.Point(818, 27)
+        Me.Button8.Location = New System.Drawing.Point(838, 27)
         Me.Button8.Name = "Button8"
-        Me.Button8.Size = New System.Drawing.Size(54, 24)
+        Me.Button8.Size = New System.Drawing.Size(48, 24)
         Me.Button8.Text = "Omitir"
         Me.Button8.UseVisualStyleBackColor = True
         '
         'Button7
         '
-        Me.Button7.Location = New System.Drawing.Point(877, 27)
+        Me.Button7.Location = New System.Drawing.Point(889, 27)
         Me.Button7.Name = "Button7"
-        Me.Button7.Size = New System.Drawing.Size(54, 24)
+        Me.Button7.Size = New System.Drawing.Size(48, 24)
         Me.Button7.Text = "Estado"
         Me.Button7.UseVisualStyleBackColor = True
         '
         'Button3
         '
-        Me.Button3.Location = New System.Drawing.Point(936, 27)
+        Me.Button3.Location = New System.Drawing.Point(940, 27)
         Me.Button3.Name = "Button3"
         Me.Button3.Size = New System.Drawing.Size(70, 24)
         Me.Button3.Text = "Estaciones"
@@ -492,7 +492,7 @@ Partial Class Frmmon
         '
         'CheckBox2
         '
-        Me.CheckBox2.Location = New System.Drawing.Point(1011, 30)
+        Me.CheckBox2.Location = New System.Drawing.Point(1013, 30)
         Me.CheckBox2.Name = "CheckBox2"
         Me.CheckBox2.Size = New System.Drawing.Size(76, 18)
         Me.CheckBox2.Text = "Cámaras"
