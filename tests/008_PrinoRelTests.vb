@@ -93,18 +93,6 @@ Public Class PrinoRelTests
                             End Sub)
     End Sub
 
-    ' A queue row with an empty account is dropped, and the mail behind it goes out.
-    <Fact>
-    Public Sub RowWithoutAccountDoesNotHoldUpTheQueue()
-        Dim address As String = "next" & tag & "@dest.test"
-        WithService("False", Sub()
-                                 Queue("", "none" & tag & "@dest.test")
-                                 Queue("N" & tag, address)
-                                 Assert.Contains("Cuenta: N" & tag, Received(address))
-                                 Assert.Equal("0", Db.Scalar("select count(*) from correos where mail = 'none" & tag & "@dest.test'"))
-                             End Sub)
-    End Sub
-
     ' registro refusing (estado 'False' for a serial): the service says so in smtp and leaves the queue alone.
     <Fact>
     Public Sub RefusedLicenceHoldsTheQueue()

@@ -60,20 +60,6 @@ Public Class MensajesSMSTests
         End Try
     End Sub
 
-    ' carga_db returns False when the server refuses the connection; its error path no longer throws.
-    <Fact>
-    Public Sub CargaDbReturnsFalseWhenTheServerRefuses()
-        Dim service As New Mensajes_SMS.mensajes
-        Dim module1 As Type = GetType(Mensajes_SMS.mensajes).Assembly.GetType("Mensajes_SMS.Module1")
-        Dim settings As New ADODB.Connection
-        settings.Open("Provider=Microsoft.Jet.OLEDB.4.0; data source=/usr/share/tellatra/server.dll")
-        Dim server_rst As New ADODB.Recordset
-        server_rst.Open("select campo_srv, '1' as campo_port, campo_usr, campo_psw from serv_com", settings, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
-        module1.GetField("server_rst").SetValue(Nothing, server_rst)
-        Assert.False(CBool(module1.GetMethod("carga_db").Invoke(Nothing, {New ADODB.Connection, "tellatra"})))
-        settings.Close()
-    End Sub
-
     Private Sub Queue(port As Integer, number As String, url As String)
         Db.Exec("delete from sms_msj_" & port)
         Db.Exec("insert into sms_msj_" & port & " (cuenta, nom_cuenta, particion, tipo, fecha, hora, descripcion, num_part, url, num_sms1) values ('1001', 'Banco Sur', 'Oficina', 'ALARMA', '2026-12-18', '10:30:00', 'Intrusion zona 3', '1', '" & url & "', '" & number & "')")

@@ -232,6 +232,7 @@ End Sub
         Try
             ' Clearing the thread fields does not stop the loops. They are foreground threads and
             ' end only with the Kill below.
+            System.Windows.Forms.Application.ExitThread()
             thread_carga_ip = Nothing
             thread_contador = Nothing
 
@@ -248,6 +249,7 @@ End Sub
 
                 rst_rec_ip_ebs = Nothing
             End If
+            System.Windows.Forms.Application.ExitThread()
 
             Threading.Thread.Sleep(500)
             ' Ends the whole process at once, so nothing placed after this line in OnStop runs.

@@ -544,9 +544,6 @@ Public Class correo
                                         carga_hst_db(Format(Now().ToUniversalTime().ToLocalTime(), "yyyy-MM-dd"), FormatDateTime(Now().ToUniversalTime().ToLocalTime(), DateFormat.ShortTime), "Correo Enviado Dirección(s): " + dir_mail_job)
                                     End If
                                 End Try
-                            Else
-                                ' A row without an account is dropped so it cannot hold up the queue.
-                                ejecuta_con_parametros(dbs, "delete from correos where id = ?", correos_query.Fields("id").Value)
                             End If
                         Else
                             ' An empty queue gets a placeholder row with cuenta '@'; the next pass
@@ -591,7 +588,7 @@ siguiente_ciclo:
                         rst_logs = Nothing
                     End If
                 End Try
-                Thread.Sleep(1000)
+
             End While
         Catch ex As Exception
             eventlog_mail.WriteEntry("Error Envio mail " + ex.Message)

@@ -47,13 +47,13 @@ Partial Module receiber_serial
                             If f = 5 Then contador_serial = 0
                             contador_local += 1
                             If contador_local > 10 Then
-                                dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('@','" & tipos(f) & "','S" & n & "','" & replica_txt & "')")
+                                ejecuta_con_trama("insert into receiber_serial (trama,tipo,canal,replica) values ('@',?,?,?)", tipos(f), "S" & n, replica_txt)
                                 contador_local = 0
                             End If
                             Exit For
                         End If
                         trama = valida_code(trama)
-                        ejecuta_con_trama("insert into receiber_serial (trama,tipo,canal,replica) values (?,'" & tipos(f) & "','S" & n & "','" & replica_txt & "')", trama)
+                        ejecuta_con_trama("insert into receiber_serial (trama,tipo,canal,replica) values (?,?,?,?)", trama, tipos(f), "S" & n, replica_txt)
                         threaf_reg_arch = New Threading.Thread(AddressOf registra_fich)
                         threaf_reg_arch.Start(New String() {"Rcb-Serial" & n & " - " & Format(Now, "yyyy-MM-dd") & " - " & Format(Now, "dd/MM/yyyy") & " - " & trama, n})
                         ejecuta_con_trama("update puerto set estado" & n & " = 'True', mensaje" & n & " = ?", trama)

@@ -38,7 +38,7 @@ Partial Module receiber_serial
     ''' parameter. Nothing is parsed out of the frame text itself. A null value is bound as "".
     ''' Math.Max keeps the declared size at 1 or more for empty values.
     ''' </summary>
-    Private Sub ejecuta_con_trama(ByVal sql As String, ByVal ParamArray valores() As String)
+    Friend Sub ejecuta_con_trama(ByVal sql As String, ByVal ParamArray valores() As String)
         Dim cmd As New ADODB.Command
         cmd.ActiveConnection = dbs
         cmd.CommandText = sql

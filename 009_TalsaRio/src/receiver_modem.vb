@@ -94,7 +94,7 @@ Public Class receiver_modem
         If ev = "1" Then ev = "E"
         If ev = "3" Then ev = "R"
         Dim trama As String = "5000000" & digitos.Substring(0, 4) & ev & digitos.Substring(7, 3) & "00" & digitos.Substring(12, 3) & Chr(20)
-        dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('" & trama & "','1','S-MODEM','" & If(replica, "True", "False") & "')")
+        ejecuta_con_trama("insert into receiber_serial (trama,tipo,canal,replica) values (?,'1','S-MODEM',?)", trama, If(replica, "True", "False"))
     End Sub
 
     Private Sub colgar()

@@ -112,12 +112,9 @@ Module Module1
         Catch e As Exception
             carga_db = False
             ' Writes to the Windows event log first, because the database insert that follows may
-            ' fail for the same reason; that failure is not passed on.
+            ' fail for the same reason.
             eventlog_sms.WriteEntry("error cargadb - " & e.Message)
-            Try
-                ejecuta_parametros(dbs, "insert into errors_log.errors_hst (fecha,hora,mensaje,evento) values (?,?,?,?)", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), CStr(valida_textbox(e.Message)), "Servicio Mensajes_SMS - Module1 - carga_db")
-            Catch ex As Exception
-            End Try
+            ejecuta_parametros(dbs, "insert into errors_log.errors_hst (fecha,hora,mensaje,evento) values (?,?,?,?)", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), CStr(valida_textbox(e.Message)), "Servicio Mensajes_SMS - Module1 - carga_db")
             Err.Clear()
         End Try
     End Function
@@ -188,7 +185,7 @@ Module Module1
             If rs_current.EOF Then
                 If crear_basdat(base_ver, "sms_msj_hst") Then
                     If (carga_db(current_db, "sms_msj_hst")) Then
-                        current_db.Execute("CREATE TABLE if not exists sms_msj_hst (modem  VARCHAR(255)  NULL,fecha  DATE  NULL,hora  TIME  NULL,mensaje  text  NULL,temp1  VARCHAR(255)  NULL,id  serial,temp2  VARCHAR(255)  NULL)")
+                        current_db.Execute("CREATE TABLE if not exists sms_msj_hst (modem  VARCHAR(10)  NULL,fecha  DATE  NULL,hora  TIME  NULL,mensaje  text  NULL,temp1  VARCHAR(255)  NULL,id  serial,temp2  VARCHAR(255)  NULL)")
                         ' fecha and hora are sent as text, so they must be in a form MySQL accepts
                         ' for its DATE and TIME columns.
                         ejecuta_parametros(current_db, "insert into sms_msj_hst (modem,fecha,hora,mensaje) values (?,?,?,?)", modem, fecha, hora, mensaje)
@@ -200,7 +197,7 @@ Module Module1
                 If (carga_db(current_db, "sms_msj_hst")) Then
                     ' The table is created even when the database already exists, so a database
                     ' without the table still gets one.
-                    current_db.Execute("CREATE TABLE if not exists sms_msj_hst (modem  VARCHAR(255)  NULL,fecha  DATE  NULL,hora  TIME  NULL,mensaje  text  NULL,temp1  VARCHAR(255)  NULL,id  serial,temp2  VARCHAR(255)  NULL)")
+                    current_db.Execute("CREATE TABLE if not exists sms_msj_hst (modem  VARCHAR(10)  NULL,fecha  DATE  NULL,hora  TIME  NULL,mensaje  text  NULL,temp1  VARCHAR(255)  NULL,id  serial,temp2  VARCHAR(255)  NULL)")
                     ejecuta_parametros(current_db, "insert into sms_msj_hst (modem,fecha,hora,mensaje) values (?,?,?,?)", modem, fecha, hora, mensaje)
                     carga_hst_db = True
                 End If
@@ -222,7 +219,7 @@ Module Module1
     ''' Values bind to the ? markers by position, so their order must match the SQL. Errors are not
     ''' caught here and go to the caller.
     ''' </summary>
-    Private Sub ejecuta_parametros(ByVal conexion As ADODB.Connection, ByVal sql As String, ByVal ParamArray valores() As String)
+    Friend Sub ejecuta_parametros(ByVal conexion As ADODB.Connection, ByVal sql As String, ByVal ParamArray valores() As String)
         '******************************************************
         '* NOMBRE: ejecuta_parametros
         '* DESCRIPCION: Ejecuta una sentencia pasando los valores

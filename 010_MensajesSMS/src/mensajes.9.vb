@@ -26,7 +26,7 @@ Partial Public Class mensajes
                                 rst_msgs_3.MoveFirst()
                                 id = CDbl(rst_msgs_3.Fields("id").Value.ToString)
                                 If rst_msgs_3.Fields("cuenta").Value.ToString = "@" Then
-                                    dbs.Execute("delete from sms_msj_3 where id = " & id)
+                                    ejecuta_parametros(dbs, "delete from sms_msj_3 where id = ?", id)
                                 Else
                                     msj = "ALERTA DE - " & rst_sms_conf.Fields("empresa").Value.ToString
                                     msj = msj & Environment.NewLine & lea_text(rst_msgs_3.Fields("fecha").Value.ToString) & " - " & lea_text(rst_msgs_3.Fields("hora").Value.ToString)
@@ -35,7 +35,7 @@ Partial Public Class mensajes
                                     msj = msj & Environment.NewLine & lea_text(rst_msgs_3.Fields("tipo").Value.ToString)
                                     msj = msj & Environment.NewLine & lea_text(rst_msgs_3.Fields("descripcion").Value.ToString)
                                     msj = msj & Environment.NewLine & lea_text(rst_msgs_3.Fields("url").Value.ToString)
-                                    dbs.Execute("delete from sms_msj_3 where id = '" & id & "'")
+                                    ejecuta_parametros(dbs, "delete from sms_msj_3 where id = ?", id)
                                     Try
                                         If IsDBNull(rst_msgs_3.Fields("num_sms1").Value) = False Then
                                             If rst_msgs_3.Fields("num_sms1").Value.ToString <> "" Then
@@ -43,10 +43,10 @@ Partial Public Class mensajes
                                             End If
                                         End If
                                     Catch ex As Exception
-                                        carga_hst_db("Error Módem 3", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), msj & " - " & ex.Message)
+                                        carga_hst_db("Error Módem 3", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), msj & " - " & ex.Message)
                                         Err.Clear()
                                     End Try
-                                    carga_hst_db("Módem 3", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), msj)
+                                    carga_hst_db("Módem 3", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), msj)
                                 End If
                             Else
                                 dbs.Execute("insert into sms_msj_3(cuenta)values('@')")
@@ -115,7 +115,7 @@ Partial Public Class mensajes
                                 rst_msgs_4.MoveFirst()
                                 id = CDbl(rst_msgs_4.Fields("id").Value.ToString)
                                 If rst_msgs_4.Fields("cuenta").Value.ToString = "@" Then
-                                    dbs.Execute("delete from sms_msj_4 where id = " & id)
+                                    ejecuta_parametros(dbs, "delete from sms_msj_4 where id = ?", id)
                                 Else
                                     msj = "ALERTA DE - " & rst_sms_conf.Fields("empresa").Value.ToString
                                     msj = msj & Environment.NewLine & lea_text(rst_msgs_4.Fields("fecha").Value.ToString) & " - " & lea_text(rst_msgs_4.Fields("hora").Value.ToString)
@@ -124,7 +124,7 @@ Partial Public Class mensajes
                                     msj = msj & Environment.NewLine & lea_text(rst_msgs_4.Fields("tipo").Value.ToString)
                                     msj = msj & Environment.NewLine & lea_text(rst_msgs_4.Fields("descripcion").Value.ToString)
                                     msj = msj & Environment.NewLine & lea_text(rst_msgs_4.Fields("url").Value.ToString)
-                                    dbs.Execute("delete from sms_msj_4 where id = '" & id & "'")
+                                    ejecuta_parametros(dbs, "delete from sms_msj_4 where id = ?", id)
                                     Try
                                         If IsDBNull(rst_msgs_4.Fields("num_sms1").Value) = False Then
                                             If rst_msgs_4.Fields("num_sms1").Value.ToString <> "" Then
@@ -132,10 +132,10 @@ Partial Public Class mensajes
                                             End If
                                         End If
                                     Catch ex As Exception
-                                        carga_hst_db("Error Módem 4", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), msj & " - " & ex.Message)
+                                        carga_hst_db("Error Módem 4", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), msj & " - " & ex.Message)
                                         Err.Clear()
                                     End Try
-                                    carga_hst_db("Módem 4", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), msj)
+                                    carga_hst_db("Módem 4", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), msj)
                                 End If
                             Else
                                 dbs.Execute("insert into sms_msj_4(cuenta)values('@')")
@@ -196,7 +196,7 @@ Partial Public Class mensajes
             Dim buff As String = serialport4.ReadExisting().Trim
             If InStr(buff, "+CME ERROR:") > 0 Then
                 Dim cde As Integer = Val(Mid$(buff, InStr(buff, ":") + 1, 4))
-                carga_hst_db("Módem 4", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Error - Modem - " & buff)
+                carga_hst_db("Módem 4", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), "Error - Modem - " & buff)
                 If cde = 0 Or cde = 1 Then
                     reset_modem(4)
                 ElseIf cde = 21 Then
@@ -204,7 +204,7 @@ Partial Public Class mensajes
                 End If
             End If
             If InStr(buff, "+CMS ERROR:") > 0 Then
-                carga_hst_db("Módem 4", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Error - Red Celular - " & buff)
+                carga_hst_db("Módem 4", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), "Error - Red Celular - " & buff)
             End If
         Catch ex As Exception
         End Try

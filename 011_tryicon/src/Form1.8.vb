@@ -194,9 +194,7 @@ Partial Public Class Form1
         ' same name is already running.
         If Process.GetProcessesByName(Process.GetCurrentProcess.ProcessName).Length > 1 Then
 
-            ' Only the exact value "Enlish" selects English. Any other value, including Nothing,
-            ' shows the Spanish message.
-            If idioma = "Enlish" Then
+            If idioma = "English" Then
                 MsgBox("The application is already in use", MsgBoxStyle.Critical, "Error")
             Else
                 MsgBox("La Aplicación ya está en uso", MsgBoxStyle.Critical, "Error")
