@@ -76,15 +76,14 @@ Partial Public Class mensajes
                 Dim cde As Integer = Val(Mid$(buff, busy + 1, 4))
                 ' Codes are matched one by one down this chain. A code that is not listed writes
                 ' no row and takes no action. Code 0, which also covers unreadable text after the
-                ' colon, logs and resets the modem. Every branch passes the same local moment
-                ' twice, once as yyyy-MM-dd and once as dd/MM/yyyy. In the second layout, "/" is
-                ' written as the current culture's date separator. Only codes 0, 1 and 21 act on
+                ' colon, logs and resets the modem. Every branch passes the local moment
+                ' as the date yyyy-MM-dd and the time HH:mm:ss. Only codes 0, 1 and 21 act on
                 ' the modem; every other code only writes a history row.
                 If cde = 0 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Phone failure")
                     ' The history row is written before reset_modem(3). If the reset throws, the
                     ' Catch swallows it and the row is still in the database. Keep this order if
@@ -94,7 +93,7 @@ Partial Public Class mensajes
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - No connection to phone")
                     ' Code 1 is handled like code 0: the row is logged first, then reset_modem(3)
                     ' is called for this modem.
@@ -103,119 +102,119 @@ Partial Public Class mensajes
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error -Modem -  Phone adapter link reserved") = True Then
                     End If
                 ElseIf cde = 3 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error -Modem -  Operation not allowed") = True Then
                     End If
                 ElseIf cde = 4 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem -  Operation not supported") = True Then
                     End If
                 ElseIf cde = 5 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - PH_SIM PIN required") = True Then
                     End If
                 ElseIf cde = 6 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - PH_FSIM PIN required") = True Then
                     End If
                 ElseIf cde = 7 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - PH_FSIM PUK required") = True Then
                     End If
                 ElseIf cde = 10 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - SIM not inserted ") = True Then
                     End If
                 ElseIf cde = 11 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - SIM PIN required") = True Then
                     End If
                 ElseIf cde = 12 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - SIM PUK required ") = True Then
                     End If
                 ElseIf cde = 13 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - SIM failure") = True Then
                     End If
                 ElseIf cde = 14 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - SIM busy") = True Then
                     End If
                 ElseIf cde = 15 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - SIM wrong") = True Then
                     End If
                 ElseIf cde = 16 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Incorrect password") = True Then
                     End If
                 ElseIf cde = 17 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - SIM PIN2 required ") = True Then
                     End If
                 ElseIf cde = 18 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - SIM PUK2 required") = True Then
                     End If
                 ElseIf cde = 20 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Memory full") = True Then
                     End If
                 ElseIf cde = 21 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Invalid index")
                     ' Code 21 is the only code that calls reinicia_modem instead of reset_modem.
                     ' As with codes 0 and 1, it logs first so the row survives a failing restart.
@@ -225,63 +224,63 @@ Partial Public Class mensajes
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Not found") = True Then
                     End If
                 ElseIf cde = 23 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Memory failure") = True Then
                     End If
                 ElseIf cde = 24 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Text string too long") = True Then
                     End If
                 ElseIf cde = 25 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Invalid characters in text string") = True Then
                     End If
                 ElseIf cde = 26 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Dial string too long") = True Then
                     End If
                 ElseIf cde = 27 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Invalid characters in dial string") = True Then
                     End If
                 ElseIf cde = 30 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - No network service") = True Then
                     End If
                 ElseIf cde = 31 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Network timeout") = True Then
                     End If
                 ElseIf cde = 32 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Network personalization PIN required") = True Then
                     End If
                 ElseIf cde = 40 Then
@@ -289,49 +288,49 @@ Partial Public Class mensajes
 
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Phone adapter link reserved") = True Then
                     End If
                 ElseIf cde = 41 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Network personalization PUK required") = True Then
                     End If
                 ElseIf cde = 42 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Network subset personalization PIN required") = True Then
                     End If
                 ElseIf cde = 43 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Network subset personalization PUK required") = True Then
                     End If
                 ElseIf cde = 44 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Service provider personalization PIN required") = True Then
                     End If
                 ElseIf cde = 45 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Service provider personalization PUK required") = True Then
                     End If
                 ElseIf cde = 46 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Corporate personalization PIN required") = True Then
                     End If
                 ElseIf cde = 47 Then
@@ -339,7 +338,7 @@ Partial Public Class mensajes
 
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Corporate personalization PUK require") = True Then
 
                     End If
@@ -348,168 +347,168 @@ Partial Public Class mensajes
 
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - PH-SIM PUK required") = True Then
                     End If
                 ElseIf cde = 100 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Unknown error") = True Then
                     End If
                 ElseIf cde = 103 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Illegal MS") = True Then
                     End If
                 ElseIf cde = 106 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Illegal ME") = True Then
                     End If
                 ElseIf cde = 107 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - GPRS services not allowed") = True Then
                     End If
                 ElseIf cde = 111 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - PLMN not allowed") = True Then
                     End If
                 ElseIf cde = 112 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Location area not allowed") = True Then
                     End If
                 ElseIf cde = 113 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Roaming not allowed in this location area") = True Then
                     End If
                 ElseIf cde = 126 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Operation temporary not allowed") = True Then
                     End If
                 ElseIf cde = 132 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Service operation not supported") = True Then
                     End If
                 ElseIf cde = 133 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Requested service option not subscribed") = True Then
                     End If
                 ElseIf cde = 134 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Service option temporary out of order") = True Then
                     End If
                 ElseIf cde = 148 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Unspecified GPRS error") = True Then
                     End If
                 ElseIf cde = 149 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - PDP authentication failur") = True Then
                     End If
                 ElseIf cde = 150 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Invalid mobile class") = True Then
                     End If
                 ElseIf cde = 256 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Operation temporarily not allowed") = True Then
                     End If
                 ElseIf cde = 257 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Call barred") = True Then
                     End If
                 ElseIf cde = 258 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Phone is busy") = True Then
                     End If
                 ElseIf cde = 259 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - User abort") = True Then
                     End If
                 ElseIf cde = 260 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Invalid dial string") = True Then
                     End If
                 ElseIf cde = 261 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - SS not executed") = True Then
                     End If
                 ElseIf cde = 262 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - SIM Blocked") = True Then
                     End If
                 ElseIf cde = 263 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - Invalid block ") = True Then
                     End If
                 ElseIf cde = 772 Then
                     'SE DETECTO UN ERROR EN EL MODELM DE ENVIO , SE REGISTRA EN LA BASE
                     carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Modem - SIM powered down")
 
                 End If
@@ -537,7 +536,7 @@ Partial Public Class mensajes
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Unassigned number") = True Then
                     End If
                 ElseIf cds = 8 Then
@@ -545,490 +544,490 @@ Partial Public Class mensajes
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Operator determined barring") = True Then
                     End If
                 ElseIf cds = 10 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Call bared") = True Then
                     End If
                 ElseIf cds = 21 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Short message transfer rejected") = True Then
                     End If
                 ElseIf cds = 27 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Destination out of service") = True Then
                     End If
                 ElseIf cds = 28 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Unindentified subscriber ") = True Then
                     End If
                 ElseIf cds = 29 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Facility rejected ") = True Then
                     End If
                 ElseIf cds = 30 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Unknown subscriber") = True Then
                     End If
                 ElseIf cds = 38 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Network out of order") = True Then
                     End If
                 ElseIf cds = 41 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Temporary failure") = True Then
                     End If
                 ElseIf cds = 42 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Congestion ") = True Then
                     End If
                 ElseIf cds = 47 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Recources unavailable") = True Then
                     End If
                 ElseIf cds = 50 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Requested facility not subscribed") = True Then
                     End If
                 ElseIf cds = 69 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Requested facility not implemented") = True Then
                     End If
                 ElseIf cds = 81 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Invalid short message transfer reference value") = True Then
                     End If
                 ElseIf cds = 95 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Invalid message unspecified") = True Then
                     End If
                 ElseIf cds = 96 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Invalid mandatory information") = True Then
                     End If
                 ElseIf cds = 97 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Message type non existent or not implemented") = True Then
                     End If
                 ElseIf cds = 98 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Message not compatible with short message protocol") = True Then
                     End If
                 ElseIf cds = 99 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Information element non-existent or not implemente") = True Then
                     End If
                 ElseIf cds = 111 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Protocol error, unspecified") = True Then
                     End If
                 ElseIf cds = 127 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Internetworking , unspecified") = True Then
                     End If
                 ElseIf cds = 128 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Telematic internetworking not supported") = True Then
                     End If
                 ElseIf cds = 129 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Short message type 0 not supported") = True Then
                     End If
                 ElseIf cds = 130 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Cannot replace short message") = True Then
                     End If
                 ElseIf cds = 143 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Unspecified TP-PID error") = True Then
                     End If
                 ElseIf cds = 144 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Data code scheme not supported") = True Then
                     End If
                 ElseIf cds = 145 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Message class not supported") = True Then
                     End If
                 ElseIf cds = 159 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Unspecified TP-DCS error") = True Then
                     End If
                 ElseIf cds = 160 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Command cannot be actioned") = True Then
                     End If
                 ElseIf cds = 161 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Command unsupported") = True Then
                     End If
                 ElseIf cds = 175 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Unspecified TP-Command error") = True Then
                     End If
                 ElseIf cds = 176 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - TPDU not supported") = True Then
                     End If
                 ElseIf cds = 192 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - SC busy") = True Then
                     End If
                 ElseIf cds = 193 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - No SC subscription") = True Then
                     End If
                 ElseIf cds = 194 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - SC System failure") = True Then
                     End If
                 ElseIf cds = 195 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Invalid SME address") = True Then
                     End If
                 ElseIf cds = 196 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Destination SME barred") = True Then
                     End If
                 ElseIf cds = 197 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - SM Rejected-Duplicate SM") = True Then
                     End If
                 ElseIf cds = 198 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - TP-VPF not supported") = True Then
                     End If
                 ElseIf cds = 199 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - TP-VP not supported") = True Then
                     End If
                 ElseIf cds = 208 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - D0 SIM SMS Storage full") = True Then
                     End If
                 ElseIf cds = 209 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - No SMS Storage capability in SIM") = True Then
                     End If
                 ElseIf cds = 210 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Error in MS") = True Then
                     End If
                 ElseIf cds = 211 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Memory capacity exceeded") = True Then
                     End If
                 ElseIf cds = 212 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Sim application toolkit busy") = True Then
                     End If
                 ElseIf cds = 213 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - SIM data download error") = True Then
                     End If
                 ElseIf cds = 255 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Unspecified error cause") = True Then
                     End If
                 ElseIf cds = 300 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - ME Failure") = True Then
                     End If
                 ElseIf cds = 301 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - SMS service of ME reserved") = True Then
                     End If
                 ElseIf cds = 302 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Operation not allowed") = True Then
                     End If
                 ElseIf cds = 303 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Operation not supported ") = True Then
                     End If
                 ElseIf cds = 304 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Invalid PDU mode parameter") = True Then
                     End If
                 ElseIf cds = 305 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Invalid Text mode parameter") = True Then
                     End If
                 ElseIf cds = 310 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - SIM not inserted") = True Then
                     End If
                 ElseIf cds = 311 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - SIM PIN required") = True Then
                     End If
                 ElseIf cds = 312 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - PH-SIM PIN required") = True Then
                     End If
                 ElseIf cds = 313 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - SIM failure") = True Then
                     End If
                 ElseIf cds = 314 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - SIM busy") = True Then
                     End If
                 ElseIf cds = 315 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - SIM wrong") = True Then
                     End If
                 ElseIf cds = 316 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - SIM PUK required") = True Then
                     End If
                 ElseIf cds = 317 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - SIM PIN2 required") = True Then
                     End If
                 ElseIf cds = 318 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - SIM PUK2 required") = True Then
                     End If
                 ElseIf cds = 320 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Memory failure") = True Then
                     End If
                 ElseIf cds = 321 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Invalid memory index") = True Then
                     End If
                 ElseIf cds = 322 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Memory full") = True Then
                     End If
                 ElseIf cds = 330 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - No network service") = True Then
                     End If
                 ElseIf cds = 331 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - No network service") = True Then
                     End If
                 ElseIf cds = 332 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Network timeout") = True Then
                     End If
                 ElseIf cds = 340 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - No +CNMA expected") = True Then
                     End If
                 ElseIf cds = 500 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Unknown error") = True Then
                     End If
 
@@ -1036,28 +1035,28 @@ Partial Public Class mensajes
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - User abort") = True Then
                     End If
                 ElseIf cds = 513 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Unable to store") = True Then
                     End If
                 ElseIf cds = 514 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Invalid Status") = True Then
                     End If
                 ElseIf cds = 515 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Device busy or Invalid Character in string") = True Then
                     End If
 
@@ -1065,28 +1064,28 @@ Partial Public Class mensajes
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Invalid length") = True Then
                     End If
                 ElseIf cds = 517 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Invalid character in PDU") = True Then
                     End If
                 ElseIf cds = 518 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Invalid parameter") = True Then
                     End If
                 ElseIf cds = 519 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Invalid length or character") = True Then
                     End If
 
@@ -1094,49 +1093,49 @@ Partial Public Class mensajes
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Invalid character in text") = True Then
                     End If
                 ElseIf cds = 521 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Timer expired") = True Then
                     End If
                 ElseIf cds = 522 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Operation temporary not allowed") = True Then
                     End If
                 ElseIf cds = 532 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - SIM not ready") = True Then
                     End If
                 ElseIf cds = 534 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Cell Broadcast error unknown") = True Then
                     End If
                 ElseIf cds = 535 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     If carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Protocol stack busy") = True Then
                     End If
                 ElseIf cds = 538 Then
                     'SE DETECTO UN ERROR EN EL PROCESO DE ENVIO, SE REGISTRA EN LA BASE
                     carga_hst_db("Módem 3",
                                  Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
+                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                  "Error - Red Celular - Invalid parameter")
                 End If
 

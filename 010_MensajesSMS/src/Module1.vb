@@ -175,8 +175,6 @@ Module Module1
 
         Try
             carga_hst_db = False
-            ' Callers pass the date as hora; the TIME column gets the time of the call.
-            hora = Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss")
             Dim current_db As New ADODB.Connection
 
             Dim rs_current As New ADODB.Recordset

@@ -85,14 +85,14 @@ Partial Public Class mensajes
                                     End If
 
                                 Catch ex As Exception
-                                    carga_hst_db("Error Web Service 1", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), num_sms1 & " - " & Texto & " - " & ex.Message)
+                                    carga_hst_db("Error Web Service 1", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), num_sms1 & " - " & Texto & " - " & ex.Message)
                                     Err.Clear()
                                 End Try
 
                                 ' This runs whether the send succeeded, failed or was skipped. A
                                 ' failure therefore gives two history rows, and a row without
                                 ' num_sms1 is logged with an empty number.
-                                If carga_hst_db("Web Service 1", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), num_sms1 & " - " & Texto) = True Then
+                                If carga_hst_db("Web Service 1", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), num_sms1 & " - " & Texto) = True Then
 
                                 End If
 
@@ -228,14 +228,14 @@ Partial Public Class mensajes
                                     End If
 
                                 Catch ex As Exception
-                                    carga_hst_db("Error Web Service 2", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), num_sms1 & " - " & Texto & " - " & ex.Message)
+                                    carga_hst_db("Error Web Service 2", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), num_sms1 & " - " & Texto & " - " & ex.Message)
                                     Err.Clear()
                                 End Try
 
                                 ' This runs whether the send succeeded, failed or was skipped. A
                                 ' failure therefore gives two history rows, and a row without
                                 ' num_sms1 is logged with an empty number.
-                                If carga_hst_db("Web Service 2", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), num_sms1 & " - " & Texto) = True Then
+                                If carga_hst_db("Web Service 2", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), num_sms1 & " - " & Texto) = True Then
 
                                 End If
 
@@ -442,14 +442,14 @@ Partial Public Class mensajes
                                         End If
 
                                     Catch ex As Exception
-                                        carga_hst_db("Error Just Remote Phone", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), num_sms1 & " - " & Texto & " - " & ex.Message)
+                                        carga_hst_db("Error Just Remote Phone", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), num_sms1 & " - " & Texto & " - " & ex.Message)
                                         Err.Clear()
                                     End Try
 
                                     ' This runs whether the send succeeded, failed or was skipped,
                                     ' so a row without num_sms1 is still logged, with an empty
                                     ' number.
-                                    carga_hst_db("Just Remote Phone", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), num_sms1 & " - " & Texto)
+                                    carga_hst_db("Just Remote Phone", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), num_sms1 & " - " & Texto)
 
                                     EventLog.WriteEntry(Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " " & FormatDateTime(Now.ToUniversalTime.ToLocalTime, DateFormat.ShortTime) & " " & num_sms1 & " - " & Texto, "Just Remote Phone")
 

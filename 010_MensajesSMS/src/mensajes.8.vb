@@ -518,13 +518,13 @@ Partial Public Class mensajes
                                         End If
                                     Catch ex As Exception
                                         ' Now.ToUniversalTime.ToLocalTime gives local time again.
-                                        ' History gets the same date in two formats, yyyy-MM-dd
-                                        ' and dd/MM/yyyy.
-                                        carga_hst_db("Error Módem 2", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), msj & " - " & ex.Message)
+                                        ' History gets the date as yyyy-MM-dd and the time as
+                                        ' HH:mm:ss.
+                                        carga_hst_db("Error Módem 2", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), msj & " - " & ex.Message)
                                         Err.Clear()
                                     End Try
 
-                                    If carga_hst_db("Módem 2", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), msj) Then
+                                    If carga_hst_db("Módem 2", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), msj) Then
                                     End If
 
                                 End If

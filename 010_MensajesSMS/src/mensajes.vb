@@ -446,13 +446,13 @@ Partial Public Class mensajes
                                             End If
                                         End If
                                     Catch ex0 As Exception
-                                        ' The date is passed in two forms, for example
-                                        ' 2024-03-05 and 05/03/2024 for the same day.
+                                        ' The date and the time are passed, for example
+                                        ' 2024-03-05 and 14:30:00.
                                         ' Converting to UTC and back to local gives the same
                                         ' local time as Now.
                                         carga_hst_db("Error Modem 1", _
                                             Format(Now.ToUniversalTime.ToLocalTime(), "yyyy-MM-dd"), _
-                                            Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), _
+                                            Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), _
                                             num_sms_1 & " - " & mensaje & "-" & ex0.Message)
                                         Err.Clear()
                                     End Try
@@ -462,7 +462,7 @@ Partial Public Class mensajes
                                     ' row had no num_sms1.
                                     If (carga_hst_db("Modem 1", _
                                     Format(Now.ToUniversalTime.ToLocalTime(), "yyyy-MM-dd"), _
-                                    Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), _
+                                    Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), _
                                     num_sms_1 & " - " & mensaje) = True) Then
 
                                     End If
