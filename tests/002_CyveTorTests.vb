@@ -174,11 +174,7 @@ Public Class CyveTorTests
         Try
             check()
         Finally
-            service.Stop()
-            Db.WaitFor(Function()
-                           service.Refresh()
-                           Return service.Status = ServiceControllerStatus.Stopped
-                       End Function, 30)
+            Db.StopAndWait(service)
             IO.File.Delete(IO.Path.Combine(bin, "CyveTor.local.config"))
             Db.Exec("delete from whats_msj where cuenta like 't002%'")
             Db.Exec("delete from whats_cfg where empresa = 't002'")

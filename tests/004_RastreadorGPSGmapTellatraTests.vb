@@ -7,44 +7,15 @@ Imports GMap.NET.WindowsForms
 Imports Rastreador_GPS_Gmap_Tellatra
 
 ' 004 Rastreador GPS Gmap Tellatra. The start runs as 012 runs it (a process with argument "6"); the screens
-' run on one thread with a message loop, where the program's default form instances live, after what
+' run on TellatraUi's thread with a message loop, where the program's default form instances live, after what
 ' frm_gpsMap_Load does first (base_dat and carga_db); the map refresh is called from another thread, as
 ' ubicar2 calls it every 10 seconds.
 Public Class RastreadorGPSGmapTellatraTests
-    Private Shared ReadOnly Ui As Form = IniciaUi()
-
     Public Sub New()
         En(Sub()
                If Module1.server_rst.State = 0 Then Llama(New frm_gpsMap, "base_dat")
                If Module1.dbs.State = 0 Then Module1.carga_db(Module1.dbs, "tellatra")
            End Sub)
-    End Sub
-
-    Private Shared Function IniciaUi() As Form
-        Dim listo As New ManualResetEvent(False)
-        Dim f As Form = Nothing
-        Dim t As New Thread(Sub()
-                               f = New Form()
-                               Dim h = f.Handle
-                               listo.Set()
-                               Application.Run()
-                           End Sub) With {.IsBackground = True}
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        listo.WaitOne()
-        Return f
-    End Function
-
-    Private Shared Sub En(accion As Action)
-        Ui.Invoke(accion)
-    End Sub
-
-    Private Shared Function Lee(Of T)(funcion As Func(Of T)) As T
-        Return CType(Ui.Invoke(funcion), T)
-    End Function
-
-    Private Shared Sub Llama(target As Object, name As String, ParamArray args As Object())
-        target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)
     End Sub
 
     ' The program's default instance of a form (My.Forms), as its own code reaches it.

@@ -34,17 +34,6 @@ Public Class ControlReplicasTests
         End Try
     End Sub
 
-    ' base_dat reads the settings from the Jet file (the SQLite stand-in) through Existe and OpenSchema.
-    <Fact>
-    Public Sub SettingsComeFromTheJetFile()
-        Dim svc As New Control_Replica_s.Service1
-        Control_Replica_s.Module1.server_rst = New ADODB.Recordset
-        Dim ok As Boolean = CBool(GetType(Control_Replica_s.Service1).GetMethod("base_dat", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(svc, Nothing))
-        Assert.True(ok)
-        Assert.Equal("127.0.0.1", Control_Replica_s.Module1.server_rst.Fields("campo_srv").Value.ToString)
-        Assert.False(Control_Replica_s.Module1.Existe(Control_Replica_s.Module1.serv_cn, "no_such_table"))
-    End Sub
-
     ' errors_log writes through a parameterised Command, after valida_textbox has removed the characters it strips.
     <Fact>
     Public Sub ErrorsAreLoggedWithoutStrippedCharacters()

@@ -139,11 +139,7 @@ Public Class MelteRexTests
             service.Refresh()
             Assert.Equal(ServiceControllerStatus.Running, service.Status)
         Finally
-            service.Stop()
-            Db.WaitFor(Function()
-                           service.Refresh()
-                           Return service.Status = ServiceControllerStatus.Stopped
-                       End Function, 30)
+            Db.StopAndWait(service)
         End Try
     End Sub
 

@@ -109,8 +109,7 @@ Public Class PrinoRelTests
     <Fact>
     Public Sub RefusedLicenceHoldsTheQueue()
         Dim address As String = "lic" & tag & "@dest.test"
-        WithTableSaved("registro", Sub()
-                                       Db.Exec("delete from registro")
+        Db.WithTableSaved("registro", Sub()
                                        Db.Exec("insert into registro (serie, estado) values ('S" & tag & "', 'False')")
                                        WithService("False", Sub()
                                                                 Assert.True(Db.WaitFor(Function() Db.Scalar("select mensaje1 from smtp order by id limit 1") = "Registro Tellatra Bloqueado", 30))
@@ -125,8 +124,8 @@ Public Class PrinoRelTests
 
     ' Runs the test with the global smtp row pointing at the SMTP stand-in and the service running; restores the row.
     Private Sub WithService(ssl As String, test As Action)
-        WithTableSaved("smtp", Sub()
-                                   If Db.Scalar("select count(*) from smtp") = "0" Then Db.Exec("insert into smtp (server) values (null)")
+        Db.WithTableSaved("smtp", Sub()
+                                   Db.Exec("insert into smtp (server) values (null)")
                                    Db.Exec("update smtp set server = '127.0.0.1', puerto = '2525', usuario = 'central', clave = 'clave', correo = 'central@tellatra.test', empresa = 'Central Pruebas', mensaje = 'Aviso de la central', ssl_1 = '" & ssl & "', mensaje1 = '' order by id limit 1")
                                    Dim service As New ServiceController("Tellatra Mail")
                                    service.Start()
@@ -142,18 +141,6 @@ Public Class PrinoRelTests
                                        If Not Db.WaitFor(Function() Not Directory.Exists("/proc/" & pid), 3) Then Process.GetProcessById(pid).Kill()
                                    End Try
                                End Sub)
-    End Sub
-
-    Private Sub WithTableSaved(table As String, body As Action)
-        Db.Exec("drop table if exists " & table & "_saved_008")
-        Db.Exec("create table " & table & "_saved_008 select * from " & table)
-        Try
-            body()
-        Finally
-            Db.Exec("delete from " & table)
-            Db.Exec("insert into " & table & " select * from " & table & "_saved_008")
-            Db.Exec("drop table " & table & "_saved_008")
-        End Try
     End Sub
 
     Private Sub Queue(account As String, mail As String)

@@ -104,11 +104,7 @@ Public Class MensajesSMSTests
         Try
             Assert.True(Db.WaitFor(sent, 90), "nothing sent")
         Finally
-            service.Stop()
-            Db.WaitFor(Function()
-                           service.Refresh()
-                           Return service.Status = ServiceControllerStatus.Stopped
-                       End Function, 30)
+            Db.StopAndWait(service)
             If stand_in IsNot Nothing AndAlso Not stand_in.HasExited Then stand_in.Kill()
             Db.Exec("update sms_conf set " & Ports)
             For n As Integer = 1 To 7

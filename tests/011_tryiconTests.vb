@@ -41,10 +41,6 @@ Public Class TryiconTests
         Return CType(GetType(tryicon.Form1).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Bandeja), ToolStripMenuItem)
     End Function
 
-    Private Shared Sub Llama(target As Object, name As String, ParamArray args As Object())
-        target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)
-    End Sub
-
     Private Shared Function Fila(list As ListView, columna As Integer, texto As String) As String()
         Return list.Items.Cast(Of ListViewItem).Single(Function(i) i.SubItems(columna).Text = texto).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text).ToArray()
     End Function

@@ -36,20 +36,6 @@ Public Class AccountSettingsTests
         Db.Exec("delete from comentarios where comentario1 like 'T15B%'")
     End Sub
 
-    ' A table the screen keeps as one settings row is kept aside while the test works it.
-    Private Shared Sub Aparte(tabla As String, prueba As Action)
-        Db.Exec("drop table if exists " & tabla & "_t15b")
-        Db.Exec("create table " & tabla & "_t15b as select * from " & tabla)
-        Db.Exec("delete from " & tabla)
-        Try
-            prueba()
-        Finally
-            Db.Exec("delete from " & tabla)
-            Db.Exec("insert into " & tabla & " select * from " & tabla & "_t15b")
-            Db.Exec("drop table " & tabla & "_t15b")
-        End Try
-    End Sub
-
     ' frm_misc from the monitor's menu (Miscellaneous).
     Private Shared Sub Misc(pestana As Integer, llena As Action(Of Tellatra.frm_misc))
         Modal(Of Tellatra.frm_misc)(Monitor, "MiscelaneasToolStripMenuItem_Click", Sub(f)
@@ -113,7 +99,7 @@ Public Class AccountSettingsTests
 
     <Fact>
     Public Sub T15B_BackupFolderAndIntervalKeepOneRowAndBackupNowMovesTheDateBack()
-        Aparte("backup", Sub()
+        Db.WithTableSaved("backup", Sub()
                              Misc(4, Sub(f)
                                       f.ComboBox1.Text = "3"
                                       f.Label14.Text = "/tmp/t15b_backup"
@@ -131,7 +117,7 @@ Public Class AccountSettingsTests
 
     <Fact>
     Public Sub T15B_DisabledStationIsListedOnceAndAuditedByTheOperator()
-        Aparte("deshabilita_est", Sub()
+        Db.WithTableSaved("deshabilita_est", Sub()
                                       Misc(5, Sub(f)
                                                f.ComboBox2.Text = "7"
                                                Llama(f, "Button23_Click", f, EventArgs.Empty)
@@ -169,7 +155,7 @@ Public Class AccountSettingsTests
 
     <Fact>
     Public Sub T15B_ClassificationsAreAddedAndMadeCompulsory()
-        Aparte("clacifi_obl", Sub()
+        Db.WithTableSaved("clacifi_obl", Sub()
                                   Misc(8, Sub(f)
                                            Llama(f, "Button32_Click", f, EventArgs.Empty)
                                            f.TextBox16.Text = "T15B FALSA ALARMA"
@@ -253,7 +239,7 @@ Public Class AccountSettingsTests
 
     <Fact>
     Public Sub T15B_StockCommentsAndAdministrationContactsFromMisc()
-        Aparte("administracion", Sub()
+        Db.WithTableSaved("administracion", Sub()
                                      Misc(0, Sub(f)
                                               Modal(Of Tellatra.frm_comentarios)(f, "ToolStripMenuItem1_Click", Sub(c)
                                                                                                                     c.TextBox1.Text = "T15B CLIENTE AVISADO"

@@ -167,18 +167,14 @@ Public Class TellatraTests
     Public Sub MinuteTickShowsTheDemoTitleAndSendsTheHeartbeat()
         EnMonitor()
         Dim inicio As String = Db.Scalar("select coalesce(max(id), 0) from receiber_serial")
-        Db.Exec("drop table if exists registro_t13")
-        Db.Exec("create table registro_t13 as select * from registro")
-        Db.Exec("delete from registro")
-        Db.Exec("insert into registro (serie, estado, tiempo) values (null, 'True', '12')")
         Try
-            En(Sub() Llama(Monitor, "Timer4_Tick", Monitor, EventArgs.Empty))
-            Assert.EndsWith(" - Le quedan 12 días en modo DEMO", Lee(Function() Monitor.Text))
-            Assert.Equal("@ 4 S1 False", Db.Scalar("select concat(trama, ' ', tipo, ' ', canal, ' ', replica) from receiber_serial where id > " & inicio & " and canal = 'S1'"))
+            Db.WithTableSaved("registro", Sub()
+                                              Db.Exec("insert into registro (serie, estado, tiempo) values (null, 'True', '12')")
+                                              En(Sub() Llama(Monitor, "Timer4_Tick", Monitor, EventArgs.Empty))
+                                              Assert.EndsWith(" - Le quedan 12 días en modo DEMO", Lee(Function() Monitor.Text))
+                                              Assert.Equal("@ 4 S1 False", Db.Scalar("select concat(trama, ' ', tipo, ' ', canal, ' ', replica) from receiber_serial where id > " & inicio & " and canal = 'S1'"))
+                                          End Sub)
         Finally
-            Db.Exec("delete from registro")
-            Db.Exec("insert into registro select * from registro_t13")
-            Db.Exec("drop table registro_t13")
             Db.Exec("delete from receiber_serial where id > " & inicio & " and canal = 'S1'")
         End Try
     End Sub

@@ -5,7 +5,7 @@ Imports System.Windows.Forms
 ' Shared by the 012 test classes: 012 runs behind its licence check (Mono has no WMI, so the check never passes here);
 ' the tests run what frmpass_Load does after it (base_dat) and drive the screens through their own handlers, all on
 ' one thread with a message loop, where the program's default form instances live. Message boxes are answered OK
-' (and counted); forms named in Cierra are closed when they show.
+' (and counted); forms named in Cierra are closed when they show. 004's tests use this UI thread too, 011's Llama.
 Public Module TellatraUi
     Public ReadOnly Ui As Form = IniciaUi()
     Public Avisos As Integer

@@ -1,4 +1,7 @@
-' Helpers for the tests: a connection to the local MariaDB the programs use, and waiting for a condition.
+Imports System.ServiceProcess
+
+' Helpers for the tests: a connection to the local MariaDB the programs use, waiting for a condition, a table kept
+' aside while a test works it, and stopping a service.
 Public Module Db
     Public Function Open(Optional database As String = "tellatra") As ADODB.Connection
         Dim cn As New ADODB.Connection
@@ -34,4 +37,27 @@ Public Module Db
         End While
         Return False
     End Function
+
+    ' Runs the body with the table emptied; its rows come back afterwards.
+    Public Sub WithTableSaved(table As String, body As Action)
+        Exec("drop table if exists " & table & "_saved")
+        Exec("create table " & table & "_saved as select * from " & table)
+        Exec("delete from " & table)
+        Try
+            body()
+        Finally
+            Exec("delete from " & table)
+            Exec("insert into " & table & " select * from " & table & "_saved")
+            Exec("drop table " & table & "_saved")
+        End Try
+    End Sub
+
+    ' Stops the service and waits (up to 30 s) until it is seen stopped.
+    Public Sub StopAndWait(service As ServiceController)
+        service.Stop()
+        WaitFor(Function()
+                    service.Refresh()
+                    Return service.Status = ServiceControllerStatus.Stopped
+                End Function, 30)
+    End Sub
 End Module

@@ -8,7 +8,6 @@ Namespace ADODB
         Public Property ActiveConnection As Connection
         Public Property CommandText As String = ""
         Public Property CommandType As CommandTypeEnum = CommandTypeEnum.adCmdText
-        Public Property CommandTimeout As Integer = 30
         Public ReadOnly Property Parameters As New Parameters
 
         Public Sub let_ActiveConnection(value As Object)

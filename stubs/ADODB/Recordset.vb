@@ -162,12 +162,6 @@ Namespace ADODB
             End Get
         End Property
 
-        Public ReadOnly Property RecordCount As Integer
-            Get
-                Return If(tbl Is Nothing, -1, view.Count)
-            End Get
-        End Property
-
         Public ReadOnly Property EditMode As EditModeEnum
             Get
                 If tbl Is Nothing OrElse pos < 0 OrElse pos >= view.Count Then Return EditModeEnum.adEditNone
