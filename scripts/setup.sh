@@ -5,7 +5,7 @@
 # and the schema under db/.
 set -euo pipefail
 cd "$(dirname "$0")/.."
-packages="mono-complete xvfb xauth mariadb-server odbc-mariadb unixodbc libsqliteodbc sqlite3 python3-aiosmtpd openssl ca-certificates-mono"
+packages="mono-complete xvfb xauth mariadb-server odbc-mariadb unixodbc libsqliteodbc sqlite3 python3-aiosmtpd openssl ca-certificates-mono faketime"
 if ! dpkg -s $packages >/dev/null 2>&1; then
   apt-get update -qq
   DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $packages >/dev/null

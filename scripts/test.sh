@@ -27,7 +27,9 @@ else
   # One runner process per test class: the 012 classes drive the screens on a thread with a message loop, and Mono's
   # WinForms keeps the state of one class's dialogs for the next; a class that hangs is ended and counts as failed.
   for class in $(sed -n 's/^Public Class \([A-Za-z0-9_]*\).*/\1/p' "$root"/tests/*.vb); do
-    timeout 900 mono "$runner" Tests.dll -parallel none -noshadow -class "$class" -xml "$root/bin/results/$class.xml" || status=1
+    # 007's workers compare times of day as text, and its tests' windows (hours around now) must not cross midnight.
+    clock=(); [ "$class" = MelteRexTests ] && clock=(faketime -f "@$(date +%F) 12:00:00")
+    timeout 900 "${clock[@]}" mono "$runner" Tests.dll -parallel none -noshadow -class "$class" -xml "$root/bin/results/$class.xml" || status=1
     [ -s "$root/bin/results/$class.xml" ] || echo "$class: no results (ended or crashed)"
   done
 fi

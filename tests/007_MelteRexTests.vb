@@ -7,7 +7,7 @@ Imports System.Threading
 ' Mono does not implement), so the workers it gates are run here directly, set up as OnStart sets them up.
 Public Class MelteRexTests
 
-    ' The service's workers run in a domain of their own and end when it is unloaded.
+    ' The service's workers run in a domain of their own, one a test, and stop when it ends (Quiet).
     Public Class Worker
         Inherits MarshalByRefObject
         Private ReadOnly service As New MelteRex.Control_Tellatra
@@ -36,7 +36,14 @@ Public Class MelteRexTests
         ' Runs a worker's loop on a thread of its own, as OnStart starts it.
         Public Sub Start(name As String)
             Dim m As MethodInfo = Find(name)
-            Dim t As New Thread(Sub() m.Invoke(If(m.IsStatic, Nothing, service), Nothing))
+            Dim t As New Thread(Sub()
+                                    Try
+                                        m.Invoke(If(m.IsStatic, Nothing, service), Nothing)
+                                    Catch ex As TargetInvocationException
+                                        ' At the end of the run Mono stops the workers and refuses the thread each
+                                        ' restarts itself with.
+                                    End Try
+                                End Sub)
             t.IsBackground = True
             t.Start()
         End Sub
@@ -48,10 +55,13 @@ Public Class MelteRexTests
             Return m.Invoke(If(m.IsStatic, Nothing, service), all)
         End Function
 
-        ' Some workers log the abort of their thread and start a new one, which runs until the domain is gone: the
-        ' test's rows are cleared first, and without the log's connection the aborts are not logged.
+        ' A test's workers stop for good when it ends: their connections are taken and kept (the ADODB stand-in locks
+        ' each while it runs a statement), so they wait in managed code, out of ODBC, and touch no later test's rows.
+        ' The domain is not unloaded: Mono fails the whole process when the unload aborts a thread inside an ODBC call.
         Public Sub Quiet()
             MelteRex.Module1.base_ver = Nothing
+            Threading.Monitor.Enter(MelteRex.Module1.dbs)
+            Threading.Monitor.Enter(MelteRex.Module1.dbs_vigilancia)
         End Sub
     End Class
 
@@ -61,9 +71,8 @@ Public Class MelteRexTests
         Try
             body(w)
         Finally
-            Clear()
             w.Quiet()
-            AppDomain.Unload(domain)
+            Clear()
         End Try
     End Sub
 
