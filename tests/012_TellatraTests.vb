@@ -261,7 +261,15 @@ Public Class TellatraTests
                                                                                    End Function).ToArray()
         Db.Exec("insert into gps_reg (cuenta_mst, fecha) values ('T24', '18/12/2025')")
         Dim m As Tellatra.Frmmon = Lee(Function() Monitor)
-        Dim lazo As New Thread(Sub() Llama(m, "sms_msj")) With {.IsBackground = True}
+        ' The threads this test starts, and those the loop and Process start from them, get none of the test's context:
+        ' Mono fails the process when it ends such a thread at exit.
+        Dim sinContexto As AsyncFlowControl = ExecutionContext.SuppressFlow()
+        Dim lazo As New Thread(Sub()
+                                   Try
+                                       Llama(m, "sms_msj")
+                                   Catch ex As TargetInvocationException
+                                   End Try
+                               End Sub) With {.IsBackground = True}
         Try
             lazo.Start()
             Assert.True(Db.WaitFor(Function() mapas().Length = 1, 30))
@@ -276,16 +284,19 @@ Public Class TellatraTests
             Llama(m, "cerrar_app", "Rastreador_GPS_Gmap_Tellatra")
             Assert.True(Db.WaitFor(Function() mapas().Length = 0, 10))
         Finally
-            ' The loop never returns: it is aborted, and its error path's minute wait is interrupted before it
-            ' starts another loop.
-            lazo.Abort()
-            Thread.Sleep(500)
-            lazo.Interrupt()
+            ' The loop never returns: its minute wait is interrupted, then its error path's, before it starts another
+            ' loop (no abort: Mono fails the process when one lands inside an ODBC call).
+            For i As Integer = 1 To 20
+                If Not lazo.IsAlive Then Exit For
+                lazo.Interrupt()
+                lazo.Join(500)
+            Next
             For Each p In mapas()
                 p.Kill()
             Next
             Db.Exec("delete from gps_reg where cuenta_mst = 'T24'")
             Db.Exec("delete from rep_usr where cliente = 'T24'")
+            sinContexto.Undo()
         End Try
     End Sub
 End Class
