@@ -261,9 +261,6 @@ Public Class TellatraTests
                                                                                    End Function).ToArray()
         Db.Exec("insert into gps_reg (cuenta_mst, fecha) values ('T24', '18/12/2025')")
         Dim m As Tellatra.Frmmon = Lee(Function() Monitor)
-        ' The threads this test starts, and those the loop and Process start from them, get none of the test's context:
-        ' Mono fails the process when it ends such a thread at exit.
-        Dim sinContexto As AsyncFlowControl = ExecutionContext.SuppressFlow()
         Dim lazo As New Thread(Sub()
                                    Try
                                        Llama(m, "sms_msj")
@@ -296,7 +293,6 @@ Public Class TellatraTests
             Next
             Db.Exec("delete from gps_reg where cuenta_mst = 'T24'")
             Db.Exec("delete from rep_usr where cliente = 'T24'")
-            sinContexto.Undo()
         End Try
     End Sub
 End Class
