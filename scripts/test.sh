@@ -25,8 +25,9 @@ if [ $# -gt 0 ]; then
   mono "$runner" Tests.dll -parallel none -noshadow -xml "$root/bin/results/run.xml" "$@" || status=1
 else
   # One runner process per test class: the 012 classes drive the screens on a thread with a message loop, and Mono's
-  # WinForms keeps the state of one class's dialogs for the next. A class counts by its results: one that hangs (ended
-  # after 300 s) or that Mono fails natively (its crash report can hang too) runs once more, then counts as failed.
+  # WinForms keeps the state of one class's dialogs for the next. A class counts by its results: one that hangs (after
+  # 300 s Mono prints its threads' stacks, then it is ended) or that Mono fails natively (its crash report can hang too)
+  # runs once more, then counts as failed.
   for class in $(sed -n 's/^Public Class \([A-Za-z0-9_]*\).*/\1/p' "$root"/tests/*.vb); do
     # 007's workers compare times of day as text, and its tests' windows (hours around now) must not cross midnight.
     clock=(); [ "$class" = MelteRexTests ] && clock=(faketime -f "@$(date +%F) 12:00:00")
@@ -34,7 +35,7 @@ else
     # domain there; at exit the monitor's threads restart themselves and the runner ends non-zero after its results.
     domain=(); [ "$class" = TellatraTests ] && domain=(-noappdomain)
     for try in 1 2; do
-      timeout -k 30 300 "${clock[@]}" mono "$runner" Tests.dll -parallel none -noshadow "${domain[@]}" -class "$class" -xml "$root/bin/results/$class.xml"
+      timeout -s QUIT -k 30 300 "${clock[@]}" mono "$runner" Tests.dll -parallel none -noshadow "${domain[@]}" -class "$class" -xml "$root/bin/results/$class.xml"
       [ -s "$root/bin/results/$class.xml" ] && break
       echo "$class: no results (ended or crashed), try $try"
     done
