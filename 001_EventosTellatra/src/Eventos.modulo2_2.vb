@@ -71,9 +71,11 @@ Partial Module Module2_2
         ' The recordset is only read and walked forward below; the first matching row ends the
         ' walk.
         r3.Open(cmd3, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
-        ' A failure anywhere in the match loop is logged by the Catch below; control then falls
-        ' through to the second block, which records the event with descrip_us instead of the user
-        ' name.
+        Dim r4_abierto As ADODB.Recordset = Nothing
+        Dim registrado As Boolean = False
+        ' A failure anywhere in the match loop is logged by the Catch below; unless the matched
+        ' user's event was already recorded, control then falls through to the second block, which
+        ' records the event with descrip_us instead of the user name.
         Try
 
             ' Len of an empty string or Nothing is 0, so the loop runs for values of up to two
@@ -98,6 +100,7 @@ Partial Module Module2_2
                             If fuera_apert(cta, part) = True Then
                                 'Verificamos si el usuario está deshabilitado temporalmente
                                 Dim r4 As New ADODB.Recordset
+                                r4_abierto = r4
                                 Dim cmd4 As New ADODB.Command
                                 cmd4.ActiveConnection = dbs
                                 ' A row for this device in deshabilita_est sends the event to the
@@ -116,6 +119,7 @@ Partial Module Module2_2
                                     Else
                                         temp_dat_id_m2(cta, fecha, hora, "APERTURA FUERA DE HORARIO", "2", zn & " - (" & descrip_zn & ")", r3("nombre").Value.ToString & " - (" & us & ")", part, device, "O", cta_polyx, subsist, instance, "", Nothing)
                                     End If
+                                    registrado = True
                                     ' The Boolean returned by varios_apertura does not change the
                                     ' flow; it is called for both outcomes of the device check.
                                     If varios_apertura(cta, part, fecha, hora) = True Then
@@ -168,6 +172,7 @@ Partial Module Module2_2
                                         hist_dat_id(error_codes)
                                     End If
 
+                                    registrado = True
                                     ' Called here as well, so varios_apertura runs once per
                                     ' handled event whichever record was written.
                                     varios_apertura(cta, part, fecha, hora)
@@ -231,6 +236,7 @@ Partial Module Module2_2
                             ElseIf pasada_apert(cta, part) = True Then
                                 'Verificamos si el usuario está deshabilitado temporalmente
                                 Dim r4 As New ADODB.Recordset
+                                r4_abierto = r4
                                 ' Reached only when fuera_apert returned False and pasada_apert
                                 ' returned True. The device lookup and the record-then-notify
                                 ' order are the same as in the out-of-hours branch.
@@ -243,8 +249,9 @@ Partial Module Module2_2
                                     If idioma = "English" Then
                                         temp_dat_id_m2(cta, fecha, hora, "OPENING HOURS LAST", prioridad, zn & " - (" & descrip_zn & ")", r3("nombre").Value.ToString & " - (" & us & ")", part, device, "O", cta_polyx, subsist, instance, "", Nothing)
                                     Else
-                                        temp_dat_id_m2(cta, fecha, hora, "APERTURA PASADA DE HORARIO", "2", zn & " - (" & descrip_zn & ")", r3("nombre").Value.ToString & " - (" & us & ")", part, device, "O", cta_polyx, subsist, instance, "", Nothing)
+                                        temp_dat_id_m2(cta, fecha, hora, "APERTURA PASADA DE HORARIO", prioridad, zn & " - (" & descrip_zn & ")", r3("nombre").Value.ToString & " - (" & us & ")", part, device, "O", cta_polyx, subsist, instance, "", Nothing)
                                     End If
+                                    registrado = True
                                     ' Return value ignored, as in the out-of-hours branch.
                                     If varios_apertura(cta, part, fecha, hora) = True Then
                                     End If
@@ -284,6 +291,7 @@ Partial Module Module2_2
                                         error_codes(12) = instance
                                         hist_dat_id(error_codes)
                                     End If
+                                    registrado = True
                                     ' Runs after the history write, matching the pending-record
                                     ' path above.
                                     varios_apertura(cta, part, fecha, hora)
@@ -340,6 +348,7 @@ Partial Module Module2_2
                                 ' Neither hours check returned True, so the event keeps its own
                                 ' code and priority in every record and notification.
                                 Dim r4 As New ADODB.Recordset
+                                r4_abierto = r4
                                 Dim cmd4 As New ADODB.Command
                                 cmd4.ActiveConnection = dbs
                                 cmd4.CommandText = "select * from deshabilita_est where numero = ?"
@@ -349,6 +358,7 @@ Partial Module Module2_2
                                     ' No language split is needed here, because the event code
                                     ' itself is passed instead of a fixed label.
                                     temp_dat_id_m2(cta, fecha, hora, evento, prioridad, zn & " - (" & descrip_zn & ")", r3("nombre").Value.ToString & " - (" & us & ")", part, device, "O", cta_polyx, subsist, instance, "", Nothing)
+                                    registrado = True
                                     If varios_apertura(cta, part, fecha, hora) = True Then
                                     End If
                                 Else
@@ -386,6 +396,7 @@ Partial Module Module2_2
                                         hist_dat_id(error_codes)
                                     End If
 
+                                    registrado = True
                                     ' Runs for the history outcome too, so every handled opening
                                     ' reaches varios_apertura exactly once.
                                     varios_apertura(cta, part, fecha, hora)
@@ -434,8 +445,12 @@ Partial Module Module2_2
         Catch ex As Exception
 
             ' Clears the legacy Err object so no stale error remains after the logged .NET
-            ' exception; execution then continues with the second block.
+            ' exception; execution then continues with the second block unless the matched user's
+            ' event was already recorded.
             Err.Clear()
+            If r4_abierto IsNot Nothing AndAlso r4_abierto.State > 0 Then
+                r4_abierto.Close()
+            End If
             ' The digit after aperturaCID (1, 2 or 3) tells which Try block logged. The account
             ' follows it directly with no separator, e.g. cta 1234 gives "aperturaCID 11234".
             Call errors_log(ex.Message, "Servicio Eventos - Module2.2 - aperturaCID 1" & cta & " - " & fecha & _
@@ -443,6 +458,9 @@ Partial Module Module2_2
                                     " codigo: " & zn & _
                                     " particion:" & hora & _
                                     " descrip: " & descrip_us)
+            If registrado Then
+                GoTo no_procedure
+            End If
 
         End Try
 
@@ -452,6 +470,7 @@ Partial Module Module2_2
         If (fuera_apert(cta, part) = True) Then
             Try
                 Dim r4 As New ADODB.Recordset
+                r4_abierto = r4
                 Dim cmd4 As New ADODB.Command
                 cmd4.ActiveConnection = dbs
                 cmd4.CommandText = "select * from deshabilita_est where numero = ?"
@@ -511,7 +530,7 @@ Partial Module Module2_2
                     varios_apertura(cta, part, fecha, hora)
                 End If
 
-                ' r4 is closed only when no exception occurs between its open and here.
+                ' r4 is closed here, or in the Catch below when an exception comes first.
                 r4.Close()
 
                 ' The notification carries the same fixed label and priority "2" as the record
@@ -562,6 +581,7 @@ Partial Module Module2_2
                 ' A failure here is logged under tag 2 and the method goes on to close r3
                 ' normally.
                 Err.Clear()
+                If r4_abierto IsNot Nothing AndAlso r4_abierto.State > 0 Then r4_abierto.Close()
                 ' Same context fields as tag 1, so both logs can be compared for one event.
                 Call errors_log(ex.Message, "Servicio Eventos - Module2.2 - aperturaCID 2" & cta & " - " & fecha & _
                                         " num_part: " & part & _
@@ -581,6 +601,7 @@ Partial Module Module2_2
                 If (pasada_apert(cta, part) = True) Then
 
                     Dim r4 As New ADODB.Recordset
+                    r4_abierto = r4
                     Dim cmd4 As New ADODB.Command
                     cmd4.ActiveConnection = dbs
                     cmd4.CommandText = "select * from deshabilita_est where numero = ?"
@@ -691,6 +712,7 @@ Partial Module Module2_2
                     ' Neither hours check returned True, so the event is recorded with its own
                     ' code and priority.
                     Dim r4 As New ADODB.Recordset
+                    r4_abierto = r4
                     Dim cmd4 As New ADODB.Command
                     cmd4.ActiveConnection = dbs
                     cmd4.CommandText = "select * from deshabilita_est where numero = ?"
@@ -772,6 +794,7 @@ Partial Module Module2_2
             Catch ex As Exception
                 ' Logged under tag 3, after which control continues to the label and r3 is closed.
                 Err.Clear()
+                If r4_abierto IsNot Nothing AndAlso r4_abierto.State > 0 Then r4_abierto.Close()
                 Call errors_log(ex.Message, "Servicio Eventos - Module2.2 - aperturaCID 3" & cta & " - " & fecha & _
                                         " num_part: " & part & _
                                         " codigo: " & zn & _
