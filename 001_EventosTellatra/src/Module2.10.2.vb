@@ -23,6 +23,8 @@ Partial Module Module2
         Dim nombre_usr = array_apertura_m0(14)
         Dim numero_orden = array_apertura_m0(15)
         Dim rs As New ADODB.Recordset
+        Dim evento_registrado As Boolean = False
+        Dim rs3 As ADODB.Recordset
         ' Four slots are declared, but only slots 0 to 2 are set and passed on. They fill
         ' positions 11 to 13 of the notice array as empty strings.
         Dim array5(3) As String
@@ -66,7 +68,7 @@ Partial Module Module2
                                 ' in that case.
                                 If fuera_apert(cuenta_mst, num_part) Then
 
-                                    Dim rs3 As New ADODB.Recordset
+                                    rs3 = New ADODB.Recordset
                                     ' A row in deshabilita_est for this client type switches the
                                     ' event from the operator queue to history. No row means an
                                     ' operator must attend it.
@@ -82,6 +84,7 @@ Partial Module Module2
                                         Else
                                             Call temp_dat_id_m0(New String(14) {cuenta_mst, num_alterno, nombre, "APERTURA FUERA DE HORARIO", "2", codigo & " - (" & direccion & ")", rs.Fields("nombre").Value.ToString & " - (" & particion & ")", num_part, tipo_cliente, "O", municipio, estado, notas, "", Nothing})
                                         End If
+                                        evento_registrado = True
 
                                         ' The result of varios_apertura is not used here. The call
                                         ' is made only for its effects.
@@ -99,6 +102,7 @@ Partial Module Module2
                                         Else
                                             Call hist_dat_id_m0(New String(13) {cuenta_mst, num_part, codigo, "APERTURA FUERA DE HORARIO", "2", rs.Fields("nombre").Value.ToString & " - (" & particion & ")", num_alterno, nombre, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", estado, notas, Nothing})
                                         End If
+                                        evento_registrado = True
 
                                         Call varios_apertura(cuenta_mst, num_part, num_alterno, nombre)
 
@@ -128,7 +132,7 @@ Partial Module Module2
                                     ' This is reached only when the opening is not after hours.
                                     If pasada_apert(cuenta_mst, num_part) Then
 
-                                        Dim rs3 As New ADODB.Recordset
+                                        rs3 = New ADODB.Recordset
                                         rs3.Open("select * from deshabilita_est where numero = '" & Replace(tipo_cliente & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                         If rs3.EOF Then
@@ -136,8 +140,9 @@ Partial Module Module2
                                             If idioma = "English" Then
                                                 Call temp_dat_id_m0(New String(14) {cuenta_mst, num_alterno, nombre, "OPENING HOURS LAST", empresa, codigo & " - (" & direccion & ")", rs.Fields("nombre").Value.ToString & " - (" & particion & ")", num_part, tipo_cliente, "O", municipio, estado, notas, "", Nothing})
                                             Else
-                                                Call temp_dat_id_m0(New String(14) {cuenta_mst, num_alterno, nombre, "APERTURA PASADA DE HORARIO", "2", codigo & " - (" & direccion & ")", rs.Fields("nombre").Value.ToString & " - (" & particion & ")", num_part, tipo_cliente, "O", municipio, estado, notas, "", Nothing})
+                                                Call temp_dat_id_m0(New String(14) {cuenta_mst, num_alterno, nombre, "APERTURA PASADA DE HORARIO", empresa, codigo & " - (" & direccion & ")", rs.Fields("nombre").Value.ToString & " - (" & particion & ")", num_part, tipo_cliente, "O", municipio, estado, notas, "", Nothing})
                                             End If
+                                            evento_registrado = True
 
                                             If varios_apertura(cuenta_mst, num_part, num_alterno, nombre) Then
                                             End If
@@ -149,6 +154,7 @@ Partial Module Module2
                                             Else
                                                 Call hist_dat_id_m0(New String(13) {cuenta_mst, num_part, codigo, "APERTURA PASADA DE HORARIO", empresa, rs.Fields("nombre").Value.ToString & " - (" & particion & ")", num_alterno, nombre, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", estado, notas, Nothing})
                                             End If
+                                            evento_registrado = True
 
                                             Call varios_apertura(cuenta_mst, num_part, num_alterno, nombre)
 
@@ -169,11 +175,12 @@ Partial Module Module2
                                         ' Neither after hours nor late: the panel's own descrip
                                         ' and empresa are used as the event text and the fourth
                                         ' field.
-                                        Dim rs3 As New ADODB.Recordset
+                                        rs3 = New ADODB.Recordset
                                         rs3.Open("select * from deshabilita_est where numero = '" & Replace(tipo_cliente & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                         If rs3.EOF Then
                                             Call temp_dat_id_m0(New String(14) {cuenta_mst, num_alterno, nombre, descrip, empresa, codigo & " - (" & direccion & ")", rs.Fields("nombre").Value.ToString & " - (" & particion & ")", num_part, tipo_cliente, "O", municipio, estado, notas, "", Nothing})
+                                            evento_registrado = True
                                             If varios_apertura(cuenta_mst, num_part, num_alterno, nombre) Then
                                             End If
                                         Else
@@ -183,6 +190,7 @@ Partial Module Module2
                                             Else
                                                 Call hist_dat_id_m0(New String(13) {cuenta_mst, num_part, codigo, descrip, empresa, rs.Fields("nombre").Value.ToString & " - (" & particion & ")", num_alterno, nombre, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", estado, notas, Nothing})
                                             End If
+                                            evento_registrado = True
 
                                             Call varios_apertura(cuenta_mst, num_part, num_alterno, nombre)
 
@@ -214,10 +222,13 @@ Partial Module Module2
                 End If
 
             Catch ex As Exception
-                ' An exception here ends the user search but does not leave the method. Execution
-                ' continues into the fallback below, which records the event using nombre_zona.
+                ' An exception here ends the user search but does not leave the method. Unless the
+                ' event was already recorded, execution continues into the fallback below, which
+                ' records the event using nombre_zona.
                 Err.Clear()
+                If Not rs3 Is Nothing AndAlso rs3.State > 0 Then rs3.Close()
                 Call errors_log(ex.Message, "Servicio Eventos - Module2.0 - aperturaCID 1" & cuenta_mst & " - " & num_alterno & " num_part: " & num_part & " codigo: " & codigo & " particion:" & nombre & " descrip: " & nombre_zona)
+                If evento_registrado Then GoTo aqui_apert_cid
             End Try
 
             ' Fallback path. It runs when no user matched, when nombre_usr had 3 or more
@@ -229,7 +240,7 @@ Partial Module Module2
                 ' Each fallback branch has its own handler. A failure is logged with tag "2" or
                 ' "3" and does not reach the outer handler, so rs is still closed at the label.
                 Try
-                    Dim rs3 As New ADODB.Recordset
+                    rs3 = New ADODB.Recordset
                     rs3.Open("select * from deshabilita_est where numero = '" & Replace(tipo_cliente & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     If rs3.EOF Then
@@ -267,6 +278,7 @@ Partial Module Module2
 
                 Catch ex As Exception
                     Err.Clear()
+                    If Not rs3 Is Nothing AndAlso rs3.State > 0 Then rs3.Close()
                     Call errors_log(ex.Message, "Servicio Eventos - Module2.0 - aperturaCID 2" & cuenta_mst & " - " & num_alterno & " num_part: " & num_part & " codigo: " & codigo & " particion:" & nombre & " descrip: " & nombre_zona)
                 End Try
 
@@ -277,7 +289,7 @@ Partial Module Module2
                     ' as in the loop.
                     If pasada_apert(cuenta_mst, num_part) Then
 
-                        Dim rs3 As New ADODB.Recordset
+                        rs3 = New ADODB.Recordset
                         rs3.Open("select * from deshabilita_est where numero = '" & Replace(tipo_cliente & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If rs3.EOF Then
@@ -316,7 +328,7 @@ Partial Module Module2
                     Else
 
                         ' Normal opening: the panel's descrip and empresa pass through unchanged.
-                        Dim rs3 As New ADODB.Recordset
+                        rs3 = New ADODB.Recordset
                         rs3.Open("select * from deshabilita_est where numero = '" & Replace(tipo_cliente & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If rs3.EOF Then
@@ -343,6 +355,7 @@ Partial Module Module2
                     End If
                 Catch ex As Exception
                     Err.Clear()
+                    If Not rs3 Is Nothing AndAlso rs3.State > 0 Then rs3.Close()
                     Call errors_log(ex.Message, "Servicio Eventos - Module2.0 - aperturaCID 3" & cuenta_mst & " - " & num_alterno & " num_part: " & num_part & " codigo: " & codigo & " particion:" & nombre & " descrip: " & nombre_zona)
                 End Try
 
