@@ -33,6 +33,8 @@ Partial Module Module2
         Dim usercode = array_apertura_m0(15)
 
         Dim rs_apertura_us As New ADODB.Recordset
+        Dim usuario_procesado As Boolean = False
+        Dim rs_rec_evento_deshabilita As ADODB.Recordset
         ' The array has four slots, but only indexes 0 to 2 are used. They stay empty strings here
         ' and are copied into slots 11 to 13 of every notification payload.
         Dim v_hist_procesado(3) As String
@@ -60,7 +62,7 @@ Partial Module Module2
             rs_apertura_us.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_m0 & "", "'", "''") & "' and num_part = '" & Replace(num_part_m0 & "", "'", "''") & "'", dbs, 2, 1)
 
             ' Errors in the user pass are logged here, and execution then continues into the
-            ' fallback pass below instead of leaving the method.
+            ' fallback pass below unless the matched user's event was already recorded.
             Try
 
 
@@ -88,7 +90,7 @@ Partial Module Module2
                                 ' pasada_apert is never consulted in that case.
                                 If fuera_apert(cuenta_m0, num_part_m0) Then
 
-                                    Dim rs_rec_evento_deshabilita As New ADODB.Recordset
+                                    rs_rec_evento_deshabilita = New ADODB.Recordset
 
                                     ' Looks up the event type in deshabilita_est. A row there
                                     ' means this type needs no operator work and is recorded as
@@ -111,6 +113,7 @@ Partial Module Module2
                                         End If
 
 
+                                        usuario_procesado = True
                                         ' varios_apertura is called on both branches, pending and
                                         ' dispatched, with the same account, partition, time and
                                         ' date. Its result is not used here.
@@ -131,6 +134,7 @@ Partial Module Module2
                                             hist_dat_id_m0(cuenta_m0, num_part_m0, cod_evento, "APERTURA FUERA DE HORARIO", "2", rs_apertura_us.Fields("nombre").Value.ToString & " - (" & nombre_us & ")", hora_m0, fecha_m0, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", id_cliente_struc_cliente, codigo_motivo, Nothing)
                                         End If
 
+                                        usuario_procesado = True
                                         varios_apertura(cuenta_m0, num_part_m0, hora_m0, fecha_m0)
 
                                     End If
@@ -191,7 +195,7 @@ Partial Module Module2
                                     ' Reached only when the opening is not after hours. It follows
                                     ' the same steps as the after-hours branch (lookup, record,
                                     ' varios_apertura, notify) with the past-schedule label.
-                                    Dim rs_rec_evento_deshabilita As New ADODB.Recordset
+                                    rs_rec_evento_deshabilita = New ADODB.Recordset
 
                                     rs_rec_evento_deshabilita.Open("select * from deshabilita_est where numero = '" & Replace(tipo_evento_eventos & "", "'", "''") & "'", dbs, 2, 1)
 
@@ -200,9 +204,10 @@ Partial Module Module2
                                         If idioma = "English" Then
                                             temp_dat_id_m0(cuenta_m0, hora_m0, fecha_m0, "OPENING HOURS LAST", part_zona, cod_evento & " - (" & desc_tipo_evento_eventos & ")", rs_apertura_us.Fields("nombre").Value.ToString & " - (" & nombre_us & ")", num_part_m0, tipo_evento_eventos, "O", critico_certificador, id_cliente_struc_cliente, codigo_motivo, "", Nothing)
                                         Else
-                                            temp_dat_id_m0(cuenta_m0, hora_m0, fecha_m0, "APERTURA PASADA DE HORARIO", "2", cod_evento & " - (" & desc_tipo_evento_eventos & ")", rs_apertura_us.Fields("nombre").Value.ToString & " - (" & nombre_us & ")", num_part_m0, tipo_evento_eventos, "O", critico_certificador, id_cliente_struc_cliente, codigo_motivo, "", Nothing)
+                                            temp_dat_id_m0(cuenta_m0, hora_m0, fecha_m0, "APERTURA PASADA DE HORARIO", part_zona, cod_evento & " - (" & desc_tipo_evento_eventos & ")", rs_apertura_us.Fields("nombre").Value.ToString & " - (" & nombre_us & ")", num_part_m0, tipo_evento_eventos, "O", critico_certificador, id_cliente_struc_cliente, codigo_motivo, "", Nothing)
                                         End If
 
+                                        usuario_procesado = True
                                         If varios_apertura(cuenta_m0, num_part_m0, hora_m0, fecha_m0) Then
 
                                         End If
@@ -215,6 +220,7 @@ Partial Module Module2
                                             hist_dat_id_m0(cuenta_m0, num_part_m0, cod_evento, "APERTURA PASADA DE HORARIO", part_zona, rs_apertura_us.Fields("nombre").Value.ToString & " - (" & nombre_us & ")", hora_m0, fecha_m0, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", id_cliente_struc_cliente, codigo_motivo, Nothing)
                                         End If
 
+                                        usuario_procesado = True
                                         varios_apertura(cuenta_m0, num_part_m0, hora_m0, fecha_m0)
                                     End If
 
@@ -263,7 +269,7 @@ Partial Module Module2
 
                                     ' Neither schedule check matched, so the event keeps the
                                     ' description the caller supplied.
-                                    Dim rs_rec_evento_deshabilita As New ADODB.Recordset
+                                    rs_rec_evento_deshabilita = New ADODB.Recordset
 
                                     rs_rec_evento_deshabilita.Open("select * from deshabilita_est where numero = '" & Replace(tipo_evento_eventos & "", "'", "''") & "'", dbs, 2, 1)
 
@@ -274,6 +280,7 @@ Partial Module Module2
                                         ' already comes from the caller in whatever language it
                                         ' was stored.
                                         temp_dat_id_m0(cuenta_m0, hora_m0, fecha_m0, desc_cod_evento, part_zona, cod_evento & " - (" & desc_tipo_evento_eventos & ")", rs_apertura_us.Fields("nombre").Value.ToString & " - (" & nombre_us & ")", num_part_m0, tipo_evento_eventos, "O", critico_certificador, id_cliente_struc_cliente, codigo_motivo, "", Nothing)
+                                        usuario_procesado = True
                                         If varios_apertura(cuenta_m0, num_part_m0, hora_m0, fecha_m0) Then
 
                                         End If
@@ -285,6 +292,7 @@ Partial Module Module2
                                             hist_dat_id_m0(cuenta_m0, num_part_m0, cod_evento, desc_cod_evento, part_zona, rs_apertura_us.Fields("nombre").Value.ToString & " - (" & nombre_us & ")", hora_m0, fecha_m0, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", id_cliente_struc_cliente, codigo_motivo, Nothing)
                                         End If
 
+                                        usuario_procesado = True
                                         varios_apertura(cuenta_m0, num_part_m0, hora_m0, fecha_m0)
                                     End If
 
@@ -333,10 +341,12 @@ Partial Module Module2
 
 
             Catch ex As Exception
-                ' Because this handler only logs, an error raised after an event was already
-                ' recorded still lets the fallback pass run.
+                ' This handler logs the error; the fallback pass runs only when no event had been
+                ' recorded yet.
                 Err.Clear()
+                If rs_rec_evento_deshabilita IsNot Nothing AndAlso rs_rec_evento_deshabilita.State > 0 Then rs_rec_evento_deshabilita.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.0 - aperturaCID 1" & cuenta_m0 & " - " & hora_m0 & " num_part: " & num_part_m0 & " codigo: " & cod_evento & " particion:" & fecha_m0 & " descrip: " & desc_part_zona)
+                If usuario_procesado Then GoTo cierra_rs
             End Try
 
 
@@ -345,7 +355,7 @@ Partial Module Module2
             If fuera_apert(cuenta_m0, num_part_m0) Then
                 Try
 
-                    Dim rs_rec_evento_deshabilita As New ADODB.Recordset
+                    rs_rec_evento_deshabilita = New ADODB.Recordset
                     rs_rec_evento_deshabilita.Open("select * from deshabilita_est where numero = '" & Replace(tipo_evento_eventos & "", "'", "''") & "'", dbs, 2, 1)
 
                     If rs_rec_evento_deshabilita.EOF Then
@@ -415,6 +425,7 @@ Partial Module Module2
 
                 Catch ex As Exception
                     Err.Clear()
+                    If rs_rec_evento_deshabilita IsNot Nothing AndAlso rs_rec_evento_deshabilita.State > 0 Then rs_rec_evento_deshabilita.Close()
                     errors_log(ex.Message, "Servicio Eventos - Module2.0 - aperturaCID 2" & cuenta_m0 & " - " & hora_m0 & " num_part: " & num_part_m0 & " codigo: " & cod_evento & " particion:" & fecha_m0 & " descrip: " & desc_part_zona)
                 End Try
 
@@ -426,7 +437,7 @@ Partial Module Module2
                     ' keeps the same priority as in the user pass.
                     If pasada_apert(cuenta_m0, num_part_m0) Then
 
-                        Dim rs_rec_evento_deshabilita As New ADODB.Recordset
+                        rs_rec_evento_deshabilita = New ADODB.Recordset
 
                         rs_rec_evento_deshabilita.Open("select * from deshabilita_est where numero = '" & Replace(tipo_evento_eventos & "", "'", "''") & "'", dbs, 2, 1)
 
@@ -510,7 +521,7 @@ Partial Module Module2
 
                         ' Neither schedule check matched in the fallback either, so the caller's
                         ' event description is used with the zone description as the name.
-                        Dim rs_rec_evento_deshabilita As New ADODB.Recordset
+                        rs_rec_evento_deshabilita = New ADODB.Recordset
 
                         rs_rec_evento_deshabilita.Open("select * from deshabilita_est where numero = '" & Replace(tipo_evento_eventos & "", "'", "''") & "'", dbs, 2, 1)
 
@@ -554,6 +565,7 @@ Partial Module Module2
 
                 Catch ex As Exception
                     Err.Clear()
+                    If rs_rec_evento_deshabilita IsNot Nothing AndAlso rs_rec_evento_deshabilita.State > 0 Then rs_rec_evento_deshabilita.Close()
                     errors_log(ex.Message, "Servicio Eventos - Module2.0 - aperturaCID 3" & cuenta_m0 & " - " & hora_m0 & " num_part: " & num_part_m0 & " codigo: " & cod_evento & " particion:" & fecha_m0 & " descrip: " & desc_part_zona)
                 End Try
 
