@@ -163,13 +163,14 @@ Partial Module Module2
 
     ''' <summary>
     ''' Copies each temporales row matching the account, partition and one of up to three codes into
-    ''' history through hist_dat_id_m0. It returns True once at least one row has been copied.
+    ''' history through hist_dat_id_m0. It returns True once at least one row has been copied and
+    ''' no lookup or copy failed.
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m0 As String, num_part_m0 As String, particion_m0 As String, nom_cuenta_m0 As String, codigo1_m0 As String, codigo2_m0 As String, codigo3_m0 As String) As Boolean
-        ' Stays False when no row matched for any code, or when every lookup failed before reading
-        ' a row.
+        ' Stays False when no row matched for any code, or when any lookup or copy failed.
         reg_lv1_tmp_id = False
         Dim result5 As Recordset
+        Dim fallo_tmp As Boolean = False
 
         Dim cuenta_sql As String = Replace(cuenta_mst_m0, "'", "''")
         Dim num_part_sql As String = Replace(num_part_m0, "'", "''")
@@ -193,8 +194,8 @@ Partial Module Module2
                     Else
                         Call hist_dat_id_m0(New String() {result5.Fields("cuenta_mst").Value.ToString, result5.Fields("num_part").Value.ToString, result5.Fields("codigo").Value.ToString, result5.Fields("tipo").Value.ToString, result5.Fields("prioridad").Value.ToString, result5.Fields("descripcion").Value.ToString, result5.Fields("nom_cuenta").Value.ToString, result5.Fields("particion").Value.ToString, result5.Fields("hora").Value.ToString, result5.Fields("fecha").Value.ToString, "Registro Automático del Sistema", result5.Fields("receptor").Value.ToString, result5.Fields("linea").Value.ToString, Nothing})
                     End If
-                    ' Set per row before moving on. A failure on a later row or code does not
-                    ' reset it, so the caller may still delete.
+                    ' Set per row before moving on. A failure on any row or code turns the
+                    ' result back to False at the end, so the caller does not delete.
                     reg_lv1_tmp_id = True
                     result5.MoveNext()
                 Loop
@@ -209,6 +210,7 @@ Partial Module Module2
                     If result5.State > 0 Then result5.Close()
                     result5 = Nothing
                 End If
+                fallo_tmp = True
                 Call errors_log(ex.Message, "Servicio Eventos - Module2.0 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m0 & " - " & nom_cuenta_m0 & " num_part: " & num_part_m0 & " particion:" & particion_m0)
             End Try
 
@@ -236,6 +238,7 @@ Partial Module Module2
                         If result5.State > 0 Then result5.Close()
                         result5 = Nothing
                     End If
+                    fallo_tmp = True
                     Call errors_log(ex.Message, "Servicio Eventos - Module2.0 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m0 & " - " & nom_cuenta_m0 & " num_part: " & num_part_m0 & " particion:" & particion_m0)
                 End Try
             End If
@@ -264,6 +267,7 @@ Partial Module Module2
                         If result5.State > 0 Then result5.Close()
                         result5 = Nothing
                     End If
+                    fallo_tmp = True
                     Call errors_log(ex.Message, "Servicio Eventos - Module2.0 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m0 & " - " & nom_cuenta_m0 & " num_part: " & num_part_m0 & " particion:" & particion_m0)
                 End Try
             End If
@@ -275,8 +279,10 @@ Partial Module Module2
                 If result5.State > 0 Then result5.Close()
                 result5 = Nothing
             End If
+            fallo_tmp = True
             Call errors_log(ex.Message, "Servicio Eventos - Module2.0 - - reg_lv1_tmp_id - " & cuenta_mst_m0 & " - " & nom_cuenta_m0 & " num_part: " & num_part_m0 & " particion:" & particion_m0)
         End Try
+        If fallo_tmp Then reg_lv1_tmp_id = False
     End Function
 
     Private Function elim_tmp(ByVal cuenta_mst_elim_tmp_m0 As String, num_part_elim_tmp_m0 As String, nom_cuenta_elim_tmp_m0 As String, particion_elim_tmp_m0 As String, ByVal codigo1_elim_tmp_m0 As String, codigo2_elim_tmp_m0 As String, codigo3_elim_tmp_m0 As String) As Boolean
