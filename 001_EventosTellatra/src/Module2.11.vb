@@ -216,14 +216,15 @@ Partial Module Module2
     ''' <summary>
     ''' Copies every temporales row for the account, partition and up to three event codes into
     ''' history through hist_dat_id_m0. The result is True when at least one row was found and
-    ''' passed on for any code. It is False when none was found, or when every query failed, because
-    ''' the first line sets False and only a processed row sets True.
+    ''' passed on for any code and no query failed. It is False when none was found, or when any
+    ''' query failed, so that the caller leaves the temporary rows in place.
     ''' </summary>
     Private Function reg_lv1_tmp_id(cuenta_mst_m0 As String, num_part_m0 As String, particion_m0 As String, nom_cuenta_m0 As String, codigo1_m0 As String, codigo2_m0 As String, codigo3_m0 As String) As Boolean
 
         reg_lv1_tmp_id = False
 
         Dim consult_t_elim As ADODB.Recordset
+        Dim fallo_tmp_m0 As Boolean = False
 
         Try
 
@@ -249,8 +250,8 @@ Partial Module Module2
                         hist_dat_id_m0({CType(consult_t_elim.Fields("cuenta_mst").Value, Object).ToString, CType(consult_t_elim.Fields("num_part").Value, Object).ToString, CType(consult_t_elim.Fields("codigo").Value, Object).ToString, CType(consult_t_elim.Fields("tipo").Value, Object).ToString, CType(consult_t_elim.Fields("prioridad").Value, Object).ToString, CType(consult_t_elim.Fields("descripcion").Value, Object).ToString, CType(consult_t_elim.Fields("nom_cuenta").Value, Object).ToString, CType(consult_t_elim.Fields("particion").Value, Object).ToString, CType(consult_t_elim.Fields("hora").Value, Object).ToString, CType(consult_t_elim.Fields("fecha").Value, Object).ToString, "Registro Automático del Sistema", CType(consult_t_elim.Fields("receptor").Value, Object).ToString, CType(consult_t_elim.Fields("linea").Value, Object).ToString, Nothing})
                     End If
 
-                    ' Once the flag is True it stays True, even if a later code's query throws.
-                    ' The caller then deletes for all three codes.
+                    ' Once the flag is True it stays True, unless any code's query throws, which
+                    ' sets it back to False at the end so the caller deletes nothing.
                     reg_lv1_tmp_id = True
                     consult_t_elim.MoveNext()
                 End While
@@ -272,6 +273,7 @@ Partial Module Module2
                     End If
                     consult_t_elim = Nothing
                 End If
+                fallo_tmp_m0 = True
                 errors_log(ex.Message, "Servicio Eventos - Module2.0 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m0 & " - " & nom_cuenta_m0 & " num_part: " & num_part_m0 & " particion:" & particion_m0)
             End Try
 
@@ -310,6 +312,7 @@ Partial Module Module2
                         End If
                         consult_t_elim = Nothing
                     End If
+                    fallo_tmp_m0 = True
                     errors_log(ex.Message, "Servicio Eventos - Module2.0 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m0 & " - " & nom_cuenta_m0 & " num_part: " & num_part_m0 & " particion:" & particion_m0)
                 End Try
 
@@ -349,6 +352,7 @@ Partial Module Module2
                         End If
                         consult_t_elim = Nothing
                     End If
+                    fallo_tmp_m0 = True
                     errors_log(ex.Message, "Servicio Eventos - Module2.0 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m0 & " - " & nom_cuenta_m0 & " num_part: " & num_part_m0 & " particion:" & particion_m0)
                 End Try
 
@@ -366,6 +370,8 @@ Partial Module Module2
             End If
             errors_log(ex.Message, "Servicio Eventos - Module2.0 - - reg_lv1_tmp_id - " & cuenta_mst_m0 & " - " & nom_cuenta_m0 & " num_part: " & num_part_m0 & " particion:" & particion_m0)
         End Try
+
+        If fallo_tmp_m0 Then reg_lv1_tmp_id = False
 
     End Function
 
