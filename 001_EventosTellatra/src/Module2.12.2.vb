@@ -39,6 +39,7 @@ Partial Module Module2
             ' fin_apertura_nt or in the outer Catch.
             Rs_introd_usr_m0.Open("select * from usuarios where cuenta_mst = '" & Replace(Convert.ToString(cuenta_apertura_m0_nt_m0), "'", "''") & "' and num_part = '" & Replace(Convert.ToString(num_apertura_m0_nt_m0), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
+            Dim historial_usuario_m0 As Boolean = False
             Try
                 ' The user lookup runs only when id_abonado is shorter than 3. Otherwise control
                 ' goes straight to the fallback block.
@@ -69,6 +70,7 @@ Partial Module Module2
                                     Else
                                         hist_dat_id_m0({cuenta_apertura_m0_nt_m0, num_apertura_m0_nt_m0, codigo_SIA_ap_nt_m0, "APERTURA FUERA DE HORARIO", "2", Rs_introd_usr_m0.Fields("nombre").Value.ToString & " - (" & unidad_apertura_m0_nt_m0 & ")", clave_casa_apertura_m0_nt_m0, clave_part_apertura_m0_nt_m0, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", num_alarma_apertura_m0_nt_m0, id_alarma_apertura_m0_nt_m0, Nothing})
                                     End If
+                                    historial_usuario_m0 = True
                                     ' In every branch varios_apertura runs after the history write
                                     ' and before the notification thread starts.
                                     Call varios_apertura(cuenta_apertura_m0_nt_m0, num_apertura_m0_nt_m0, clave_casa_apertura_m0_nt_m0, clave_part_apertura_m0_nt_m0)
@@ -127,6 +129,7 @@ Partial Module Module2
                                     Else
                                         hist_dat_id_m0({cuenta_apertura_m0_nt_m0, num_apertura_m0_nt_m0, codigo_SIA_ap_nt_m0, "APERTURA PASADA DE HORARIO", num_zona_nt, Rs_introd_usr_m0.Fields("nombre").Value.ToString & " - (" & unidad_apertura_m0_nt_m0 & ")", clave_casa_apertura_m0_nt_m0, clave_part_apertura_m0_nt_m0, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", num_alarma_apertura_m0_nt_m0, id_alarma_apertura_m0_nt_m0, Nothing})
                                     End If
+                                    historial_usuario_m0 = True
                                     Call varios_apertura(cuenta_apertura_m0_nt_m0, num_apertura_m0_nt_m0, clave_casa_apertura_m0_nt_m0, clave_part_apertura_m0_nt_m0)
 
                                     If (idioma = "English") Then
@@ -175,6 +178,7 @@ Partial Module Module2
                                     Else
                                         hist_dat_id_m0({cuenta_apertura_m0_nt_m0, num_apertura_m0_nt_m0, codigo_SIA_ap_nt_m0, codigo_evento_nt_m0, num_zona_nt, Rs_introd_usr_m0.Fields("nombre").Value.ToString & " - (" & unidad_apertura_m0_nt_m0 & ")", clave_casa_apertura_m0_nt_m0, clave_part_apertura_m0_nt_m0, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", num_alarma_apertura_m0_nt_m0, id_alarma_apertura_m0_nt_m0, Nothing})
                                     End If
+                                    historial_usuario_m0 = True
                                     Call varios_apertura(cuenta_apertura_m0_nt_m0, num_apertura_m0_nt_m0, clave_casa_apertura_m0_nt_m0, clave_part_apertura_m0_nt_m0)
                                     ' In the ordinary case the raw event code goes into slot 3 for
                                     ' both languages, so no language branch is needed here.
@@ -207,16 +211,17 @@ Partial Module Module2
                     End If
                 End If
             Catch ex As Exception
-                ' After this is logged, execution goes on into the fallback block. A failure
-                ' during the user search still leads to a history entry built from
-                ' descrip_evento_nt_m0.
+                ' After this is logged, execution goes on into the fallback block unless the
+                ' user's history entry was already written. A failure during the user search
+                ' before that still leads to a history entry built from descrip_evento_nt_m0.
                 Err.Clear()
                 Call errors_log(ex.Message, "Servicio Eventos - Module2.0 - AperturaNT - codigo_SIA_ap_nt_m0 - " & cuenta_apertura_m0_nt_m0 & " - " & clave_casa_apertura_m0_nt_m0 & " num_part: " & num_apertura_m0_nt_m0 & " codigo: " & codigo_SIA_ap_nt_m0 & " particion:" & clave_part_apertura_m0_nt_m0 & " descrip: " & descrip_evento_nt_m0)
+                If historial_usuario_m0 Then GoTo fin_apertura_nt
             End Try
             ' Fallback for every case not finished above. That covers an id_abonado of length 3 or
             ' more, verifica_evento rejecting the codes, no user row, no row passing us_zn1_id, or
-            ' an exception inside the user search. The event is recorded with the panel
-            ' description in place of a user name.
+            ' an exception inside the user search before its history entry. The event is recorded
+            ' with the panel description in place of a user name.
             Try
                 If fuera_apert(cuenta_apertura_m0_nt_m0, num_apertura_m0_nt_m0) Then
                     If (idioma = "English") Then
