@@ -27,6 +27,7 @@ Partial Module Module2
         Dim tipo_ap_nt_m0 As Object = array_apertura_m0_nt_m0_m0(13)
         Dim conta_ev_m0 As Object = array_apertura_m0_nt_m0_m0(14)
         Dim rs2 As New Recordset
+        Dim hist_usuario_m0 As Boolean = False
         ' Four slots are allocated, but only the first three are set to empty strings and passed
         ' to the notifier; the fourth stays Nothing.
         Dim notify(3) As String
@@ -69,6 +70,7 @@ Partial Module Module2
                                 End If
                                 ' varios_apertura runs on this thread, after the history write and
                                 ' before the notification thread starts.
+                                hist_usuario_m0 = True
                                 varios_apertura(cta_m, part, partition_ap_nt_m0, hora_act_ap_m0)
                                 If idioma = "English" Then
                                     ' The notification runs on a new thread started with a single
@@ -97,6 +99,7 @@ Partial Module Module2
                                 Else
                                     hist_dat_id_m0(New String() {cta_m, part, codigo_SIA_ap_nt_m0, "APERTURA PASADA DE HORARIO", fecha_ap_nt_m0, rs2.Fields("nombre").Value.ToString & " - (" & usuario_nt_m0 & ")", partition_ap_nt_m0, hora_act_ap_m0, Format(Now.ToUniversalTime().ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", address_m0_m0, port_m0_m0, Nothing})
                                 End If
+                                hist_usuario_m0 = True
                                 varios_apertura(cta_m, part, partition_ap_nt_m0, hora_act_ap_m0)
                                 If idioma = "English" Then
                                     thread_sms_whats = New Thread(AddressOf verifica_group_sms_mail_notify)
@@ -117,6 +120,7 @@ Partial Module Module2
                                 Else
                                     hist_dat_id_m0(New String() {cta_m, part, codigo_SIA_ap_nt_m0, codigo_contacto_ap_m0, fecha_ap_nt_m0, rs2.Fields("nombre").Value.ToString & " - (" & usuario_nt_m0 & ")", partition_ap_nt_m0, hora_act_ap_m0, Format(Now.ToUniversalTime().ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", address_m0_m0, port_m0_m0, Nothing})
                                 End If
+                                hist_usuario_m0 = True
                                 varios_apertura(cta_m, part, partition_ap_nt_m0, hora_act_ap_m0)
                                 'verifica envio sms / whats 49
                                 thread_sms_whats = New Thread(AddressOf verifica_group_sms_mail_notify)
@@ -138,15 +142,17 @@ Partial Module Module2
                 End If
 
             Catch ex As Exception
-                ' Errors from the matching pass are logged and swallowed, so the description-based
-                ' pass below still runs. Err.Clear resets the legacy Err object alongside the .NET
-                ' exception.
+                ' Errors from the matching pass are logged and swallowed; unless a history entry
+                ' was already written, the description-based pass below still runs. Err.Clear
+                ' resets the legacy Err object alongside the .NET exception.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.0 - AperturaNT - codigo_SIA_ap_nt_m0 - " & cta_m & " - " & partition_ap_nt_m0 & " num_part: " & part & " codigo: " & codigo_SIA_ap_nt_m0 & " particion:" & hora_act_ap_m0 & " descrip: " & descrip_ap_nt_m0)
+                If hist_usuario_m0 Then GoTo cierre_rs
             End Try
 
-            ' Reached when the user pass was skipped, found no match or threw. It repeats the same
-            ' three-way classification, but puts descrip_ap_nt_m0 where the user's nombre went.
+            ' Reached when the user pass was skipped, found no match or threw before writing its
+            ' history entry. It repeats the same three-way classification, but puts
+            ' descrip_ap_nt_m0 where the user's nombre went.
             Try
 
                 ' fuera_apert and pasada_apert are called again here with the same arguments
