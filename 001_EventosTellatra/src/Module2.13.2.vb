@@ -51,7 +51,7 @@ Partial Module Module2
                     ' A failed write is only logged, so the history entry and notifications still
                     ' run.
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.0 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.0 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.0 - autotest_CID update - " & cuenta_mst & " - " & cid & " num_part: " & num_part & " codigo: " & codigo & " particion:" & partition & " descrip: " & tipo_alarma)
                 End Try
 
@@ -63,7 +63,7 @@ Partial Module Module2
                     dbs.Execute("insert into autotest (temp1,hor_ini,fecha,cuenta_mst,num_part)values('0','" & Format((Now).ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','" & Format((Now).ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Replace(cuenta_mst & "", "'", "''") & "','" & Replace(num_part & "", "'", "''") & "')")
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.0 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.0 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.0 - autotest_CID insert - " & cuenta_mst & " - " & cid & " num_part: " & num_part & " codigo: " & codigo & " particion:" & partition & " descrip: " & tipo_alarma)
                 End Try
 
@@ -125,7 +125,7 @@ Partial Module Module2
                 rs_at = Nothing
             End If
 
-            eventlog_control.WriteEntry("error :Module2.0 - autotest_CID " & Err.Description)
+            eventlog_control.WriteEntry("error :Module2.0 - autotest_CID " & ex.Message)
             errors_log(ex.Message, "Servicio Eventos - Module2.0 - autotest_CID - " & cuenta_mst & " - " & cid & " num_part: " & num_part & " codigo: " & codigo & " particion:" & partition & " descrip: " & tipo_alarma)
         End Try
 
