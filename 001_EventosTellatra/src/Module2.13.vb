@@ -53,7 +53,7 @@ Partial Module Module2
                         ' A failed update or insert is logged here but not rethrown, so the
                         ' history entry and notification check still run.
                         Err.Clear()
-                        eventlog_control.WriteEntry("error :Module2.0 - autotest_CID update" & Err.Description)
+                        eventlog_control.WriteEntry("error :Module2.0 - autotest_CID update" & errtp.Message)
                         errors_log(errtp.Message, "Servicio Eventos - Module2.0 - autotest_CID update - " & cuentamst & " - " & unidad_s & " num_part: " & num_part & " codigo: " & codigo & " particion:" & zona_s & " descrip: " & dia_s)
                     End Try
                 Else
@@ -61,7 +61,7 @@ Partial Module Module2
                         dbs.Execute("insert into autotest (temp1,hor_ini,fecha,cuenta_mst,num_part)values('0','" & Format(Now.ToUniversalTime().ToLocalTime(), "HH:mm:ss") & "','" & Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy") & "','" & cuentamst_sql & "','" & num_part_sql & "')")
                     Catch errtp As Exception
                         Err.Clear()
-                        eventlog_control.WriteEntry("error :Module2.0 - autotest_CID update" & Err.Description)
+                        eventlog_control.WriteEntry("error :Module2.0 - autotest_CID update" & errtp.Message)
                         errors_log(errtp.Message, "Servicio Eventos - Module2.0 - autotest_CID insert - " & cuentamst & " - " & unidad_s & " num_part: " & num_part & " codigo: " & codigo & " particion:" & zona_s & " descrip: " & dia_s)
                     End Try
                 End If
@@ -115,7 +115,7 @@ Partial Module Module2
                 End If
                 POINTER = Nothing
             End If
-            eventlog_control.WriteEntry("error :Module2.0 - autotest_CID " & Err.Description)
+            eventlog_control.WriteEntry("error :Module2.0 - autotest_CID " & errtp.Message)
             ' The log entry includes the account, unit, partition number, code and zone, so a
             ' failure can be traced to the device that sent the signal.
             errors_log(errtp.Message, "Servicio Eventos - Module2.0 - autotest_CID - " & cuentamst & " - " & unidad_s & " num_part: " & num_part & " codigo: " & codigo & " particion:" & zona_s & " descrip: " & dia_s)
