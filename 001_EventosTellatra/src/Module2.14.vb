@@ -332,12 +332,12 @@ Partial Module Module2
 
                         If idioma = "English" Then
 
-                            ' In this English past-time branch, the dispatch note is the Spanish
-                            ' text, while the normal-time branch below uses the English one.
+                            ' In this English past-time branch, the dispatch note is the English
+                            ' text, the same one the normal-time branch below uses.
                             hist_dat_id_m0({cuenta_m_cid_m0, num_part_m_cid_m0, codigo_cid_m0, "CLOSING TIME PAST",
                                            hora_cid_m0, descrip_cid_m0 & " - (" & zona_m_cid_m0 & ")",
                                            cuenta_conv_m0, particion_m_cid_m0, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
-                                           "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", rta_cid_m0, hora_rta_cier_m0, Nothing})
+                                           "Automatic Dispatch System - No Procedure Selected Event", rta_cid_m0, hora_rta_cier_m0, Nothing})
 
                         Else
 
