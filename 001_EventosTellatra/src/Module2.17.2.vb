@@ -32,8 +32,8 @@ Partial Module Module2
                                     Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System",
                                     receptor_code_0, linea_code_0, Nothing})
                     Else
-                        hist_dat_id_m0({cuenta_evt_0, num_part_evt_0, codigo_evt_0, "cuenta_Cta_desh_m0 DESHABILITADA", "9",
-                                   "cuenta_Cta_desh_m0 DESHABILITADA",
+                        hist_dat_id_m0({cuenta_evt_0, num_part_evt_0, codigo_evt_0, "CUENTA DESHABILITADA", "9",
+                                   "CUENTA DESHABILITADA",
                                    recordset_dat_id_m0.Fields("nom_cuenta").Value.ToString, recordset_dat_id_m0.Fields("particion").Value.ToString,
                                     Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                     Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema",
@@ -49,8 +49,8 @@ Partial Module Module2
                                    Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System",
                                    receptor_code_0, linea_code_0, Nothing})
                     Else
-                        hist_dat_id_m0({cuenta_evt_0, num_part_evt_0, codigo_evt_0, "cuenta_Cta_desh_m0 DESHABILITADA", "9",
-                                   "cuenta_Cta_desh_m0 DESHABILITADA",
+                        hist_dat_id_m0({cuenta_evt_0, num_part_evt_0, codigo_evt_0, "CUENTA DESHABILITADA", "9",
+                                   "CUENTA DESHABILITADA",
                                    "NO ENCONTRADO", "NO ENCONTRADO",
                                    Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                    Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema",
@@ -61,6 +61,7 @@ Partial Module Module2
                 recordset_dat_id_m0 = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If recordset_dat_id_m0 IsNot Nothing AndAlso recordset_dat_id_m0.State > ADODB.ObjectStateEnum.adStateClosed Then recordset_dat_id_m0.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.0 - particiones cuenta_desh -  " & cuenta_evt_0 & " num_part: " & num_part_evt_0 & " codigo: " & codigo_evt_0)
                 eventlog_control.WriteEntry("Module2.0 - particiones cuenta_desh " & codigo_evt_0)
             End Try
@@ -85,6 +86,7 @@ Partial Module Module2
                 recordset_m0 = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If recordset_m0 IsNot Nothing AndAlso recordset_m0.State > ADODB.ObjectStateEnum.adStateClosed Then recordset_m0.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.0 - autotest cuenta_desh -  " & cuenta_evt_0 & " num_part: " & num_part_evt_0 & " codigo: " & codigo_evt_0)
                 eventlog_control.WriteEntry("Module2.0 - autotest cuenta_desh " & codigo_evt_0)
             End Try
@@ -113,6 +115,8 @@ Partial Module Module2
         Dim recordset_auto_call0 As New ADODB.Recordset
         Dim recordset_call_id0 As New ADODB.Recordset
         Dim recordset_dat_id_call0 As New ADODB.Recordset
+        Dim recordset_estacion0 As ADODB.RecordsetClass = Nothing
+        Dim recordset_est_desh_m0 As ADODB.RecordsetClass = Nothing
 
         Dim est_cuenta_call0 As String
 
@@ -123,7 +127,7 @@ Partial Module Module2
             recordset_auto_call0.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If recordset_auto_call0.EOF = False Then
                 If Not IsDBNull(recordset_auto_call0.Fields("estacion").Value) And recordset_auto_call0.Fields("estacion").Value.ToString <> "" Then
-                    Dim recordset_estacion0 As New ADODB.RecordsetClass
+                    recordset_estacion0 = New ADODB.RecordsetClass
                     recordset_estacion0.Open("select * from estaciones where numero = " & recordset_auto_call0.Fields("estacion").Value.ToString, dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                     If recordset_estacion0.EOF Then
                         est_cuenta_call0 = "0"
@@ -170,7 +174,7 @@ Partial Module Module2
 
             recordset_dat_id_call0.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "' and num_part = '" & num_part_evt_call0 & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If recordset_dat_id_call0.EOF Then
-                Dim recordset_est_desh_m0 As New ADODB.RecordsetClass
+                recordset_est_desh_m0 = New ADODB.RecordsetClass
                 recordset_est_desh_m0.Open("select * from deshabilita_est where numero = '" & est_cuenta_call0 & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                 If recordset_est_desh_m0.EOF Then
 
@@ -204,7 +208,7 @@ Partial Module Module2
 
             Else
 
-                Dim recordset_est_desh_m0 As New ADODB.RecordsetClass
+                recordset_est_desh_m0 = New ADODB.RecordsetClass
                 recordset_est_desh_m0.Open("select * from deshabilita_est where numero = '" & est_cuenta_call0 & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                 If recordset_est_desh_m0.EOF Then
 
@@ -248,6 +252,8 @@ Partial Module Module2
 
         Catch ex As Exception
             Err.Clear()
+            If recordset_estacion0 IsNot Nothing AndAlso recordset_estacion0.State > ADODB.ObjectStateEnum.adStateClosed Then recordset_estacion0.Close()
+            If recordset_est_desh_m0 IsNot Nothing AndAlso recordset_est_desh_m0.State > ADODB.ObjectStateEnum.adStateClosed Then recordset_est_desh_m0.Close()
             If recordset_call_id0 IsNot Nothing Then
                 If recordset_call_id0.State > ADODB.ObjectStateEnum.adStateClosed Then
                     recordset_call_id0.Close()
