@@ -132,14 +132,14 @@ Partial Module Module2
                     rs_last_id.Open("SELECT LAST_INSERT_ID() AS UltimoID", dbs, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockReadOnly)
 
                     If Not rs_last_id.EOF Then
-                        ' Stays 0 if the lookup fails or returns no row, and 0 is then forwarded
-                        ' as "indice".
+                        ' Stays 0 if the lookup returns no row. A failed lookup is passed to the
+                        ' handler below, which logs it, and the event is not forwarded.
                         ultimoID = Convert.ToInt64(rs_last_id.Fields("UltimoID").Value)
                     End If
 
 
                 Catch ex As Exception
-                    Err.Clear()
+                    Throw
                 Finally
                     If rs_last_id IsNot Nothing Then
                         If rs_last_id.State > 0 Then
@@ -212,6 +212,8 @@ Partial Module Module2
 
                     Call registro_notify_m0(New String() {cta_mst00, nom_cta00, parti00, tip00, pri00, cod00, describ00, num_part00, Nothing})
 
+                    Dim rs_app_ext As New ADODB.Recordset
+
                     Try
 
                         ServicePointManager.Expect100Continue = True
@@ -237,8 +239,6 @@ Partial Module Module2
                         col.Add("receptor", receptor00)
                         col.Add("linea", linea00)
                         col.Add("indice", ultimoID)
-
-                        Dim rs_app_ext As New ADODB.Recordset
 
                         rs_app_ext.Open("select * from app_ext_web", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
 
@@ -274,6 +274,10 @@ Partial Module Module2
 
                     Catch ex As Exception
                         Err.Clear()
+
+                        If rs_app_ext IsNot Nothing AndAlso rs_app_ext.State > 0 Then
+                            rs_app_ext.Close()
+                        End If
 
                         eventlog_control.WriteEntry("Servicio Eventos - Reenvio App Ext _m0")
                         errors_log(ex.Message, "Servicio Eventos - Reenvio App Ext _m0")
