@@ -111,9 +111,9 @@ Partial Module Module2
           End If
 
         Catch ex As Exception
-          ' If the id query fails, id_temp_dat stays 0 and forwarding still proceeds with that
-          ' value.
-          Err.Clear()
+          ' If the id query fails, the error is passed to the handler below, which logs it, and the
+          ' event is not forwarded.
+          Throw
         Finally
           If Not rs_ultimoId Is Nothing Then
             If rs_ultimoId.State > 0 Then
@@ -190,12 +190,13 @@ Partial Module Module2
           ' Passes a nine-slot array whose last slot is Nothing; registro_notify_m0 reads only
           ' slots 0 to 7.
           registro_notify_m0({cuenta_mst_x, nom_cuenta_x, particion_x, tipo_x, prioridad_x, Codigo_x, descripcion_x, num_part_x, Nothing})
+          Dim client As WebClient = Nothing
           Try
             ' These ServicePointManager settings are process-wide, so they also affect every other
             ' outgoing connection in the service.
             System.Net.ServicePointManager.Expect100Continue = True
             System.Net.ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
-            Dim client As New WebClient()
+            client = New WebClient()
             Dim nvc As New NameValueCollection()
             nvc.Add("fecha", fecha_x)
             nvc.Add("hora", hora_x)
@@ -245,6 +246,15 @@ Partial Module Module2
             Err.Clear()
           Finally
             mensajer = ""
+            If Not rs_ext_web Is Nothing Then
+              If rs_ext_web.State > 0 Then
+                rs_ext_web.Close()
+              End If
+              rs_ext_web = Nothing
+            End If
+            If Not client Is Nothing Then
+              client.Dispose()
+            End If
           End Try
         End If
         rs_web_tip.Close()
