@@ -45,18 +45,23 @@ Partial Module Module2
             Dim conection_verbd As New ADODB.Recordset
             ' The history database is created on first use. The connection is then loaded for it
             ' whether it was just created or already existed.
-            conection_verbd.Open("select schema_name from schemata WHERE schema_name = '" & db_carga_tr & "'", base_ver)
-            If conection_verbd.EOF Then
-                If crear_basdat(base_ver, db_carga_tr) = True Then
-                    If carga_db(conection_th, db_carga_tr) = True Then
+            Try
+                conection_verbd.Open("select schema_name from schemata WHERE schema_name = '" & db_carga_tr & "'", base_ver)
+                If conection_verbd.EOF Then
+                    If crear_basdat(base_ver, db_carga_tr) = True Then
+                        If carga_db(conection_th, db_carga_tr) = True Then
 
+                        End If
                     End If
-                End If
-            Else
-                carga_db(conection_th, db_carga_tr)
+                Else
+                    carga_db(conection_th, db_carga_tr)
 
-            End If
-            conection_verbd.Close()
+                End If
+            Finally
+                If conection_verbd.State > 0 Then
+                    conection_verbd.Close()
+                End If
+            End Try
             ' Only failures outside the inner Try blocks reach the outer Catch and queue a retry.
             ' Failures inside them are logged, or for the ALTERs silently cleared, and processing
             ' continues.
@@ -205,7 +210,7 @@ Partial Module Module2
                 ' comentario_evento fills both opr and clacificar. fecha_conv and hora_conv fill
                 ' the fecha, organizacion and recepcion columns. fecha_mon and hora_mon fill
                 ' fecha_d, hora_d and the despacho columns. num_evento goes to prioridad.
-                Dim valores_hist As Object() = {cuenta_id, fecha_conv, num_evento, hora_conv, tipo_mensaje, part,
+                Dim valores_hist As Object() = {cuenta_id, fecha_conv, num_evento, If(hora_conv = "", CObj(DBNull.Value), CObj(hora_conv)), tipo_mensaje, part,
                                                 tipo_mensaje_evento, cod, desc, num_part, hora_mon, fecha_mon,
                                                 coment, comentario_evento, receptor, linea, comentario_evento,
                                                 fecha_conv, hora_conv, fecha_conv, hora_conv, fecha_mon, hora_mon, cent_cost}
@@ -217,9 +222,9 @@ Partial Module Module2
                                      "(?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)"
                 For Each valor_hist As Object In valores_hist
                     ' Every value is sent as text. Appending "" turns Nothing into an empty
-                    ' string, so missing values are stored as empty text, not NULL.
+                    ' string, so missing values are stored as empty text, not NULL. DBNull is sent as NULL.
                     Dim texto_hist As String = valor_hist & ""
-                    cmd_hist.Parameters.Append(cmd_hist.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, texto_hist.Length), texto_hist))
+                    cmd_hist.Parameters.Append(cmd_hist.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, texto_hist.Length), If(TypeOf valor_hist Is DBNull, CObj(DBNull.Value), CObj(texto_hist))))
                 Next
                 ' Option 1 is adCmdText.
                 cmd_hist.Execute(, , 1)
