@@ -167,7 +167,7 @@ Partial Module Module2
                     deshabilita_zona.Close()
 
                     Dim array_alarm_m0_sms_whats(14) As String
-                    array_alarm_m0_sms_whats(0) = cuenta : array_alarm_m0_sms_whats(1) = mensaje : array_alarm_m0_sms_whats(2) = aa : array_alarm_m0_sms_whats(3) = particion : array_alarm_m0_sms_whats(4) = receptor : array_alarm_m0_sms_whats(5) = cod_evento : array_alarm_m0_sms_whats(6) = cta_trad & " - (" & linea & ")" : array_alarm_m0_sms_whats(7) = num_part : array_alarm_m0_sms_whats(8) = linea : array_alarm_m0_sms_whats(9) = just3 : array_alarm_m0_sms_whats(10) = backup3
+                    array_alarm_m0_sms_whats(0) = cuenta : array_alarm_m0_sms_whats(1) = mensaje : array_alarm_m0_sms_whats(2) = aa : array_alarm_m0_sms_whats(3) = particion : array_alarm_m0_sms_whats(4) = receptor : array_alarm_m0_sms_whats(5) = cod_evento : array_alarm_m0_sms_whats(6) = cta_trad & ins_eventos & " - (" & linea & ")" : array_alarm_m0_sms_whats(7) = num_part : array_alarm_m0_sms_whats(8) = linea : array_alarm_m0_sms_whats(9) = just3 : array_alarm_m0_sms_whats(10) = backup3
                     ' array_camaras still holds blanks here, because camera data comes only from a
                     ' matched zone.
                     array_alarm_m0_sms_whats(11) = array_camaras(0) : array_alarm_m0_sms_whats(12) = array_camaras(1) : array_alarm_m0_sms_whats(13) = array_camaras(2)
@@ -178,12 +178,13 @@ Partial Module Module2
             ' Inactive zones get no GPS record; a GPS failure is logged here and does not stop the
             ' self-test reset.
             If zona_inactiva = False Then
+                Dim alm_gps As ADODB.Recordset = Nothing
                 Try
 
                     ' The GPS step runs only when just3 is non-empty; just3 is stored as longitud
                     ' and backup3 as latitud.
                     If just3 <> "" Then
-                        Dim alm_gps As ADODB.Recordset = New ADODB.Recordset
+                        alm_gps = New ADODB.Recordset
                         If armed3 <> "" Then
                             alm_gps.Open(cmd_alarm_cid("select id_disp from gps_reg where id_disp = ?", New Object() {armed3}), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         Else
@@ -213,6 +214,7 @@ Partial Module Module2
                     End If
                 Catch ex As Exception
                     Err.Clear()
+                    If alm_gps IsNot Nothing AndAlso alm_gps.State > 0 Then alm_gps.Close()
                     eventlog_control.WriteEntry("Alarm CID modulo 2 - hist_dat_gps - " & ex.Message)
                 End Try
             End If
