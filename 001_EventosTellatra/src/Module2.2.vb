@@ -235,20 +235,21 @@ Partial Module Module2
 					End If
 					rec_zn_des.Close()
 					Dim array_1 As Object
-					' The notification text omits mensaje_g_m. mensaje_threads is always empty
-					' here, because only the zone branch that sets zona_atendida fills it.
-					array_1 = New String() {cuenta_mst, nom_cuenta, part, tipo, prioridad, codigo, descrip & " - (" & zona_usuario & ")", num_part, zona_usuario, longitud, latitud, mensaje_threads(0), mensaje_threads(1), mensaje_threads(2), Nothing}
+					' mensaje_threads is always empty here, because only the zone branch that sets
+					' zona_atendida fills it.
+					array_1 = New String() {cuenta_mst, nom_cuenta, part, tipo, prioridad, codigo, descrip & mensaje_g_m & " - (" & zona_usuario & ")", num_part, zona_usuario, longitud, latitud, mensaje_threads(0), mensaje_threads(1), mensaje_threads(2), Nothing}
 					thread_sms_whats = New Thread(AddressOf verifica_group_sms_mail_notify)
 					thread_sms_whats.Start(array_1)
 				End If
 			End If
 			
 			If omitir_gps = False Then
+				Dim obj_gps As ADODB.Recordset
+				obj_gps = Nothing
 				Try
 					' A GPS update happens only when a longitude is present. The existing row is
 					' looked up by id_disp_gps when one is known, otherwise by account.
 					If longitud <> "" Then
-						Dim obj_gps As ADODB.Recordset
 						obj_gps = New ADODB.Recordset
 						
 						If id_disp_gps <> "" Then
@@ -278,6 +279,12 @@ Partial Module Module2
 					End If
 				Catch e1 As Exception
 					Err.Clear()
+					If Not obj_gps Is Nothing Then
+						If obj_gps.State > ADODB.ObjectStateEnum.adStateClosed Then
+							obj_gps.Close()
+						End If
+						obj_gps = Nothing
+					End If
 					eventlog_control.WriteEntry("Alarm CID modulo 2 - hist_dat_gps" & " - " & e1.Message)
 				End Try
 			End If
