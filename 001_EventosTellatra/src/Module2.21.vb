@@ -31,8 +31,8 @@ Partial Module Module2
         Return cmd_m0
     End Function
     ''' <summary>
-    ''' Expects at least 15 elements in the order read below. The result is always False; failures
-    ''' are reported only through errors_log.
+    ''' Expects at least 15 elements in the order read below. The result is True once the history
+    ''' row is written; failures are reported only through errors_log.
     ''' </summary>
     Private Function hist_dat_gps(array_hist_dat_gps_m0() As Object) As Boolean
         Dim cuenta_mst_m0 = array_hist_dat_gps_m0(0)
@@ -128,6 +128,7 @@ Partial Module Module2
                 ' and hora take the module's fecha_mon and hora_mon, while fecha_d and hora_d hold
                 ' the event's own date and time.
                 comando_sql(conn_hist_dat_gps, "insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)", cuenta_mst_m0, fecha_mon, prioridad_m0, hora_mon, nombre_m0, particion_m0, tipo_evento_m0, codigo_m0, descripcion_m0, num_part_m0, hora_d_m0, fecha_d_m0, "Registro Automático del Sistema", receptor_m0, linea_m0, latitud_m0, longitud_m0, id_disp_m0).Execute()
+                hist_dat_gps = True
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.0 - Hist_dat_gps - Salvar Registro -  " & cuenta_mst_m0 & " - " & nombre_m0 & " num_part: " & num_part_m0 & " codigo: " & codigo_m0 & " particion:" & particion_m0 & " descrip: " & descripcion_m0)
@@ -148,19 +149,18 @@ Partial Module Module2
             End If
             errors_log(ex.Message, "Servidor - Module2.0 - hist_dat_gps" & cuenta_mst_m0 & " - " & nombre_m0 & " num_part: " & num_part_m0 & " codigo: " & codigo_m0 & " particion:" & particion_m0 & " descrip: " & descripcion_m0)
         End Try
-        Return Nothing
     End Function
     ''' <summary>
     ''' Appends only the first group that has a nonzero value, checked in the order id, rg, pi, ti,
     ''' ai, level, ph, cf, pt. For example, id 0, rg 3 and pi 5 give " - RG:3 - SDI:5". The text
-    ''' starts with " - " so the caller can append it directly. When an exception occurs the result
-    ''' is Nothing, not "".
+    ''' starts with " - " so the caller can append it directly. When an exception occurs it is
+    ''' logged and the text built so far is returned.
     ''' </summary>
     Private Function mensaje_bosch(cuenta_mst_m0 As String, num_part_m0 As Integer, id_bosh_m0 As Integer, level_bosh_m0 As Integer, value_bosh_m0 As Integer, ph_bosch_m0 As Integer, cf_bosch_m0 As Integer, rg_bosch_m0 As Integer, pi_bosch_m0 As Integer, ai_bosch_m0 As Integer, ti_bosch_m0 As Integer, pa_bosch_m0 As Integer, pt_bosch_m0 As Integer) As String
         Dim msg_out As String = ""
+        Dim rs_apellido_id_bosch_m0 As Recordset = New Recordset
         Try
             If id_bosh_m0 > 0 Then
-                Dim rs_apellido_id_bosch_m0 As Recordset = New Recordset
                 ' id_bosh_m0 is an Integer, so only digits reach the query.
                 rs_apellido_id_bosch_m0.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m0 & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                 If rs_apellido_id_bosch_m0.EOF = False Then
@@ -207,6 +207,9 @@ Partial Module Module2
 
         Catch ex As Exception
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.0 - mensaje_bosch - " & cuenta_mst_m0)
+            If rs_apellido_id_bosch_m0 IsNot Nothing AndAlso rs_apellido_id_bosch_m0.State > 0 Then rs_apellido_id_bosch_m0.Close()
+            Return msg_out
         End Try
     End Function
     Private Function verifica_camera_ip(cuenta_m0 As String, us_zn_m0 As String) As String
@@ -252,6 +255,8 @@ Partial Module Module2
                             rst_pop_up_cam_m0 = Nothing
                         End If
                         verifica_camera_ip = id_camera_f_m0
+                        rst_schedules_m0.Close()
+                        rst_schedules_m0 = Nothing
                         Exit Function
                     Else
                         If rst_pop_up_cam_m0 IsNot Nothing Then
@@ -261,6 +266,8 @@ Partial Module Module2
                             rst_pop_up_cam_m0 = Nothing
                         End If
                         verifica_camera_ip = "0"
+                        rst_schedules_m0.Close()
+                        rst_schedules_m0 = Nothing
                         Exit Function
                     End If
                 Catch ex As Exception
