@@ -2,14 +2,15 @@ Partial Module Module2
 
     Private Function baston_gprs(ByVal cuenta_bt_gprs_m0 As String, ByVal nom_cuenta_bt_gprs_m0 As String, ByVal num_part_bt_gprs_m0 As String, ByVal codigo_bt_gprs_m0 As String, ByVal us_zn_bt_gprs_m0 As String, ByVal tag_gprs_m0 As String, ByVal num_est_bt_gprs_m0 As String, ByVal tipo_bt_gprs_m0 As String, ByVal prioridad_bt_gprs_m0 As String, ByVal descripcion_bt_gprs_m0 As String, ByVal particion_bt_gprs_m0 As String, ByVal canal_bt_gprs_m0 As String, ByVal procedimiento_bt_gprs_m0 As String, ByVal receptor_bt_gprs_m0 As String, ByVal linea_bt_gprs_m0 As String, ByVal no_busca_zona_bt_gprs_m0 As String, ByVal fecha_g_bt_gprs_m0 As String, ByVal hora_g_bt_gprs_m0 As String, ByVal longitud_bt_gprs_m0 As String, ByVal latitud_bt_gprs_m0 As String) As Boolean
         Dim rst_est_desh_td_m0 As ADODB.Recordset
+        Dim rst_tag_gprs_vald_s As ADODB.Recordset = Nothing
         Try
-            Dim rst_tag_gprs_vald_s As New ADODB.Recordset
+            rst_tag_gprs_vald_s = New ADODB.Recordset
             ' Single quotes are doubled before concatenation so that a tag containing ' stays
             ' inside the SQL string literal.
             rst_tag_gprs_vald_s.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m0, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If rst_tag_gprs_vald_s.EOF = False Then
-                ' A tag row with a null or empty nombre falls through here, so the alarm is
-                ' neither queued nor written to history.
+                ' A tag row with a null or empty nombre is queued without a name, as an unknown
+                ' tag is, and nothing is sent or written to history.
                 If IsDBNull(rst_tag_gprs_vald_s!nombre.Value) = False And rst_tag_gprs_vald_s!nombre.Value.ToString <> "" Then
                     rst_est_desh_td_m0 = New ADODB.Recordset
                     ' No matching row in deshabilita_est queues the alarm; a matching row sends it
@@ -60,6 +61,13 @@ Partial Module Module2
                         End If
                         rst_est_desh_td_m0 = Nothing
                     End If
+                Else
+                    Try
+                        Call temp_dat_id_m0(cuenta_bt_gprs_m0, nom_cuenta_bt_gprs_m0, particion_bt_gprs_m0, tipo_bt_gprs_m0, prioridad_bt_gprs_m0, codigo_bt_gprs_m0 & " - (" & canal_bt_gprs_m0 & ")", descripcion_bt_gprs_m0 & " - (" & us_zn_bt_gprs_m0 & ")", num_part_bt_gprs_m0, num_est_bt_gprs_m0, "", procedimiento_bt_gprs_m0, receptor_bt_gprs_m0, linea_bt_gprs_m0, "", Nothing)
+                    Catch ex As Exception
+                        Err.Clear()
+                        Call errors_log(ex.Message, "Servidor - Module2.0 - BastronGprs TempId")
+                    End Try
                 End If
                 If rst_est_desh_td_m0 Is Nothing = False Then
                     If rst_est_desh_td_m0.State > 0 Then
@@ -84,12 +92,24 @@ Partial Module Module2
                 End If
                 rst_tag_gprs_vald_s = Nothing
             End If
-            ' The result is False on every path, including after a caught exception.
-            Return False
+            ' The result is True once the event is handled and False after a caught exception.
+            Return True
         Catch ex As Exception
             ' Exceptions are logged with the account details and never reach the caller.
             Err.Clear()
             Call errors_log(ex.Message, "Servidor - Module2.0 - GRPS Event" & cuenta_bt_gprs_m0 & " - " & nom_cuenta_bt_gprs_m0 & " num_part: " & num_part_bt_gprs_m0 & " codigo: " & codigo_bt_gprs_m0 & " particion:" & particion_bt_gprs_m0 & " descrip: " & descripcion_bt_gprs_m0)
+            If rst_est_desh_td_m0 Is Nothing = False Then
+                If rst_est_desh_td_m0.State > 0 Then
+                    rst_est_desh_td_m0.Close()
+                End If
+                rst_est_desh_td_m0 = Nothing
+            End If
+            If rst_tag_gprs_vald_s Is Nothing = False Then
+                If rst_tag_gprs_vald_s.State > 0 Then
+                    rst_tag_gprs_vald_s.Close()
+                End If
+                rst_tag_gprs_vald_s = Nothing
+            End If
         End Try
     End Function
 
