@@ -8,8 +8,8 @@ Partial Module Module2
     Dim thread_sms_whats As Thread
 
     ''' <summary>
-    ''' Every path returns False: success sets it at the end, and an exception leaves the default
-    ''' False. Callers cannot tell the outcomes apart from the result.
+    ''' Success sets True at the end, and an exception leaves the default
+    ''' False. Callers can tell the outcomes apart from the result.
     ''' </summary>
     Private Function baston_gprs(cuenta_bt_gprs_m0 As String,
               nom_cuenta_bt_gprs_m0 As String,
@@ -31,16 +31,17 @@ Partial Module Module2
               hora_g_bt_gprs_m0 As String,
               longitud_bt_gprs_m0 As String,
               latitud_bt_gprs_m0 As String) As Boolean
-        Dim est_d_rs_gprs As ADODB.Recordset
+        Dim est_d_rs_gprs As ADODB.Recordset = Nothing
+        Dim tag_rs_gprs As ADODB.Recordset = Nothing
         Try
-            Dim tag_rs_gprs As New ADODB.Recordset
+            tag_rs_gprs = New ADODB.Recordset
             ' Single quotes are doubled so the tag can sit inside the SQL literal. Cursor type 2
             ' and lock type 1 are adOpenDynamic and adLockReadOnly.
             tag_rs_gprs.Open("select * from tag_gprs where  tag = '" + Replace(tag_gprs_m0, "'", "''") + "'", dbs, 2, 1)
             If tag_rs_gprs.EOF = False Then
 
-                ' A tag row whose name is null or empty does nothing at all: no queue entry, no
-                ' alerts and no history.
+                ' A tag row whose name is null or empty is queued without a name, as an unknown
+                ' tag is, with no alerts and no history.
                 If IsDBNull(tag_rs_gprs.Fields("nombre").Value) = False And tag_rs_gprs.Fields("nombre").Value.ToString <> "" Then
 
                     est_d_rs_gprs = New ADODB.Recordset
@@ -96,6 +97,13 @@ Partial Module Module2
                         est_d_rs_gprs = Nothing
                     End If
 
+                Else
+                    Try
+                        temp_dat_id_m0({cuenta_bt_gprs_m0, nom_cuenta_bt_gprs_m0, particion_bt_gprs_m0, tipo_bt_gprs_m0, prioridad_bt_gprs_m0, codigo_bt_gprs_m0 + " - (" + canal_bt_gprs_m0 + ")", descripcion_bt_gprs_m0 + " - (" + us_zn_bt_gprs_m0 + ")", num_part_bt_gprs_m0, num_est_bt_gprs_m0, "", procedimiento_bt_gprs_m0, receptor_bt_gprs_m0, linea_bt_gprs_m0, "", Nothing})
+                    Catch ex As Exception
+                        Err.Clear()
+                        errors_log(ex.Message, "Servidor - Module2.0 - BastronGprs TempId")
+                    End Try
                 End If
 
                 If est_d_rs_gprs IsNot Nothing Then
@@ -115,18 +123,26 @@ Partial Module Module2
 
             End If
 
-            ' Reached only if nothing threw earlier. The outer Catch does not close either
-            ' recordset.
+            ' Reached only if nothing threw earlier. The outer Catch closes any recordset
+            ' still open.
             If tag_rs_gprs IsNot Nothing Then
                 If tag_rs_gprs.State > 0 Then tag_rs_gprs.Close()
                 tag_rs_gprs = Nothing
             End If
-            baston_gprs = False
+            baston_gprs = True
         Catch ex As Exception
             Err.Clear()
             ' The log text carries the account, name, partition number, code, partition and
             ' description, so the failed event can be identified from the log alone.
             errors_log(ex.Message, "Servidor - Module2.0 - GRPS Event" + cuenta_bt_gprs_m0 + " - " + nom_cuenta_bt_gprs_m0 + " num_part: " + num_part_bt_gprs_m0 + " codigo: " + codigo_bt_gprs_m0 + " particion:" + particion_bt_gprs_m0 + " descrip: " + descripcion_bt_gprs_m0)
+            If est_d_rs_gprs IsNot Nothing Then
+                If est_d_rs_gprs.State > 0 Then est_d_rs_gprs.Close()
+                est_d_rs_gprs = Nothing
+            End If
+            If tag_rs_gprs IsNot Nothing Then
+                If tag_rs_gprs.State > 0 Then tag_rs_gprs.Close()
+                tag_rs_gprs = Nothing
+            End If
         End Try
     End Function
 
