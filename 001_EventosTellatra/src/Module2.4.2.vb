@@ -126,10 +126,13 @@ nuevo_integrador:
             Catch e2 As Exception
                 Err.Clear()
                 errors_log(e2.Message, "Servidor - Module2.0 - verifica_group_sms_mail_notify Correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                If dbt1 IsNot Nothing AndAlso dbt1.State <> ObjectStateEnum.adStateClosed Then dbt1.Close()
+                If dbt IsNot Nothing AndAlso dbt.State <> ObjectStateEnum.adStateClosed Then dbt.Close()
             End Try
 
-            ' SMS has no Try of its own. A failure here skips WhatsApp/Telegram and all group
-            ' alerts.
+            ' SMS has its own Try, so an SMS failure still lets WhatsApp/Telegram and group alerts
+            ' run.
+            Try
             dbt2 = New Recordset
             dbt2.Open("select * from sms_msj_conf where cuenta = '" & texto_sql(cuenta) & "'", dbs)
             While Not dbt2.EOF
@@ -144,6 +147,12 @@ nuevo_integrador:
             End While
             dbt2.Close()
             dbt2 = Nothing
+            Catch e2 As Exception
+                Err.Clear()
+                errors_log(e2.Message, "Servidor - Module2.0 - verifica_group_sms_mail_notify Sms" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                If dbt3 IsNot Nothing AndAlso dbt3.State <> ObjectStateEnum.adStateClosed Then dbt3.Close()
+                If dbt2 IsNot Nothing AndAlso dbt2.State <> ObjectStateEnum.adStateClosed Then dbt2.Close()
+            End Try
             'env _telegram
             Try
                 Dim typeteleg As String = ""
@@ -290,6 +299,8 @@ phone_list:
                 Catch e2 As Exception
                     Err.Clear()
                     errors_log(e2.Message, "Servicio Eventos - Module2.0 - verifica_group_sms_mail_notify - grupo whats" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If dbt5 IsNot Nothing AndAlso dbt5.State <> ObjectStateEnum.adStateClosed Then dbt5.Close()
+                    If dbt4 IsNot Nothing AndAlso dbt4.State <> ObjectStateEnum.adStateClosed Then dbt4.Close()
                 End Try
 
                 dbt6.MoveNext()
