@@ -118,6 +118,7 @@ Partial Module Module2
                 Do While Not mrs_mst.EOF
 
                     Dim mrs1 As New Recordset
+                    Try
                     ' Acts as a filter: a recipient gets mail only if a correos_tipo row links its
                     ' id to this alarm type. Only existence is checked, not the row's contents.
                     mrs1.Open("select * from correos_tipo where cuenta = '" & texto_sql(cuenta_padre) & "' and id_mail = '" & texto_sql(mrs_mst.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql(tipo_alarma) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
@@ -131,6 +132,9 @@ Partial Module Module2
                     ' Each per-recipient recordset is closed before moving on, so only one filter
                     ' cursor is open at a time.
                     mrs1.Close()
+                    Finally
+                        If (mrs1.State And ObjectStateEnum.adStateOpen) <> 0 Then mrs1.Close()
+                    End Try
 
                     mrs_mst.MoveNext()
 
@@ -141,14 +145,16 @@ Partial Module Module2
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servidor - Module2.0 - verifica_group_sms_mail_notify Correo" & cuenta_padre & " - " & nombre_cliente & " num_part: " & num_part_zon & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                If mrs_mst IsNot Nothing AndAlso (mrs_mst.State And ObjectStateEnum.adStateOpen) <> 0 Then mrs_mst.Close()
             End Try
 
             Dim mrs_maps, mrs_img_maps As Recordset
 
             ''SMS MSJ''
+            Try
             mrs_maps = New Recordset
-            ' The account-level SMS block has no Try of its own. An error here jumps to the outer
-            ' Catch and skips the WhatsApp/Telegram and group sections for this event.
+            ' The account-level SMS block has its own Try, so a failure here is logged and the
+            ' WhatsApp/Telegram and group sections still run for this event.
             mrs_maps.Open("select * from sms_msj_conf where cuenta = '" & texto_sql(cuenta_padre) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             Do While Not mrs_maps.EOF
 
@@ -168,6 +174,12 @@ Partial Module Module2
             Loop
             mrs_maps.Close()
             mrs_maps = Nothing
+            Catch ex As Exception
+                Err.Clear()
+                errors_log(ex.Message, "Servidor - Module2.0 - verifica_group_sms_mail_notify SMS" & cuenta_padre & " - " & nombre_cliente & " num_part: " & num_part_zon & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                If mrs_img_maps IsNot Nothing AndAlso (mrs_img_maps.State And ObjectStateEnum.adStateOpen) <> 0 Then mrs_img_maps.Close()
+                If mrs_maps IsNot Nothing AndAlso (mrs_maps.State And ObjectStateEnum.adStateOpen) <> 0 Then mrs_maps.Close()
+            End Try
 
 
             ''Grabar DB_App''
@@ -295,6 +307,7 @@ Partial Module Module2
                 End Try
 
                 ''Grabar DB_App''
+                Dim Recordset_whats_grupos As Recordset = Nothing
                 Try
                     mrs_whats_usr = New Recordset
                     mrs_whats_usr.Open("select * from whats_msj_group_conf where grupo = '" & texto_sql(Recordset_grupos.Fields("nombre").Value.ToString) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
@@ -317,7 +330,6 @@ Partial Module Module2
                             End If
                         End If
 
-                        Dim Recordset_whats_grupos As Recordset
                         Recordset_whats_grupos = New Recordset
                         Recordset_whats_grupos.Open("select * from whats_msj_group_tipo where grupo = '" & texto_sql(Recordset_grupos.Fields("nombre").Value.ToString) & "' and id_sms = '" & texto_sql(mrs_whats_usr.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql(tipo_alarma) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                         If Not Recordset_whats_grupos.EOF Then
@@ -335,6 +347,8 @@ Partial Module Module2
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.0 - verifica_group_sms_mail_notify - grupo whats" & cuenta_padre & " - " & nombre_cliente & " num_part: " & num_part_zon & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If Recordset_whats_grupos IsNot Nothing AndAlso (Recordset_whats_grupos.State And ObjectStateEnum.adStateOpen) <> 0 Then Recordset_whats_grupos.Close()
+                    If mrs_whats_usr IsNot Nothing AndAlso (mrs_whats_usr.State And ObjectStateEnum.adStateOpen) <> 0 Then mrs_whats_usr.Close()
                 End Try
                 ' Advances to the next group only after all three channel sections, so each
                 ' group's channels are queued together in the order mail, SMS, then app messages.
@@ -345,8 +359,8 @@ Partial Module Module2
 
         Catch ex As Exception
             Err.Clear()
-            ' Catches anything not handled by an inner block: array access, the account-level SMS
-            ' section, the group query or date parsing. Whatever was already queued before the
+            ' Catches anything not handled by an inner block: array access,
+            ' the group query or date parsing. Whatever was already queued before the
             ' error stays in the tables.
             errors_log(ex.Message, "Servicio Eventos - Module2.0 - verifica_group_sms_mail_notify" & cuenta_padre & " - " & nombre_cliente & " num_part: " & num_part_zon & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
         End Try
