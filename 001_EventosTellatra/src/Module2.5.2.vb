@@ -52,8 +52,8 @@ Partial Module Module2
         Dim miStringHora As Date
         ' The date and time are taken once, so every row this call queues on every channel carries
         ' the same fecha and hora.
-        miStringFecha = Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy")
-        miStringHora = Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss")
+        miStringFecha = Now.ToUniversalTime.ToLocalTime
+        miStringHora = Now.ToUniversalTime.ToLocalTime
 
         ' Without both coordinates url_map stays "", and rows are still queued with an empty url.
         If gps_lat <> "" And gps_long <> "" Then
@@ -82,6 +82,8 @@ Partial Module Module2
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.0 - SendSmsWhatsGroupGprs Correo" & id_cliente & " - " & part & " num_part: " & num_part & " codigo: " & codigo & " particion:" & descrip_eve & " descrip: " & descrip)
+            If rs1 IsNot Nothing AndAlso rs1.State > 0 Then rs1.Close()
+            If rs2 IsNot Nothing AndAlso rs2.State > 0 Then rs2.Close()
         End Try
 
         Try
@@ -100,6 +102,8 @@ Partial Module Module2
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.0 - SendSmsWhatsGroupGprs SMS" & id_cliente & " - " & part & " num_part: " & num_part & " codigo: " & codigo & " particion:" & descrip_eve & " descrip: " & descrip)
+            If rs10 IsNot Nothing AndAlso rs10.State > 0 Then rs10.Close()
+            If rs11 IsNot Nothing AndAlso rs11.State > 0 Then rs11.Close()
         End Try
 
 
@@ -142,6 +146,8 @@ Partial Module Module2
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.0 - SendSmsWhatsGroupGprs Whats" & id_cliente & " - " & part & " num_part: " & num_part & " codigo: " & codigo & " particion:" & descrip_eve & " descrip: " & descrip)
+            If rs12 IsNot Nothing AndAlso rs12.State > 0 Then rs12.Close()
+            If rs20 IsNot Nothing AndAlso rs20.State > 0 Then rs20.Close()
         End Try
 
 
@@ -180,6 +186,9 @@ Partial Module Module2
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.0 - SendSmsWhatsGroupGprs CorreoGrupo" & id_cliente & " - " & part & " num_part: " & num_part & " codigo: " & codigo & " particion:" & descrip_eve & " descrip: " & descrip)
+                    If rs4 IsNot Nothing AndAlso rs4.State > 0 Then rs4.Close()
+                    If rs1 IsNot Nothing AndAlso rs1.State > 0 Then rs1.Close()
+                    If rs2 IsNot Nothing AndAlso rs2.State > 0 Then rs2.Close()
                 End Try
                 Try
                     rs11 = New ADODB.Recordset
@@ -205,6 +214,9 @@ Partial Module Module2
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.0 - SendSmsWhatsGroupGprs SmsGrupo" & id_cliente & " - " & part & " num_part: " & num_part & " codigo: " & codigo & " particion:" & descrip_eve & " descrip: " & descrip)
+                    If rs4 IsNot Nothing AndAlso rs4.State > 0 Then rs4.Close()
+                    If rs10 IsNot Nothing AndAlso rs10.State > 0 Then rs10.Close()
+                    If rs11 IsNot Nothing AndAlso rs11.State > 0 Then rs11.Close()
                 End Try
 
 
@@ -250,6 +262,9 @@ Partial Module Module2
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.0 - SendSmsWhatsGroupGprs WhatsGrupo" & id_cliente & " - " & part & " num_part: " & num_part & " codigo: " & codigo & " particion:" & descrip_eve & " descrip: " & descrip)
+                    If rs4 IsNot Nothing AndAlso rs4.State > 0 Then rs4.Close()
+                    If rs12 IsNot Nothing AndAlso rs12.State > 0 Then rs12.Close()
+                    If rs20 IsNot Nothing AndAlso rs20.State > 0 Then rs20.Close()
                 End Try
 
 
@@ -261,6 +276,7 @@ Partial Module Module2
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.0 - SendSmsWhatsGroupGprs Grupos" & id_cliente & " - " & part & " num_part: " & num_part & " codigo: " & codigo & " particion:" & descrip_eve & " descrip: " & descrip)
+            If rs IsNot Nothing AndAlso rs.State > 0 Then rs.Close()
         End Try
 
     End Sub
