@@ -134,6 +134,12 @@ Partial Module Module2
             rs4 = Nothing
 
         Catch ex As Exception
+            If rs4 IsNot Nothing Then
+                If rs4.State > ADODB.ObjectStateEnum.adStateClosed Then
+                    rs4.Close()
+                End If
+                rs4 = Nothing
+            End If
             Err.Clear()
             errors_log(ex.Message, "Servicio Eventos - Module2.0 - sms_msj-1 al 6" & cuenta_sms_msj_m0 & " - " & nom_cuenta_sms_msj_m0 & " num_part: " & num_part_sms_msj_m0 & " codigo: " & codigo_sms_msj_m0 & " particion:" & particion_sms_msj_m0 & " descrip: " & descripcion_sms_msj_m0)
         End Try
