@@ -235,6 +235,7 @@ Partial Module Module2
             sdts.Close() : sdts = Nothing
         Catch ex As Exception
             'error al insertar en tabla sms o mail, seccion, codigos tipo sms o mail, no existe la tabla en db grabado (reportado)
+            If sdts Is Nothing = False Then If sdts.State > 0 Then sdts.Close() : sdts = Nothing
             Err.Clear()
             ' Any failure in the configuration read or in the insert for ports 1 to 6 ends up here
             ' and is logged with the event's identifying fields. The method then continues to the
