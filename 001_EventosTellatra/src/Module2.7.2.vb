@@ -86,9 +86,9 @@ Partial Module Module2
                                     ' after the close. Both comparisons are strict, so exactly at
                                     ' the start or close time counts as inside. Example: for
                                     ' 08:00:00–12:00:00 with no allowance, 07:30:00 and 13:00:00
-                                    ' are outside and 10:00:00 is inside. VB's Or evaluates every
-                                    ' operand, so each of these expressions runs on every pass.
-                                    If IsDBNull(rs.Fields("lun_ap1").Value) Or (Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
+                                    ' are outside and 10:00:00 is inside. A null opening time
+                                    ' ends the test before the time text is parsed.
+                                    If IsDBNull(rs.Fields("lun_ap1").Value) OrElse (Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
                                         ' A null or non-"True" activo2 means there is no second
                                         ' window to defer to, and being outside window 1 is final.
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
@@ -112,6 +112,10 @@ Partial Module Module2
                                         rs.Close()
                                         rs = Nothing
                                         Return True
+                                    Else
+                                        rs.Close()
+                                        rs = Nothing
+                                        Return False
                                     End If
                                 Catch ex As Exception
                                     ' A failure in one day's block is logged and not rethrown.
@@ -143,7 +147,7 @@ Partial Module Module2
                                             fin = Format(DateTime.Parse(rs.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(rs.Fields("mar_ap1").Value) Or (Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
+                                    If IsDBNull(rs.Fields("mar_ap1").Value) OrElse (Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
                                                 If fin < ahora Then
@@ -155,6 +159,10 @@ Partial Module Module2
                                         rs.Close()
                                         rs = Nothing
                                         Return True
+                                    Else
+                                        rs.Close()
+                                        rs = Nothing
+                                        Return False
                                     End If
                                 Catch ex As Exception
                                     Err.Clear()
@@ -179,7 +187,7 @@ Partial Module Module2
                                             fin = Format(DateTime.Parse(rs.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(rs.Fields("mie_ap1").Value) Or (Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
+                                    If IsDBNull(rs.Fields("mie_ap1").Value) OrElse (Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
                                                 If fin < ahora Then
@@ -191,6 +199,10 @@ Partial Module Module2
                                         rs.Close()
                                         rs = Nothing
                                         Return True
+                                    Else
+                                        rs.Close()
+                                        rs = Nothing
+                                        Return False
                                     End If
                                 Catch ex As Exception
                                     Err.Clear()
@@ -215,7 +227,7 @@ Partial Module Module2
                                             fin = Format(DateTime.Parse(rs.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(rs.Fields("jue_ap1").Value) Or (Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
+                                    If IsDBNull(rs.Fields("jue_ap1").Value) OrElse (Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
                                                 If fin < ahora Then
@@ -227,6 +239,10 @@ Partial Module Module2
                                         rs.Close()
                                         rs = Nothing
                                         Return True
+                                    Else
+                                        rs.Close()
+                                        rs = Nothing
+                                        Return False
                                     End If
                                 Catch ex As Exception
                                     Err.Clear()
@@ -251,7 +267,7 @@ Partial Module Module2
                                             fin = Format(DateTime.Parse(rs.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(rs.Fields("vie_ap1").Value) Or (Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
+                                    If IsDBNull(rs.Fields("vie_ap1").Value) OrElse (Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
                                                 If fin < ahora Then
@@ -263,6 +279,10 @@ Partial Module Module2
                                         rs.Close()
                                         rs = Nothing
                                         Return True
+                                    Else
+                                        rs.Close()
+                                        rs = Nothing
+                                        Return False
                                     End If
                                 Catch ex As Exception
                                     Err.Clear()
@@ -287,7 +307,7 @@ Partial Module Module2
                                             fin = Format(DateTime.Parse(rs.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(rs.Fields("sab_ap1").Value) Or (Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
+                                    If IsDBNull(rs.Fields("sab_ap1").Value) OrElse (Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
                                                 If fin < ahora Then
@@ -299,6 +319,10 @@ Partial Module Module2
                                         rs.Close()
                                         rs = Nothing
                                         Return True
+                                    Else
+                                        rs.Close()
+                                        rs = Nothing
+                                        Return False
                                     End If
                                 Catch ex As Exception
                                     Err.Clear()
@@ -323,7 +347,7 @@ Partial Module Module2
                                             fin = Format(DateTime.Parse(rs.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(rs.Fields("dom_ap1").Value) Or (Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
+                                    If IsDBNull(rs.Fields("dom_ap1").Value) OrElse (Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
                                                 If fin < ahora Then
@@ -335,6 +359,10 @@ Partial Module Module2
                                         rs.Close()
                                         rs = Nothing
                                         Return True
+                                    Else
+                                        rs.Close()
+                                        rs = Nothing
+                                        Return False
                                     End If
                                 Catch ex As Exception
                                     Err.Clear()
@@ -343,9 +371,8 @@ Partial Module Module2
                             End If
                         End If
                     End If
-' This point is reached by the GoTo above. It is also reached by falling through whenever window 1
-' did not return, which includes when window 1 is inactive, when now is inside it, and when its
-' block raised an exception.
+' This point is reached by the GoTo above. It is also reached by falling through when window 1 is
+' inactive or when its block raised an exception.
 subhorario:
                     ' Window 2 is checked only when activo2 reads exactly "True". Otherwise
                     ' execution goes to cleanup and returns False.
@@ -384,7 +411,7 @@ subhorario:
                                     ' or after the close. Example: for 14:00:00–18:00:00, 13:30:00
                                     ' and 18:30:00 are outside, and 15:00:00 is inside and leads
                                     ' to False.
-                                    If IsDBNull(rs.Fields("lun_ap2").Value) Or (Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
+                                    If IsDBNull(rs.Fields("lun_ap2").Value) OrElse (Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
                                         rs.Close()
                                         rs = Nothing
                                         Return True
@@ -414,7 +441,7 @@ subhorario:
                                             fin = Format(DateTime.Parse(rs.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(rs.Fields("mar_ap2").Value) Or (Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
+                                    If IsDBNull(rs.Fields("mar_ap2").Value) OrElse (Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
                                         rs.Close()
                                         rs = Nothing
                                         Return True
@@ -442,7 +469,7 @@ subhorario:
                                             fin = Format(DateTime.Parse(rs.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(rs.Fields("mie_ap2").Value) Or (Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
+                                    If IsDBNull(rs.Fields("mie_ap2").Value) OrElse (Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
                                         rs.Close()
                                         rs = Nothing
                                         Return True
@@ -470,7 +497,7 @@ subhorario:
                                             fin = Format(DateTime.Parse(rs.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(rs.Fields("jue_ap2").Value) Or (Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
+                                    If IsDBNull(rs.Fields("jue_ap2").Value) OrElse (Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
                                         rs.Close()
                                         rs = Nothing
                                         Return True
@@ -498,7 +525,7 @@ subhorario:
                                             fin = Format(DateTime.Parse(rs.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(rs.Fields("vie_ap2").Value) Or (Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
+                                    If IsDBNull(rs.Fields("vie_ap2").Value) OrElse (Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
                                         rs.Close()
                                         rs = Nothing
                                         Return True
@@ -526,7 +553,7 @@ subhorario:
                                             fin = Format(DateTime.Parse(rs.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(rs.Fields("sab_ap2").Value) Or (Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
+                                    If IsDBNull(rs.Fields("sab_ap2").Value) OrElse (Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
 
                                         rs.Close()
                                         rs = Nothing
@@ -555,7 +582,7 @@ subhorario:
                                             fin = Format(DateTime.Parse(rs.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(rs.Fields("dom_ap2").Value) Or (Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
+                                    If IsDBNull(rs.Fields("dom_ap2").Value) OrElse (Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or inicio > ahora Or fin < ahora Then
 
                                         rs.Close()
                                         rs = Nothing
@@ -576,7 +603,7 @@ subhorario:
                     eventlog_control.WriteEntry("Fuera de Apertura Total - " & ex.Message)
                 End Try
             End If
-            ' Every path that did not return True ends here. A State greater than zero means the
+            ' Every path that did not return earlier ends here. A State greater than zero means the
             ' recordset is still open and must be closed.
             If Not rs Is Nothing Then
                 If rs.State > 0 Then
