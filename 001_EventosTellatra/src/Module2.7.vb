@@ -51,6 +51,7 @@ Partial Module Module2
                     ' midnight leaves the shift-1 value in place.
                     Dim horafinal_HInG As Date = Nothing
                     Dim horainicio_HInG As Date = Nothing
+                    Dim turno1_dentro As Boolean = False
 
                     ' activo1 gates the shift-1 checks. It is compared through its text, so only a
                     ' value whose ToString is exactly "True" enables them. Otherwise control goes
@@ -100,9 +101,10 @@ Partial Module Module2
                                     ' after the closing. Worked case with opening 08:00:00 and
                                     ' closing 18:00:00: at 07:15:00 the before-opening test is
                                     ' true, and at 12:00:00 every comparison is false. When every
-                                    ' part is false, this block neither returns nor jumps, and
-                                    ' control continues to the SALTAR2 section.
-                                    If IsDBNull(rs_horario.Fields("lun_ap1").Value) Or Format(DateTime.Parse(rs_horario.Fields("lun_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
+                                    ' part is false, this block neither returns nor jumps; it
+                                    ' records that now lies inside shift 1, so the function
+                                    ' returns False after the day tests.
+                                    If IsDBNull(rs_horario.Fields("lun_ap1").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("lun_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
 
                                         ' A second shift can change the outcome, but only after
                                         ' shift 1 has closed. Worked case with shift 1 at
@@ -125,6 +127,7 @@ Partial Module Module2
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    turno1_dentro = True
 
                                 Catch ex As Exception
                                     ' The exception goes to errors_log, tagged with the shift, the
@@ -168,7 +171,7 @@ Partial Module Module2
                                     ' Boundary behaviour: an exact match is inside hours, because
                                     ' the tests are strict > and <. With closing 18:00:00, a time
                                     ' of 18:00:00 passes and 18:00:01 is out.
-                                    If IsDBNull(rs_horario.Fields("mar_ap1").Value) Or Format(DateTime.Parse(rs_horario.Fields("mar_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
+                                    If IsDBNull(rs_horario.Fields("mar_ap1").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("mar_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
 
                                         If Not IsDBNull(rs_horario.Fields("activo2").Value) Then
                                             If rs_horario.Fields("activo2").Value.ToString = "True" Then
@@ -190,6 +193,7 @@ Partial Module Module2
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    turno1_dentro = True
 
                                 Catch ex As Exception
                                     Err.Clear()
@@ -229,7 +233,7 @@ Partial Module Module2
                                     ' changed allowance therefore moves the opening threshold but
                                     ' never decides on its own whether the day has an opening at
                                     ' all.
-                                    If IsDBNull(rs_horario.Fields("mie_ap1").Value) Or Format(DateTime.Parse(rs_horario.Fields("mie_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
+                                    If IsDBNull(rs_horario.Fields("mie_ap1").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("mie_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
 
                                         If Not IsDBNull(rs_horario.Fields("activo2").Value) Then
                                             If rs_horario.Fields("activo2").Value.ToString = "True" Then
@@ -249,6 +253,7 @@ Partial Module Module2
                                         Exit Function
 
                                     End If
+                                    turno1_dentro = True
 
                                 Catch ex As Exception
                                     ' The log tag carries "dia 3", matching Weekday's Monday-first
@@ -289,7 +294,7 @@ Partial Module Module2
                                     ' Every value compared here was built from "HH:mm:ss" text.
                                     ' Differences below one second are therefore already gone when
                                     ' the comparison runs.
-                                    If IsDBNull(rs_horario.Fields("jue_ap1").Value) Or Format(DateTime.Parse(rs_horario.Fields("jue_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
+                                    If IsDBNull(rs_horario.Fields("jue_ap1").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("jue_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
 
                                         If Not IsDBNull(rs_horario.Fields("activo2").Value) Then
                                             If rs_horario.Fields("activo2").Value.ToString = "True" Then
@@ -308,6 +313,7 @@ Partial Module Module2
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    turno1_dentro = True
 
                                 Catch ex As Exception
                                     Err.Clear()
@@ -342,7 +348,7 @@ Partial Module Module2
                                     ' Worked case with opening 07:00:00 and closing 15:00:00, now
                                     ' 16:10:00: the closing part is true. That alone causes either
                                     ' the jump to shift 2 or a True result.
-                                    If IsDBNull(rs_horario.Fields("vie_ap1").Value) Or Format(DateTime.Parse(rs_horario.Fields("vie_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
+                                    If IsDBNull(rs_horario.Fields("vie_ap1").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("vie_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
 
                                         If Not IsDBNull(rs_horario.Fields("activo2").Value) Then
                                             If rs_horario.Fields("activo2").Value.ToString = "True" Then
@@ -357,6 +363,7 @@ Partial Module Module2
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    turno1_dentro = True
 
                                 Catch ex As Exception
                                     Err.Clear()
@@ -390,7 +397,7 @@ Partial Module Module2
                                     ' no shift-1 opening, and the time is out of hours at any
                                     ' hour. Shift 2 is consulted only when the past-closing test
                                     ' is also true.
-                                    If IsDBNull(rs_horario.Fields("sab_ap1").Value) Or Format(DateTime.Parse(rs_horario.Fields("sab_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
+                                    If IsDBNull(rs_horario.Fields("sab_ap1").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("sab_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
 
                                         If Not IsDBNull(rs_horario.Fields("activo2").Value) Then
                                             If rs_horario.Fields("activo2").Value.ToString = "True" Then
@@ -405,6 +412,7 @@ Partial Module Module2
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    turno1_dentro = True
 
                                 Catch ex As Exception
                                     Err.Clear()
@@ -437,7 +445,7 @@ Partial Module Module2
                                     ' Worked case with dom_ap1 at 10:00:00, dom_ci1 at 14:00:00,
                                     ' now 09:59:59: the before-opening test is true and there is
                                     ' no jump to shift 2, so the function reports out of hours.
-                                    If IsDBNull(rs_horario.Fields("dom_ap1").Value) Or Format(DateTime.Parse(rs_horario.Fields("dom_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
+                                    If IsDBNull(rs_horario.Fields("dom_ap1").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("dom_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
 
                                         If Not IsDBNull(rs_horario.Fields("activo2").Value) Then
                                             If rs_horario.Fields("activo2").Value.ToString = "True" Then
@@ -452,6 +460,7 @@ Partial Module Module2
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    turno1_dentro = True
 
                                 Catch ex As Exception
                                     Err.Clear()
@@ -460,10 +469,17 @@ Partial Module Module2
                                     errors_log(ex.Message, "Servicio Eventos - Module2.0 - Fuerta Apert - activo 1- dia 7 - " & cuenta_m0 & " -  num_part: " & num_part_m0)
                                 End Try
                             End If
+
+                            If turno1_dentro Then
+                                rs_horario.Close()
+                                rs_horario = Nothing
+                                fuera_apert = False
+                                Exit Function
+                            End If
                         End If
                     End If
 ' SALTAR2 is reached in three ways: by the jump once shift 1 has closed, by falling through when
-' shift 1 did not return, and directly when activo1 is off or null. In each case horainicio_HInG
+' a shift-1 check logged an error, and directly when activo1 is off or null. In each case horainicio_HInG
 ' and horafinal_HInG still hold whatever shift 1 left in them.
 SALTAR2:
                     ' activo2 gates the shift-2 checks. If it is null or its text is not "True",
@@ -503,7 +519,7 @@ SALTAR2:
                                     ' returns True at once. Worked case with shift 2 at
                                     ' 16:00–20:00: at 21:00, 20:00 < 21:00 gives True; at 17:00
                                     ' every part is false, and the function ends with False.
-                                    If IsDBNull(rs_horario.Fields("lun_ap2").Value) Or Format(DateTime.Parse(rs_horario.Fields("lun_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
+                                    If IsDBNull(rs_horario.Fields("lun_ap2").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("lun_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
                                         rs_horario.Close()
                                         rs_horario = Nothing
                                         fuera_apert = True
@@ -542,7 +558,7 @@ SALTAR2:
                                     ' Carry-over example: shift 1 closes at 13:00 and mar_ci2 is
                                     ' null, while mar_ap2 is 15:00. At 16:00 horafinal_HInG is
                                     ' still 13:00, so 13:00 < 16:00 makes this return True.
-                                    If IsDBNull(rs_horario.Fields("mar_ap2").Value) Or Format(DateTime.Parse(rs_horario.Fields("mar_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
+                                    If IsDBNull(rs_horario.Fields("mar_ap2").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("mar_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
                                         rs_horario.Close()
                                         rs_horario = Nothing
                                         fuera_apert = True
@@ -580,7 +596,7 @@ SALTAR2:
                                     ' As in shift 1, a midnight opening is judged on the raw
                                     ' mie_ap2 column, while the before-opening test uses the
                                     ' adjusted value.
-                                    If IsDBNull(rs_horario.Fields("mie_ap2").Value) Or Format(DateTime.Parse(rs_horario.Fields("mie_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
+                                    If IsDBNull(rs_horario.Fields("mie_ap2").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("mie_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
                                         rs_horario.Close()
                                         rs_horario = Nothing
                                         fuera_apert = True
@@ -617,7 +633,7 @@ SALTAR2:
 
                                     ' Boundary example with jue_ap2 at 15:00:00: a time of
                                     ' 15:00:00 is inside hours, while 14:59:59 returns True.
-                                    If IsDBNull(rs_horario.Fields("jue_ap2").Value) Or Format(DateTime.Parse(rs_horario.Fields("jue_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
+                                    If IsDBNull(rs_horario.Fields("jue_ap2").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("jue_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
                                         rs_horario.Close()
                                         rs_horario = Nothing
                                         fuera_apert = True
@@ -654,7 +670,7 @@ SALTAR2:
                                     ' Example with vie_ap2 18:00:00 and vie_ci2 23:00:00: at
                                     ' 23:30:00 the past-closing test is true, and the function
                                     ' returns True.
-                                    If IsDBNull(rs_horario.Fields("vie_ap2").Value) Or Format(DateTime.Parse(rs_horario.Fields("vie_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
+                                    If IsDBNull(rs_horario.Fields("vie_ap2").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("vie_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
                                         rs_horario.Close()
                                         rs_horario = Nothing
                                         fuera_apert = True
@@ -691,7 +707,7 @@ SALTAR2:
 
                                     ' The decision has the same shape as Saturday's shift-1 test,
                                     ' without the jump, because no third shift follows.
-                                    If IsDBNull(rs_horario.Fields("sab_ap2").Value) Or Format(DateTime.Parse(rs_horario.Fields("sab_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
+                                    If IsDBNull(rs_horario.Fields("sab_ap2").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("sab_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
                                         rs_horario.Close()
                                         rs_horario = Nothing
                                         fuera_apert = True
@@ -726,7 +742,7 @@ SALTAR2:
                                         End If
                                     End If
 
-                                    If IsDBNull(rs_horario.Fields("dom_ap2").Value) Or Format(DateTime.Parse(rs_horario.Fields("dom_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
+                                    If IsDBNull(rs_horario.Fields("dom_ap2").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("dom_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horainicio_HInG > timeLocal Or horafinal_HInG < timeLocal Then
                                         rs_horario.Close()
                                         rs_horario = Nothing
                                         fuera_apert = True
