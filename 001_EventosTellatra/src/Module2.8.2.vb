@@ -58,7 +58,7 @@ Partial Module Module2
 
                                 ' An opening of 00:00:00 means no opening is set for this slot on
                                 ' this day.
-                                If Not IsDBNull(rs.Fields.Item("lun_ap1").Value) And Format(Date.Parse(rs.Fields.Item("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("lun_ap1").Value) AndAlso Format(Date.Parse(rs.Fields.Item("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     ' hentrada starts as the opening time. If the delay field
                                     ' holds a non-zero value, the next step replaces it with the
@@ -75,15 +75,15 @@ Partial Module Module2
 
                                 ' A closing of 00:00:00 is treated like a missing closing, so
                                 ' hsalida keeps its midnight default.
-                                If Not IsDBNull(rs.Fields.Item("lun_ci1").Value) And Format(Date.Parse(rs.Fields.Item("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("lun_ci1").Value) AndAlso Format(Date.Parse(rs.Fields.Item("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hsalida = Format(Date.Parse(rs.Fields.Item("lun_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' The slot counts as passed in four cases: no opening is set, the
                                 ' opening is zero, the delayed opening is earlier than now, or the
-                                ' closing is earlier than now. Each operand is evaluated, because
-                                ' Or does not short-circuit.
-                                If IsDBNull(rs.Fields.Item("lun_ap1").Value) Or Format(Date.Parse(rs.Fields.Item("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
+                                ' closing is earlier than now. OrElse skips the parse when the
+                                ' opening is null.
+                                If IsDBNull(rs.Fields.Item("lun_ap1").Value) OrElse Format(Date.Parse(rs.Fields.Item("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
 
                                     ' When slot 2 is enabled and slot 1 has already closed, the
                                     ' opening that matters is slot 2's. Control then jumps to the
@@ -124,7 +124,7 @@ Partial Module Module2
 
                                 ' Tuesday uses the same rules as Monday, with the mar_ fields and
                                 ' ret_ape_mar delay.
-                                If Not IsDBNull(rs.Fields.Item("mar_ap1").Value) And Format(Date.Parse(rs.Fields.Item("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("mar_ap1").Value) AndAlso Format(Date.Parse(rs.Fields.Item("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
 
 
                                     hentrada = Format(Date.Parse(rs.Fields.Item("mar_ap1").Value.ToString), "HH:mm:ss")
@@ -135,13 +135,13 @@ Partial Module Module2
 
                                 End If
 
-                                If Not IsDBNull(rs.Fields.Item("mar_ci1").Value) And Format(Date.Parse(rs.Fields.Item("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("mar_ci1").Value) AndAlso Format(Date.Parse(rs.Fields.Item("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hsalida = Format(Date.Parse(rs.Fields.Item("mar_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' This is the same passed test as Monday: missing or zero opening,
                                 ' delayed opening before now, or closing before now.
-                                If IsDBNull(rs.Fields.Item("mar_ap1").Value) Or Format(Date.Parse(rs.Fields.Item("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
+                                If IsDBNull(rs.Fields.Item("mar_ap1").Value) OrElse Format(Date.Parse(rs.Fields.Item("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
 
                                     If rs.Fields.Item("activo2").Value.ToString = "True" Then
 
@@ -174,7 +174,7 @@ Partial Module Module2
 
                                 ' Wednesday uses the same rules as Monday, with the mie_ fields
                                 ' and ret_ape_mie delay.
-                                If Not IsDBNull(rs.Fields.Item("mie_ap1").Value) And Format(Date.Parse(rs.Fields.Item("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("mie_ap1").Value) AndAlso Format(Date.Parse(rs.Fields.Item("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hentrada = Format(Date.Parse(rs.Fields.Item("mie_ap1").Value.ToString), "HH:mm:ss")
 
@@ -185,11 +185,11 @@ Partial Module Module2
 
                                 End If
 
-                                If Not IsDBNull(rs.Fields.Item("mie_ci1").Value) And Format(Date.Parse(rs.Fields.Item("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("mie_ci1").Value) AndAlso Format(Date.Parse(rs.Fields.Item("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hsalida = Format(Date.Parse(rs.Fields.Item("mie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs.Fields.Item("mie_ap1").Value) Or Format(Date.Parse(rs.Fields.Item("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
+                                If IsDBNull(rs.Fields.Item("mie_ap1").Value) OrElse Format(Date.Parse(rs.Fields.Item("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
 
                                     If rs.Fields.Item("activo2").Value.ToString = "True" Then
 
@@ -223,7 +223,7 @@ Partial Module Module2
 
                                 ' Thursday uses the same rules as Monday, with the jue_ fields and
                                 ' ret_ape_jue delay.
-                                If Not IsDBNull(rs.Fields.Item("jue_ap1").Value) And Format(Date.Parse(rs.Fields.Item("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("jue_ap1").Value) AndAlso Format(Date.Parse(rs.Fields.Item("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hentrada = Format(Date.Parse(rs.Fields.Item("jue_ap1").Value.ToString), "HH:mm:ss")
 
@@ -233,11 +233,11 @@ Partial Module Module2
 
                                 End If
 
-                                If Not IsDBNull(rs.Fields.Item("jue_ci1").Value) And Format(Date.Parse(rs.Fields.Item("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("jue_ci1").Value) AndAlso Format(Date.Parse(rs.Fields.Item("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hsalida = Format(Date.Parse(rs.Fields.Item("jue_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs.Fields.Item("jue_ap1").Value) Or Format(Date.Parse(rs.Fields.Item("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
+                                If IsDBNull(rs.Fields.Item("jue_ap1").Value) OrElse Format(Date.Parse(rs.Fields.Item("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
 
                                     If rs.Fields.Item("activo2").Value.ToString = "True" Then
 
@@ -271,7 +271,7 @@ Partial Module Module2
 
                                 ' Friday uses the same rules as Monday, with the vie_ fields and
                                 ' ret_ape_vie delay.
-                                If Not IsDBNull(rs.Fields.Item("vie_ap1").Value) And Format(Date.Parse(rs.Fields.Item("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("vie_ap1").Value) AndAlso Format(Date.Parse(rs.Fields.Item("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hentrada = Format(Date.Parse(rs.Fields.Item("vie_ap1").Value.ToString), "HH:mm:ss")
 
@@ -281,11 +281,11 @@ Partial Module Module2
 
                                 End If
 
-                                If Not IsDBNull(rs.Fields.Item("vie_ci1").Value) And Format(Date.Parse(rs.Fields.Item("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("vie_ci1").Value) AndAlso Format(Date.Parse(rs.Fields.Item("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hsalida = Format(Date.Parse(rs.Fields.Item("vie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs.Fields.Item("vie_ap1").Value) Or Format(Date.Parse(rs.Fields.Item("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
+                                If IsDBNull(rs.Fields.Item("vie_ap1").Value) OrElse Format(Date.Parse(rs.Fields.Item("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
 
                                     If rs.Fields.Item("activo2").Value.ToString = "True" Then
 
@@ -318,7 +318,7 @@ Partial Module Module2
 
                                 ' Saturday uses the same rules as Monday, with the sab_ fields and
                                 ' ret_ape_sab delay.
-                                If Not IsDBNull(rs.Fields.Item("sab_ap1").Value) And Format(Date.Parse(rs.Fields.Item("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("sab_ap1").Value) AndAlso Format(Date.Parse(rs.Fields.Item("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hentrada = Format(Date.Parse(rs.Fields.Item("sab_ap1").Value.ToString), "HH:mm:ss")
 
@@ -328,11 +328,11 @@ Partial Module Module2
 
                                 End If
 
-                                If Not IsDBNull(rs.Fields.Item("sab_ci1").Value) And Format(Date.Parse(rs.Fields.Item("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("sab_ci1").Value) AndAlso Format(Date.Parse(rs.Fields.Item("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hsalida = Format(Date.Parse(rs.Fields.Item("sab_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs.Fields.Item("sab_ap1").Value) Or Format(Date.Parse(rs.Fields.Item("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
+                                If IsDBNull(rs.Fields.Item("sab_ap1").Value) OrElse Format(Date.Parse(rs.Fields.Item("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
 
                                     If rs.Fields.Item("activo2").Value.ToString = "True" Then
 
@@ -365,7 +365,7 @@ Partial Module Module2
 
                                 ' Sunday uses the same rules as Monday, with the dom_ fields and
                                 ' ret_ape_dom delay.
-                                If Not IsDBNull(rs.Fields.Item("dom_ap1").Value) And Format(Date.Parse(rs.Fields.Item("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("dom_ap1").Value) AndAlso Format(Date.Parse(rs.Fields.Item("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hentrada = Format(Date.Parse(rs.Fields.Item("dom_ap1").Value.ToString), "HH:mm:ss")
 
@@ -375,11 +375,11 @@ Partial Module Module2
 
                                 End If
 
-                                If Not IsDBNull(rs.Fields.Item("dom_ci1").Value) And Format(Date.Parse(rs.Fields.Item("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("dom_ci1").Value) AndAlso Format(Date.Parse(rs.Fields.Item("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hsalida = Format(Date.Parse(rs.Fields.Item("dom_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs.Fields.Item("dom_ap1").Value) Or Format(Date.Parse(rs.Fields.Item("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
+                                If IsDBNull(rs.Fields.Item("dom_ap1").Value) OrElse Format(Date.Parse(rs.Fields.Item("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
 
                                     If rs.Fields.Item("activo2").Value.ToString = "True" Then
 
@@ -430,7 +430,7 @@ activo2_dom:
 
                                 ' If slot 2 has no opening or the opening is zero, hentrada keeps
                                 ' the value from slot 1, or midnight if slot 1 never set it.
-                                If Not IsDBNull(rs.Fields.Item("lun_ap2").Value) And Format(Date.Parse(rs.Fields.Item("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("lun_ap2").Value) AndAlso Format(Date.Parse(rs.Fields.Item("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hentrada = Format(Date.Parse(rs.Fields.Item("lun_ap2").Value.ToString), "HH:mm:ss")
 
@@ -445,13 +445,13 @@ activo2_dom:
                                 ' If slot 2 has no closing or the closing is zero, hsalida keeps
                                 ' the slot 1 closing. Once slot 1 has closed, that value alone
                                 ' makes the test below true.
-                                If Not IsDBNull(rs.Fields.Item("lun_ci2").Value) And Format(Date.Parse(rs.Fields.Item("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("lun_ci2").Value) AndAlso Format(Date.Parse(rs.Fields.Item("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hsalida = Format(Date.Parse(rs.Fields.Item("lun_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' Slot 2 is the last slot, so a passed result here always returns
                                 ' True.
-                                If IsDBNull(rs.Fields.Item("lun_ap2").Value) Or Format(Date.Parse(rs.Fields.Item("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
+                                If IsDBNull(rs.Fields.Item("lun_ap2").Value) OrElse Format(Date.Parse(rs.Fields.Item("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
 
                                     pasada_apert = True
 
@@ -475,7 +475,7 @@ activo2_dom:
 
                                 ' Tuesday uses the same slot 2 rules as Monday, with the mar_
                                 ' fields.
-                                If Not IsDBNull(rs.Fields.Item("mar_ap2").Value) And Format(Date.Parse(rs.Fields.Item("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("mar_ap2").Value) AndAlso Format(Date.Parse(rs.Fields.Item("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hentrada = Format(Date.Parse(rs.Fields.Item("mar_ap2").Value.ToString), "HH:mm:ss")
 
@@ -486,11 +486,11 @@ activo2_dom:
                                 End If
 
 
-                                If Not IsDBNull(rs.Fields.Item("mar_ci2").Value) And Format(Date.Parse(rs.Fields.Item("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("mar_ci2").Value) AndAlso Format(Date.Parse(rs.Fields.Item("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hsalida = Format(Date.Parse(rs.Fields.Item("mar_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs.Fields.Item("mar_ap2").Value) Or Format(Date.Parse(rs.Fields.Item("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
+                                If IsDBNull(rs.Fields.Item("mar_ap2").Value) OrElse Format(Date.Parse(rs.Fields.Item("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
 
                                     pasada_apert = True
 
@@ -513,7 +513,7 @@ activo2_dom:
 
                                 ' Wednesday uses the same slot 2 rules as Monday, with the mie_
                                 ' fields.
-                                If Not IsDBNull(rs.Fields.Item("mie_ap2").Value) And Format(Date.Parse(rs.Fields.Item("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("mie_ap2").Value) AndAlso Format(Date.Parse(rs.Fields.Item("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hentrada = Format(Date.Parse(rs.Fields.Item("mie_ap2").Value.ToString), "HH:mm:ss")
 
@@ -523,11 +523,11 @@ activo2_dom:
 
                                 End If
 
-                                If Not IsDBNull(rs.Fields.Item("mie_ci2").Value) And Format(Date.Parse(rs.Fields.Item("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("mie_ci2").Value) AndAlso Format(Date.Parse(rs.Fields.Item("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hsalida = Format(Date.Parse(rs.Fields.Item("mie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs.Fields.Item("mie_ap2").Value) Or Format(Date.Parse(rs.Fields.Item("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
+                                If IsDBNull(rs.Fields.Item("mie_ap2").Value) OrElse Format(Date.Parse(rs.Fields.Item("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
 
                                     pasada_apert = True
 
@@ -550,7 +550,7 @@ activo2_dom:
 
                                 ' Thursday uses the same slot 2 rules as Monday, with the jue_
                                 ' fields.
-                                If Not IsDBNull(rs.Fields.Item("jue_ap2").Value) And Format(Date.Parse(rs.Fields.Item("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("jue_ap2").Value) AndAlso Format(Date.Parse(rs.Fields.Item("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hentrada = Format(Date.Parse(rs.Fields.Item("jue_ap2").Value.ToString), "HH:mm:ss")
 
@@ -560,11 +560,11 @@ activo2_dom:
 
                                 End If
 
-                                If Not IsDBNull(rs.Fields.Item("jue_ci2").Value) And Format(Date.Parse(rs.Fields.Item("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("jue_ci2").Value) AndAlso Format(Date.Parse(rs.Fields.Item("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hsalida = Format(Date.Parse(rs.Fields.Item("jue_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs.Fields.Item("jue_ap2").Value) Or Format(Date.Parse(rs.Fields.Item("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
+                                If IsDBNull(rs.Fields.Item("jue_ap2").Value) OrElse Format(Date.Parse(rs.Fields.Item("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
 
                                     pasada_apert = True
 
@@ -587,7 +587,7 @@ activo2_dom:
 
                                 ' Friday uses the same slot 2 rules as Monday, with the vie_
                                 ' fields.
-                                If Not IsDBNull(rs.Fields.Item("vie_ap2").Value) And Format(Date.Parse(rs.Fields.Item("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("vie_ap2").Value) AndAlso Format(Date.Parse(rs.Fields.Item("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hentrada = Format(Date.Parse(rs.Fields.Item("vie_ap2").Value.ToString), "HH:mm:ss")
 
@@ -597,11 +597,11 @@ activo2_dom:
 
                                 End If
 
-                                If Not IsDBNull(rs.Fields.Item("vie_ci2").Value) And Format(Date.Parse(rs.Fields.Item("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("vie_ci2").Value) AndAlso Format(Date.Parse(rs.Fields.Item("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hsalida = Format(Date.Parse(rs.Fields.Item("vie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs.Fields.Item("vie_ap2").Value) Or Format(Date.Parse(rs.Fields.Item("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
+                                If IsDBNull(rs.Fields.Item("vie_ap2").Value) OrElse Format(Date.Parse(rs.Fields.Item("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
 
                                     pasada_apert = True
 
@@ -624,7 +624,7 @@ activo2_dom:
 
                                 ' Saturday uses the same slot 2 rules as Monday, with the sab_
                                 ' fields.
-                                If Not IsDBNull(rs.Fields.Item("sab_ap2").Value) And Format(Date.Parse(rs.Fields.Item("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("sab_ap2").Value) AndAlso Format(Date.Parse(rs.Fields.Item("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hentrada = Format(Date.Parse(rs.Fields.Item("sab_ap2").Value.ToString), "HH:mm:ss")
 
@@ -634,11 +634,11 @@ activo2_dom:
 
                                 End If
 
-                                If Not IsDBNull(rs.Fields.Item("sab_ci2").Value) And Format(Date.Parse(rs.Fields.Item("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("sab_ci2").Value) AndAlso Format(Date.Parse(rs.Fields.Item("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hsalida = Format(Date.Parse(rs.Fields.Item("sab_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs.Fields.Item("sab_ap2").Value) Or Format(Date.Parse(rs.Fields.Item("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
+                                If IsDBNull(rs.Fields.Item("sab_ap2").Value) OrElse Format(Date.Parse(rs.Fields.Item("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
 
                                     pasada_apert = True
 
@@ -661,7 +661,7 @@ activo2_dom:
 
                                 ' Sunday uses the same slot 2 rules as Monday, with the dom_
                                 ' fields.
-                                If Not IsDBNull(rs.Fields.Item("dom_ap2").Value) And Format(Date.Parse(rs.Fields.Item("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("dom_ap2").Value) AndAlso Format(Date.Parse(rs.Fields.Item("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hentrada = Format(Date.Parse(rs.Fields.Item("dom_ap2").Value.ToString), "HH:mm:ss")
 
@@ -671,11 +671,11 @@ activo2_dom:
 
                                 End If
 
-                                If Not IsDBNull(rs.Fields.Item("dom_ci2").Value) And Format(Date.Parse(rs.Fields.Item("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields.Item("dom_ci2").Value) AndAlso Format(Date.Parse(rs.Fields.Item("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hsalida = Format(Date.Parse(rs.Fields.Item("dom_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs.Fields.Item("dom_ap2").Value) Or Format(Date.Parse(rs.Fields.Item("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
+                                If IsDBNull(rs.Fields.Item("dom_ap2").Value) OrElse Format(Date.Parse(rs.Fields.Item("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hentrada < hora_act_apertura Or hsalida < hora_act_apertura Then
 
                                     pasada_apert = True
 
@@ -706,9 +706,11 @@ activo2_dom:
             ' An error outside the per-day blocks, such as a failed query, is logged and the
             ' function returns False.
             Err.Clear()
-            rs.Filter = ""
             If rs Is Nothing = False Then
-                If rs.State > 0 Then rs.Close()
+                If rs.State > 0 Then
+                    rs.Filter = ""
+                    rs.Close()
+                End If
                 rs = Nothing
             End If
             errors_log(ex.Message, "Servicio Eventos - Module2.0 - pasada_apert")
@@ -720,6 +722,7 @@ activo2_dom:
 ' Every True result arrives here by a jump. The function then returns with pasada_apert set to
 ' True.
 fin_pasada_apert:
+        rs.Close()
 
     End Function
 
