@@ -9,8 +9,8 @@ Partial Module Module2
         ' catch.
         pasada_apert = False
         ' Only the first row that matches the account and partition is read; nothing moves the
-        ' cursor past it. It is opened below and closed either at the normal end or in the outer
-        ' catch.
+        ' cursor past it. It is opened below and closed at the normal end, in the outer catch, or
+        ' in the Finally block after an early return.
         Dim rs7 = New ADODB.Recordset
         ' The seven opening variables hold the effective opening time of one day; only the one for
         ' today is ever assigned. The shift-2 block writes to the same variable, so a shift-1
@@ -81,7 +81,7 @@ Partial Module Module2
                                 ' day. Passing the value through DateTime.Parse and Format reduces
                                 ' it to a time of day, whatever date part or text form it was
                                 ' stored with.
-                                If Not IsDBNull(rs7.Fields("lun_ap1").Value) And Format(DateTime.Parse(rs7.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("lun_ap1").Value) AndAlso Format(DateTime.Parse(rs7.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     lunes_ape = Format(DateTime.Parse(rs7.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
 
                                     ' The delay applies only when ret_ape_lun is non-null, not
@@ -94,7 +94,7 @@ Partial Module Module2
                                 End If
                                 ' The closing time is taken only when present and not midnight;
                                 ' otherwise lunes_cierre keeps its default of midnight.
-                                If Not IsDBNull(rs7.Fields("lun_ci1").Value) And Format(DateTime.Parse(rs7.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("lun_ci1").Value) AndAlso Format(DateTime.Parse(rs7.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     lunes_cierre = Format(DateTime.Parse(rs7.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -103,7 +103,7 @@ Partial Module Module2
                                 ' closing time is earlier than now. Example: lun_ap1 08:00, no
                                 ' delay, lun_ci1 14:00. At 07:30 none of these holds and the block
                                 ' ends without deciding; at 09:00, 08:00 < 09:00 holds.
-                                If IsDBNull(rs7.Fields("lun_ap1").Value) Or Format(DateTime.Parse(rs7.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or lunes_ape < hora_actual Or lunes_cierre < hora_actual Then
+                                If IsDBNull(rs7.Fields("lun_ap1").Value) OrElse Format(DateTime.Parse(rs7.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or lunes_ape < hora_actual Or lunes_cierre < hora_actual Then
                                     ' When shift 2 is active and the shift-1 closing time has
                                     ' already passed, shift 2 decides instead of returning here.
                                     ' Example: at 15:00 with lun_ci1 14:00, lun_ap2 16:00 and
@@ -130,18 +130,18 @@ Partial Module Module2
                             Try
 
 
-                                If Not IsDBNull(rs7.Fields("mar_ap1").Value) And Format(DateTime.Parse(rs7.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("mar_ap1").Value) AndAlso Format(DateTime.Parse(rs7.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     martes_ape = Format(DateTime.Parse(rs7.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(rs7.Fields("ret_ape_mar").Value) And rs7.Fields("ret_ape_mar").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs7.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         martes_ape = Format(DateTime.Parse(SumarHoras(rs7.Fields("mar_ap1").Value.ToString, rs7.Fields("ret_ape_mar").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(rs7.Fields("mar_ci1").Value) And Format(DateTime.Parse(rs7.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("mar_ci1").Value) AndAlso Format(DateTime.Parse(rs7.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     martes_cierre = Format(DateTime.Parse(rs7.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs7.Fields("mar_ap1").Value) Or Format(DateTime.Parse(rs7.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or martes_ape < hora_actual Or martes_cierre < hora_actual Then
+                                If IsDBNull(rs7.Fields("mar_ap1").Value) OrElse Format(DateTime.Parse(rs7.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or martes_ape < hora_actual Or martes_cierre < hora_actual Then
                                     ' GoTo leaves this inner Try for the label in the enclosing
                                     ' block. Visual Basic allows jumping out of a Try but not into
                                     ' one, which is why the label sits outside every day block.
@@ -161,18 +161,18 @@ Partial Module Module2
                             Try
 
 
-                                If Not IsDBNull(rs7.Fields("mie_ap1").Value) And Format(DateTime.Parse(rs7.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("mie_ap1").Value) AndAlso Format(DateTime.Parse(rs7.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     miercoles_ape = Format(DateTime.Parse(rs7.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(rs7.Fields("ret_ape_mie").Value) And rs7.Fields("ret_ape_mie").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs7.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         miercoles_ape = Format(DateTime.Parse(SumarHoras(rs7.Fields("mie_ap1").Value.ToString, rs7.Fields("ret_ape_mie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(rs7.Fields("mie_ci1").Value) And Format(DateTime.Parse(rs7.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("mie_ci1").Value) AndAlso Format(DateTime.Parse(rs7.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     miercoles_cierre = Format(DateTime.Parse(rs7.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs7.Fields("mie_ap1").Value) Or Format(DateTime.Parse(rs7.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or miercoles_ape < hora_actual Or miercoles_cierre < hora_actual Then
+                                If IsDBNull(rs7.Fields("mie_ap1").Value) OrElse Format(DateTime.Parse(rs7.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or miercoles_ape < hora_actual Or miercoles_cierre < hora_actual Then
                                     If rs7.Fields("activo2").Value.ToString = "True" AndAlso miercoles_cierre < hora_actual Then
                                         GoTo activo_2
                                     End If
@@ -189,18 +189,18 @@ Partial Module Module2
                             Try
 
 
-                                If Not IsDBNull(rs7.Fields("jue_ap1").Value) And Format(DateTime.Parse(rs7.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("jue_ap1").Value) AndAlso Format(DateTime.Parse(rs7.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     jueves_ape = Format(DateTime.Parse(rs7.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(rs7.Fields("ret_ape_jue").Value) And rs7.Fields("ret_ape_jue").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs7.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         jueves_ape = Format(DateTime.Parse(SumarHoras(rs7.Fields("jue_ap1").Value.ToString, rs7.Fields("ret_ape_jue").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(rs7.Fields("jue_ci1").Value) And Format(DateTime.Parse(rs7.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("jue_ci1").Value) AndAlso Format(DateTime.Parse(rs7.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     jueves_cierre = Format(DateTime.Parse(rs7.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs7.Fields("jue_ap1").Value) Or Format(DateTime.Parse(rs7.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or jueves_ape < hora_actual Or jueves_cierre < hora_actual Then
+                                If IsDBNull(rs7.Fields("jue_ap1").Value) OrElse Format(DateTime.Parse(rs7.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or jueves_ape < hora_actual Or jueves_cierre < hora_actual Then
                                     If rs7.Fields("activo2").Value.ToString = "True" AndAlso jueves_cierre < hora_actual Then
                                         GoTo activo_2
                                     End If
@@ -217,18 +217,18 @@ Partial Module Module2
                             Try
 
 
-                                If Not IsDBNull(rs7.Fields("vie_ap1").Value) And Format(DateTime.Parse(rs7.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("vie_ap1").Value) AndAlso Format(DateTime.Parse(rs7.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     viernes_ape = Format(DateTime.Parse(rs7.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(rs7.Fields("ret_ape_vie").Value) And rs7.Fields("ret_ape_vie").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs7.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         viernes_ape = Format(DateTime.Parse(SumarHoras(rs7.Fields("vie_ap1").Value.ToString, rs7.Fields("ret_ape_vie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(rs7.Fields("vie_ci1").Value) And Format(DateTime.Parse(rs7.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("vie_ci1").Value) AndAlso Format(DateTime.Parse(rs7.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     viernes_cierre = Format(DateTime.Parse(rs7.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs7.Fields("vie_ap1").Value) Or Format(DateTime.Parse(rs7.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or viernes_ape < hora_actual Or viernes_cierre < hora_actual Then
+                                If IsDBNull(rs7.Fields("vie_ap1").Value) OrElse Format(DateTime.Parse(rs7.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or viernes_ape < hora_actual Or viernes_cierre < hora_actual Then
                                     If rs7.Fields("activo2").Value.ToString = "True" AndAlso viernes_cierre < hora_actual Then
                                         GoTo activo_2
                                     End If
@@ -245,18 +245,18 @@ Partial Module Module2
                             Try
 
 
-                                If Not IsDBNull(rs7.Fields("sab_ap1").Value) And Format(DateTime.Parse(rs7.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("sab_ap1").Value) AndAlso Format(DateTime.Parse(rs7.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sabado_ape = Format(DateTime.Parse(rs7.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(rs7.Fields("ret_ape_sab").Value) And rs7.Fields("ret_ape_sab").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs7.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         sabado_ape = Format(DateTime.Parse(SumarHoras(rs7.Fields("sab_ap1").Value.ToString, rs7.Fields("ret_ape_sab").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(rs7.Fields("sab_ci1").Value) And Format(DateTime.Parse(rs7.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("sab_ci1").Value) AndAlso Format(DateTime.Parse(rs7.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sabado_cierre = Format(DateTime.Parse(rs7.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs7.Fields("sab_ap1").Value) Or Format(DateTime.Parse(rs7.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or sabado_ape < hora_actual Or sabado_cierre < hora_actual Then
+                                If IsDBNull(rs7.Fields("sab_ap1").Value) OrElse Format(DateTime.Parse(rs7.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or sabado_ape < hora_actual Or sabado_cierre < hora_actual Then
                                     If rs7.Fields("activo2").Value.ToString = "True" AndAlso sabado_cierre < hora_actual Then
                                         GoTo activo_2
                                     End If
@@ -274,18 +274,18 @@ Partial Module Module2
                             Try
 
 
-                                If Not IsDBNull(rs7.Fields("dom_ap1").Value) And Format(DateTime.Parse(rs7.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("dom_ap1").Value) AndAlso Format(DateTime.Parse(rs7.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     domingo_ape = Format(DateTime.Parse(rs7.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(rs7.Fields("ret_ape_dom").Value) And rs7.Fields("ret_ape_dom").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs7.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         domingo_ape = Format(DateTime.Parse(SumarHoras(rs7.Fields("dom_ap1").Value.ToString, rs7.Fields("ret_ape_dom").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(rs7.Fields("dom_ci1").Value) And Format(DateTime.Parse(rs7.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("dom_ci1").Value) AndAlso Format(DateTime.Parse(rs7.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     domingo_cierre = Format(DateTime.Parse(rs7.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs7.Fields("dom_ap1").Value) Or Format(DateTime.Parse(rs7.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or domingo_ape < hora_actual Or domingo_cierre < hora_actual Then
+                                If IsDBNull(rs7.Fields("dom_ap1").Value) OrElse Format(DateTime.Parse(rs7.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or domingo_ape < hora_actual Or domingo_cierre < hora_actual Then
                                     If rs7.Fields("activo2").Value.ToString = "True" AndAlso domingo_cierre < hora_actual Then
                                         GoTo activo_2
                                     End If
@@ -320,7 +320,7 @@ activo_2:
                                 ' If lun_ap2 is null or midnight, lunes_ape keeps whatever shift 1
                                 ' set, but the decision below then returns True anyway through its
                                 ' own null-or-midnight test.
-                                If Not IsDBNull(rs7.Fields("lun_ap2").Value) And Format(DateTime.Parse(rs7.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("lun_ap2").Value) AndAlso Format(DateTime.Parse(rs7.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     lunes_ape = Format(DateTime.Parse(rs7.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(rs7.Fields("ret_ape_lun").Value) And rs7.Fields("ret_ape_lun").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs7.Fields("ret_ape_lun").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -331,13 +331,13 @@ activo_2:
                                 ' closing time. After the GoTo from shift 1, that time is already
                                 ' below now, so the test below returns True. Example: lun_ci1
                                 ' 14:00, no lun_ci2, at 15:00 the result is True.
-                                If Not IsDBNull(rs7.Fields("lun_ci2").Value) And Format(DateTime.Parse(rs7.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("lun_ci2").Value) AndAlso Format(DateTime.Parse(rs7.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     lunes_cierre = Format(DateTime.Parse(rs7.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Same three conditions as shift 1, with no escape: the second
                                 ' opening (plus delay) passed, the second closing passed, or no
                                 ' second opening configured.
-                                If IsDBNull(rs7.Fields("lun_ap2").Value) Or Format(DateTime.Parse(rs7.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or lunes_ape < hora_actual Or lunes_cierre < hora_actual Then
+                                If IsDBNull(rs7.Fields("lun_ap2").Value) OrElse Format(DateTime.Parse(rs7.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or lunes_ape < hora_actual Or lunes_cierre < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -354,17 +354,17 @@ activo_2:
                             Try
 
 
-                                If Not IsDBNull(rs7.Fields("mar_ap2").Value) And Format(DateTime.Parse(rs7.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("mar_ap2").Value) AndAlso Format(DateTime.Parse(rs7.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     martes_ape = Format(DateTime.Parse(rs7.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(rs7.Fields("ret_ape_mar").Value) And rs7.Fields("ret_ape_mar").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs7.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         martes_ape = Format(DateTime.Parse(SumarHoras(rs7.Fields("mar_ap2").Value.ToString, rs7.Fields("ret_ape_mar").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(rs7.Fields("mar_ci2").Value) And Format(DateTime.Parse(rs7.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("mar_ci2").Value) AndAlso Format(DateTime.Parse(rs7.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     martes_cierre = Format(DateTime.Parse(rs7.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs7.Fields("mar_ap2").Value) Or Format(DateTime.Parse(rs7.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or martes_ape < hora_actual Or martes_cierre < hora_actual Then
+                                If IsDBNull(rs7.Fields("mar_ap2").Value) OrElse Format(DateTime.Parse(rs7.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or martes_ape < hora_actual Or martes_cierre < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -379,17 +379,17 @@ activo_2:
                             Try
 
 
-                                If Not IsDBNull(rs7.Fields("mie_ap2").Value) And Format(DateTime.Parse(rs7.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("mie_ap2").Value) AndAlso Format(DateTime.Parse(rs7.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     miercoles_ape = Format(DateTime.Parse(rs7.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(rs7.Fields("ret_ape_mie").Value) And rs7.Fields("ret_ape_mie").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs7.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         miercoles_ape = Format(DateTime.Parse(SumarHoras(rs7.Fields("mie_ap2").Value.ToString, rs7.Fields("ret_ape_mie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(rs7.Fields("mie_ci2").Value) And Format(DateTime.Parse(rs7.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("mie_ci2").Value) AndAlso Format(DateTime.Parse(rs7.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     miercoles_cierre = Format(DateTime.Parse(rs7.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs7.Fields("mie_ap2").Value) Or Format(DateTime.Parse(rs7.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or miercoles_ape < hora_actual Or miercoles_cierre < hora_actual Then
+                                If IsDBNull(rs7.Fields("mie_ap2").Value) OrElse Format(DateTime.Parse(rs7.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or miercoles_ape < hora_actual Or miercoles_cierre < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -404,17 +404,17 @@ activo_2:
                             Try
 
 
-                                If Not IsDBNull(rs7.Fields("jue_ap2").Value) And Format(DateTime.Parse(rs7.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("jue_ap2").Value) AndAlso Format(DateTime.Parse(rs7.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     jueves_ape = Format(DateTime.Parse(rs7.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(rs7.Fields("ret_ape_jue").Value) And rs7.Fields("ret_ape_jue").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs7.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         jueves_ape = Format(DateTime.Parse(SumarHoras(rs7.Fields("jue_ap2").Value.ToString, rs7.Fields("ret_ape_jue").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(rs7.Fields("jue_ci2").Value) And Format(DateTime.Parse(rs7.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("jue_ci2").Value) AndAlso Format(DateTime.Parse(rs7.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     jueves_cierre = Format(DateTime.Parse(rs7.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs7.Fields("jue_ap2").Value) Or Format(DateTime.Parse(rs7.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or jueves_ape < hora_actual Or jueves_cierre < hora_actual Then
+                                If IsDBNull(rs7.Fields("jue_ap2").Value) OrElse Format(DateTime.Parse(rs7.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or jueves_ape < hora_actual Or jueves_cierre < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -429,17 +429,17 @@ activo_2:
                             Try
 
 
-                                If Not IsDBNull(rs7.Fields("vie_ap2").Value) And Format(DateTime.Parse(rs7.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("vie_ap2").Value) AndAlso Format(DateTime.Parse(rs7.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     viernes_ape = Format(DateTime.Parse(rs7.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(rs7.Fields("ret_ape_vie").Value) And rs7.Fields("ret_ape_vie").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs7.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         viernes_ape = Format(DateTime.Parse(SumarHoras(rs7.Fields("vie_ap2").Value.ToString, rs7.Fields("ret_ape_vie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(rs7.Fields("vie_ci2").Value) And Format(DateTime.Parse(rs7.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("vie_ci2").Value) AndAlso Format(DateTime.Parse(rs7.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     viernes_cierre = Format(DateTime.Parse(rs7.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs7.Fields("vie_ap2").Value) Or Format(DateTime.Parse(rs7.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or viernes_ape < hora_actual Or viernes_cierre < hora_actual Then
+                                If IsDBNull(rs7.Fields("vie_ap2").Value) OrElse Format(DateTime.Parse(rs7.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or viernes_ape < hora_actual Or viernes_cierre < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -454,17 +454,17 @@ activo_2:
                             Try
 
 
-                                If Not IsDBNull(rs7.Fields("sab_ap2").Value) And Format(DateTime.Parse(rs7.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("sab_ap2").Value) AndAlso Format(DateTime.Parse(rs7.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sabado_ape = Format(DateTime.Parse(rs7.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(rs7.Fields("ret_ape_sab").Value) And rs7.Fields("ret_ape_sab").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs7.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         sabado_ape = Format(DateTime.Parse(SumarHoras(rs7.Fields("sab_ap2").Value.ToString, rs7.Fields("ret_ape_sab").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(rs7.Fields("sab_ci2").Value) And Format(DateTime.Parse(rs7.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("sab_ci2").Value) AndAlso Format(DateTime.Parse(rs7.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sabado_cierre = Format(DateTime.Parse(rs7.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs7.Fields("sab_ap2").Value) Or Format(DateTime.Parse(rs7.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or sabado_ape < hora_actual Or sabado_cierre < hora_actual Then
+                                If IsDBNull(rs7.Fields("sab_ap2").Value) OrElse Format(DateTime.Parse(rs7.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or sabado_ape < hora_actual Or sabado_cierre < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -479,17 +479,17 @@ activo_2:
                             Try
 
 
-                                If Not IsDBNull(rs7.Fields("dom_ap2").Value) And Format(DateTime.Parse(rs7.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("dom_ap2").Value) AndAlso Format(DateTime.Parse(rs7.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     domingo_ape = Format(DateTime.Parse(rs7.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(rs7.Fields("ret_ape_dom").Value) And rs7.Fields("ret_ape_dom").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs7.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         domingo_ape = Format(DateTime.Parse(SumarHoras(rs7.Fields("dom_ap2").Value.ToString, rs7.Fields("ret_ape_dom").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(rs7.Fields("dom_ci2").Value) And Format(DateTime.Parse(rs7.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs7.Fields("dom_ci2").Value) AndAlso Format(DateTime.Parse(rs7.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     domingo_cierre = Format(DateTime.Parse(rs7.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs7.Fields("dom_ap2").Value) Or Format(DateTime.Parse(rs7.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or domingo_ape < hora_actual Or domingo_cierre < hora_actual Then
+                                If IsDBNull(rs7.Fields("dom_ap2").Value) OrElse Format(DateTime.Parse(rs7.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or domingo_ape < hora_actual Or domingo_cierre < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -513,11 +513,11 @@ activo_2:
             ' failing or a flag field lookup failing. The result stays False because no True
             ' assignment happened before the throw.
             Err.Clear()
-            rs7.Filter = ""
             ' State greater than zero means the recordset is still open (adStateClosed is 0), so
             ' Close is only called on an open recordset before the reference is released.
             If Not rs7 Is Nothing Then
                 If rs7.State > 0 Then
+                    rs7.Filter = ""
                     rs7.Close()
                 End If
                 rs7 = Nothing
@@ -525,6 +525,10 @@ activo_2:
             ' This tag carries no account or partition, unlike the per-day tags, so failures here
             ' are identified only by the exception message.
             errors_log(ex.Message, "Servicio Eventos - Module2.0 - pasada_apert")
+        Finally
+            If Not rs7 Is Nothing AndAlso rs7.State > 0 Then
+                rs7.Close()
+            End If
         End Try
     End Function
 
