@@ -62,7 +62,7 @@ Partial Module Module2
                                 ' dia1_inicio then keeps its default Date value, which compares as
                                 ' 00:00:00 on the same date part as hora_actual. An unset closing
                                 ' time therefore acts like a closing at midnight.
-                                If Not IsDBNull(rs_horario.Fields("lun_ci1").Value) And Format(DateTime.Parse(rs_horario.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("lun_ci1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_inicio = Format(DateTime.Parse(rs_horario.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
                                     ' ----------------------------------------------------------------------------------------------
                                     If Not IsDBNull(rs_horario.Fields("ret_sal_lun").Value) And rs_horario.Fields("ret_sal_lun").Value.ToString <> "" Then
@@ -83,7 +83,7 @@ Partial Module Module2
                                 ' As with the closing time, an opening time of 00:00:00 counts as
                                 ' not set and leaves dia1_termino at 00:00:00. That value can
                                 ' never exceed dia1_inicio, so the window test below is skipped.
-                                If Not IsDBNull(rs_horario.Fields("lun_ap1").Value) And Format(DateTime.Parse(rs_horario.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("lun_ap1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_termino = Format(DateTime.Parse(rs_horario.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' ------------------------------------------
@@ -142,7 +142,7 @@ Partial Module Module2
                             If dia = 2 Then
                                 Dim dia1_inicio As Date
                                 Dim dia1_termino As Date
-                                If Not IsDBNull(rs_horario.Fields("mar_ci1").Value) And Format(DateTime.Parse(rs_horario.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("mar_ci1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_inicio = Format(DateTime.Parse(rs_horario.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                     ' ----------------------------------------------------------------------------------------------
                                     If Not IsDBNull(rs_horario.Fields("ret_sal_mar").Value) And rs_horario.Fields("ret_sal_mar").Value.ToString <> "" Then
@@ -155,7 +155,7 @@ Partial Module Module2
                                     End If
                                     ' ----------------------------------------------------------------------------------------------
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("mar_ap1").Value) And Format(DateTime.Parse(rs_horario.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("mar_ap1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_termino = Format(DateTime.Parse(rs_horario.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' ------------------------------------------
@@ -189,7 +189,7 @@ Partial Module Module2
                             If dia = 3 Then
                                 Dim dia1_inicio As Date
                                 Dim dia1_termino As Date
-                                If Not IsDBNull(rs_horario.Fields("mie_ci1").Value) And Format(DateTime.Parse(rs_horario.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("mie_ci1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_inicio = Format(DateTime.Parse(rs_horario.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                     ' ----------------------------------------------------------------------------------------------
                                     If Not IsDBNull(rs_horario.Fields("ret_sal_mie").Value) And rs_horario.Fields("ret_sal_mie").Value.ToString <> "" Then
@@ -199,7 +199,7 @@ Partial Module Module2
                                     End If
                                     ' ----------------------------------------------------------------------------------------------
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("mie_ap1").Value) And Format(DateTime.Parse(rs_horario.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("mie_ap1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_termino = Format(DateTime.Parse(rs_horario.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' ------------------------------------------
@@ -232,7 +232,7 @@ Partial Module Module2
                             If dia = 4 Then
                                 Dim dia1_inicio As Date
                                 Dim dia1_termino As Date
-                                If Not IsDBNull(rs_horario.Fields("jue_ci1").Value) And Format(DateTime.Parse(rs_horario.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("jue_ci1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_inicio = Format(DateTime.Parse(rs_horario.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                     ' ----------------------------------------------------------------------------------------------
                                     If Not IsDBNull(rs_horario.Fields("ret_sal_jue").Value) And rs_horario.Fields("ret_sal_jue").Value.ToString <> "" Then
@@ -242,7 +242,7 @@ Partial Module Module2
                                     End If
                                     ' ----------------------------------------------------------------------------------------------
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("jue_ap1").Value) And Format(DateTime.Parse(rs_horario.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("jue_ap1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_termino = Format(DateTime.Parse(rs_horario.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' ------------------------------------------
@@ -275,7 +275,7 @@ Partial Module Module2
                             If dia = 5 Then
                                 Dim dia1_inicio As Date
                                 Dim dia1_termino As Date
-                                If Not IsDBNull(rs_horario.Fields("vie_ci1").Value) And Format(DateTime.Parse(rs_horario.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("vie_ci1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_inicio = Format(DateTime.Parse(rs_horario.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                     ' ----------------------------------------------------------------------------------------------
                                     If Not IsDBNull(rs_horario.Fields("ret_sal_vie").Value) And rs_horario.Fields("ret_sal_vie").Value.ToString <> "" Then
@@ -285,7 +285,7 @@ Partial Module Module2
                                     End If
                                     ' ----------------------------------------------------------------------------------------------
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("vie_ap1").Value) And Format(DateTime.Parse(rs_horario.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("vie_ap1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_termino = Format(DateTime.Parse(rs_horario.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' ------------------------------------------
@@ -318,7 +318,7 @@ Partial Module Module2
                             If dia = 6 Then
                                 Dim dia1_inicio As Date
                                 Dim dia1_termino As Date
-                                If Not IsDBNull(rs_horario.Fields("sab_ci1").Value) And Format(DateTime.Parse(rs_horario.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("sab_ci1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_inicio = Format(DateTime.Parse(rs_horario.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                     ' ----------------------------------------------------------------------------------------------
                                     If Not IsDBNull(rs_horario.Fields("ret_sal_sab").Value) And rs_horario.Fields("ret_sal_sab").Value.ToString <> "" Then
@@ -328,7 +328,7 @@ Partial Module Module2
                                     End If
                                     ' ----------------------------------------------------------------------------------------------
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("sab_ap1").Value) And Format(DateTime.Parse(rs_horario.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("sab_ap1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_termino = Format(DateTime.Parse(rs_horario.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' ------------------------------------------
@@ -362,7 +362,7 @@ Partial Module Module2
                             If dia = 7 Then
                                 Dim dia1_inicio As Date
                                 Dim dia1_termino As Date
-                                If Not IsDBNull(rs_horario.Fields("dom_ci1").Value) And Format(DateTime.Parse(rs_horario.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("dom_ci1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_inicio = Format(DateTime.Parse(rs_horario.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                     ' ----------------------------------------------------------------------------------------------
                                     If Not IsDBNull(rs_horario.Fields("ret_sal_dom").Value) And rs_horario.Fields("ret_sal_dom").Value.ToString <> "" Then
@@ -372,7 +372,7 @@ Partial Module Module2
                                     End If
                                     ' ----------------------------------------------------------------------------------------------
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("dom_ap1").Value) And Format(DateTime.Parse(rs_horario.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("dom_ap1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_termino = Format(DateTime.Parse(rs_horario.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' ------------------------------------------
@@ -414,7 +414,7 @@ Partial Module Module2
                             If dia = 1 Then
                                 Dim dia1_inicio As Date
                                 Dim dia1_termino As Date
-                                If Not IsDBNull(rs_horario.Fields("lun_ci2").Value) And Format(DateTime.Parse(rs_horario.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("lun_ci2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_inicio = Format(DateTime.Parse(rs_horario.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                     ' ----------------------------------------------------------------------------------------------
                                     If Not IsDBNull(rs_horario.Fields("ret_sal_lun").Value) And rs_horario.Fields("ret_sal_lun").Value.ToString <> "" Then
@@ -427,7 +427,7 @@ Partial Module Module2
                                     End If
                                     ' ----------------------------------------------------------------------------------------------
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("lun_ap2").Value) And Format(DateTime.Parse(rs_horario.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("lun_ap2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_termino = Format(DateTime.Parse(rs_horario.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' ------------------------------------------
@@ -463,7 +463,7 @@ Partial Module Module2
                             If dia = 2 Then
                                 Dim dia1_inicio As Date
                                 Dim dia1_termino As Date
-                                If Not IsDBNull(rs_horario.Fields("mar_ci2").Value) And Format(DateTime.Parse(rs_horario.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("mar_ci2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_inicio = Format(DateTime.Parse(rs_horario.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                     ' ----------------------------------------------------------------------------------------------
                                     If Not IsDBNull(rs_horario.Fields("ret_sal_mar").Value) And rs_horario.Fields("ret_sal_mar").Value.ToString <> "" Then
@@ -473,7 +473,7 @@ Partial Module Module2
                                     End If
                                     ' ----------------------------------------------------------------------------------------------
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("mar_ap2").Value) And Format(DateTime.Parse(rs_horario.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("mar_ap2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_termino = Format(DateTime.Parse(rs_horario.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' ------------------------------------------
@@ -507,7 +507,7 @@ Partial Module Module2
                             If dia = 3 Then
                                 Dim dia1_inicio As Date
                                 Dim dia1_termino As Date
-                                If Not IsDBNull(rs_horario.Fields("mie_ci2").Value) And Format(DateTime.Parse(rs_horario.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("mie_ci2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_inicio = Format(DateTime.Parse(rs_horario.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                     ' ----------------------------------------------------------------------------------------------
                                     If Not IsDBNull(rs_horario.Fields("ret_sal_mie").Value) And rs_horario.Fields("ret_sal_mie").Value.ToString <> "" Then
@@ -517,7 +517,7 @@ Partial Module Module2
                                     End If
                                     ' ----------------------------------------------------------------------------------------------
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("mie_ap2").Value) And Format(DateTime.Parse(rs_horario.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("mie_ap2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_termino = Format(DateTime.Parse(rs_horario.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' ------------------------------------------
@@ -551,7 +551,7 @@ Partial Module Module2
                             If dia = 4 Then
                                 Dim dia1_inicio As Date
                                 Dim dia1_termino As Date
-                                If Not IsDBNull(rs_horario.Fields("jue_ci2").Value) And Format(DateTime.Parse(rs_horario.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("jue_ci2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_inicio = Format(DateTime.Parse(rs_horario.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                     ' ----------------------------------------------------------------------------------------------
                                     If Not IsDBNull(rs_horario.Fields("ret_sal_jue").Value) And rs_horario.Fields("ret_sal_jue").Value.ToString <> "" Then
@@ -561,7 +561,7 @@ Partial Module Module2
                                     End If
                                     ' ----------------------------------------------------------------------------------------------
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("jue_ap2").Value) And Format(DateTime.Parse(rs_horario.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("jue_ap2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_termino = Format(DateTime.Parse(rs_horario.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' ------------------------------------------
@@ -595,7 +595,7 @@ Partial Module Module2
                             If dia = 5 Then
                                 Dim dia1_inicio As Date
                                 Dim dia1_termino As Date
-                                If Not IsDBNull(rs_horario.Fields("vie_ci2").Value) And Format(DateTime.Parse(rs_horario.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("vie_ci2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_inicio = Format(DateTime.Parse(rs_horario.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                     ' ----------------------------------------------------------------------------------------------
                                     If Not IsDBNull(rs_horario.Fields("ret_sal_vie").Value) And rs_horario.Fields("ret_sal_vie").Value.ToString <> "" Then
@@ -605,7 +605,7 @@ Partial Module Module2
                                     End If
                                     ' ----------------------------------------------------------------------------------------------
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("vie_ap2").Value) And Format(DateTime.Parse(rs_horario.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("vie_ap2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_termino = Format(DateTime.Parse(rs_horario.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' ------------------------------------------
@@ -639,7 +639,7 @@ Partial Module Module2
                             If dia = 6 Then
                                 Dim dia1_inicio As Date
                                 Dim dia1_termino As Date
-                                If Not IsDBNull(rs_horario.Fields("sab_ci2").Value) And Format(DateTime.Parse(rs_horario.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("sab_ci2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_inicio = Format(DateTime.Parse(rs_horario.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                     ' ----------------------------------------------------------------------------------------------
                                     If Not IsDBNull(rs_horario.Fields("ret_sal_sab").Value) And rs_horario.Fields("ret_sal_sab").Value.ToString <> "" Then
@@ -649,7 +649,7 @@ Partial Module Module2
                                     End If
                                     ' ----------------------------------------------------------------------------------------------
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("sab_ap2").Value) And Format(DateTime.Parse(rs_horario.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("sab_ap2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_termino = Format(DateTime.Parse(rs_horario.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' ------------------------------------------
@@ -683,7 +683,7 @@ Partial Module Module2
                             If dia = 7 Then
                                 Dim dia1_inicio As Date
                                 Dim dia1_termino As Date
-                                If Not IsDBNull(rs_horario.Fields("dom_ci2").Value) And Format(DateTime.Parse(rs_horario.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("dom_ci2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_inicio = Format(DateTime.Parse(rs_horario.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                     ' ----------------------------------------------------------------------------------------------
                                     If Not IsDBNull(rs_horario.Fields("ret_sal_dom").Value) And rs_horario.Fields("ret_sal_dom").Value.ToString <> "" Then
@@ -693,7 +693,7 @@ Partial Module Module2
                                     End If
                                     ' ----------------------------------------------------------------------------------------------
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("dom_ap2").Value) And Format(DateTime.Parse(rs_horario.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("dom_ap2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dia1_termino = Format(DateTime.Parse(rs_horario.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' ------------------------------------------
@@ -734,12 +734,12 @@ Partial Module Module2
             ' handlers. The result stays False, because every True path has already left the
             ' function.
             Err.Clear()
-            rs_horario.Filter = ""
             If Not rs_horario Is Nothing Then
                 ' State above 0 means the recordset is not closed (adStateClosed is 0). Closing
                 ' only in that case avoids raising a second error while the first is being
                 ' handled.
                 If rs_horario.State > 0 Then
+                    rs_horario.Filter = ""
                     rs_horario.Close()
                 End If
                 rs_horario = Nothing
@@ -748,6 +748,8 @@ Partial Module Module2
             ' one with only the function name.
             errors_log(ex.Message, "Servicio Eventos - Module2.0 - Pasada Cierre -  -  Cuenta - " & cuenta_m0 & " num_part - " & num_part_m0)
             errors_log(ex.Message, "Servicio Eventos - Module2.0 - pasada_cierre")
+        Finally
+            If Not rs_horario Is Nothing AndAlso rs_horario.State > 0 Then rs_horario.Close()
         End Try
     End Function
 
