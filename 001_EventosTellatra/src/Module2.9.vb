@@ -8,8 +8,8 @@ Partial Module Module2
     ''' report True. Schedule 2's False or True is final.
     ''' </summary>
     Private Function pasada_cierre(ByVal cuenta_m0 As String, ByVal num_part_m0 As String) As Boolean
-        ' Opened by the query below and closed either at the end of the main path or in the outer
-        ' Catch.
+        ' Opened by the query below and closed at the end of the main path, in the outer Catch,
+        ' or in the outer Finally for paths that return early.
         Dim rspassdm0 As New ADODB.Recordset
         ' Starts False, so any path that never reaches a Return True, including the outer Catch,
         ' yields False.
@@ -54,10 +54,9 @@ Partial Module Module2
                             ' whether now lies past the closing.
                             If dia = 1 Then
                                 ' A closing of exactly 00:00:00 means no closing is set, and
-                                ' dato_c keeps its earlier value. Because And evaluates both
-                                ' operands, Parse runs even on a null field, and any exception
-                                ' there goes to this day's Catch.
-                                If IsDBNull((rspassdm0.Fields("lun_ci1").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("lun_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                ' dato_c keeps its earlier value. AndAlso skips Parse on a null
+                                ' field, and any other exception there goes to this day's Catch.
+                                If IsDBNull((rspassdm0.Fields("lun_ci1").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("lun_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Closing time without delay, trimmed to time of day like the
                                     ' current time.
                                     dato_c = Format(DateTime.Parse((rspassdm0.Fields("lun_ci1").Value).ToString), "HH:mm:ss")
@@ -79,7 +78,7 @@ Partial Module Module2
                                 ' A midnight opening is treated as unset, so dato_ai keeps
                                 ' whatever it already held, which is the Date default on the first
                                 ' schedule.
-                                If IsDBNull((rspassdm0.Fields("lun_ap1").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("lun_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("lun_ap1").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("lun_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_ai = Format(DateTime.Parse((rspassdm0.Fields("lun_ap1").Value).ToString), "HH:mm:ss")
                                 End If
 
@@ -135,7 +134,7 @@ Partial Module Module2
                                 ' If mar_ci1 is 00:00:00 and mar_ap1 is unset too, both stay at
                                 ' midnight. The crossing test is false and the closing check never
                                 ' holds, so the block reaches Return True at any hour.
-                                If IsDBNull((rspassdm0.Fields("mar_ci1").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("mar_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("mar_ci1").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("mar_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_c = Format(DateTime.Parse((rspassdm0.Fields("mar_ci1").Value).ToString), "HH:mm:ss")
                                     If IsDBNull((rspassdm0.Fields("ret_sal_mar").Value)) = False And (rspassdm0.Fields("ret_sal_mar").Value.ToString) <> "" Then
                                         Format(DateTime.Parse((rspassdm0.Fields("ret_sal_mar").Value).ToString), "HH:mm:ss")
@@ -147,7 +146,7 @@ Partial Module Module2
                                         End If
                                     End If
                                 End If
-                                If IsDBNull((rspassdm0.Fields("mar_ap1").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("mar_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("mar_ap1").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("mar_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_ai = Format(DateTime.Parse((rspassdm0.Fields("mar_ap1").Value).ToString), "HH:mm:ss")
                                 End If
                                 ' A Tuesday span such as open 21:00 and close 03:00 takes this
@@ -185,7 +184,7 @@ Partial Module Module2
                             ' Wednesday uses mie_ci1, mie_ap1 and ret_sal_mie in the same order:
                             ' closing first, delay second, opening last.
                             If dia = 3 Then
-                                If IsDBNull((rspassdm0.Fields("mie_ci1").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("mie_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("mie_ci1").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("mie_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_c = Format(DateTime.Parse((rspassdm0.Fields("mie_ci1").Value).ToString), "HH:mm:ss")
                                     If IsDBNull((rspassdm0.Fields("ret_sal_mie").Value)) = False And (rspassdm0.Fields("ret_sal_mie").Value.ToString) <> "" Then
                                         If Format(DateTime.Parse((rspassdm0.Fields("ret_sal_mie").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -195,7 +194,7 @@ Partial Module Module2
                                 End If
                                 ' The opening is read after the closing and delay, so the crossing
                                 ' test always compares against the delayed closing.
-                                If IsDBNull((rspassdm0.Fields("mie_ap1").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("mie_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("mie_ap1").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("mie_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_ai = Format(DateTime.Parse((rspassdm0.Fields("mie_ap1").Value).ToString), "HH:mm:ss")
                                 End If
                                 ' For example, open 20:00 and close 04:00 on Wednesday. At 03:00
@@ -235,7 +234,7 @@ Partial Module Module2
                         Try
                             ' Thursday block, with jue_ columns and ret_sal_jue.
                             If dia = 4 Then
-                                If IsDBNull((rspassdm0.Fields("jue_ci1").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("jue_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("jue_ci1").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("jue_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_c = Format(DateTime.Parse((rspassdm0.Fields("jue_ci1").Value).ToString), "HH:mm:ss")
                                     ' A delay field that is empty or midnight leaves the plain
                                     ' jue_ci1 closing in place.
@@ -245,7 +244,7 @@ Partial Module Module2
                                         End If
                                     End If
                                 End If
-                                If IsDBNull((rspassdm0.Fields("jue_ap1").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("jue_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("jue_ap1").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("jue_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_ai = Format(DateTime.Parse((rspassdm0.Fields("jue_ap1").Value).ToString), "HH:mm:ss")
                                 End If
                                 ' The closing here already includes any delay. A delay that pushes
@@ -280,7 +279,7 @@ Partial Module Module2
                         Try
                             ' Friday block, with vie_ columns and ret_sal_vie.
                             If dia = 5 Then
-                                If IsDBNull((rspassdm0.Fields("vie_ci1").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("vie_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("vie_ci1").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("vie_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_c = Format(DateTime.Parse((rspassdm0.Fields("vie_ci1").Value).ToString), "HH:mm:ss")
                                     If IsDBNull((rspassdm0.Fields("ret_sal_vie").Value)) = False And (rspassdm0.Fields("ret_sal_vie").Value.ToString) <> "" Then
                                         If Format(DateTime.Parse((rspassdm0.Fields("ret_sal_vie").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -288,7 +287,7 @@ Partial Module Module2
                                         End If
                                     End If
                                 End If
-                                If IsDBNull((rspassdm0.Fields("vie_ap1").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("vie_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("vie_ap1").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("vie_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' If vie_ap1 is midnight, dato_ai stays at its default or
                                     ' earlier value, and the crossing branch is decided by that
                                     ' value.
@@ -326,7 +325,7 @@ Partial Module Module2
                         Try
                             ' Saturday block, with sab_ columns and ret_sal_sab.
                             If dia = 6 Then
-                                If IsDBNull((rspassdm0.Fields("sab_ci1").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("sab_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("sab_ci1").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("sab_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_c = Format(DateTime.Parse((rspassdm0.Fields("sab_ci1").Value).ToString), "HH:mm:ss")
                                     If IsDBNull((rspassdm0.Fields("ret_sal_sab").Value)) = False And (rspassdm0.Fields("ret_sal_sab").Value.ToString) <> "" Then
                                         If Format(DateTime.Parse((rspassdm0.Fields("ret_sal_sab").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -334,7 +333,7 @@ Partial Module Module2
                                         End If
                                     End If
                                 End If
-                                If IsDBNull((rspassdm0.Fields("sab_ap1").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("sab_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("sab_ap1").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("sab_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_ai = Format(DateTime.Parse((rspassdm0.Fields("sab_ap1").Value).ToString), "HH:mm:ss")
                                 End If
                                 ' With equal opening and closing, for example both 09:00, this
@@ -370,7 +369,7 @@ Partial Module Module2
                             ' Sunday is 7 under the Monday-first numbering, so dom_ columns and
                             ' ret_sal_dom apply.
                             If dia = 7 Then
-                                If IsDBNull((rspassdm0.Fields("dom_ci1").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("dom_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("dom_ci1").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("dom_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_c = Format(DateTime.Parse((rspassdm0.Fields("dom_ci1").Value).ToString), "HH:mm:ss")
                                     If IsDBNull((rspassdm0.Fields("ret_sal_dom").Value)) = False And (rspassdm0.Fields("ret_sal_dom").Value.ToString) <> "" Then
                                         If Format(DateTime.Parse((rspassdm0.Fields("ret_sal_dom").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -378,7 +377,7 @@ Partial Module Module2
                                         End If
                                     End If
                                 End If
-                                If IsDBNull((rspassdm0.Fields("dom_ap1").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("dom_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("dom_ap1").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("dom_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_ai = Format(DateTime.Parse((rspassdm0.Fields("dom_ap1").Value).ToString), "HH:mm:ss")
                                 End If
                                 ' A Sunday span such as open 23:00 and close 01:00 crosses
@@ -429,7 +428,7 @@ siguiente_pc:
                                 ' If lun_ci2 is midnight, dato_c keeps the Monday closing computed
                                 ' by schedule 1, including its delay, and the checks below use
                                 ' that value.
-                                If IsDBNull((rspassdm0.Fields("lun_ci2").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("lun_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("lun_ci2").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("lun_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_c = Format(DateTime.Parse((rspassdm0.Fields("lun_ci2").Value).ToString), "HH:mm:ss")
                                     If IsDBNull((rspassdm0.Fields("ret_sal_lun").Value)) = False And (rspassdm0.Fields("ret_sal_lun").Value.ToString) <> "" Then
                                         If Format(DateTime.Parse((rspassdm0.Fields("ret_sal_lun").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -441,7 +440,7 @@ siguiente_pc:
                                 End If
                                 ' An unset lun_ap2 leaves schedule 1's Monday opening in dato_ai
                                 ' for the crossing test.
-                                If IsDBNull((rspassdm0.Fields("lun_ap2").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("lun_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("lun_ap2").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("lun_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_ai = Format(DateTime.Parse((rspassdm0.Fields("lun_ap2").Value).ToString), "HH:mm:ss")
                                 End If
                                 ' Same midnight-crossing handling as schedule 1. For example, open
@@ -451,8 +450,7 @@ siguiente_pc:
                                     Dim hora235959 As Date
                                     hora235959 = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
                                     If horario_c_inicio < hora235959 And dato_ai < horario_c_inicio Then
-                                        ' Evening side of a crossing span: the result is False and
-                                        ' the recordset is not closed on this path.
+                                        ' Evening side of a crossing span: the result is False.
                                         Return False
                                     End If
                                     If horario_c_inicio < hora235959 And dato_c > horario_c_inicio Then
@@ -479,7 +477,7 @@ siguiente_pc:
                         Try
                             ' Tuesday of schedule 2, with mar_ci2, mar_ap2 and ret_sal_mar.
                             If dia = 2 Then
-                                If IsDBNull((rspassdm0.Fields("mar_ci2").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("mar_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("mar_ci2").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("mar_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_c = Format(DateTime.Parse((rspassdm0.Fields("mar_ci2").Value).ToString), "HH:mm:ss")
                                     If IsDBNull((rspassdm0.Fields("ret_sal_mar").Value)) = False And (rspassdm0.Fields("ret_sal_mar").Value.ToString) <> "" Then
                                         If Format(DateTime.Parse((rspassdm0.Fields("ret_sal_mar").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -487,7 +485,7 @@ siguiente_pc:
                                         End If
                                     End If
                                 End If
-                                If IsDBNull((rspassdm0.Fields("mar_ap2").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("mar_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("mar_ap2").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("mar_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_ai = Format(DateTime.Parse((rspassdm0.Fields("mar_ap2").Value).ToString), "HH:mm:ss")
                                 End If
                                 ' For example, Tuesday open 23:30 and close 02:00. At 00:45 the
@@ -516,7 +514,7 @@ siguiente_pc:
                         Try
                             ' Wednesday of schedule 2, with mie_ci2, mie_ap2 and ret_sal_mie.
                             If dia = 3 Then
-                                If IsDBNull((rspassdm0.Fields("mie_ci2").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("mie_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("mie_ci2").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("mie_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_c = Format(DateTime.Parse((rspassdm0.Fields("mie_ci2").Value).ToString), "HH:mm:ss")
                                     If IsDBNull((rspassdm0.Fields("ret_sal_mie").Value)) = False And (rspassdm0.Fields("ret_sal_mie").Value.ToString) <> "" Then
                                         If Format(DateTime.Parse((rspassdm0.Fields("ret_sal_mie").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -524,7 +522,7 @@ siguiente_pc:
                                         End If
                                     End If
                                 End If
-                                If IsDBNull((rspassdm0.Fields("mie_ap2").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("mie_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("mie_ap2").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("mie_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_ai = Format(DateTime.Parse((rspassdm0.Fields("mie_ap2").Value).ToString), "HH:mm:ss")
                                 End If
                                 ' Crossing test on the second Wednesday span. Values left from
@@ -553,7 +551,7 @@ siguiente_pc:
                         Try
                             ' Thursday of schedule 2, with jue_ci2, jue_ap2 and ret_sal_jue.
                             If dia = 4 Then
-                                If IsDBNull((rspassdm0.Fields("jue_ci2").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("jue_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("jue_ci2").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("jue_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_c = Format(DateTime.Parse((rspassdm0.Fields("jue_ci2").Value).ToString), "HH:mm:ss")
                                     If IsDBNull((rspassdm0.Fields("ret_sal_jue").Value)) = False And (rspassdm0.Fields("ret_sal_jue").Value.ToString) <> "" Then
                                         If Format(DateTime.Parse((rspassdm0.Fields("ret_sal_jue").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -561,7 +559,7 @@ siguiente_pc:
                                         End If
                                     End If
                                 End If
-                                If IsDBNull((rspassdm0.Fields("jue_ap2").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("jue_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("jue_ap2").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("jue_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_ai = Format(DateTime.Parse((rspassdm0.Fields("jue_ap2").Value).ToString), "HH:mm:ss")
                                 End If
                                 If dato_ai > dato_c Then
@@ -588,7 +586,7 @@ siguiente_pc:
                         Try
                             ' Friday of schedule 2, with vie_ci2, vie_ap2 and ret_sal_vie.
                             If dia = 5 Then
-                                If IsDBNull((rspassdm0.Fields("vie_ci2").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("vie_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("vie_ci2").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("vie_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_c = Format(DateTime.Parse((rspassdm0.Fields("vie_ci2").Value).ToString), "HH:mm:ss")
                                     If IsDBNull((rspassdm0.Fields("ret_sal_vie").Value)) = False And (rspassdm0.Fields("ret_sal_vie").Value.ToString) <> "" Then
                                         If Format(DateTime.Parse((rspassdm0.Fields("ret_sal_vie").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -596,7 +594,7 @@ siguiente_pc:
                                         End If
                                     End If
                                 End If
-                                If IsDBNull((rspassdm0.Fields("vie_ap2").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("vie_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("vie_ap2").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("vie_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_ai = Format(DateTime.Parse((rspassdm0.Fields("vie_ap2").Value).ToString), "HH:mm:ss")
                                 End If
                                 If dato_ai > dato_c Then
@@ -624,7 +622,7 @@ siguiente_pc:
                         Try
                             ' Saturday of schedule 2, with sab_ci2, sab_ap2 and ret_sal_sab.
                             If dia = 6 Then
-                                If IsDBNull((rspassdm0.Fields("sab_ci2").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("sab_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("sab_ci2").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("sab_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_c = Format(DateTime.Parse((rspassdm0.Fields("sab_ci2").Value).ToString), "HH:mm:ss")
                                     If IsDBNull((rspassdm0.Fields("ret_sal_sab").Value)) = False And (rspassdm0.Fields("ret_sal_sab").Value.ToString) <> "" Then
                                         If Format(DateTime.Parse((rspassdm0.Fields("ret_sal_sab").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -632,7 +630,7 @@ siguiente_pc:
                                         End If
                                     End If
                                 End If
-                                If IsDBNull((rspassdm0.Fields("sab_ap2").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("sab_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("sab_ap2").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("sab_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_ai = Format(DateTime.Parse((rspassdm0.Fields("sab_ap2").Value).ToString), "HH:mm:ss")
                                 End If
                                 If dato_ai > dato_c Then
@@ -659,7 +657,7 @@ siguiente_pc:
                         Try
                             ' Sunday of schedule 2, with dom_ci2, dom_ap2 and ret_sal_dom.
                             If dia = 7 Then
-                                If IsDBNull((rspassdm0.Fields("dom_ci2").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("dom_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("dom_ci2").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("dom_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_c = Format(DateTime.Parse((rspassdm0.Fields("dom_ci2").Value).ToString), "HH:mm:ss")
                                     If IsDBNull((rspassdm0.Fields("ret_sal_dom").Value)) = False And (rspassdm0.Fields("ret_sal_dom").Value.ToString) <> "" Then
                                         If Format(DateTime.Parse((rspassdm0.Fields("ret_sal_dom").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -667,7 +665,7 @@ siguiente_pc:
                                         End If
                                     End If
                                 End If
-                                If IsDBNull((rspassdm0.Fields("dom_ap2").Value)) = False And Format(DateTime.Parse((rspassdm0.Fields("dom_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull((rspassdm0.Fields("dom_ap2").Value)) = False AndAlso Format(DateTime.Parse((rspassdm0.Fields("dom_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     dato_ai = Format(DateTime.Parse((rspassdm0.Fields("dom_ap2").Value).ToString), "HH:mm:ss")
                                 End If
                                 If dato_ai > dato_c Then
@@ -705,11 +703,11 @@ siguiente_pc:
             Err.Clear()
             ' Outer handler for failures outside the per-day Try blocks, such as the query itself
             ' or reading an activo field. The recordset is cleaned up before logging.
-            rspassdm0.Filter = ""
             If Not rspassdm0 Is Nothing Then
                 ' State above zero means the recordset is not closed, so Close is only called on
                 ' an open one.
                 If rspassdm0.State > 0 Then
+                    rspassdm0.Filter = ""
                     rspassdm0.Close()
                 End If
                 ' Drops the reference once the recordset has been closed.
@@ -719,6 +717,12 @@ siguiente_pc:
             ' with only the function name. The result stays False.
             errors_log(ex.Message, "Servicio Eventos - Module2.0 - Pasada Cierre -  -  Cuenta - " & cuenta_m0 & " num_part - " & num_part_m0)
             errors_log(ex.Message, "Servicio Eventos - Module2.0 - pasada_cierre")
+        Finally
+            If Not rspassdm0 Is Nothing Then
+                If rspassdm0.State > 0 Then
+                    rspassdm0.Close()
+                End If
+            End If
         End Try
     End Function
 End Module
