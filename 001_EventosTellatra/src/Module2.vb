@@ -139,6 +139,7 @@ Partial Module Module2
                 ' Option 1 is adCmdText, so ADO sends the text as a plain SQL statement and does
                 ' not try to resolve it as a table or procedure name.
                 cmd_hist.Execute(, , 1)
+                hist_dat_gps = True
             Catch ez As Exception
                 Err.Clear()
                 errors_log(ez.Message, "Servicio Eventos - Module2.0 - Hist_dat_gps - Salvar Registro -  " & cta_event & " - " & nm_event2 & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
@@ -174,9 +175,9 @@ Partial Module Module2
                                    ByVal id_bosh_m0 As Integer, ByVal level_bosh_m0 As Integer, ByVal value_bosh_m0 As Integer, ByVal ph_bosch_m0 As Integer,
                                    ByVal cf_bosch_m0 As Integer, ByVal rg_bosch_m0 As Integer, ByVal pi_bosch_m0 As Integer, ByVal ai_bosch_m0 As Integer, ByVal ti_bosch_m0 As Integer, ByVal pa_bosch_m0 As Integer, ByVal pt_bosch_m0 As Integer) As String
         Dim str_bosk_txt = ""
+        Dim dbs_o = New ADODB.Recordset
         Try
             If id_bosh_m0 > 0 Then
-                Dim dbs_o = New ADODB.Recordset
                 ' When usuarios has a row for this id, its name is added before the card number.
                 ' For id 7, a user found there gives " - ID: <name> - 7 - CRD: 7". With no user,
                 ' the text is just " - CRD: 7".
@@ -224,9 +225,10 @@ Partial Module Module2
             End If
             Return str_bosk_txt
         Catch ex As Exception
-            ' After a caught exception the function reaches its end without a Return, so the
-            ' caller receives Nothing instead of a string.
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.0 - mensaje_bosch - " & cuenta_mst_m0)
+            If dbs_o IsNot Nothing AndAlso dbs_o.State > 0 Then dbs_o.Close()
+            Return str_bosk_txt
         End Try
     End Function
 #Region "Modulo SOS"
@@ -296,6 +298,8 @@ Partial Module Module2
                             End If
                             dbs_sos_zn = Nothing
                         End If
+                        dbs_sos.Close()
+                        dbs_sos = Nothing
                         Return id_m0
                     End If
                     If Not dbs_sos_zn Is Nothing Then
@@ -304,6 +308,8 @@ Partial Module Module2
                         End If
                         dbs_sos_zn = Nothing
                     End If
+                    dbs_sos.Close()
+                    dbs_sos = Nothing
                     Return "0"
                 Catch ex As Exception
                     Err.Clear()
