@@ -5,7 +5,7 @@ Module Module2_1
     ''' <summary>
     ''' Returns True only when the first horario row for this account and partition has an active
     ''' shift whose window for today contains the current local time. Shift 1 is tried before shift
-    ''' 2. A missing row, inactive shifts, unset times for today, or any error all give False.
+    ''' 2. A missing row, inactive shifts, or any error all give False.
     ''' </summary>
     Private Function pasada_cierre(ByVal cuenta_m1 As String, ByVal num_part_m1 As String) As Boolean
 
@@ -55,7 +55,7 @@ Module Module2_1
                                 ' as unset. When the field is unset, HIni keeps whatever it
                                 ' already held: the Date default of midnight or a value from an
                                 ' earlier block.
-                                If Not IsDBNull(arec_h1.Fields("lun_ci1").Value) And Format(Date.Parse(arec_h1.Fields("lun_ci1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("lun_ci1").Value) AndAlso Format(Date.Parse(arec_h1.Fields("lun_ci1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Assigning the HH:mm:ss string to a Date also keeps only the
                                     ' time, on the same base date as hora.
                                     HIni = Format(Date.Parse(arec_h1.Fields("lun_ci1").Value.ToString()), "HH:mm:ss")
@@ -75,7 +75,7 @@ Module Module2_1
                                     End If
 
                                 End If
-                                If Not IsDBNull(arec_h1.Fields("lun_ap1").Value) And Format(Date.Parse(arec_h1.Fields("lun_ap1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("lun_ap1").Value) AndAlso Format(Date.Parse(arec_h1.Fields("lun_ap1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HFin = Format(Date.Parse(arec_h1.Fields("lun_ap1").Value.ToString()), "HH:mm:ss")
                                 End If
                                 If HFin > HIni Then
@@ -119,7 +119,7 @@ Module Module2_1
                             ' to the window rules must be made in all fourteen blocks to keep the
                             ' shifts consistent.
                             If d_week = 2 Then
-                                If Not IsDBNull(arec_h1.Fields("mar_ci1").Value) And Format(Date.Parse(arec_h1.Fields("mar_ci1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("mar_ci1").Value) AndAlso Format(Date.Parse(arec_h1.Fields("mar_ci1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HIni = Format(Date.Parse(arec_h1.Fields("mar_ci1").Value.ToString()), "HH:mm:ss")
 
                                     If Not IsDBNull(arec_h1.Fields("ret_sal_mar").Value) And arec_h1.Fields("ret_sal_mar").Value.ToString() <> "" Then
@@ -129,7 +129,7 @@ Module Module2_1
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(arec_h1.Fields("mar_ap1").Value) And Format(Date.Parse(arec_h1.Fields("mar_ap1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("mar_ap1").Value) AndAlso Format(Date.Parse(arec_h1.Fields("mar_ap1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HFin = Format(Date.Parse(arec_h1.Fields("mar_ap1").Value.ToString()), "HH:mm:ss")
                                 End If
                                 If HFin > HIni Then
@@ -156,7 +156,7 @@ Module Module2_1
                         End Try
                         Try
                             If d_week = 3 Then
-                                If Not IsDBNull(arec_h1.Fields("mie_ci1").Value) And Format(Date.Parse(arec_h1.Fields("mie_ci1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("mie_ci1").Value) AndAlso Format(Date.Parse(arec_h1.Fields("mie_ci1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HIni = Format(Date.Parse(arec_h1.Fields("mie_ci1").Value.ToString()), "HH:mm:ss")
 
                                     If Not IsDBNull(arec_h1.Fields("ret_sal_mie").Value) And arec_h1.Fields("ret_sal_mie").Value.ToString() <> "" Then
@@ -165,7 +165,7 @@ Module Module2_1
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(arec_h1.Fields("mie_ap1").Value) And Format(Date.Parse(arec_h1.Fields("mie_ap1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("mie_ap1").Value) AndAlso Format(Date.Parse(arec_h1.Fields("mie_ap1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HFin = Format(Date.Parse(arec_h1.Fields("mie_ap1").Value.ToString()), "HH:mm:ss")
                                 End If
                                 If HFin > HIni Then
@@ -192,7 +192,7 @@ Module Module2_1
                         End Try
                         Try
                             If d_week = 4 Then
-                                If Not IsDBNull(arec_h1.Fields("jue_ci1").Value) And Format(Date.Parse(arec_h1.Fields("jue_ci1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("jue_ci1").Value) AndAlso Format(Date.Parse(arec_h1.Fields("jue_ci1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HIni = Format(Date.Parse(arec_h1.Fields("jue_ci1").Value.ToString()), "HH:mm:ss")
 
                                     If Not IsDBNull(arec_h1.Fields("ret_sal_jue").Value) And arec_h1.Fields("ret_sal_jue").Value.ToString() <> "" Then
@@ -201,7 +201,7 @@ Module Module2_1
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(arec_h1.Fields("jue_ap1").Value) And Format(Date.Parse(arec_h1.Fields("jue_ap1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("jue_ap1").Value) AndAlso Format(Date.Parse(arec_h1.Fields("jue_ap1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HFin = Format(Date.Parse(arec_h1.Fields("jue_ap1").Value.ToString()), "HH:mm:ss")
                                 End If
                                 If HFin > HIni Then
@@ -228,7 +228,7 @@ Module Module2_1
                         End Try
                         Try
                             If d_week = 5 Then
-                                If Not IsDBNull(arec_h1.Fields("vie_ci1").Value) And Format(Date.Parse(arec_h1.Fields("vie_ci1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("vie_ci1").Value) AndAlso Format(Date.Parse(arec_h1.Fields("vie_ci1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HIni = Format(Date.Parse(arec_h1.Fields("vie_ci1").Value.ToString()), "HH:mm:ss")
 
                                     If Not IsDBNull(arec_h1.Fields("ret_sal_vie").Value) And arec_h1.Fields("ret_sal_vie").Value.ToString() <> "" Then
@@ -237,7 +237,7 @@ Module Module2_1
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(arec_h1.Fields("vie_ap1").Value) And Format(Date.Parse(arec_h1.Fields("vie_ap1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("vie_ap1").Value) AndAlso Format(Date.Parse(arec_h1.Fields("vie_ap1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HFin = Format(Date.Parse(arec_h1.Fields("vie_ap1").Value.ToString()), "HH:mm:ss")
                                 End If
                                 If HFin > HIni Then
@@ -264,7 +264,7 @@ Module Module2_1
                         End Try
                         Try
                             If d_week = 6 Then
-                                If Not IsDBNull(arec_h1.Fields("sab_ci1").Value) And Format(Date.Parse(arec_h1.Fields("sab_ci1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("sab_ci1").Value) AndAlso Format(Date.Parse(arec_h1.Fields("sab_ci1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HIni = Format(Date.Parse(arec_h1.Fields("sab_ci1").Value.ToString()), "HH:mm:ss")
 
                                     If Not IsDBNull(arec_h1.Fields("ret_sal_sab").Value) And arec_h1.Fields("ret_sal_sab").Value.ToString() <> "" Then
@@ -273,7 +273,7 @@ Module Module2_1
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(arec_h1.Fields("sab_ap1").Value) And Format(Date.Parse(arec_h1.Fields("sab_ap1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("sab_ap1").Value) AndAlso Format(Date.Parse(arec_h1.Fields("sab_ap1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HFin = Format(Date.Parse(arec_h1.Fields("sab_ap1").Value.ToString()), "HH:mm:ss")
                                 End If
                                 If HFin > HIni Then
@@ -301,7 +301,7 @@ Module Module2_1
 
                         Try
                             If d_week = 7 Then
-                                If Not IsDBNull(arec_h1.Fields("dom_ci1").Value) And Format(Date.Parse(arec_h1.Fields("dom_ci1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("dom_ci1").Value) AndAlso Format(Date.Parse(arec_h1.Fields("dom_ci1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HIni = Format(Date.Parse(arec_h1.Fields("dom_ci1").Value.ToString()), "HH:mm:ss")
 
                                     If Not IsDBNull(arec_h1.Fields("ret_sal_dom").Value) And arec_h1.Fields("ret_sal_dom").Value.ToString() <> "" Then
@@ -310,7 +310,7 @@ Module Module2_1
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(arec_h1.Fields("dom_ap1").Value) And Format(Date.Parse(arec_h1.Fields("dom_ap1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("dom_ap1").Value) AndAlso Format(Date.Parse(arec_h1.Fields("dom_ap1").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HFin = Format(Date.Parse(arec_h1.Fields("dom_ap1").Value.ToString()), "HH:mm:ss")
                                 End If
                                 If HFin > HIni Then
@@ -348,7 +348,7 @@ Module Module2_1
                             ' These are the same window rules as shift 1, using the ci2 and ap2
                             ' columns but the shared ret_sal delay for the day.
                             If d_week = 1 Then
-                                If Not IsDBNull(arec_h1.Fields("lun_ci2").Value) And Format(Date.Parse(arec_h1.Fields("lun_ci2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("lun_ci2").Value) AndAlso Format(Date.Parse(arec_h1.Fields("lun_ci2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HIni = Format(Date.Parse(arec_h1.Fields("lun_ci2").Value.ToString()), "HH:mm:ss")
 
                                     If Not IsDBNull(arec_h1.Fields("ret_sal_lun").Value) And arec_h1.Fields("ret_sal_lun").Value.ToString() <> "" Then
@@ -360,7 +360,7 @@ Module Module2_1
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(arec_h1.Fields("lun_ap2").Value) And Format(Date.Parse(arec_h1.Fields("lun_ap2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("lun_ap2").Value) AndAlso Format(Date.Parse(arec_h1.Fields("lun_ap2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HFin = Format(Date.Parse(arec_h1.Fields("lun_ap2").Value.ToString()), "HH:mm:ss")
                                 End If
                                 If HFin > HIni Then
@@ -389,7 +389,7 @@ Module Module2_1
                         End Try
                         Try
                             If d_week = 2 Then
-                                If Not IsDBNull(arec_h1.Fields("mar_ci2").Value) And Format(Date.Parse(arec_h1.Fields("mar_ci2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("mar_ci2").Value) AndAlso Format(Date.Parse(arec_h1.Fields("mar_ci2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HIni = Format(Date.Parse(arec_h1.Fields("mar_ci2").Value.ToString()), "HH:mm:ss")
 
                                     If Not IsDBNull(arec_h1.Fields("ret_sal_mar").Value) And arec_h1.Fields("ret_sal_mar").Value.ToString() <> "" Then
@@ -398,7 +398,7 @@ Module Module2_1
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(arec_h1.Fields("mar_ap2").Value) And Format(Date.Parse(arec_h1.Fields("mar_ap2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("mar_ap2").Value) AndAlso Format(Date.Parse(arec_h1.Fields("mar_ap2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HFin = Format(Date.Parse(arec_h1.Fields("mar_ap2").Value.ToString()), "HH:mm:ss")
                                 End If
                                 If HFin > HIni Then
@@ -425,7 +425,7 @@ Module Module2_1
                         End Try
                         Try
                             If d_week = 3 Then
-                                If Not IsDBNull(arec_h1.Fields("mie_ci2").Value) And Format(Date.Parse(arec_h1.Fields("mie_ci2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("mie_ci2").Value) AndAlso Format(Date.Parse(arec_h1.Fields("mie_ci2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HIni = Format(Date.Parse(arec_h1.Fields("mie_ci2").Value.ToString()), "HH:mm:ss")
 
                                     If Not IsDBNull(arec_h1.Fields("ret_sal_mie").Value) And arec_h1.Fields("ret_sal_mie").Value.ToString() <> "" Then
@@ -434,7 +434,7 @@ Module Module2_1
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(arec_h1.Fields("mie_ap2").Value) And Format(Date.Parse(arec_h1.Fields("mie_ap2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("mie_ap2").Value) AndAlso Format(Date.Parse(arec_h1.Fields("mie_ap2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HFin = Format(Date.Parse(arec_h1.Fields("mie_ap2").Value.ToString()), "HH:mm:ss")
                                 End If
                                 If HFin > HIni Then
@@ -461,7 +461,7 @@ Module Module2_1
                         End Try
                         Try
                             If d_week = 4 Then
-                                If Not IsDBNull(arec_h1.Fields("jue_ci2").Value) And Format(Date.Parse(arec_h1.Fields("jue_ci2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("jue_ci2").Value) AndAlso Format(Date.Parse(arec_h1.Fields("jue_ci2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HIni = Format(Date.Parse(arec_h1.Fields("jue_ci2").Value.ToString()), "HH:mm:ss")
 
                                     If Not IsDBNull(arec_h1.Fields("ret_sal_jue").Value) And arec_h1.Fields("ret_sal_jue").Value.ToString() <> "" Then
@@ -470,7 +470,7 @@ Module Module2_1
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(arec_h1.Fields("jue_ap2").Value) And Format(Date.Parse(arec_h1.Fields("jue_ap2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("jue_ap2").Value) AndAlso Format(Date.Parse(arec_h1.Fields("jue_ap2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HFin = Format(Date.Parse(arec_h1.Fields("jue_ap2").Value.ToString()), "HH:mm:ss")
                                 End If
                                 If HFin > HIni Then
@@ -497,7 +497,7 @@ Module Module2_1
                         End Try
                         Try
                             If d_week = 5 Then
-                                If Not IsDBNull(arec_h1.Fields("vie_ci2").Value) And Format(Date.Parse(arec_h1.Fields("vie_ci2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("vie_ci2").Value) AndAlso Format(Date.Parse(arec_h1.Fields("vie_ci2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HIni = Format(Date.Parse(arec_h1.Fields("vie_ci2").Value.ToString()), "HH:mm:ss")
 
                                     If Not IsDBNull(arec_h1.Fields("ret_sal_vie").Value) And arec_h1.Fields("ret_sal_vie").Value.ToString() <> "" Then
@@ -506,7 +506,7 @@ Module Module2_1
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(arec_h1.Fields("vie_ap2").Value) And Format(Date.Parse(arec_h1.Fields("vie_ap2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("vie_ap2").Value) AndAlso Format(Date.Parse(arec_h1.Fields("vie_ap2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HFin = Format(Date.Parse(arec_h1.Fields("vie_ap2").Value.ToString()), "HH:mm:ss")
                                 End If
                                 If HFin > HIni Then
@@ -533,7 +533,7 @@ Module Module2_1
                         End Try
                         Try
                             If d_week = 6 Then
-                                If Not IsDBNull(arec_h1.Fields("sab_ci2").Value) And Format(Date.Parse(arec_h1.Fields("sab_ci2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("sab_ci2").Value) AndAlso Format(Date.Parse(arec_h1.Fields("sab_ci2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HIni = Format(Date.Parse(arec_h1.Fields("sab_ci2").Value.ToString()), "HH:mm:ss")
 
                                     If Not IsDBNull(arec_h1.Fields("ret_sal_sab").Value) And arec_h1.Fields("ret_sal_sab").Value.ToString() <> "" Then
@@ -542,7 +542,7 @@ Module Module2_1
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(arec_h1.Fields("sab_ap2").Value) And Format(Date.Parse(arec_h1.Fields("sab_ap2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("sab_ap2").Value) AndAlso Format(Date.Parse(arec_h1.Fields("sab_ap2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HFin = Format(Date.Parse(arec_h1.Fields("sab_ap2").Value.ToString()), "HH:mm:ss")
                                 End If
                                 If HFin > HIni Then
@@ -569,7 +569,7 @@ Module Module2_1
                         End Try
                         Try
                             If d_week = 7 Then
-                                If Not IsDBNull(arec_h1.Fields("dom_ci2").Value) And Format(Date.Parse(arec_h1.Fields("dom_ci2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("dom_ci2").Value) AndAlso Format(Date.Parse(arec_h1.Fields("dom_ci2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HIni = Format(Date.Parse(arec_h1.Fields("dom_ci2").Value.ToString()), "HH:mm:ss")
 
                                     If Not IsDBNull(arec_h1.Fields("ret_sal_dom").Value) And arec_h1.Fields("ret_sal_dom").Value.ToString() <> "" Then
@@ -578,7 +578,7 @@ Module Module2_1
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(arec_h1.Fields("dom_ap2").Value) And Format(Date.Parse(arec_h1.Fields("dom_ap2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(arec_h1.Fields("dom_ap2").Value) AndAlso Format(Date.Parse(arec_h1.Fields("dom_ap2").Value.ToString()), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HFin = Format(Date.Parse(arec_h1.Fields("dom_ap2").Value.ToString()), "HH:mm:ss")
                                 End If
                                 If HFin > HIni Then
@@ -607,7 +607,7 @@ Module Module2_1
                 End If
             End If
             ' Reached only when no shift returned a result for today: no row, no active shift,
-            ' unset times, or every relevant block failed.
+            ' or every relevant block failed.
             arec_h1.Close()
             ' The result is forced to False here, so nothing set earlier in a fall-through path
             ' can leak into the return value.
@@ -617,15 +617,19 @@ Module Module2_1
             ' The outer catch covers failures in building or running the query and in reading the
             ' activo fields. It logs the account and partition and returns the default False.
             Err.Clear()
-            arec_h1.Filter = ""
             If Not arec_h1 Is Nothing Then
                 ' A State above 0 means the recordset is not closed, so Close is called only when
                 ' there is something to close.
-                If arec_h1.State > 0 Then arec_h1.Close()
+                If arec_h1.State > 0 Then
+                    arec_h1.Filter = ""
+                    arec_h1.Close()
+                End If
                 arec_h1 = Nothing
             End If
             errors_log(ex.Message(), "Servicio Eventos - Module2.1 - Pasada Cierre -  -  Cuenta - " & cuenta_m1 & " num_part - " & num_part_m1)
             errors_log(ex.Message(), "Servicio Eventos - Module2.1 - pasada_cierre")
+        Finally
+            If arec_h1 IsNot Nothing AndAlso arec_h1.State > 0 Then arec_h1.Close()
         End Try
 
     End Function
