@@ -34,6 +34,7 @@ Partial Module Module2_1
         ' branch.
         Dim rs As New ADODB.Recordset
         Dim rs1 As ADODB.Recordset
+        Dim usuario_atendido As Boolean = False
         Dim instrucciones_sms_whats() As String
         Dim instrucciones_evento() As String
 
@@ -61,8 +62,9 @@ Partial Module Module2_1
             rs.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_mst & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, 2, 1)
 
             ' Any exception in this matching stage is logged with the tag "aperturaCID 1", and
-            ' execution then continues into the fallback block below. The event is therefore still
-            ' processed, using the panel's user description.
+            ' unless the matched user's event was already recorded, execution then continues into
+            ' the fallback block below. The event is therefore still processed, using the panel's
+            ' user description.
             Try
                 ' The per-user matching runs only when param3 is at most two characters long (Len
                 ' of Nothing is 0). A longer param3 skips straight to the fallback block.
@@ -122,6 +124,7 @@ Partial Module Module2_1
                                             End Try
                                         End If
 
+                                        usuario_atendido = True
                                         ' varios_apertura is called whether the alarm was queued
                                         ' or sent to history, and its return value does not change
                                         ' what happens next.
@@ -141,6 +144,7 @@ Partial Module Module2_1
                                             hist_dat_id({cuenta_mst, num_part, cod_cid, "APERTURA FUERA DE HORARIO", "2", (rs("nombre").Value.ToString() & " - (" & zona & ")"), zona_particion, zona_descrip, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", sector_descrip, posicion, Nothing})
                                         End If
 
+                                        usuario_atendido = True
                                         varios_apertura(cuenta_mst, num_part, zona_particion, zona_descrip)
                                     End If
                                     ' The episode lookup is closed before the notification is
@@ -221,12 +225,13 @@ Partial Module Module2_1
                                                 End Try
                                             Else
                                                 Try
-                                                    temp_dat_id_m1({cuenta_mst, zona_particion, zona_descrip, "APERTURA PASADA DE HORARIO", "2", cod_cid & " - (" & descrip_cid & ")", (rs("nombre").Value.ToString() & " - (" & zona & ")"), num_part, episodio, "O", sector, sector_descrip, posicion, "", Nothing})
+                                                    temp_dat_id_m1({cuenta_mst, zona_particion, zona_descrip, "APERTURA PASADA DE HORARIO", param2, cod_cid & " - (" & descrip_cid & ")", (rs("nombre").Value.ToString() & " - (" & zona & ")"), num_part, episodio, "O", sector, sector_descrip, posicion, "", Nothing})
                                                 Catch ex As Exception
                                                     Err.Clear()
                                                 End Try
                                             End If
 
+                                            usuario_atendido = True
                                             If varios_apertura(cuenta_mst, num_part, zona_particion, zona_descrip) = True Then
                                             End If
                                         Else
@@ -240,6 +245,7 @@ Partial Module Module2_1
                                                 hist_dat_id({cuenta_mst, num_part, cod_cid, "APERTURA PASADA DE HORARIO", param2, (rs("nombre").Value.ToString() & " - (" & zona & ")"), zona_particion, zona_descrip, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", sector_descrip, posicion, Nothing})
                                             End If
 
+                                            usuario_atendido = True
                                             varios_apertura(cuenta_mst, num_part, zona_particion, zona_descrip)
                                         End If
                                         rs1.Close()
@@ -306,6 +312,7 @@ Partial Module Module2_1
                                                 Err.Clear()
                                             End Try
 
+                                            usuario_atendido = True
                                             If varios_apertura(cuenta_mst, num_part, zona_particion, zona_descrip) = True Then
                                             End If
                                         Else
@@ -319,6 +326,7 @@ Partial Module Module2_1
                                                 hist_dat_id({cuenta_mst, num_part, cod_cid, param1, param2, (rs("nombre").Value.ToString() & " - (" & zona & ")"), zona_particion, zona_descrip, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", sector_descrip, posicion, Nothing})
                                             End If
 
+                                            usuario_atendido = True
                                             varios_apertura(cuenta_mst, num_part, zona_particion, zona_descrip)
                                         End If
                                         rs1.Close()
@@ -359,17 +367,19 @@ Partial Module Module2_1
                 End If
             Catch ex As Exception
                 Err.Clear()
+                If rs1 IsNot Nothing AndAlso rs1.State > 0 Then rs1.Close()
                 ' The log text joins the tag and the account with no separator, followed by
                 ' partition, code and descriptions, so the failing event can be identified from
                 ' the log alone.
                 errors_log(ex.Message, "Servicio Eventos - Module2.1 - aperturaCID 1" & cuenta_mst & " - " & zona_particion & " num_part: " & num_part & " codigo: " & cod_cid & " particion:" & zona_descrip & " descrip: " & usuario_descrip)
+                If usuario_atendido Then GoTo fin_apertura
             End Try
 
 
             ' Fallback stage. It runs when no user row matched, when param3 was longer than two
-            ' characters, when verifica_evento was False, or when the matching stage threw. It
-            ' follows the same decision tree, but every person label uses usuario_descrip instead
-            ' of a looked-up nombre.
+            ' characters, when verifica_evento was False, or when the matching stage threw before
+            ' recording. It follows the same decision tree, but every person label uses
+            ' usuario_descrip instead of a looked-up nombre.
             If fuera_apert(cuenta_mst, num_part) Then
                 Try
                     rs1 = New ADODB.Recordset
@@ -419,7 +429,7 @@ Partial Module Module2_1
                         varios_apertura(cuenta_mst, num_part, zona_particion, zona_descrip)
                     End If
                     ' rs1 is closed before the thread starts. If an exception occurs before this
-                    ' point, it is logged under "aperturaCID 2" and rs1 is left open.
+                    ' point, it is logged under "aperturaCID 2" and rs1 is closed in the handler.
                     rs1.Close()
 
                     If idioma = "English" Then
@@ -468,6 +478,7 @@ Partial Module Module2_1
                     End If
                 Catch ex As Exception
                     Err.Clear()
+                    If rs1 IsNot Nothing AndAlso rs1.State > 0 Then rs1.Close()
                     ' Failures in the after-hours fallback are logged under "aperturaCID 2". No
                     ' alarm is retried, and execution continues to fin_apertura.
                     errors_log(ex.Message, "Servicio Eventos - Module2.1 - aperturaCID 2" & cuenta_mst & " - " & zona_particion & " num_part: " & num_part & " codigo: " & cod_cid & " particion:" & zona_descrip & " descrip: " & usuario_descrip)
@@ -485,7 +496,7 @@ Partial Module Module2_1
 
                             If idioma = "English" Then
                                 Try
-                                    ' Both languages use param2 as the queue priority here, unlike
+                                    ' Both languages use param2 as the queue priority here, as in
                                     ' the matched-user late branch.
                                     temp_dat_id_m1({cuenta_mst, zona_particion, zona_descrip, "OPENING HOURS LAST", param2, cod_cid & " - (" & descrip_cid & ")", (usuario_descrip & " - (" & zona & ")"), num_part, episodio, "O", sector, sector_descrip, posicion, "", Nothing})
                                 Catch ex As Exception
@@ -613,6 +624,7 @@ Partial Module Module2_1
                     End If
                 Catch ex As Exception
                     Err.Clear()
+                    If rs1 IsNot Nothing AndAlso rs1.State > 0 Then rs1.Close()
                     ' Errors in the late or normal fallback are logged under "aperturaCID 3",
                     ' separately from the after-hours fallback.
                     errors_log(ex.Message, "Servicio Eventos - Module2.1 - aperturaCID 3" & cuenta_mst & " - " & zona_particion & " num_part: " & num_part & " codigo: " & cod_cid & " particion:" & zona_descrip & " descrip: " & usuario_descrip)
