@@ -28,6 +28,7 @@ Partial Module Module2_1
         ' even if the failure happens before the query opens.
         Dim rs_m As New ADODB.Recordset
         Dim rs_d As ADODB.Recordset
+        Dim usuario_atendido As Boolean = False
         ' vecg(3) declares four slots (0 to 3). Only slots 0 to 2 are filled and passed to the
         ' notifier; slot 3 stays Nothing.
         Dim vecg(3) As String
@@ -89,6 +90,7 @@ Partial Module Module2_1
                                                     Err.Clear()
                                                 End Try
                                             End If
+                                            usuario_atendido = True
                                             ' The result is not used; the call is made for its
                                             ' effect, the same as in the history branch.
                                             If varios_apertura(cuenta_ane, num_part, labelxx, tipovento) = True Then
@@ -103,6 +105,7 @@ Partial Module Module2_1
                                             Else
                                                 Call hist_dat_id(New String() {cuenta_ane, num_part, codigo, "APERTURA FUERA DE HORARIO", "2", rs_m.Fields("nombre").Value.ToString() & " - (" & particion & ")", labelxx, tipovento, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", email_cc_m, email_bcc_m, Nothing})
                                             End If
+                                            usuario_atendido = True
                                             Call varios_apertura(cuenta_ane, num_part, labelxx, tipovento)
                                         End If
                                         ' Both branches leave rs_d open, so it is closed once
@@ -132,11 +135,12 @@ Partial Module Module2_1
                                                 End Try
                                             Else
                                                 Try
-                                                    Call temp_dat_id_m1(New String() {cuenta_ane, labelxx, tipovento, "APERTURA PASADA DE HORARIO", "2", codigo & " - (" & label_d1 & ")", rs_m.Fields("nombre").Value.ToString() & " - (" & particion & ")", num_part, numero_d1, "O", email_m, email_cc_m, email_bcc_m, "", Nothing})
+                                                    Call temp_dat_id_m1(New String() {cuenta_ane, labelxx, tipovento, "APERTURA PASADA DE HORARIO", partxx, codigo & " - (" & label_d1 & ")", rs_m.Fields("nombre").Value.ToString() & " - (" & particion & ")", num_part, numero_d1, "O", email_m, email_cc_m, email_bcc_m, "", Nothing})
                                                 Catch ex As Exception
                                                     Err.Clear()
                                                 End Try
                                             End If
+                                            usuario_atendido = True
                                             If varios_apertura(cuenta_ane, num_part, labelxx, tipovento) = True Then
                                             End If
                                         Else
@@ -145,6 +149,7 @@ Partial Module Module2_1
                                             Else
                                                 Call hist_dat_id(New String() {cuenta_ane, num_part, codigo, "APERTURA PASADA DE HORARIO", partxx, rs_m.Fields("nombre").Value.ToString() & " - (" & particion & ")", labelxx, tipovento, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", email_cc_m, email_bcc_m, Nothing})
                                             End If
+                                            usuario_atendido = True
                                             Call varios_apertura(cuenta_ane, num_part, labelxx, tipovento)
                                         End If
                                         rs_d.Close()
@@ -167,6 +172,7 @@ Partial Module Module2_1
                                             Catch ex As Exception
                                                 Err.Clear()
                                             End Try
+                                            usuario_atendido = True
                                             If varios_apertura(cuenta_ane, num_part, labelxx, tipovento) = True Then
                                             End If
                                         Else
@@ -175,6 +181,7 @@ Partial Module Module2_1
                                             Else
                                                 Call hist_dat_id(New String() {cuenta_ane, num_part, codigo, num_par_ret, partxx, rs_m.Fields("nombre").Value.ToString() & " - (" & particion & ")", labelxx, tipovento, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", email_cc_m, email_bcc_m, Nothing})
                                             End If
+                                            usuario_atendido = True
                                             Call varios_apertura(cuenta_ane, num_part, labelxx, tipovento)
                                         End If
                                         rs_d.Close()
@@ -194,11 +201,13 @@ Partial Module Module2_1
                     End If
                 End If
             Catch ex As Exception
-                ' Errors in the user stage are logged and execution continues into the
-                ' account-level stage. That stage repeats its own schedule checks from the start.
-                ' The "1" in the log text marks this stage.
+                ' Errors in the user stage are logged. Unless the matched user's event was already
+                ' recorded, execution continues into the account-level stage, which repeats its own
+                ' schedule checks from the start. The "1" in the log text marks this stage.
                 Err.Clear()
                 Call errors_log(ex.Message(), "Servicio Eventos - Module2.1 - aperturaCID 1" & cuenta_ane & " - " & labelxx & " num_part: " & num_part & " codigo: " & codigo & " particion:" & tipovento & " descrip: " & retardo)
+                If Not rs_d Is Nothing AndAlso rs_d.State > 0 Then rs_d.Close()
+                If usuario_atendido Then GoTo fin_apertura
             End Try
 
             ' This stage is reached when no user matched the partition, when particion_part is
@@ -248,6 +257,7 @@ Partial Module Module2_1
                     ' The "2" in the log text marks the after-hours path of the account-level
                     ' stage.
                     Call errors_log(ex.Message(), "Servicio Eventos - Module2.1 - aperturaCID 2" & cuenta_ane & " - " & labelxx & " num_part: " & num_part & " codigo: " & codigo & " particion:" & tipovento & " descrip: " & retardo)
+                    If Not rs_d Is Nothing AndAlso rs_d.State > 0 Then rs_d.Close()
                 End Try
             Else
                 Try
@@ -315,6 +325,7 @@ Partial Module Module2_1
                     End If
                 Catch ex As Exception
                     Err.Clear()
+                    If Not rs_d Is Nothing AndAlso rs_d.State > 0 Then rs_d.Close()
                     ' The "3" in the log text marks the late and normal paths of the account-level
                     ' stage.
                     Call errors_log(ex.Message(), "Servicio Eventos - Module2.1 - aperturaCID 3" & cuenta_ane & " - " & labelxx & " num_part: " & num_part & " codigo: " & codigo & " particion:" & tipovento & " descrip: " & retardo)
