@@ -188,15 +188,16 @@ Partial Module Module2_1
     ''' <summary>
     ''' Copies every temporales row that matches the account, the partition and each of up to three
     ''' event codes into history, with one hist_dat_id call per row. It returns True if at least one
-    ''' row was handed to hist_dat_id under any code, and elim_tmp uses that result to decide
-    ''' whether to delete. The parameter order puts particion before nom_cuenta, the reverse of
-    ''' elim_tmp, and both are used only in log text here.
+    ''' row was handed to hist_dat_id under any code and no code's query or copy failed, and
+    ''' elim_tmp uses that result to decide whether to delete. The parameter order puts particion
+    ''' before nom_cuenta, the reverse of elim_tmp, and both are used only in log text here.
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m1 As String, ByVal num_part_m1 As String, ByVal particion_m1 As String, ByVal nom_cuenta_m1 As String, ByVal codigo1_m1 As String, ByVal codigo2_m1 As String, ByVal codigo3_m1 As String) As Boolean
         ' Starts as False, so a key with no matching rows, or a first query that fails before any
         ' row, leaves the result False.
         reg_lv1_tmp_id = False
         Dim rec As ADODB.Recordset
+        Dim fallo_tmp_m1 As Boolean = False
         Try
             Try
                 rec = New ADODB.Recordset
@@ -206,8 +207,8 @@ Partial Module Module2_1
                          "num_part = '" & comillas_sql(num_part_m1) & "' and " & _
                          "codigo = '" & comillas_sql(codigo1_m1) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' Each pass sends one row and then advances. A failure partway through jumps to
-                ' the catch, but rows already handed to hist_dat_id stay sent and the result keeps
-                ' its value.
+                ' the catch; rows already handed to hist_dat_id stay sent, and the result is set
+                ' to False at the end so nothing is deleted.
                 Do While rec.EOF <> True
                     ' idioma only chooses the label recorded as the registering user. All other
                     ' values are copied from the row as text, and a null column arrives as an
@@ -264,6 +265,7 @@ Partial Module Module2_1
                     rec = Nothing
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.1 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m1 & " - " & nom_cuenta_m1 & " num_part: " & num_part_m1 & " particion:" & particion_m1)
+                fallo_tmp_m1 = True
             End Try
             ' varios_apertura always supplies three non-empty codes, so all three queries run on
             ' that path.
@@ -317,6 +319,7 @@ Partial Module Module2_1
                         rec = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.1 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m1 & " - " & nom_cuenta_m1 & " num_part: " & num_part_m1 & " particion:" & particion_m1)
+                    fallo_tmp_m1 = True
                 End Try
             End If
             ' Same rule as for code 2: the third code is skipped entirely when it is empty.
@@ -370,6 +373,7 @@ Partial Module Module2_1
                         rec = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.1 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m1 & " - " & nom_cuenta_m1 & " num_part: " & num_part_m1 & " particion:" & particion_m1)
+                    fallo_tmp_m1 = True
                 End Try
             End If
         Catch ex As Exception
@@ -382,6 +386,7 @@ Partial Module Module2_1
             End If
             errors_log(ex.Message, "Servicio Eventos - Module2.1 - - reg_lv1_tmp_id - " & cuenta_mst_m1 & " - " & nom_cuenta_m1 & " num_part: " & num_part_m1 & " particion:" & particion_m1)
         End Try
+        If fallo_tmp_m1 Then reg_lv1_tmp_id = False
     End Function
 
     ''' <summary>
