@@ -39,6 +39,7 @@ Partial Module Module2_1
         msg_eememosms_ap_nt_m1(0) = ""
         msg_eememosms_ap_nt_m1(1) = ""
         msg_eememosms_ap_nt_m1(2) = ""
+        Dim registrado_ap_nt_m1 As Boolean = False
         Try
             ' Val returns 0 for empty or non-numeric text as well as for "0". For example, a zone
             ' of "" with bytesfijados 5 is treated as zone 5 for the user match and for every text
@@ -73,6 +74,7 @@ Partial Module Module2_1
                                     Else
                                         hist_dat_id({codigo_SIA_ap_nt_m1, num_part_ap_nt_m1, myTipo_ap_nt_m1, "APERTURA FUERA DE HORARIO", "2", rsAP("nombre").Value.ToString & " - (" & cod_zona_ap_nt_m1 & ")", myMacFld_ap_nt_m1, mypart_ap_nt_m1, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", numsec_ap_nt_m1, orpt1_ap_nt_m1, Nothing})
                                     End If
+                                    registrado_ap_nt_m1 = True
                                     varios_apertura(codigo_SIA_ap_nt_m1, num_part_ap_nt_m1, myMacFld_ap_nt_m1, mypart_ap_nt_m1)
                                     If idioma = "English" Then
                                         ' The notification starts only after hist_dat_id and
@@ -95,6 +97,7 @@ Partial Module Module2_1
                                         Else
                                             hist_dat_id({codigo_SIA_ap_nt_m1, num_part_ap_nt_m1, myTipo_ap_nt_m1, "APERTURA PASADA DE HORARIO", MyCodigo_ap_nt_m1, rsAP("nombre").Value.ToString & " - (" & cod_zona_ap_nt_m1 & ")", myMacFld_ap_nt_m1, mypart_ap_nt_m1, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", numsec_ap_nt_m1, orpt1_ap_nt_m1, Nothing})
                                         End If
+                                        registrado_ap_nt_m1 = True
                                         varios_apertura(codigo_SIA_ap_nt_m1, num_part_ap_nt_m1, myMacFld_ap_nt_m1, mypart_ap_nt_m1)
                                         If idioma = "English" Then
                                             thread_sms_whats = New Thread(AddressOf verifica_group_sms_mail_notify)
@@ -109,6 +112,7 @@ Partial Module Module2_1
                                         Else
                                             hist_dat_id({codigo_SIA_ap_nt_m1, num_part_ap_nt_m1, myTipo_ap_nt_m1, tipoevento_ap_nt_m1, MyCodigo_ap_nt_m1, rsAP("nombre").Value.ToString & " - (" & cod_zona_ap_nt_m1 & ")", myMacFld_ap_nt_m1, mypart_ap_nt_m1, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", numsec_ap_nt_m1, orpt1_ap_nt_m1, Nothing})
                                         End If
+                                        registrado_ap_nt_m1 = True
                                         varios_apertura(codigo_SIA_ap_nt_m1, num_part_ap_nt_m1, myMacFld_ap_nt_m1, mypart_ap_nt_m1)
                                         ' There is no language split here because the event text
                                         ' comes from tipoevento; only the history description
@@ -130,12 +134,13 @@ Partial Module Module2_1
                 ' Exceptions are logged and cleared, and none reach the caller from here.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.1 - AperturaNT - codigo_SIA_ap_nt_m1 - " & codigo_SIA_ap_nt_m1 & " - " & myMacFld_ap_nt_m1 & " num_part: " & num_part_ap_nt_m1 & " codigo: " & myTipo_ap_nt_m1 & " particion:" & mypart_ap_nt_m1 & " descrip: " & descrip_ap_nt_m1)
+                If registrado_ap_nt_m1 Then GoTo salida_ap_nt_m1
             End Try
 
             ' Fallback, reached when reporte has 3 or more characters, verifica_evento returns
             ' False, no row passes us_zn1_id, or the block above threw. It records the same three
-            ' cases with descrip in place of the user name. An exception above is only logged, so
-            ' this block also runs after a partly completed first attempt.
+            ' cases with descrip in place of the user name. An exception above is only logged, and
+            ' this block is skipped once a matched user's history row has been written.
             Try
                 If fuera_apert(codigo_SIA_ap_nt_m1, num_part_ap_nt_m1) Then
                     If idioma = "English" Then
