@@ -39,7 +39,7 @@ Partial Module Module2_1
                     autotest_comando("update autotest set temp1 = '0', hor_ini = ?, fecha = ? where cuenta_mst = ? and num_part = ?", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), cuenta_mst, num_part).Execute()
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.1 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.1 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.1 - autotest_CID update - " & cuenta_mst & " - " & grupo & " num_part: " & num_part & " codigo: " & codigo & " particion:" & zona_sector & " descrip: " & particion)
                 End Try
             Else
@@ -49,7 +49,7 @@ Partial Module Module2_1
                     autotest_comando("insert into autotest (temp1,hor_ini,fecha,cuenta_mst,num_part)values('0',?,?,?,?)", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), cuenta_mst, num_part).Execute()
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.1 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.1 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.1 - autotest_CID insert - " & cuenta_mst & " - " & grupo & " num_part: " & num_part & " codigo: " & codigo & " particion:" & zona_sector & " descrip: " & particion)
                 End Try
             End If
@@ -86,7 +86,7 @@ Partial Module Module2_1
                 End If
                 rs = Nothing
             End If
-            eventlog_control.WriteEntry("error :Module2.1 - autotest_CID " & Err.Description)
+            eventlog_control.WriteEntry("error :Module2.1 - autotest_CID " & ex.Message)
             errors_log(ex.Message, "Servicio Eventos - Module2.1 - autotest_CID - " & cuenta_mst & " - " & grupo & " num_part: " & num_part & " codigo: " & codigo & " particion:" & zona_sector & " descrip: " & particion)
         End Try
     End Sub
