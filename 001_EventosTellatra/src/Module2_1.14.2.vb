@@ -35,7 +35,7 @@ Partial Module Module2_1
                     ' A failed update or insert is only logged; the history entry, the
                     ' pending-event cleanup and the notifications still run.
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.1 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.1 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.1 - autotest_CID update" & " - " & num_cta & " - " & particion & " num_part: " & num_rec & " codigo: " & linea & " particion:" & tipo_cta & " descrip: " & descrip_event)
                 End Try
             Else
@@ -43,7 +43,7 @@ Partial Module Module2_1
                     dbs.Execute("insert into autotest (temp1,hor_ini,fecha,cuenta_mst,num_part)values('0','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & cta_sql & "','" & rec_sql & "')")
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.1 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.1 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.1 - autotest_CID insert" & " - " & num_cta & " - " & particion & " num_part: " & num_rec & " codigo: " & linea & " particion:" & tipo_cta & " descrip: " & descrip_event)
                 End Try
             End If
@@ -92,7 +92,7 @@ Partial Module Module2_1
                 End If
                 rst_test = Nothing
             End If
-            eventlog_control.WriteEntry("error :Module2.1 - autotest_CID " & Err.Description)
+            eventlog_control.WriteEntry("error :Module2.1 - autotest_CID " & ex.Message)
             errors_log(ex.Message, "Servicio Eventos - Module2.1 - autotest_CID - " & num_cta & " - " & particion & " num_part: " & num_rec & " codigo: " & linea & " particion:" & tipo_cta & " descrip: " & descrip_event)
         End Try
     End Sub
