@@ -83,14 +83,14 @@ Partial Module Module2_1
                                                     ' event log, so a failed insert does not stop
                                                     ' varios_cierre from running afterwards.
                                                     Err.Clear()
-                                                    eventlog_control.WriteEntry("error :Module2.1 - CierreID 1" & Err.Description)
+                                                    eventlog_control.WriteEntry("error :Module2.1 - CierreID 1" & ex.Message)
                                                 End Try
                                             Else
                                                 Try
                                                     Call temp_dat_id_m1(New String() {cuenta_mst, area, texto_cid, "CIERRE PASADO DE HORARIO", descrip, codigo & " - (" & brazo_desarmado & ")", rs_1.Fields("nombre").Value.ToString & " - (" & part & ")", num_part, usr_, "C", descrip_ext, descrip_subtipo, id_subt, "", Nothing})
                                                 Catch ex As Exception
                                                     Err.Clear()
-                                                    eventlog_control.WriteEntry("error :Module2.1 - CierreID 2" & Err.Description)
+                                                    eventlog_control.WriteEntry("error :Module2.1 - CierreID 2" & ex.Message)
                                                 End Try
                                             End If
 
@@ -101,7 +101,7 @@ Partial Module Module2_1
                                                 Call temp_dat_id_m1(New String() {cuenta_mst, area, texto_cid, out_id, descrip, codigo & " - (" & brazo_desarmado & ")", rs_1.Fields("nombre").Value.ToString & " - (" & part & ")", num_part, usr_, "C", descrip_ext, descrip_subtipo, id_subt, "", Nothing})
                                             Catch ex As Exception
                                                 Err.Clear()
-                                                eventlog_control.WriteEntry("error :Module2.1 - CierreID 3" & Err.Description)
+                                                eventlog_control.WriteEntry("error :Module2.1 - CierreID 3" & ex.Message)
                                             End Try
                                         End If
                                     Catch ex As Exception
@@ -230,14 +230,14 @@ Partial Module Module2_1
                                 Err.Clear()
                                 ' The numbers 4 to 6 in these event-log texts tell apart the
                                 ' unmatched inserts from the matched ones numbered 1 to 3.
-                                eventlog_control.WriteEntry("error :Module2.1 - CierreID 4" & Err.Description)
+                                eventlog_control.WriteEntry("error :Module2.1 - CierreID 4" & ex.Message)
                             End Try
                         Else
                             Try
                                 Call temp_dat_id_m1(New String() {cuenta_mst, area, texto_cid, "CIERRE PASADO DE HORARIO", descrip, codigo & " - (" & brazo_desarmado & ")", subtipo & " - (" & part & ")", num_part, usr_, "C", descrip_ext, descrip_subtipo, id_subt, "", Nothing})
                             Catch ex As Exception
                                 Err.Clear()
-                                eventlog_control.WriteEntry("error :Module2.1 - CierreID 5" & Err.Description)
+                                eventlog_control.WriteEntry("error :Module2.1 - CierreID 5" & ex.Message)
                             End Try
                         End If
                     Else
@@ -245,7 +245,7 @@ Partial Module Module2_1
                             Call temp_dat_id_m1(New String() {cuenta_mst, area, texto_cid, out_id, descrip, codigo & " - (" & brazo_desarmado & ")", subtipo & " - (" & part & ")", num_part, usr_, "C", descrip_ext, descrip_subtipo, id_subt, "", Nothing})
                         Catch ex As Exception
                             Err.Clear()
-                            eventlog_control.WriteEntry("error :Module2.1 - CierreID 6" & Err.Description)
+                            eventlog_control.WriteEntry("error :Module2.1 - CierreID 6" & ex.Message)
                         End Try
                     End If
                 Catch ex As Exception
