@@ -83,6 +83,12 @@ Partial Module Module2_1
                 rs_evt_ = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If Not rs_evt_ Is Nothing Then
+                    If rs_evt_.State > 0 Then
+                        rs_evt_.Close()
+                    End If
+                    rs_evt_ = Nothing
+                End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.1 - particiones cuenta_desh -  " & cuenta & " num_part: " & particion & " codigo: " & cod_rx)
                 eventlog_control.WriteEntry("Module2.1 - particiones cuenta_desh " & cod_rx)
             End Try
@@ -105,6 +111,7 @@ Partial Module Module2_1
                 auto_evt = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If Not auto_evt Is Nothing AndAlso auto_evt.State > 0 Then auto_evt.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.1 - autotest cuenta_desh -  " & cuenta & " num_part: " & particion & " codigo: " & cod_rx)
                 eventlog_control.WriteEntry("Module2.1 - autotest cuenta_desh " & cod_rx)
             End Try
@@ -142,6 +149,7 @@ Partial Module Module2_1
         Dim particiones_call1 As New ADODB.Recordset
         Dim estacion_call1 As String
         Dim part_evt_call As Integer
+        Dim r_dh_m1 As ADODB.Recordset = Nothing
 
         Try
 
@@ -204,7 +212,7 @@ Partial Module Module2_1
             ' With no partition row, the record is filed with not-found names and passes "3". The
             ' branch below instead passes "8" together with the real names from the row.
             If particiones_call1.EOF Then
-                Dim r_dh_m1 As New ADODB.Recordset
+                r_dh_m1 = New ADODB.Recordset
                 ' estacion_call1 is a string, so comando_m2_1 binds it as text rather than as an
                 ' integer. A matching row sends the event straight to history; no row leaves it
                 ' pending through temp_dat_id_m1.
@@ -233,7 +241,7 @@ Partial Module Module2_1
 
             Else
 
-                Dim r_dh_m1 As New ADODB.Recordset
+                r_dh_m1 = New ADODB.Recordset
                 r_dh_m1.Open(comando_m2_1("select * from deshabilita_est where numero = ?", estacion_call1), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
 
 
@@ -264,6 +272,12 @@ Partial Module Module2_1
             Err.Clear()
             ' Each recordset is closed only if it is still open, then released, before the error
             ' is logged with the account, partition and code.
+            If Not r_dh_m1 Is Nothing Then
+                If r_dh_m1.State > 0 Then
+                    r_dh_m1.Close()
+                End If
+                r_dh_m1 = Nothing
+            End If
             If Not deshabilitada_call1 Is Nothing Then
                 If deshabilitada_call1.State > 0 Then
                     deshabilitada_call1.Close()
