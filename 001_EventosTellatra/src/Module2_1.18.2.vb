@@ -32,19 +32,22 @@ Partial Module Module2_1
                     If idioma = "English" Then
                         hist_dat_id({cuenta_m1, num_part_m1, codigo_m1, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", rec_m1.Fields("nom_cuenta").Value.ToString, rec_m1.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", ho_dat_m1, fe_dat_m1, Nothing})
                     Else
-                        hist_dat_id({cuenta_m1, num_part_m1, codigo_m1, "cuenta_Cta_desh_m1 DESHABILITADA", "9", "cuenta_Cta_desh_m1 DESHABILITADA", rec_m1.Fields("nom_cuenta").Value.ToString, rec_m1.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", ho_dat_m1, fe_dat_m1, Nothing})
+                        hist_dat_id({cuenta_m1, num_part_m1, codigo_m1, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", rec_m1.Fields("nom_cuenta").Value.ToString, rec_m1.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", ho_dat_m1, fe_dat_m1, Nothing})
                     End If
                 Else
                     If idioma = "English" Then
                         hist_dat_id({cuenta_m1, num_part_m1, codigo_m1, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", "NO FOUND", "NO FOUND", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", ho_dat_m1, fe_dat_m1, Nothing})
                     Else
-                        hist_dat_id({cuenta_m1, num_part_m1, codigo_m1, "cuenta_Cta_desh_m1 DESHABILITADA", "9", "cuenta_Cta_desh_m1 DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", ho_dat_m1, fe_dat_m1, Nothing})
+                        hist_dat_id({cuenta_m1, num_part_m1, codigo_m1, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", ho_dat_m1, fe_dat_m1, Nothing})
                     End If
                 End If
                 rec_m1.Close()
                 rec_m1 = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If Not (rec_m1 Is Nothing) AndAlso rec_m1.State > 0 Then
+                    rec_m1.Close()
+                End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.1 - particiones cuenta_desh -  " & cuenta_m1 & " num_part: " & num_part_m1 & " codigo: " & codigo_m1)
                 eventlog_control.WriteEntry("Module2.1 - particiones cuenta_desh " & codigo_m1)
             End Try
@@ -68,6 +71,9 @@ Partial Module Module2_1
 
             Catch ex As Exception
                 Err.Clear()
+                If Not (rec_m2 Is Nothing) AndAlso rec_m2.State > 0 Then
+                    rec_m2.Close()
+                End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.1 - autotest cuenta_desh -  " & cuenta_m1 & " num_part: " & num_part_m1 & " codigo: " & codigo_m1)
                 eventlog_control.WriteEntry("Module2.1 - autotest cuenta_desh " & codigo_m1)
             End Try
@@ -103,6 +109,8 @@ Partial Module Module2_1
         Dim rec_m1 As New ADODB.Recordset
         Dim rec_m2 As New ADODB.Recordset
         Dim rec_m3 As New ADODB.Recordset
+        Dim rec_m6 As ADODB.RecordsetClass = Nothing
+        Dim rec_m7 As ADODB.RecordsetClass = Nothing
         Try
             ' conex_call falls back to "0" when the client is missing, its station is null or
             ' empty, or the station number has no row in estaciones.
@@ -157,7 +165,7 @@ Partial Module Module2_1
             ' An unknown partition is still reported, as type "3" with placeholder names. A known
             ' one becomes type "8" with its stored names.
             If rec_m3.EOF Then
-                Dim rec_m7 As New ADODB.RecordsetClass
+                rec_m7 = New ADODB.RecordsetClass
                 rec_m7.Open("select * from deshabilita_est where numero = '" & Replace(conex_call, "'", "''") & "'", dbs, 2, 1)
                 ' An empty result means the station is not disabled, so the event goes to the
                 ' operator queue. A listed station goes directly to history instead.
@@ -176,7 +184,7 @@ Partial Module Module2_1
                 End If
                 rec_m7.Close()
             Else
-                Dim rec_m6 As New ADODB.RecordsetClass
+                rec_m6 = New ADODB.RecordsetClass
                 rec_m6.Open("select * from deshabilita_est where numero = '" & Replace(conex_call, "'", "''") & "'", dbs, 2, 1)
                 If rec_m6.EOF Then
                     If idioma = "English" Then
@@ -208,6 +216,18 @@ Partial Module Module2_1
                     rec_m3.Close()
                 End If
                 rec_m3 = Nothing
+            End If
+            If Not (rec_m6 Is Nothing) Then
+                If rec_m6.State > 0 Then
+                    rec_m6.Close()
+                End If
+                rec_m6 = Nothing
+            End If
+            If Not (rec_m7 Is Nothing) Then
+                If rec_m7.State > 0 Then
+                    rec_m7.Close()
+                End If
+                rec_m7 = Nothing
             End If
             If Not (rec_m1 Is Nothing) Then
                 If rec_m1.State > 0 Then
