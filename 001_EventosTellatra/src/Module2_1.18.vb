@@ -112,12 +112,12 @@ Partial Module Module2_1
                     rs.CursorLocation = CursorLocationEnum.adUseClient
                     rs.Open("SELECT LAST_INSERT_ID() AS UltimoID", dbs, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockReadOnly)
                     If Not rs.EOF Then
-                        ' If the query fails or returns no row, the error is cleared and ultimoId
-                        ' stays 0. The event is still forwarded, with indice 0.
+                        ' If the query returns no row, ultimoId stays 0. A failed query is passed
+                        ' to the handler below, which logs it, and the event is not forwarded.
                         ultimoId = Convert.ToInt64(rs.Fields("UltimoID").Value)
                     End If
                 Catch ex As Exception
-                    Err.Clear()
+                    Throw
                 Finally
                     If rs IsNot Nothing Then
                         If rs.State > 0 Then
@@ -140,9 +140,9 @@ Partial Module Module2_1
 
             Catch ex As Exception
                 Err.Clear()
-                ' Only failures from this block reach this handler, such as a failure to start the
-                ' thread. They are written to the event log with the event code and are not passed
-                ' on to the caller.
+                ' Only failures from this block reach this handler, such as a failed id query or a
+                ' failure to start the thread. They are written to the event log with the event
+                ' code and are not passed on to the caller.
                 eventlog_control.WriteEntry("Sacar ultimo ID - temp_dat_id_m1 " & codigo_tmp & " - " & ex.Message)
             End Try
 
@@ -185,7 +185,7 @@ Partial Module Module2_1
         Try
             Try
                 Dim rs_app_ext_web_tipo As New ADODB.Recordset
-                Dim rs_app_ext_web As ADODB.Recordset
+                Dim rs_app_ext_web As ADODB.Recordset = Nothing
 
 
                 rs_app_ext_web_tipo.Open("select * from app_ext_web_tipo where cuenta = '" & txt_sql_m21(cuenta_mst_web) & "' and tipo = '" & txt_sql_m21(tipo_web) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
@@ -242,8 +242,8 @@ Partial Module Module2_1
                                 End If
                             End If
                         End If
-                        ' The app_ext_web recordset is closed here only when no exception occurred
-                        ' before this point.
+                        ' The app_ext_web recordset is closed here when no exception occurred
+                        ' before this point; otherwise the Finally block closes it.
                         rs_app_ext_web.Close()
                         rs_app_ext_web = Nothing
                     Catch ex As Exception
@@ -252,6 +252,12 @@ Partial Module Module2_1
                         errors_log(ex.Message, "Servicio Eventos - Reenvio App Ext _m1")
                         Err.Clear()
                     Finally
+                        If rs_app_ext_web IsNot Nothing Then
+                            If rs_app_ext_web.State > 0 Then
+                                rs_app_ext_web.Close()
+                            End If
+                            rs_app_ext_web = Nothing
+                        End If
                     End Try
                 End If
                 ' This line is reached whether or not a matching type row existed. A failure in
