@@ -74,14 +74,14 @@ Partial Module Module2_1
                     rs_ultimo_id.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                     ' LAST_INSERT_ID is kept per connection, so this must run on dbs straight
                     ' after the temporales insert. hist_cuenta runs before that insert so its own
-                    ' statements come first. On any failure last_id stays 0 and the event is still
-                    ' forwarded, with indice 0.
+                    ' statements come first. A failure is passed to the handler below, which logs
+                    ' it, and the event is not forwarded.
                     rs_ultimo_id.Open("SELECT LAST_INSERT_ID() AS UltimoID", dbs, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockReadOnly)
                     If Not rs_ultimo_id.EOF Then
                         last_id = Convert.ToInt64(rs_ultimo_id.Fields("UltimoID").Value)
                     End If
                 Catch ex As Exception
-                    Err.Clear()
+                    Throw
                 Finally
                     If rs_ultimo_id IsNot Nothing Then
                         If rs_ultimo_id.State > 0 Then rs_ultimo_id.Close()
@@ -153,6 +153,7 @@ Partial Module Module2_1
                     ' never used.
                     Dim sendNot_m1 As String() = {cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descripcion, num_part, Nothing}
                     registro_notify_m1(sendNot_m1)
+                    Dim rs_config_ext_web = New ADODB.Recordset
                     Try
                         ' ServicePointManager settings apply to the whole process. Assigning Tls12
                         ' replaces any other protocols enabled for every later HTTPS call, not
@@ -177,7 +178,6 @@ Partial Module Module2_1
                         myParameters.Add("receptor", receptor)
                         myParameters.Add("linea", linea)
                         myParameters.Add("indice", indice)
-                        Dim rs_config_ext_web = New ADODB.Recordset
                         rs_config_ext_web.Open("select * from app_ext_web", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rs_config_ext_web.EOF Then
                             ' enable is read as text and converted to Boolean by VB rules. For
@@ -197,6 +197,7 @@ Partial Module Module2_1
                         errors_log(ex.Message, "Servicio Eventos - Reenvio App Ext _m1")
                         Err.Clear()
                     Finally
+                        If rs_config_ext_web IsNot Nothing AndAlso rs_config_ext_web.State > 0 Then rs_config_ext_web.Close()
                     End Try
                 End If
                 rs_web.Close()
