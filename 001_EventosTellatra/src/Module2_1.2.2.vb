@@ -138,6 +138,7 @@ Partial Module Module2_1
                 cn_local_m1.Execute("insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) " &
                                     "VALUES ('" & sql_txt(cuenta_mst_m1) & "','" & sql_txt(fecha_mon) & "','" & sql_txt(coment_m1) & "','" & sql_txt(hora_mon) & "','" & sql_txt(num_puerta_m1) & "','" & sql_txt(cod_trans_m1) & "','" & sql_txt(cod_m1) & "','" & sql_txt(tipo_m1) & "','" & sql_txt(descrip_m1) & "','" & sql_txt(num_part_m1) & "','" & hora_d_m1 & "','" & fecha_d_m1 & "','" & "Registro Automático del Sistema" & "','" & sql_txt(prioridad_ml) & "','" & sql_txt(latitud_m1) & "','" & sql_txt(part_m1) & "','" & sql_txt(part_name_m1) & "','" & sql_txt(longitud_m1) & "')", , ADODB.CommandTypeEnum.adCmdText)
 
+                hist_dat_gps = True
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.1 - Hist_dat_gps - Salvar Registro -  " & cuenta_mst_m1 & " - " & num_puerta_m1 & " num_part: " & num_part_m1 & " codigo: " & tipo_m1 & " particion:" & cod_trans_m1 & " descrip: " & descrip_m1)
@@ -223,6 +224,14 @@ Partial Module Module2_1
             Return msn_add_m1
         Catch ex As Exception
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.1 - mensaje_bosch - " & cuenta_mst_m1)
+            If Not rs_id_m1 Is Nothing Then
+                If rs_id_m1.State > 0 Then
+                    rs_id_m1.Close()
+                End If
+                rs_id_m1 = Nothing
+            End If
+            Return msn_add_m1
         End Try
     End Function
 
@@ -272,6 +281,8 @@ Partial Module Module2_1
                         Dim id_cam_pop_up_cam_m1 As String = rs_pop_up_m1.Fields("id").Value.ToString
                         rs_pop_up_m1.Close()
                         rs_pop_up_m1 = Nothing
+                        rs_camaraip_m1.Close()
+                        rs_camaraip_m1 = Nothing
                         Return id_cam_pop_up_cam_m1
 
                     End If
