@@ -116,7 +116,7 @@ Partial Module Module2_1
                                     Err.Clear()
                                     ' A queueing failure is only written to the event log, and the
                                     ' notifications below still run.
-                                    eventlog_control.WriteEntry("error :Module2.1 - Temp_dat Alarm CID 1" & Err.Description)
+                                    eventlog_control.WriteEntry("error :Module2.1 - Temp_dat Alarm CID 1" & ex.Message)
                                 End Try
                             Else
                                 If idioma = "English" Then
@@ -156,8 +156,7 @@ Partial Module Module2_1
                             array_whats_sms(3) = tipo
                             array_whats_sms(4) = prioridad
                             array_whats_sms(5) = codigo
-                            ' This description includes the Bosch legend, while the fallback path
-                            ' builds its description without it.
+                            ' This description includes the Bosch legend, as the fallback path's does.
                             array_whats_sms(6) = rs_zn("descripcion").Value.ToString & leyenda_bos & " - (" & zona & ")"
                             array_whats_sms(7) = num_part
                             array_whats_sms(8) = zona
@@ -202,7 +201,7 @@ Partial Module Module2_1
                         temp_dat_id_m1(New String() {cuenta_mst, nom_cuenta, particion, tipo, prioridad, codigo & " - (" & IP_o_fono & ")", descripcion & leyenda_bos & " - (" & zona & ")", num_part, id_evento, "A", id_eve_id, receptor, linea, camera_ip_en_eve, Nothing})
                     Catch ex As Exception
                         Err.Clear()
-                        eventlog_control.WriteEntry("error :Module2.1 - Temp_dat Alarm CID 2" & Err.Description)
+                        eventlog_control.WriteEntry("error :Module2.1 - Temp_dat Alarm CID 2" & ex.Message)
                     End Try
                 Else
 
@@ -225,7 +224,7 @@ Partial Module Module2_1
                 array_whats_sms(3) = tipo
                 array_whats_sms(4) = prioridad
                 array_whats_sms(5) = codigo
-                array_whats_sms(6) = descripcion & " - (" & zona & ")"
+                array_whats_sms(6) = descripcion & leyenda_bos & " - (" & zona & ")"
                 array_whats_sms(7) = num_part
                 array_whats_sms(8) = zona
                 array_whats_sms(9) = lon_gps
@@ -242,29 +241,34 @@ revisa_gps:
             ' GPS work happens only when a longitude was received.
             If lon_gps <> "" Then
                 Dim rs_est As New ADODB.Recordset
-                ' The lookup key picks which row gets updated. It uses the device id when there is
-                ' one, otherwise the account, so each keeps a single current gps_reg row.
-                If id_disp_gps <> "" Then
-                    rs_est.Open("select id_disp from gps_reg where id_disp = '" & txt_sql(id_disp_gps) & "'", dbs, 2, 1)
-                Else
-                    rs_est.Open("select cuenta_mst from gps_reg where cuenta_mst = '" & txt_sql(cuenta_mst) & "'", dbs, 2, 1)
-                End If
-
-                ' No existing row means a new one is inserted, and otherwise the keyed row is
-                ' overwritten. fecha_mon and hora_mon come from module state. Both time values are
-                ' parsed and re-formatted, so "7:05:09 PM" is stored as "19:05:09". An unparseable
-                ' time throws into the outer Catch and skips the self-test reset.
-                If rs_est.EOF Then
-                    dbs.Execute("insert into gps_reg (fecha,hora,fecha_d,hora_d,nom_cuenta,particion,tipo,codigo,descripcion,num_part,cuenta_mst,prioridad,latitud,longitud,receptor,linea,id_disp) values ('" & txt_sql(fecha_mon) & "','" & Format(DateTime.Parse(hora_mon), "HH:mm:ss") & "','" & txt_sql(fecha_gps) & "','" & Format(DateTime.Parse(hora_gps), "HH:mm:ss") & "','" & txt_sql(nom_cuenta) & "','" & txt_sql(particion) & "','" & txt_sql(tipo) & "','" & txt_sql(codigo) & "','" & txt_sql(descripcion) & "','" & txt_sql(num_part) & "','" & txt_sql(cuenta_mst) & "','" & txt_sql(prioridad) & "','" & txt_sql(lat_gps) & "','" & txt_sql(lon_gps) & "','" & txt_sql(receptor) & "','" & txt_sql(linea) & "','" & txt_sql(id_disp_gps) & "')")
-                Else
+                Try
+                    ' The lookup key picks which row gets updated. It uses the device id when there is
+                    ' one, otherwise the account, so each keeps a single current gps_reg row.
                     If id_disp_gps <> "" Then
-                        dbs.Execute("update gps_reg set cuenta_mst = '" & txt_sql(cuenta_mst) & "',nom_cuenta = '" & txt_sql(nom_cuenta) & "',num_part = '" & txt_sql(num_part) & "',particion = '" & txt_sql(particion) & "', fecha = '" & txt_sql(fecha_mon) & "',hora = '" & Format(DateTime.Parse(hora_mon), "HH:mm:ss") & "',fecha_d = '" & txt_sql(fecha_gps) & "',hora_d = '" & Format(DateTime.Parse(hora_gps), "HH:mm:ss") & "',latitud = '" & txt_sql(lat_gps) & "',longitud = '" & txt_sql(lon_gps) & "',tipo = '" & txt_sql(tipo) & "',codigo = '" & txt_sql(codigo) & "', descripcion = '" & txt_sql(descripcion) & "', id_disp = '" & txt_sql(id_disp_gps) & "' where  id_disp = '" & txt_sql(id_disp_gps) & "'")
+                        rs_est.Open("select id_disp from gps_reg where id_disp = '" & txt_sql(id_disp_gps) & "'", dbs, 2, 1)
                     Else
-                        dbs.Execute("update gps_reg set  cuenta_mst = '" & txt_sql(cuenta_mst) & "',nom_cuenta = '" & txt_sql(nom_cuenta) & "',num_part = '" & txt_sql(num_part) & "',particion = '" & txt_sql(particion) & "', fecha = '" & txt_sql(fecha_mon) & "',hora = '" & Format(DateTime.Parse(hora_mon), "HH:mm:ss") & "',fecha_d = '" & txt_sql(fecha_gps) & "',hora_d = '" & Format(DateTime.Parse(hora_gps), "HH:mm:ss") & "',latitud = '" & txt_sql(lat_gps) & "',longitud = '" & txt_sql(lon_gps) & "',tipo = '" & txt_sql(tipo) & "',codigo = '" & txt_sql(codigo) & "', descripcion = '" & txt_sql(descripcion) & "', id_disp = '" & txt_sql(id_disp_gps) & "' where cuenta_mst = '" & txt_sql(cuenta_mst) & "'")
+                        rs_est.Open("select cuenta_mst from gps_reg where cuenta_mst = '" & txt_sql(cuenta_mst) & "'", dbs, 2, 1)
                     End If
 
-                End If
-                rs_est.Close()
+                    ' No existing row means a new one is inserted, and otherwise the keyed row is
+                    ' overwritten. fecha_mon and hora_mon come from module state. Both time values are
+                    ' parsed and re-formatted, so "7:05:09 PM" is stored as "19:05:09". An unparseable
+                    ' time throws into the outer Catch and skips the self-test reset.
+                    If rs_est.EOF Then
+                        dbs.Execute("insert into gps_reg (fecha,hora,fecha_d,hora_d,nom_cuenta,particion,tipo,codigo,descripcion,num_part,cuenta_mst,prioridad,latitud,longitud,receptor,linea,id_disp) values ('" & txt_sql(fecha_mon) & "','" & Format(DateTime.Parse(hora_mon), "HH:mm:ss") & "','" & txt_sql(fecha_gps) & "','" & Format(DateTime.Parse(hora_gps), "HH:mm:ss") & "','" & txt_sql(nom_cuenta) & "','" & txt_sql(particion) & "','" & txt_sql(tipo) & "','" & txt_sql(codigo) & "','" & txt_sql(descripcion) & "','" & txt_sql(num_part) & "','" & txt_sql(cuenta_mst) & "','" & txt_sql(prioridad) & "','" & txt_sql(lat_gps) & "','" & txt_sql(lon_gps) & "','" & txt_sql(receptor) & "','" & txt_sql(linea) & "','" & txt_sql(id_disp_gps) & "')")
+                    Else
+                        If id_disp_gps <> "" Then
+                            dbs.Execute("update gps_reg set cuenta_mst = '" & txt_sql(cuenta_mst) & "',nom_cuenta = '" & txt_sql(nom_cuenta) & "',num_part = '" & txt_sql(num_part) & "',particion = '" & txt_sql(particion) & "', fecha = '" & txt_sql(fecha_mon) & "',hora = '" & Format(DateTime.Parse(hora_mon), "HH:mm:ss") & "',fecha_d = '" & txt_sql(fecha_gps) & "',hora_d = '" & Format(DateTime.Parse(hora_gps), "HH:mm:ss") & "',latitud = '" & txt_sql(lat_gps) & "',longitud = '" & txt_sql(lon_gps) & "',tipo = '" & txt_sql(tipo) & "',codigo = '" & txt_sql(codigo) & "', descripcion = '" & txt_sql(descripcion) & "', id_disp = '" & txt_sql(id_disp_gps) & "' where  id_disp = '" & txt_sql(id_disp_gps) & "'")
+                        Else
+                            dbs.Execute("update gps_reg set  cuenta_mst = '" & txt_sql(cuenta_mst) & "',nom_cuenta = '" & txt_sql(nom_cuenta) & "',num_part = '" & txt_sql(num_part) & "',particion = '" & txt_sql(particion) & "', fecha = '" & txt_sql(fecha_mon) & "',hora = '" & Format(DateTime.Parse(hora_mon), "HH:mm:ss") & "',fecha_d = '" & txt_sql(fecha_gps) & "',hora_d = '" & Format(DateTime.Parse(hora_gps), "HH:mm:ss") & "',latitud = '" & txt_sql(lat_gps) & "',longitud = '" & txt_sql(lon_gps) & "',tipo = '" & txt_sql(tipo) & "',codigo = '" & txt_sql(codigo) & "', descripcion = '" & txt_sql(descripcion) & "', id_disp = '" & txt_sql(id_disp_gps) & "' where cuenta_mst = '" & txt_sql(cuenta_mst) & "'")
+                        End If
+
+                    End If
+                Finally
+                    If rs_est.State > 0 Then
+                        rs_est.Close()
+                    End If
+                End Try
                 ' A GPS history entry is appended on every position report, whether the row above
                 ' was inserted or updated.
                 hist_dat_gps(New String() {cuenta_mst, num_part, nom_cuenta, particion, hora_gps, fecha_gps, lat_gps, lon_gps, codigo, tipo, descripcion, prioridad, receptor, linea, id_disp_gps, Nothing})
