@@ -60,16 +60,19 @@ Partial Module Module2_1
             Dim schema_name As String = "hst_Tellatra"
             Dim rs11 As New ADODB.RecordsetClass
             rs11.Open("select schema_name from schemata WHERE schema_name = '" & schema_name & "'", base_ver)
-            If (rs11.EOF = True) Then
-                ' If crear_basdat returns False, carga_db is not called for conn, and the inner
-                ' Try blocks below catch the statements that fail.
-                If (crear_basdat(base_ver, schema_name)) Then
+            Try
+                If (rs11.EOF = True) Then
+                    ' If crear_basdat returns False, carga_db is not called for conn, and the inner
+                    ' Try blocks below catch the statements that fail.
+                    If (crear_basdat(base_ver, schema_name)) Then
+                        carga_db(conn, schema_name)
+                    End If
+                Else
                     carga_db(conn, schema_name)
                 End If
-            Else
-                carga_db(conn, schema_name)
-            End If
-            rs11.Close()
+            Finally
+                rs11.Close()
+            End Try
 
             Try
                 ' "if not exists" makes repeat calls harmless, and "id serial" numbers the rows
@@ -224,12 +227,13 @@ Partial Module Module2_1
                 ' id_, hora_d and fecha_d get hora_mon and fecha_mon, and despacho gets fecha_mon
                 ' and hora_mon.
                 cmd_hst.CommandText = "insert into " & tabla_hist_id(cuenta_) & " " & "(cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,comentario,opr,receptor,linea,clacificar," & "fecha_organizacion,hora_organizacion,fecha_recepcion,hora_recepcion,fecha_despacho,hora_despacho,centro_costos) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)"
-                For Each valor_hst As Object In New Object() {cuenta_, fecha_hist_dat, particion_num_, hora_hist_dat, par_, tipo_, id_, codigo_, descip_, num_part_, hora_mon, fecha_mon, comentario_, comentario_eve1, receptor_, linea_, comentario_eve1, fecha_hist_dat, hora_hist_dat, fecha_hist_dat, hora_hist_dat, fecha_mon, hora_mon, cent_cost}
+                For Each valor_hst As Object In New Object() {cuenta_, fecha_hist_dat, particion_num_, If(hora_hist_dat = "", CObj(DBNull.Value), hora_hist_dat), par_, tipo_, id_, codigo_, descip_, num_part_, hora_mon, fecha_mon, comentario_, comentario_eve1, receptor_, linea_, comentario_eve1, fecha_hist_dat, hora_hist_dat, fecha_hist_dat, hora_hist_dat, fecha_mon, hora_mon, cent_cost}
                     Dim texto_hst As String = Convert.ToString(valor_hst)
                     ' Every value is sent as text. The size is at least 1 because ADO does not
                     ' accept size 0 for a variable-length parameter. A Nothing value becomes an
-                    ' empty string.
-                    cmd_hst.Parameters.Append(cmd_hst.CreateParameter("", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Math.Max(1, texto_hst.Length), texto_hst))
+                    ' empty string; DBNull, an empty hora_hist_dat, is sent as NULL, since the TIME
+                    ' column hora refuses empty text.
+                    cmd_hst.Parameters.Append(cmd_hst.CreateParameter("", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Math.Max(1, texto_hst.Length), If(TypeOf valor_hst Is DBNull, valor_hst, texto_hst)))
                 Next
                 ' Option 1 is adCmdText.
                 cmd_hst.Execute(, , 1)
