@@ -62,6 +62,7 @@ Partial Module Module2_1
         vec_url(1) = ""
         vec_url(2) = ""
         Dim recordsetAutotest As New Recordset
+        Dim recordsetDispositivo As Recordset = Nothing
         Dim cam_m1_ip As String
         cam_m1_ip = ""
         Try
@@ -188,7 +189,7 @@ Partial Module Module2_1
                 End If
                 records_em.Close()
                 thread_sms_whats = New System.Threading.Thread(AddressOf verifica_group_sms_mail_notify)
-                thread_sms_whats.Start(New String() {cuenta_mst, na, particion, evento, prioridad, codigo, descrip & " - (" & tipo & ")", num_part, tipo, longitud, latitud, vec_url(0), vec_url(1), vec_url(2), Nothing})
+                thread_sms_whats.Start(New String() {cuenta_mst, na, particion, evento, prioridad, codigo, descrip & razon & " - (" & tipo & ")", num_part, tipo, longitud, latitud, vec_url(0), vec_url(1), vec_url(2), Nothing})
 
 
             End If
@@ -196,7 +197,7 @@ registro_gps:
             ' GPS is stored only when a longitude came with the event. The row is keyed by id_disp
             ' when present, otherwise by cuenta_mst.
             If longitud <> "" Then
-                Dim recordsetDispositivo As New Recordset
+                recordsetDispositivo = New Recordset
                 If id_disp <> "" Then
                     recordsetDispositivo.Open(comando_cid("select id_disp from gps_reg where id_disp = ?", id_disp), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                 Else
@@ -264,6 +265,12 @@ verifica_autotest:
                     recordsetAutotest.Close()
                 End If
                 recordsetAutotest = Nothing
+            End If
+            If Not recordsetDispositivo Is Nothing Then
+                If recordsetDispositivo.State > 0 Then
+                    recordsetDispositivo.Close()
+                End If
+                recordsetDispositivo = Nothing
             End If
             eventlog_control.WriteEntry("Alarm CID modulo 2 - " & ex.Message)
             errors_log(ex.Message, "Servidor - Module2.1 - hist_dat_gps" & cuenta_mst & " - " & na & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
