@@ -12,8 +12,8 @@ Partial Module Module2_1
     ''' <summary>
     ''' Looks up the tracker tag, then either queues the event and starts a background SMS/WhatsApp
     ''' send, or writes an automatic-dispatch history entry when the station is listed as disabled.
-    ''' Every path returns False, including after a caught error, where the function ends without a
-    ''' Return and yields the Boolean default.
+    ''' Returns True once the event is handled; after a caught error the function ends without a
+    ''' Return and yields the Boolean default False.
     ''' </summary>
     Private Function baston_gprs(ByVal cuenta_bt_gprs_m1 As String, _
                              ByVal nom_cuenta_bt_gprs_m1 As String, ByVal num_part_bt_gprs_m1 As String, ByVal codigo_bt_gprs_m1 As String, _
@@ -23,20 +23,21 @@ Partial Module Module2_1
                              ByVal prioridad_bt_gprs_m1 As String, ByVal descripcion_bt_gprs_m1 As String, ByVal particion_bt_gprs_m1 As String, _
                              ByVal canal_bt_gprs_m1 As String, ByVal procedimiento_bt_gprs_m1 As String, ByVal receptor_bt_gprs_m1 As String, ByVal linea_bt_gprs_m1 As String, ByVal no_busca_zona_bt_gprs_m1 As String, _
                              ByVal fecha_g_bt_gprs_m1 As String, ByVal hora_g_bt_gprs_m1 As String, ByVal longitud_bt_gprs_m1 As String, ByVal latitud_bt_gprs_m1 As String) As Boolean
-        ' Declared before the Try because it is opened inside one branch and released after that
-        ' branch in two places.
+        ' Declared before the Try so that the recordsets can also be released when the Try ends,
+        ' whether or not it failed.
         Dim deshabilita_rs As ADODB.Recordset = Nothing
+        Dim tag_gprs_rs As ADODB.Recordset = Nothing
         Try
             '************************************************************************************************
-            Dim tag_gprs_rs As New ADODB.Recordset
+            tag_gprs_rs = New ADODB.Recordset
             'Busca id asignado a tag_gprs
             tag_gprs_rs.Open("select * from tag_gprs where  tag = '" & Replace(tag_gprs_m1, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' A tag with no row in tag_gprs goes to the Else branch, which still queues the event
             ' but without a tag name.
             If Not tag_gprs_rs.EOF Then
                 ' With And both sides are evaluated, and a DBNull name turns to an empty string
-                ' through ToString. A tag row with a null or empty name therefore queues nothing,
-                ' logs nothing and sends nothing.
+                ' through ToString. A tag row with a null or empty name is therefore queued
+                ' without a tag name, as an unknown tag is, and nothing is sent.
                 If Not IsDBNull(tag_gprs_rs!nombre.Value) And tag_gprs_rs!nombre.Value.ToString <> "" Then
                     '############ si encuentra un id procede a verificar el tipo de notificacion, sms, whats ta
                     '__________________ si la zona esta en cancelacion automatica muy util si se va a efecutar mantenimientos
@@ -54,9 +55,10 @@ Partial Module Module2_1
                             ' and the channel is appended to the code the same way.
                             temp_dat_id_m1(New String() {cuenta_bt_gprs_m1, nom_cuenta_bt_gprs_m1, particion_bt_gprs_m1, tipo_bt_gprs_m1, prioridad_bt_gprs_m1, codigo_bt_gprs_m1 + " - (" & canal_bt_gprs_m1 & ")", descripcion_bt_gprs_m1 & " - " & tag_gprs_rs!nombre.Value.ToString & " - (" & us_zn_bt_gprs_m1 & ")", num_part_bt_gprs_m1, num_est_bt_gprs_m1, "", procedimiento_bt_gprs_m1, receptor_bt_gprs_m1, linea_bt_gprs_m1, "", Nothing})
                         Catch Exception As Exception
-                            ' A failure to queue is dropped without logging, unlike the untagged
-                            ' path below, and the notification is still sent.
+                            ' A failure to queue is logged, as on the untagged path below, and
+                            ' the notification is still sent.
                             Err.Clear()
+                            errors_log(Exception.Message, "Servidor - Module2.1 - BastronGprs TempId")
 
                         End Try
                         '_____________________ Manda SMS o Whatsapp________________________
@@ -103,6 +105,13 @@ Partial Module Module2_1
                         End If
                         deshabilita_rs = Nothing
                     End If
+                Else
+                    Try
+                        temp_dat_id_m1(New String() {cuenta_bt_gprs_m1, nom_cuenta_bt_gprs_m1, particion_bt_gprs_m1, tipo_bt_gprs_m1, prioridad_bt_gprs_m1, codigo_bt_gprs_m1 + " - (" & canal_bt_gprs_m1 & ")", descripcion_bt_gprs_m1 & " - (" & us_zn_bt_gprs_m1 & ")", num_part_bt_gprs_m1, num_est_bt_gprs_m1, "", procedimiento_bt_gprs_m1, receptor_bt_gprs_m1, linea_bt_gprs_m1, "", Nothing})
+                    Catch Exception As Exception
+                        Err.Clear()
+                        errors_log(Exception.Message, "Servidor - Module2.1 - BastronGprs TempId")
+                    End Try
                 End If
                 If deshabilita_rs IsNot Nothing Then
                     If deshabilita_rs.State > 0 Then
@@ -128,12 +137,25 @@ Partial Module Module2_1
                 tag_gprs_rs = Nothing
             End If
             '_____________________ Salida_____________
-            Return False
+            Return True
         Catch ex As Exception
             Err.Clear()
             ' The log message carries the account, partition, code and description, so a failed
             ' event can be traced.
             errors_log(ex.Message, "Servidor - Module2.1 - GRPS Event" & cuenta_bt_gprs_m1 & " - " & nom_cuenta_bt_gprs_m1 & " num_part: " & num_part_bt_gprs_m1 & " codigo: " & codigo_bt_gprs_m1 & " particion:" & particion_bt_gprs_m1 & " descrip: " & descripcion_bt_gprs_m1)
+        Finally
+            If tag_gprs_rs IsNot Nothing Then
+                If tag_gprs_rs.State > 0 Then
+                    tag_gprs_rs.Close()
+                End If
+                tag_gprs_rs = Nothing
+            End If
+            If deshabilita_rs IsNot Nothing Then
+                If deshabilita_rs.State > 0 Then
+                    deshabilita_rs.Close()
+                End If
+                deshabilita_rs = Nothing
+            End If
         End Try
     End Function
 
