@@ -3,16 +3,17 @@ Imports System.ServiceProcess
 Partial Module Module2_1
 
     Private Function baston_gprs(ByVal cuenta_bt_gprs_m1 As String, ByVal nom_cuenta_bt_gprs_m1 As String, ByVal num_part_bt_gprs_m1 As String, ByVal codigo_bt_gprs_m1 As String, ByVal us_zn_bt_gprs_m1 As String, ByVal tag_gprs_m1 As String, ByVal num_est_bt_gprs_m1 As String, ByVal tipo_bt_gprs_m1 As String, ByVal prioridad_bt_gprs_m1 As String, descripcion_bt_gprs_m1 As String, ByVal particion_bt_gprs_m1 As String, ByVal canal_bt_gprs_m1 As String, ByVal procedimiento_bt_gprs_m1 As String, ByVal receptor_bt_gprs_m1 As String, ByVal linea_bt_gprs_m1 As String, ByVal no_busca_zona_bt_gprs_m1 As String, ByVal fecha_g_bt_gprs_m1 As String, hora_g_bt_gprs_m1 As String, longitud_bt_gprs_m1 As String, latitud_bt_gprs_m1 As String) As Boolean
-        Dim rs_from_deshabilita_est As ADODB.Recordset
+        Dim rs_from_deshabilita_est As ADODB.Recordset = Nothing
+        Dim rs_user As ADODB.Recordset = Nothing
         Try
 
-            Dim rs_user As New ADODB.Recordset
+            rs_user = New ADODB.Recordset
             ' Single quotes are doubled so the tag stays one SQL string literal, e.g. a'b becomes
             ' a''b. Only the first matching row is read.
             rs_user.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m1, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs_user.EOF <> True Then
-                ' With no owner name, nothing is queued, alerted or written to history for this
-                ' event.
+                ' With no owner name, the event is queued without a name, as an unknown tag is,
+                ' and nothing is alerted or written to history.
                 If IsDBNull(rs_user("nombre").Value) = False And rs_user("nombre").Value.ToString <> "" Then
                     'Verificamos que el estado este para ser reportado
                     rs_from_deshabilita_est = New ADODB.Recordset
@@ -22,12 +23,13 @@ Partial Module Module2_1
                     If rs_from_deshabilita_est.EOF = True Then
 
                         Try
-                            ' If queueing fails, the error is dropped without logging and the
-                            ' SMS/WhatsApp alerts still go out.
+                            ' If queueing fails, the error is logged and the SMS/WhatsApp
+                            ' alerts still go out.
                             temp_dat_id_m1(New String() {cuenta_bt_gprs_m1, nom_cuenta_bt_gprs_m1, particion_bt_gprs_m1, tipo_bt_gprs_m1, prioridad_bt_gprs_m1, codigo_bt_gprs_m1 & " - (" & canal_bt_gprs_m1 & ")", descripcion_bt_gprs_m1 & " - " & rs_user("nombre").Value.ToString & " - (" & us_zn_bt_gprs_m1 & ")", num_part_bt_gprs_m1, num_est_bt_gprs_m1, "", procedimiento_bt_gprs_m1, receptor_bt_gprs_m1, linea_bt_gprs_m1, "", Nothing})
 
                         Catch ex As Exception
                             Err.Clear()
+                            errors_log(ex.Message, "Servidor - Module2.1 - BastronGprs TempId")
                         End Try
 
                         ' Sixteen slots, filled 0 to 14, so slot 15 stays Nothing. Positions are
@@ -70,6 +72,13 @@ Partial Module Module2_1
                         rs_from_deshabilita_est = Nothing
                     End If
 
+                Else
+                    Try
+                        temp_dat_id_m1(New String() {cuenta_bt_gprs_m1, nom_cuenta_bt_gprs_m1, particion_bt_gprs_m1, tipo_bt_gprs_m1, prioridad_bt_gprs_m1, codigo_bt_gprs_m1 & " - (" & canal_bt_gprs_m1 & ")", descripcion_bt_gprs_m1 & " - (" & us_zn_bt_gprs_m1 & ")", num_part_bt_gprs_m1, num_est_bt_gprs_m1, "", procedimiento_bt_gprs_m1, receptor_bt_gprs_m1, linea_bt_gprs_m1, "", Nothing})
+                    Catch ex As Exception
+                        Err.Clear()
+                        errors_log(ex.Message, "Servidor - Module2.1 - BastronGprs TempId")
+                    End Try
                 End If
                 ' This also covers the empty-name path, where the recordset was never opened and
                 ' is still Nothing.
@@ -96,11 +105,23 @@ Partial Module Module2_1
                 rs_user = Nothing
             End If
 
-            ' The result is False on every path, including after a logged exception.
-            baston_gprs = False
+            ' The result is True once the event is handled and False after a logged exception.
+            baston_gprs = True
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.1 - GRPS Event" & cuenta_bt_gprs_m1 & " - " & nom_cuenta_bt_gprs_m1 & " num_part: " & num_part_bt_gprs_m1 & " codigo: " & codigo_bt_gprs_m1 & " particion:" & particion_bt_gprs_m1 & " descrip: " & descripcion_bt_gprs_m1)
+            If Not rs_from_deshabilita_est Is Nothing Then
+                If rs_from_deshabilita_est.State > 0 Then
+                    rs_from_deshabilita_est.Close()
+                End If
+                rs_from_deshabilita_est = Nothing
+            End If
+            If Not rs_user Is Nothing Then
+                If rs_user.State > 0 Then
+                    rs_user.Close()
+                End If
+                rs_user = Nothing
+            End If
         End Try
     End Function
 
