@@ -106,42 +106,61 @@ Partial Module Module2_1
                 ' Each correos_conf row is one address. It gets a row only when correos_tipo links
                 ' its id to this event type for the account, so an address listed twice gets two
                 ' rows.
-                rec02.Open(crea_comando_param("select * from correos_conf where cuenta = ?", cuenta_tsk), , 2, 1)
-                While Not rec02.EOF
-                    Dim rec03 As New Recordset
-                    rec03.Open(crea_comando_param("select * from correos_tipo where cuenta = ? and id_mail = ? and tipo = ?", cuenta_tsk, rec02.Fields("id").Value.ToString, tipo_tsk), , 2, 1)
-                    If Not rec03.EOF Then
-                        ' The command is built and executed at once; its values bind in order to
-                        ' the thirteen ? markers, and the stored url_cam is the relative path of
-                        ' the snapshot.
-                        crea_comando_param("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora,url_cam) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?)", cuenta_tsk, nom_ct_tsk, part_final_tsk, tipo_tsk, num_evt_tsk, cod_cod_tsk, descrip_tsk, part_tsk, link_maps, rec02.Fields("mail").Value.ToString, fecha_mon, hora_mon, "/images/" + filename_img_url).Execute()
-                    End If
-                    rec03.Close()
-                    rec02.MoveNext()
-                End While
-                rec02.Close()
-                rec02 = Nothing
+                Try
+                    rec02.Open(crea_comando_param("select * from correos_conf where cuenta = ?", cuenta_tsk), , 2, 1)
+                    While Not rec02.EOF
+                        Dim rec03 As New Recordset
+                        Try
+                            rec03.Open(crea_comando_param("select * from correos_tipo where cuenta = ? and id_mail = ? and tipo = ?", cuenta_tsk, rec02.Fields("id").Value.ToString, tipo_tsk), , 2, 1)
+                            If Not rec03.EOF Then
+                                ' The command is built and executed at once; its values bind in order to
+                                ' the thirteen ? markers, and the stored url_cam is the relative path of
+                                ' the snapshot.
+                                crea_comando_param("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora,url_cam) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?)", cuenta_tsk, nom_ct_tsk, part_final_tsk, tipo_tsk, num_evt_tsk, cod_cod_tsk, descrip_tsk, part_tsk, link_maps, rec02.Fields("mail").Value.ToString, fecha_mon, hora_mon, "/images/" + filename_img_url).Execute()
+                            End If
+                            rec03.Close()
+                        Finally
+                            If rec03.State = ObjectStateEnum.adStateOpen Then rec03.Close()
+                        End Try
+                        rec02.MoveNext()
+                    End While
+                    rec02.Close()
+                    rec02 = Nothing
+                Finally
+                    If rec02 IsNot Nothing AndAlso rec02.State = ObjectStateEnum.adStateOpen Then rec02.Close()
+                End Try
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servidor - Module2.1 - verifica_group_sms_mail_notify Correo" & cuenta_tsk & " - " & nom_ct_tsk & " num_part: " & part_tsk & " codigo: " & cod_cod_tsk & " particion:" & part_final_tsk & " descrip: " & descrip_tsk)
             End Try
 
 
-            ' SMS has no Try of its own. An exception here goes to the outer Catch and skips the
-            ' messaging step and all group notifications.
+            ' SMS has its own Try, so a failure here is logged and the messaging step and group
+            ' notifications still run.
             Dim rec01 As New Recordset
-            rec01.Open(crea_comando_param("select * from sms_msj_conf where cuenta = ?", cuenta_tsk), , 2, 1)
-            While Not rec01.EOF
-                Dim rec02 As New Recordset
-                rec02.Open(crea_comando_param("select * from sms_msj_tipo where cuenta = ? and id_sms = ? and tipo = ?", cuenta_tsk, rec01.Fields("id").Value.ToString, tipo_tsk), , 2, 1)
-                If Not rec02.EOF Then
-                    ' sms_msj receives the number, port and map link but not the snapshot path.
-                    sms_msj(cuenta_tsk, nom_ct_tsk, part_final_tsk, tipo_tsk, num_evt_tsk, cod_cod_tsk, descrip_tsk, part_tsk, rec01.Fields("num_sms").Value.ToString, rec01.Fields("puerto").Value.ToString, link_maps)
-                End If
-                rec02.Close()
-                rec01.MoveNext()
-            End While
-            rec01.Close()
+            Try
+                rec01.Open(crea_comando_param("select * from sms_msj_conf where cuenta = ?", cuenta_tsk), , 2, 1)
+                While Not rec01.EOF
+                    Dim rec02 As New Recordset
+                    Try
+                        rec02.Open(crea_comando_param("select * from sms_msj_tipo where cuenta = ? and id_sms = ? and tipo = ?", cuenta_tsk, rec01.Fields("id").Value.ToString, tipo_tsk), , 2, 1)
+                        If Not rec02.EOF Then
+                            ' sms_msj receives the number, port and map link but not the snapshot path.
+                            sms_msj(cuenta_tsk, nom_ct_tsk, part_final_tsk, tipo_tsk, num_evt_tsk, cod_cod_tsk, descrip_tsk, part_tsk, rec01.Fields("num_sms").Value.ToString, rec01.Fields("puerto").Value.ToString, link_maps)
+                        End If
+                        rec02.Close()
+                    Finally
+                        If rec02.State = ObjectStateEnum.adStateOpen Then rec02.Close()
+                    End Try
+                    rec01.MoveNext()
+                End While
+                rec01.Close()
+            Catch ex As Exception
+                Err.Clear()
+                errors_log(ex.Message, "Servidor - Module2.1 - verifica_group_sms_mail_notify SMS" & cuenta_tsk & " - " & nom_ct_tsk & " num_part: " & part_tsk & " codigo: " & cod_cod_tsk & " particion:" & part_final_tsk & " descrip: " & descrip_tsk)
+            Finally
+                If rec01.State = ObjectStateEnum.adStateOpen Then rec01.Close()
+            End Try
             rec01 = Nothing
 
 
@@ -248,8 +267,9 @@ Partial Module Module2_1
                     errors_log(ex.Message, "Servicio Eventos - Module2.1 - verifica_group_sms_mail_notify - grupo sms" & cuenta_tsk & " - " & nom_ct_tsk & " num_part: " & part_tsk & " codigo: " & cod_cod_tsk & " particion:" & part_final_tsk & " descrip: " & descrip_tsk)
                 End Try
 
+                Dim rec05 As New Recordset
+                Dim rec06 As Recordset = Nothing
                 Try
-                    Dim rec05 As New Recordset
                     rec05.Open(crea_comando_param("select * from whats_msj_group_conf where grupo = ?", rec10.Fields("nombre").Value.ToString), , 2, 1)
                     While Not rec05.EOF
 
@@ -272,7 +292,7 @@ Partial Module Module2_1
                             End If
                         End If
 
-                        Dim rec06 As New Recordset
+                        rec06 = New Recordset
                         rec06.Open(crea_comando_param("select * from whats_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", rec10.Fields("nombre").Value.ToString, rec05.Fields("id").Value.ToString, tipo_tsk), , 2, 1)
                         If Not rec06.EOF Then
                             ' Unlike the account-level step, this insert has no Try of its own. A
@@ -291,6 +311,8 @@ Partial Module Module2_1
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.1 - verifica_group_sms_mail_notify - grupo whats" & cuenta_tsk & " - " & nom_ct_tsk & " num_part: " & part_tsk & " codigo: " & cod_cod_tsk & " particion:" & part_final_tsk & " descrip: " & descrip_tsk)
+                    If rec06 IsNot Nothing AndAlso rec06.State = ObjectStateEnum.adStateOpen Then rec06.Close()
+                    If rec05 IsNot Nothing AndAlso rec05.State = ObjectStateEnum.adStateOpen Then rec05.Close()
                 End Try
 
 
