@@ -96,10 +96,14 @@ Partial Module Module2_1
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servidor - Module2.1 - verifica_group_sms_mail_notify Correo" & cta_sms1 & " - " & descripcion & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descript_ev_sms)
+            Finally
+                If rs14 IsNot Nothing AndAlso rs14.State <> ADODB.ObjectStateEnum.adStateClosed Then rs14.Close()
+                If rs9 IsNot Nothing AndAlso rs9.State <> ADODB.ObjectStateEnum.adStateClosed Then rs9.Close()
             End Try
 
-            ' Account SMS has no Try of its own. An exception here jumps to the outer Catch and
-            ' skips WhatsApp and all group notifications.
+            ' Account SMS has its own Try, so a failure here is logged and WhatsApp and group
+            ' notifications still run.
+            Try
             rs2 = New ADODB.Recordset
             rs2.Open("select * from sms_msj_conf where cuenta = '" & sql_texto(cta_sms1) & "'", dbs, 2, 1)
             While Not rs2.EOF
@@ -115,6 +119,13 @@ Partial Module Module2_1
             End While
             rs2.Close()
             rs2 = Nothing
+            Catch ex As Exception
+                Err.Clear()
+                errors_log(ex.Message, "Servidor - Module2.1 - verifica_group_sms_mail_notify SMS" & cta_sms1 & " - " & descripcion & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descript_ev_sms)
+            Finally
+                If rs6 IsNot Nothing AndAlso rs6.State <> ADODB.ObjectStateEnum.adStateClosed Then rs6.Close()
+                If rs2 IsNot Nothing AndAlso rs2.State <> ADODB.ObjectStateEnum.adStateClosed Then rs2.Close()
+            End Try
 
             Try
                 rs3 = New ADODB.Recordset
@@ -245,6 +256,9 @@ Partial Module Module2_1
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.1 - verifica_group_sms_mail_notify - grupo whats" & cta_sms1 & " - " & descripcion & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descript_ev_sms)
+                Finally
+                    If rs7 IsNot Nothing AndAlso rs7.State <> ADODB.ObjectStateEnum.adStateClosed Then rs7.Close()
+                    If rs3 IsNot Nothing AndAlso rs3.State <> ADODB.ObjectStateEnum.adStateClosed Then rs3.Close()
                 End Try
                 rs8.MoveNext()
             End While
