@@ -51,15 +51,14 @@ Partial Module Module2_1
 
         ' Convierte toda la fecha actual a UTC
         timeUtc = timeUtc.ToUniversalTime
-        ' Converting to UTC and back again gives local time once more. The formatted string is
-        ' then parsed back into a Date.
-        date_sql = Format(timeUtc.ToLocalTime, "dd/MM/yyyy")
+        ' Converting to UTC and back again gives local time once more.
+        date_sql = timeUtc.ToLocalTime
 
         timeUtc = Now
         ' Convierte toda la fecha actual a UTC
         timeUtc = timeUtc.ToUniversalTime
         ' Now is read a second time for the hour, separately from the date.
-        hour_sql = Format(timeUtc.ToLocalTime, "HH:mm:ss")
+        hour_sql = timeUtc.ToLocalTime
 
 
         ' The link is built only when both coordinates are non-empty; otherwise the url column
@@ -96,6 +95,8 @@ Partial Module Module2_1
             ' Resets the VB Err object so that later Err checks elsewhere do not see this failure.
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.1 - SendSmsWhatsGroupGprs Correo" & cuenta & " - " & group_nom & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+            If rs_correo_tipo IsNot Nothing AndAlso rs_correo_tipo.State > 0 Then rs_correo_tipo.Close()
+            If rs_correo_g IsNot Nothing AndAlso rs_correo_g.State > 0 Then rs_correo_g.Close()
         End Try
 
         'SMS
@@ -118,6 +119,8 @@ Partial Module Module2_1
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.1 - SendSmsWhatsGroupGprs SMS" & cuenta & " - " & group_nom & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+            If rs_msj_sms_tag_gprs_tipo IsNot Nothing AndAlso rs_msj_sms_tag_gprs_tipo.State > 0 Then rs_msj_sms_tag_gprs_tipo.Close()
+            If rs_sms_m IsNot Nothing AndAlso rs_sms_m.State > 0 Then rs_sms_m.Close()
         End Try
 
 
@@ -158,6 +161,8 @@ Partial Module Module2_1
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.1 - SendSmsWhatsGroupGprs Whats" & cuenta & " - " & group_nom & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+            If rs_msj_whats_tag_gprs_tipo IsNot Nothing AndAlso rs_msj_whats_tag_gprs_tipo.State > 0 Then rs_msj_whats_tag_gprs_tipo.Close()
+            If rs_whats_m IsNot Nothing AndAlso rs_whats_m.State > 0 Then rs_whats_m.Close()
         End Try
 
 
@@ -196,6 +201,9 @@ Partial Module Module2_1
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.1 - SendSmsWhatsGroupGprs CorreoGrupo" & cuenta & " - " & group_nom & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rs_tag_conf IsNot Nothing AndAlso rs_tag_conf.State > 0 Then rs_tag_conf.Close()
+                    If rs_correo_tipo IsNot Nothing AndAlso rs_correo_tipo.State > 0 Then rs_correo_tipo.Close()
+                    If rs_correo_g IsNot Nothing AndAlso rs_correo_g.State > 0 Then rs_correo_g.Close()
                 End Try
                 'SMS
                 Try
@@ -222,6 +230,9 @@ Partial Module Module2_1
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.1 - SendSmsWhatsGroupGprs SmsGrupo" & cuenta & " - " & group_nom & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rs_tag_conf IsNot Nothing AndAlso rs_tag_conf.State > 0 Then rs_tag_conf.Close()
+                    If rs_msj_sms_tag_gprs_tipo IsNot Nothing AndAlso rs_msj_sms_tag_gprs_tipo.State > 0 Then rs_msj_sms_tag_gprs_tipo.Close()
+                    If rs_sms_m IsNot Nothing AndAlso rs_sms_m.State > 0 Then rs_sms_m.Close()
                 End Try
                 'WHATSAPP
                 Try
@@ -263,6 +274,9 @@ Partial Module Module2_1
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.1 - SendSmsWhatsGroupGprs WhatsGrupo" & cuenta & " - " & group_nom & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rs_tag_conf IsNot Nothing AndAlso rs_tag_conf.State > 0 Then rs_tag_conf.Close()
+                    If rs_msj_whats_tag_gprs_tipo IsNot Nothing AndAlso rs_msj_whats_tag_gprs_tipo.State > 0 Then rs_msj_whats_tag_gprs_tipo.Close()
+                    If rs_whats_m IsNot Nothing AndAlso rs_whats_m.State > 0 Then rs_whats_m.Close()
                 End Try
                 rs.MoveNext()
             Loop
@@ -272,6 +286,7 @@ Partial Module Module2_1
             ' remaining groups.
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.1 - SendSmsWhatsGroupGprs Grupos" & cuenta & " - " & group_nom & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+            If rs IsNot Nothing AndAlso rs.State > 0 Then rs.Close()
         End Try
 
     End Sub
