@@ -197,6 +197,10 @@ Partial Module Module2_1
             rsTemp_CDB.Close()
             rsTemp_CDB = Nothing
         Catch ex As Exception
+            If Not rsTemp_CDB Is Nothing Then
+                If rsTemp_CDB.State > 0 Then rsTemp_CDB.Close()
+                rsTemp_CDB = Nothing
+            End If
             Err.Clear()
             errors_log(ex.Message, "Servicio Eventos - Module2.1 - sms_msj-1 al 6" & cuenta_sms_msj_m1 & " - " & nom_cuenta_sms_msj_m1 & " num_part: " & num_part_sms_msj_m1 & " codigo: " & codigo_sms_msj_m1 & " particion:" & particion_sms_msj_m1 & " descrip: " & descripcion_sms_msj_m1)
         End Try
