@@ -96,7 +96,7 @@ Partial Module Module2_1
                                     End If
 
                                     'si el dia es uno, el activo 1 es igual a 1 boolean y la hora de apertura es mayor que la hora local es para fuera de apertura
-                                    If IsDBNull(rs.Fields("lun_ap1").Value) Or Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap_1 > hora_local_c Or cie_1 < hora_local_c Then
+                                    If IsDBNull(rs.Fields("lun_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") OrElse ap_1 > hora_local_c OrElse cie_1 < hora_local_c Then
 
                                         ' This is reached only when the condition above held. If
                                         ' activo2 is null, the exit below is never taken and the
@@ -122,6 +122,9 @@ Partial Module Module2_1
                                         rs = Nothing
                                         Return True
                                     End If
+                                    rs.Close()
+                                    rs = Nothing
+                                    Return False
 
                                 Catch ex As Exception
                                     ' Err.Clear resets the VB Err object alongside this structured
@@ -162,14 +165,14 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    ' Or evaluates every operand, so a null mar_ap1 makes
-                                    ' DateTime.Parse receive the empty text from DBNull.ToString
-                                    ' and throw; the Catch logs it and this window does not return
-                                    ' True. Otherwise the test holds for a midnight opening, a
+                                    ' OrElse stops at the first operand that holds, so a null
+                                    ' mar_ap1 makes the test hold without DateTime.Parse ever
+                                    ' receiving the empty text from DBNull.ToString.
+                                    ' Otherwise the test holds for a midnight opening, a
                                     ' time before ap_1 or a time after cie_1. Example: ap_1
                                     ' 08:00:00, cie_1 12:00:00 and 13:00:00 now make cie_1 <
                                     ' hora_local_c true.
-                                    If IsDBNull(rs.Fields("mar_ap1").Value) Or Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap_1 > hora_local_c Or cie_1 < hora_local_c Then
+                                    If IsDBNull(rs.Fields("mar_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") OrElse ap_1 > hora_local_c OrElse cie_1 < hora_local_c Then
 
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
@@ -189,6 +192,9 @@ Partial Module Module2_1
                                         rs = Nothing
                                         Return True
                                     End If
+                                    rs.Close()
+                                    rs = Nothing
+                                    Return False
 
                                 Catch ex As Exception
                                     Err.Clear()
@@ -233,7 +239,7 @@ Partial Module Module2_1
                                     ' produced rather than mie_ap1 itself, while the null and
                                     ' midnight tests in the same condition still read mie_ap1
                                     ' directly.
-                                    If IsDBNull(rs.Fields("mie_ap1").Value) Or Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap_1 > hora_local_c Or cie_1 < hora_local_c Then
+                                    If IsDBNull(rs.Fields("mie_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") OrElse ap_1 > hora_local_c OrElse cie_1 < hora_local_c Then
 
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             ' activo2 is read again from the same row rather than
@@ -252,6 +258,9 @@ Partial Module Module2_1
                                         rs = Nothing
                                         Return True
                                     End If
+                                    rs.Close()
+                                    rs = Nothing
+                                    Return False
 
                                 Catch ex As Exception
                                     Err.Clear()
@@ -290,7 +299,7 @@ Partial Module Module2_1
                                     ' Midnight in jue_ap1 makes the whole condition hold, so the
                                     ' day counts as outside for window 1 unless the activo2 exit
                                     ' below applies.
-                                    If IsDBNull(rs.Fields("jue_ap1").Value) Or Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap_1 > hora_local_c Or cie_1 < hora_local_c Then
+                                    If IsDBNull(rs.Fields("jue_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") OrElse ap_1 > hora_local_c OrElse cie_1 < hora_local_c Then
 
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
@@ -309,6 +318,9 @@ Partial Module Module2_1
                                         rs = Nothing
                                         Return True
                                     End If
+                                    rs.Close()
+                                    rs = Nothing
+                                    Return False
 
                                 Catch ex As Exception
                                     Err.Clear()
@@ -346,7 +358,7 @@ Partial Module Module2_1
                                     ' neither > nor < holds, so both boundary seconds count as
                                     ' inside. For example 12:00:00 now with vie_ci1 12:00:00 is
                                     ' still inside.
-                                    If IsDBNull(rs.Fields("vie_ap1").Value) Or Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap_1 > hora_local_c Or cie_1 < hora_local_c Then
+                                    If IsDBNull(rs.Fields("vie_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") OrElse ap_1 > hora_local_c OrElse cie_1 < hora_local_c Then
 
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
@@ -364,6 +376,9 @@ Partial Module Module2_1
                                         rs = Nothing
                                         Return True
                                     End If
+                                    rs.Close()
+                                    rs = Nothing
+                                    Return False
 
                                 Catch ex As Exception
                                     Err.Clear()
@@ -401,7 +416,7 @@ Partial Module Module2_1
                                     ' 13:00:00; at 08:30:00 ap_1 > hora_local_c holds, and since
                                     ' 13:00:00 is not before 08:30:00 the activo2 exit is not
                                     ' taken, so True is returned.
-                                    If IsDBNull(rs.Fields("sab_ap1").Value) Or Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap_1 > hora_local_c Or cie_1 < hora_local_c Then
+                                    If IsDBNull(rs.Fields("sab_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") OrElse ap_1 > hora_local_c OrElse cie_1 < hora_local_c Then
 
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
@@ -416,6 +431,9 @@ Partial Module Module2_1
                                         rs = Nothing
                                         Return True
                                     End If
+                                    rs.Close()
+                                    rs = Nothing
+                                    Return False
 
                                 Catch ex As Exception
                                     Err.Clear()
@@ -447,9 +465,9 @@ Partial Module Module2_1
                                     End If
 
                                     ' The dom check has the same structure as every other day,
-                                    ' including the Or that evaluates DateTime.Parse even when
+                                    ' including the OrElse that skips DateTime.Parse when
                                     ' dom_ap1 is null.
-                                    If IsDBNull(rs.Fields("dom_ap1").Value) Or Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap_1 > hora_local_c Or cie_1 < hora_local_c Then
+                                    If IsDBNull(rs.Fields("dom_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") OrElse ap_1 > hora_local_c OrElse cie_1 < hora_local_c Then
 
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
@@ -464,6 +482,9 @@ Partial Module Module2_1
                                         rs = Nothing
                                         Return True
                                     End If
+                                    rs.Close()
+                                    rs = Nothing
+                                    Return False
 
                                 Catch ex As Exception
                                     Err.Clear()
@@ -515,7 +536,7 @@ Partial Module Module2_1
                                     ' allowance; at 15:00:00 neither comparison holds and the
                                     ' function goes on to return False, while at 19:00:00 cie_1 <
                                     ' hora_local_c holds and True is returned.
-                                    If IsDBNull(rs.Fields("lun_ap2").Value) Or Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap_1 > hora_local_c Or cie_1 < hora_local_c Then
+                                    If IsDBNull(rs.Fields("lun_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") OrElse ap_1 > hora_local_c OrElse cie_1 < hora_local_c Then
                                         'es fuera de apertura
                                         rs.Close()
                                         rs = Nothing
@@ -553,10 +574,10 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    ' The same non-short-circuit Or applies here: a null mar_ap2
-                                    ' throws inside DateTime.Parse and ends in the Catch, logged,
-                                    ' instead of in True.
-                                    If IsDBNull(rs.Fields("mar_ap2").Value) Or Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap_1 > hora_local_c Or cie_1 < hora_local_c Then
+                                    ' The same short-circuit OrElse applies here: a null mar_ap2
+                                    ' makes the test hold before DateTime.Parse is reached, so
+                                    ' it ends in True.
+                                    If IsDBNull(rs.Fields("mar_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") OrElse ap_1 > hora_local_c OrElse cie_1 < hora_local_c Then
                                         'es fuera de apertura
                                         rs.Close()
                                         rs = Nothing
@@ -594,7 +615,7 @@ Partial Module Module2_1
                                     ' When both mie_ap2 and ret_ing_mie are unset, ap_1 still
                                     ' holds Wednesday's window 1 opening, or its
                                     ' allowance-adjusted value, from the block above.
-                                    If IsDBNull(rs.Fields("mie_ap2").Value) Or Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap_1 > hora_local_c Or cie_1 < hora_local_c Then
+                                    If IsDBNull(rs.Fields("mie_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") OrElse ap_1 > hora_local_c OrElse cie_1 < hora_local_c Then
                                         'es fuera de apertura
                                         rs.Close()
                                         rs = Nothing
@@ -632,7 +653,7 @@ Partial Module Module2_1
                                     ' Reaching this test after the window 1 Exit Try means the
                                     ' time is already past jue_ci1, so only the window 2 bounds
                                     ' decide the result.
-                                    If IsDBNull(rs.Fields("jue_ap2").Value) Or Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap_1 > hora_local_c Or cie_1 < hora_local_c Then
+                                    If IsDBNull(rs.Fields("jue_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") OrElse ap_1 > hora_local_c OrElse cie_1 < hora_local_c Then
                                         'es fuera de apertura
                                         rs.Close()
                                         rs = Nothing
@@ -669,7 +690,7 @@ Partial Module Module2_1
 
                                     ' Here too both boundary seconds count as inside, because the
                                     ' comparisons with ap_1 and cie_1 are strict.
-                                    If IsDBNull(rs.Fields("vie_ap2").Value) Or Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap_1 > hora_local_c Or cie_1 < hora_local_c Then
+                                    If IsDBNull(rs.Fields("vie_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") OrElse ap_1 > hora_local_c OrElse cie_1 < hora_local_c Then
                                         'es fuera de apertura
                                         rs.Close()
                                         rs = Nothing
@@ -704,7 +725,7 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    If IsDBNull(rs.Fields("sab_ap2").Value) Or Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap_1 > hora_local_c Or cie_1 < hora_local_c Then
+                                    If IsDBNull(rs.Fields("sab_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") OrElse ap_1 > hora_local_c OrElse cie_1 < hora_local_c Then
                                         'es fuera de apertura
                                         rs.Close()
                                         rs = Nothing
@@ -742,7 +763,7 @@ Partial Module Module2_1
                                     ' Example: dom_ap2 16:00:00 and dom_ci2 20:00:00 with no
                                     ' allowance; at 21:00:00 the closing comparison holds and True
                                     ' is returned.
-                                    If IsDBNull(rs.Fields("dom_ap2").Value) Or Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap_1 > hora_local_c Or cie_1 < hora_local_c Then
+                                    If IsDBNull(rs.Fields("dom_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") OrElse ap_1 > hora_local_c OrElse cie_1 < hora_local_c Then
                                         'es fuera de apertura
                                         rs.Close()
                                         rs = Nothing
