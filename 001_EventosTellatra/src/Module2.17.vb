@@ -98,6 +98,7 @@ Partial Module Module2
 
             Catch ex As Exception
                 Err.Clear()
+                If ADOR_m0_desh IsNot Nothing AndAlso ADOR_m0_desh.State > 0 Then ADOR_m0_desh.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.0 - particiones cuenta_desh -  " & cuenta_desh_m0 & " num_part: " & num_part_m0_desh & " codigo: " & codigo_m0_desh)
                 eventlog_control.WriteEntry("Module2.0 - particiones cuenta_desh " & codigo_m0_desh)
             End Try
@@ -115,6 +116,7 @@ Partial Module Module2
                 ADOR_desh = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If ADOR_desh IsNot Nothing AndAlso ADOR_desh.State > 0 Then ADOR_desh.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.0 - autotest cuenta_desh -  " & cuenta_desh_m0 & " num_part: " & num_part_m0_desh & " codigo: " & codigo_m0_desh)
                 eventlog_control.WriteEntry("Module2.0 - autotest cuenta_desh " & codigo_m0_desh)
             End Try
@@ -143,6 +145,7 @@ Partial Module Module2
         Dim ADOR_estab_call_m0 As Recordset
         Dim ADOR_desh_estab_call_m0 As Recordset
         Dim ADOR_evt_call0 As Recordset
+        Dim ADOR_desh_tst As Recordset = Nothing
         ADOR_estab_call_m0 = New Recordset
         ADOR_desh_estab_call_m0 = New Recordset
         ADOR_evt_call0 = New Recordset
@@ -195,7 +198,6 @@ Partial Module Module2
             ADOR_evt_call0.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "' and num_part = '" & num_part_evt_call0 & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             If ADOR_evt_call0.EOF = True Then
 
-                Dim ADOR_desh_tst As Recordset
                 ADOR_desh_tst = New Recordset
                 ADOR_desh_tst.Open("select * from deshabilita_est where numero = '" & estab_call_m0 & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                 If ADOR_desh_tst.EOF = True Then
@@ -273,7 +275,6 @@ Partial Module Module2
                 End If
                 ADOR_desh_tst.Close()
             Else
-                Dim ADOR_desh_tst As Recordset
                 ADOR_desh_tst = New Recordset
                 ADOR_desh_tst.Open("select * from deshabilita_est where numero = '" & estab_call_m0 & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                 If ADOR_desh_tst.EOF = True Then
@@ -353,6 +354,7 @@ Partial Module Module2
             ADOR_evt_call0.Close()
         Catch ex As Exception
             Err.Clear()
+            If ADOR_desh_tst IsNot Nothing AndAlso ADOR_desh_tst.State > 0 Then ADOR_desh_tst.Close()
             If ADOR_desh_estab_call_m0 IsNot Nothing Then
                 If ADOR_desh_estab_call_m0.State > 0 Then
                     ADOR_desh_estab_call_m0.Close()

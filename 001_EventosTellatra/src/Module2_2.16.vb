@@ -59,6 +59,7 @@ Partial Module Module2_2
                 rs_part_desh_m2 = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If rs_part_desh_m2 IsNot Nothing AndAlso rs_part_desh_m2.State > 0 Then rs_part_desh_m2.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.2 - particiones cuenta_desh -  " & cuenta_desh_m2 & " num_part: " & num_part_desh_m2 & " codigo: " & codigo_desh_m2)
                 eventlog_control.WriteEntry("Module2.2 - particiones cuenta_desh " & codigo_desh_m2)
             End Try
@@ -81,6 +82,7 @@ Partial Module Module2_2
                 rs_evt_desh_m2 = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If rs_evt_desh_m2 IsNot Nothing AndAlso rs_evt_desh_m2.State > 0 Then rs_evt_desh_m2.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.2 - autotest cuenta_desh -  " & cuenta_desh_m2 & " num_part: " & num_part_desh_m2 & " codigo: " & codigo_desh_m2)
                 eventlog_control.WriteEntry("Module2.2 - autotest cuenta_desh " & codigo_desh_m2)
             End Try
@@ -116,6 +118,7 @@ Partial Module Module2_2
         Dim rs_cuenta_call_m2 As New Recordset
         Dim rs_evt_cuenta_call_m2 As New Recordset
         Dim rs_part_evt_call_m2 As New Recordset
+        Dim rs_evt_deshabilita As Recordset = Nothing
 
         Try
             ' The station resolves to "0" when the account is missing, when its estacion is null
@@ -169,7 +172,7 @@ Partial Module Module2_2
             ' type value ("3" without a partition, "8" with one). Whether the station is in
             ' deshabilita_est then sets queue versus direct history.
             If rs_part_evt_call_m2.EOF = True Then
-                Dim rs_evt_deshabilita As New Recordset
+                rs_evt_deshabilita = New Recordset
                 ' When the station resolved to "0", this looks up numero '0'.
                 rs_evt_deshabilita.Open("select * from deshabilita_est where numero = '" & txt_sql_m2_2(estacion_evt_call_m2) & "'", dbs, CursorTypeEnum.adOpenDynamic, 1)
                 ' With no deshabilita_est row, the event is queued with placeholder names, the
@@ -192,7 +195,7 @@ Partial Module Module2_2
                 End If
                 rs_evt_deshabilita.Close()
             Else
-                Dim rs_evt_deshabilita As New Recordset
+                rs_evt_deshabilita = New Recordset
                 rs_evt_deshabilita.Open("select * from deshabilita_est where numero = '" & txt_sql_m2_2(estacion_evt_call_m2) & "'", dbs, CursorTypeEnum.adOpenDynamic, 1)
                 If rs_evt_deshabilita.EOF = True Then
                     If idioma = "English" Then
@@ -217,6 +220,7 @@ Partial Module Module2_2
             ' cuenta_desh, which also writes to the service event log. If the failure came after
             ' normalisation, the logged partition is the padded form.
             Err.Clear()
+            If rs_evt_deshabilita IsNot Nothing AndAlso rs_evt_deshabilita.State > 0 Then rs_evt_deshabilita.Close()
             If Not rs_evt_cuenta_call_m2 Is Nothing Then
                 If rs_evt_cuenta_call_m2.State > 0 Then
                     rs_evt_cuenta_call_m2.Close()

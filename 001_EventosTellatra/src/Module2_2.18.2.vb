@@ -38,19 +38,20 @@ Partial Module Module2_2
                     If idioma = "English" Then
                         hist_dat_id(New String() {cuenta_dis_desh_m2, num_part_dis_desh_m2, codigo_dis_desh_m2, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", rs_part_dis_desh_m2.Fields("nom_cuenta").Value.ToString, rs_part_dis_desh_m2.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", receptor_evento_dis_desh_m2, linea_evento_dis_desh_m2, Nothing})
                     Else
-                        hist_dat_id(New String() {cuenta_dis_desh_m2, num_part_dis_desh_m2, codigo_dis_desh_m2, "cuenta_Cta_desh_m2 DESHABILITADA", "9", "cuenta_Cta_desh_m2 DESHABILITADA", rs_part_dis_desh_m2.Fields("nom_cuenta").Value.ToString, rs_part_dis_desh_m2.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_evento_dis_desh_m2, linea_evento_dis_desh_m2, Nothing})
+                        hist_dat_id(New String() {cuenta_dis_desh_m2, num_part_dis_desh_m2, codigo_dis_desh_m2, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", rs_part_dis_desh_m2.Fields("nom_cuenta").Value.ToString, rs_part_dis_desh_m2.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_evento_dis_desh_m2, linea_evento_dis_desh_m2, Nothing})
                     End If
                 Else
                     If idioma = "English" Then
                         hist_dat_id(New String() {cuenta_dis_desh_m2, num_part_dis_desh_m2, codigo_dis_desh_m2, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", "NO FOUND", "NO FOUND", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", receptor_evento_dis_desh_m2, linea_evento_dis_desh_m2, Nothing})
                     Else
-                        hist_dat_id(New String() {cuenta_dis_desh_m2, num_part_dis_desh_m2, codigo_dis_desh_m2, "cuenta_Cta_desh_m2 DESHABILITADA", "9", "cuenta_Cta_desh_m2 DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_evento_dis_desh_m2, linea_evento_dis_desh_m2, Nothing})
+                        hist_dat_id(New String() {cuenta_dis_desh_m2, num_part_dis_desh_m2, codigo_dis_desh_m2, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_evento_dis_desh_m2, linea_evento_dis_desh_m2, Nothing})
                     End If
                 End If
                 rs_part_dis_desh_m2.Close()
                 rs_part_dis_desh_m2 = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If rs_part_dis_desh_m2 IsNot Nothing AndAlso rs_part_dis_desh_m2.State > 0 Then rs_part_dis_desh_m2.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.2 - particiones cuenta_desh - " & " " & cuenta_dis_desh_m2 & " num_part: " & num_part_dis_desh_m2 & " codigo: " & codigo_dis_desh_m2)
                 eventlog_control.WriteEntry("Module2.2 - particiones cuenta_desh " & codigo_dis_desh_m2)
             End Try
@@ -73,6 +74,7 @@ Partial Module Module2_2
                 rs_autotest_dis_desh_m2 = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If rs_autotest_dis_desh_m2 IsNot Nothing AndAlso rs_autotest_dis_desh_m2.State > 0 Then rs_autotest_dis_desh_m2.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.2 - autotest cuenta_desh - " & " " & cuenta_dis_desh_m2 & " num_part: " & num_part_dis_desh_m2 & " codigo: " & codigo_dis_desh_m2)
                 eventlog_control.WriteEntry("Module2.2 - autotest cuenta_desh " & codigo_dis_desh_m2)
             End Try
@@ -103,6 +105,8 @@ Partial Module Module2_2
         Dim rs_call_evt_call0 As Recordset
         rs_call_evt_call0 = New Recordset
         Dim rs_part_evt_call0 As Recordset
+        Dim rs_mail_est_call As Recordset = Nothing
+        Dim rs_mail_est_call3 As Recordset = Nothing
         rs_part_evt_call0 = New Recordset
 
         Try
@@ -174,7 +178,7 @@ Partial Module Module2_2
 
             rs_part_evt_call0.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & sql_texto(cuenta_evt_call0) & "' and num_part = '" & sql_texto(num_part_evt_call0) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             If rs_part_evt_call0.EOF = True Then
-                Dim rs_mail_est_call3 As New Recordset
+                rs_mail_est_call3 = New Recordset
                 ' If the station has a row in deshabilita_est, the event goes straight to history.
                 ' Otherwise temp_dat_id_m2 queues it for operators. Code "3" marks an unknown
                 ' partition and "8" a known one.
@@ -194,7 +198,7 @@ Partial Module Module2_2
                 End If
                 rs_mail_est_call3.Close()
             Else
-                Dim rs_mail_est_call As New Recordset
+                rs_mail_est_call = New Recordset
                 rs_mail_est_call.Open("select * from deshabilita_est where numero = '" & sql_texto(usuario_rec_evt_call0) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                 If rs_mail_est_call.EOF = True Then
                     If idioma = "English" Then
@@ -214,6 +218,8 @@ Partial Module Module2_2
             rs_part_evt_call0.Close()
         Catch ex As Exception
             Err.Clear()
+            If rs_mail_est_call IsNot Nothing AndAlso rs_mail_est_call.State > 0 Then rs_mail_est_call.Close()
+            If rs_mail_est_call3 IsNot Nothing AndAlso rs_mail_est_call3.State > 0 Then rs_mail_est_call3.Close()
             ' Recordsets are released here before the error is logged. Unlike cuenta_desh, this
             ' Catch writes nothing to the event log.
             If rs_call_evt_call0 IsNot Nothing Then

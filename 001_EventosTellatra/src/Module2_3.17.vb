@@ -58,6 +58,7 @@ Partial Module Module2_3
 
             Catch ex As Exception
                 Err.Clear()
+                If rs3_desh_m3 IsNot Nothing AndAlso rs3_desh_m3.State > 0 Then rs3_desh_m3.Close()
                 Call errors_log(ex.Message, "Servicio Eventos - Module2.3 - particiones cuenta_desh -  " & cta_desh_m3 & " num_part: " & part_desh_m3 & " codigo: " & cod_desh_m3)
                 eventlog_control.WriteEntry("Module2.3 - particiones cuenta_desh " & cod_desh_m3)
             End Try
@@ -81,6 +82,7 @@ Partial Module Module2_3
 
             Catch ex As Exception
                 Err.Clear()
+                If rs4_desh_m3 IsNot Nothing AndAlso rs4_desh_m3.State > 0 Then rs4_desh_m3.Close()
                 Call errors_log(ex.Message, "Servicio Eventos - Module2.3 - autotest cuenta_desh -  " & cta_desh_m3 & " num_part: " & part_desh_m3 & " codigo: " & cod_desh_m3)
                 eventlog_control.WriteEntry("Module2.3 - autotest cuenta_desh " & cod_desh_m3)
             End Try
@@ -117,6 +119,8 @@ Partial Module Module2_3
         Dim rs1_evt_call0 As New ADODB.Recordset
         Dim rs2_evt_call0 As New ADODB.Recordset
         Dim rs3_evt_call0 As New ADODB.Recordset
+        Dim rs4_evt_call0 As ADODB.RecordsetClass = Nothing
+        Dim rs4_evt2_call0 As ADODB.RecordsetClass = Nothing
 
         Try
 
@@ -169,7 +173,7 @@ Partial Module Module2_3
                                ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rs3_evt_call0.EOF Then
 
-                Dim rs4_evt2_call0 As New ADODB.RecordsetClass
+                rs4_evt2_call0 = New ADODB.RecordsetClass
                 rs4_evt2_call0.Open("select * from deshabilita_est where numero = '" & estacion_evt_call0 & "'", dbs, _
                                     ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs4_evt2_call0.EOF Then
@@ -201,7 +205,7 @@ Partial Module Module2_3
 
             Else
 
-                Dim rs4_evt_call0 As New ADODB.RecordsetClass
+                rs4_evt_call0 = New ADODB.RecordsetClass
                 rs4_evt_call0.Open("select * from deshabilita_est where numero = '" & estacion_evt_call0 & "'", dbs, _
                                    ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs4_evt_call0.EOF Then
@@ -239,6 +243,8 @@ Partial Module Module2_3
         Catch ex As Exception
 
             Err.Clear()
+            If rs4_evt_call0 IsNot Nothing AndAlso rs4_evt_call0.State > 0 Then rs4_evt_call0.Close()
+            If rs4_evt2_call0 IsNot Nothing AndAlso rs4_evt2_call0.State > 0 Then rs4_evt2_call0.Close()
 
             If Not rs2_evt_call0 Is Nothing Then
                 If rs2_evt_call0.State > 0 Then

@@ -32,8 +32,8 @@ Partial Module Module2_3
                                              Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), _
                                              Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", receptor_Cta_desh_m3, linea_Cta_desh_m3, Nothing})
                     Else
-                        hist_dat_id(New String() {cuenta_Cta_desh_m3, num_part_Cta_desh_m3, codigo_Cta_desh_m3, "cuenta_Cta_desh_m3 DESHABILITADA", _
-                                            "9", "cuenta_Cta_desh_m3 DESHABILITADA", _
+                        hist_dat_id(New String() {cuenta_Cta_desh_m3, num_part_Cta_desh_m3, codigo_Cta_desh_m3, "CUENTA DESHABILITADA", _
+                                            "9", "CUENTA DESHABILITADA", _
                                              rec_part_m0.Fields("nom_cuenta").Value.ToString, rec_part_m0.Fields("particion").Value.ToString, _
                                              Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), _
                                              Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_Cta_desh_m3, linea_Cta_desh_m3, Nothing})
@@ -48,8 +48,8 @@ Partial Module Module2_3
                                                  Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), _
                                                  Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", receptor_Cta_desh_m3, linea_Cta_desh_m3, Nothing})
                     Else
-                        hist_dat_id(New String() {cuenta_Cta_desh_m3, num_part_Cta_desh_m3, codigo_Cta_desh_m3, "cuenta_Cta_desh_m3 DESHABILITADA", _
-                                                "9", "cuenta_Cta_desh_m3 DESHABILITADA", _
+                        hist_dat_id(New String() {cuenta_Cta_desh_m3, num_part_Cta_desh_m3, codigo_Cta_desh_m3, "CUENTA DESHABILITADA", _
+                                                "9", "CUENTA DESHABILITADA", _
                                                  "NO ENCONTRADO", "NO ENCONTRADO", _
                                                  Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), _
                                                  Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_Cta_desh_m3, linea_Cta_desh_m3, Nothing})
@@ -63,6 +63,7 @@ Partial Module Module2_3
 
             Catch ex As Exception
                 Err.Clear()
+                If rec_part_m0 IsNot Nothing AndAlso rec_part_m0.State > 0 Then rec_part_m0.Close()
 
                 errors_log(ex.Message, "Servicio Eventos - Module2.3 - particiones cuenta_desh -  " & cuenta_Cta_desh_m3 & " num_part: " & num_part_Cta_desh_m3 & " codigo: " & codigo_Cta_desh_m3)
                 eventlog_control.WriteEntry("Module2.3 - particiones cuenta_desh " & codigo_Cta_desh_m3)
@@ -96,6 +97,7 @@ Partial Module Module2_3
             Catch ex As Exception
 
                 Err.Clear()
+                If rec_auto_m0 IsNot Nothing AndAlso rec_auto_m0.State > 0 Then rec_auto_m0.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.3 - autotest cuenta_desh -  " & cuenta_Cta_desh_m3 & " num_part: " & num_part_Cta_desh_m3 & " codigo: " & codigo_Cta_desh_m3)
                 eventlog_control.WriteEntry("Module2.3 - autotest cuenta_desh " & codigo_Cta_desh_m3)
 
@@ -136,6 +138,7 @@ Partial Module Module2_3
         Dim rec_cliente_evt_call0 As New Recordset
         Dim rec_dsh_rt1_evt_call0 As New Recordset
         Dim rec_part_evt_call0 As New Recordset
+        Dim dsh_est_evt_call0 As Recordset = Nothing
 
         Dim numero_estacion_evt_call0 As String
         Dim part_evt_call0 As Integer
@@ -192,7 +195,7 @@ Partial Module Module2_3
             If rec_part_evt_call0.EOF = True Then
 
 
-                Dim dsh_est_evt_call0 As New Recordset
+                dsh_est_evt_call0 = New Recordset
 
                 dsh_est_evt_call0.Open("select * from deshabilita_est where numero = '" + numero_estacion_evt_call0 + "'", dbs, 2, 1)
 
@@ -253,7 +256,7 @@ Partial Module Module2_3
                 dsh_est_evt_call0.Close()
             Else
 
-                Dim dsh_est_evt_call0 As New Recordset
+                dsh_est_evt_call0 = New Recordset
 
                 dsh_est_evt_call0.Open("select * from deshabilita_est where numero = '" + numero_estacion_evt_call0 + "'", dbs, 2, 1)
 
@@ -320,6 +323,7 @@ Partial Module Module2_3
         Catch ex As Exception
 
             Err.Clear()
+            If dsh_est_evt_call0 IsNot Nothing AndAlso dsh_est_evt_call0.State > 0 Then dsh_est_evt_call0.Close()
             If rec_dsh_rt1_evt_call0 IsNot Nothing Then
                 If rec_dsh_rt1_evt_call0.State > 0 Then
                     rec_dsh_rt1_evt_call0.Close()

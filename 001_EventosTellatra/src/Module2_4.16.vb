@@ -59,6 +59,7 @@ Partial Module Module2_4
                 ' Errors in the history step are logged to both the error log and the event log,
                 ' then swallowed, so the self-test step still runs.
                 Err.Clear()
+                If rs_particiones_desh_m4 IsNot Nothing AndAlso rs_particiones_desh_m4.State > 0 Then rs_particiones_desh_m4.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.4 - particiones cuenta_desh -  " & codigo_desh_m4 & " num_part: " & num_part_desh_m4 & " codigo: " & evento_dats_desh_m4)
                 eventlog_control.WriteEntry("Module2.4 - particiones cuenta_desh " & evento_dats_desh_m4)
             End Try
@@ -82,6 +83,7 @@ Partial Module Module2_4
                 rs_autotest_TEMP_desh_m4 = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If rs_autotest_TEMP_desh_m4 IsNot Nothing AndAlso rs_autotest_TEMP_desh_m4.State > 0 Then rs_autotest_TEMP_desh_m4.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.4 - autotest cuenta_desh -  " & codigo_desh_m4 & " num_part: " & num_part_desh_m4 & " codigo: " & evento_dats_desh_m4)
                 eventlog_control.WriteEntry("Module2.4 - autotest cuenta_desh " & evento_dats_desh_m4)
             End Try
@@ -115,6 +117,8 @@ Partial Module Module2_4
         Dim rs_cliente_evt_call0 As New ADODB.Recordset
         Dim rs_desh_evt_call0 As New ADODB.Recordset
         Dim rs_part_evt_call0 As New ADODB.Recordset
+        Dim rs_desh_est As ADODB.RecordsetClass = Nothing
+        Dim rs_desh_est_evt_call0 As ADODB.RecordsetClass = Nothing
 
         Dim num_estacion As String
 
@@ -175,7 +179,7 @@ Partial Module Module2_4
             rs_part_evt_call0.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "' and num_part = '" & num_part_evt_call0 & "'", dbs, 2, 1)
 
             If rs_part_evt_call0.EOF = True Then '# Partición no encontrada
-                Dim rs_desh_est_evt_call0 As New ADODB.RecordsetClass
+                rs_desh_est_evt_call0 = New ADODB.RecordsetClass
                 ' Here the station number is quoted as text, unlike the numeric estaciones query.
                 ' An unresolved station is looked up as '0'.
                 rs_desh_est_evt_call0.Open("select * from deshabilita_est where numero = '" & num_estacion & "'", dbs, 2, 1)
@@ -203,7 +207,7 @@ Partial Module Module2_4
                 End If
                 rs_desh_est_evt_call0.Close()
             Else
-                Dim rs_desh_est As New ADODB.RecordsetClass
+                rs_desh_est = New ADODB.RecordsetClass
                 rs_desh_est.Open("select * from deshabilita_est where numero = '" & num_estacion & "'", dbs, 2, 1)
                 If rs_desh_est.EOF = True Then
                     If idioma = "English" Then 'Idioma Sistema
@@ -233,6 +237,8 @@ Partial Module Module2_4
             ' closed and only errors_log is called, with the padded partition if padding had
             ' already happened.
             Err.Clear()
+            If rs_desh_est IsNot Nothing AndAlso rs_desh_est.State > 0 Then rs_desh_est.Close()
+            If rs_desh_est_evt_call0 IsNot Nothing AndAlso rs_desh_est_evt_call0.State > 0 Then rs_desh_est_evt_call0.Close()
             If rs_desh_evt_call0 Is Nothing = False Then
                 If rs_desh_evt_call0.State > 0 Then rs_desh_evt_call0.Close()
                 rs_desh_evt_call0 = Nothing

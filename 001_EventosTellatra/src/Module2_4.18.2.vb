@@ -34,7 +34,7 @@ Partial Module Module2_4
                         ' "14:05:09" and "03/07/2024".
                         hist_dat_id(cuenta_evt_desh, num_part_evt_desh, codigo_evt_desh, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", hist_part_desh.Fields("nom_cuenta").Value.ToString, hist_part_desh.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), "Automatic Dispatch System", receptor, linea, Nothing)
                     Else
-                        hist_dat_id(cuenta_evt_desh, num_part_evt_desh, codigo_evt_desh, "cuenta_Cta_desh_m4 DESHABILITADA", "9", "cuenta_Cta_desh_m4 DESHABILITADA", hist_part_desh.Fields("nom_cuenta").Value.ToString, hist_part_desh.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor, linea, Nothing)
+                        hist_dat_id(cuenta_evt_desh, num_part_evt_desh, codigo_evt_desh, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", hist_part_desh.Fields("nom_cuenta").Value.ToString, hist_part_desh.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor, linea, Nothing)
                     End If
                 Else
 
@@ -42,13 +42,14 @@ Partial Module Module2_4
                         hist_dat_id(cuenta_evt_desh, num_part_evt_desh, codigo_evt_desh, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", "NO FOUND", "NO FOUND", Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), "Automatic Dispatch System", receptor, linea, Nothing)
 
                     Else
-                        hist_dat_id(cuenta_evt_desh, num_part_evt_desh, codigo_evt_desh, "cuenta_Cta_desh_m4 DESHABILITADA", "9", "cuenta_Cta_desh_m4 DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor, linea, Nothing)
+                        hist_dat_id(cuenta_evt_desh, num_part_evt_desh, codigo_evt_desh, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor, linea, Nothing)
                     End If
                 End If
                 hist_part_desh.Close()
                 hist_part_desh = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If hist_part_desh IsNot Nothing AndAlso hist_part_desh.State > 0 Then hist_part_desh.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.4 - particiones cuenta_desh -  " & cuenta_evt_desh & " num_part: " & num_part_evt_desh & " codigo: " & codigo_evt_desh)
                 eventlog_control.WriteEntry("Module2.4 - particiones cuenta_desh " & codigo_evt_desh)
             End Try
@@ -71,6 +72,7 @@ Partial Module Module2_4
                 hist_aut_desh = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If hist_aut_desh IsNot Nothing AndAlso hist_aut_desh.State > 0 Then hist_aut_desh.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.4 - autotest cuenta_desh -  " & cuenta_evt_desh & " num_part: " & num_part_evt_desh & " codigo: " & codigo_evt_desh)
                 eventlog_control.WriteEntry("Module2.4 - autotest cuenta_desh " & codigo_evt_desh)
             End Try
@@ -105,6 +107,7 @@ Partial Module Module2_4
         Dim hist_est_call = New ADODB.Recordset
         Dim temp_part_part = New ADODB.Recordset
         Dim hist_part_call = New ADODB.Recordset
+        Dim hist_est_desh As ADODB.Recordset = Nothing
         Dim num_estac_call As String
         Try
             Dim contador_part_recep As Integer
@@ -168,7 +171,7 @@ Partial Module Module2_4
             hist_part_call.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "' and num_part = '" & num_part_evt_call0 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             'Se valida que la cuenta se encuentre en particiones y se pueda registrar el evento para la respectiva partición según el evento recibido
             If hist_part_call.EOF Then
-                Dim hist_est_desh = New ADODB.Recordset
+                hist_est_desh = New ADODB.Recordset
                 hist_est_desh.Open("select * from deshabilita_est where numero = '" & num_estac_call & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' No row in deshabilita_est means the station is enabled, so the event goes to the
                 ' queue instead of straight to history.
@@ -191,7 +194,7 @@ Partial Module Module2_4
                 End If
                 hist_est_desh.Close()
             Else
-                Dim hist_est_desh = New ADODB.Recordset
+                hist_est_desh = New ADODB.Recordset
                 hist_est_desh.Open("select * from deshabilita_est where numero = '" & num_estac_call & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' Same split as above, but with the partition found the code passes "8" instead of
                 ' "3", along with the account and partition names from the row.
@@ -216,6 +219,7 @@ Partial Module Module2_4
 
         Catch ex As Exception
             Err.Clear()
+            If hist_est_desh IsNot Nothing AndAlso hist_est_desh.State > 0 Then hist_est_desh.Close()
             ' Only the recordsets still set and open are closed before the error is logged.
             If Not temp_part_part Is Nothing Then
                 If temp_part_part.State > 0 Then

@@ -69,6 +69,7 @@ Partial Module Module2_5
                 rec_cta_desh_m5 = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If rec_cta_desh_m5 IsNot Nothing AndAlso rec_cta_desh_m5.State > 0 Then rec_cta_desh_m5.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - particiones cuenta_desh -  " & cuenta_desh_m5 & " num_part: " & num_part_desh_m5 & " codigo: " & codigo_desh_m5)
                 eventlog_control.WriteEntry("Module2.5 - particiones cuenta_desh " & codigo_desh_m5)
             End Try
@@ -91,6 +92,7 @@ Partial Module Module2_5
                 rec_aut_desh_m5 = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If rec_aut_desh_m5 IsNot Nothing AndAlso rec_aut_desh_m5.State > 0 Then rec_aut_desh_m5.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - autotest cuenta_desh -  " & cuenta_desh_m5 & " num_part: " & num_part_desh_m5 & " codigo: " & codigo_desh_m5)
                 eventlog_control.WriteEntry("Module2.5 - autotest cuenta_desh " & codigo_desh_m5)
             End Try
@@ -125,6 +127,7 @@ Partial Module Module2_5
         Dim rec_cta_evt_call0 As New Recordset
         Dim rec_dhb_call As New Recordset
         Dim rec_ptc_call As New Recordset
+        Dim rec_desp_auto_call As RecordsetClass = Nothing
         Dim estacion_evt_call0 As String
         Dim num_part_int_0 As Integer
         Try
@@ -190,7 +193,7 @@ Partial Module Module2_5
             ' "00"-prefixed form.
             rec_ptc_call.Open(comando_sql("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst = ? and num_part = ?", cuenta_evt_call0, num_part_evt_call0), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             If rec_ptc_call.EOF Then
-                Dim rec_desp_auto_call As New RecordsetClass
+                rec_desp_auto_call = New RecordsetClass
                 ' The deshabilita_est lookup is keyed by the resolved station, which may be the
                 ' fallback "0". A matching row sends the call to history instead of the pending
                 ' list.
@@ -216,7 +219,7 @@ Partial Module Module2_5
             Else
                 ' This repeats the station check above, but uses the partition's real nom_cuenta
                 ' and particion values and passes "8" instead of "3".
-                Dim rec_desp_auto_call As New RecordsetClass
+                rec_desp_auto_call = New RecordsetClass
                 rec_desp_auto_call.Open(comando_sql("select * from deshabilita_est where numero = ?", estacion_evt_call0), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                 If rec_desp_auto_call.EOF Then
                     If idioma = "English" Then
@@ -236,6 +239,7 @@ Partial Module Module2_5
             rec_ptc_call.Close()
         Catch ex As Exception
             Err.Clear()
+            If rec_desp_auto_call IsNot Nothing AndAlso rec_desp_auto_call.State > 0 Then rec_desp_auto_call.Close()
             ' Closes only the recordsets that are still open before logging. This catch writes to
             ' the error log only, not to the event log.
             If rec_dhb_call IsNot Nothing Then

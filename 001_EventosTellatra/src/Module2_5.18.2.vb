@@ -46,7 +46,7 @@ Partial Module Module2_5
                     If idioma = "English" Then
                         hist_dat_id({cuenta_desh_m5, num_part_desh_m5, codigo_desh_m5, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", temp_part_m5.Fields("nom_cuenta").Value.ToString, temp_part_m5.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), "Automatic Dispatch System", us_zn_desh_m5, canal_desh_m5, Nothing})
                     Else
-                        hist_dat_id({cuenta_desh_m5, num_part_desh_m5, codigo_desh_m5, "cuenta_Cta_desh_m5 DESHABILITADA", "9", "cuenta_Cta_desh_m5 DESHABILITADA", temp_part_m5.Fields("nom_cuenta").Value.ToString, temp_part_m5.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema", us_zn_desh_m5, canal_desh_m5, Nothing})
+                        hist_dat_id({cuenta_desh_m5, num_part_desh_m5, codigo_desh_m5, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", temp_part_m5.Fields("nom_cuenta").Value.ToString, temp_part_m5.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema", us_zn_desh_m5, canal_desh_m5, Nothing})
                     End If
                 Else
                     ' A missing partition still produces a history entry, using not-found
@@ -55,7 +55,7 @@ Partial Module Module2_5
                         hist_dat_id({cuenta_desh_m5, num_part_desh_m5, codigo_desh_m5, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", "NO FOUND", "NO FOUND", Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), "Automatic Dispatch System", us_zn_desh_m5, canal_desh_m5, Nothing})
                     Else
 
-                        hist_dat_id({cuenta_desh_m5, num_part_desh_m5, codigo_desh_m5, "cuenta_Cta_desh_m5 DESHABILITADA", "9", "cuenta_Cta_desh_m5 DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema", us_zn_desh_m5, canal_desh_m5, Nothing})
+                        hist_dat_id({cuenta_desh_m5, num_part_desh_m5, codigo_desh_m5, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema", us_zn_desh_m5, canal_desh_m5, Nothing})
                     End If
                 End If
 
@@ -64,6 +64,7 @@ Partial Module Module2_5
 
             Catch ex As Exception
                 Err.Clear()
+                If temp_part_m5 IsNot Nothing AndAlso temp_part_m5.State > 0 Then temp_part_m5.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - particiones cuenta_desh -  " & cuenta_desh_m5 & " num_part: " & num_part_desh_m5 & " codigo: " & codigo_desh_m5)
                 eventlog_control.WriteEntry("Module2.5 - particiones cuenta_desh " & codigo_desh_m5)
             End Try
@@ -96,6 +97,7 @@ Partial Module Module2_5
 
             Catch ex As Exception
                 Err.Clear()
+                If temp_autotest_m5 IsNot Nothing AndAlso temp_autotest_m5.State > 0 Then temp_autotest_m5.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - autotest cuenta_desh -  " & cuenta_desh_m5 & " num_part: " & num_part_desh_m5 & " codigo: " & codigo_desh_m5)
                 eventlog_control.WriteEntry("Module2.5 - autotest cuenta_desh " & codigo_desh_m5)
             End Try
@@ -133,6 +135,8 @@ Partial Module Module2_5
         Dim cuenta_evt_call As New Recordset
         Dim deshabilitada_evt_call As New Recordset
         Dim desh_evt_call As New Recordset
+        Dim est_desh_evt_call2 As Recordset = Nothing
+        Dim est_desh_evt_call As Recordset = Nothing
 
         Try
 
@@ -203,7 +207,7 @@ Partial Module Module2_5
             ' Without a matching partition the event uses type "3" and not-found names. With a
             ' match it uses type "8" and the stored account and partition names.
             If desh_evt_call.EOF = True Then
-                Dim est_desh_evt_call As New Recordset
+                est_desh_evt_call = New Recordset
 
                 ' A row in deshabilita_est means the station is disabled. The event then goes
                 ' straight to history instead of being queued as pending.
@@ -225,7 +229,7 @@ Partial Module Module2_5
 
                 est_desh_evt_call.Close()
             Else
-                Dim est_desh_evt_call2 As New Recordset
+                est_desh_evt_call2 = New Recordset
 
                 est_desh_evt_call2.Open("select * from deshabilita_est where numero = '" & txt_sql_m5(estacion_evt_call0) & "'", dbs, 2, 1)
 
@@ -250,6 +254,8 @@ Partial Module Module2_5
             desh_evt_call.Close()
         Catch ex As Exception
             Err.Clear()
+            If est_desh_evt_call2 IsNot Nothing AndAlso est_desh_evt_call2.State > 0 Then est_desh_evt_call2.Close()
+            If est_desh_evt_call IsNot Nothing AndAlso est_desh_evt_call.State > 0 Then est_desh_evt_call.Close()
             If deshabilitada_evt_call IsNot Nothing Then
                 If deshabilitada_evt_call.State > 0 Then deshabilitada_evt_call.Close()
 

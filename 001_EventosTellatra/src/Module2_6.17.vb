@@ -61,6 +61,7 @@ Partial Module Module2_6
                 ' This inner Catch logs the error and carries on, so the autotest reset below
                 ' still runs when the history write fails.
                 Err.Clear()
+                If rs_deshm6 IsNot Nothing AndAlso rs_deshm6.State > 0 Then rs_deshm6.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.6 - particiones cuenta_desh -  " & cuenta_desh_m6 & " num_part: " & num_particion_m6 & " codigo: " & codigo_m6)
                 eventlog_control.WriteEntry("Module2.6 - particiones cuenta_desh " & codigo_m6)
             End Try
@@ -81,6 +82,7 @@ Partial Module Module2_6
                 rs_auto_deshm6 = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If rs_auto_deshm6 IsNot Nothing AndAlso rs_auto_deshm6.State > 0 Then rs_auto_deshm6.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.6 - autotest cuenta_desh -  " & cuenta_desh_m6 & " num_part: " & num_particion_m6 & " codigo: " & codigo_m6)
                 eventlog_control.WriteEntry("Module2.6 - autotest cuenta_desh " & codigo_m6)
             End Try
@@ -122,6 +124,7 @@ Partial Module Module2_6
         Dim estac_call0 As String
         Dim rs_desh_call0 As New Recordset
         Dim rs_part_call0 As New Recordset
+        Dim rs_des_est_call0 As Recordset = Nothing
         Try
             rs_est_cl_call0.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             If Not rs_est_cl_call0.EOF Then
@@ -175,7 +178,7 @@ Partial Module Module2_6
             ' recorded with placeholders and "3" in the fifth slot instead of "8".
             rs_part_call0.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "' and num_part = '" & Replace(num_part_evt_call0, "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             If rs_part_call0.EOF Then
-                Dim rs_des_est_call0 As New Recordset
+                rs_des_est_call0 = New Recordset
                 ' A row in deshabilita_est for the resolved station turns the event into
                 ' auto-dispatched history. Otherwise it stays pending for an operator.
                 rs_des_est_call0.Open("select * from deshabilita_est where numero = '" & Replace(estac_call0, "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
@@ -198,7 +201,7 @@ Partial Module Module2_6
                 End If
                 rs_des_est_call0.Close()
             Else
-                Dim rs_des_est_call0 As New Recordset
+                rs_des_est_call0 = New Recordset
                 rs_des_est_call0.Open("select * from deshabilita_est where numero = '" & Replace(estac_call0, "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                 If rs_des_est_call0.EOF Then
                     If idioma = "English" Then
@@ -222,6 +225,7 @@ Partial Module Module2_6
             ' Unlike cuenta_desh, this Catch writes only to errors_log and adds no event log
             ' entry. A failed call leaves no pending or history record.
             Err.Clear()
+            If rs_des_est_call0 IsNot Nothing AndAlso rs_des_est_call0.State > 0 Then rs_des_est_call0.Close()
             If rs_desh_call0 IsNot Nothing Then
                 If rs_desh_call0.State > 0 Then
                     rs_desh_call0.Close()

@@ -33,19 +33,20 @@ Partial Module Module2_6
                         ' name, time, date, dispatch text, receiver, line.
                         hist_dat_id(New String() {cuenta, num_part, cod_evet, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", rs_part_desh_m6.Fields("nom_cuenta").Value.ToString, rs_part_desh_m6.Fields("particion").Value.ToString, Format((Now).ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format((Now).ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", receptor, linea, Nothing})
                     Else
-                        hist_dat_id(New String() {cuenta, num_part, cod_evet, "cuenta_Cta_desh_m6 DESHABILITADA", "9", "cuenta_Cta_desh_m6 DESHABILITADA", rs_part_desh_m6.Fields("nom_cuenta").Value.ToString, rs_part_desh_m6.Fields("particion").Value.ToString, Format((Now).ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format((Now).ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor, linea, Nothing})
+                        hist_dat_id(New String() {cuenta, num_part, cod_evet, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", rs_part_desh_m6.Fields("nom_cuenta").Value.ToString, rs_part_desh_m6.Fields("particion").Value.ToString, Format((Now).ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format((Now).ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor, linea, Nothing})
                     End If
                 Else
                     If idioma = "English" Then
                         hist_dat_id(New String() {cuenta, num_part, cod_evet, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", "NO FOUND", "NO FOUND", Format((Now).ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format((Now).ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", receptor, linea, Nothing})
                     Else
-                        hist_dat_id(New String() {cuenta, num_part, cod_evet, "cuenta_Cta_desh_m6 DESHABILITADA", "9", "cuenta_Cta_desh_m6 DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format((Now).ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format((Now).ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor, linea, Nothing})
+                        hist_dat_id(New String() {cuenta, num_part, cod_evet, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format((Now).ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format((Now).ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor, linea, Nothing})
                     End If
                 End If
                 rs_part_desh_m6.Close()
                 rs_part_desh_m6 = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If rs_part_desh_m6 IsNot Nothing AndAlso rs_part_desh_m6.State > 0 Then rs_part_desh_m6.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.6 - particiones cuenta_desh -  " & cuenta & " num_part: " & num_part & " codigo: " & cod_evet)
                 eventlog_control.WriteEntry("Module2.6 - particiones cuenta_desh " & cod_evet)
             End Try
@@ -68,6 +69,7 @@ Partial Module Module2_6
                 rs_autotest_m6 = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If rs_autotest_m6 IsNot Nothing AndAlso rs_autotest_m6.State > 0 Then rs_autotest_m6.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.6 - autotest cuenta_desh -  " & cuenta & " num_part: " & num_part & " codigo: " & cod_evet)
                 eventlog_control.WriteEntry("Module2.6 - autotest cuenta_desh " & cod_evet)
             End Try
@@ -107,6 +109,7 @@ Partial Module Module2_6
         Dim rs_clientes_call As New ADODB.Recordset
         Dim rs_desh_call As New ADODB.Recordset
         Dim rs_part_call As New ADODB.Recordset
+        Dim rs_estac As ADODB.Recordset = Nothing
         Dim num_part_call As Integer
         Dim estac_call As String
 
@@ -166,7 +169,7 @@ Partial Module Module2_6
             rs_part_call.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" + Replace(cuenta_evt_call0, "'", "''") + "' and num_part = '" + num_part_evt_call0 + "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rs_part_call.EOF = True Then
 
-                Dim rs_estac = New ADODB.Recordset
+                rs_estac = New ADODB.Recordset
                 ' The fallback station "0" is looked up too, so a deshabilita_est row numbered '0'
                 ' would send every event without a known station straight to history.
                 rs_estac.Open("select * from deshabilita_est where numero = '" + estac_call + "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
@@ -191,7 +194,7 @@ Partial Module Module2_6
                 rs_estac.Close()
             Else
 
-                Dim rs_estac = New ADODB.Recordset
+                rs_estac = New ADODB.Recordset
                 rs_estac.Open("select * from deshabilita_est where numero = '" + estac_call + "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs_estac.EOF Then
                     If idioma = "English" Then
@@ -213,6 +216,7 @@ Partial Module Module2_6
 
         Catch ex As Exception
             Err.Clear()
+            If rs_estac IsNot Nothing AndAlso rs_estac.State > 0 Then rs_estac.Close()
             If Not rs_desh_call Is Nothing Then
                 If rs_desh_call.State > 0 Then
                     rs_desh_call.Close()

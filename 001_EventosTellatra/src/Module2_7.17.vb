@@ -92,6 +92,7 @@ Partial Module Module2_7
                 ' The failure goes to both the error log and the Windows event log, and execution
                 ' then continues with the autotest step below.
                 Err.Clear()
+                If rs_def_m7 IsNot Nothing AndAlso rs_def_m7.State > 0 Then rs_def_m7.Close()
 
                 errors_log(ex.Message, "Servicio Eventos - Module2.7 - particiones cuenta_desh -  " & Cuenta & " num_part: " & Num_part & " codigo: " & Codigo)
                 eventlog_control.WriteEntry("Module2.7 - particiones cuenta_desh " & Codigo)
@@ -123,6 +124,7 @@ Partial Module Module2_7
             Catch ex As Exception
 
                 Err.Clear()
+                If autotest_cta_desh_m7 IsNot Nothing AndAlso autotest_cta_desh_m7.State > 0 Then autotest_cta_desh_m7.Close()
 
                 errors_log(ex.Message, "Servicio Eventos - Module2.7 - autotest cuenta_desh -  " & Cuenta & " num_part: " & Num_part & " codigo: " & Codigo)
                 eventlog_control.WriteEntry("Module2.7 - autotest cuenta_desh " & Codigo)
@@ -186,6 +188,7 @@ Partial Module Module2_7
         Dim estac As ADODB.Recordset = New ADODB.RecordsetClass
         Dim deshab_part As ADODB.Recordset = New ADODB.RecordsetClass
         Dim rs_tmp_part As ADODB.Recordset = New ADODB.RecordsetClass
+        Dim deshabilita_est_m7_rs As ADODB.Recordset = Nothing
 
         Try
             ' The station from cliente is used only if it is non-empty and a matching row exists
@@ -270,7 +273,7 @@ Partial Module Module2_7
 
                 If rs_tmp_part.EOF Then
 
-                    Dim deshabilita_est_m7_rs As New ADODB.Recordset
+                    deshabilita_est_m7_rs = New ADODB.Recordset
 
                     ' A row for the station in deshabilita_est means its events go straight to
                     ' history instead of the operator queue. A station resolved to "0" is looked
@@ -313,7 +316,7 @@ Partial Module Module2_7
 
                 Else
 
-                    Dim deshabilita_est_m7_rs As New ADODB.Recordset
+                    deshabilita_est_m7_rs = New ADODB.Recordset
 
                     deshabilita_est_m7_rs.Open("select * from deshabilita_est where numero = '" & Replace(estacion_call, "'", "''") & "'", dbs, 2, 1)
 
@@ -363,6 +366,7 @@ Partial Module Module2_7
             ' If the failure came after padding, num_part_evt_call0 in the message is already the
             ' padded value.
             Err.Clear()
+            If deshabilita_est_m7_rs IsNot Nothing AndAlso deshabilita_est_m7_rs.State > 0 Then deshabilita_est_m7_rs.Close()
 
             If deshab_part Is Nothing = False Then
 

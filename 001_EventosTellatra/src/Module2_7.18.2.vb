@@ -43,7 +43,7 @@ Partial Module Module2_7
 
                     Else
 
-                        Call hist_dat_id(New String() {cuenta_desh0, num_part_desh0, codigo_desh0, "cuenta_Cta_desh_m7 DESHABILITADA", "9", "cuenta_Cta_desh_m7 DESHABILITADA", part_desh.Fields("nom_cuenta").Value.ToString, part_desh.Fields("particion").Value.ToString _
+                        Call hist_dat_id(New String() {cuenta_desh0, num_part_desh0, codigo_desh0, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", part_desh.Fields("nom_cuenta").Value.ToString, part_desh.Fields("particion").Value.ToString _
                                  , Format((Now()).ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format((Now()).ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh0, linea_desh0, Nothing})
 
                     End If
@@ -54,7 +54,7 @@ Partial Module Module2_7
                                 , Format((Now()).ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format((Now()).ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", receptor_desh0, linea_desh0, Nothing})
 
                     Else
-                        Call hist_dat_id(New String() {cuenta_desh0, num_part_desh0, codigo_desh0, "cuenta_Cta_desh_m7 DESHABILITADA", "9", "cuenta_Cta_desh_m7 DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO" _
+                        Call hist_dat_id(New String() {cuenta_desh0, num_part_desh0, codigo_desh0, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO" _
                                 , Format((Now()).ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format((Now()).ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh0, linea_desh0, Nothing})
 
                     End If
@@ -70,6 +70,7 @@ Partial Module Module2_7
                 ' Clears the legacy Err object so a stale error does not carry over to later code
                 ' on this thread.
                 Err.Clear()
+                If part_desh IsNot Nothing AndAlso part_desh.State > 0 Then part_desh.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.7 - particiones cuenta_desh -  " & cuenta_desh0 & " num_part: " & num_part_desh0 & " codigo: " & codigo_desh0)
 
                 eventlog_control.WriteEntry("Module2.7 - particiones cuenta_desh " & codigo_desh0)
@@ -109,6 +110,7 @@ Partial Module Module2_7
 
             Catch ex As Exception
                 Err.Clear()
+                If rs_autotest IsNot Nothing AndAlso rs_autotest.State > 0 Then rs_autotest.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.7 - autotest cuenta_desh -  " & cuenta_desh0 & " num_part: " & num_part_desh0 & " codigo: " & codigo_desh0)
 
                 eventlog_control.WriteEntry("Module2.7 - autotest cuenta_desh " & codigo_desh0)
@@ -156,6 +158,7 @@ Partial Module Module2_7
         Dim rs_estacion As New Recordset
         Dim rs_deshabilitada As New Recordset
         Dim part_evt_call As New Recordset
+        Dim rs_estacion_3 As Recordset = Nothing
 
         Try
             '******************************************************************************************
@@ -272,7 +275,7 @@ Partial Module Module2_7
                     ' CUARTO PASO - VER SI TRAMITA EL EVENTO POR LA ESTACION
                     '******************************************************************************************
 
-                    Dim rs_estacion_3 As New Recordset
+                    rs_estacion_3 = New Recordset
 
                     ' A station listed in deshabilita_est sends the event straight to history
                     ' instead of the operator queue. Accounts without a valid station carry "0",
@@ -326,7 +329,7 @@ Partial Module Module2_7
                     ' CUARTO PASO - VER SI TRAMITA EL EVENTO POR LA ESTACION
                     '******************************************************************************************
 
-                    Dim rs_estacion_3 As New Recordset
+                    rs_estacion_3 = New Recordset
 
                     rs_estacion_3.Open("select * from deshabilita_est where numero = '" & sql_texto_m7(estacion_evt_call) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
 
@@ -377,6 +380,7 @@ Partial Module Module2_7
             ' On any failure the event is logged with the partition as normalised so far, and
             ' nothing is queued or written to history.
             Err.Clear()
+            If rs_estacion_3 IsNot Nothing AndAlso rs_estacion_3.State > 0 Then rs_estacion_3.Close()
             If rs_deshabilitada IsNot Nothing Then
                 If rs_deshabilitada.State > 0 Then
                     rs_deshabilitada.Close()

@@ -55,6 +55,7 @@ Partial Module Module2_8
                 ' Clears the legacy VB Err object, then logs the context so the autotest step
                 ' below still runs for this account.
                 Err.Clear()
+                If rs_part_desh IsNot Nothing AndAlso rs_part_desh.State > 0 Then rs_part_desh.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.8 - particiones cuenta_desh -  " & cuenta_desh_m8 & " num_part: " & num_part_desh & " codigo: " & codigo_desh)
                 eventlog_control.WriteEntry("Module2.8 - particiones cuenta_desh " & codigo_desh)
             End Try
@@ -79,6 +80,7 @@ Partial Module Module2_8
                 rs_test_desh = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If rs_test_desh IsNot Nothing AndAlso rs_test_desh.State > 0 Then rs_test_desh.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.8 - autotest cuenta_desh -  " & cuenta_desh_m8 & " num_part: " & num_part_desh & " codigo: " & codigo_desh)
                 eventlog_control.WriteEntry("Module2.8 - autotest cuenta_desh " & codigo_desh)
             End Try
@@ -117,6 +119,7 @@ Partial Module Module2_8
         Dim rs_evt_call As New Recordset
         Dim rs_dis_call As New Recordset
         Dim rs_prt_call As New Recordset
+        Dim rs_dis_stn As RecordsetClass = Nothing
 
         Try
 
@@ -179,7 +182,7 @@ Partial Module Module2_8
             ' Without a matching partition the event is sent with NOT FOUND names and type "3".
             ' With one, the names come from the partition row and the type is "8".
             If rs_prt_call.EOF = True Then
-                Dim rs_dis_stn = New RecordsetClass
+                rs_dis_stn = New RecordsetClass
                 ' A station listed in deshabilita_est has its events filed straight into history
                 ' with an automatic-dispatch note instead of being queued. Station "0" is looked
                 ' up here like any other number.
@@ -202,7 +205,7 @@ Partial Module Module2_8
                 End If
                 rs_dis_stn.Close()
             Else
-                Dim rs_dis_stn = New RecordsetClass
+                rs_dis_stn = New RecordsetClass
                 ' The same station check as above, repeated for the branch where the partition was
                 ' found.
                 rs_dis_stn.Open(comando_param_m8("select * from deshabilita_est where numero = ?", estacion_evt_call), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
@@ -227,6 +230,7 @@ Partial Module Module2_8
             rs_prt_call.Close()
         Catch ex As Exception
             Err.Clear()
+            If rs_dis_stn IsNot Nothing AndAlso rs_dis_stn.State > 0 Then rs_dis_stn.Close()
             ' Each recordset is closed only if it is still open. The Catch logs the error, and no
             ' value is assigned to the function's result on any path.
             If rs_dis_call Is Nothing = False Then

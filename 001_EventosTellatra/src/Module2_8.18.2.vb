@@ -40,7 +40,7 @@ Partial Module Module2_8
                         hist_dat_id_m8(ingles_m8)
 
                     Else
-                        Dim español_m8() As String = {cuenta_get_desh_m8, particion_get_desh_m8, fecha_ret_m8, "cuenta_Cta_desh_m8 DESHABILITADA", "9", "cuenta_Cta_desh_m8 DESHABILITADA", rs_dat_desh_m8.Fields("nom_cuenta").Value.ToString, rs_dat_desh_m8.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh_m8, linea_desh_m8, Nothing}
+                        Dim español_m8() As String = {cuenta_get_desh_m8, particion_get_desh_m8, fecha_ret_m8, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", rs_dat_desh_m8.Fields("nom_cuenta").Value.ToString, rs_dat_desh_m8.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh_m8, linea_desh_m8, Nothing}
 
                         hist_dat_id_m8(español_m8)
 
@@ -56,7 +56,7 @@ Partial Module Module2_8
 
                         hist_dat_id_m8(ingles_m8)
                     Else
-                        Dim español_m8() As String = {cuenta_get_desh_m8, particion_get_desh_m8, fecha_ret_m8, "cuenta_Cta_desh_m8 DESHABILITADA", "9", "cuenta_Cta_desh_m8 DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh_m8, linea_desh_m8, Nothing}
+                        Dim español_m8() As String = {cuenta_get_desh_m8, particion_get_desh_m8, fecha_ret_m8, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_desh_m8, linea_desh_m8, Nothing}
 
                         hist_dat_id_m8(español_m8)
 
@@ -70,6 +70,7 @@ Partial Module Module2_8
             Catch ex As Exception
 
                 Err.Clear()
+                If rs_dat_desh_m8 IsNot Nothing AndAlso rs_dat_desh_m8.State > 0 Then rs_dat_desh_m8.Close()
 
                 errors_log(ex.Message, "Servicio Eventos - Module2.8 - particiones cuenta_desh -  " & cuenta_get_desh_m8 & " num_part: " & particion_get_desh_m8 & " codigo: " & fecha_ret_m8)
                 eventlog_control.WriteEntry("Module2.8 - particiones cuenta_desh " & fecha_ret_m8)
@@ -104,6 +105,7 @@ Partial Module Module2_8
             Catch ex As Exception
 
                 Err.Clear()
+                If rs_test_desh_m8 IsNot Nothing AndAlso rs_test_desh_m8.State > 0 Then rs_test_desh_m8.Close()
 
                 errors_log(ex.Message, "Servicio Eventos - Module2.8 - autotest cuenta_desh -  " & cuenta_get_desh_m8 & " num_part: " & particion_get_desh_m8 & " codigo: " & fecha_ret_m8)
                 eventlog_control.WriteEntry("Module2.8 - autotest cuenta_desh " & fecha_ret_m8)
@@ -153,6 +155,8 @@ Partial Module Module2_8
         Dim num_part_m8 As Integer
         Dim rs_dat_evt_call0 As New ADODB.Recordset
         Dim rs_des_m8 As New ADODB.Recordset
+        Dim rs_dia_evt_m8 As ADODB.RecordsetClass = Nothing
+        Dim rs_dia_evt_call0 As ADODB.RecordsetClass = Nothing
 
         Try
 
@@ -242,7 +246,7 @@ Partial Module Module2_8
             ' for the names and type "3" instead of "8".
             If rs_dat_evt_call0.EOF = True Then
 
-                Dim rs_dia_evt_call0 As New ADODB.RecordsetClass
+                rs_dia_evt_call0 = New ADODB.RecordsetClass
 
                 ' A deshabilita_est row for the station means its dispatch is off, so the event
                 ' goes straight to history as auto-dispatched instead of the operator queue.
@@ -286,7 +290,7 @@ Partial Module Module2_8
 
             Else
 
-                Dim rs_dia_evt_m8 As New ADODB.RecordsetClass
+                rs_dia_evt_m8 = New ADODB.RecordsetClass
 
                 rs_dia_evt_m8.Open("select * from deshabilita_est where numero = '" & numero_est_m8 & "'", dbs, 2, 1)
 
@@ -329,6 +333,8 @@ Partial Module Module2_8
         Catch ex As Exception
 
             Err.Clear()
+            If rs_dia_evt_m8 IsNot Nothing AndAlso rs_dia_evt_m8.State > 0 Then rs_dia_evt_m8.Close()
+            If rs_dia_evt_call0 IsNot Nothing AndAlso rs_dia_evt_call0.State > 0 Then rs_dia_evt_call0.Close()
 
             If rs_des_m8 Is Nothing = False Then
 

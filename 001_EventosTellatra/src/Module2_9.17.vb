@@ -60,6 +60,7 @@ Partial Module Module2_9
                 rs_cuentadesh_m9 = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If rs_cuentadesh_m9 IsNot Nothing AndAlso rs_cuentadesh_m9.State > 0 Then rs_cuentadesh_m9.Close()
                 ' The log text carries the account, partition and event code so the failure can be
                 ' matched to its event. The Windows event log gets only the code.
                 errors_log(ex.Message, "Servicio Eventos - Module2.9 - particiones cuenta_desh -  " & nombre_cuenta_m9 & " num_part: " & particion_cuenta_m9 & " codigo: " & cod_evento_m9)
@@ -88,6 +89,7 @@ Partial Module Module2_9
                 rs_partcuentadesh_m9 = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If rs_partcuentadesh_m9 IsNot Nothing AndAlso rs_partcuentadesh_m9.State > 0 Then rs_partcuentadesh_m9.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.9 - autotest cuenta_desh -  " & nombre_cuenta_m9 & " num_part: " & particion_cuenta_m9 & " codigo: " & cod_evento_m9)
                 eventlog_control.WriteEntry("Module2.9 - autotest cuenta_desh " & cod_evento_m9)
             End Try
@@ -124,6 +126,8 @@ Partial Module Module2_9
         Dim rs_callid As New Recordset
         Dim rs_call_part As New Recordset
         Dim rs_call_deshab As New Recordset
+        Dim rs_estcallid As ADODB.RecordsetClass = Nothing
+        Dim rs_call_desha As ADODB.RecordsetClass = Nothing
         Try
             ' cuenta_est ends as the client's station number only when the client exists, has a
             ' non-empty estacion and that number exists in estaciones. Every other case yields
@@ -133,7 +137,7 @@ Partial Module Module2_9
                 ' VB's And does not short-circuit, so ToString also runs on a DBNull value.
                 ' DBNull.ToString returns an empty string, so this test does not throw.
                 If Not IsDBNull(rs_callid.Fields("estacion").Value) And Not rs_callid.Fields("estacion").Value.ToString = "" Then
-                    Dim rs_estcallid As New ADODB.RecordsetClass
+                    rs_estcallid = New ADODB.RecordsetClass
                     ' The station value is concatenated without quotes, so it is compared as a
                     ' number.
                     rs_estcallid.Open("select * from estaciones where numero = " & rs_callid.Fields("estacion").Value.ToString, dbs, 2, 1)
@@ -187,7 +191,7 @@ Partial Module Module2_9
                 ' An unknown partition is filed with event class "3" and not-found names. A known
                 ' partition, further down, uses class "8" and the stored names.
                 If rs_call_part.EOF Then
-                    Dim rs_call_desha As New ADODB.RecordsetClass
+                    rs_call_desha = New ADODB.RecordsetClass
                     ' A station with no deshabilita_est row goes to temp_dat_id_m9, with the
                     ' channel appended to the code. A listed station goes to hist_dat_id with the
                     ' current time and an automatic-dispatch label instead. The fallback "0" is
@@ -221,7 +225,7 @@ Partial Module Module2_9
                 Else
                     ' Repeats the station test from the unknown-partition branch, this time for a
                     ' found partition.
-                    Dim rs_estcallid As New ADODB.RecordsetClass
+                    rs_estcallid = New ADODB.RecordsetClass
                     rs_estcallid.Open("select * from deshabilita_est" & _
                                      " where numero = '" & cuenta_est & "'", dbs, 2, 1)
                     If rs_estcallid.EOF Then
@@ -251,6 +255,8 @@ Partial Module Module2_9
             End If
         Catch ex As Exception
             Err.Clear()
+            If rs_estcallid IsNot Nothing AndAlso rs_estcallid.State > 0 Then rs_estcallid.Close()
+            If rs_call_desha IsNot Nothing AndAlso rs_call_desha.State > 0 Then rs_call_desha.Close()
             ' Closes whichever of the three recordsets is still open, then logs the account,
             ' padded partition and code.
             If rs_call_deshab Is Nothing = False Then

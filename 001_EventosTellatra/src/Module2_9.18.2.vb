@@ -34,19 +34,20 @@ Partial Module Module2_9
                     If idioma = "English" Then
                         hist_dat_id(New String() {cta_mst, num_part, cod_evt, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", rs.Fields("nom_cuenta").Value.ToString, rs.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", us_zn, linea, Nothing})
                     Else
-                        hist_dat_id(New String() {cta_mst, num_part, cod_evt, "cuenta_Cta_desh_m9 DESHABILITADA", "9", "cuenta_Cta_desh_m9 DESHABILITADA", rs.Fields("nom_cuenta").Value.ToString, rs.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", us_zn, linea, Nothing})
+                        hist_dat_id(New String() {cta_mst, num_part, cod_evt, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", rs.Fields("nom_cuenta").Value.ToString, rs.Fields("particion").Value.ToString, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", us_zn, linea, Nothing})
                     End If
                 Else
                     If idioma = "English" Then
                         hist_dat_id(New String() {cta_mst, num_part, cod_evt, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", "NO FOUND", "NO FOUND", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", us_zn, linea, Nothing})
                     Else
-                        hist_dat_id(New String() {cta_mst, num_part, cod_evt, "cuenta_Cta_desh_m9 DESHABILITADA", "9", "cuenta_Cta_desh_m9 DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", us_zn, linea, Nothing})
+                        hist_dat_id(New String() {cta_mst, num_part, cod_evt, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", us_zn, linea, Nothing})
                     End If
                 End If
                 rs.Close()
                 rs = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If rs IsNot Nothing AndAlso rs.State > 0 Then rs.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.9 - particiones cuenta_desh -  " & cta_mst & " num_part: " & num_part & " codigo: " & cod_evt)
                 eventlog_control.WriteEntry("Module2.9 - particiones cuenta_desh " & cod_evt)
             End Try
@@ -69,6 +70,7 @@ Partial Module Module2_9
                 rs2 = Nothing
             Catch ex As Exception
                 Err.Clear()
+                If rs2 IsNot Nothing AndAlso rs2.State > 0 Then rs2.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.9 - autotest cuenta_desh -  " & cta_mst & " num_part: " & num_part & " codigo: " & cod_evt)
                 eventlog_control.WriteEntry("Module2.9 - autotest cuenta_desh " & cod_evt)
             End Try
@@ -93,6 +95,7 @@ Partial Module Module2_9
         Dim rs_cta As New ADODB.Recordset
         Dim rs_deshab As New ADODB.Recordset
         Dim rs_particion As New ADODB.Recordset
+        Dim rs_est As ADODB.Recordset = Nothing
         Try
 
 
@@ -151,7 +154,7 @@ Partial Module Module2_9
                 rs_deshab.Close()
                 rs_particion.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & sql_txt_m9(cuenta_evt_call0) & "' and num_part = '" & sql_txt_m9(num_part_evt_call0) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                 If rs_particion.EOF Then
-                    Dim rs_est As New ADODB.Recordset
+                    rs_est = New ADODB.Recordset
                     ' A row for the station in deshabilita_est means dispatch is disabled there,
                     ' so the signal goes straight to history instead of the operator queue.
                     rs_est.Open("select * from deshabilita_est where numero = '" & sql_txt_m9(est_deshab) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
@@ -172,7 +175,7 @@ Partial Module Module2_9
                     End If
                     rs_est.Close()
                 Else
-                    Dim rs_est As New ADODB.Recordset
+                    rs_est = New ADODB.Recordset
                     rs_est.Open("select * from deshabilita_est where numero = '" & sql_txt_m9(est_deshab) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                     If rs_est.EOF Then
                         If idioma = "English" Then
@@ -193,6 +196,7 @@ Partial Module Module2_9
             End If
         Catch ex As Exception
             Err.Clear()
+            If rs_est IsNot Nothing AndAlso rs_est.State > 0 Then rs_est.Close()
             If Not rs_deshab Is Nothing Then
                 If rs_deshab.State > 0 Then rs_deshab.Close()
                 rs_deshab = Nothing

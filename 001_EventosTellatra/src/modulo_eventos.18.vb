@@ -41,13 +41,13 @@ Partial Public Class modulo_eventos
                         If idioma = "English" Then
                             hist_dat_id({cuenta_mst, num_part, abonado, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", .Fields("nom_cuenta").Value.ToString, .Fields("particion").Value.ToString, Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss"), Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", zonas, sectores, Nothing})
                         Else
-                            hist_dat_id({cuenta_mst, num_part, abonado, "cuenta_Cta_desh_m2 DESHABILITADA", "9", "cuenta_Cta_desh_m2 DESHABILITADA", .Fields("nom_cuenta").Value.ToString, .Fields("particion").Value.ToString, Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss"), Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", zonas, sectores, Nothing})
+                            hist_dat_id({cuenta_mst, num_part, abonado, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", .Fields("nom_cuenta").Value.ToString, .Fields("particion").Value.ToString, Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss"), Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", zonas, sectores, Nothing})
                         End If
                     Else
                         If idioma = "English" Then
                             hist_dat_id({cuenta_mst, num_part, abonado, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", "NO FOUND", "NO FOUND", Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss"), Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System", zonas, sectores, Nothing})
                         Else
-                            hist_dat_id({cuenta_mst, num_part, abonado, "cuenta_Cta_desh_m2 DESHABILITADA", "9", "cuenta_Cta_desh_m2 DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss"), Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", zonas, sectores, Nothing})
+                            hist_dat_id({cuenta_mst, num_part, abonado, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss"), Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", zonas, sectores, Nothing})
                         End If
                     End If
 
