@@ -51,6 +51,7 @@ Partial Module Module2
         End Try
 
         Dim dblogs As New ADODB.Connection
+        Dim rs_dbsbase As New ADODB.Recordset
 
         Try
             ' hist_cuenta receives the account name as it arrived, before val_cuenta_id replaces
@@ -61,8 +62,6 @@ Partial Module Module2
             ' t_1234historia, and it is also the value handed to the retry.
             cuenta_nombre = val_cuenta_id(cuenta_nombre)
             Dim bas As String = "hst_Tellatra"
-
-            Dim rs_dbsbase As New ADODB.Recordset
 
             ' The schema name is matched against the schemata catalog over base_ver, and EOF means
             ' the database does not exist yet.
@@ -260,12 +259,13 @@ Partial Module Module2
                 ' recepcion columns, and fecha_mon and hora_mon fill fecha_d, hora_d and the
                 ' despacho columns. Particion_ev goes into nombre, tipo into particion and element
                 ' 3 into tipo.
-                Dim valores_hist() As Object = {cuenta_nombre, fecha_ent, Prioridad, hora_ent, Particion_ev, tipo, array, codigo, Descripcion, num_part, hora_mon, fecha_mon, Comentario, Fecha_mon_h, Receptor, linea, Fecha_mon_h, fecha_ent, hora_ent, fecha_ent, hora_ent, fecha_mon, hora_mon, centro_costos}
+                Dim valores_hist() As Object = {cuenta_nombre, fecha_ent, Prioridad, If(hora_ent = "", CObj(DBNull.Value), hora_ent), Particion_ev, tipo, array, codigo, Descripcion, num_part, hora_mon, fecha_mon, Comentario, Fecha_mon_h, Receptor, linea, Fecha_mon_h, fecha_ent, hora_ent, fecha_ent, hora_ent, fecha_mon, hora_mon, centro_costos}
                 For Each valor_hist In valores_hist
                     ' Concatenating with an empty string turns Nothing into an empty string, and
-                    ' every value is then sent as adVarChar.
+                    ' every value is then sent as adVarChar. DBNull, an empty hora_ent, is sent as
+                    ' NULL, since the TIME column hora refuses empty text.
                     Dim texto_hist As String = "" & valor_hist
-                    cmd_hist.Parameters.Append(cmd_hist.CreateParameter(, ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(texto_hist)), texto_hist))
+                    cmd_hist.Parameters.Append(cmd_hist.CreateParameter(, ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(texto_hist)), If(TypeOf valor_hist Is DBNull, valor_hist, texto_hist)))
                 Next
 
                 cmd_hist.Execute()
@@ -284,6 +284,7 @@ Partial Module Module2
 
         Catch ex As Exception
             Err.Clear()
+            If rs_dbsbase.State > 0 Then rs_dbsbase.Close()
             If dblogs IsNot Nothing Then
                 ' State above zero means the connection is open, so Close is called only then and
                 ' never on a connection that failed to open.

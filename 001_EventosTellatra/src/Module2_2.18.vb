@@ -39,6 +39,7 @@ Partial Module Module2_2
 
         ' Created outside the Try so that the outer Catch can still close it.
         Dim dbc_hst As New Connection
+        Dim rDb As New Recordset
         Try
             ' Receives the account as it arrived; the next line replaces id with the result of
             ' val_cuenta_id, and that result names the table, is stored and is passed on if the
@@ -48,7 +49,6 @@ Partial Module Module2_2
             Dim tabla_hst As String = tabla_hist(id)
             Dim db_hst As String = "hst_Tellatra"
 
-            Dim rDb As New Recordset
             ' Checks for the history schema on base_ver; a missing row means the schema must be
             ' created before dbc_hst is loaded with it.
             rDb.Open("select schema_name from schemata WHERE schema_name = '" & db_hst & "'", base_ver)
@@ -215,11 +215,12 @@ Partial Module Module2_2
                 ' Values bind by position, so element n fills the nth column in the list above;
                 ' adding a column needs a new name, a new ? and a new value, all at the same
                 ' position.
-                Dim valores() As Object = {id, fe_d_mon, num_rec, ho_d_mon, nombre, tipo, particion, codigo, descrip, num_part, _
+                Dim valores() As Object = {id, fe_d_mon, num_rec, If(ho_d_mon = "", CObj(DBNull.Value), ho_d_mon), nombre, tipo, particion, codigo, descrip, num_part, _
                                            hora_mon, fecha_mon, Opr, clasifica, linea, comentario, clasifica, _
                                            fe_d_mon, ho_d_mon, fe_d_mon, ho_d_mon, fecha_mon, hora_mon, ccos}
-                ' Every value goes as varchar text, and Nothing or DBNull is sent as an empty
-                ' string rather than SQL NULL, including into the TIME columns hora and hora_d.
+                ' Every value goes as varchar text, and Nothing is sent as an empty string rather
+                ' than SQL NULL. DBNull, an empty ho_d_mon, is sent as NULL, since the TIME column
+                ' hora refuses empty text.
                 For Each valor As Object In valores
                     Dim texto As String = ""
                     If Not (valor Is Nothing OrElse TypeOf valor Is DBNull) Then
@@ -227,7 +228,7 @@ Partial Module Module2_2
                     End If
                     ' Size is the text length with a minimum of 1, so "14:05:09" declares 8 and an
                     ' empty value declares 1.
-                    cmd_ins.Parameters.Append(cmd_ins.CreateParameter("", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Math.Max(texto.Length, 1), texto))
+                    cmd_ins.Parameters.Append(cmd_ins.CreateParameter("", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Math.Max(texto.Length, 1), If(TypeOf valor Is DBNull, valor, texto)))
                 Next
                 cmd_ins.Execute()
             Catch ex As Exception
@@ -243,6 +244,7 @@ Partial Module Module2_2
             ' This Catch handles errors from hist_cuenta, val_cuenta_id, the table name, the
             ' schema check or loading, and the final Close.
             Err.Clear()
+            If rDb.State > 0 Then rDb.Close()
             If Not dbc_hst Is Nothing Then
                 ' A nonzero State means the connection was opened, so Close is called only on an
                 ' opened connection.

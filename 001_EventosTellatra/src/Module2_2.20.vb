@@ -30,6 +30,7 @@ Partial Module Module2_2
             errors_log(ex.Message, "Servicio Eventos - Module2.2.0 - hist_dat_id - Convierte fecha y hora - " & fecha & " - " & hora)
         End Try
         Dim cn_hist = New ADODB.Connection
+        Dim recordset = New ADODB.Recordset
         Try
             'Historicos
             'Valida si existe la base historica
@@ -39,7 +40,6 @@ Partial Module Module2_2
             ' outer retry gets the converted ID if a later step fails.
             ID = val_cuenta_id(ID)
             Dim base As String = "hst_Tellatra"
-            Dim recordset = New ADODB.Recordset
             ' The schema check runs on base_ver. cn_hist is opened only through carga_db, so if
             ' crear_basdat returns False, cn_hist stays unopened.
             recordset.Open("select schema_name from schemata WHERE schema_name = '" & base & "'", base_ver)
@@ -182,14 +182,15 @@ Partial Module Module2_2
                 errors_log(ex.Message, "Servicio Eventos - Module2.2 - Hist_dat_id - Centro Costos -  " & ID & " - " & nombre & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
             End Try
             Try
-                ' fecha/hora and the organizacion/recepcion pairs take the event's date and time.
+                ' fecha/hora and the organizacion/recepcion pairs take the event's date and time;
+                ' an empty hora_hist goes to the TIME column hora as NULL, since it refuses ''.
                 ' fecha_d/hora_d and the despacho pair take fecha_mon/hora_mon. Option 1 runs the
                 ' string as command text. An insert failure is only logged, and only errors that
                 ' reach the outer Catch queue a retry.
                 cn_hist.Execute("insert into " & hist_tabla(ID) & " " &
                                 "(cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,comentario,opr,receptor,linea,clacificar," &
                                 "fecha_organizacion,hora_organizacion,fecha_recepcion,hora_recepcion,fecha_despacho,hora_despacho,centro_costos) VALUES ('" &
-                                hist_txt_sql(ID) & "','" & fecha_hist & "','" & hist_txt_sql(prioridad) & "','" & hora_hist & "','" & hist_txt_sql(nombre) & "','" & hist_txt_sql(particion) & "','" & hist_txt_sql(tipo) & "','" & hist_txt_sql(codigo) & "','" & hist_txt_sql(descrip) &
+                                hist_txt_sql(ID) & "','" & fecha_hist & "','" & hist_txt_sql(prioridad) & "'," & If(hora_hist = "", "NULL", "'" & hora_hist & "'") & ",'" & hist_txt_sql(nombre) & "','" & hist_txt_sql(particion) & "','" & hist_txt_sql(tipo) & "','" & hist_txt_sql(codigo) & "','" & hist_txt_sql(descrip) &
                                 "','" & hist_txt_sql(num_part) & "','" & hora_mon & "','" & fecha_mon & "','" & hist_txt_sql(comentario) & "','" & hist_txt_sql(comentario_hist) & "','" & hist_txt_sql(receptor) & "','" & hist_txt_sql(linea) &
                                 "','" & hist_txt_sql(comentario_hist) & "','" & fecha_hist & "','" & hora_hist & "','" & fecha_hist & "','" & hora_hist & "','" & fecha_mon & "','" & hora_mon & "','" & hist_txt_sql(costos_cent) & "')", , 1)
             Catch ex As Exception
@@ -202,6 +203,7 @@ Partial Module Module2_2
             cn_hist = Nothing
         Catch ex As Exception
             Err.Clear()
+            If recordset.State > 0 Then recordset.Close()
             ' State > 0 means the connection is open, so Close is only called on an open
             ' connection.
             If Not cn_hist Is Nothing Then

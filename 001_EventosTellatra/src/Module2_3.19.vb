@@ -27,13 +27,13 @@ Partial Module Module2_3
         End Try
 
         Dim cn As New Connection
+        Dim bases_hst_query As New Recordset
         Try
             hist_cuenta(fecha, hora, cuenta_mst, nombre, prioridad, num_part, codigo, particion, descrip)
 
             cuenta_mst = val_cuenta_id(cuenta_mst)
 
             Dim db_hst As String = "hst_Tellatra"
-            Dim bases_hst_query As New Recordset
             bases_hst_query.Open("select schema_name from schemata WHERE schema_name = '" & db_hst & "'", base_ver)
             If bases_hst_query.EOF Then
                 If crear_basdat(base_ver, db_hst) Then
@@ -193,7 +193,7 @@ Partial Module Module2_3
                 Dim valores As Object() = {cuenta_mst, _
                        fecha, _
                        tipo, _
-                       hora, _
+                       If(hora = "", CObj(DBNull.Value), hora), _
                        nombre, _
                        prioridad, _
                        particion, _
@@ -216,7 +216,7 @@ Partial Module Module2_3
                        cent_cost}
                 For Each valor As Object In valores
                     Dim texto As String = "" & valor
-                    cmd_insert.Parameters.Append(cmd_insert.CreateParameter("", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Math.Max(1, texto.Length), texto))
+                    cmd_insert.Parameters.Append(cmd_insert.CreateParameter("", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Math.Max(1, texto.Length), If(TypeOf valor Is DBNull, valor, texto)))
                 Next
                 cmd_insert.Execute()
             Catch ex As Exception
@@ -227,6 +227,7 @@ Partial Module Module2_3
             cn = Nothing
         Catch ex As Exception
             Err.Clear()
+            If bases_hst_query.State > 0 Then bases_hst_query.Close()
             If Not cn Is Nothing Then
                 If cn.State > 0 Then
                     cn.Close()

@@ -30,13 +30,13 @@ Partial Module Module2_3
             errors_log(ex.Message, "Servicio Eventos - Module2.3.0 - hist_dat_id - Convierte fecha y hora - " & tiempo3 & " - " & tiempo)
         End Try
         Dim dbs_t As ADODB.Connection = New ADODB.Connection
+        Dim db_names As New ADODB.Recordset
         Try
             hist_cuenta(fecha_h, fecha_f, id, nombre, usuario, num_par, codigo, particion, descripcion)
             ' hist_cuenta receives the id as passed in. The table name and every later query use
             ' the value returned here.
             id = val_cuenta_id(id)
             Dim db_name As String = "hst_Tellatra"
-            Dim db_names As New ADODB.Recordset
             ' The history database is looked up through base_ver. If crear_basdat returns False,
             ' dbs_t is never opened, and each following statement fails into its own handler.
             db_names.Open("select schema_name from schemata WHERE schema_name = '" & db_name & "'", base_ver)
@@ -155,15 +155,16 @@ Partial Module Module2_3
                 ' Parameters are positional. This list must stay in the column order of the
                 ' insert: 24 values for 24 placeholders. For example, cod_evt fills prioridad,
                 ' fecha_f fills hora, and tiempo_h and tiempo_f fill receptor and linea.
-                Dim valores As Object() = {id, fecha_h, cod_evt, fecha_f, nombre, usuario, particion, codigo, descripcion, num_par, hora_mon, fecha_mon, comentario, mens_v, tiempo_h, tiempo_f, mens_v, fecha_h, fecha_f, fecha_h, fecha_f, fecha_mon, hora_mon, cent_costos}
+                Dim valores As Object() = {id, fecha_h, cod_evt, If(fecha_f = "", CObj(DBNull.Value), fecha_f), nombre, usuario, particion, codigo, descripcion, num_par, hora_mon, fecha_mon, comentario, mens_v, tiempo_h, tiempo_f, mens_v, fecha_h, fecha_f, fecha_h, fecha_f, fecha_mon, hora_mon, cent_costos}
                 Dim cmd_ins As New ADODB.Command
                 cmd_ins.ActiveConnection = dbs_t
                 cmd_ins.CommandType = ADODB.CommandTypeEnum.adCmdText
                 cmd_ins.CommandText = "insert into t_" & id & "historia " & "(cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,comentario,opr,receptor,linea,clacificar," & "fecha_organizacion,hora_organizacion,fecha_recepcion,hora_recepcion,fecha_despacho,hora_despacho,centro_costos) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)"
                 For Each valor As Object In valores
-                    ' Every value is sent as text, including the TIME columns hora and hora_d.
+                    ' Every value is sent as text, including the TIME columns hora and hora_d, but
+                    ' DBNull, an empty fecha_f, is sent as NULL, since hora refuses empty text.
                     Dim texto As String = "" & valor
-                    cmd_ins.Parameters.Append(cmd_ins.CreateParameter("", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(texto.Length, 1), texto))
+                    cmd_ins.Parameters.Append(cmd_ins.CreateParameter("", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(texto.Length, 1), If(TypeOf valor Is DBNull, valor, texto)))
                 Next
                 cmd_ins.Execute(, , ADODB.CommandTypeEnum.adCmdText)
             Catch ex As Exception
@@ -174,6 +175,7 @@ Partial Module Module2_3
             dbs_t = Nothing
         Catch ex As Exception
             Err.Clear()
+            If db_names.State > 0 Then db_names.Close()
             ' State is above 0 only while the connection is open. Closing is skipped otherwise.
             If dbs_t IsNot Nothing Then
                 If dbs_t.State > 0 Then dbs_t.Close()

@@ -40,6 +40,7 @@ Partial Module Module2_4
         End Try
         ' Declared before the Try so the outer Catch can still close it when a later step fails.
         Dim db As New ADODB.Connection
+        Dim rs6 As New Recordset
         Try
             ' hist_cuenta gets the account value exactly as received, before val_cuenta_id
             ' normalises it.
@@ -49,7 +50,6 @@ Partial Module Module2_4
             ' account 1234 gives `t_1234historia`.
             Dim tabla_hist As String = "`t_" & Convert.ToString(cuenta_id).Replace("`", "``") & "historia`"
             Dim basname As String = "hst_Tellatra"
-            Dim rs6 As New Recordset
             ' Looks up the history database by name through base_ver; EOF means it does not exist
             ' yet.
             rs6.Open("select schema_name from schemata WHERE schema_name = '" & basname & "'", base_ver)
@@ -204,7 +204,7 @@ Partial Module Module2_4
                 ' Values bind to the placeholders by position, so these 24 entries must stay in
                 ' the same order as the 24 columns. For example, the third value, tmp_num_zon,
                 ' lands in prioridad, and the last, centrocostos, lands in centro_costos.
-                Dim valores As Object() = {cuenta_id, fecha_conv, tmp_num_zon, hora_conv, tmp_nombre_alarm, tmp_particion_alarm, tmp_codigo, tmp_codigo_stand, tmp_descrip, tmp_num_particion, hora_mon, fecha_mon, tmp_opr, comm, tmp_comentario, tmp_receptor, comm, fecha_conv, hora_conv, fecha_conv, hora_conv, fecha_mon, hora_mon, centrocostos}
+                Dim valores As Object() = {cuenta_id, fecha_conv, tmp_num_zon, If(hora_conv = "", CObj(DBNull.Value), hora_conv), tmp_nombre_alarm, tmp_particion_alarm, tmp_codigo, tmp_codigo_stand, tmp_descrip, tmp_num_particion, hora_mon, fecha_mon, tmp_opr, comm, tmp_comentario, tmp_receptor, comm, fecha_conv, hora_conv, fecha_conv, hora_conv, fecha_mon, hora_mon, centrocostos}
                 Dim cmd As New ADODB.Command
                 cmd.ActiveConnection = db
                 cmd.CommandText = "insert into " & tabla_hist & " " & _
@@ -216,9 +216,10 @@ Partial Module Module2_4
                           "?,?,?,?,?,?)"
                 For Each valor As Object In valores
                     ' Every value is sent as text and left to the server to convert. For example,
-                    ' hora_conv "19:05:09" goes into the TIME column hora.
+                    ' hora_conv "19:05:09" goes into the TIME column hora. An empty hora_conv is
+                    ' sent as NULL (DBNull), since that column refuses empty text.
                     Dim texto As String = If(IsDBNull(valor), "", CStr(valor))
-                    cmd.Parameters.Append(cmd.CreateParameter(, DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Math.Max(texto.Length, 1), texto))
+                    cmd.Parameters.Append(cmd.CreateParameter(, DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Math.Max(texto.Length, 1), If(IsDBNull(valor), valor, texto)))
                 Next
                 ' Option 1 is adCmdText, so the command text is run as a plain SQL statement.
                 cmd.Execute(, , 1)
@@ -234,6 +235,7 @@ Partial Module Module2_4
             ' Reached by failures no inner handler catches, such as the schemata query, creating
             ' or opening the database, or closing db.
             Err.Clear()
+            If rs6.State > 0 Then rs6.Close()
             If (Not db Is Nothing) Then
                 ' A State above zero means the connection is open, so Close is called only on an
                 ' open connection.

@@ -41,6 +41,7 @@ Partial Module Module2_4
 
 
         Dim con_hst As New ADODB.Connection
+        Dim con_h As New ADODB.Recordset
 
         Try
 
@@ -56,7 +57,6 @@ Partial Module Module2_4
             Dim tabla_hist As String = "`t_" & Replace(cuenta & "", "`", "``") & "historia`"
 
             Dim DB_validas As String = "hst_Tellatra"
-            Dim con_h As New ADODB.Recordset
             ' The unqualified table name resolves against base_ver's current database.
             con_h.Open("select schema_name from schemata WHERE schema_name = '" & DB_validas & "'", base_ver)
 
@@ -283,11 +283,12 @@ Partial Module Module2_4
 
                 ' Values bind by position to the 24 listed columns. A new column needs its value
                 ' at the same place. The particion column takes fecha_str_sql and tipo takes
-                ' particion, matching the log text.
+                ' particion, matching the log text. An empty hora_formato goes to the TIME column
+                ' hora as NULL, since that column refuses ''.
                 con_hst.Execute("insert into " & tabla_hist & " " & _
                                 "(cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,comentario,opr,receptor,linea,clacificar," & _
                                 "fecha_organizacion,hora_organizacion,fecha_recepcion,hora_recepcion,fecha_despacho,hora_despacho,centro_costos) VALUES ('" & _
-                                sql_txt(cuenta) & "','" & fecha_formato & "','" & sql_txt(id_evento) & "','" & hora_formato & "','" & sql_txt(TipoEvento) & "','" & sql_txt(fecha_str_sql) & "','" & _
+                                sql_txt(cuenta) & "','" & fecha_formato & "','" & sql_txt(id_evento) & "'," & If(hora_formato = "", "NULL", "'" & hora_formato & "'") & ",'" & sql_txt(TipoEvento) & "','" & sql_txt(fecha_str_sql) & "','" & _
                                 sql_txt(particion) & "','" & sql_txt(codigo) & "','" & sql_txt(descrip) & "','" & sql_txt(num_part) & "','" & hora_mon & "','" & fecha_mon & "','" & sql_txt(fecha_d2) & "','" & comentario & "','" & _
                                 sql_txt(clacificar) & "','" & sql_txt(fecha_organizacion) & "','" & comentario & "','" & fecha_formato & "','" & hora_formato & "','" & fecha_formato & "','" & hora_formato & "','" & _
                                 fecha_mon & "','" & hora_mon & "','" & sql_txt(cent_cost) & "')", , 1)
@@ -305,6 +306,7 @@ Partial Module Module2_4
 
         Catch ex As Exception
             Err.Clear()
+            If con_h.State > 0 Then con_h.Close()
 
             If Not con_hst Is Nothing Then
                 ' A State above 0 means open. Closing only then keeps a second error from being

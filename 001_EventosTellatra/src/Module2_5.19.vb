@@ -40,6 +40,7 @@ Partial Module Module2_5
 
         ' The connection is declared outside the Try so that the outer catch can close it.
         Dim cnhst As New ADODB.Connection
+        Dim hbdd2 As New ADODB.Recordset
 
         Try
             ' hist_cuenta receives the account value before val_cuenta_id has run on it.
@@ -51,7 +52,7 @@ Partial Module Module2_5
             'Crear base de datos
             Dim cho2 As String = "hst_Tellatra"
             ' No row from schemata on base_ver means the schema does not exist yet.
-            Dim hbdd2 As New ADODB.Recordset : hbdd2.Open("select schema_name from schemata WHERE schema_name = '" & cho2 & "'", base_ver)
+            hbdd2.Open("select schema_name from schemata WHERE schema_name = '" & cho2 & "'", base_ver)
 
             If hbdd2.EOF Then
                 ' cnhst is opened only when crear_basdat reports success. Otherwise it stays
@@ -194,11 +195,12 @@ Partial Module Module2_5
                 ' lands in, so adding a column needs a placeholder and a value at the same
                 ' position.
                 cmd_hst.CommandText = "insert into t_" & cuenta_mst & "historia " & "(cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,comentario,opr,receptor,linea,clacificar," & "fecha_organizacion,hora_organizacion,fecha_recepcion,hora_recepcion,fecha_despacho,hora_despacho,centro_costos) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)"
-                For Each valor As Object In New Object() {cuenta_mst, fecha, linea, hora, nombre, prioridad, particion, codigo, descripcion, num_part, hora_mon, fecha_mon, opr, coment, receptor, tipo, coment, fecha, hora, fecha, hora, fecha_mon, hora_mon, cest}
+                For Each valor As Object In New Object() {cuenta_mst, fecha, linea, If(hora = "", CObj(DBNull.Value), hora), nombre, prioridad, particion, codigo, descripcion, num_part, hora_mon, fecha_mon, opr, coment, receptor, tipo, coment, fecha, hora, fecha, hora, fecha_mon, hora_mon, cest}
                     ' Every value is sent as a Unicode string of up to 4000 characters, and "" &
                     ' valor turns Nothing into an empty string. The server converts the strings
-                    ' for the TIME columns.
-                    cmd_hst.Parameters.Append(cmd_hst.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 4000, "" & valor))
+                    ' for the TIME columns; an empty hora goes as NULL (DBNull), since hora
+                    ' refuses empty text.
+                    cmd_hst.Parameters.Append(cmd_hst.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 4000, If(TypeOf valor Is DBNull, valor, "" & valor)))
                 Next
                 Dim afectados As Object = Nothing
                 ' Option 1 is adCmdText. afectados receives the affected-row count, which is not
@@ -214,6 +216,7 @@ Partial Module Module2_5
             cnhst = Nothing
         Catch cn2_err As Exception
             Err.Clear()
+            If hbdd2.State > 0 Then hbdd2.Close()
             ' A State greater than zero means the connection is open, so Close is called only on
             ' an open connection.
             If cnhst IsNot Nothing Then

@@ -39,13 +39,13 @@ Partial Module Module2_5
         End Try
 
         Dim baset As New ADODB.Connection
+        Dim rsta As New ADODB.Recordset
         Try
             hist_cuenta(fecha_sql, hora_sql, CType(cte_clave, String), CType(nombre, String), CType(particion, String), CType(num_part, String), CType(codigo, String), CType(tipo, String), CType(descrip, String))
 
             cte_clave = val_cuenta_id(CType(cte_clave, String))
 
             Dim var_original As String = "hst_Tellatra"
-            Dim rsta As New ADODB.Recordset
             rsta.Open("select schema_name from schemata WHERE schema_name = '" & var_original & "'", base_ver)
             If rsta.EOF Then
                 If crear_basdat(base_ver, var_original) Then
@@ -170,7 +170,7 @@ Partial Module Module2_5
                 cmd_ins.ActiveConnection = baset
                 cmd_ins.CommandType = ADODB.CommandTypeEnum.adCmdText
                 cmd_ins.CommandText = "insert into t_" & cte_clave & "historia " & "(cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,comentario,opr,receptor,linea,clacificar," & "fecha_organizacion,hora_organizacion,fecha_recepcion,hora_recepcion,fecha_despacho,hora_despacho,centro_costos) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)"
-                Dim valores() As Object = {cte_clave, fecha_sql, prioridad, hora_sql, nombre, particion, tipo, codigo, descrip, num_part, hora_mon, fecha_mon, comentario, descripcion, receptor, linea, descripcion, fecha_sql, hora_sql, fecha_sql, hora_sql, fecha_mon, hora_mon, cent_cost_}
+                Dim valores() As Object = {cte_clave, fecha_sql, prioridad, If(hora_sql = "", CObj(DBNull.Value), hora_sql), nombre, particion, tipo, codigo, descrip, num_part, hora_mon, fecha_mon, comentario, descripcion, receptor, linea, descripcion, fecha_sql, hora_sql, fecha_sql, hora_sql, fecha_mon, hora_mon, cent_cost_}
                 For Each valor As Object In valores
                     agregar_param(cmd_ins, valor)
                 Next
@@ -184,6 +184,7 @@ Partial Module Module2_5
             baset = Nothing
         Catch ex As Exception
             Err.Clear()
+            If rsta.State > 0 Then rsta.Close()
             If baset IsNot Nothing Then
                 If baset.State > 0 Then
                     baset.Close()
@@ -198,7 +199,8 @@ Partial Module Module2_5
 
     Private Sub agregar_param(ByVal cmd As ADODB.Command, ByVal valor As Object)
         Dim texto As String = "" & valor
-        cmd.Parameters.Append(cmd.CreateParameter(, ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, texto.Length), texto))
+        ' DBNull, an empty hora_sql, is sent as NULL, since the TIME column hora refuses empty text.
+        cmd.Parameters.Append(cmd.CreateParameter(, ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, texto.Length), If(TypeOf valor Is DBNull, valor, texto)))
     End Sub
 
 End Module

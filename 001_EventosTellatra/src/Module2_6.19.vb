@@ -54,6 +54,7 @@ Partial Module Module2_6
         End Try
 
         Dim adoCon As New ADODB.Connection
+        Dim Consulta_tabla As New ADODB.Recordset
         Try
             ' hist_cuenta runs before any history-database work, and an exception from it skips
             ' the insert and goes to the outer handler, which queues a retry.
@@ -62,8 +63,6 @@ Partial Module Module2_6
             ' the value returned by val_cuenta_id.
             id = val_cuenta_id(id)
             Dim nombre_dbs As String = "hst_Tellatra"
-
-            Dim Consulta_tabla As New ADODB.Recordset
             ' The schema lookup runs on Module1.base_ver, and an empty result means the database
             ' is created before adoCon is opened on it.
             Consulta_tabla.Open("select schema_name from schemata WHERE schema_name = '" & nombre_dbs & "'", Module1.base_ver)
@@ -227,13 +226,14 @@ Partial Module Module2_6
                 ' Values are bound by position only, so this list must stay in the same order and
                 ' count as the 24 column names and placeholders above. Several variables fill more
                 ' than one column: coment_opr, fecha_dd, hora_d, fecha_mon and hora_mon.
-                For Each valor As Object In New Object() {id, fecha_dd, prioridad, hora_d, tipo, nombre, particion, codigo, descrip, num_part, _
+                For Each valor As Object In New Object() {id, fecha_dd, prioridad, If(hora_d = "", CObj(DBNull.Value), hora_d), tipo, nombre, particion, codigo, descrip, num_part, _
                                                           hora_mon, fecha_mon, comentario, coment_opr, opr, receptor, coment_opr, _
                                                           fecha_dd, hora_d, fecha_dd, hora_d, fecha_mon, hora_mon, centro_cost}
-                    ' Concatenating with empty text turns Nothing or DBNull into empty text, so
-                    ' every value is sent as a string whatever its source type.
+                    ' Concatenating with empty text turns Nothing into empty text, so every value
+                    ' is sent as a string whatever its source type. DBNull, an empty hora_d, is
+                    ' sent as NULL, since the TIME column hora refuses empty text.
                     Dim texto As String = valor & ""
-                    cmd_hist.Parameters.Append(cmd_hist.CreateParameter(, DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Math.Max(texto.Length, 1), texto))
+                    cmd_hist.Parameters.Append(cmd_hist.CreateParameter(, DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Math.Max(texto.Length, 1), If(TypeOf valor Is DBNull, valor, texto)))
                 Next
                 cmd_hist.Execute(, , 1)
             Catch ex As Exception
@@ -246,6 +246,7 @@ Partial Module Module2_6
             adoCon = Nothing
         Catch ex As Exception
             Err.Clear()
+            If Consulta_tabla.State > 0 Then Consulta_tabla.Close()
             ' adoCon may be Nothing or never opened if the failure came before carga_db. State
             ' above 0 means it is still open, and only then is Close called, since closing a
             ' closed ADO connection raises an error.

@@ -55,6 +55,7 @@ Partial Module Module2_6
         End Try
 
         Dim base_h As New ADODB.Connection
+        Dim rs As New ADODB.Recordset
         Try
             hist_cuenta(fecha, hora, cuenta_mst, nombre, cod_cliente, num_part, codigo, particion, descripcion)
 
@@ -63,7 +64,6 @@ Partial Module Module2_6
             cuenta_mst = val_cuenta_id(cuenta_mst)
 
             Dim historia = "hst_Tellatra"
-            Dim rs As New ADODB.Recordset
             ' The history schema is created on base_ver only when it is missing. Either way base_h
             ' is then connected to it.
             rs.Open("select schema_name from schemata WHERE schema_name = '" & historia & "'", base_ver)
@@ -224,11 +224,12 @@ Partial Module Module2_6
                 ' prioridad gets tipo, particion gets cod_cliente, tipo gets particion, comentario
                 ' gets fecha_hora_d, receptor gets comentario and linea gets prioridad. Both the
                 ' organisation and reception fields get the event date and time, while dispatch
-                ' gets fecha_mon and hora_mon.
+                ' gets fecha_mon and hora_mon. An empty hora goes to the TIME column hora as NULL,
+                ' since that column refuses ''.
                 base_h.Execute("insert into " & hist_tabla(cuenta_mst) & " " & _
                             "(cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,comentario,opr,receptor,linea,clacificar," & _
                             "fecha_organizacion,hora_organizacion,fecha_recepcion,hora_recepcion,fecha_despacho,hora_despacho,centro_costos) VALUES ('" & _
-                            hist_sql_txt(cuenta_mst) & "','" & fecha & "','" & hist_sql_txt(tipo) & "','" & hora & "','" & hist_sql_txt(nombre) & "','" & hist_sql_txt(cod_cliente) & "','" & hist_sql_txt(particion) & "','" & hist_sql_txt(codigo) & "','" & hist_sql_txt(descripcion) & "','" & hist_sql_txt(num_part) & "','" & _
+                            hist_sql_txt(cuenta_mst) & "','" & fecha & "','" & hist_sql_txt(tipo) & "'," & If(hora = "", "NULL", "'" & hora & "'") & ",'" & hist_sql_txt(nombre) & "','" & hist_sql_txt(cod_cliente) & "','" & hist_sql_txt(particion) & "','" & hist_sql_txt(codigo) & "','" & hist_sql_txt(descripcion) & "','" & hist_sql_txt(num_part) & "','" & _
                             hora_mon & "','" & fecha_mon & "','" & hist_sql_txt(fecha_hora_d) & "','" & comen & "','" & hist_sql_txt(comentario) & "','" & hist_sql_txt(prioridad) & "','" & comen & "','" & _
                             fecha & "','" & hora & "','" & fecha & "','" & hora & "','" & fecha_mon & "','" & hora_mon & "','" & hist_sql_txt(cent_cos) & "')", , 1)
             Catch ex As Exception
@@ -244,6 +245,7 @@ Partial Module Module2_6
             ' State > 0 means the connection is not closed, so it is closed before the retry opens
             ' its own.
             Err.Clear()
+            If rs.State > 0 Then rs.Close()
             If base_h IsNot Nothing Then
                 If base_h.State > 0 Then
                     base_h.Close()

@@ -42,6 +42,7 @@ Partial Module Module2_7
         ' Declared outside the Try so the outer handler can still close it when a later step
         ' throws.
         Dim dbd As New ADODB.Connection
+        Dim reg_hst As New ADODB.Recordset
 
         Try
             ' hist_cuenta gets the account as received. Only after this call is cuenta_mst
@@ -51,7 +52,6 @@ Partial Module Module2_7
             Dim tabla As String = nombre_tabla_hist(cuenta_mst)
 
             Dim hst As String = "hst_Tellatra"
-            Dim reg_hst As New ADODB.Recordset
             With reg_hst
                 ' Queries the schemata table through base_ver. No row (EOF) means the history
                 ' schema does not exist yet and must be created before the connection is opened on
@@ -262,18 +262,19 @@ Partial Module Module2_7
                 ' Values bind to placeholders by position only, so this array's order must match
                 ' the column list exactly. Adding or moving a column means editing both lists
                 ' together.
-                Dim valores() As Object = {cuenta_mst, d_fecha, recepto, d_hora, nombre, particion, tipo,
+                Dim valores() As Object = {cuenta_mst, d_fecha, recepto, If(d_hora = "", CObj(DBNull.Value), d_hora), nombre, particion, tipo,
                         codigo, descripcion, num_part, hora_mon, fecha_mon,
                         comentario, salida_1, fecha_org, hora_org, salida_1, d_fecha, d_hora,
                         d_fecha, d_hora, fecha_mon, hora_mon,
                         centro_cst}
                 ' Every value goes in as varchar text built the same way as the account, including
                 ' the TIME columns hora and hora_d, which MySQL converts when it stores the row.
+                ' An empty d_hora goes as NULL (DBNull), since hora refuses empty text.
                 For Each valor As Object In valores
                     Dim texto As String = "" & valor
                     ' Parameters have no names, so only the order in which they are appended
                     ' decides which column gets which value.
-                    cmd_hst.Parameters.Append(cmd_hst.CreateParameter("", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Math.Max(1, texto.Length), texto))
+                    cmd_hst.Parameters.Append(cmd_hst.CreateParameter("", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Math.Max(1, texto.Length), If(TypeOf valor Is DBNull, valor, texto)))
                 Next
                 cmd_hst.Execute(, , CommandTypeEnum.adCmdText)
             Catch er As Exception
@@ -290,6 +291,7 @@ Partial Module Module2_7
             ' Reaches here only from steps without their own handler, such as hist_cuenta,
             ' val_cuenta_id, the schema check, carga_db or the final Close.
             Err.Clear()
+            If reg_hst.State > 0 Then reg_hst.Close()
             If dbd IsNot Nothing Then
                 ' A State above 0 means the connection is open, so Close is called only on an open
                 ' connection.

@@ -32,6 +32,7 @@ Partial Module Module2_7
 
 
         Dim connect As New ADODB.Connection
+        Dim resultSet As New ADODB.Recordset
 
         Try
             ''-----CAPTURA DATOS DE LA CUENTA Y CONFIGURA LA BASE DE DATOS 
@@ -40,7 +41,6 @@ Partial Module Module2_7
             ' val_cuenta_id result.
             cuenta_hst = val_cuenta_id(cuenta_hst)
             Dim nombre As String = "hst_Tellatra"
-            Dim resultSet As New ADODB.Recordset
             resultSet.Open("select schema_name from schemata WHERE schema_name = '" & nombre & "'", base_ver)
 
 
@@ -188,12 +188,13 @@ Partial Module Module2_7
                 "fecha_organizacion,hora_organizacion,fecha_recepcion,hora_recepcion,fecha_despacho,hora_despacho,centro_costos) VALUES (" &
                 "?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)"
                 For Each valor As Object In New Object() {
-                    cuenta_hst, f_d, particion_hst, h_d, cuenta_mst_hst, prioridad_hst, tipo_hst, codigo_hst, descripcion_hst, num_part_hst, hora_mon, fecha_mon,
+                    cuenta_hst, f_d, particion_hst, If(h_d = "", CObj(DBNull.Value), h_d), cuenta_mst_hst, prioridad_hst, tipo_hst, codigo_hst, descripcion_hst, num_part_hst, hora_mon, fecha_mon,
                     opr_hst, histo, receptor_hst, linea_hst, histo, f_d, h_d, f_d, h_d, fecha_mon, hora_mon, centro_costo}
                     ' Concatenating with "" turns Nothing into an empty string, so every value,
-                    ' including the TIME columns, is sent as text.
+                    ' including the TIME columns, is sent as text. DBNull, an empty h_d, is sent
+                    ' as NULL, since the TIME column hora refuses empty text.
                     Dim texto As String = valor & ""
-                    cmd_ins.Parameters.Append(cmd_ins.CreateParameter(, ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, texto.Length), texto))
+                    cmd_ins.Parameters.Append(cmd_ins.CreateParameter(, ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, texto.Length), If(TypeOf valor Is DBNull, valor, texto)))
                 Next
                 ' 1 is adCmdText, so the command is sent as plain SQL text.
                 cmd_ins.Execute(, , 1)
@@ -207,6 +208,7 @@ Partial Module Module2_7
             connect = Nothing
         Catch ex As Exception
             Err.Clear()
+            If resultSet.State > 0 Then resultSet.Close()
             If connect IsNot Nothing Then
                 ' A State of 0 means closed, so only an open connection is closed here.
                 If (connect.State > 0) Then

@@ -41,6 +41,7 @@ Partial Module Module2_8
         ' The connection is created before the outer Try so the outer Catch can close it if it is
         ' still open.
         cnn = New ADODB.Connection
+        Dim query As New ADODB.Recordset
         Try
             ' hist_cuenta is called with the raw cuenta, before val_cuenta_id replaces it.
             hist_cuenta(fecha_r, hora_r, cuenta, nombre, particion, num_part, codigo, tipo, descripcion)
@@ -49,8 +50,6 @@ Partial Module Module2_8
             cuenta = val_cuenta_id(cuenta)
             Dim tabla As String = tabla_hist_m8(cuenta)
             Dim base As String = "hst_Tellatra"
-
-            Dim query As New ADODB.Recordset
             ' Looks up the schema through base_ver. When no row comes back, the schema is created
             ' first; when crear_basdat returns False, carga_db is never called for cnn.
             query.Open("select schema_name from schemata WHERE schema_name = '" & base & "'", base_ver)
@@ -208,7 +207,7 @@ Partial Module Module2_8
                 ' placeholders. For example, fecha_org fills opr and clacificar, fecha_r and
                 ' hora_r fill the organizacion and recepcion columns, and fecha_mon and hora_mon
                 ' fill hora_d, fecha_d and the despacho columns.
-                Dim valores() As Object = {cuenta, fecha_r, prioridad, hora_r, nombre, particion, tipo, codigo, descripcion, num_part, hora_mon, fecha_mon, comentario, fecha_org, receptor, linea, fecha_org, fecha_r, hora_r, fecha_r, hora_r, fecha_mon, hora_mon, centro_costos}
+                Dim valores() As Object = {cuenta, fecha_r, prioridad, If(hora_r = "", CObj(DBNull.Value), hora_r), nombre, particion, tipo, codigo, descripcion, num_part, hora_mon, fecha_mon, comentario, fecha_org, receptor, linea, fecha_org, fecha_r, hora_r, fecha_r, hora_r, fecha_mon, hora_mon, centro_costos}
                 Dim comando As New ADODB.Command
                 comando.ActiveConnection = cnn
                 comando.CommandText = "insert into " & tabla & " " & _
@@ -217,9 +216,10 @@ Partial Module Module2_8
                             "VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)"
                 For Each valor As Object In valores
                     ' Every value, including those for the TIME columns hora and hora_d, is sent
-                    ' as adVarChar text. Nothing becomes "".
+                    ' as adVarChar text. Nothing becomes "". DBNull, an empty hora_r, is sent as
+                    ' NULL, since hora refuses empty text.
                     Dim texto As String = valor & ""
-                    comando.Parameters.Append(comando.CreateParameter(, ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(Len(texto), 1), texto))
+                    comando.Parameters.Append(comando.CreateParameter(, ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(Len(texto), 1), If(TypeOf valor Is DBNull, valor, texto)))
                 Next
                 ' 1 is adCmdText. A failed insert is logged inside its own Catch and does not
                 ' reach the retry path.
@@ -236,6 +236,7 @@ Partial Module Module2_8
             ' Only failures outside the inner Try blocks land here, such as those from
             ' hist_cuenta, val_cuenta_id, the schema lookup, carga_db or the final Close.
             Err.Clear()
+            If query.State > 0 Then query.Close()
 
             If Not cnn Is Nothing Then
                 ' A State of 0 is adStateClosed, so Close is called only on a connection that is

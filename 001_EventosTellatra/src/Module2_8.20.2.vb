@@ -32,6 +32,7 @@ Partial Module Module2_8
         End Try
         Dim adoconn As ADODB.Connection
         adoconn = New ADODB.Connection
+        Dim rs As New ADODB.Recordset
         Try
             ' hist_cuenta receives cuenta before val_cuenta_id replaces it, while the table name
             ' below uses the replaced value.
@@ -39,7 +40,6 @@ Partial Module Module2_8
             cuenta = val_cuenta_id(cuenta)
 
             Dim db_name As String = "hst_Tellatra"
-            Dim rs As New ADODB.Recordset
             rs.Open("select schema_name from schemata WHERE schema_name = '" & db_name & "'", base_ver)
             ' No row means the database is missing. It is created first, and carga_db runs only if
             ' crear_basdat returns True.
@@ -167,15 +167,16 @@ Partial Module Module2_8
                 ' Values bind by position to the 24 columns above, so this list must stay in the
                 ' same order as the column list. For example, the hora_d column receives hora_mon,
                 ' the comentario column receives opr, and clacificar receives hist_opr.
-                For Each valor In New Object() {cuenta, fecha_d, prioridad, hora_d, Nombre,
+                For Each valor In New Object() {cuenta, fecha_d, prioridad, If(hora_d = "", CObj(DBNull.Value), hora_d), Nombre,
                                     particion, Tipo, codigo, Descripcion, num_part, hora_mon, fecha_mon, opr, hist_opr, receptor, linea,
                                     hist_opr, fecha_d, hora_d, fecha_d, hora_d, fecha_mon, hora_mon, centro_costos}
                     ' Nothing becomes "" here, so missing values are stored as empty text rather
-                    ' than NULL.
+                    ' than NULL. DBNull, an empty hora_d, is sent as NULL, since the TIME column
+                    ' hora refuses empty text.
                     Dim texto As String = valor & ""
                     ' The parameter size is at least 1 because an empty text would give size 0.
                     ' For example, "" gets size 1 and "1234" gets size 4.
-                    cmd.Parameters.Append(cmd.CreateParameter(, ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, texto.Length), texto))
+                    cmd.Parameters.Append(cmd.CreateParameter(, ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, texto.Length), If(TypeOf valor Is DBNull, valor, texto)))
                 Next
                 cmd.Execute()
             Catch ex As Exception
@@ -186,6 +187,7 @@ Partial Module Module2_8
             adoconn = Nothing
         Catch ex As Exception
             Err.Clear()
+            If rs.State > 0 Then rs.Close()
             ' State is checked so that Close is only called on a connection that is not already
             ' closed.
             If Not adoconn Is Nothing Then

@@ -33,6 +33,7 @@ Partial Module Module2_9
         End Try
 
         Dim conn_h_1 As New Connection
+        Dim rsx As New Recordset
 
         Try
 
@@ -43,8 +44,6 @@ Partial Module Module2_9
 
             'verifica si existe base de datos
             Dim nom_base As String = "hst_Tellatra"
-
-            Dim rsx As New Recordset
             rsx.Open("select schema_name from schemata WHERE schema_name = '" & nom_base & "'", base_ver)
 
             If rsx.EOF Then
@@ -214,7 +213,7 @@ Partial Module Module2_9
                 & "(cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,comentario,opr,receptor,linea,clacificar," _
                 & "fecha_organizacion,hora_organizacion,fecha_recepcion,hora_recepcion,fecha_despacho,hora_despacho,centro_costos) VALUES (" _
                 & "?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)"
-                For Each valor As Object In New Object() {cuenta, fecha_t, tipo, hora_t, point, zonas, particion, codigo, descrip, num_part, hora_mon, fecha_mon, operador, eventos_txt, centro_costos, classificar, eventos_txt, fecha_t, hora_t, fecha_t, hora_t, fecha_mon, hora_mon, centro_costos_txt}
+                For Each valor As Object In New Object() {cuenta, fecha_t, tipo, If(hora_t = "", CObj(DBNull.Value), hora_t), point, zonas, particion, codigo, descrip, num_part, hora_mon, fecha_mon, operador, eventos_txt, centro_costos, classificar, eventos_txt, fecha_t, hora_t, fecha_t, hora_t, fecha_mon, hora_mon, centro_costos_txt}
                     cmd_h.Parameters.Append(param_texto(cmd_h, valor))
                 Next
                 cmd_h.Execute(, , 1)
@@ -228,6 +227,7 @@ Partial Module Module2_9
 
         Catch ex As Exception
             Err.Clear()
+            If rsx.State > 0 Then rsx.Close()
 
             If Not conn_h_1 Is Nothing Then
                 If conn_h_1.State > 0 Then
@@ -246,7 +246,8 @@ Partial Module Module2_9
 
     Private Function param_texto(ByVal cmd As Command, ByVal valor As Object) As Parameter
         Dim texto As String = If(valor Is Nothing OrElse IsDBNull(valor), "", CStr(valor))
-        Return cmd.CreateParameter("", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Math.Max(1, Len(texto)), texto)
+        ' DBNull, an empty hora_t, is sent as NULL, since the TIME column hora refuses empty text.
+        Return cmd.CreateParameter("", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Math.Max(1, Len(texto)), If(IsDBNull(valor), valor, texto))
     End Function
 
 #End Region

@@ -218,7 +218,7 @@ Partial Module Module2_9
                 ' markers. fecha_str and hora_str fill fecha, organizacion and recepcion.
                 ' fecha_mon and hora_mon fill the _d and despacho columns. textos_adjuntos fills
                 ' both opr and clacificar.
-                Dim valores_hst As Object() = {used_account, fecha_str, prioridad, hora_str, nombre, particion, tipo, codigo, descripcion, num_part, hora_mon, fecha_mon, comentario, textos_adjuntos, receptor, linea, textos_adjuntos, fecha_str, hora_str, fecha_str, hora_str, fecha_mon, hora_mon, centro_costos__}
+                Dim valores_hst As Object() = {used_account, fecha_str, prioridad, If(hora_str = "", CObj(DBNull.Value), hora_str), nombre, particion, tipo, codigo, descripcion, num_part, hora_mon, fecha_mon, comentario, textos_adjuntos, receptor, linea, textos_adjuntos, fecha_str, hora_str, fecha_str, hora_str, fecha_mon, hora_mon, centro_costos__}
                 cmd_hst.ActiveConnection = Connection1_m
                 cmd_hst.CommandText = "insert into t_" & used_account & "historia " & _
                             "(cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,comentario,opr,receptor,linea,clacificar," & _
@@ -226,10 +226,10 @@ Partial Module Module2_9
                             "?,?,?,?,?,?,?,?,?,?,?,?," & _
                             "?,?,?,?,?,?,?,?,?,?,?,?)"
                 For Each valor_hst As Object In valores_hst
-                    ' Every value goes as text, and Nothing becomes "", so no column receives
-                    ' NULL.
+                    ' Every value goes as text, and Nothing becomes "". Only DBNull, an empty
+                    ' hora_str, is sent as NULL, since the TIME column hora refuses empty text.
                     Dim texto_hst As String = "" & valor_hst
-                    cmd_hst.Parameters.Append(cmd_hst.CreateParameter("", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Math.Max(Len(texto_hst), 1), texto_hst))
+                    cmd_hst.Parameters.Append(cmd_hst.CreateParameter("", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Math.Max(Len(texto_hst), 1), If(TypeOf valor_hst Is DBNull, valor_hst, texto_hst)))
                 Next
                 ' 1 is adCmdText.
                 cmd_hst.Execute(, , 1)
@@ -244,6 +244,7 @@ Partial Module Module2_9
             Connection1_m = Nothing
         Catch ex As Exception
             Err.Clear()
+            If rsc IsNot Nothing AndAlso rsc.State > 0 Then rsc.Close()
             If Not Connection1_m Is Nothing Then
                 ' A State above 0 means the connection is not closed.
                 If Connection1_m.State > 0 Then

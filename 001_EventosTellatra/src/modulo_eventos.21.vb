@@ -30,11 +30,11 @@ Partial Public Class modulo_eventos
             errors_log(ex.Message, "Servicio Eventos - Module2.2.0 - hist_dat_id - Convierte fecha y hora - " & fecha_date & " - " & hora_str)
         End Try
         Dim enl_sql As New ADODB.Connection
+        Dim ruta As New ADODB.Recordset
         Try
             hist_cuenta(fecha, hora, cuenta, nombre, comentario, num_part, codigo, particion, descriopcion)
             cuenta = val_cuenta_id(cuenta)
             Dim name_schema As String = "hst_Tellatra"
-            Dim ruta As New ADODB.Recordset
             With ruta
                 .Open("select schema_name from schemata WHERE schema_name = '" & name_schema & "'", base_ver)
                 If .EOF Then
@@ -174,11 +174,11 @@ Partial Public Class modulo_eventos
                                 & "(cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,comentario,opr,receptor,linea,clacificar," _
                                 & "fecha_organizacion,hora_organizacion,fecha_recepcion,hora_recepcion,fecha_despacho,hora_despacho,centro_costos) VALUES (" _
                                 & "?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)"
-                For Each valor As Object In New Object() {cuenta, fecha, tipo, hora, nombre, comentario, particion, codigo, descriopcion, num_part,
+                For Each valor As Object In New Object() {cuenta, fecha, tipo, If(hora = "", CObj(DBNull.Value), hora), nombre, comentario, particion, codigo, descriopcion, num_part,
                                                           hora_mon, fecha_mon, priopridad, Info_text, receptor, linea, Info_text,
                                                           fecha, hora, fecha, hora, fecha_mon, hora_mon, centro_costos}
                     Dim texto As String = valor & ""
-                    cmd_hist.Parameters.Append(cmd_hist.CreateParameter("", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Math.Max(1, texto.Length), texto))
+                    cmd_hist.Parameters.Append(cmd_hist.CreateParameter("", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Math.Max(1, texto.Length), If(TypeOf valor Is DBNull, valor, texto)))
                 Next
                 cmd_hist.Execute(, , 1)
             Catch ex As Exception
@@ -189,6 +189,7 @@ Partial Public Class modulo_eventos
             enl_sql = Nothing
         Catch ex As Exception
             Err.Clear()
+            If ruta.State > 0 Then ruta.Close()
             If Not enl_sql Is Nothing Then
                 If enl_sql.State > 0 Then
                     enl_sql.Close()
