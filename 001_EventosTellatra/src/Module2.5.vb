@@ -56,9 +56,9 @@ Partial Module Module2
         Dim fecha_env_act As DateTime
         Dim hora_env_act As DateTime
         ' Date and time are taken once per call, so every row queued by the stages below carries
-        ' the same stamp; both are formatted again when written into the insert strings.
-        fecha_env_act = Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy")
-        hora_env_act = Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss")
+        ' the same stamp; both are formatted when written into the insert strings.
+        fecha_env_act = Now.ToUniversalTime.ToLocalTime
+        hora_env_act = Now.ToUniversalTime.ToLocalTime
 
         ' Both coordinates must be non-empty; with only one of them no link is built.
         If lat_m <> "" And lon_m <> "" Then
@@ -101,6 +101,8 @@ Partial Module Module2
             ' on to the SMS stage instead of leaving the routine.
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.0 - SendSmsWhatsGroupGprs Correo" & cuenta_m & " - " & part_m & " num_part: " & num_part_m & " codigo: " & cod_evento_m & " particion:" & particion_m & " descrip: " & desc_evento_m)
+            If rd_tag_gprs IsNot Nothing AndAlso rd_tag_gprs.State > 0 Then rd_tag_gprs.Close()
+            If rd_tag_gprs2 IsNot Nothing AndAlso rd_tag_gprs2.State > 0 Then rd_tag_gprs2.Close()
         End Try
         'Sms------------------------------------------
         Try
@@ -128,12 +130,14 @@ Partial Module Module2
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.0 - SendSmsWhatsGroupGprs SMS" & cuenta_m & " - " & part_m & " num_part: " & num_part_m & " codigo: " & cod_evento_m & " particion:" & particion_m & " descrip: " & desc_evento_m)
+            If rd_tag_gprs1 IsNot Nothing AndAlso rd_tag_gprs1.State > 0 Then rd_tag_gprs1.Close()
+            If rd_tag_gprs3 IsNot Nothing AndAlso rd_tag_gprs3.State > 0 Then rd_tag_gprs3.Close()
         End Try
 
         'Whats------------------------------------------
+        Dim rd4 As Recordset = Nothing
         Try
 
-            Dim rd4 As Recordset
             rd4 = New Recordset
             rd4.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_gps(cuenta_m) & "' and tag = '" & sql_gps(descrip_m) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             While rd4.EOF = False
@@ -177,17 +181,19 @@ Partial Module Module2
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.0 - SendSmsWhatsGroupGprs Whats" & cuenta_m & " - " & part_m & " num_part: " & num_part_m & " codigo: " & cod_evento_m & " particion:" & particion_m & " descrip: " & desc_evento_m)
+            If rd_tag_gprs IsNot Nothing AndAlso rd_tag_gprs.State > 0 Then rd_tag_gprs.Close()
+            If rd4 IsNot Nothing AndAlso rd4.State > 0 Then rd4.Close()
         End Try
 
 
         Dim rd_grupo1_gprs1 As Recordset
         Dim rd_grupo1_gprs2 As Recordset
         Dim rd_tag_gprs5 As Recordset
+        Dim rd_g As Recordset = Nothing
 
 
         Try
 
-            Dim rd_g As Recordset
             Dim rd_gs As Recordset
             rd_g = New Recordset
             ' Groups this account belongs to: grupos1 links the account to grupos through
@@ -234,6 +240,9 @@ Partial Module Module2
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.0 - SendSmsWhatsGroupGprs CorreoGrupo" & cuenta_m & " - " & part_m & " num_part: " & num_part_m & " codigo: " & cod_evento_m & " particion:" & particion_m & " descrip: " & desc_evento_m)
+                    If rd_tag_gprs5 IsNot Nothing AndAlso rd_tag_gprs5.State > 0 Then rd_tag_gprs5.Close()
+                    If rd_grupo1_gprs1 IsNot Nothing AndAlso rd_grupo1_gprs1.State > 0 Then rd_grupo1_gprs1.Close()
+                    If rd_grupo1_gprs2 IsNot Nothing AndAlso rd_grupo1_gprs2.State > 0 Then rd_grupo1_gprs2.Close()
                 End Try
 
                 'Sms Grupo
@@ -271,10 +280,14 @@ Partial Module Module2
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.0 - SendSmsWhatsGroupGprs SmsGrupo" & cuenta_m & " - " & part_m & " num_part: " & num_part_m & " codigo: " & cod_evento_m & " particion:" & particion_m & " descrip: " & desc_evento_m)
+                    If rd_tag_gprs5 IsNot Nothing AndAlso rd_tag_gprs5.State > 0 Then rd_tag_gprs5.Close()
+                    If rd_tag_gprs IsNot Nothing AndAlso rd_tag_gprs.State > 0 Then rd_tag_gprs.Close()
+                    If rd_tag_gprs3 IsNot Nothing AndAlso rd_tag_gprs3.State > 0 Then rd_tag_gprs3.Close()
                 End Try
 
 
                 'Whats Grupo
+                Dim rd_whats_group1 As Recordset = Nothing
                 Try
 
                     rd_gs = New Recordset
@@ -301,7 +314,6 @@ Partial Module Module2
                             End If
                         End If
 
-                        Dim rd_whats_group1 As Recordset
                         rd_whats_group1 = New Recordset
                         rd_whats_group1.Open("select * from whats_msj_group_tipo where grupo = '" & sql_gps(rd_g.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_gps(rd_gs.Fields("id").Value.ToString) & "' and tipo = '" & sql_gps(tipo_evento_m) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                         If rd_whats_group1.EOF = False Then
@@ -327,6 +339,9 @@ Partial Module Module2
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.0 - SendSmsWhatsGroupGprs WhatsGrupo" & cuenta_m & " - " & part_m & " num_part: " & num_part_m & " codigo: " & cod_evento_m & " particion:" & particion_m & " descrip: " & desc_evento_m)
+                    If rd_tag_gprs5 IsNot Nothing AndAlso rd_tag_gprs5.State > 0 Then rd_tag_gprs5.Close()
+                    If rd_whats_group1 IsNot Nothing AndAlso rd_whats_group1.State > 0 Then rd_whats_group1.Close()
+                    If rd_gs IsNot Nothing AndAlso rd_gs.State > 0 Then rd_gs.Close()
                 End Try
 
                 ' Advances only after all three channels for this group have run.
@@ -340,6 +355,7 @@ Partial Module Module2
             ' Reached when the group query or its iteration fails; any remaining groups are
             ' skipped.
             errors_log(ex.Message, "Servidor - Module2.0 - SendSmsWhatsGroupGprs Grupos" & cuenta_m & " - " & part_m & " num_part: " & num_part_m & " codigo: " & cod_evento_m & " particion:" & particion_m & " descrip: " & desc_evento_m)
+            If rd_g IsNot Nothing AndAlso rd_g.State > 0 Then rd_g.Close()
         End Try
 
     End Sub

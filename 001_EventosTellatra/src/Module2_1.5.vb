@@ -43,17 +43,15 @@ Partial Module Module2_1
             fecha_hora_ultima_salida = Now
             fecha_hora_ultima_salida = fecha_hora_ultima_salida.ToUniversalTime
 
-            ' Only the day survives here: the local time is formatted as dd/MM/yyyy text and
-            ' converted back into a Date, which drops the time of day before the inserts format it
-            ' again.
-            fecha_hora_fin_servicio = Format(fecha_hora_ultima_salida.ToLocalTime, "dd/MM/yyyy")
+            ' Only the day is used: the inserts format this local time as dd/MM/yyyy.
+            fecha_hora_fin_servicio = fecha_hora_ultima_salida.ToLocalTime
 
             fecha_hora_ultima_salida = Now
             fecha_hora_ultima_salida = fecha_hora_ultima_salida.ToUniversalTime
 
-            ' The time is kept as HH:mm:ss text converted to a Date, and it is read back later
-            ' only through Format(..., "HH:mm:ss").
-            hora_fin_servicio = Format(fecha_hora_ultima_salida.ToLocalTime, "HH:mm:ss")
+            ' Only the time of day is used: it is read back later only through
+            ' Format(..., "HH:mm:ss").
+            hora_fin_servicio = fecha_hora_ultima_salida.ToLocalTime
 
             ' The map link is built only when both coordinates are non-empty. Otherwise url stays
             ' "", and rows are still queued with an empty url.
@@ -95,6 +93,8 @@ Partial Module Module2_1
                 Err.Clear()
 
                 errors_log(ex.Message, "Servidor - Module2.1 - SendSmsWhatsGroupGprs Correo" & user_array_m1 & " - " & tag_array_m1 & " num_part: " & num_part_array_m1 & " codigo: " & code_zona_array_m1 & " particion:" & part_array_m1 & " descrip: " & zona_array_m1)
+                If rs1 IsNot Nothing AndAlso rs1.State > 0 Then rs1.Close()
+                If rs3 IsNot Nothing AndAlso rs3.State > 0 Then rs3.Close()
             End Try
 
 
@@ -123,6 +123,8 @@ Partial Module Module2_1
                 Err.Clear()
 
                 errors_log(ex.Message, "Servidor - Module2.1 - SendSmsWhatsGroupGprs SMS" & user_array_m1 & " - " & tag_array_m1 & " num_part: " & num_part_array_m1 & " codigo: " & code_zona_array_m1 & " particion:" & part_array_m1 & " descrip: " & zona_array_m1)
+                If rs6 IsNot Nothing AndAlso rs6.State > 0 Then rs6.Close()
+                If rs5 IsNot Nothing AndAlso rs5.State > 0 Then rs5.Close()
             End Try
 
             Try
@@ -173,16 +175,19 @@ Partial Module Module2_1
                 Err.Clear()
 
                 errors_log(ex.Message, "Servidor - Module2.1 - SendSmsWhatsGroupGprs Whats" & user_array_m1 & " - " & tag_array_m1 & " num_part: " & num_part_array_m1 & " codigo: " & code_zona_array_m1 & " particion:" & part_array_m1 & " descrip: " & zona_array_m1)
+                If rs7 IsNot Nothing AndAlso rs7.State > 0 Then rs7.Close()
+                If rs4 IsNot Nothing AndAlso rs4.State > 0 Then rs4.Close()
             End Try
 
+            Dim rs_group As New ADODB.Recordset
             Try
-                Dim rs_group As New ADODB.Recordset
                 ' The account's groups come from grupos1.cuenta_mst joined to grupos. Each group's
                 ' settings are then looked up by its nombre text, not by its id.
                 rs_group.Open(comando_sql_m1("select * from grupos, grupos1 where grupos1.cuenta_mst = ? and grupos1.id_grupo =  grupos.id", user_array_m1), , ADODB.CursorTypeEnum.adOpenDynamic)
                 Do Until rs_group.EOF
 
                     'Correos
+                    Dim rs_correo_tag_gprs_conf As ADODB.Recordset = Nothing
                     Try
                         rs3 = New ADODB.Recordset
                     ' Each per-group channel has its own Try, so a failing group channel is logged
@@ -198,7 +203,7 @@ Partial Module Module2_1
                         If rs1.EOF = False Then
 
                             'busca la cuenta del gprs
-                            Dim rs_correo_tag_gprs_conf = New ADODB.Recordset
+                            rs_correo_tag_gprs_conf = New ADODB.Recordset
                             ' A group address is queued only if the account itself has an e-mail
                             ' conf row for this tag. Only the first such row is read, and its
                             ' nombre replaces cadena in the description.
@@ -222,9 +227,13 @@ Partial Module Module2_1
                         Err.Clear()
 
                         errors_log(ex.Message, "Servidor - Module2.1 - SendSmsWhatsGroupGprs CorreoGrupo" & user_array_m1 & " - " & tag_array_m1 & " num_part: " & num_part_array_m1 & " codigo: " & code_zona_array_m1 & " particion:" & part_array_m1 & " descrip: " & zona_array_m1)
+                    If rs_correo_tag_gprs_conf IsNot Nothing AndAlso rs_correo_tag_gprs_conf.State > 0 Then rs_correo_tag_gprs_conf.Close()
+                    If rs1 IsNot Nothing AndAlso rs1.State > 0 Then rs1.Close()
+                    If rs3 IsNot Nothing AndAlso rs3.State > 0 Then rs3.Close()
                     End Try
 
                     'SMS
+                    Dim rs_sms_tag_gprs_conf As ADODB.Recordset = Nothing
                     Try
                         rs5 = New ADODB.Recordset
                     rs5.Open(comando_sql_m1("select * from sms_msj_group_conf where grupo = ?", rs_group.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic)
@@ -238,7 +247,7 @@ Partial Module Module2_1
                         If rs6.EOF = False Then
 
                             'busca la cuenta del gprs
-                            Dim rs_sms_tag_gprs_conf = New ADODB.Recordset
+                            rs_sms_tag_gprs_conf = New ADODB.Recordset
                             ' As with e-mail, group SMS is sent only when the account has its own
                             ' sms_msj_tag_gprs_conf row for this tag. That row's nombre is used in
                             ' the text.
@@ -261,8 +270,12 @@ Partial Module Module2_1
                         Err.Clear()
 
                         errors_log(ex.Message, "Servidor - Module2.1 - SendSmsWhatsGroupGprs SmsGrupo" & user_array_m1 & " - " & tag_array_m1 & " num_part: " & num_part_array_m1 & " codigo: " & code_zona_array_m1 & " particion:" & part_array_m1 & " descrip: " & zona_array_m1)
+                        If rs_sms_tag_gprs_conf IsNot Nothing AndAlso rs_sms_tag_gprs_conf.State > 0 Then rs_sms_tag_gprs_conf.Close()
+                        If rs6 IsNot Nothing AndAlso rs6.State > 0 Then rs6.Close()
+                        If rs5 IsNot Nothing AndAlso rs5.State > 0 Then rs5.Close()
                     End Try
 
+                    Dim rs_whats_tag_gprs_conf As ADODB.Recordset = Nothing
                     Try
                         rs4 = New ADODB.Recordset
                     rs4.Open(comando_sql_m1("select * from whats_msj_group_conf where grupo = ?", rs_group.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic)
@@ -291,7 +304,7 @@ Partial Module Module2_1
                         If rs7.EOF = False Then
 
                             'busca la cuenta del gprs
-                            Dim rs_whats_tag_gprs_conf = New ADODB.Recordset
+                            rs_whats_tag_gprs_conf = New ADODB.Recordset
                             ' Group WhatsApp/Telegram messages need the account's
                             ' whats_msj_tag_gprs_conf row for this tag. Without it, the group's
                             ' destinations are skipped silently.
@@ -321,6 +334,9 @@ Partial Module Module2_1
                         Err.Clear()
 
                         errors_log(ex.Message, "Servidor - Module2.1 - SendSmsWhatsGroupGprs WhatsGrupo" & user_array_m1 & " - " & tag_array_m1 & " num_part: " & num_part_array_m1 & " codigo: " & code_zona_array_m1 & " particion:" & part_array_m1 & " descrip: " & zona_array_m1)
+                    If rs_whats_tag_gprs_conf IsNot Nothing AndAlso rs_whats_tag_gprs_conf.State > 0 Then rs_whats_tag_gprs_conf.Close()
+                    If rs7 IsNot Nothing AndAlso rs7.State > 0 Then rs7.Close()
+                    If rs4 IsNot Nothing AndAlso rs4.State > 0 Then rs4.Close()
                     End Try
 
                 rs_group.MoveNext()
@@ -330,6 +346,7 @@ Partial Module Module2_1
                 Err.Clear()
 
                 errors_log(ex.Message, "Servidor - Module2.1 - SendSmsWhatsGroupGprs Grupos" & user_array_m1 & " - " & tag_array_m1 & " num_part: " & num_part_array_m1 & " codigo: " & code_zona_array_m1 & " particion:" & part_array_m1 & " descrip: " & zona_array_m1)
+                If rs_group IsNot Nothing AndAlso rs_group.State > 0 Then rs_group.Close()
             End Try
 
     End Sub

@@ -40,12 +40,11 @@ Partial Module Module2_2
         url_gps = ""
         url_gps_2 = ""
 
-        ' fecha keeps only the date and hora only the time of day. Both are formatted back to
-        ' dd/MM/yyyy and HH:mm:ss text in every insert, so all rows queued by one call carry the
-        ' same stamp; an event at 14:05:09 is stored with hora '14:05:09' even if queuing takes
-        ' longer.
-        fecha = CDate(Format(Now().ToUniversalTime.ToLocalTime, "dd/MM/yyyy"))
-        hora = CDate(Format(Now().ToUniversalTime.ToLocalTime, "HH:mm:ss"))
+        ' fecha and hora are formatted to dd/MM/yyyy and HH:mm:ss text in every insert, so all
+        ' rows queued by one call carry the same stamp; an event at 14:05:09 is stored with hora
+        ' '14:05:09' even if queuing takes longer.
+        fecha = Now().ToUniversalTime.ToLocalTime
+        hora = Now().ToUniversalTime.ToLocalTime
 
 
         ' Both values must be non-empty, or url_gps stays "" and every row is still queued with a
@@ -108,6 +107,8 @@ Partial Module Module2_2
                         & " codigo: " & codigo _
                         & " particion:" & num_particion _
                         & " descrip: " & descrip_code)
+            If rs1_m IsNot Nothing AndAlso rs1_m.State > 0 Then rs1_m.Close()
+            If rs4_m IsNot Nothing AndAlso rs4_m.State > 0 Then rs4_m.Close()
         End Try
 
         'sms a los que referencia el TAG
@@ -142,6 +143,8 @@ Partial Module Module2_2
                         & " codigo: " & codigo _
                         & " particion:" & num_particion _
                         & " descrip: " & descrip_code)
+            If rs_t_2 IsNot Nothing AndAlso rs_t_2.State > 0 Then rs_t_2.Close()
+            If rs_t_1 IsNot Nothing AndAlso rs_t_1.State > 0 Then rs_t_1.Close()
         End Try
         ''
         ''Whats
@@ -225,6 +228,8 @@ Partial Module Module2_2
                         & " codigo: " & codigo _
                         & " particion:" & num_particion _
                         & " descrip: " & descrip_code)
+            If rs1_w IsNot Nothing AndAlso rs1_w.State > 0 Then rs1_w.Close()
+            If rs3_m IsNot Nothing AndAlso rs3_m.State > 0 Then rs3_m.Close()
         End Try
         '''''''''''''''GRUPOS''''''''''''''''''
 
@@ -291,6 +296,9 @@ Partial Module Module2_2
                         & " codigo: " & codigo _
                         & " particion:" & num_particion _
                         & " descrip: " & descrip_code)
+                    If rs_t_3 IsNot Nothing AndAlso rs_t_3.State > 0 Then rs_t_3.Close()
+                    If rs1_m IsNot Nothing AndAlso rs1_m.State > 0 Then rs1_m.Close()
+                    If rs4_m IsNot Nothing AndAlso rs4_m.State > 0 Then rs4_m.Close()
                 End Try
 
                 'sms a los que referencia el GRUPO
@@ -329,6 +337,9 @@ Partial Module Module2_2
                         & " codigo: " & codigo _
                         & " particion:" & num_particion _
                         & " descrip: " & descrip_code)
+                    If rs_t_3 IsNot Nothing AndAlso rs_t_3.State > 0 Then rs_t_3.Close()
+                    If rs_t_2 IsNot Nothing AndAlso rs_t_2.State > 0 Then rs_t_2.Close()
+                    If rs_t_1 IsNot Nothing AndAlso rs_t_1.State > 0 Then rs_t_1.Close()
                 End Try
 
                 'Whats a los que referencia el GRUPO
@@ -412,6 +423,9 @@ Partial Module Module2_2
                         & " codigo: " & codigo _
                         & " particion:" & num_particion _
                         & " descrip: " & descrip_code)
+                    If rs_t_3 IsNot Nothing AndAlso rs_t_3.State > 0 Then rs_t_3.Close()
+                    If rs1_w IsNot Nothing AndAlso rs1_w.State > 0 Then rs1_w.Close()
+                    If rs3_m IsNot Nothing AndAlso rs3_m.State > 0 Then rs3_m.Close()
                 End Try
 
                 ' Advances to the next group only after all three channel sections. Those sections
@@ -431,6 +445,7 @@ Partial Module Module2_2
                         & " codigo: " & codigo _
                         & " particion:" & num_particion _
                         & " descrip: " & descrip_code)
+            If rs_gr_1 IsNot Nothing AndAlso rs_gr_1.State > 0 Then rs_gr_1.Close()
         End Try
 
     End Sub

@@ -54,8 +54,8 @@ Partial Module Module2_2
 
         ' The date and time are taken once, before any loop, so every row queued for this event
         ' carries the same timestamp.
-        fecha = Format(DateAndTime.Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy")
-        hora = Format(DateAndTime.Now.ToUniversalTime.ToLocalTime, "HH:mm:ss")
+        fecha = DateAndTime.Now.ToUniversalTime.ToLocalTime
+        hora = DateAndTime.Now.ToUniversalTime.ToLocalTime
 
         ' If either coordinate is empty, url stays empty and every message is still queued or
         ' sent, just with no map link.
@@ -89,6 +89,8 @@ Partial Module Module2_2
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.2 - SendSmsWhatsGroupGprs Correo" & cuenta_sms_wa & " - " & nom_cuenta & " num_part: " & num_part_sms_wa & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+            If rs_tipo_gt IsNot Nothing AndAlso rs_tipo_gt.State > 0 Then rs_tipo_gt.Close()
+            If rs_gt IsNot Nothing AndAlso rs_gt.State > 0 Then rs_gt.Close()
         End Try
 
         Try
@@ -111,6 +113,8 @@ Partial Module Module2_2
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.2 - SendSmsWhatsGroupGprs SMS" & cuenta_sms_wa & " - " & nom_cuenta & " num_part: " & num_part_sms_wa & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+            If rs_sms_c IsNot Nothing AndAlso rs_sms_c.State > 0 Then rs_sms_c.Close()
+            If rs_sms_t IsNot Nothing AndAlso rs_sms_t.State > 0 Then rs_sms_t.Close()
         End Try
 
         Try
@@ -157,6 +161,8 @@ Partial Module Module2_2
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.2 - SendSmsWhatsGroupGprs Whats" & cuenta_sms_wa & " - " & nom_cuenta & " num_part: " & num_part_sms_wa & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+            If rs_wa_c IsNot Nothing AndAlso rs_wa_c.State > 0 Then rs_wa_c.Close()
+            If rs_wa_t IsNot Nothing AndAlso rs_wa_t.State > 0 Then rs_wa_t.Close()
         End Try
 
         ' RECORRE TODOS LOS GRUPOS
@@ -201,6 +207,9 @@ Partial Module Module2_2
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.2 - SendSmsWhatsGroupGprs CorreoGrupo" & cuenta_sms_wa & " - " & nom_cuenta & " num_part: " & num_part_sms_wa & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rs_conf_gt IsNot Nothing AndAlso rs_conf_gt.State > 0 Then rs_conf_gt.Close()
+                    If rs_tipo_gt IsNot Nothing AndAlso rs_tipo_gt.State > 0 Then rs_tipo_gt.Close()
+                    If rs_gt IsNot Nothing AndAlso rs_gt.State > 0 Then rs_gt.Close()
                 End Try
 
                 ' RECORRE todos los sms por grupos
@@ -231,6 +240,9 @@ Partial Module Module2_2
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.2 - SendSmsWhatsGroupGprs SmsGrupo" & cuenta_sms_wa & " - " & nom_cuenta & " num_part: " & num_part_sms_wa & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rs_conf_gt IsNot Nothing AndAlso rs_conf_gt.State > 0 Then rs_conf_gt.Close()
+                    If rs_sms_c IsNot Nothing AndAlso rs_sms_c.State > 0 Then rs_sms_c.Close()
+                    If rs_sms_t IsNot Nothing AndAlso rs_sms_t.State > 0 Then rs_sms_t.Close()
                 End Try
                 Try
                     rs_wa_t = New Recordset
@@ -276,6 +288,9 @@ Partial Module Module2_2
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.2 - SendSmsWhatsGroupGprs WhatsGrupo" & cuenta_sms_wa & " - " & nom_cuenta & " num_part: " & num_part_sms_wa & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rs_conf_gt IsNot Nothing AndAlso rs_conf_gt.State > 0 Then rs_conf_gt.Close()
+                    If rs_wa_c IsNot Nothing AndAlso rs_wa_c.State > 0 Then rs_wa_c.Close()
+                    If rs_wa_t IsNot Nothing AndAlso rs_wa_t.State > 0 Then rs_wa_t.Close()
                 End Try
                 ' MoveNext sits outside the per-group Try blocks, so the loop advances even after
                 ' a logged failure. An error here or in the group query ends all remaining groups.
@@ -285,6 +300,7 @@ Partial Module Module2_2
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.2 - SendSmsWhatsGroupGprs Grupos" & cuenta_sms_wa & " - " & nom_cuenta & " num_part: " & num_part_sms_wa & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+            If rs_g IsNot Nothing AndAlso rs_g.State > 0 Then rs_g.Close()
         End Try
     End Sub
 End Module

@@ -65,14 +65,14 @@ Partial Module Module2_3
         REM # Formato para envio de fecha y hora
         Dim now_fmt_time_gps As Date = Now
         ' The local clock is converted to UTC and back to local time. The date and the time are
-        ' then taken from two separate reads of Now, each keeping only the part it formats.
+        ' then taken from two separate reads of Now; the inserts format only the part each needs.
         now_fmt_time_gps = now_fmt_time_gps.ToUniversalTime()
-        fecha_d = Format(now_fmt_time_gps.ToLocalTime, "dd/MM/yyyy")
+        fecha_d = now_fmt_time_gps.ToLocalTime
         now_fmt_time_gps = Now
         now_fmt_time_gps = now_fmt_time_gps.ToUniversalTime()
         ' Only the time part of hora_c is used later, through the "HH:mm:ss" format; for example,
         ' 9:05:03 pm is written as '21:05:03'.
-        hora_c = Format(now_fmt_time_gps.ToLocalTime, "HH:mm:ss")
+        hora_c = now_fmt_time_gps.ToLocalTime
 
         REM # obtengo la informacion del gps para luego acortar url en sms, correos, whats, app
         If type_part_gps <> "" And description_part_gps <> "" Then
@@ -114,6 +114,8 @@ Partial Module Module2_3
             Err.Clear()
             REM # Escribo error log
             errors_log(ex.Message, "Servidor - Module2.3 - SendSmsWhatsGroupGprs Correo" & cuenta_gps & " - " & cod_event_gps & " num_part: " & num_part_gps & " codigo: " & zone_alarm_gps & " particion:" & zone_varios_gps & " descrip: " & zone_event_gps)
+            If db_msj_tpb_gps IsNot Nothing AndAlso db_msj_tpb_gps.State > 0 Then db_msj_tpb_gps.Close()
+            If db_msj_tcf_gps IsNot Nothing AndAlso db_msj_tcf_gps.State > 0 Then db_msj_tcf_gps.Close()
         End Try
         REM # Envios multiples correos
 
@@ -143,6 +145,8 @@ Partial Module Module2_3
             Err.Clear()
             REM # Escribo error log
             errors_log(ex.Message, "Servidor - Module2.3 - SendSmsWhatsGroupGprs SMS" & cuenta_gps & " - " & cod_event_gps & " num_part: " & num_part_gps & " codigo: " & zone_alarm_gps & " particion:" & zone_varios_gps & " descrip: " & zone_event_gps)
+            If db_msj_tpl_gps IsNot Nothing AndAlso db_msj_tpl_gps.State > 0 Then db_msj_tpl_gps.Close()
+            If db_msj_twa_gps IsNot Nothing AndAlso db_msj_twa_gps.State > 0 Then db_msj_twa_gps.Close()
         End Try
         REM # Fin Envios multiples msj
 
@@ -196,6 +200,8 @@ Partial Module Module2_3
             Err.Clear()
             REM # Escribo error log
             errors_log(ex.Message, "Servidor - Module2.3 - SendSmsWhatsGroupGprs Whats" & cuenta_gps & " - " & cod_event_gps & " num_part: " & num_part_gps & " codigo: " & zone_alarm_gps & " particion:" & zone_varios_gps & " descrip: " & zone_event_gps)
+            If db_msj_tpw_gps IsNot Nothing AndAlso db_msj_tpw_gps.State > 0 Then db_msj_tpw_gps.Close()
+            If db_msj_t_gps IsNot Nothing AndAlso db_msj_t_gps.State > 0 Then db_msj_t_gps.Close()
         End Try
         REM # Fin Envios multiples whats
 
@@ -245,6 +251,9 @@ Partial Module Module2_3
                     Err.Clear()
                     REM # Escribo error log
                     errors_log(ex.Message, "Servidor - Module2.3 - SendSmsWhatsGroupGprs CorreoGrupo" & cuenta_gps & " - " & cod_event_gps & " num_part: " & num_part_gps & " codigo: " & zone_alarm_gps & " particion:" & zone_varios_gps & " descrip: " & zone_event_gps)
+                    If db_msj_post_gps IsNot Nothing AndAlso db_msj_post_gps.State > 0 Then db_msj_post_gps.Close()
+                    If db_msj_tpb_gps IsNot Nothing AndAlso db_msj_tpb_gps.State > 0 Then db_msj_tpb_gps.Close()
+                    If db_msj_tcf_gps IsNot Nothing AndAlso db_msj_tcf_gps.State > 0 Then db_msj_tcf_gps.Close()
                 End Try
                 REM # Correos de grupo
 
@@ -276,6 +285,9 @@ Partial Module Module2_3
                     Err.Clear()
                     REM # Escribo error log
                     errors_log(ex.Message, "Servidor - Module2.3 - SendSmsWhatsGroupGprs SmsGrupo" & cuenta_gps & " - " & cod_event_gps & " num_part: " & num_part_gps & " codigo: " & zone_alarm_gps & " particion:" & zone_varios_gps & " descrip: " & zone_event_gps)
+                    If db_msj_post_gps IsNot Nothing AndAlso db_msj_post_gps.State > 0 Then db_msj_post_gps.Close()
+                    If db_msj_tpl_gps IsNot Nothing AndAlso db_msj_tpl_gps.State > 0 Then db_msj_tpl_gps.Close()
+                    If db_msj_twa_gps IsNot Nothing AndAlso db_msj_twa_gps.State > 0 Then db_msj_twa_gps.Close()
                 End Try
                 REM # SMS de grupo
 
@@ -327,6 +339,9 @@ Partial Module Module2_3
                     Err.Clear()
                     REM # Escribo error log
                     errors_log(ex.Message, "Servidor - Module2.3 - SendSmsWhatsGroupGprs WhatsGrupo" & cuenta_gps & " - " & cod_event_gps & " num_part: " & num_part_gps & " codigo: " & zone_alarm_gps & " particion:" & zone_varios_gps & " descrip: " & zone_event_gps)
+                    If db_msj_post_gps IsNot Nothing AndAlso db_msj_post_gps.State > 0 Then db_msj_post_gps.Close()
+                    If db_msj_tpw_gps IsNot Nothing AndAlso db_msj_tpw_gps.State > 0 Then db_msj_tpw_gps.Close()
+                    If db_msj_t_gps IsNot Nothing AndAlso db_msj_t_gps.State > 0 Then db_msj_t_gps.Close()
                 End Try
                 REM # Whats de grupo
                 db_msj_rem_gps.MoveNext()
@@ -340,6 +355,7 @@ Partial Module Module2_3
             Err.Clear()
             REM # Escribo error log
             errors_log(ex.Message, "Servidor - Module2.3 - SendSmsWhatsGroupGprs Grupos" & cuenta_gps & " - " & cod_event_gps & " num_part: " & num_part_gps & " codigo: " & zone_alarm_gps & " particion:" & zone_varios_gps & " descrip: " & zone_event_gps)
+            If db_msj_rem_gps IsNot Nothing AndAlso db_msj_rem_gps.State > 0 Then db_msj_rem_gps.Close()
         End Try
 
     End Sub

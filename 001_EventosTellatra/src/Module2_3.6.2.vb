@@ -40,8 +40,8 @@ Partial Module Module2_3
         Dim cTime2 As DateTime
         ' The time is taken once, so every row queued for this event, across all channels and
         ' groups, carries the same fecha and hora.
-        cTime = Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy")
-        cTime2 = Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss")
+        cTime = Now.ToUniversalTime.ToLocalTime
+        cTime2 = Now.ToUniversalTime.ToLocalTime
 
         ' If either coordinate is empty or Nothing, url_gps stays "" and every queued notice
         ' stores an empty url. Both sides of And are always evaluated.
@@ -76,6 +76,8 @@ Partial Module Module2_3
             ' failure.
             Err.Clear()
             errors_log(ex5.Message, "Servidor - Module2.3 - SendSmsWhatsGroupGprs Correo" & cuenta_m & " - " & codigo_m & " num_part: " & num_part_m & " codigo: " & codigoN_m & " particion:" & codigoS_m & " descrip: " & descripcion_m)
+            If regis_tipo IsNot Nothing AndAlso regis_tipo.State > 0 Then regis_tipo.Close()
+            If cod_msj IsNot Nothing AndAlso cod_msj.State > 0 Then cod_msj.Close()
         End Try
 
         Try
@@ -100,6 +102,8 @@ Partial Module Module2_3
         Catch ex5 As Exception
             Err.Clear()
             errors_log(ex5.Message, "Servidor - Module2.3 - SendSmsWhatsGroupGprs SMS" & cuenta_m & " - " & codigo_m & " num_part: " & num_part_m & " codigo: " & codigoN_m & " particion:" & codigoS_m & " descrip: " & descripcion_m)
+            If regis_tipo2 IsNot Nothing AndAlso regis_tipo2.State > 0 Then regis_tipo2.Close()
+            If regis_cuentas2 IsNot Nothing AndAlso regis_cuentas2.State > 0 Then regis_cuentas2.Close()
         End Try
 
         Try
@@ -143,6 +147,8 @@ Partial Module Module2_3
         Catch ex5 As Exception
             Err.Clear()
             errors_log(ex5.Message, "Servidor - Module2.3 - SendSmsWhatsGroupGprs Whats" & cuenta_m & " - " & codigo_m & " num_part: " & num_part_m & " codigo: " & codigoN_m & " particion:" & codigoS_m & " descrip: " & descripcion_m)
+            If regis_tipo IsNot Nothing AndAlso regis_tipo.State > 0 Then regis_tipo.Close()
+            If regis_cuentas3 IsNot Nothing AndAlso regis_cuentas3.State > 0 Then regis_cuentas3.Close()
         End Try
 
         Try
@@ -184,6 +190,9 @@ Partial Module Module2_3
                 Catch ex5 As Exception
                     Err.Clear()
                     errors_log(ex5.Message, "Servidor - Module2.3 - SendSmsWhatsGroupGprs CorreoGrupo" & cuenta_m & " - " & codigo_m & " num_part: " & num_part_m & " codigo: " & codigoN_m & " particion:" & codigoS_m & " descrip: " & descripcion_m)
+                    If regis_tipo IsNot Nothing AndAlso regis_tipo.State > 0 Then regis_tipo.Close()
+                    If regis_tipo2 IsNot Nothing AndAlso regis_tipo2.State > 0 Then regis_tipo2.Close()
+                    If regis_cuentas IsNot Nothing AndAlso regis_cuentas.State > 0 Then regis_cuentas.Close()
                 End Try
 
                 Try
@@ -213,6 +222,9 @@ Partial Module Module2_3
                 Catch ex5 As Exception
                     Err.Clear()
                     errors_log(ex5.Message, "Servidor - Module2.3 - SendSmsWhatsGroupGprs SmsGrupo" & cuenta_m & " - " & codigo_m & " num_part: " & num_part_m & " codigo: " & codigoN_m & " particion:" & codigoS_m & " descrip: " & descripcion_m)
+                    If regis_tipo IsNot Nothing AndAlso regis_tipo.State > 0 Then regis_tipo.Close()
+                    If regis_tipo2 IsNot Nothing AndAlso regis_tipo2.State > 0 Then regis_tipo2.Close()
+                    If regis_cuentas2 IsNot Nothing AndAlso regis_cuentas2.State > 0 Then regis_cuentas2.Close()
                 End Try
 
                 Try
@@ -260,6 +272,9 @@ Partial Module Module2_3
                 Catch ex5 As Exception
                     Err.Clear()
                     errors_log(ex5.Message, "Servidor - Module2.3 - SendSmsWhatsGroupGprs WhatsGrupo" & cuenta_m & " - " & codigo_m & " num_part: " & num_part_m & " codigo: " & codigoN_m & " particion:" & codigoS_m & " descrip: " & descripcion_m)
+                    If regis_tipo IsNot Nothing AndAlso regis_tipo.State > 0 Then regis_tipo.Close()
+                    If regis_tipo2 IsNot Nothing AndAlso regis_tipo2.State > 0 Then regis_tipo2.Close()
+                    If regis_cuentas3 IsNot Nothing AndAlso regis_cuentas3.State > 0 Then regis_cuentas3.Close()
                 End Try
 
                 ' This MoveNext sits outside the inner Trys, so the loop advances to the next
@@ -270,6 +285,7 @@ Partial Module Module2_3
         Catch ex5 As Exception
             Err.Clear()
             errors_log(ex5.Message, "Servidor - Module2.3 - SendSmsWhatsGroupGprs Grupos" & cuenta_m & " - " & codigo_m & " num_part: " & num_part_m & " codigo: " & codigoN_m & " particion:" & codigoS_m & " descrip: " & descripcion_m)
+            If regis_msj IsNot Nothing AndAlso regis_msj.State > 0 Then regis_msj.Close()
         End Try
 
     End Sub

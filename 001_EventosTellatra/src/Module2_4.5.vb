@@ -39,8 +39,8 @@ Partial Module Module2_4
         Dim mytime As DateTime
         ' Date and time are read once, so every notice queued by this call carries the same stamp.
         ' The inserts later format them as dd/MM/yyyy and HH:mm:ss.
-        mydate = Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy")
-        mytime = Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss")
+        mydate = Now.ToUniversalTime.ToLocalTime
+        mytime = Now.ToUniversalTime.ToLocalTime
 
         ' The map link is built only when both coordinates are present. Otherwise dir_url stays ""
         ' and every notice is queued with an empty url.
@@ -81,6 +81,8 @@ Partial Module Module2_4
             ' section.
             Err.Clear() 'limpiar errores
             errors_log(ex.Message, "Servidor - Module2.4 - SendSmsWhatsGroupGprs Correo" & cuenta & " - " & part & " num_part: " & num_part & " codigo: " & eventos & " particion:" & ident & " descrip: " & descri)
+            If rs21 IsNot Nothing AndAlso rs21.State > 0 Then rs21.Close()
+            If rs2 IsNot Nothing AndAlso rs2.State > 0 Then rs2.Close()
         End Try
 
         '================================== enviar sms
@@ -109,6 +111,8 @@ Partial Module Module2_4
         Catch ex As Exception
             Err.Clear() 'limpiar errores
             errors_log(ex.Message, "Servidor - Module2.4 - SendSmsWhatsGroupGprs SMS" & cuenta & " - " & part & " num_part: " & num_part & " codigo: " & eventos & " particion:" & ident & " descrip: " & descri)
+            If rs4 IsNot Nothing AndAlso rs4.State > 0 Then rs4.Close()
+            If rs3 IsNot Nothing AndAlso rs3.State > 0 Then rs3.Close()
         End Try
 
         '====================================== enviar whatsapp
@@ -155,6 +159,8 @@ Partial Module Module2_4
         Catch ex As Exception
             Err.Clear() 'limpiar errores
             errors_log(ex.Message, "Servidor - Module2.4 - SendSmsWhatsGroupGprs Whats" & cuenta & " - " & part & " num_part: " & num_part & " codigo: " & eventos & " particion:" & ident & " descrip: " & descri)
+            If rs4 IsNot Nothing AndAlso rs4.State > 0 Then rs4.Close()
+            If rs41 IsNot Nothing AndAlso rs41.State > 0 Then rs41.Close()
         End Try
 
         '========================================================== FIN SMS_MSJ
@@ -204,6 +210,9 @@ Partial Module Module2_4
                     ' group's SMS and messaging steps, and all later groups, still running.
                     Err.Clear() 'limpiar errores
                     errors_log(ex.Message, "Servidor - Module2.4 - SendSmsWhatsGroupGprs CorreoGrupo" & cuenta & " - " & part & " num_part: " & num_part & " codigo: " & eventos & " particion:" & ident & " descrip: " & descri)
+                    If rs5 IsNot Nothing AndAlso rs5.State > 0 Then rs5.Close()
+                    If rs21 IsNot Nothing AndAlso rs21.State > 0 Then rs21.Close()
+                    If rs2 IsNot Nothing AndAlso rs2.State > 0 Then rs2.Close()
                 End Try
 
                 '========================================== SMS
@@ -237,6 +246,9 @@ Partial Module Module2_4
                 Catch ex As Exception
                     Err.Clear() 'limpiar errores
                     errors_log(ex.Message, "Servidor - Module2.4 - SendSmsWhatsGroupGprs SmsGrupo" & cuenta & " - " & part & " num_part: " & num_part & " codigo: " & eventos & " particion:" & ident & " descrip: " & descri)
+                    If rs5 IsNot Nothing AndAlso rs5.State > 0 Then rs5.Close()
+                    If rs4 IsNot Nothing AndAlso rs4.State > 0 Then rs4.Close()
+                    If rs3 IsNot Nothing AndAlso rs3.State > 0 Then rs3.Close()
                 End Try
 
                 '===================================== WHATSAPP
@@ -290,6 +302,9 @@ Partial Module Module2_4
                 Catch ex As Exception
                     Err.Clear() 'limpiar errores
                     errors_log(ex.Message, "Servidor - Module2.4 - SendSmsWhatsGroupGprs WhatsGrupo" & cuenta & " - " & part & " num_part: " & num_part & " codigo: " & eventos & " particion:" & ident & " descrip: " & descri)
+                    If rs5 IsNot Nothing AndAlso rs5.State > 0 Then rs5.Close()
+                    If rs4 IsNot Nothing AndAlso rs4.State > 0 Then rs4.Close()
+                    If rs41 IsNot Nothing AndAlso rs41.State > 0 Then rs41.Close()
                 End Try
 
                 ' The move to the next group happens after all three inner Try blocks, so an error
@@ -303,6 +318,7 @@ Partial Module Module2_4
             ' remaining group.
             Err.Clear() 'limpiar errores
             errors_log(ex.Message, "Servidor - Module2.4 - SendSmsWhatsGroupGprs Grupos" & cuenta & " - " & part & " num_part: " & num_part & " codigo: " & eventos & " particion:" & ident & " descrip: " & descri)
+            If rs IsNot Nothing AndAlso rs.State > 0 Then rs.Close()
         End Try
 
     End Sub

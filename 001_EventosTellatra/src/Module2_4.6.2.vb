@@ -32,13 +32,12 @@ Partial Module Module2_4
         Dim date_log_gps_send_sms_msj_whats As Date
         Dim time_log_gps_send_sms_msj_whats As Date
 
-        ' The UTC round trip ends on the local clock. The date variable keeps only the local day
-        ' and the time variable only the time of day, and both are formatted again with the same
-        ' patterns for fecha and hora.
+        ' The UTC round trip ends on the local clock. The inserts format the date variable as
+        ' dd/MM/yyyy for fecha and the time variable as HH:mm:ss for hora.
         date_log_gps_send_sms_msj_whats = Now.ToUniversalTime
-        date_log_gps_send_sms_msj_whats = Format(date_log_gps_send_sms_msj_whats.ToLocalTime, "dd/MM/yyyy")
+        date_log_gps_send_sms_msj_whats = date_log_gps_send_sms_msj_whats.ToLocalTime
         time_log_gps_send_sms_msj_whats = Now.ToUniversalTime
-        time_log_gps_send_sms_msj_whats = Format(time_log_gps_send_sms_msj_whats.ToLocalTime, "HH:mm:ss")
+        time_log_gps_send_sms_msj_whats = time_log_gps_send_sms_msj_whats.ToLocalTime
 
         ' The map link is built only when both coordinates are present; otherwise url is queued as
         ' "". EscapeDataString turns the comma into %2C, so "19.4,-99.1" becomes "19.4%2C-99.1".
@@ -76,6 +75,8 @@ Partial Module Module2_4
             ' channel failed.
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.4 - SendSmsWhatsGroupGprs Correo" & cuenta_gps_send_sms_msj_whats & " - " & nom_cuenta_gps_send_sms_msj_whats & " num_part: " & num_part_gps_send_sms_msj_whats & " codigo: " & codigo_gps_send_sms_msj_whats & " particion:" & particion_gps_send_sms_msj_whats & " descrip: " & descripcion_gps_send_sms_msj_whats)
+            If rs2_gps IsNot Nothing AndAlso rs2_gps.State > 0 Then rs2_gps.Close()
+            If rs_evento IsNot Nothing AndAlso rs_evento.State > 0 Then rs_evento.Close()
         End Try
         Try
             rs6_gps = New ADODB.Recordset
@@ -95,6 +96,8 @@ Partial Module Module2_4
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.4 - SendSmsWhatsGroupGprs SMS" & cuenta_gps_send_sms_msj_whats & " - " & nom_cuenta_gps_send_sms_msj_whats & " num_part: " & num_part_gps_send_sms_msj_whats & " codigo: " & codigo_gps_send_sms_msj_whats & " particion:" & particion_gps_send_sms_msj_whats & " descrip: " & descripcion_gps_send_sms_msj_whats)
+            If rs5_gps IsNot Nothing AndAlso rs5_gps.State > 0 Then rs5_gps.Close()
+            If rs6_gps IsNot Nothing AndAlso rs6_gps.State > 0 Then rs6_gps.Close()
         End Try
         Try
             rs7_gps = New ADODB.Recordset
@@ -134,6 +137,8 @@ Partial Module Module2_4
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.4 - SendSmsWhatsGroupGprs Whats" & cuenta_gps_send_sms_msj_whats & " - " & nom_cuenta_gps_send_sms_msj_whats & " num_part: " & num_part_gps_send_sms_msj_whats & " codigo: " & codigo_gps_send_sms_msj_whats & " particion:" & particion_gps_send_sms_msj_whats & " descrip: " & descripcion_gps_send_sms_msj_whats)
+            If rs2_evento IsNot Nothing AndAlso rs2_evento.State > 0 Then rs2_evento.Close()
+            If rs7_gps IsNot Nothing AndAlso rs7_gps.State > 0 Then rs7_gps.Close()
         End Try
 
         ' Tracker recipients are handled first, then group recipients. There is no duplicate
@@ -171,6 +176,9 @@ Partial Module Module2_4
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.4 - SendSmsWhatsGroupGprs CorreoGrupo" & cuenta_gps_send_sms_msj_whats & " - " & nom_cuenta_gps_send_sms_msj_whats & " num_part: " & num_part_gps_send_sms_msj_whats & " codigo: " & codigo_gps_send_sms_msj_whats & " particion:" & particion_gps_send_sms_msj_whats & " descrip: " & descripcion_gps_send_sms_msj_whats)
+                    If rs8_gps IsNot Nothing AndAlso rs8_gps.State > 0 Then rs8_gps.Close()
+                    If rs2_gps IsNot Nothing AndAlso rs2_gps.State > 0 Then rs2_gps.Close()
+                    If rs_evento IsNot Nothing AndAlso rs_evento.State > 0 Then rs_evento.Close()
                 End Try
                 Try
                     rs6_gps = New ADODB.Recordset
@@ -195,6 +203,9 @@ Partial Module Module2_4
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.4 - SendSmsWhatsGroupGprs SmsGrupo" & cuenta_gps_send_sms_msj_whats & " - " & nom_cuenta_gps_send_sms_msj_whats & " num_part: " & num_part_gps_send_sms_msj_whats & " codigo: " & codigo_gps_send_sms_msj_whats & " particion:" & particion_gps_send_sms_msj_whats & " descrip: " & descripcion_gps_send_sms_msj_whats)
+                    If rs8_gps IsNot Nothing AndAlso rs8_gps.State > 0 Then rs8_gps.Close()
+                    If rs5_gps IsNot Nothing AndAlso rs5_gps.State > 0 Then rs5_gps.Close()
+                    If rs6_gps IsNot Nothing AndAlso rs6_gps.State > 0 Then rs6_gps.Close()
                 End Try
                 Try
                     rs7_gps = New ADODB.Recordset
@@ -241,6 +252,9 @@ Partial Module Module2_4
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.4 - SendSmsWhatsGroupGprs WhatsGrupo" & cuenta_gps_send_sms_msj_whats & " - " & nom_cuenta_gps_send_sms_msj_whats & " num_part: " & num_part_gps_send_sms_msj_whats & " codigo: " & codigo_gps_send_sms_msj_whats & " particion:" & particion_gps_send_sms_msj_whats & " descrip: " & descripcion_gps_send_sms_msj_whats)
+                    If rs8_gps IsNot Nothing AndAlso rs8_gps.State > 0 Then rs8_gps.Close()
+                    If rs2_evento IsNot Nothing AndAlso rs2_evento.State > 0 Then rs2_evento.Close()
+                    If rs7_gps IsNot Nothing AndAlso rs7_gps.State > 0 Then rs7_gps.Close()
                 End Try
                 rs_gps.MoveNext()
             End While
@@ -248,6 +262,7 @@ Partial Module Module2_4
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.4 - SendSmsWhatsGroupGprs Grupos" & cuenta_gps_send_sms_msj_whats & " - " & nom_cuenta_gps_send_sms_msj_whats & " num_part: " & num_part_gps_send_sms_msj_whats & " codigo: " & codigo_gps_send_sms_msj_whats & " particion:" & particion_gps_send_sms_msj_whats & " descrip: " & descripcion_gps_send_sms_msj_whats)
+            If rs_gps IsNot Nothing AndAlso rs_gps.State > 0 Then rs_gps.Close()
         End Try
 
     End Sub

@@ -47,14 +47,14 @@ Partial Module Module2_5
         Dim str_time As DateTime
         Dim cmd_fechahora As DateTime
         ' Each timestamp comes from its own read of Now, converted to UTC and back to local time.
-        ' The date and time are then formatted again as dd/MM/yyyy and HH:mm:ss text when written
+        ' The date and time are then formatted as dd/MM/yyyy and HH:mm:ss text when written
         ' to the insert statements.
         cmd_fechahora = Now
         cmd_fechahora = cmd_fechahora.ToUniversalTime
-        str_date = Format(cmd_fechahora.ToLocalTime(), "dd/MM/yyyy")
+        str_date = cmd_fechahora.ToLocalTime()
         cmd_fechahora = Now
         cmd_fechahora = cmd_fechahora.ToUniversalTime
-        str_time = Format(cmd_fechahora.ToLocalTime(), "HH:mm:ss")
+        str_time = cmd_fechahora.ToLocalTime()
         ' A map link is built only when both lat_m and lon_m are non-empty. Otherwise url_act
         ' stays "" and every row queued below stores an empty url.
         If (lat_m <> "") And (lon_m <> "") Then
@@ -94,6 +94,8 @@ Partial Module Module2_5
         Catch errr As Exception
             Err.Clear()
             Call errors_log(errr.Message, "Servidor - Module2.5 - SendSmsWhatsGroupGprs Correo" & cuenta_m & " - " & cuenta_par & " num_part: " & num_part_m & " codigo: " & cod_m & " particion:" & particion_m & " descrip: " & descrip1_m)
+            If dbs_log IsNot Nothing AndAlso dbs_log.State > 0 Then dbs_log.Close()
+            If dbs_log3 IsNot Nothing AndAlso dbs_log3.State > 0 Then dbs_log3.Close()
         End Try
         '4.Enviamos el SMS
         Try
@@ -125,6 +127,8 @@ Partial Module Module2_5
             ' Errors here are logged with an "SMS" label so they can be told apart from the email
             ' and WhatsApp failures of the same event.
             Call errors_log(errr.Message, "Servidor - Module2.5 - SendSmsWhatsGroupGprs SMS" & cuenta_m & " - " & cuenta_par & " num_part: " & num_part_m & " codigo: " & cod_m & " particion:" & particion_m & " descrip: " & descrip1_m)
+            If dbs_sql_m2 IsNot Nothing AndAlso dbs_sql_m2.State > 0 Then dbs_sql_m2.Close()
+            If dbs_sql_m IsNot Nothing AndAlso dbs_sql_m.State > 0 Then dbs_sql_m.Close()
         End Try
         'Mirar si coincide con Whatsapp
         'Comprobamos si tenemos SMS configurados para el tag y tipo de evento
@@ -186,10 +190,12 @@ Partial Module Module2_5
             ' This logs under the "Whats" label. The group section below still runs after a
             ' failure here.
             Call errors_log(errr.Message, "Servidor - Module2.5 - SendSmsWhatsGroupGprs Whats" & cuenta_m & " - " & cuenta_par & " num_part: " & num_part_m & " codigo: " & cod_m & " particion:" & particion_m & " descrip: " & descrip1_m)
+            If dbs_sql_m4 IsNot Nothing AndAlso dbs_sql_m4.State > 0 Then dbs_sql_m4.Close()
+            If dbs_sql_m3 IsNot Nothing AndAlso dbs_sql_m3.State > 0 Then dbs_sql_m3.Close()
         End Try
         '3.Comprobamos que el grupo tenga el mail en el tag y tipo de evento que se ha activado 
+        Dim dbs_sql_grupo As Recordset = Nothing
         Try
-            Dim dbs_sql_grupo As Recordset
             dbs_sql_grupo = New Recordset
             ' The account's groups come from joining grupos1 (membership by cuenta_mst) to grupos
             ' on id. There is one row per group, and the group's name keys all the group tables
@@ -239,6 +245,9 @@ Partial Module Module2_5
                 Catch errr As Exception
                     Err.Clear()
                     Call errors_log(errr.Message, "Servidor - Module2.5 - SendSmsWhatsGroupGprs CorreoGrupo" & cuenta_m & " - " & cuenta_par & " num_part: " & num_part_m & " codigo: " & cod_m & " particion:" & particion_m & " descrip: " & descrip1_m)
+                    If dbs_log2 IsNot Nothing AndAlso dbs_log2.State > 0 Then dbs_log2.Close()
+                    If dbs_log IsNot Nothing AndAlso dbs_log.State > 0 Then dbs_log.Close()
+                    If dbs_log3 IsNot Nothing AndAlso dbs_log3.State > 0 Then dbs_log3.Close()
                 End Try
                 '4.Enviamos el SMS
                 'Comprobamos si tenemos SMS configurados para el tag y tipo de evento
@@ -276,6 +285,9 @@ Partial Module Module2_5
                 Catch errr As Exception
                     Err.Clear()
                     Call errors_log(errr.Message, "Servidor - Module2.5 - SendSmsWhatsGroupGprs SmsGrupo" & cuenta_m & " - " & cuenta_par & " num_part: " & num_part_m & " codigo: " & cod_m & " particion:" & particion_m & " descrip: " & descrip1_m)
+                    If dbs_log2 IsNot Nothing AndAlso dbs_log2.State > 0 Then dbs_log2.Close()
+                    If dbs_sql_m2 IsNot Nothing AndAlso dbs_sql_m2.State > 0 Then dbs_sql_m2.Close()
+                    If dbs_sql_m IsNot Nothing AndAlso dbs_sql_m.State > 0 Then dbs_sql_m.Close()
                 End Try
                 'Mirar si coincide con Whatsapp
                 'Comprobamos si tenemos SMS configurados para el tag y tipo de evento
@@ -336,6 +348,9 @@ Partial Module Module2_5
                 Catch errr As Exception
                     Err.Clear()
                     Call errors_log(errr.Message, "Servidor - Module2.5 - SendSmsWhatsGroupGprs WhatsGrupo" & cuenta_m & " - " & cuenta_par & " num_part: " & num_part_m & " codigo: " & cod_m & " particion:" & particion_m & " descrip: " & descrip1_m)
+                    If dbs_log2 IsNot Nothing AndAlso dbs_log2.State > 0 Then dbs_log2.Close()
+                    If dbs_sql_m4 IsNot Nothing AndAlso dbs_sql_m4.State > 0 Then dbs_sql_m4.Close()
+                    If dbs_sql_m3 IsNot Nothing AndAlso dbs_sql_m3.State > 0 Then dbs_sql_m3.Close()
                 End Try
                 ' Moving to the next group happens outside the channel Trys, so a failure in any
                 ' channel still advances the group loop.
@@ -347,6 +362,7 @@ Partial Module Module2_5
             ' This outer handler catches only failures of the group query or its cursor.
             ' Per-channel failures were already logged by the inner handlers.
             Call errors_log(errr.Message, "Servidor - Module2.5 - SendSmsWhatsGroupGprs Grupos" & cuenta_m & " - " & cuenta_par & " num_part: " & num_part_m & " codigo: " & cod_m & " particion:" & particion_m & " descrip: " & descrip1_m)
+            If dbs_sql_grupo IsNot Nothing AndAlso dbs_sql_grupo.State > 0 Then dbs_sql_grupo.Close()
         End Try
     End Sub
 End Module

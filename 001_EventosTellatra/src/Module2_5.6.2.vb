@@ -35,10 +35,10 @@ Partial Module Module2_5
         ' fecha_m5 and hora_m5. The UTC round trip gives local time back.
         Dim dtUTC = Now
         dtUTC = dtUTC.ToUniversalTime()
-        fecha = Format(dtUTC.ToLocalTime, "dd/MM/yyyy")
+        fecha = dtUTC.ToLocalTime
         dtUTC = Now
         dtUTC = dtUTC.ToUniversalTime()
-        hora = Format(dtUTC.ToLocalTime, "HH:mm:ss")
+        hora = dtUTC.ToLocalTime
 
 
         ' The map link is built only when both coordinates are present; otherwise url is stored as
@@ -72,6 +72,8 @@ Partial Module Module2_5
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.5 - SendSmsWhatsGroupGprs Correo" & cuenta_m5 & " - " & nom_cuenta_m5 & " num_part: " & num_part_m5 & " codigo: " & codigo_m5 & " particion:" & particion_m5 & " descrip: " & descrip_m5)
+            If rs1_c IsNot Nothing AndAlso rs1_c.State > 0 Then rs1_c.Close()
+            If rs2_c IsNot Nothing AndAlso rs2_c.State > 0 Then rs2_c.Close()
         End Try
 
         'coneccion planes de accion sms
@@ -93,6 +95,8 @@ Partial Module Module2_5
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.5 - SendSmsWhatsGroupGprs SMS" & cuenta_m5 & " - " & nom_cuenta_m5 & " num_part: " & num_part_m5 & " codigo: " & codigo_m5 & " particion:" & particion_m5 & " descrip: " & descrip_m5)
+            If rs111 IsNot Nothing AndAlso rs111.State > 0 Then rs111.Close()
+            If rs11 IsNot Nothing AndAlso rs11.State > 0 Then rs11.Close()
         End Try
 
         'coneccion planes de accion whatsap
@@ -132,6 +136,8 @@ Partial Module Module2_5
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.5 - SendSmsWhatsGroupGprs Whats" & cuenta_m5 & " - " & nom_cuenta_m5 & " num_part: " & num_part_m5 & " codigo: " & codigo_m5 & " particion:" & particion_m5 & " descrip: " & descrip_m5)
+            If rs222 IsNot Nothing AndAlso rs222.State > 0 Then rs222.Close()
+            If rs22 IsNot Nothing AndAlso rs22.State > 0 Then rs22.Close()
         End Try
 
         'aqui se conecto los usuarios por grupo-----------------------------------------------------------------------------------------------------
@@ -170,6 +176,9 @@ Partial Module Module2_5
                     ' all group sending.
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.5 - SendSmsWhatsGroupGprs CorreoGrupo" & cuenta_m5 & " - " & nom_cuenta_m5 & " num_part: " & num_part_m5 & " codigo: " & codigo_m5 & " particion:" & particion_m5 & " descrip: " & descrip_m5)
+                    If rs1 IsNot Nothing AndAlso rs1.State > 0 Then rs1.Close()
+                    If rs1_c IsNot Nothing AndAlso rs1_c.State > 0 Then rs1_c.Close()
+                    If rs2_c IsNot Nothing AndAlso rs2_c.State > 0 Then rs2_c.Close()
                 End Try
 
                 'envio de sms por grupos
@@ -198,6 +207,9 @@ Partial Module Module2_5
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.5 - SendSmsWhatsGroupGprs SmsGrupo" & cuenta_m5 & " - " & nom_cuenta_m5 & " num_part: " & num_part_m5 & " codigo: " & codigo_m5 & " particion:" & particion_m5 & " descrip: " & descrip_m5)
+                    If rs1 IsNot Nothing AndAlso rs1.State > 0 Then rs1.Close()
+                    If rs111 IsNot Nothing AndAlso rs111.State > 0 Then rs111.Close()
+                    If rs11 IsNot Nothing AndAlso rs11.State > 0 Then rs11.Close()
                 End Try
 
                 'envio de menaje watsapp por grupos
@@ -236,6 +248,9 @@ Partial Module Module2_5
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.5 - SendSmsWhatsGroupGprs WhatsGrupo" & cuenta_m5 & " - " & nom_cuenta_m5 & " num_part: " & num_part_m5 & " codigo: " & codigo_m5 & " particion:" & particion_m5 & " descrip: " & descrip_m5)
+                    If rs1 IsNot Nothing AndAlso rs1.State > 0 Then rs1.Close()
+                    If rs222 IsNot Nothing AndAlso rs222.State > 0 Then rs222.Close()
+                    If rs22 IsNot Nothing AndAlso rs22.State > 0 Then rs22.Close()
                 End Try
 
                 rs33.MoveNext()
@@ -244,6 +259,7 @@ Partial Module Module2_5
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.5 - SendSmsWhatsGroupGprs Grupos" & cuenta_m5 & " - " & nom_cuenta_m5 & " num_part: " & num_part_m5 & " codigo: " & codigo_m5 & " particion:" & particion_m5 & " descrip: " & descrip_m5)
+            If rs33 IsNot Nothing AndAlso rs33.State > 0 Then rs33.Close()
         End Try
 
     End Sub

@@ -40,19 +40,17 @@ Partial Module Module2_6
         Dim fecha_system As Date
         Dim hora_system As Date
 
-        ' Now is converted to UTC and back to local time, then formatted as "dd/MM/yyyy". That
-        ' string is implicitly converted back to a Date under the current culture, so fecha_system
-        ' keeps only the date part.
+        ' Now is converted to UTC and back to local time; the inserts format only its date part,
+        ' as "dd/MM/yyyy".
         Dim zdate As DateTime = Now
         zdate = zdate.ToUniversalTime()
-        fecha_system = Format(zdate.ToLocalTime(), "dd/MM/yyyy")
+        fecha_system = zdate.ToLocalTime()
 
         ' Now is read a second time for the time, so the date and time come from two separate
-        ' clock reads. hora_system keeps the time of day, and its date part is the default one
-        ' produced by the string conversion.
+        ' clock reads. The inserts format only the time of day of hora_system.
         zdate = Now
         zdate = zdate.ToUniversalTime()
-        hora_system = Format(zdate.ToLocalTime(), "HH:mm:ss")
+        hora_system = zdate.ToLocalTime()
 
 
         ' A map link is built only when both coordinates are non-empty. Otherwise url stays "" and
@@ -67,7 +65,7 @@ Partial Module Module2_6
 
         ' Each stage has its own Try, so a failure in one channel is logged and the later stages
         ' still run. An exception inside a loop skips the rest of that stage's contacts, and the
-        ' recordsets already open are not closed there.
+        ' stage's Catch closes the recordsets already open.
         Try
 
             'correos
@@ -104,6 +102,8 @@ Partial Module Module2_6
             ' The log text carries the account, partition, code and description, so the failed
             ' event can be identified from the log alone.
             Call errors_log(ex.Message, "Servidor - Module2.6 - SendSmsWhatsGroupGprs Correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+            If recset_tipo IsNot Nothing AndAlso recset_tipo.State > 0 Then recset_tipo.Close()
+            If recset_part_cam IsNot Nothing AndAlso recset_part_cam.State > 0 Then recset_part_cam.Close()
         End Try
 
         Try
@@ -139,6 +139,8 @@ Partial Module Module2_6
             ' Errors are logged with a distinct tag, here "SMS", so each of the seven Try blocks
             ' can be told apart in the log.
             Call errors_log(ex.Message, "Servidor - Module2.6 - SendSmsWhatsGroupGprs SMS" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+            If rec_sms_msj_tipo IsNot Nothing AndAlso rec_sms_msj_tipo.State > 0 Then rec_sms_msj_tipo.Close()
+            If rec_sms_msj_part IsNot Nothing AndAlso rec_sms_msj_part.State > 0 Then rec_sms_msj_part.Close()
         End Try
 
         Try
@@ -197,6 +199,8 @@ Partial Module Module2_6
         Catch ex As Exception
             Err.Clear()
             Call errors_log(ex.Message, "Servidor - Module2.6 - SendSmsWhatsGroupGprs Whats" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+            If rec_whats_msj_tipo IsNot Nothing AndAlso rec_whats_msj_tipo.State > 0 Then rec_whats_msj_tipo.Close()
+            If rec_whats_msj_part IsNot Nothing AndAlso rec_whats_msj_part.State > 0 Then rec_whats_msj_part.Close()
         End Try
 
         Try
@@ -258,6 +262,9 @@ Partial Module Module2_6
                 Catch ex As Exception
                     Err.Clear()
                     Call errors_log(ex.Message, "Servidor - Module2.6 - SendSmsWhatsGroupGprs CorreoGrupo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rec_tag_gprs_sms_correo_whats_msj IsNot Nothing AndAlso rec_tag_gprs_sms_correo_whats_msj.State > 0 Then rec_tag_gprs_sms_correo_whats_msj.Close()
+                    If recset_tipo IsNot Nothing AndAlso recset_tipo.State > 0 Then recset_tipo.Close()
+                    If recset_part_cam IsNot Nothing AndAlso recset_part_cam.State > 0 Then recset_part_cam.Close()
                 End Try
 
 
@@ -309,6 +316,9 @@ Partial Module Module2_6
                 Catch ex As Exception
                     Err.Clear()
                     Call errors_log(ex.Message, "Servidor - Module2.6 - SendSmsWhatsGroupGprs SmsGrupo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rec_tag_gprs_sms_correo_whats_msj IsNot Nothing AndAlso rec_tag_gprs_sms_correo_whats_msj.State > 0 Then rec_tag_gprs_sms_correo_whats_msj.Close()
+                    If rec_sms_msj_tipo IsNot Nothing AndAlso rec_sms_msj_tipo.State > 0 Then rec_sms_msj_tipo.Close()
+                    If rec_sms_msj_part IsNot Nothing AndAlso rec_sms_msj_part.State > 0 Then rec_sms_msj_part.Close()
                 End Try
 
                 'whats
@@ -376,6 +386,9 @@ Partial Module Module2_6
                 Catch ex As Exception
                     Err.Clear()
                     Call errors_log(ex.Message, "Servidor - Module2.6 - SendSmsWhatsGroupGprs WhatsGrupo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rec_tag_gprs_sms_correo_whats_msj IsNot Nothing AndAlso rec_tag_gprs_sms_correo_whats_msj.State > 0 Then rec_tag_gprs_sms_correo_whats_msj.Close()
+                    If rec_whats_msj_tipo IsNot Nothing AndAlso rec_whats_msj_tipo.State > 0 Then rec_whats_msj_tipo.Close()
+                    If rec_whats_msj_part IsNot Nothing AndAlso rec_whats_msj_part.State > 0 Then rec_whats_msj_part.Close()
                 End Try
 
                 ' The next group is reached only after all three channel blocks have run, whether
@@ -386,6 +399,7 @@ Partial Module Module2_6
         Catch ex As Exception
             Err.Clear()
             Call errors_log(ex.Message, "Servidor - Module2.6 - SendSmsWhatsGroupGprs Grupos" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+            If recset IsNot Nothing AndAlso recset.State > 0 Then recset.Close()
         End Try
 
 

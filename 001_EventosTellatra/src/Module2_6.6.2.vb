@@ -43,10 +43,10 @@ Partial Module Module2_6
         ' reads of Now and are stored as text in the dd/MM/yyyy and HH:mm:ss forms.
         Dim ahora As Date = Now
         ahora = ahora.ToUniversalTime
-        fecha1 = Format(ahora.ToLocalTime, "dd/MM/yyyy")
+        fecha1 = ahora.ToLocalTime
         ahora = Now
         ahora = ahora.ToUniversalTime
-        hora1 = Format(ahora.ToLocalTime, "HH:mm:ss")
+        hora1 = ahora.ToLocalTime
         If latitud <> "" And longitud <> "" Then
             url_gps1 = borra_space(latitud & "," & longitud)
             url_gps = ("https://www.google.com/maps?q=" + System.Uri.EscapeDataString(url_gps1).ToString)
@@ -73,6 +73,8 @@ Partial Module Module2_6
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.6 - SendSmsWhatsGroupGprs Correo" & cuenta & " - " & nombre_cuenta & " num_part: " & num_ab & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+            If rs1 IsNot Nothing AndAlso rs1.State > 0 Then rs1.Close()
+            If rs2 IsNot Nothing AndAlso rs2.State > 0 Then rs2.Close()
         End Try
         Try
             rsx2 = New ADODB.Recordset
@@ -92,6 +94,8 @@ Partial Module Module2_6
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.6 - SendSmsWhatsGroupGprs SMS" & cuenta & " - " & nombre_cuenta & " num_part: " & num_ab & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+            If rsx1 IsNot Nothing AndAlso rsx1.State > 0 Then rsx1.Close()
+            If rsx2 IsNot Nothing AndAlso rsx2.State > 0 Then rsx2.Close()
         End Try
         Try
             rsx3 = New ADODB.Recordset
@@ -130,6 +134,8 @@ Partial Module Module2_6
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.6 - SendSmsWhatsGroupGprs Whats" & cuenta & " - " & nombre_cuenta & " num_part: " & num_ab & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+            If rs3 IsNot Nothing AndAlso rs3.State > 0 Then rs3.Close()
+            If rsx3 IsNot Nothing AndAlso rsx3.State > 0 Then rsx3.Close()
         End Try
         ' Groups are matched through grupos1.cuenta_mst and read by group name. Nothing removes
         ' duplicates, so a contact listed for the tag and for a group, or in two groups, gets one
@@ -166,6 +172,9 @@ Partial Module Module2_6
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.6 - SendSmsWhatsGroupGprs CorreoGrupo" & cuenta & " - " & nombre_cuenta & " num_part: " & num_ab & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rsx4 IsNot Nothing AndAlso rsx4.State > 0 Then rsx4.Close()
+                    If rs1 IsNot Nothing AndAlso rs1.State > 0 Then rs1.Close()
+                    If rs2 IsNot Nothing AndAlso rs2.State > 0 Then rs2.Close()
                 End Try
                 Try
                     rsx2 = New ADODB.Recordset
@@ -191,6 +200,9 @@ Partial Module Module2_6
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.6 - SendSmsWhatsGroupGprs SmsGrupo" & cuenta & " - " & nombre_cuenta & " num_part: " & num_ab & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rsx4 IsNot Nothing AndAlso rsx4.State > 0 Then rsx4.Close()
+                    If rsx1 IsNot Nothing AndAlso rsx1.State > 0 Then rsx1.Close()
+                    If rsx2 IsNot Nothing AndAlso rsx2.State > 0 Then rsx2.Close()
                 End Try
                 Try
                     rsx3 = New ADODB.Recordset
@@ -234,6 +246,9 @@ Partial Module Module2_6
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.6 - SendSmsWhatsGroupGprs WhatsGrupo" & cuenta & " - " & nombre_cuenta & " num_part: " & num_ab & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rsx4 IsNot Nothing AndAlso rsx4.State > 0 Then rsx4.Close()
+                    If rs3 IsNot Nothing AndAlso rs3.State > 0 Then rs3.Close()
+                    If rsx3 IsNot Nothing AndAlso rsx3.State > 0 Then rsx3.Close()
                 End Try
                 rs.MoveNext()
             Loop
@@ -241,6 +256,7 @@ Partial Module Module2_6
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.6 - SendSmsWhatsGroupGprs Grupos" & cuenta & " - " & nombre_cuenta & " num_part: " & num_ab & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+            If rs IsNot Nothing AndAlso rs.State > 0 Then rs.Close()
         End Try
     End Sub
 

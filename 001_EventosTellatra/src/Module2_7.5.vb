@@ -33,16 +33,16 @@ Partial Module Module2_7
         Dim rate, rate1, rate2, rate3 As ADODB.Recordset
         Dim mail_message As String
         ' fecha and hora come from two separate reads of Now, each converted to UTC and back with
-        ' ToLocalTime. When written they are formatted again as dd/MM/yyyy and HH:mm:ss, so only
+        ' ToLocalTime. When written they are formatted as dd/MM/yyyy and HH:mm:ss, so only
         ' the day and the clock time reach the queued rows, and every row of one event shares
         ' them.
         Dim date_fecha As Date = Now
         date_fecha = date_fecha.ToUniversalTime
-        Dim fecha As Date = Format(date_fecha.ToLocalTime, "dd/MM/yyyy")
+        Dim fecha As Date = date_fecha.ToLocalTime
         date_fecha = Now
         date_fecha = date_fecha.ToUniversalTime
         Dim mi_hora = date_fecha.ToLocalTime
-        Dim hora As Date = Format(mi_hora, "HH:mm:ss")
+        Dim hora As Date = mi_hora
         ' A map link is built only when both coordinates are non-empty; otherwise url_gps stays
         ' empty and every row stores an empty url. Longitude goes first: longitud "-58.38" and
         ' latitud "-34.60" give q=-58.38%2C-34.60, because EscapeDataString encodes the comma.
@@ -74,6 +74,8 @@ Partial Module Module2_7
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.7 - SendSmsWhatsGroupGprs Correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & alarma)
+            If rate2 IsNot Nothing AndAlso rate2.State > 0 Then rate2.Close()
+            If rate1 IsNot Nothing AndAlso rate1.State > 0 Then rate1.Close()
         End Try
 
         ' The SMS stage mirrors the e-mail one, but each match is passed to sms_msj with the
@@ -96,6 +98,8 @@ Partial Module Module2_7
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.7 - SendSmsWhatsGroupGprs SMS" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & alarma)
+            If auxrec1 IsNot Nothing AndAlso auxrec1.State > 0 Then auxrec1.Close()
+            If rate IsNot Nothing AndAlso rate.State > 0 Then rate.Close()
         End Try
 
 
@@ -140,6 +144,8 @@ Partial Module Module2_7
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.7 - SendSmsWhatsGroupGprs Whats" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & alarma)
+            If auxrec2 IsNot Nothing AndAlso auxrec2.State > 0 Then auxrec2.Close()
+            If rate3 IsNot Nothing AndAlso rate3.State > 0 Then rate3.Close()
         End Try
 
 
@@ -184,6 +190,9 @@ Partial Module Module2_7
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.7 - SendSmsWhatsGroupGprs CorreoGrupo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & alarma)
+                    If auxrec3 IsNot Nothing AndAlso auxrec3.State > 0 Then auxrec3.Close()
+                    If rate2 IsNot Nothing AndAlso rate2.State > 0 Then rate2.Close()
+                    If rate1 IsNot Nothing AndAlso rate1.State > 0 Then rate1.Close()
                 End Try
                 Try
                     rate = New ADODB.Recordset
@@ -209,6 +218,9 @@ Partial Module Module2_7
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.7 - SendSmsWhatsGroupGprs SmsGrupo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & alarma)
+                    If auxrec3 IsNot Nothing AndAlso auxrec3.State > 0 Then auxrec3.Close()
+                    If auxrec1 IsNot Nothing AndAlso auxrec1.State > 0 Then auxrec1.Close()
+                    If rate IsNot Nothing AndAlso rate.State > 0 Then rate.Close()
                 End Try
                 Try
                     rate3 = New ADODB.Recordset
@@ -256,6 +268,9 @@ Partial Module Module2_7
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.7 - SendSmsWhatsGroupGprs WhatsGrupo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & alarma)
+                    If auxrec3 IsNot Nothing AndAlso auxrec3.State > 0 Then auxrec3.Close()
+                    If auxrec2 IsNot Nothing AndAlso auxrec2.State > 0 Then auxrec2.Close()
+                    If rate3 IsNot Nothing AndAlso rate3.State > 0 Then rate3.Close()
                 End Try
                 ' Moves to the next group only after all three channel attempts, whatever their
                 ' outcome.
@@ -265,6 +280,7 @@ Partial Module Module2_7
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.7 - SendSmsWhatsGroupGprs Grupos" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & alarma)
+            If auxrec IsNot Nothing AndAlso auxrec.State > 0 Then auxrec.Close()
         End Try
     End Sub
 

@@ -46,8 +46,8 @@ Partial Module Module2_7
         Dim fecha_actual_m7, hora_actual_m7 As Date
         ' Date and time are taken once, so every row queued by this call carries the same stamp
         ' even if the loops run past a second boundary.
-        fecha_actual_m7 = Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy")
-        hora_actual_m7 = Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss")
+        fecha_actual_m7 = Now.ToUniversalTime.ToLocalTime
+        hora_actual_m7 = Now.ToUniversalTime.ToLocalTime
 
         ' When either coordinate is empty the link stays "" and alerts are still queued, just
         ' without a map.
@@ -96,6 +96,8 @@ Partial Module Module2_7
             ' Resets the VB Err object; the exception itself is handled by the log call below.
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.7 - SendSmsWhatsGroupGprs Correo" & cuenta_m7 & " - " & nom_cuenta_m7 & " num_part: " & num_part_m7 & " codigo: " & codigo_m7 & " particion:" & particion_m7 & " descrip: " & descripcion_m7)
+            If Rst_correos_tag_gps_tipo_m7 IsNot Nothing AndAlso Rst_correos_tag_gps_tipo_m7.State > 0 Then Rst_correos_tag_gps_tipo_m7.Close()
+            If Rst_correos_tag_gps_conf_m7 IsNot Nothing AndAlso Rst_correos_tag_gps_conf_m7.State > 0 Then Rst_correos_tag_gps_conf_m7.Close()
         End Try
 
         Try
@@ -125,6 +127,8 @@ Partial Module Module2_7
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.7 - SendSmsWhatsGroupGprs SMS" & cuenta_m7 & " - " & nom_cuenta_m7 & " num_part: " & num_part_m7 & " codigo: " & codigo_m7 & " particion:" & particion_m7 & " descrip: " & descripcion_m7)
 
+            If Rst_sms_msj_tag_gps_tipo_m7 IsNot Nothing AndAlso Rst_sms_msj_tag_gps_tipo_m7.State > 0 Then Rst_sms_msj_tag_gps_tipo_m7.Close()
+            If Rst_sms_msj_tag_gps_conf_m7 IsNot Nothing AndAlso Rst_sms_msj_tag_gps_conf_m7.State > 0 Then Rst_sms_msj_tag_gps_conf_m7.Close()
         End Try
 
         Try
@@ -174,6 +178,8 @@ Partial Module Module2_7
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.7 - SendSmsWhatsGroupGprs Whats" & cuenta_m7 & " - " & nom_cuenta_m7 & " num_part: " & num_part_m7 & " codigo: " & codigo_m7 & " particion:" & particion_m7 & " descrip: " & descripcion_m7)
 
+            If Rst_whats_msj_tag_gps_tipo_m7 IsNot Nothing AndAlso Rst_whats_msj_tag_gps_tipo_m7.State > 0 Then Rst_whats_msj_tag_gps_tipo_m7.Close()
+            If Rst_whats_msj_tag_gps_conf_m7 IsNot Nothing AndAlso Rst_whats_msj_tag_gps_conf_m7.State > 0 Then Rst_whats_msj_tag_gps_conf_m7.Close()
         End Try
 
         'enviamos el telegram,watssap a todo su grupo
@@ -223,6 +229,9 @@ Partial Module Module2_7
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.7 - SendSmsWhatsGroupGprs CorreoGrupo" & cuenta_m7 & " - " & nom_cuenta_m7 & " num_part: " & num_part_m7 & " codigo: " & codigo_m7 & " particion:" & particion_m7 & " descrip: " & descripcion_m7)
 
+                    If RStemp_m7 IsNot Nothing AndAlso RStemp_m7.State > 0 Then RStemp_m7.Close()
+                    If Rst_correos_tag_gps_tipo_m7 IsNot Nothing AndAlso Rst_correos_tag_gps_tipo_m7.State > 0 Then Rst_correos_tag_gps_tipo_m7.Close()
+                    If Rst_correos_tag_gps_conf_m7 IsNot Nothing AndAlso Rst_correos_tag_gps_conf_m7.State > 0 Then Rst_correos_tag_gps_conf_m7.Close()
                 End Try
 
                 'buscamos el tag del grupo
@@ -257,6 +266,9 @@ Partial Module Module2_7
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.7 - SendSmsWhatsGroupGprs SmsGrupo" & cuenta_m7 & " - " & nom_cuenta_m7 & " num_part: " & num_part_m7 & " codigo: " & codigo_m7 & " particion:" & particion_m7 & " descrip: " & descripcion_m7)
 
+                    If RStemp_m7 IsNot Nothing AndAlso RStemp_m7.State > 0 Then RStemp_m7.Close()
+                    If Rst_sms_msj_tag_gps_tipo_m7 IsNot Nothing AndAlso Rst_sms_msj_tag_gps_tipo_m7.State > 0 Then Rst_sms_msj_tag_gps_tipo_m7.Close()
+                    If Rst_sms_msj_tag_gps_conf_m7 IsNot Nothing AndAlso Rst_sms_msj_tag_gps_conf_m7.State > 0 Then Rst_sms_msj_tag_gps_conf_m7.Close()
                 End Try
 
                 'buscamos el tag del grupo
@@ -311,6 +323,9 @@ Partial Module Module2_7
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.7 - SendSmsWhatsGroupGprs WhatsGrupo" & cuenta_m7 & " - " & nom_cuenta_m7 & " num_part: " & num_part_m7 & " codigo: " & codigo_m7 & " particion:" & particion_m7 & " descrip: " & descripcion_m7)
 
+                    If RStemp_m7 IsNot Nothing AndAlso RStemp_m7.State > 0 Then RStemp_m7.Close()
+                    If Rst_whats_msj_tag_gps_tipo_m7 IsNot Nothing AndAlso Rst_whats_msj_tag_gps_tipo_m7.State > 0 Then Rst_whats_msj_tag_gps_tipo_m7.Close()
+                    If Rst_whats_msj_tag_gps_conf_m7 IsNot Nothing AndAlso Rst_whats_msj_tag_gps_conf_m7.State > 0 Then Rst_whats_msj_tag_gps_conf_m7.Close()
                 End Try
 
                 Rst_correos_group_m7.MoveNext()
@@ -323,6 +338,7 @@ Partial Module Module2_7
             ' so remaining groups get nothing. Channel failures are caught inside the loop.
             errors_log(ex.Message, "Servidor - Module2.7 - SendSmsWhatsGroupGprs Grupos" & cuenta_m7 & " - " & nom_cuenta_m7 & " num_part: " & num_part_m7 & " codigo: " & codigo_m7 & " particion:" & particion_m7 & " descrip: " & descripcion_m7)
 
+            If Rst_correos_group_m7 IsNot Nothing AndAlso Rst_correos_group_m7.State > 0 Then Rst_correos_group_m7.Close()
         End Try
 
     End Sub

@@ -40,9 +40,9 @@ Partial Module Module2_8
         Dim dt_now = Now
         ' Date and time are taken once, so every row queued for this event carries the same stamp,
         ' written as dd/MM/yyyy and HH:mm:ss text.
-        Dim fecha As Date = CDate(Format(dt_now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"))
+        Dim fecha As Date = dt_now.ToUniversalTime.ToLocalTime
         dt_now = Now
-        Dim hora_n As Date = CDate(Format(dt_now.ToUniversalTime.ToLocalTime, "HH:mm:ss"))
+        Dim hora_n As Date = dt_now.ToUniversalTime.ToLocalTime
 
         ' The map link is built only when both coordinates are present; otherwise every message is
         ' queued with an empty url. For example, -12.05 and -77.04 give q=-12.05%2C-77.04, because
@@ -72,6 +72,8 @@ Partial Module Module2_8
             ' entry carries the account, partition and event for tracing.
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.8 - SendSmsWhatsGroupGprs Correo" & var_cuenta & " - " & var_nom_cuenta & " num_part: " & var_tecnico & " codigo: " & var_codigo & " particion:" & var_particion & " descrip: " & var_evento)
+            If rs_b IsNot Nothing AndAlso rs_b.State > 0 Then rs_b.Close()
+            If rstmp IsNot Nothing AndAlso rstmp.State > 0 Then rstmp.Close()
         End Try
 
         Try
@@ -92,6 +94,8 @@ Partial Module Module2_8
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.8 - SendSmsWhatsGroupGprs SMS" & var_cuenta & " - " & var_nom_cuenta & " num_part: " & var_tecnico & " codigo: " & var_codigo & " particion:" & var_particion & " descrip: " & var_evento)
+            If rs_b_sms IsNot Nothing AndAlso rs_b_sms.State > 0 Then rs_b_sms.Close()
+            If rstmp_sms IsNot Nothing AndAlso rstmp_sms.State > 0 Then rstmp_sms.Close()
         End Try
 
         Try
@@ -132,6 +136,8 @@ Partial Module Module2_8
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.8 - SendSmsWhatsGroupGprs Whats" & var_cuenta & " - " & var_nom_cuenta & " num_part: " & var_tecnico & " codigo: " & var_codigo & " particion:" & var_particion & " descrip: " & var_evento)
+            If rs_c IsNot Nothing AndAlso rs_c.State > 0 Then rs_c.Close()
+            If rstmp_whats IsNot Nothing AndAlso rstmp_whats.State > 0 Then rstmp_whats.Close()
         End Try
 
         'Grupos
@@ -168,6 +174,9 @@ Partial Module Module2_8
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.8 - SendSmsWhatsGroupGprs CorreoGrupo" & var_cuenta & " - " & var_nom_cuenta & " num_part: " & var_tecnico & " codigo: " & var_codigo & " particion:" & var_particion & " descrip: " & var_evento)
+                    If rs_tag IsNot Nothing AndAlso rs_tag.State > 0 Then rs_tag.Close()
+                    If rs_b IsNot Nothing AndAlso rs_b.State > 0 Then rs_b.Close()
+                    If rstmp IsNot Nothing AndAlso rstmp.State > 0 Then rstmp.Close()
                 End Try
 
                 'sms_msj
@@ -195,6 +204,9 @@ Partial Module Module2_8
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.8 - SendSmsWhatsGroupGprs SmsGrupo" & var_cuenta & " - " & var_nom_cuenta & " num_part: " & var_tecnico & " codigo: " & var_codigo & " particion:" & var_particion & " descrip: " & var_evento)
+                    If rs_tag IsNot Nothing AndAlso rs_tag.State > 0 Then rs_tag.Close()
+                    If rs_b_sms IsNot Nothing AndAlso rs_b_sms.State > 0 Then rs_b_sms.Close()
+                    If rstmp_sms IsNot Nothing AndAlso rstmp_sms.State > 0 Then rstmp_sms.Close()
                 End Try
                 'whastsapp
                 Try
@@ -238,6 +250,9 @@ Partial Module Module2_8
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.8 - SendSmsWhatsGroupGprs WhatsGrupo" & var_cuenta & " - " & var_nom_cuenta & " num_part: " & var_tecnico & " codigo: " & var_codigo & " particion:" & var_particion & " descrip: " & var_evento)
+                    If rs_tag IsNot Nothing AndAlso rs_tag.State > 0 Then rs_tag.Close()
+                    If rs_c IsNot Nothing AndAlso rs_c.State > 0 Then rs_c.Close()
+                    If rstmp_whats IsNot Nothing AndAlso rstmp_whats.State > 0 Then rstmp_whats.Close()
                 End Try
 
                 rs.MoveNext()
@@ -246,6 +261,7 @@ Partial Module Module2_8
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.8 - SendSmsWhatsGroupGprs Grupos" & var_cuenta & " - " & var_nom_cuenta & " num_part: " & var_tecnico & " codigo: " & var_codigo & " particion:" & var_particion & " descrip: " & var_evento)
+            If rs IsNot Nothing AndAlso rs.State > 0 Then rs.Close()
         End Try
 
     End Sub

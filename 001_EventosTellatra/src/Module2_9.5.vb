@@ -46,18 +46,17 @@ Partial Module Module2_9
         Dim rec_correo_config_gprs_t_9 As Recordset
         Dim rec_correo_config_gprs_t_10 As Recordset
         Dim rec_correo_config_gprs_t_11 As Recordset
-        ' The time is converted to UTC and back to local time, then rebuilt from a dd/MM/yyyy
-        ' string; the inserts format it again with the same pattern, so only its date part reaches
-        ' the queue tables.
+        ' The time is converted to UTC and back to local time; the inserts format it with the
+        ' dd/MM/yyyy pattern, so only its date part reaches the queue tables.
         Dim fecha_actual As Date = Now
         fecha_actual = fecha_actual.ToUniversalTime()
-        Dim fecha_envio As Date = Format(fecha_actual.ToLocalTime(), "dd/MM/yyyy")
+        Dim fecha_envio As Date = fecha_actual.ToLocalTime()
 
         ' Now is read a second time for the clock value. The inserts format hora_envio as
         ' HH:mm:ss, so only its time part is stored: 14:05:09 becomes the text 14:05:09.
         fecha_actual = Now
         fecha_actual = fecha_actual.ToUniversalTime()
-        Dim hora_envio As Date = Format(fecha_actual.ToLocalTime(), "HH:mm:ss")
+        Dim hora_envio As Date = fecha_actual.ToLocalTime()
 
         'ENVIO DE CORREO   
         If latitud <> "" And longitud <> "" Then
@@ -98,6 +97,8 @@ Partial Module Module2_9
             ' logged, and the SMS section below still runs.
             Err.Clear()
             Call errors_log(ex.Message, "Servidor - Module2.9 - SendSmsWhatsGroupGprs Correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_partition & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+            If rec_correo_config_gprs_t_7 IsNot Nothing AndAlso rec_correo_config_gprs_t_7.State > 0 Then rec_correo_config_gprs_t_7.Close()
+            If rs_sebin_5 IsNot Nothing AndAlso rs_sebin_5.State > 0 Then rs_sebin_5.Close()
         End Try
 
         'ENVIO DE SMS
@@ -128,6 +129,8 @@ Partial Module Module2_9
             ' followed by the account and event fields, so a logged failure can be traced to its
             ' section.
             Call errors_log(ex.Message, "Servidor - Module2.9 - SendSmsWhatsGroupGprs SMS" & cuenta & " - " & nom_cuenta & " num_part: " & num_partition & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+            If rec_correo_config_gprs_t_8 IsNot Nothing AndAlso rec_correo_config_gprs_t_8.State > 0 Then rec_correo_config_gprs_t_8.Close()
+            If rs_sebin_5 IsNot Nothing AndAlso rs_sebin_5.State > 0 Then rs_sebin_5.Close()
         End Try
 
 
@@ -180,6 +183,8 @@ Partial Module Module2_9
             ' below still runs.
             Err.Clear()
             Call errors_log(ex.Message, "Servidor - Module2.9 - SendSmsWhatsGroupGprs Whats" & cuenta & " - " & nom_cuenta & " num_part: " & num_partition & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+            If rec_correo_config_gprs_t_10 IsNot Nothing AndAlso rec_correo_config_gprs_t_10.State > 0 Then rec_correo_config_gprs_t_10.Close()
+            If rs_sebin_5 IsNot Nothing AndAlso rs_sebin_5.State > 0 Then rs_sebin_5.Close()
         End Try
 
         'CARGO LOS GRUPOS
@@ -227,6 +232,9 @@ Partial Module Module2_9
                 Catch ex As Exception
                     Err.Clear()
                     Call errors_log(ex.Message, "Servidor - Module2.9 - SendSmsWhatsGroupGprs CorreoGrupo" & cuenta & " - " & nom_cuenta & " num_part: " & num_partition & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rec_correo_config_gprs_t_10 IsNot Nothing AndAlso rec_correo_config_gprs_t_10.State > 0 Then rec_correo_config_gprs_t_10.Close()
+                    If rec_correo_config_gprs_t_7 IsNot Nothing AndAlso rec_correo_config_gprs_t_7.State > 0 Then rec_correo_config_gprs_t_7.Close()
+                    If rec_correo_config_gprs_t_9 IsNot Nothing AndAlso rec_correo_config_gprs_t_9.State > 0 Then rec_correo_config_gprs_t_9.Close()
                 End Try
 
                 'SMS
@@ -260,6 +268,9 @@ Partial Module Module2_9
                 Catch ex As Exception
                     Err.Clear()
                     Call errors_log(ex.Message, "Servidor - Module2.9 - SendSmsWhatsGroupGprs SmsGrupo" & cuenta & " - " & nom_cuenta & " num_part: " & num_partition & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rec_correo_config_gprs_t_10 IsNot Nothing AndAlso rec_correo_config_gprs_t_10.State > 0 Then rec_correo_config_gprs_t_10.Close()
+                    If rec_correo_config_gprs_t_11 IsNot Nothing AndAlso rec_correo_config_gprs_t_11.State > 0 Then rec_correo_config_gprs_t_11.Close()
+                    If rec_correo_config_gprs_t_8 IsNot Nothing AndAlso rec_correo_config_gprs_t_8.State > 0 Then rec_correo_config_gprs_t_8.Close()
                 End Try
 
                 'WHATSAPP
@@ -316,6 +327,9 @@ Partial Module Module2_9
 
                     Err.Clear()
                     Call errors_log(ex.Message, "Servidor - Module2.9 - SendSmsWhatsGroupGprs WhatsGrupo" & cuenta & " - " & nom_cuenta & " num_part: " & num_partition & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rec_correo_config_gprs_t_10 IsNot Nothing AndAlso rec_correo_config_gprs_t_10.State > 0 Then rec_correo_config_gprs_t_10.Close()
+                    If rec_correo_config_gprs_t_7 IsNot Nothing AndAlso rec_correo_config_gprs_t_7.State > 0 Then rec_correo_config_gprs_t_7.Close()
+                    If rec_correo_config_gprs_t_9 IsNot Nothing AndAlso rec_correo_config_gprs_t_9.State > 0 Then rec_correo_config_gprs_t_9.Close()
                 End Try
                 ' The outer group cursor advances only after all three group channels have
                 ' finished for the current group.
@@ -329,6 +343,7 @@ Partial Module Module2_9
             ' failures were already logged above.
             Err.Clear()
             Call errors_log(ex.Message, "Servidor - Module2.9 - SendSmsWhatsGroupGprs Grupos" & cuenta & " - " & nom_cuenta & " num_part: " & num_partition & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+            If rs_sebin_5 IsNot Nothing AndAlso rs_sebin_5.State > 0 Then rs_sebin_5.Close()
         End Try
 
     End Sub

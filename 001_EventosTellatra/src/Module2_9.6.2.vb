@@ -54,8 +54,8 @@ Partial Module Module2_9
         ' The date and time are taken once, so every row this call queues, across all channels and
         ' groups, carries the same fecha and hora. They are stored as text in dd/MM/yyyy and
         ' HH:mm:ss.
-        dia_msj = Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy")
-        hora_msj = Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss")
+        dia_msj = Now.ToUniversalTime.ToLocalTime
+        hora_msj = Now.ToUniversalTime.ToLocalTime
 
 
         ' The link is built only when both coordinates are non-empty; otherwise url is stored
@@ -98,6 +98,8 @@ Partial Module Module2_9
             ' fields. Rows already queued before the failure stay queued.
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.9 - SendSmsWhatsGroupGprs Correo" & cuenta_sel_m9_0 & " - " & nom_cuenta_sel_m9_2 & " num_part: " & num_part_sel_m9_1 & " codigo: " & codigo_sel_m9_10 & " particion:" & particion_sel_m9_12 & " descrip: " & descrip_sel_m9_11)
+            If recordset47 IsNot Nothing AndAlso recordset47.State > 0 Then recordset47.Close()
+            If recordset46 IsNot Nothing AndAlso recordset46.State > 0 Then recordset46.Close()
         End Try
 
         Try
@@ -124,6 +126,8 @@ Partial Module Module2_9
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.9 - SendSmsWhatsGroupGprs SMS" & cuenta_sel_m9_0 & " - " & nom_cuenta_sel_m9_2 & " num_part: " & num_part_sel_m9_1 & " codigo: " & codigo_sel_m9_10 & " particion:" & particion_sel_m9_12 & " descrip: " & descrip_sel_m9_11)
+            If recordset49 IsNot Nothing AndAlso recordset49.State > 0 Then recordset49.Close()
+            If recordset50 IsNot Nothing AndAlso recordset50.State > 0 Then recordset50.Close()
         End Try
 
         Try
@@ -169,6 +173,8 @@ Partial Module Module2_9
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.9 - SendSmsWhatsGroupGprs Whats" & cuenta_sel_m9_0 & " - " & nom_cuenta_sel_m9_2 & " num_part: " & num_part_sel_m9_1 & " codigo: " & codigo_sel_m9_10 & " particion:" & particion_sel_m9_12 & " descrip: " & descrip_sel_m9_11)
+            If recordset51 IsNot Nothing AndAlso recordset51.State > 0 Then recordset51.Close()
+            If recordset48 IsNot Nothing AndAlso recordset48.State > 0 Then recordset48.Close()
         End Try
 
         Try
@@ -215,6 +221,9 @@ Partial Module Module2_9
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.9 - SendSmsWhatsGroupGprs CorreoGrupo" & cuenta_sel_m9_0 & " - " & nom_cuenta_sel_m9_2 & " num_part: " & num_part_sel_m9_1 & " codigo: " & codigo_sel_m9_10 & " particion:" & particion_sel_m9_12 & " descrip: " & descrip_sel_m9_11)
+                    If recordset45 IsNot Nothing AndAlso recordset45.State > 0 Then recordset45.Close()
+                    If recordset47 IsNot Nothing AndAlso recordset47.State > 0 Then recordset47.Close()
+                    If recordset46 IsNot Nothing AndAlso recordset46.State > 0 Then recordset46.Close()
                 End Try
 
                 Try
@@ -248,6 +257,9 @@ Partial Module Module2_9
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.9 - SendSmsWhatsGroupGprs SmsGrupo" & cuenta_sel_m9_0 & " - " & nom_cuenta_sel_m9_2 & " num_part: " & num_part_sel_m9_1 & " codigo: " & codigo_sel_m9_10 & " particion:" & particion_sel_m9_12 & " descrip: " & descrip_sel_m9_11)
+                    If recordset45 IsNot Nothing AndAlso recordset45.State > 0 Then recordset45.Close()
+                    If recordset49 IsNot Nothing AndAlso recordset49.State > 0 Then recordset49.Close()
+                    If recordset50 IsNot Nothing AndAlso recordset50.State > 0 Then recordset50.Close()
                 End Try
 
 
@@ -299,6 +311,9 @@ Partial Module Module2_9
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.9 - SendSmsWhatsGroupGprs WhatsGrupo" & cuenta_sel_m9_0 & " - " & nom_cuenta_sel_m9_2 & " num_part: " & num_part_sel_m9_1 & " codigo: " & codigo_sel_m9_10 & " particion:" & particion_sel_m9_12 & " descrip: " & descrip_sel_m9_11)
+                    If recordset45 IsNot Nothing AndAlso recordset45.State > 0 Then recordset45.Close()
+                    If recordset51 IsNot Nothing AndAlso recordset51.State > 0 Then recordset51.Close()
+                    If recordset48 IsNot Nothing AndAlso recordset48.State > 0 Then recordset48.Close()
                 End Try
 
                 recordset44.MoveNext()
@@ -309,6 +324,7 @@ Partial Module Module2_9
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.9 - SendSmsWhatsGroupGprs Grupos" & cuenta_sel_m9_0 & " - " & nom_cuenta_sel_m9_2 & " num_part: " & num_part_sel_m9_1 & " codigo: " & codigo_sel_m9_10 & " particion:" & particion_sel_m9_12 & " descrip: " & descrip_sel_m9_11)
+            If recordset44 IsNot Nothing AndAlso recordset44.State > 0 Then recordset44.Close()
         End Try
 
     End Sub

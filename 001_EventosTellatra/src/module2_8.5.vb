@@ -37,11 +37,10 @@ Partial Module Module2_8
 
         Dim recordset1, recordset2_, recordset3_, recordset4 As ADODB.Recordset
         Dim fecha, hora As Date
-        ' Format returns text, which is implicitly converted back into a Date. fecha and hora are
-        ' reformatted with the same patterns when each row is inserted. Both are taken once, so
-        ' every row queued for this event carries the same date and time.
-        fecha = Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy")
-        hora = Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss")
+        ' fecha and hora are formatted as dd/MM/yyyy and HH:mm:ss when each row is inserted. Both
+        ' are taken once, so every row queued for this event carries the same date and time.
+        fecha = Now.ToUniversalTime.ToLocalTime
+        hora = Now.ToUniversalTime.ToLocalTime
 
         ' A location link is built only when both coordinates are non-empty; otherwise url stays
         ' "" and every queued row gets an empty url. For example, latitude "-34.6" and longitude
@@ -94,6 +93,8 @@ Partial Module Module2_8
             ' with "Correo" so the failed pass can be told apart from the other five.
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.8 - SendSmsWhatsGroupGprs Correo" & _id_particion & " - " & nom_part & " num_part: " & _num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+            If recordsets4_ IsNot Nothing AndAlso recordsets4_.State > 0 Then recordsets4_.Close()
+            If recordsets5_ IsNot Nothing AndAlso recordsets5_.State > 0 Then recordsets5_.Close()
         End Try
 
         ' Tag SMS pass: same recipient and type matching as the e-mail pass, but instead of
@@ -117,6 +118,8 @@ Partial Module Module2_8
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.8 - SendSmsWhatsGroupGprs SMS" & _id_particion & " - " & nom_part & " num_part: " & _num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+            If recordset1 IsNot Nothing AndAlso recordset1.State > 0 Then recordset1.Close()
+            If recordset2_ IsNot Nothing AndAlso recordset2_.State > 0 Then recordset2_.Close()
         End Try
 
         Try
@@ -177,6 +180,8 @@ Partial Module Module2_8
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.8 - SendSmsWhatsGroupGprs Whats" & _id_particion & " - " & nom_part & " num_part: " & _num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+            If recordsets6_ IsNot Nothing AndAlso recordsets6_.State > 0 Then recordsets6_.Close()
+            If recordset3_ IsNot Nothing AndAlso recordset3_.State > 0 Then recordset3_.Close()
         End Try
 
         ' Group passes: grupos1 links the account (cuenta_mst) to group ids, and the comma join
@@ -235,6 +240,9 @@ Partial Module Module2_8
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.8 - SendSmsWhatsGroupGprs CorreoGrupo" & _id_particion & " - " & nom_part & " num_part: " & _num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If recordset4 IsNot Nothing AndAlso recordset4.State > 0 Then recordset4.Close()
+                    If recordsets4_ IsNot Nothing AndAlso recordsets4_.State > 0 Then recordsets4_.Close()
+                    If recordsets5_ IsNot Nothing AndAlso recordsets5_.State > 0 Then recordsets5_.Close()
                 End Try
 
                 Try
@@ -265,6 +273,9 @@ Partial Module Module2_8
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.8 - SendSmsWhatsGroupGprs SmsGrupo" & _id_particion & " - " & nom_part & " num_part: " & _num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If recordset4 IsNot Nothing AndAlso recordset4.State > 0 Then recordset4.Close()
+                    If recordset1 IsNot Nothing AndAlso recordset1.State > 0 Then recordset1.Close()
+                    If recordset2_ IsNot Nothing AndAlso recordset2_.State > 0 Then recordset2_.Close()
                 End Try
 
                 Try
@@ -326,6 +337,9 @@ Partial Module Module2_8
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servidor - Module2.8 - SendSmsWhatsGroupGprs WhatsGrupo" & _id_particion & " - " & nom_part & " num_part: " & _num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If recordset4 IsNot Nothing AndAlso recordset4.State > 0 Then recordset4.Close()
+                    If recordsets6_ IsNot Nothing AndAlso recordsets6_.State > 0 Then recordsets6_.Close()
+                    If recordset3_ IsNot Nothing AndAlso recordset3_.State > 0 Then recordset3_.Close()
                 End Try
                 ' The group advances only after all three channel passes for it have finished,
                 ' whether or not they failed.
@@ -335,6 +349,7 @@ Partial Module Module2_8
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.8 - SendSmsWhatsGroupGprs Grupos" & _id_particion & " - " & nom_part & " num_part: " & _num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+            If recordset IsNot Nothing AndAlso recordset.State > 0 Then recordset.Close()
         End Try
     End Sub
 

@@ -48,12 +48,12 @@ Partial Public Class modulo_eventos
     ' not the event's own fecha and hora. Date and time come from two separate reads of Now.
     Dim customUtcfgt As DateTime = Now
     customUtcfgt = customUtcfgt.ToUniversalTime()
-    fecha_g = Format(customUtcfgt.ToLocalTime(), "dd/MM/yyyy")
+    fecha_g = customUtcfgt.ToLocalTime()
     customUtcfgt = Now
     customUtcfgt = customUtcfgt.ToUniversalTime()
-    ' Only the time part of hora_g and the day part of fecha_g are used; both are formatted again
-    ' at every insert.
-    hora_g = Format(customUtcfgt.ToLocalTime(), "HH:mm:ss")
+    ' Only the time part of hora_g and the day part of fecha_g are used; both are formatted at
+    ' every insert.
+    hora_g = customUtcfgt.ToLocalTime()
 
     cuenta = array_send_sms_msj_whats_gps_m2(0)
     num_part = array_send_sms_msj_whats_gps_m2(1)
@@ -119,6 +119,7 @@ Partial Public Class modulo_eventos
           rts_corr_tipos.Close()
         End If
       End If
+      If Not rts_c Is Nothing AndAlso rts_c.State > 0 Then rts_c.Close()
     Finally
       rts_corr_tipos = Nothing
     End Try
@@ -149,6 +150,7 @@ Partial Public Class modulo_eventos
           rts_sms_tag.Close()
         End If
       End If
+      If Not rts_sms_tag_tipo Is Nothing AndAlso rts_sms_tag_tipo.State > 0 Then rts_sms_tag_tipo.Close()
     Finally
       rts_sms_tag = Nothing
     End Try
@@ -260,6 +262,7 @@ Partial Public Class modulo_eventos
                   rts_c.Close()
                 End If
               End If
+              If Not rts_tag_conf Is Nothing AndAlso rts_tag_conf.State > 0 Then rts_tag_conf.Close()
             Finally
               rts_c = Nothing
             End Try
@@ -310,6 +313,7 @@ Partial Public Class modulo_eventos
                   rts_sms_tag_tipo.Close()
                 End If
               End If
+              If Not rts_tag_conf Is Nothing AndAlso rts_tag_conf.State > 0 Then rts_tag_conf.Close()
             End Try
             rts_sms_tag.MoveNext()
           End While
