@@ -176,6 +176,7 @@ Partial Module Module2_1
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m1 As String, ByVal num_part_m1 As String, ByVal particion_m1 As String, ByVal nom_cuenta_m1 As String, ByVal codigo1_m1 As String, ByVal codigo2_m1 As String, ByVal codigo3_m1 As String) As Boolean
         Dim reg As Boolean = False
         Dim rs_m As ADODB.Recordset
+        Dim fallo_tmp_m1 As Boolean = False
         Try
             Try
                 rs_m = New ADODB.Recordset
@@ -221,6 +222,7 @@ Partial Module Module2_1
                     rs_m = Nothing
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.1 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m1 & " - " & nom_cuenta_m1 & " num_part: " & num_part_m1 & " particion:" & particion_m1)
+                fallo_tmp_m1 = True
             End Try
             ' A blank second or third code skips its query, so callers can pass fewer than three
             ' codes.
@@ -259,9 +261,10 @@ Partial Module Module2_1
                         End If
                         rs_m = Nothing
                     End If
-                    ' Each code has its own Try. A failure on one code is logged, and the rows
-                    ' already passed for the other codes still count toward the result.
+                    ' Each code has its own Try. A failure on one code is logged, and the result is
+                    ' set to False at the end so that elim_tmp deletes nothing.
                     errors_log(ex.Message, "Servicio Eventos - Module2.1 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m1 & " - " & nom_cuenta_m1 & " num_part: " & num_part_m1 & " particion:" & particion_m1)
+                    fallo_tmp_m1 = True
                 End Try
             End If
             If codigo3_m1 <> "" Then
@@ -300,6 +303,7 @@ Partial Module Module2_1
                         rs_m = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.1 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m1 & " - " & nom_cuenta_m1 & " num_part: " & num_part_m1 & " particion:" & particion_m1)
+                    fallo_tmp_m1 = True
                 End Try
             End If
         Catch ex As Exception
@@ -312,6 +316,7 @@ Partial Module Module2_1
             End If
             errors_log(ex.Message, "Servicio Eventos - Module2.1 - - reg_lv1_tmp_id - " & cuenta_mst_m1 & " - " & nom_cuenta_m1 & " num_part: " & num_part_m1 & " particion:" & particion_m1)
         End Try
+        If fallo_tmp_m1 Then reg = False
         Return reg
     End Function
     ''' <summary>

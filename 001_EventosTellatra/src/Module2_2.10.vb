@@ -222,10 +222,10 @@ Partial Module Module2_2
     ''' two and three are optional and skipped when empty.
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m2 As String, ByVal num_part_m2 As String, ByVal particion_m2 As String, ByVal nom_cuenta_m2 As String, ByVal codigo1_m2 As String, ByVal codigo2_m2 As String, ByVal codigo3_m2 As String) As Boolean
-        ' False is the result when no code matches any row or every lookup fails before copying
-        ' one.
+        ' False is the result when no code matches any row or any lookup or copy fails.
         reg_lv1_tmp_id = False
         Dim rs_reg_lv1_tmp_id As ADODB.Recordset
+        Dim fallo_tmp_m2 As Boolean = False
 
         Try
 
@@ -247,8 +247,8 @@ Partial Module Module2_2
                     Else
                         hist_dat_id(New String() {rs_reg_lv1_tmp_id.Fields("cuenta_mst").Value.ToString, rs_reg_lv1_tmp_id.Fields("num_part").Value.ToString, rs_reg_lv1_tmp_id.Fields("codigo").Value.ToString, rs_reg_lv1_tmp_id.Fields("tipo").Value.ToString, rs_reg_lv1_tmp_id.Fields("prioridad").Value.ToString, rs_reg_lv1_tmp_id.Fields("descripcion").Value.ToString, rs_reg_lv1_tmp_id.Fields("nom_cuenta").Value.ToString, rs_reg_lv1_tmp_id.Fields("particion").Value.ToString, rs_reg_lv1_tmp_id.Fields("hora").Value.ToString, rs_reg_lv1_tmp_id.Fields("fecha").Value.ToString, "Registro Automático del Sistema", rs_reg_lv1_tmp_id.Fields("receptor").Value.ToString, rs_reg_lv1_tmp_id.Fields("linea").Value.ToString, Nothing})
                     End If
-                    ' Set inside the loop, so it stays True even if a later row or code then
-                    ' fails. A partial copy still counts as success.
+                    ' Set inside the loop. A later failure on any row or code sets the result
+                    ' back to False at the end, so a partial copy deletes nothing.
                     reg_lv1_tmp_id = True
                     rs_reg_lv1_tmp_id.MoveNext()
                 Loop
@@ -273,6 +273,7 @@ Partial Module Module2_2
                     rs_reg_lv1_tmp_id = Nothing
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.2 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m2 & " - " & nom_cuenta_m2 & " num_part: " & num_part_m2 & " particion:" & particion_m2)
+                fallo_tmp_m2 = True
 
             End Try
 
@@ -310,6 +311,7 @@ Partial Module Module2_2
                         rs_reg_lv1_tmp_id = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m2 & " - " & nom_cuenta_m2 & " num_part: " & num_part_m2 & " particion:" & particion_m2)
+                    fallo_tmp_m2 = True
                 End Try
             End If
 
@@ -344,6 +346,7 @@ Partial Module Module2_2
                         rs_reg_lv1_tmp_id = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m2 & " - " & nom_cuenta_m2 & " num_part: " & num_part_m2 & " particion:" & particion_m2)
+                    fallo_tmp_m2 = True
                 End Try
             End If
 
@@ -361,6 +364,7 @@ Partial Module Module2_2
             errors_log(ex.Message, "Servicio Eventos - Module2.2 - - reg_lv1_tmp_id - " & cuenta_mst_m2 & " - " & nom_cuenta_m2 & " num_part: " & num_part_m2 & " particion:" & particion_m2)
 
         End Try
+        If fallo_tmp_m2 Then reg_lv1_tmp_id = False
     End Function
 
 

@@ -186,6 +186,7 @@ Partial Module Module2_2
                                     ByVal codigo1_m2 As String, ByVal codigo2_m2 As String, ByVal codigo3_m2 As String) As Boolean
         reg_lv1_tmp_id = False
         Dim rs As ADODB.Recordset = Nothing
+        Dim fallo_tmp_m2 As Boolean = False
         Try
             Try
                 rs = New ADODB.Recordset
@@ -220,6 +221,7 @@ Partial Module Module2_2
                     rs = Nothing
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.2 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m2 & " - " & nom_cuenta_m2 & " num_part: " & num_part_m2 & " particion:" & particion_m2)
+                fallo_tmp_m2 = True
             End Try
             ' An empty second or third code is not queried. The first code is always queried, even
             ' when empty.
@@ -253,6 +255,7 @@ Partial Module Module2_2
                         rs = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m2 & " - " & nom_cuenta_m2 & " num_part: " & num_part_m2 & " particion:" & particion_m2)
+                    fallo_tmp_m2 = True
                 End Try
             End If
 
@@ -284,6 +287,7 @@ Partial Module Module2_2
                         rs = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m2 & " - " & nom_cuenta_m2 & " num_part: " & num_part_m2 & " particion:" & particion_m2)
+                    fallo_tmp_m2 = True
                 End Try
             End If
         Catch ex As Exception
@@ -296,6 +300,7 @@ Partial Module Module2_2
             End If
             errors_log(ex.Message, "Servicio Eventos - Module2.2 - - reg_lv1_tmp_id - " & cuenta_mst_m2 & " - " & nom_cuenta_m2 & " num_part: " & num_part_m2 & " particion:" & particion_m2)
         End Try
+        If fallo_tmp_m2 Then reg_lv1_tmp_id = False
     End Function
     ''' <summary>
     ''' The rows are deleted only after reg_lv1_tmp_id reports that at least one row reached

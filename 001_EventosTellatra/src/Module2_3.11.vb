@@ -224,10 +224,11 @@ Partial Module Module2_3
     ''' nom_cuenta.
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m3 As String, ByVal num_part_m3 As String, ByVal particion_m3 As String, ByVal nom_cuenta_m3 As String, ByVal codigo1_m3 As String, ByVal codigo2_m3 As String, ByVal codigo3_m3 As String) As Boolean
-        ' Starts as False, so elim_tmp deletes nothing when no row matches or when every query
-        ' fails before a copy.
+        ' Starts as False, so elim_tmp deletes nothing when no row matches; a failed query or copy
+        ' sets it back to False at the end.
         reg_lv1_tmp_id = False
         Dim AccessoBd As ADODB.Recordset
+        Dim fallo_tmp_m3 As Boolean = False
         Try
             Try
                 AccessoBd = New ADODB.Recordset
@@ -268,6 +269,7 @@ Partial Module Module2_3
                 ' A failure on the first code is logged, and the second and third codes are still
                 ' tried.
                 errors_log(ex.Message, "Servicio Eventos - Module2.3 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m3 & " - " & nom_cuenta_m3 & " num_part: " & num_part_m3 + " particion:" + particion_m3)
+                fallo_tmp_m3 = True
             End Try
             ' In Visual Basic, Nothing compares equal to "", so a Nothing code is also skipped.
             If codigo2_m3 <> "" Then
@@ -299,6 +301,7 @@ Partial Module Module2_3
                         AccessoBd = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m3 & " - " & nom_cuenta_m3 & " num_part: " & num_part_m3 + " particion:" + particion_m3)
+                    fallo_tmp_m3 = True
                 End Try
             End If
             If codigo3_m3 <> "" Then
@@ -331,6 +334,7 @@ Partial Module Module2_3
                         AccessoBd = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m3 & " - " & nom_cuenta_m3 & " num_part: " & num_part_m3 + " particion:" + particion_m3)
+                    fallo_tmp_m3 = True
                 End Try
             End If
         Catch ex As Exception
@@ -342,6 +346,7 @@ Partial Module Module2_3
             End If
             errors_log(ex.Message, "Servicio Eventos - Module2.3 - - reg_lv1_tmp_id - " & cuenta_mst_m3 & " - " & nom_cuenta_m3 & " num_part: " & num_part_m3 + " particion:" + particion_m3)
         End Try
+        If fallo_tmp_m3 Then reg_lv1_tmp_id = False
     End Function
     ''' <summary>
     ''' Runs history first and deletion second, so rows are removed only after reg_lv1_tmp_id

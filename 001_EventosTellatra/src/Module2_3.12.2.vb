@@ -186,13 +186,14 @@ Partial Module Module2_3
     ''' <summary>
     ''' Copies temporales rows for up to three codes into history and credits them to the automatic
     ''' system. Returns True if at least one row was copied across all codes. A failure on one code
-    ''' is logged and the next code is still tried. Rows copied before a failure still count.
+    ''' is logged and the next code is still tried, but the result is then False.
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m3 As String, ByVal num_part_m3 As String, ByVal particion_m3 As String, ByVal nom_cuenta_m3 As String, ByVal codigo1_m3 As String, ByVal codigo2_m3 As String, ByVal codigo3_m3 As String) As Boolean
 
         reg_lv1_tmp_id = False
 
         Dim rs As ADODB.Recordset
+        Dim fallo_tmp_m3 As Boolean = False
 
         Try
 
@@ -208,8 +209,8 @@ Partial Module Module2_3
                     Else
                         hist_dat_id(rs.Fields("cuenta_mst").Value.ToString, rs.Fields("num_part").Value.ToString, rs.Fields("codigo").Value.ToString, rs.Fields("tipo").Value.ToString, rs.Fields("prioridad").Value.ToString, rs.Fields("descripcion").Value.ToString, rs.Fields("nom_cuenta").Value.ToString, rs.Fields("particion").Value.ToString, rs.Fields("hora").Value.ToString, rs.Fields("fecha").Value.ToString, "Registro Automático del Sistema", rs.Fields("receptor").Value.ToString, rs.Fields("linea").Value.ToString, Nothing)
                     End If
-                    ' Set on the first copied row and never reset, so later failures do not change
-                    ' it back to False.
+                    ' Set on the first copied row. Any failure sets it back to False at the end,
+                    ' so elim_tmp deletes nothing.
                     reg_lv1_tmp_id = True
                     rs.MoveNext()
                 Loop
@@ -230,6 +231,7 @@ Partial Module Module2_3
                     rs = Nothing
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.3 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m3 & " - " & nom_cuenta_m3 & " num_part: " & num_part_m3 & " particion:" & particion_m3)
+                fallo_tmp_m3 = True
             End Try
 
             ' An empty code means there is no second code to copy.
@@ -261,6 +263,7 @@ Partial Module Module2_3
                         rs = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m3 & " - " & nom_cuenta_m3 & " num_part: " & num_part_m3 & " particion:" & particion_m3)
+                    fallo_tmp_m3 = True
                 End Try
             End If
 
@@ -292,6 +295,7 @@ Partial Module Module2_3
                         rs = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m3 & " - " & nom_cuenta_m3 & " num_part: " & num_part_m3 & " particion:" & particion_m3)
+                    fallo_tmp_m3 = True
                 End Try
             End If
 
@@ -306,6 +310,7 @@ Partial Module Module2_3
             errors_log(ex.Message, "Servicio Eventos - Module2.3 - - reg_lv1_tmp_id - " & cuenta_mst_m3 & " - " & nom_cuenta_m3 & " num_part: " & num_part_m3 & " particion:" & particion_m3)
         End Try
 
+        If fallo_tmp_m3 Then reg_lv1_tmp_id = False
     End Function
 
     ''' <summary>

@@ -194,14 +194,15 @@ Module Module2_4
     ''' <summary>
     ''' Copies every temporales row of this account partition whose codigo matches one of up to
     ''' three codes into history through hist_dat_id, each with an automatic-registration note in
-    ''' the language chosen by idioma. Returns True once at least one row has been copied, even if a
-    ''' later lookup fails, and False when nothing matched or the first lookup failed before any
-    ''' copy. Rows are only read here; elim_tmp deletes them afterwards.
+    ''' the language chosen by idioma. Returns True once at least one row has been copied, and False
+    ''' when nothing matched or any lookup or copy failed. Rows are only read here; elim_tmp deletes
+    ''' them afterwards.
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m4 As String, ByVal num_part_m4 As String, ByVal particion_m4 As String, ByVal nom_cuenta_m4 As String, ByVal codigo1_m4 As String, ByVal codigo2_m4 As String, ByVal codigo3_m4 As String) As Boolean
         ' Starts False so a call that copies nothing reports that there is nothing to delete.
         reg_lv1_tmp_id = False
         Dim rs_tmp As Recordset
+        Dim fallo_tmp_m4 As Boolean = False
         Try
             Try
                 rs_tmp = New Recordset
@@ -233,8 +234,8 @@ Module Module2_4
                                 "Registro Automático del Sistema", _
                                 rs_tmp.Fields("receptor").Value.ToString, rs_tmp.Fields("linea").Value.ToString, Nothing})
                     End If
-                    ' Set once per copied row; later codes can only set it to True, never reset
-                    ' it, so a True from the first code survives a failure on the third.
+                    ' Set once per copied row; a failure on any code sets it back to False at the
+                    ' end, so nothing is deleted.
                     reg_lv1_tmp_id = True
                     rs_tmp.MoveNext()
                 Loop
@@ -245,8 +246,8 @@ Module Module2_4
                     rs_tmp = Nothing
                 End If
             Catch ex As Exception
-                ' A failure on one code is logged and the method carries on with the next code,
-                ' keeping any True already set.
+                ' A failure on one code is logged and the method carries on with the next code;
+                ' the result is then False.
                 Err.Clear()
                 If Not rs_tmp Is Nothing Then
                     If rs_tmp.State > 0 Then
@@ -255,6 +256,7 @@ Module Module2_4
                     rs_tmp = Nothing
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.4 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m4 & " - " & nom_cuenta_m4 & " num_part: " & num_part_m4 & " particion:" & particion_m4)
+                fallo_tmp_m4 = True
             End Try
 
             ' Same copy for the second code, run only when one was given.
@@ -300,6 +302,7 @@ Module Module2_4
                         rs_tmp = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.4 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m4 & " - " & nom_cuenta_m4 & " num_part: " & num_part_m4 & " particion:" & particion_m4)
+                    fallo_tmp_m4 = True
                 End Try
             End If
 
@@ -346,6 +349,7 @@ Module Module2_4
                         rs_tmp = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.4 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m4 & " - " & nom_cuenta_m4 & " num_part: " & num_part_m4 & " particion:" & particion_m4)
+                    fallo_tmp_m4 = True
                 End Try
             End If
 
@@ -359,6 +363,7 @@ Module Module2_4
             End If
             errors_log(ex.Message, "Servicio Eventos - Module2.4 - - reg_lv1_tmp_id - " & cuenta_mst_m4 & " - " & nom_cuenta_m4 & " num_part: " & num_part_m4 & " particion:" & particion_m4)
         End Try
+        If fallo_tmp_m4 Then reg_lv1_tmp_id = False
     End Function
     ''' <summary>
     ''' Moves temporales rows for up to three codes into history and then deletes them, but only

@@ -222,6 +222,7 @@ Partial Module Module2_4
 
         Dim flag As Boolean = False
         Dim rs As ADODB.Recordset = Nothing
+        Dim fallo_tmp_m4 As Boolean = False
 
         Try
 
@@ -248,8 +249,8 @@ Partial Module Module2_4
 
                     End If
 
-                    ' Once set, flag stays True even if a later pass fails, so elim_tmp will still
-                    ' run its delete.
+                    ' Once set, flag stays True unless a pass fails, which sets it back to False
+                    ' before the return, so elim_tmp deletes nothing.
                     flag = True
 
                     rs.MoveNext()
@@ -268,6 +269,7 @@ Partial Module Module2_4
                     rs = Nothing
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.4 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m4 & " - " & nom_cuenta_m4 & " num_part: " & num_part_m4 & " particion:" & particion_m4)
+                fallo_tmp_m4 = True
 
             End Try
 
@@ -308,6 +310,7 @@ Partial Module Module2_4
                         rs = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.4 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m4 & " - " & nom_cuenta_m4 & " num_part: " & num_part_m4 & " particion:" & particion_m4)
+                    fallo_tmp_m4 = True
 
                 End Try
 
@@ -349,6 +352,7 @@ Partial Module Module2_4
                         rs = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.4 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m4 & " - " & nom_cuenta_m4 & " num_part: " & num_part_m4 & " particion:" & particion_m4)
+                    fallo_tmp_m4 = True
 
                 End Try
 
@@ -365,8 +369,9 @@ Partial Module Module2_4
 
         End Try
 
-        ' False means no row was copied for any of the codes, either because none matched or
-        ' because every pass failed.
+        ' False means nothing is to be deleted, either because no row matched any of the codes or
+        ' because a pass failed.
+        If fallo_tmp_m4 Then flag = False
         Return flag
 
     End Function

@@ -211,6 +211,7 @@ Partial Module Module2_5
         ' One recordset variable is reused for up to three queries. Each block closes it and sets
         ' it to Nothing before the next block assigns a new one.
         Dim OpenRS2_m8 As ADODB.Recordset
+        Dim fallo_tmp_m5 As Boolean = False
         ' The function returns False unless at least one temporales row is passed to hist_dat_id.
         reg_lv1_tmp_id = False
         Try
@@ -259,6 +260,7 @@ Partial Module Module2_5
                     OpenRS2_m8 = Nothing
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m5 & " - " & nom_cuenta_m5 & " num_part: " & num_part_m5 & " particion:" & particion_m5)
+                fallo_tmp_m5 = True
             End Try
 
             ' An empty second code skips this query completely, so callers can pass "" for codes
@@ -294,6 +296,7 @@ Partial Module Module2_5
                         OpenRS2_m8 = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.5 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m5 & " - " & nom_cuenta_m5 & " num_part: " & num_part_m5 & " particion:" & particion_m5)
+                    fallo_tmp_m5 = True
                 End Try
             End If
 
@@ -328,6 +331,7 @@ Partial Module Module2_5
                         OpenRS2_m8 = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.5 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m5 & " - " & nom_cuenta_m5 & " num_part: " & num_part_m5 & " particion:" & particion_m5)
+                    fallo_tmp_m5 = True
                 End Try
             End If
 
@@ -343,6 +347,7 @@ Partial Module Module2_5
             End If
             errors_log(ex.Message, "Servicio Eventos - Module2.5 - - reg_lv1_tmp_id - " & cuenta_mst_m5 & " - " & nom_cuenta_m5 & " num_part: " & num_part_m5 & " particion:" & particion_m5)
         End Try
+        If fallo_tmp_m5 Then reg_lv1_tmp_id = False
     End Function
 
     '********************************************   FUNCION ELIMINAR DE TEMPORALES DE TODAS LAS PARTICIONES  **********************************************

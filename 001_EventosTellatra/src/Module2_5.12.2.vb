@@ -175,6 +175,7 @@ Partial Module Module2_5
         ' codes.
         reg_lv1_tmp_id = False 'valor por defecto de la funcion
         Dim rec_temporales As ADODB.Recordset
+        Dim fallo_tmp_m5 As Boolean = False
 
         Try
             ' Each code runs in its own Try, so a failure on one code is logged and the remaining
@@ -198,7 +199,8 @@ Partial Module Module2_5
                     End If
 
                     ' The result turns True as soon as any row for any of the three codes has been
-                    ' sent to hist_dat_id, and it stays True even if a later code fails.
+                    ' sent to hist_dat_id; a failure on any code sets it back to False at the end
+                    ' so that nothing is deleted.
                     reg_lv1_tmp_id = True
 
                     rec_temporales.MoveNext()
@@ -214,6 +216,7 @@ Partial Module Module2_5
                     rec_temporales = Nothing 'vaciamos el objeto
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m5 & " - " & nom_cuenta_m5 & " num_part: " & num_part_m5 & " particion:" & particion_m5)
+                fallo_tmp_m5 = True
             End Try
 
             ' The second and third codes are optional: an empty string skips that query, while the
@@ -247,6 +250,7 @@ Partial Module Module2_5
                         rec_temporales = Nothing 'vaciamos el objeto
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.5 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m5 & " - " & nom_cuenta_m5 & " num_part: " & num_part_m5 & " particion:" & particion_m5)
+                    fallo_tmp_m5 = True
                 End Try
             End If
 
@@ -277,6 +281,7 @@ Partial Module Module2_5
                         rec_temporales = Nothing 'vaciamos el objeto
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.5 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m5 & " - " & nom_cuenta_m5 & " num_part: " & num_part_m5 & " particion:" & particion_m5)
+                    fallo_tmp_m5 = True
                 End Try
             End If
         Catch ex As Exception
@@ -288,6 +293,7 @@ Partial Module Module2_5
             errors_log(ex.Message, "Servicio Eventos - Module2.5 - - reg_lv1_tmp_id - " & cuenta_mst_m5 & " - " & nom_cuenta_m5 & " num_part: " & num_part_m5 & " particion:" & particion_m5)
         End Try
 
+        If fallo_tmp_m5 Then reg_lv1_tmp_id = False
     End Function
     '______________________________________________________________________________________________________________________________________________________
     'Nombre: elim_tmp

@@ -178,6 +178,7 @@ Partial Module Module2_6
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m6 As String, ByVal num_part_m6 As String, ByVal particion_m6 As String, ByVal nom_cuenta_m6 As String, ByVal codigo1_m6 As String, ByVal codigo2_m6 As String, ByVal codigo3_m6 As String) As Boolean
         Dim temp_mon As ADODB.Recordset
+        Dim fallo_tmp_m6 As Boolean = False
         reg_lv1_tmp_id = False
         Try
             Try
@@ -214,6 +215,7 @@ Partial Module Module2_6
                 ' A failure on one code is logged and the loop for the next code still runs; rows
                 ' already sent to history stay there.
                 errors_log(excep.Message, "Servicio Eventos - Module2.6 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m6 & " - " & nom_cuenta_m6 & " num_part: " & num_part_m6 & " particion:" & particion_m6)
+                fallo_tmp_m6 = True
             End Try
             If codigo2_m6 <> "" Then
                 Try
@@ -240,6 +242,7 @@ Partial Module Module2_6
                         temp_mon = Nothing
                     End If
                     errors_log(excep.Message, "Servicio Eventos - Module2.6 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m6 & " - " & nom_cuenta_m6 & " num_part: " & num_part_m6 & " particion:" & particion_m6)
+                    fallo_tmp_m6 = True
                 End Try
             End If
             If codigo3_m6 <> "" Then
@@ -267,6 +270,7 @@ Partial Module Module2_6
                         temp_mon = Nothing
                     End If
                     errors_log(excep.Message, "Servicio Eventos - Module2.6 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m6 & " - " & nom_cuenta_m6 & " num_part: " & num_part_m6 & " particion:" & particion_m6)
+                    fallo_tmp_m6 = True
                 End Try
             End If
         Catch excep As Exception
@@ -279,6 +283,7 @@ Partial Module Module2_6
             End If
             errors_log(excep.Message, "Servicio Eventos - Module2.6 - - reg_lv1_tmp_id - " & cuenta_mst_m6 & " - " & nom_cuenta_m6 & " num_part: " & num_part_m6 & " particion:" & particion_m6)
         End Try
+        If fallo_tmp_m6 Then reg_lv1_tmp_id = False
     End Function
 
     ''' <summary>

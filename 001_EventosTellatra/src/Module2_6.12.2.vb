@@ -184,6 +184,7 @@ Partial Module Module2_6
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m6 As String, ByVal num_part_m6 As String, ByVal particion_m6 As String, ByVal nom_cuenta_m6 As String, ByVal codigo1_m6 As String, ByVal codigo2_m6 As String, ByVal codigo3_m6 As String) As Boolean
         Dim resp_hist As Boolean = False
         Dim rec_tmp As ADODB.Recordset
+        Dim fallo_tmp_m6 As Boolean = False
         Try
             Try
                 rec_tmp = New ADODB.Recordset
@@ -196,8 +197,8 @@ Partial Module Module2_6
                     Else
                         hist_dat_id({rec_tmp.Fields("cuenta_mst").Value.ToString, rec_tmp.Fields("num_part").Value.ToString, rec_tmp.Fields("codigo").Value.ToString, rec_tmp.Fields("tipo").Value.ToString, rec_tmp.Fields("prioridad").Value.ToString, rec_tmp.Fields("descripcion").Value.ToString, rec_tmp.Fields("nom_cuenta").Value.ToString, rec_tmp.Fields("particion").Value.ToString, rec_tmp.Fields("hora").Value.ToString, rec_tmp.Fields("fecha").Value.ToString, "Registro Automático del Sistema", rec_tmp.Fields("receptor").Value.ToString, rec_tmp.Fields("linea").Value.ToString, Nothing})
                     End If
-                    ' Stays True once any row of any code has gone to hist_dat_id, even if a later
-                    ' row or code fails, so elim_tmp will still run its delete.
+                    ' Stays True once any row of any code has gone to hist_dat_id, unless a row or
+                    ' code fails, which sets it back to False so elim_tmp deletes nothing.
                     resp_hist = True
                     rec_tmp.MoveNext()
                 End While
@@ -216,6 +217,7 @@ Partial Module Module2_6
                     rec_tmp = Nothing
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.6 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m6 & " - " & nom_cuenta_m6 & " num_part: " & num_part_m6 & " particion:" & particion_m6)
+                fallo_tmp_m6 = True
             End Try
 
             ' Each code has its own Try, so a failure reading one code does not stop the others,
@@ -248,6 +250,7 @@ Partial Module Module2_6
                         rec_tmp = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.6 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m6 & " - " & nom_cuenta_m6 & " num_part: " & num_part_m6 & " particion:" & particion_m6)
+                    fallo_tmp_m6 = True
                 End Try
             End If
             If codigo3_m6 <> "" Then
@@ -278,6 +281,7 @@ Partial Module Module2_6
                         rec_tmp = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.6 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m6 & " - " & nom_cuenta_m6 & " num_part: " & num_part_m6 & " particion:" & particion_m6)
+                    fallo_tmp_m6 = True
                 End Try
             End If
 
@@ -293,10 +297,11 @@ Partial Module Module2_6
             End If
             errors_log(ex.Message, "Servicio Eventos - Module2.6 - - reg_lv1_tmp_id - " & cuenta_mst_m6 & " - " & nom_cuenta_m6 & " num_part: " & num_part_m6 & " particion:" & particion_m6)
         End Try
+        If fallo_tmp_m6 Then resp_hist = False
         Return resp_hist
     End Function
     ''' <summary>
-    ''' Returns without deleting when reg_lv1_tmp_id copied nothing or failed before copying. A
+    ''' Returns without deleting when reg_lv1_tmp_id copied nothing or any copy failed. A
     ''' failure in the delete is written to both the Windows event log and errors_log.
     ''' </summary>
     Private Function elim_tmp(ByVal cuenta_mst_elim_tmp_m6 As String, ByVal num_part_elim_tmp_m6 As String, ByVal nom_cuenta_elim_tmp_m6 As String, ByVal particion_elim_tmp_m6 As String, ByVal codigo1_elim_tmp_m6 As String, ByVal codigo2_elim_tmp_m6 As String, ByVal codigo3_elim_tmp_m6 As String) As Boolean

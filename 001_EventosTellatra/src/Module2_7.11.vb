@@ -208,6 +208,7 @@ Partial Module Module2_7
     Private Function reg_lv1_tmp_id(cuenta_mst_m7 As String, num_part_m7 As String, particion_m7 As String, nom_cuenta_m7 As String, codigo1_m7 As String, codigo2_m7 As String, codigo3_m7 As String) As Boolean
 
         Dim rs_m28 As ADODB.Recordset
+        Dim fallo_tmp_m7 As Boolean = False
         ' Starts at False so that, when no row matches or every query fails before a row is read,
         ' the caller sees False.
         reg_lv1_tmp_id = False
@@ -242,7 +243,7 @@ Partial Module Module2_7
                 End If
             Catch ex As Exception
                 ' A failure on the first code is logged, and the second and third codes are still
-                ' tried. Any True already set stays True.
+                ' tried. The result is then set to False at the end.
                 Err.Clear()
                 If Not rs_m28 Is Nothing Then
                     If rs_m28.State > 0 Then
@@ -251,6 +252,7 @@ Partial Module Module2_7
                     rs_m28 = Nothing
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.7 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m7 & " - " & nom_cuenta_m7 & " num_part: " & num_part_m7 & " particion:" & particion_m7)
+                fallo_tmp_m7 = True
             End Try
             ' The second and third codes are optional. An empty string skips that query
             ' completely.
@@ -282,6 +284,7 @@ Partial Module Module2_7
                         rs_m28 = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.7 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m7 & " - " & nom_cuenta_m7 & " num_part: " & num_part_m7 & " particion:" & particion_m7)
+                    fallo_tmp_m7 = True
                 End Try
             End If
             ' Same handling as the second code, applied to the third code.
@@ -313,6 +316,7 @@ Partial Module Module2_7
                         rs_m28 = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.7 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m7 & " - " & nom_cuenta_m7 & " num_part: " & num_part_m7 & " particion:" & particion_m7)
+                    fallo_tmp_m7 = True
                 End Try
             End If
         Catch ex As Exception
@@ -327,6 +331,7 @@ Partial Module Module2_7
             End If
             errors_log(ex.Message, "Servicio Eventos - Module2.7 - - reg_lv1_tmp_id - " & cuenta_mst_m7 & " - " & nom_cuenta_m7 & " num_part: " & num_part_m7 & " particion:" & particion_m7)
         End Try
+        If fallo_tmp_m7 Then reg_lv1_tmp_id = False
     End Function
 
     ''' <summary>

@@ -210,12 +210,13 @@ Partial Module Module2_7
     ''' <summary>
     ''' Copies every temporales row for this account and partition whose codigo equals one of up to
     ''' three codes into the history through hist_dat_id. Returns True once any row has been handed
-    ''' over, and False if none matched or every read failed. Each code gets its own Try, so a
+    ''' over, and False if none matched or any read failed. Each code gets its own Try, so a
     ''' failure on one code is logged and the other codes are still read.
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m7 As String, ByVal num_part_m7 As String, ByVal particion_m7 As String, ByVal nom_cuenta_m7 As String, ByVal codigo1_m7 As String, ByVal codigo2_m7 As String, ByVal codigo3_m7 As String) As Boolean
         reg_lv1_tmp_id = False
         Dim recordsets As ADODB.Recordset
+        Dim fallo_tmp_m7 As Boolean = False
 
         Try
 
@@ -259,6 +260,7 @@ Partial Module Module2_7
                 End If
 
                 errors_log(ex.Message, "Servicio Eventos - Module2.7 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m7 & " - " & nom_cuenta_m7 & " num_part: " & num_part_m7 & " particion:" & particion_m7)
+                fallo_tmp_m7 = True
 
             End Try
 
@@ -298,6 +300,7 @@ Partial Module Module2_7
                     End If
 
                     errors_log(ex.Message, "Servicio Eventos - Module2.7 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m7 & " - " & nom_cuenta_m7 & " num_part: " & num_part_m7 & " particion:" & particion_m7)
+                    fallo_tmp_m7 = True
 
                 End Try
             End If
@@ -336,6 +339,7 @@ Partial Module Module2_7
                     End If
 
                     errors_log(ex.Message, "Servicio Eventos - Module2.7 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m7 & " - " & nom_cuenta_m7 & " num_part: " & num_part_m7 & " particion:" & particion_m7)
+                    fallo_tmp_m7 = True
 
                 End Try
             End If
@@ -352,6 +356,7 @@ Partial Module Module2_7
             errors_log(ex.Message, "Servicio Eventos - Module2.7 - - reg_lv1_tmp_id - " & cuenta_mst_m7 & " - " & nom_cuenta_m7 & " num_part: " & num_part_m7 & " particion:" & particion_m7)
 
         End Try
+        If fallo_tmp_m7 Then reg_lv1_tmp_id = False
     End Function
 
     ''' <summary>
@@ -363,8 +368,8 @@ Partial Module Module2_7
             If reg_lv1_tmp_id(cuenta_mst_elim_tmp_m7, num_part_elim_tmp_m7, particion_elim_tmp_m7, nom_cuenta_elim_tmp_m7, codigo1_elim_tmp_m7, codigo2_elim_tmp_m7, codigo3_elim_tmp_m7) = True Then
                 ' AND binds tighter than OR in SQL, so this deletes rows that match the account,
                 ' the partition and any one of the three codes. It runs only after reg_lv1_tmp_id
-                ' reports at least one row copied to history. When none were copied, including
-                ' when every read failed, temporales is left untouched.
+                ' reports at least one row copied to history. When none were copied, or when any
+                ' read failed, temporales is left untouched.
                 dbs.Execute("delete from temporales where cuenta_mst = '" & texto_sql_m7(cuenta_mst_elim_tmp_m7) & "' and num_part = '" & texto_sql_m7(num_part_elim_tmp_m7) & "' and codigo = '" & texto_sql_m7(codigo1_elim_tmp_m7) & "' or cuenta_mst = '" & texto_sql_m7(cuenta_mst_elim_tmp_m7) & "' and num_part = '" & texto_sql_m7(num_part_elim_tmp_m7) & "' and codigo = '" & texto_sql_m7(codigo2_elim_tmp_m7) & "' or cuenta_mst = '" & texto_sql_m7(cuenta_mst_elim_tmp_m7) & "' and num_part = '" & texto_sql_m7(num_part_elim_tmp_m7) & "' and codigo = '" & texto_sql_m7(codigo3_elim_tmp_m7) & "'")
             End If
         Catch ex As Exception

@@ -203,6 +203,7 @@ Partial Module Module2_8
         ' row.
         reg_lv1_tmp_id = False
         Dim rs_temporales As Recordset
+        Dim fallo_tmp_m8 As Boolean = False
     Try
         Try
             rs_temporales = New Recordset
@@ -222,8 +223,8 @@ Partial Module Module2_8
                 Else
                     Call hist_dat_id_m8(New String() {rs_temporales.Fields("cuenta_mst").Value.ToString(), rs_temporales.Fields("num_part").Value.ToString(), rs_temporales.Fields("codigo").Value.ToString(), rs_temporales.Fields("tipo").Value.ToString(), rs_temporales.Fields("prioridad").Value.ToString(), rs_temporales.Fields("descripcion").Value.ToString(), rs_temporales.Fields("nom_cuenta").Value.ToString(), rs_temporales.Fields("particion").Value.ToString(), rs_temporales.Fields("hora").Value.ToString(), rs_temporales.Fields("fecha").Value.ToString(), "Registro Automático del Sistema", rs_temporales.Fields("receptor").Value.ToString(), rs_temporales.Fields("linea").Value.ToString(), Nothing})
                 End If
-            ' Set inside the loop, so a True result survives a later failure. Rows already copied
-            ' still count toward the delete decision.
+            ' Set inside the loop. A later failure sets the result back to False at the end, so
+            ' rows already copied are not deleted with the rest.
             reg_lv1_tmp_id = True
             ' Without advancing, EOF never turns True and the loop would repeat the same row
             ' forever.
@@ -244,6 +245,7 @@ Partial Module Module2_8
                 rs_temporales = Nothing
             End If
             errors_log(ex.Message(), "Servicio Eventos - Module2.8 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m8 & " - " & nom_cuenta_m8 & " num_part: " & num_part_m8 & " particion:" & particion_m8)
+            fallo_tmp_m8 = True
         End Try
             ' An empty code means that slot is unused, so no query runs for it.
             If codigo2_m8 <> "" Then
@@ -278,6 +280,7 @@ Partial Module Module2_8
                 ' Each code block logs under its own label (codigo 1, 2 or 3), so the log shows
                 ' which query failed.
                 errors_log(ex.Message(), "Servicio Eventos - Module2.8 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m8 & " - " & nom_cuenta_m8 & " num_part: " & num_part_m8 & " particion:" & particion_m8)
+                fallo_tmp_m8 = True
             End Try
             End If
             If codigo3_m8 <> "" Then
@@ -310,6 +313,7 @@ Partial Module Module2_8
                     rs_temporales = Nothing
                 End If
                 errors_log(ex.Message(), "Servicio Eventos - Module2.8 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m8 & " - " & nom_cuenta_m8 & " num_part: " & num_part_m8 & " particion:" & particion_m8)
+                fallo_tmp_m8 = True
             End Try
             End If
     Catch ex As Exception
@@ -325,6 +329,7 @@ Partial Module Module2_8
         errors_log(ex.Message(), "Servicio Eventos - Module2.8 - - reg_lv1_tmp_id - " & cuenta_mst_m8 & " - " & nom_cuenta_m8 & " num_part: " & num_part_m8 & " particion:" & particion_m8)
     End Try
 
+        If fallo_tmp_m8 Then reg_lv1_tmp_id = False
     End Function
 
     ''' <summary>

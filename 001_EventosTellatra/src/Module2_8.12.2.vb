@@ -284,6 +284,7 @@ Partial Module Module2_8
         reg_lv1_tmp_id = False
 
         Dim rstReponer As ADODB.Recordset
+        Dim fallo_tmp_m8 As Boolean = False
 
         Try
 
@@ -343,6 +344,7 @@ Partial Module Module2_8
                 End If
                 '* Control de errores.
                 errors_log(ex.Message, "Servicio Eventos - Module2.8 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m8 & " - " & nom_cuenta_m8 & " num_part: " & num_part_m8 & " particion:" & particion_m8)
+                fallo_tmp_m8 = True
 
             End Try
 
@@ -402,6 +404,7 @@ Partial Module Module2_8
                     End If
                     '* Control de errores.
                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m8 & " - " & nom_cuenta_m8 & " num_part: " & num_part_m8 & " particion:" & particion_m8)
+                    fallo_tmp_m8 = True
 
                 End Try
 
@@ -457,6 +460,7 @@ Partial Module Module2_8
                     End If
                     '* Control de errores.
                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m8 & " - " & nom_cuenta_m8 & " num_part: " & num_part_m8 & " particion:" & particion_m8)
+                    fallo_tmp_m8 = True
 
                 End Try
 
@@ -479,6 +483,7 @@ Partial Module Module2_8
 
         End Try
 
+        If fallo_tmp_m8 Then reg_lv1_tmp_id = False
     End Function
 
     '********************************************************************************

@@ -202,6 +202,7 @@ Partial Module Module2_9
         ' before any row, reports nothing copied.
         reg_lv1_tmp_id = False
         Dim dbs_m9 As ADODB.Recordset
+        Dim fallo_tmp_m9 As Boolean = False
         Try
             Try
                 dbs_m9 = New ADODB.Recordset
@@ -219,7 +220,7 @@ Partial Module Module2_9
                         hist_dat_id({(dbs_m9.Fields("cuenta_mst").Value).ToString, (dbs_m9.Fields("num_part").Value).ToString, (dbs_m9.Fields("codigo").Value).ToString, (dbs_m9.Fields("tipo").Value).ToString, (dbs_m9.Fields("prioridad").Value).ToString, (dbs_m9.Fields("descripcion").Value).ToString, (dbs_m9.Fields("nom_cuenta").Value).ToString, (dbs_m9.Fields("particion").Value).ToString, (dbs_m9.Fields("hora").Value).ToString, (dbs_m9.Fields("fecha").Value).ToString, "Registro Automático del Sistema", (dbs_m9.Fields("receptor").Value).ToString, (dbs_m9.Fields("linea").Value).ToString, Nothing})
                     End If
                     ' Set after each successful hand-over. If hist_dat_id throws on a later row,
-                    ' the loop stops, the error is logged, and a True from earlier rows stands.
+                    ' the loop stops, the error is logged, and the result is False at the end.
                     reg_lv1_tmp_id = True
                     ' Without MoveNext the While loop would never reach EOF.
                     dbs_m9.MoveNext()
@@ -239,6 +240,7 @@ Partial Module Module2_9
                     dbs_m9 = Nothing
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.9 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m9 & " - " & nom_cuenta_m9 & " num_part: " & num_part_m9 & " particion:" & particion_m9)
+                fallo_tmp_m9 = True
             End Try
             ' An empty second code means no second lookup.
             If codigo2_m9 <> "" Then
@@ -271,6 +273,7 @@ Partial Module Module2_9
                         dbs_m9 = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.9 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m9 & " - " & nom_cuenta_m9 & " num_part: " & num_part_m9 & " particion:" & particion_m9)
+                    fallo_tmp_m9 = True
                 End Try
             End If
             ' An empty third code means no third lookup.
@@ -278,7 +281,7 @@ Partial Module Module2_9
                 Try
                     dbs_m9 = New ADODB.Recordset
                     ' The same lookup and copy again. A failure here is logged under its own
-                    ' label, and any True already set is kept.
+                    ' label, and the result is then False.
                     dbs_m9.Open("select * from temporales where cuenta_mst = '" & sql_m9(cuenta_mst_m9) & "' and num_part = '" & sql_m9(num_part_m9) & "' and codigo = '" & sql_m9(codigo3_m9) & "'", dbs, 2, 1)
                     While dbs_m9.EOF = False
                         If idioma = "English" Then
@@ -304,6 +307,7 @@ Partial Module Module2_9
                         dbs_m9 = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.9 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m9 & " - " & nom_cuenta_m9 & " num_part: " & num_part_m9 & " particion:" & particion_m9)
+                    fallo_tmp_m9 = True
                 End Try
             End If
         Catch ex As Exception
@@ -318,6 +322,7 @@ Partial Module Module2_9
             End If
             errors_log(ex.Message, "Servicio Eventos - Module2.9 - - reg_lv1_tmp_id - " & cuenta_mst_m9 & " - " & nom_cuenta_m9 & " num_part: " & num_part_m9 & " particion:" & particion_m9)
         End Try
+        If fallo_tmp_m9 Then reg_lv1_tmp_id = False
     End Function
     ''' <summary>
     ''' Moves pending events to history. reg_lv1_tmp_id copies the rows matching up to three codes,

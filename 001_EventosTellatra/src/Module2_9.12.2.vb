@@ -179,10 +179,11 @@ Partial Module Module2_9
     ''' before nom_cuenta here, which is the reverse of elim_tmp's order.
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m9 As String, ByVal num_part_m9 As String, ByVal particion_m9 As String, ByVal nom_cuenta_m9 As String, ByVal codigo1_m9 As String, ByVal codigo2_m9 As String, ByVal codigo3_m9 As String) As Boolean
-        ' Stays False when no row matches any code, or when every lookup fails before copying a
-        ' row.
+        ' Stays False when no row matches any code, and is set back to False when any lookup or
+        ' copy fails.
         reg_lv1_tmp_id = False
         Dim rs As ADODB.Recordset
+        Dim fallo_tmp_m9 As Boolean = False
         Try
             Try
                 rs = New ADODB.Recordset
@@ -197,7 +198,7 @@ Partial Module Module2_9
                     Else
                         hist_dat_id({rs.Fields("cuenta_mst").Value.ToString, rs.Fields("num_part").Value.ToString, rs.Fields("codigo").Value.ToString, rs.Fields("tipo").Value.ToString, rs.Fields("prioridad").Value.ToString, rs.Fields("descripcion").Value.ToString, rs.Fields("nom_cuenta").Value.ToString, rs.Fields("particion").Value.ToString, rs.Fields("hora").Value.ToString, rs.Fields("fecha").Value.ToString, "Registro Automático del Sistema", rs.Fields("receptor").Value.ToString, rs.Fields("linea").Value.ToString, Nothing})
                     End If
-                    ' This is set per row, so a later failure in the same loop does not undo it.
+                    ' This is set per row; any failure sets it back to False at the end.
                     reg_lv1_tmp_id = True
                     rs.MoveNext()
                 Loop
@@ -216,6 +217,7 @@ Partial Module Module2_9
                     rs = Nothing
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.9 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m9 & " - " & nom_cuenta_m9 & " num_part: " & num_part_m9 & " particion:" & particion_m9)
+                fallo_tmp_m9 = True
             End Try
             ' Each code block opens a new recordset into the same variable. The previous one was
             ' closed just before.
@@ -247,6 +249,7 @@ Partial Module Module2_9
                         rs = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.9 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m9 & " - " & nom_cuenta_m9 & " num_part: " & num_part_m9 & " particion:" & particion_m9)
+                    fallo_tmp_m9 = True
                 End Try
             End If
             If codigo3_m9 <> "" Then
@@ -277,6 +280,7 @@ Partial Module Module2_9
                         rs = Nothing
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.9 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m9 & " - " & nom_cuenta_m9 & " num_part: " & num_part_m9 & " particion:" & particion_m9)
+                    fallo_tmp_m9 = True
                 End Try
             End If
         Catch ex As Exception
@@ -289,6 +293,7 @@ Partial Module Module2_9
             End If
             errors_log(ex.Message, "Servicio Eventos - Module2.9 - - reg_lv1_tmp_id - " & cuenta_mst_m9 & " - " & nom_cuenta_m9 & " num_part: " & num_part_m9 & " particion:" & particion_m9)
         End Try
+        If fallo_tmp_m9 Then reg_lv1_tmp_id = False
     End Function
 
     ''' <summary>

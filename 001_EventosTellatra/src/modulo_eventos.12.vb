@@ -189,6 +189,7 @@ Partial Public Class modulo_eventos
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m2 As String, ByVal num_part_m2 As String, ByVal particion_m2 As String, ByVal nom_cuenta_m2 As String, ByVal codigo1_m2 As String, ByVal codigo2_m2 As String, ByVal codigo3_m2 As String) As Boolean
         Dim rs As ADODB.Recordset
+        Dim fallo_tmp_m2 As Boolean = False
         Dim reg_man As Boolean = False
         reg_man = False
         Try
@@ -224,6 +225,7 @@ Partial Public Class modulo_eventos
                     End If
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.2 - reg_lv1_tmp_id - codigo 1 - " & cuenta_mst_m2 & " - " & nom_cuenta_m2 & " num_part: " & num_part_m2 & " particion:" & particion_m2)
+                fallo_tmp_m2 = True
             Finally
                 rs = Nothing
             End Try
@@ -254,6 +256,7 @@ Partial Public Class modulo_eventos
                         End If
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - - reg_lv1_tmp_id - codigo 2 - " & cuenta_mst_m2 & " - " & nom_cuenta_m2 & " num_part: " & num_part_m2 & " particion:" & particion_m2)
+                    fallo_tmp_m2 = True
                 Finally
                     rs = Nothing
                 End Try
@@ -284,6 +287,7 @@ Partial Public Class modulo_eventos
                         End If
                     End If
                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - - reg_lv1_tmp_id - codigo 3 - " & cuenta_mst_m2 & " - " & nom_cuenta_m2 & " num_part: " & num_part_m2 & " particion:" & particion_m2)
+                    fallo_tmp_m2 = True
                 Finally
                     rs = Nothing
                 End Try
@@ -298,12 +302,13 @@ Partial Public Class modulo_eventos
             End If
             errors_log(ex.Message, "Servicio Eventos - Module2.2 - - reg_lv1_tmp_id - " & cuenta_mst_m2 & " - " & nom_cuenta_m2 & " num_part: " & num_part_m2 & " particion:" & particion_m2)
         End Try
+        If fallo_tmp_m2 Then reg_man = False
         Return reg_man
     End Function
     Private Function elim_tmp(ByVal cuenta_mst_elim_tmp_m2 As String, ByVal num_part_elim_tmp_m2 As String, ByVal nom_cuenta_elim_tmp_m2 As String, ByVal particion_elim_tmp_m2 As String, ByVal codigo1_elim_tmp_m2 As String, ByVal codigo2_elim_tmp_m2 As String, ByVal codigo3_elim_tmp_m2 As String) As Boolean
         Try
             ' Rows are deleted only after at least one row has been passed to hist_dat_id. When no
-            ' row matches any of the codes, or every lookup fails, nothing is deleted.
+            ' row matches any of the codes, or any lookup fails, nothing is deleted.
             If reg_lv1_tmp_id(cuenta_mst_elim_tmp_m2, num_part_elim_tmp_m2, particion_elim_tmp_m2, nom_cuenta_elim_tmp_m2, codigo1_elim_tmp_m2, codigo2_elim_tmp_m2, codigo3_elim_tmp_m2) = True Then
                 ' SQL AND binds tighter than OR, so this WHERE is three groups of (cuenta_mst and
                 ' num_part and codigo) joined by OR, one per code. Any added condition must go
