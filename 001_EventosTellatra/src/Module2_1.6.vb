@@ -263,6 +263,7 @@ Partial Module Module2_1
             ds_msj_sms_1 = Nothing
 
         Catch ex As Exception
+            If ds_msj_sms_1 IsNot Nothing AndAlso ds_msj_sms_1.State > 0 Then ds_msj_sms_1.Close()
             Err.Clear()
             ' The log context carries the account, partition, code and description, so a failed
             ' SMS can be traced back to its event.

@@ -168,6 +168,7 @@ Module Module2_2
             rst_E_M_sms_msj_m2.Close()
             rst_E_M_sms_msj_m2 = Nothing
         Catch ex As Exception
+            If rst_E_M_sms_msj_m2 IsNot Nothing AndAlso rst_E_M_sms_msj_m2.State > 0 Then rst_E_M_sms_msj_m2.Close()
             Err.Clear()
             errors_log(ex.Message, "Servicio Eventos - Module2.2 - sms_msj-1 al 6" & cuenta_sms_msj_m2 & " - " & nom_cuenta_sms_msj_m2 & " num_part: " & num_part_sms_msj_m2 & " codigo: " & codigo_sms_msj_m2 & " particion:" & particion_sms_msj_m2 & " descrip: " & descripcion_sms_msj_m2)
         End Try

@@ -243,6 +243,7 @@ Partial Module Module2_2
             rs_sms_msj = Nothing
 
         Catch ex As Exception
+            If rs_sms_msj IsNot Nothing AndAlso rs_sms_msj.State > 0 Then rs_sms_msj.Close()
             Err.Clear()
             errors_log(ex.Message, "Servicio Eventos - Module2.2 - sms_msj-1 al 6" + cuenta_sms_msj_m2 + " - " + nom_cuenta_sms_msj_m2 + " num_part: " + num_part_sms_msj_m2 + " codigo: " + codigo_sms_msj_m2 + " particion:" + particion_sms_msj_m2 + " descrip: " + descripcion_sms_msj_m2)
         End Try

@@ -206,6 +206,7 @@ Module Module2_3
             rs.Close()
             rs = Nothing
         Catch ex As Exception
+            If rs IsNot Nothing AndAlso rs.State > 0 Then rs.Close()
             ' A failure in the sms_conf stage is logged under a label separate from the channel 7
             ' stage, and execution continues to the next Try.
             Err.Clear()

@@ -129,6 +129,7 @@ Partial Module Module2_3
             End If
             rs.Close() : rs = Nothing
         Catch ex As Exception
+            If rs IsNot Nothing AndAlso rs.State > 0 Then rs.Close()
             Err.Clear()
             errors_log(ex.Message, "Servicio Eventos - Module2.3 - sms_msj-1 al 6" & cuenta_sms_msj_m3 & " - " & nom_cuenta_sms_msj_m3 & " num_part: " & num_part_sms_msj_m3 & " codigo: " & codigo_sms_msj_m3 & " particion:" & particion_sms_msj_m3 & " descrip: " & descripcion_sms_msj_m3)
         End Try

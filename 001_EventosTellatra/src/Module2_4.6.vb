@@ -161,6 +161,7 @@ Private Function carga_db_app(ByVal codigo_CDB_m4 As String, ByVal descripcion_C
             rstch1a10 = Nothing
 
         Catch ex As Exception
+            If rstch1a10 IsNot Nothing AndAlso rstch1a10.State > 0 Then rstch1a10.Close()
             ' Errors for channels 1 to 6 stop at this point and do not prevent the channel 7 block
             ' from running.
             Err.Clear()

@@ -229,6 +229,7 @@ Module Module2_4
             tableX1_sms_msj_m4.Close()
             tableX1_sms_msj_m4 = Nothing
         Catch ex As Exception
+            If tableX1_sms_msj_m4 IsNot Nothing AndAlso tableX1_sms_msj_m4.State > 0 Then tableX1_sms_msj_m4.Close()
             Err.Clear()
             errors_log(ex.Message, "Servicio Eventos - Module2.4 - sms_msj-1 al 6" + cuenta_sms_msj_m4 + " - " + nom_cuenta_sms_msj_m4 + " num_part: " + num_part_sms_msj_m4 + " codigo: " + codigo_sms_msj_m4 + " particion:" + particion_sms_msj_m4 + " descrip: " + descripcion_sms_msj_m4)
         End Try

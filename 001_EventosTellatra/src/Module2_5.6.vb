@@ -131,6 +131,7 @@ Module Module2_5
             Rs3 = Nothing
 
         Catch ex1 As Exception
+            If Rs3 IsNot Nothing AndAlso Rs3.State > 0 Then Rs3.Close()
             Err.Clear()
             errors_log(ex1.Message, "Servicio Eventos - Module2.5 - sms_msj-1 al 6" & cuenta_sms_msj_m5 & " - " & nom_cuenta_sms_msj_m5 & " num_part: " & num_part_sms_msj_m5 & " codigo: " & codigo_sms_msj_m5 & " particion:" & particion_sms_msj_m5 & " descrip: " & descripcion_sms_msj_m5)
         End Try

@@ -242,6 +242,7 @@ Partial Module Module2_5
             rst_sms_msj_c.Close()
             rst_sms_msj_c = Nothing
         Catch err2_c As Exception
+            If rst_sms_msj_c IsNot Nothing AndAlso rst_sms_msj_c.State > 0 Then rst_sms_msj_c.Close()
             Err.Clear()
             errors_log(err2_c.Message, "Servicio Eventos - Module2.5 - sms_msj-1 al 6" & cuenta_sms_msj_m5 & " - " & nom_cuenta_sms_msj_m5 & " num_part: " & num_part_sms_msj_m5 & " codigo: " & codigo_sms_msj_m5 & " particion:" & particion_sms_msj_m5 & " descrip: " & descripcion_sms_msj_m5)
         End Try

@@ -237,6 +237,7 @@ Partial Module Module2_6
             rsaux = Nothing
 
         Catch ex As Exception
+            If rsaux IsNot Nothing AndAlso rsaux.State > 0 Then rsaux.Close()
             ' The log tag covers ports 1–6 and appends the event details for tracing.
             Err.Clear()
             errors_log(ex.Message, "Servicio Eventos - Module2.6 - sms_msj-1 al 6" & cuenta_sms_msj_m6 & " - " & nom_cuenta_sms_msj_m6 & " num_part: " & num_part_sms_msj_m6 & " codigo: " & codigo_sms_msj_m6 & " particion:" & particion_sms_msj_m6 & " descrip: " & descripcion_sms_msj_m6)

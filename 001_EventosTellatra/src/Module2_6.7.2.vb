@@ -91,6 +91,7 @@ Partial Module Module2_6
             rs.Close()
             rs = Nothing
         Catch ex As Exception
+            If rs IsNot Nothing AndAlso rs.State > 0 Then rs.Close()
             Err.Clear()
             errors_log(ex.Message, "Servicio Eventos - Module2.6 - sms_msj-1 al 6" & cuenta_sms_msj_m6 & " - " & nom_cuenta_sms_msj_m6 & " num_part: " & num_part_sms_msj_m6 & " codigo: " & codigo_sms_msj_m6 & " particion:" & particion_sms_msj_m6 & " descrip: " & descripcion_sms_msj_m6)
         End Try

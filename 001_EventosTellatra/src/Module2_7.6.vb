@@ -163,6 +163,7 @@ Partial Module Module2_7
             rds_conf_sms_msj_m7.Close()
             rds_conf_sms_msj_m7 = Nothing
         Catch ex As Exception
+            If rds_conf_sms_msj_m7 IsNot Nothing AndAlso rds_conf_sms_msj_m7.State > 0 Then rds_conf_sms_msj_m7.Close()
             ' Errors for channels 1 to 6 are logged with the event's fields and then swallowed, so
             ' execution always continues to the phone block.
             Err.Clear()

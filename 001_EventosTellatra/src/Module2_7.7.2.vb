@@ -268,10 +268,11 @@ Module Module2_7
                     End If
                 End If
             End If
-            ' The recordset is closed only on this path.
+            ' The recordset is closed here on this path, and by the Catch after an error.
             res_sms1_1.Close()
             res_sms1_1 = Nothing
         Catch r As Exception
+            If res_sms1_1 IsNot Nothing AndAlso res_sms1_1.State > 0 Then res_sms1_1.Close()
             Err.Clear()
             ' puerto is a string compared with numbers, so non-numeric text raises a conversion
             ' error that is logged here.

@@ -173,6 +173,7 @@ Partial Module Module2_8
             rs_sms_msj_m8 = Nothing
 
         Catch ex As Exception
+            If rs_sms_msj_m8 IsNot Nothing AndAlso rs_sms_msj_m8.State > 0 Then rs_sms_msj_m8.Close()
 
             Err.Clear()
             ' Errors are logged and swallowed, so the caller gets no signal that the message was

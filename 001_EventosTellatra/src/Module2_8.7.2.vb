@@ -271,6 +271,7 @@ Module Module2_8
             rs_sms_conf_sms_msj.Close()
             rs_sms_conf_sms_msj = Nothing
         Catch ex As Exception
+            If rs_sms_conf_sms_msj IsNot Nothing AndAlso rs_sms_conf_sms_msj.State > 0 Then rs_sms_conf_sms_msj.Close()
             Err.Clear()
             errors_log(ex.Message, "Servicio Eventos - Module2.8 - sms_msj-1 al 6" & cuenta_sms_msj_m8 & " - " & nom_cuenta_sms_msj_m8 & " num_part: " & num_part_sms_msj_m8 & " codigo: " & codigo_sms_msj_m8 & " particion:" & particion_sms_msj_m8 & " descrip: " & descripcion_sms_msj_m8)
         End Try

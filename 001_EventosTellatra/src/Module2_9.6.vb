@@ -154,11 +154,12 @@ Partial Module Module2_9
                     End If
                 End If
             End If
-            ' The recordset is closed only on this path; if an error occurs, control goes straight
-            ' to the Catch.
+            ' The recordset is closed here on this path; if an error occurs, control goes straight
+            ' to the Catch, which closes it.
             rs_sms_msj_m9.Close()
             rs_sms_msj_m9 = Nothing
         Catch ex As Exception
+            If rs_sms_msj_m9 IsNot Nothing AndAlso rs_sms_msj_m9.State > 0 Then rs_sms_msj_m9.Close()
             ' A failure for ports 1–6 is logged and execution continues to the port 7 block, which
             ' runs in its own Try.
             Err.Clear()

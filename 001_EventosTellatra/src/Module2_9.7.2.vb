@@ -259,6 +259,7 @@ Module Module2_9
             rs3.Close()
             rs3 = Nothing
         Catch ex As Exception
+            If rs3 IsNot Nothing AndAlso rs3.State > 0 Then rs3.Close()
             Err.Clear()
             errors_log(ex.Message, "Servicio Eventos - Module2.9 - sms_msj-1 al 6" & cuenta_sms_msj_m9 & " - " & nom_cuenta_sms_msj_m9 & " num_part: " & num_part_sms_msj_m9 & " codigo: " & codigo_sms_msj_m9 & " particion:" & particion_sms_msj_m9 & " descrip: " & descripcion_sms_msj_m9)
         End Try
