@@ -8,6 +8,7 @@ Partial Module Module2_1
         Dim h_apertura As Date
         Dim h_cerre As Date
         Dim devent As Date
+        Dim dentro1 As Boolean
 
         Try
             ' This is the default result. Every True path sets the result and exits at once.
@@ -88,8 +89,8 @@ Partial Module Module2_1
                                     ' 00:00:00, when it is before h_apertura, or when it is past
                                     ' h_cerre. With h_apertura 07:45:00 and h_cerre 13:00:00,
                                     ' 07:30:00 is before opening and 14:05:30 is past closing. At
-                                    ' 10:00:00 nothing happens here.
-                                    If IsDBNull(rs.Fields("lun_ap1").Value) Or Format(Date.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
+                                    ' 10:00:00 the time is inside slot 1.
+                                    If IsDBNull(rs.Fields("lun_ap1").Value) OrElse Format(Date.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
 
                                         ' A null activo2 means there is no second slot, so being
                                         ' outside slot 1 is final.
@@ -125,6 +126,8 @@ Partial Module Module2_1
                                             Exit Function
                                         End If
 
+                                    Else
+                                        dentro1 = True
                                     End If
 
                                 Catch ex As Exception
@@ -160,7 +163,7 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    If IsDBNull(rs.Fields("mar_ap1").Value) Or Format(Date.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
+                                    If IsDBNull(rs.Fields("mar_ap1").Value) OrElse Format(Date.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
 
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
@@ -183,6 +186,8 @@ Partial Module Module2_1
                                             fuera_apert = True
                                             Exit Function
                                         End If
+                                    Else
+                                        dentro1 = True
                                     End If
 
                                 Catch ex As Exception
@@ -217,7 +222,7 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    If IsDBNull(rs.Fields("mie_ap1").Value) Or Format(Date.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
+                                    If IsDBNull(rs.Fields("mie_ap1").Value) OrElse Format(Date.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
 
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
@@ -241,6 +246,8 @@ Partial Module Module2_1
                                             Exit Function
                                         End If
 
+                                    Else
+                                        dentro1 = True
                                     End If
 
                                 Catch ex As Exception
@@ -274,7 +281,7 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    If IsDBNull(rs.Fields("jue_ap1").Value) Or Format(Date.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
+                                    If IsDBNull(rs.Fields("jue_ap1").Value) OrElse Format(Date.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
 
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
@@ -298,6 +305,8 @@ Partial Module Module2_1
                                             Exit Function
                                         End If
 
+                                    Else
+                                        dentro1 = True
                                     End If
 
                                 Catch ex As Exception
@@ -331,7 +340,7 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    If IsDBNull(rs.Fields("vie_ap1").Value) Or Format(Date.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
+                                    If IsDBNull(rs.Fields("vie_ap1").Value) OrElse Format(Date.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
 
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
@@ -354,6 +363,8 @@ Partial Module Module2_1
                                             fuera_apert = True
                                             Exit Function
                                         End If
+                                    Else
+                                        dentro1 = True
                                     End If
 
                                 Catch ex As Exception
@@ -387,7 +398,7 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    If IsDBNull(rs.Fields("sab_ap1").Value) Or Format(Date.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
+                                    If IsDBNull(rs.Fields("sab_ap1").Value) OrElse Format(Date.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
 
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
@@ -411,6 +422,8 @@ Partial Module Module2_1
                                             Exit Function
                                         End If
 
+                                    Else
+                                        dentro1 = True
                                     End If
 
                                 Catch ex As Exception
@@ -443,7 +456,7 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    If IsDBNull(rs.Fields("dom_ap1").Value) Or Format(Date.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
+                                    If IsDBNull(rs.Fields("dom_ap1").Value) OrElse Format(Date.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
 
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
@@ -467,6 +480,8 @@ Partial Module Module2_1
                                             Exit Function
                                         End If
 
+                                    Else
+                                        dentro1 = True
                                     End If
 
                                 Catch ex As Exception
@@ -480,9 +495,16 @@ Partial Module Module2_1
 
                     End If
 
+                    ' A time inside today's slot 1 is inside hours, so slot 2 is not consulted.
+                    If dentro1 Then
+                        rs.Close()
+                        rs = Nothing
+                        Exit Function
+                    End If
+
                     ' This runs after the slot 1 block whenever activo2 is "True", whether or not
-                    ' slot 1 was active or matched. Unlike slot 1 there is no fallback here, so a
-                    ' time outside slot 2's window returns True.
+                    ' slot 1 was active. Unlike slot 1 there is no fallback here, so a time
+                    ' outside slot 2's window returns True.
                     If Not IsDBNull(rs.Fields("activo2").Value) Then
 
                         If rs.Fields("activo2").Value.ToString = "True" Then
@@ -522,7 +544,7 @@ Partial Module Module2_1
                                     ' With h_apertura 16:00:00 and h_cerre 20:00:00, 21:10:00
                                     ' returns True, while 17:00:00 falls through and the function
                                     ' returns False.
-                                    If IsDBNull(rs.Fields("lun_ap2").Value) Or Format(Date.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
+                                    If IsDBNull(rs.Fields("lun_ap2").Value) OrElse Format(Date.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
                                         rs.Close()
                                         rs = Nothing
                                         fuera_apert = True
@@ -561,7 +583,7 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    If IsDBNull(rs.Fields("mar_ap2").Value) Or Format(Date.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
+                                    If IsDBNull(rs.Fields("mar_ap2").Value) OrElse Format(Date.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
                                         rs.Close()
                                         rs = Nothing
                                         fuera_apert = True
@@ -599,7 +621,7 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    If IsDBNull(rs.Fields("mie_ap2").Value) Or Format(Date.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
+                                    If IsDBNull(rs.Fields("mie_ap2").Value) OrElse Format(Date.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
                                         rs.Close()
                                         rs = Nothing
                                         fuera_apert = True
@@ -637,7 +659,7 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    If IsDBNull(rs.Fields("jue_ap2").Value) Or Format(Date.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
+                                    If IsDBNull(rs.Fields("jue_ap2").Value) OrElse Format(Date.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
                                         rs.Close()
                                         rs = Nothing
                                         fuera_apert = True
@@ -675,7 +697,7 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    If IsDBNull(rs.Fields("vie_ap2").Value) Or Format(Date.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
+                                    If IsDBNull(rs.Fields("vie_ap2").Value) OrElse Format(Date.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
                                         rs.Close()
                                         rs = Nothing
                                         fuera_apert = True
@@ -712,7 +734,7 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    If IsDBNull(rs.Fields("sab_ap2").Value) Or Format(Date.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
+                                    If IsDBNull(rs.Fields("sab_ap2").Value) OrElse Format(Date.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
                                         rs.Close()
                                         rs = Nothing
                                         fuera_apert = True
@@ -749,7 +771,7 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    If IsDBNull(rs.Fields("dom_ap2").Value) Or Format(Date.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
+                                    If IsDBNull(rs.Fields("dom_ap2").Value) OrElse Format(Date.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or h_apertura > devent Or h_cerre < devent Then
                                         rs.Close()
                                         rs = Nothing
                                         fuera_apert = True

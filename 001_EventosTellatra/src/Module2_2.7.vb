@@ -44,6 +44,7 @@ Module Module2_2
                     ' never assigned below acts as midnight in the comparisons.
                     Dim hora_inicio1 As Date = Nothing
                     Dim hora_fin1 As Date = Nothing
+                    Dim dentro1 As Boolean = False
 
                     ' An activo1 value that is null or does not read "True" skips every window-1
                     ' check, and execution continues straight to the evaluar2 label, where only
@@ -85,7 +86,7 @@ Module Module2_2
                                 ' close is earlier than now. Example: a window from 08:00 to 13:00
                                 ' with ahora at 07:00 gives start > now, so the condition holds;
                                 ' with ahora at 10:00 none of the tests hold.
-                                If IsDBNull(rs_fdh.Fields("lun_ap1").Value) Or Format(DateTime.Parse(rs_fdh.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
+                                If IsDBNull(rs_fdh.Fields("lun_ap1").Value) OrElse Format(DateTime.Parse(rs_fdh.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
                                     'EVALUCAION DE EVENTOS EN ACTIVO 2
                                     If IsDBNull(rs_fdh.Fields("activo2").Value) = False AndAlso rs_fdh.Fields("activo2").Value.ToString = "True" AndAlso hora_fin1 < ahora Then 'SI EL EVENTO ESTA FUERA DE APERTURA EN EL ACTIVO 2 significa que esta dentro del activo 1
                                         ' Only an event after window 1's close, on a schedule with
@@ -104,6 +105,7 @@ Module Module2_2
                                     fuera_apert = True
                                     Exit Function
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 ' A failure, such as a stored value that DateTime.Parse cannot
                                 ' read, is recorded with account, partition and day 1; the
@@ -136,7 +138,7 @@ Module Module2_2
                                 ' Example: a window from 09:00 to 14:00 with ahora at 14:30 gives
                                 ' hora_fin1 < ahora, so the event is outside window 1 and may
                                 ' still be inside window 2.
-                                If IsDBNull(rs_fdh.Fields("mar_ap1").Value) Or Format(DateTime.Parse(rs_fdh.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
+                                If IsDBNull(rs_fdh.Fields("mar_ap1").Value) OrElse Format(DateTime.Parse(rs_fdh.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
                                     'EVALUCAION DE EVENTOS EN ACTIVO 2
                                     If IsDBNull(rs_fdh.Fields("activo2").Value) = False AndAlso rs_fdh.Fields("activo2").Value.ToString = "True" AndAlso hora_fin1 < ahora Then 'SI EL EVENTO ESTA FUERA DE APERTURA EN EL ACTIVO 2 significa que esta dentro del activo 1
                                         ' The jump passes over the remaining day blocks; none of
@@ -150,6 +152,7 @@ Module Module2_2
                                     fuera_apert = True
                                     Exit Function
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 ' A Tuesday parse failure is logged as day 2, and execution
                                 ' carries on to evaluar2.
@@ -180,7 +183,7 @@ Module Module2_2
                                 ' Example: a window from 08:00 to 12:00 with ahora at 11:59 passes
                                 ' every test, so no value is returned here and execution continues
                                 ' past the remaining day blocks.
-                                If IsDBNull(rs_fdh.Fields("mie_ap1").Value) Or Format(DateTime.Parse(rs_fdh.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
+                                If IsDBNull(rs_fdh.Fields("mie_ap1").Value) OrElse Format(DateTime.Parse(rs_fdh.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
                                     'EVALUCAION DE EVENTOS EN ACTIVO 2
                                     If IsDBNull(rs_fdh.Fields("activo2").Value) = False AndAlso rs_fdh.Fields("activo2").Value.ToString = "True" AndAlso hora_fin1 < ahora Then 'SI EL EVENTO ESTA FUERA DE APERTURA EN EL ACTIVO 2 significa que esta dentro del activo 1
                                         ' Jumping leaves hora_inicio1 and hora_fin1 holding
@@ -195,6 +198,7 @@ Module Module2_2
                                     fuera_apert = True
                                     Exit Function
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 ' A Wednesday failure is logged as day 3 without ending the check.
                                 Err.Clear()
@@ -222,7 +226,7 @@ Module Module2_2
 
                                 ' A jue_ap1 of 00:00:00 is treated like a missing opening, so the
                                 ' event counts as outside window 1 whatever the current time.
-                                If IsDBNull(rs_fdh.Fields("jue_ap1").Value) Or Format(DateTime.Parse(rs_fdh.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
+                                If IsDBNull(rs_fdh.Fields("jue_ap1").Value) OrElse Format(DateTime.Parse(rs_fdh.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
                                     'EVALUCAION DE EVENTOS EN ACTIVO 2
                                     If IsDBNull(rs_fdh.Fields("activo2").Value) = False AndAlso rs_fdh.Fields("activo2").Value.ToString = "True" AndAlso hora_fin1 < ahora Then 'SI EL EVENTO ESTA FUERA DE APERTURA EN EL ACTIVO 2 significa que esta dentro del activo 1
                                         ' The jump to window 2 happens only when ahora is past the
@@ -237,6 +241,7 @@ Module Module2_2
                                     fuera_apert = True
                                     Exit Function
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 ' A Thursday failure is logged as day 4, and execution carries on
                                 ' to evaluar2.
@@ -264,7 +269,7 @@ Module Module2_2
                                 ' Example: a window from 07:30 to 18:00 with ahora at 18:00:00 is
                                 ' inside, because the test is strictly less than; at 18:00:01 it
                                 ' is outside.
-                                If IsDBNull(rs_fdh.Fields("vie_ap1").Value) Or Format(DateTime.Parse(rs_fdh.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
+                                If IsDBNull(rs_fdh.Fields("vie_ap1").Value) OrElse Format(DateTime.Parse(rs_fdh.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
                                     'EVALUCAION DE EVENTOS EN ACTIVO 2
                                     If IsDBNull(rs_fdh.Fields("activo2").Value) = False AndAlso rs_fdh.Fields("activo2").Value.ToString = "True" AndAlso hora_fin1 < ahora Then 'SI EL EVENTO ESTA FUERA DE APERTURA EN EL ACTIVO 2 significa que esta dentro del activo 1
                                         ' This jump and the ordinary fall-through after the day
@@ -278,6 +283,7 @@ Module Module2_2
                                     fuera_apert = True
                                     Exit Function
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 ' A Friday failure is logged as day 5, without ending the check.
                                 Err.Clear()
@@ -306,7 +312,7 @@ Module Module2_2
                                 ' All four tests are joined with Or, so each one is evaluated,
                                 ' including the parse of sab_ap1, even when an earlier test is
                                 ' already true.
-                                If IsDBNull(rs_fdh.Fields("sab_ap1").Value) Or Format(DateTime.Parse(rs_fdh.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
+                                If IsDBNull(rs_fdh.Fields("sab_ap1").Value) OrElse Format(DateTime.Parse(rs_fdh.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
                                     'EVALUCAION DE EVENTOS EN ACTIVO 2
                                     If IsDBNull(rs_fdh.Fields("activo2").Value) = False AndAlso rs_fdh.Fields("activo2").Value.ToString = "True" AndAlso hora_fin1 < ahora Then 'SI EL EVENTO ESTA FUERA DE APERTURA EN EL ACTIVO 2 significa que esta dentro del activo 1
                                         ' Saturday events past the window-1 close continue to the
@@ -320,6 +326,7 @@ Module Module2_2
                                     fuera_apert = True
                                     Exit Function
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 ' A Saturday failure is logged as day 6, and execution carries on
                                 ' to evaluar2.
@@ -348,7 +355,7 @@ Module Module2_2
                                 ' Example: a Sunday window from 10:00 to 14:00 with ahora at 09:00
                                 ' puts the event before the start, so the result is True
                                 ' regardless of window 2.
-                                If IsDBNull(rs_fdh.Fields("dom_ap1").Value) Or Format(DateTime.Parse(rs_fdh.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
+                                If IsDBNull(rs_fdh.Fields("dom_ap1").Value) OrElse Format(DateTime.Parse(rs_fdh.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
                                     'EVALUCAION DE EVENTOS EN ACTIVO 2
                                     If IsDBNull(rs_fdh.Fields("activo2").Value) = False AndAlso rs_fdh.Fields("activo2").Value.ToString = "True" AndAlso hora_fin1 < ahora Then 'SI EL EVENTO ESTA FUERA DE APERTURA EN EL ACTIVO 2 significa que esta dentro del activo 1
                                         ' The jump to window 2 happens only when ahora is past the
@@ -362,6 +369,7 @@ Module Module2_2
                                     fuera_apert = True
                                     Exit Function
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 ' A Sunday failure is logged as day 7, and execution carries on to
                                 ' evaluar2.
@@ -370,8 +378,15 @@ Module Module2_2
                             End Try
                         End If
                     End If
+                    ' A time inside today's window 1 is inside hours; window 2 is not consulted.
+                    If dentro1 Then
+                        rs_fdh.Close()
+                        rs_fdh = Nothing
+                        Exit Function
+                    End If
 ' Execution reaches this label both through the GoTo and by running past the end of the window-1
-' section, so window 2 is checked whenever activo2 reads "True".
+' section when window 1 is off or its check failed, so window 2 is then checked whenever activo2
+' reads "True".
 evaluar2:
                     ' When activo2 is null or not "True", nothing below runs, and the function
                     ' reaches the final cleanup and returns False.
@@ -402,7 +417,7 @@ evaluar2:
                                 ' Window 2 gives the final answer: any test that holds returns
                                 ' True. Example: a window from 15:00 to 19:00 with ahora at 16:00
                                 ' fails every test and falls through to return False.
-                                If IsDBNull(rs_fdh.Fields("lun_ap2").Value) Or Format(DateTime.Parse(rs_fdh.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
+                                If IsDBNull(rs_fdh.Fields("lun_ap2").Value) OrElse Format(DateTime.Parse(rs_fdh.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
                                     ' The recordset is released before leaving, because the common
                                     ' cleanup is skipped.
                                     rs_fdh.Close()
@@ -436,7 +451,7 @@ evaluar2:
 
                                 ' Example: a window from 16:00 to 20:00 with ahora at 21:00 gives
                                 ' hora_fin1 < ahora, so the event is reported as outside.
-                                If IsDBNull(rs_fdh.Fields("mar_ap2").Value) Or Format(DateTime.Parse(rs_fdh.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
+                                If IsDBNull(rs_fdh.Fields("mar_ap2").Value) OrElse Format(DateTime.Parse(rs_fdh.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
                                     rs_fdh.Close()
                                     rs_fdh = Nothing
                                     fuera_apert = True
@@ -470,7 +485,7 @@ evaluar2:
 
                                 ' A mie_ap2 that is null or midnight makes the event count as
                                 ' outside, whatever the current time.
-                                If IsDBNull(rs_fdh.Fields("mie_ap2").Value) Or Format(DateTime.Parse(rs_fdh.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
+                                If IsDBNull(rs_fdh.Fields("mie_ap2").Value) OrElse Format(DateTime.Parse(rs_fdh.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
                                     rs_fdh.Close()
                                     rs_fdh = Nothing
                                     fuera_apert = True
@@ -504,7 +519,7 @@ evaluar2:
 
                                 ' Example: a window from 14:00 to 22:00 with ahora at 13:59 gives
                                 ' start > now, so the result is True.
-                                If IsDBNull(rs_fdh.Fields("jue_ap2").Value) Or Format(DateTime.Parse(rs_fdh.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
+                                If IsDBNull(rs_fdh.Fields("jue_ap2").Value) OrElse Format(DateTime.Parse(rs_fdh.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
                                     rs_fdh.Close()
                                     rs_fdh = Nothing
                                     fuera_apert = True
@@ -538,7 +553,7 @@ evaluar2:
 
                                 ' The comparisons are strict, so an event at exactly the start or
                                 ' exactly the close counts as inside window 2.
-                                If IsDBNull(rs_fdh.Fields("vie_ap2").Value) Or Format(DateTime.Parse(rs_fdh.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
+                                If IsDBNull(rs_fdh.Fields("vie_ap2").Value) OrElse Format(DateTime.Parse(rs_fdh.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
                                     rs_fdh.Close()
                                     rs_fdh = Nothing
                                     fuera_apert = True
@@ -572,7 +587,7 @@ evaluar2:
 
                                 ' Example: a window from 17:00 to 23:00 with ahora at 23:30 puts
                                 ' the event after the close, so the result is True.
-                                If IsDBNull(rs_fdh.Fields("sab_ap2").Value) Or Format(DateTime.Parse(rs_fdh.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
+                                If IsDBNull(rs_fdh.Fields("sab_ap2").Value) OrElse Format(DateTime.Parse(rs_fdh.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
                                     rs_fdh.Close()
                                     rs_fdh = Nothing
                                     fuera_apert = True
@@ -607,7 +622,7 @@ evaluar2:
 
                                 ' Example: a window from 18:00 to 21:00 with ahora at 19:00 is
                                 ' inside, so execution reaches the cleanup and returns False.
-                                If IsDBNull(rs_fdh.Fields("dom_ap2").Value) Or Format(DateTime.Parse(rs_fdh.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
+                                If IsDBNull(rs_fdh.Fields("dom_ap2").Value) OrElse Format(DateTime.Parse(rs_fdh.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio1 > ahora Or hora_fin1 < ahora Then
                                     rs_fdh.Close()
                                     rs_fdh = Nothing
                                     fuera_apert = True

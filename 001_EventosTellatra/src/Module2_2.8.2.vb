@@ -33,6 +33,7 @@ Partial Module Module2_2
                     ' that.
                     Dim new_ap_s As Date = Nothing
                     Dim new_ci_s As Date = Nothing
+                    Dim dentro1 As Boolean = False
 
 
                     ' With activo1 null or not True, every shift 1 block is skipped and control
@@ -81,7 +82,7 @@ Partial Module Module2_2
                                     ' 22:00–06:00, counts as outside at 23:00 because 06:00 <
                                     ' 23:00. An unset closing leaves new_ci_s at 00:00:00, so any
                                     ' later time counts as past closing.
-                                    If IsDBNull(rs_matriz.Fields("lun_ap1").Value) = True Or Format(DateTime.Parse(rs_matriz.Fields("lun_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
+                                    If IsDBNull(rs_matriz.Fields("lun_ap1").Value) = True OrElse Format(DateTime.Parse(rs_matriz.Fields("lun_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
                                         ' Shift 2 is only tried once shift 1's closing has passed.
                                         ' Being before shift 1's opening returns True at once,
                                         ' even with shift 2 active. Example: with shift 1
@@ -102,6 +103,7 @@ Partial Module Module2_2
                                         fuera_apert = True
                                         GoTo fin_rot
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - Fuerta Apert - activo 1 - dia 1 - " & cuenta_m2 & " -  num_part: " & num_part_m2)
@@ -130,7 +132,7 @@ Partial Module Module2_2
 
                                     End If
 
-                                    If IsDBNull(rs_matriz.Fields("mar_ap1").Value) = True Or Format(DateTime.Parse(rs_matriz.Fields("mar_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
+                                    If IsDBNull(rs_matriz.Fields("mar_ap1").Value) = True OrElse Format(DateTime.Parse(rs_matriz.Fields("mar_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
                                         If IsDBNull(rs_matriz.Fields("activo2").Value) = False Then
                                             If rs_matriz.Fields("activo2").Value.ToString = "True" Then
                                                 If new_ci_s < hora_server Then
@@ -144,6 +146,7 @@ Partial Module Module2_2
                                         fuera_apert = True
                                         GoTo fin_rot
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - Fuerta Apert - activo 1 - dia 2 - " & cuenta_m2 & " -  num_part: " & num_part_m2)
@@ -173,7 +176,7 @@ Partial Module Module2_2
 
                                     End If
 
-                                    If IsDBNull(rs_matriz.Fields("mie_ap1").Value) = True Or Format(DateTime.Parse(rs_matriz.Fields("mie_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
+                                    If IsDBNull(rs_matriz.Fields("mie_ap1").Value) = True OrElse Format(DateTime.Parse(rs_matriz.Fields("mie_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
                                         If IsDBNull(rs_matriz.Fields("activo2").Value) = False Then
                                             If rs_matriz.Fields("activo2").Value.ToString = "True" Then
                                                 If new_ci_s < hora_server Then
@@ -187,6 +190,7 @@ Partial Module Module2_2
                                         fuera_apert = True
                                         GoTo fin_rot
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - Fuerta Apert - activo 1 - dia 3 - " & cuenta_m2 & " -  num_part: " & num_part_m2)
@@ -215,7 +219,7 @@ Partial Module Module2_2
 
                                     End If
 
-                                    If IsDBNull(rs_matriz.Fields("jue_ap1").Value) = True Or Format(DateTime.Parse(rs_matriz.Fields("jue_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
+                                    If IsDBNull(rs_matriz.Fields("jue_ap1").Value) = True OrElse Format(DateTime.Parse(rs_matriz.Fields("jue_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
                                         If IsDBNull(rs_matriz.Fields("activo2").Value) = False Then
                                             If rs_matriz.Fields("activo2").Value.ToString = "True" Then
                                                 If new_ci_s < hora_server Then
@@ -229,6 +233,7 @@ Partial Module Module2_2
                                         fuera_apert = True
                                         GoTo fin_rot
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
 
@@ -258,7 +263,7 @@ Partial Module Module2_2
 
                                     End If
 
-                                    If IsDBNull(rs_matriz.Fields("vie_ap1").Value) = True Or Format(DateTime.Parse(rs_matriz.Fields("vie_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
+                                    If IsDBNull(rs_matriz.Fields("vie_ap1").Value) = True OrElse Format(DateTime.Parse(rs_matriz.Fields("vie_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
                                         If IsDBNull(rs_matriz.Fields("activo2").Value) = False Then
                                             If rs_matriz.Fields("activo2").Value.ToString = "True" Then
                                                 If new_ci_s < hora_server Then
@@ -272,6 +277,7 @@ Partial Module Module2_2
                                         fuera_apert = True
                                         GoTo fin_rot
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - Fuerta Apert - activo 1 - dia 5 - " & cuenta_m2 & " -  num_part: " & num_part_m2)
@@ -301,7 +307,7 @@ Partial Module Module2_2
 
                                     End If
 
-                                    If IsDBNull(rs_matriz.Fields("sab_ap1").Value) = True Or Format(DateTime.Parse(rs_matriz.Fields("sab_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
+                                    If IsDBNull(rs_matriz.Fields("sab_ap1").Value) = True OrElse Format(DateTime.Parse(rs_matriz.Fields("sab_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
                                         If IsDBNull(rs_matriz.Fields("activo2").Value) = False Then
                                             If rs_matriz.Fields("activo2").Value.ToString = "True" Then
                                                 If new_ci_s < hora_server Then
@@ -315,6 +321,7 @@ Partial Module Module2_2
                                         fuera_apert = True
                                         GoTo fin_rot
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - Fuerta Apert - activo 1 - dia 6 - " & cuenta_m2 & " -  num_part: " & num_part_m2)
@@ -344,7 +351,7 @@ Partial Module Module2_2
 
                                     End If
 
-                                    If IsDBNull(rs_matriz.Fields("dom_ap1").Value) = True Or Format(DateTime.Parse(rs_matriz.Fields("dom_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
+                                    If IsDBNull(rs_matriz.Fields("dom_ap1").Value) = True OrElse Format(DateTime.Parse(rs_matriz.Fields("dom_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
                                         If IsDBNull(rs_matriz.Fields("activo2").Value) = False Then
                                             If rs_matriz.Fields("activo2").Value.ToString = "True" Then
                                                 If new_ci_s < hora_server Then
@@ -358,6 +365,7 @@ Partial Module Module2_2
                                         fuera_apert = True
                                         GoTo fin_rot
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - Fuerta Apert - activo 1- dia 7 - " & cuenta_m2 & " -  num_part: " & num_part_m2)
@@ -365,9 +373,15 @@ Partial Module Module2_2
                             End If
                         End If
                     End If
-' This label is reached in several ways: by the GoTo from shift 1, by falling through after shift
-' 1 finds the time inside its window, after a shift 1 error is caught and logged, and when activo1
-' is not True. So shift 2 is always evaluated whenever activo2 is True.
+                    ' A time inside today's shift 1 is inside hours, so shift 2 is not evaluated.
+                    If dentro1 Then
+                        rs_matriz.Close()
+                        rs_matriz = Nothing
+                        GoTo fin_rot
+                    End If
+' This label is reached in several ways: by the GoTo from shift 1, after a shift 1 error is caught
+' and logged, and when activo1 is not True. In those cases shift 2 is evaluated whenever activo2
+' is True.
 turno_2:
                     ' With activo2 null or not True, control reaches the cleanup below and the
                     ' function returns False.
@@ -405,7 +419,7 @@ turno_2:
                                     ' Shift 2 has no further fallback, so any failure of this test
                                     ' returns True. With 15:00–19:00, 14:00 gives True because
                                     ' 15:00 > 14:00, and 16:00 passes and ends with False.
-                                    If IsDBNull(rs_matriz.Fields("lun_ap2").Value) = True Or Format(DateTime.Parse(rs_matriz.Fields("lun_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
+                                    If IsDBNull(rs_matriz.Fields("lun_ap2").Value) = True OrElse Format(DateTime.Parse(rs_matriz.Fields("lun_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
 
                                         ' Close before jumping, because fin_rot skips the cleanup
                                         ' after the Try.
@@ -446,7 +460,7 @@ turno_2:
 
                                     End If
 
-                                    If IsDBNull(rs_matriz.Fields("mar_ap2").Value) = True Or Format(DateTime.Parse(rs_matriz.Fields("mar_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
+                                    If IsDBNull(rs_matriz.Fields("mar_ap2").Value) = True OrElse Format(DateTime.Parse(rs_matriz.Fields("mar_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
 
                                         rs_matriz.Close()
                                         rs_matriz = Nothing
@@ -484,7 +498,7 @@ turno_2:
 
                                     End If
 
-                                    If IsDBNull(rs_matriz.Fields("mie_ap2").Value) = True Or Format(DateTime.Parse(rs_matriz.Fields("mie_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
+                                    If IsDBNull(rs_matriz.Fields("mie_ap2").Value) = True OrElse Format(DateTime.Parse(rs_matriz.Fields("mie_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
 
                                         rs_matriz.Close()
                                         rs_matriz = Nothing
@@ -520,7 +534,7 @@ turno_2:
 
                                     End If
 
-                                    If IsDBNull(rs_matriz.Fields("jue_ap2").Value) = True Or Format(DateTime.Parse(rs_matriz.Fields("jue_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
+                                    If IsDBNull(rs_matriz.Fields("jue_ap2").Value) = True OrElse Format(DateTime.Parse(rs_matriz.Fields("jue_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
 
                                         rs_matriz.Close()
                                         rs_matriz = Nothing
@@ -555,7 +569,7 @@ turno_2:
                                         End If
                                     End If
 
-                                    If IsDBNull(rs_matriz.Fields("vie_ap2").Value) = True Or Format(DateTime.Parse(rs_matriz.Fields("vie_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
+                                    If IsDBNull(rs_matriz.Fields("vie_ap2").Value) = True OrElse Format(DateTime.Parse(rs_matriz.Fields("vie_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
 
                                         rs_matriz.Close()
                                         rs_matriz = Nothing
@@ -590,7 +604,7 @@ turno_2:
                                         End If
                                     End If
 
-                                    If IsDBNull(rs_matriz.Fields("sab_ap2").Value) = True Or Format(DateTime.Parse(rs_matriz.Fields("sab_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
+                                    If IsDBNull(rs_matriz.Fields("sab_ap2").Value) = True OrElse Format(DateTime.Parse(rs_matriz.Fields("sab_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
 
                                         rs_matriz.Close()
                                         rs_matriz = Nothing
@@ -626,7 +640,7 @@ turno_2:
                                         End If
                                     End If
 
-                                    If IsDBNull(rs_matriz.Fields("dom_ap2").Value) = True Or Format(DateTime.Parse(rs_matriz.Fields("dom_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
+                                    If IsDBNull(rs_matriz.Fields("dom_ap2").Value) = True OrElse Format(DateTime.Parse(rs_matriz.Fields("dom_ap2").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or (new_ap_s > hora_server) Or (new_ci_s < hora_server) Then
 
                                         rs_matriz.Close()
                                         rs_matriz = Nothing
@@ -670,8 +684,9 @@ turno_2:
             Err.Clear()
             fuera_apert = False
         End Try
-' Only the True paths jump here, and they skip the cleanup at the bottom of the Try. That is why
-' each one closes the recordset before jumping. Any new early exit must do the same.
+' The True paths, and a time inside shift 1, jump here, and they skip the cleanup at the bottom
+' of the Try. That is why each one closes the recordset before jumping. Any new early exit must do
+' the same.
 fin_rot:
     End Function
 End Module

@@ -49,6 +49,7 @@ Partial Module Module2_3
                     ' closing time counts as outside the window.
                     Dim ap As New DateTime
                     Dim cie As New DateTime
+                    Dim dentro1 As Boolean = False
 
                     ' Each activo flag is compared against the text "True", so only a field whose
                     ' string form is exactly "True" enables that shift. A null flag, or any other
@@ -89,9 +90,9 @@ Partial Module Module2_3
                                     ' Outside means the opening is null or midnight, the adjusted
                                     ' opening is still ahead, or the closing has passed. With ap
                                     ' 08:00 and cie 18:00: at 07:30, ap > hoy is true; at 19:00,
-                                    ' cie < hoy is true; at 12:00 neither holds, and control falls
-                                    ' through to the second shift.
-                                    If IsDBNull(rs.Fields("lun_ap1").Value) Or Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
+                                    ' cie < hoy is true; at 12:00 neither holds, and the time is
+                                    ' inside the first shift.
+                                    If IsDBNull(rs.Fields("lun_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
                                         ' Once the first shift has closed and a second shift is
                                         ' enabled, Exit Try leaves this day's block without
                                         ' deciding. The second-shift block further down then makes
@@ -114,6 +115,7 @@ Partial Module Module2_3
                                         Exit Function
 
                                     End If
+                                    dentro1 = True
 
                                 Catch ex As Exception
                                     ' A failure in one day block is logged with the shift and day
@@ -152,7 +154,7 @@ Partial Module Module2_3
                                     ' When the Tuesday window has not opened, has closed, or has
                                     ' no opening time, the result is True unless the second-shift
                                     ' deferral below applies.
-                                    If IsDBNull(rs.Fields("mar_ap1").Value) Or Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
+                                    If IsDBNull(rs.Fields("mar_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
 
                                         ' This deferral only looks at the closing time. A time
                                         ' before the first opening still returns True.
@@ -171,6 +173,7 @@ Partial Module Module2_3
                                         Exit Function
 
                                     End If
+                                    dentro1 = True
 
                                 Catch ex As Exception
                                     ' This Catch swallows the error for Tuesday only, after
@@ -206,7 +209,7 @@ Partial Module Module2_3
                                     End If
                                     ' Same outside test as the other days: null or midnight
                                     ' opening, not yet open, or already closed.
-                                    If IsDBNull(rs.Fields("mie_ap1").Value) Or Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
+                                    If IsDBNull(rs.Fields("mie_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
                                                 ' The deferral to the second shift applies only
@@ -223,6 +226,7 @@ Partial Module Module2_3
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
 
                                 Catch ex As Exception
                                     Err.Clear()
@@ -258,7 +262,7 @@ Partial Module Module2_3
                                     End If
                                     ' Example for Thursday: with the adjusted opening at 09:45 and
                                     ' the closing at 13:00, a check at 13:10 makes cie < hoy true.
-                                    If IsDBNull(rs.Fields("jue_ap1").Value) Or Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
+                                    If IsDBNull(rs.Fields("jue_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
 
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
@@ -277,6 +281,7 @@ Partial Module Module2_3
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     ' The logged text carries the account and partition so that a
@@ -310,7 +315,7 @@ Partial Module Module2_3
                                     End If
                                     ' When the Friday window test reports outside, the result
                                     ' becomes True unless the second-shift deferral applies.
-                                    If IsDBNull(rs.Fields("vie_ap1").Value) Or Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
+                                    If IsDBNull(rs.Fields("vie_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
 
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
@@ -329,6 +334,7 @@ Partial Module Module2_3
                                         Exit Function
 
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - Fuerta Apert - activo 1 - dia 5 - " & cuenta_m3 & " -  num_part: " & num_part_m3)
@@ -360,7 +366,7 @@ Partial Module Module2_3
                                     End If
                                     ' Saturday outside test, identical in form to the weekday
                                     ' tests.
-                                    If IsDBNull(rs.Fields("sab_ap1").Value) Or Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
+                                    If IsDBNull(rs.Fields("sab_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
 
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
@@ -379,6 +385,7 @@ Partial Module Module2_3
                                         Exit Function
 
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - Fuerta Apert - activo 1 - dia 6 - " & cuenta_m3 & " -  num_part: " & num_part_m3)
@@ -409,7 +416,7 @@ Partial Module Module2_3
                                     End If
                                     ' The Sunday outside test. True is returned here unless the
                                     ' shift-2 deferral below applies.
-                                    If IsDBNull(rs.Fields("dom_ap1").Value) Or Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
+                                    If IsDBNull(rs.Fields("dom_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
 
                                         If Not IsDBNull(rs.Fields("activo2").Value) Then
                                             If rs.Fields("activo2").Value.ToString = "True" Then
@@ -428,6 +435,7 @@ Partial Module Module2_3
                                         Exit Function
 
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     ' The logged tag uses the day number 7, matching dia_num for
@@ -439,11 +447,18 @@ Partial Module Module2_3
                         End If
                     End If
 
+                    ' A time inside today's first shift is inside hours; the second shift is not
+                    ' consulted.
+                    If dentro1 Then
+                        rs.Close()
+                        rs = Nothing
+                        Exit Function
+                    End If
 
                     ' Second shift. This block is reached whenever the first-shift block did not
-                    ' return: shift 1 disabled, the time inside shift 1, a deferral by Exit Try,
-                    ' or a logged error. ap and cie still hold any first-shift values, so a null
-                    ' or midnight second-shift field leaves the earlier value in place.
+                    ' return: shift 1 disabled, a deferral by Exit Try, or a logged error. ap and
+                    ' cie still hold any first-shift values, so a null or midnight second-shift
+                    ' field leaves the earlier value in place.
                     If Not IsDBNull(rs.Fields("activo2").Value) Then
                         If rs.Fields("activo2").Value.ToString = "True" Then
 
@@ -479,7 +494,7 @@ Partial Module Module2_3
                                     ' here returns True directly. Example: with the second shift
                                     ' from 15:00 to 20:00, a check at 14:00 makes ap > hoy true
                                     ' and returns True.
-                                    If IsDBNull(rs.Fields("lun_ap2").Value) Or Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
+                                    If IsDBNull(rs.Fields("lun_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
 
                                         ' The recordset is released before Exit Function, which
                                         ' bypasses the cleanup at the end of the method.
@@ -525,7 +540,7 @@ Partial Module Module2_3
                                     End If
                                     ' The Tuesday second-shift outside test returns True without
                                     ' checking any further shift.
-                                    If IsDBNull(rs.Fields("mar_ap2").Value) Or Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
+                                    If IsDBNull(rs.Fields("mar_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
 
 
                                         rs.Close()
@@ -568,7 +583,7 @@ Partial Module Module2_3
                                     End If
                                     ' With no second opening time stored, this test reports
                                     ' outside for the whole day.
-                                    If IsDBNull(rs.Fields("mie_ap2").Value) Or Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
+                                    If IsDBNull(rs.Fields("mie_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
 
                                         rs.Close()
                                         rs = Nothing
@@ -610,7 +625,7 @@ Partial Module Module2_3
                                     End If
                                     ' Thursday second-shift outside test. Inside the window,
                                     ' control falls through to the False result.
-                                    If IsDBNull(rs.Fields("jue_ap2").Value) Or Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
+                                    If IsDBNull(rs.Fields("jue_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
 
                                         rs.Close()
                                         rs = Nothing
@@ -650,7 +665,7 @@ Partial Module Module2_3
                                     End If
                                     ' Friday second-shift outside test, with the same rule as the
                                     ' other days.
-                                    If IsDBNull(rs.Fields("vie_ap2").Value) Or Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
+                                    If IsDBNull(rs.Fields("vie_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
 
                                         rs.Close()
                                         rs = Nothing
@@ -689,7 +704,7 @@ Partial Module Module2_3
                                         End If
                                     End If
                                     ' Saturday second-shift outside test.
-                                    If IsDBNull(rs.Fields("sab_ap2").Value) Or Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
+                                    If IsDBNull(rs.Fields("sab_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
 
                                         rs.Close()
                                         rs = Nothing
@@ -730,7 +745,7 @@ Partial Module Module2_3
                                     End If
                                     ' Sunday second-shift outside test. This is the last point at
                                     ' which True can be returned.
-                                    If IsDBNull(rs.Fields("dom_ap2").Value) Or Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
+                                    If IsDBNull(rs.Fields("dom_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap > hoy Or cie < hoy Then
 
 
                                         rs.Close()

@@ -36,6 +36,7 @@ Module Module2_3
                     ' after 00:00:00, so a day with no closing time counts as outside.
                     Dim horaEntradaActivo1 As DateTime = Nothing
                     Dim horaSalidaActivo1 As DateTime = Nothing
+                    Dim dentro1 As Boolean = False
                     ' A null activo1 skips the first-shift checks and goes straight to the
                     ' second-shift checks at label1.
                     If Not IsDBNull(rsHor.Fields("activo1").Value) Then
@@ -101,6 +102,7 @@ Module Module2_3
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     ' The error is logged with its shift and day number and is
                                     ' not rethrown. The checks continue at label1.
@@ -141,6 +143,7 @@ Module Module2_3
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - Fuerta Apert - activo 1 - dia 2 - " & cuenta_m3 & " -  num_part: " & num_part_m3)
@@ -179,6 +182,7 @@ Module Module2_3
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - Fuerta Apert - activo 1 - dia 3 - " & cuenta_m3 & " -  num_part: " & num_part_m3)
@@ -217,6 +221,7 @@ Module Module2_3
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - Fuerta Apert - activo 1 - dia 4 - " & cuenta_m3 & " -  num_part: " & num_part_m3)
@@ -255,6 +260,7 @@ Module Module2_3
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - Fuerta Apert - activo 1 - dia 5 - " & cuenta_m3 & " -  num_part: " & num_part_m3)
@@ -293,6 +299,7 @@ Module Module2_3
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - Fuerta Apert - activo 1 - dia 6 - " & cuenta_m3 & " -  num_part: " & num_part_m3)
@@ -331,6 +338,7 @@ Module Module2_3
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - Fuerta Apert - activo 1- dia 7 - " & cuenta_m3 & " -  num_part: " & num_part_m3)
@@ -338,8 +346,15 @@ Module Module2_3
                             End If
                         End If
                     End If
+                    ' Now inside today's first shift is inside hours; the second shift is not
+                    ' consulted.
+                    If dentro1 Then
+                        rsHor.Close()
+                        rsHor = Nothing
+                        Exit Function
+                    End If
 ' This point is reached by the GoTo after the first closing. It is also reached by falling through
-' whenever the first-shift checks do not return, including when activo1 is null or not "True".
+' when activo1 is null or not "True", or after a first-shift check logged an error.
 label1:
                     ' Only the exact text "True" in activo2 enables the second-shift checks.
                     ' Otherwise the result stays False.

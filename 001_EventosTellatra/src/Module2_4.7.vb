@@ -71,6 +71,7 @@ Module Module2_4
                     ' any time after 00:00:00, so it counts as "after closing".
                     Dim cal_start_u1 As DateTime = Nothing
                     Dim cal_end_u1 As DateTime = Nothing
+                    Dim dentro1 As Boolean = False
 
 
                     ' Band 1 runs only when activo1 is not null and its text is exactly "True",
@@ -123,7 +124,7 @@ Module Module2_4
                                     ' meets start > now; 13:00:00 meets neither test; 13:00:01
                                     ' meets end < now.
                                     If IsDBNull(rs.Fields("lun_ap1").Value) _
-                                    Or Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
+                                    OrElse Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
                                     Or cal_start_u1 > hora_after _
                                     Or cal_end_u1 < hora_after Then
 
@@ -171,6 +172,8 @@ Module Module2_4
                                             rs = Nothing
                                             Exit Function
                                         End If
+                                    Else
+                                        dentro1 = True
                                     End If
                                 Catch ex As Exception
                                     Err.Clear()
@@ -215,7 +218,7 @@ Module Module2_4
                                     ' This is the same three-way "outside band 1" test as the dia
                                     ' 1 block, applied to the mar values.
                                     If IsDBNull(rs.Fields("mar_ap1").Value) _
-                                    Or Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
+                                    OrElse Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
                                     Or cal_start_u1 > hora_after _
                                     Or cal_end_u1 < hora_after Then
 
@@ -255,6 +258,8 @@ Module Module2_4
                                             rs = Nothing
                                             Exit Function
                                         End If
+                                    Else
+                                        dentro1 = True
                                     End If
                                 Catch ex As Exception
                                     Err.Clear()
@@ -293,7 +298,7 @@ Module Module2_4
                                     ' 07:29:59 gives True, 12:00 gives no return here, and
                                     ' 18:00:01 gives True.
                                     If IsDBNull(rs.Fields("mie_ap1").Value) _
-                                    Or Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
+                                    OrElse Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
                                     Or cal_start_u1 > hora_after _
                                     Or cal_end_u1 < hora_after Then
 
@@ -329,6 +334,8 @@ Module Module2_4
                                             rs = Nothing
                                             Exit Function
                                         End If
+                                    Else
+                                        dentro1 = True
                                     End If
                                 Catch ex As Exception
                                     Err.Clear()
@@ -369,7 +376,7 @@ Module Module2_4
                                     ' Example: jue_ap1 00:00 means no opening on this day, so the
                                     ' test is met whatever the time.
                                     If IsDBNull(rs.Fields("jue_ap1").Value) _
-                                    Or Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
+                                    OrElse Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
                                     Or cal_start_u1 > hora_after _
                                     Or cal_end_u1 < hora_after Then
 
@@ -404,6 +411,8 @@ Module Module2_4
                                             rs = Nothing
                                             Exit Function
                                         End If
+                                    Else
+                                        dentro1 = True
                                     End If
                                 Catch ex As Exception
                                     Err.Clear()
@@ -443,7 +452,7 @@ Module Module2_4
                                     ' passes to band 2. At 07:45 the test is met through start >
                                     ' now and the result is True.
                                     If IsDBNull(rs.Fields("vie_ap1").Value) _
-                                    Or Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
+                                    OrElse Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
                                     Or cal_start_u1 > hora_after _
                                     Or cal_end_u1 < hora_after Then
 
@@ -477,6 +486,8 @@ Module Module2_4
                                             rs = Nothing
                                             Exit Function
                                         End If
+                                    Else
+                                        dentro1 = True
                                     End If
                                 Catch ex As Exception
                                     Err.Clear()
@@ -513,7 +524,7 @@ Module Module2_4
                                     ' This is the same outside test as the other days, applied to
                                     ' the sab values.
                                     If IsDBNull(rs.Fields("sab_ap1").Value) _
-                                    Or Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
+                                    OrElse Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
                                     Or cal_start_u1 > hora_after _
                                     Or cal_end_u1 < hora_after Then
 
@@ -548,6 +559,8 @@ Module Module2_4
                                             rs = Nothing
                                             Exit Function
                                         End If
+                                    Else
+                                        dentro1 = True
                                     End If
                                 Catch ex As Exception
                                     Err.Clear()
@@ -584,7 +597,7 @@ Module Module2_4
                                     ' The result is True at 09:00 and at 15:00, and there is no
                                     ' return here at 11:00.
                                     If IsDBNull(rs.Fields("dom_ap1").Value) _
-                                    Or Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
+                                    OrElse Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
                                     Or cal_start_u1 > hora_after _
                                     Or cal_end_u1 < hora_after Then
 
@@ -618,6 +631,8 @@ Module Module2_4
                                             rs = Nothing
                                             Exit Function
                                         End If
+                                    Else
+                                        dentro1 = True
                                     End If
                                 Catch ex As Exception
                                     Err.Clear()
@@ -627,6 +642,12 @@ Module Module2_4
                                 End Try
                             End If
                         End If
+                    End If
+                    ' Now inside today's band 1 is inside hours, so band 2 is not consulted.
+                    If dentro1 Then
+                        rs.Close()
+                        rs = Nothing
+                        Exit Function
                     End If
                     ' The band 2 section runs whenever activo2's text is exactly "True" and band 1
                     ' did not already return. This covers the cases where band 1 was off, where it
@@ -671,7 +692,7 @@ Module Module2_4
                                     ' here and ends with False, and 19:30 returns True through end
                                     ' < now.
                                     If IsDBNull(rs.Fields("lun_ap2").Value) _
-                                    Or Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
+                                    OrElse Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
                                     Or cal_start_u1 > hora_after _
                                     Or cal_end_u1 < hora_after Then
 
@@ -718,7 +739,7 @@ Module Module2_4
 
                                     ' Being outside band 2 is final here and returns True.
                                     If IsDBNull(rs.Fields("mar_ap2").Value) _
-                                    Or Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
+                                    OrElse Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
                                     Or cal_start_u1 > hora_after _
                                     Or cal_end_u1 < hora_after Then
 
@@ -763,7 +784,7 @@ Module Module2_4
                                     ' Example: mie_ap2 16:00 and mie_ci2 20:00. The result is True
                                     ' at 15:59 and at 20:00:01, while 18:00 ends with False.
                                     If IsDBNull(rs.Fields("mie_ap2").Value) _
-                                    Or Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
+                                    OrElse Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
                                     Or cal_start_u1 > hora_after _
                                     Or cal_end_u1 < hora_after Then
 
@@ -807,7 +828,7 @@ Module Module2_4
                                     ' This is the same strict outside test as band 1, but here it
                                     ' returns True directly.
                                     If IsDBNull(rs.Fields("jue_ap2").Value) _
-                                    Or Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
+                                    OrElse Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
                                     Or cal_start_u1 > hora_after _
                                     Or cal_end_u1 < hora_after Then
 
@@ -851,7 +872,7 @@ Module Module2_4
                                     ' A midnight vie_ap2 makes this test pass whatever the time,
                                     ' so the result is True.
                                     If IsDBNull(rs.Fields("vie_ap2").Value) _
-                                    Or Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
+                                    OrElse Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
                                     Or cal_start_u1 > hora_after _
                                     Or cal_end_u1 < hora_after Then
 
@@ -895,7 +916,7 @@ Module Module2_4
                                     ' Being outside band 2 returns True. Being inside falls
                                     ' through to the final False.
                                     If IsDBNull(rs.Fields("sab_ap2").Value) _
-                                    Or Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
+                                    OrElse Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
                                     Or cal_start_u1 > hora_after _
                                     Or cal_end_u1 < hora_after Then
 
@@ -939,7 +960,7 @@ Module Module2_4
                                     ' This is the same final outside test, applied to the dom band
                                     ' 2 values.
                                     If IsDBNull(rs.Fields("dom_ap2").Value) _
-                                    Or Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
+                                    OrElse Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") _
                                     Or cal_start_u1 > hora_after _
                                     Or cal_end_u1 < hora_after Then
 

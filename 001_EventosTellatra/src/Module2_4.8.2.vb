@@ -33,6 +33,7 @@ TOmar_Dbs_fuera_apert:
                     ' leaves hora_ap at 00:00:00, which is never greater than hora_ac.
                     Dim hora_ap As Date = Nothing
                     Dim hora_ci As Date = Nothing
+                    Dim dentro1 As Boolean = False
                     ' The flag is compared by its text, so only a value whose string form is
                     ' exactly "True" enables shift 1. A null or any other value skips straight to
                     ' the second-shift label.
@@ -63,10 +64,9 @@ TOmar_Dbs_fuera_apert:
                                 ' event at 13:10 gives hora_ci < hora_ac and is outside. A shift
                                 ' whose closing time is earlier than its opening time, such as
                                 ' 22:00 to 06:00, makes one of the two comparisons true at every
-                                ' moment. Or evaluates every operand, so the Parse on the opening
-                                ' field still runs when that field is null, and any exception
-                                ' there goes to the Catch below.
-                                If IsDBNull(dbs_fuera_apert.Fields("lun_ap1").Value) = True Or Format(DateTime.Parse(dbs_fuera_apert.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
+                                ' moment. OrElse stops at a null opening field, so the Parse on
+                                ' it does not run.
+                                If IsDBNull(dbs_fuera_apert.Fields("lun_ap1").Value) = True OrElse Format(DateTime.Parse(dbs_fuera_apert.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
                                     If IsDBNull(dbs_fuera_apert.Fields("activo2").Value) = False AndAlso dbs_fuera_apert.Fields("activo2").Value.ToString = "True" Then
                                         ' Only an event after the first shift's close is handed to
                                         ' the second shift. An event before the first shift opens
@@ -83,6 +83,7 @@ TOmar_Dbs_fuera_apert:
                                     dbs_fuera_apert = Nothing
                                     Return True
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 ' A failure while reading this day's shift-1 fields is logged with
                                 ' the shift and day numbers and does not return True. Control goes
@@ -104,7 +105,7 @@ TOmar_Dbs_fuera_apert:
                                 If IsDBNull(dbs_fuera_apert.Fields("mar_ci1").Value) = False AndAlso Format(DateTime.Parse(dbs_fuera_apert.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(dbs_fuera_apert.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(dbs_fuera_apert.Fields("mar_ap1").Value) = True Or Format(DateTime.Parse(dbs_fuera_apert.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
+                                If IsDBNull(dbs_fuera_apert.Fields("mar_ap1").Value) = True OrElse Format(DateTime.Parse(dbs_fuera_apert.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
                                     If IsDBNull(dbs_fuera_apert.Fields("activo2").Value) = False AndAlso dbs_fuera_apert.Fields("activo2").Value.ToString = "True" Then
                                         If hora_ci < hora_ac Then
                                             GoTo almacena_380_lunes_activo_2
@@ -114,6 +115,7 @@ TOmar_Dbs_fuera_apert:
                                     dbs_fuera_apert = Nothing
                                     Return True
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servicio Eventos - Module2.4 - Fuerta Apert - activo 1 - dia 2 - " & cuenta_m4 & " -  num_part: " & num_part_m4)
@@ -132,7 +134,7 @@ TOmar_Dbs_fuera_apert:
                                 If IsDBNull(dbs_fuera_apert.Fields("mie_ci1").Value) = False AndAlso dbs_fuera_apert.Fields("mie_ci1").Value.ToString <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(dbs_fuera_apert.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(dbs_fuera_apert.Fields("mie_ap1").Value) = True Or Format(DateTime.Parse(dbs_fuera_apert.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
+                                If IsDBNull(dbs_fuera_apert.Fields("mie_ap1").Value) = True OrElse Format(DateTime.Parse(dbs_fuera_apert.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
                                     If IsDBNull(dbs_fuera_apert.Fields("activo2").Value) = False AndAlso dbs_fuera_apert.Fields("activo2").Value.ToString = "True" Then
                                         If hora_ci < hora_ac Then
                                             GoTo almacena_380_lunes_activo_2
@@ -142,6 +144,7 @@ TOmar_Dbs_fuera_apert:
                                     dbs_fuera_apert = Nothing
                                     Return True
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servicio Eventos - Module2.4 - Fuerta Apert - activo 1 - dia 3 - " & cuenta_m4 & " -  num_part: " & num_part_m4)
@@ -160,7 +163,7 @@ TOmar_Dbs_fuera_apert:
                                 If IsDBNull(dbs_fuera_apert.Fields("jue_ci1").Value) = False AndAlso Format(DateTime.Parse(dbs_fuera_apert.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(dbs_fuera_apert.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(dbs_fuera_apert.Fields("jue_ap1").Value) = True Or Format(DateTime.Parse(dbs_fuera_apert.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
+                                If IsDBNull(dbs_fuera_apert.Fields("jue_ap1").Value) = True OrElse Format(DateTime.Parse(dbs_fuera_apert.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
                                     If IsDBNull(dbs_fuera_apert.Fields("activo2").Value) = False AndAlso dbs_fuera_apert.Fields("activo2").Value.ToString = "True" Then
                                         If hora_ci < hora_ac Then
                                             GoTo almacena_380_lunes_activo_2
@@ -170,6 +173,7 @@ TOmar_Dbs_fuera_apert:
                                     dbs_fuera_apert = Nothing
                                     Return True
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servicio Eventos - Module2.4 - Fuerta Apert - activo 1 - dia 4 - " & cuenta_m4 & " -  num_part: " & num_part_m4)
@@ -188,7 +192,7 @@ TOmar_Dbs_fuera_apert:
                                 If IsDBNull(dbs_fuera_apert.Fields("vie_ci1").Value) = False AndAlso Format(DateTime.Parse(dbs_fuera_apert.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(dbs_fuera_apert.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(dbs_fuera_apert.Fields("vie_ap1").Value) = True Or Format(DateTime.Parse(dbs_fuera_apert.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
+                                If IsDBNull(dbs_fuera_apert.Fields("vie_ap1").Value) = True OrElse Format(DateTime.Parse(dbs_fuera_apert.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
                                     If IsDBNull(dbs_fuera_apert.Fields("activo2").Value) = False AndAlso dbs_fuera_apert.Fields("activo2").Value.ToString = "True" Then
                                         If hora_ci < hora_ac Then
                                             GoTo almacena_380_lunes_activo_2
@@ -198,6 +202,7 @@ TOmar_Dbs_fuera_apert:
                                     dbs_fuera_apert = Nothing
                                     Return True
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servicio Eventos - Module2.4 - Fuerta Apert - activo 1 - dia 5 - " & cuenta_m4 & " -  num_part: " & num_part_m4)
@@ -216,7 +221,7 @@ TOmar_Dbs_fuera_apert:
                                 If IsDBNull(dbs_fuera_apert.Fields("sab_ci1").Value) = False AndAlso Format(DateTime.Parse(dbs_fuera_apert.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(dbs_fuera_apert.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(dbs_fuera_apert.Fields("sab_ap1").Value) = True Or Format(DateTime.Parse(dbs_fuera_apert.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
+                                If IsDBNull(dbs_fuera_apert.Fields("sab_ap1").Value) = True OrElse Format(DateTime.Parse(dbs_fuera_apert.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
                                     If IsDBNull(dbs_fuera_apert.Fields("activo2").Value) = False AndAlso dbs_fuera_apert.Fields("activo2").Value.ToString = "True" Then
                                         If hora_ci < hora_ac Then
                                             GoTo almacena_380_lunes_activo_2
@@ -226,6 +231,7 @@ TOmar_Dbs_fuera_apert:
                                     dbs_fuera_apert = Nothing
                                     Return True
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servicio Eventos - Module2.4 - Fuerta Apert - activo 1 - dia 6 - " & cuenta_m4 & " -  num_part: " & num_part_m4)
@@ -244,7 +250,7 @@ TOmar_Dbs_fuera_apert:
                                 If IsDBNull(dbs_fuera_apert.Fields("dom_ci1").Value) = False AndAlso Format(DateTime.Parse(dbs_fuera_apert.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(dbs_fuera_apert.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(dbs_fuera_apert.Fields("dom_ap1").Value) = True Or Format(DateTime.Parse(dbs_fuera_apert.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
+                                If IsDBNull(dbs_fuera_apert.Fields("dom_ap1").Value) = True OrElse Format(DateTime.Parse(dbs_fuera_apert.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
                                     If IsDBNull(dbs_fuera_apert.Fields("activo2").Value) = False AndAlso dbs_fuera_apert.Fields("activo2").Value.ToString = "True" Then
                                         If hora_ci < hora_ac Then
                                             GoTo almacena_380_lunes_activo_2
@@ -254,14 +260,23 @@ TOmar_Dbs_fuera_apert:
                                     dbs_fuera_apert = Nothing
                                     Return True
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servicio Eventos - Module2.4 - Fuerta Apert - activo 1- dia 7 - " & cuenta_m4 & " -  num_part: " & num_part_m4)
                             End Try
                         End If
                     End If
+                    ' Now inside today's first shift is inside hours; the second shift is not
+                    ' consulted.
+                    If dentro1 Then
+                        dbs_fuera_apert.Close()
+                        dbs_fuera_apert = Nothing
+                        Return False
+                    End If
 
-' Reached by the GoTo from any day's shift-1 block, or by continuing past the shift-1 blocks.
+' Reached by the GoTo from any day's shift-1 block, or by continuing past the shift-1 blocks when
+' shift 1 is off or its check failed.
 almacena_380_lunes_activo_2:
 
                     ' Second shift. hora_ap and hora_ci are not reset before this point, so a
@@ -286,7 +301,7 @@ almacena_380_lunes_activo_2:
                                 End If
                                 ' There is no third shift, so being outside shift 2 means outside
                                 ' hours.
-                                If IsDBNull(dbs_fuera_apert.Fields("lun_ap2").Value) = True Or Format(DateTime.Parse(dbs_fuera_apert.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
+                                If IsDBNull(dbs_fuera_apert.Fields("lun_ap2").Value) = True OrElse Format(DateTime.Parse(dbs_fuera_apert.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
                                     dbs_fuera_apert.Close()
                                     dbs_fuera_apert = Nothing
                                     Return True
@@ -310,7 +325,7 @@ almacena_380_lunes_activo_2:
                                 If IsDBNull(dbs_fuera_apert.Fields("mar_ci2").Value) = False AndAlso Format(DateTime.Parse(dbs_fuera_apert.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(dbs_fuera_apert.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(dbs_fuera_apert.Fields("mar_ap2").Value) = True Or Format(DateTime.Parse(dbs_fuera_apert.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
+                                If IsDBNull(dbs_fuera_apert.Fields("mar_ap2").Value) = True OrElse Format(DateTime.Parse(dbs_fuera_apert.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
                                     dbs_fuera_apert.Close()
                                     dbs_fuera_apert = Nothing
                                     Return True
@@ -332,7 +347,7 @@ almacena_380_lunes_activo_2:
                                 If IsDBNull(dbs_fuera_apert.Fields("mie_ci2").Value) = False AndAlso Format(DateTime.Parse(dbs_fuera_apert.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(dbs_fuera_apert.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(dbs_fuera_apert.Fields("mie_ap2").Value) = True Or Format(DateTime.Parse(dbs_fuera_apert.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
+                                If IsDBNull(dbs_fuera_apert.Fields("mie_ap2").Value) = True OrElse Format(DateTime.Parse(dbs_fuera_apert.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
                                     dbs_fuera_apert.Close()
                                     dbs_fuera_apert = Nothing
                                     Return True
@@ -354,7 +369,7 @@ almacena_380_lunes_activo_2:
                                 If IsDBNull(dbs_fuera_apert.Fields("jue_ci2").Value) = False AndAlso Format(DateTime.Parse(dbs_fuera_apert.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(dbs_fuera_apert.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(dbs_fuera_apert.Fields("jue_ap2").Value) = True Or Format(DateTime.Parse(dbs_fuera_apert.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
+                                If IsDBNull(dbs_fuera_apert.Fields("jue_ap2").Value) = True OrElse Format(DateTime.Parse(dbs_fuera_apert.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
                                     dbs_fuera_apert.Close()
                                     dbs_fuera_apert = Nothing
                                     Return True
@@ -376,7 +391,7 @@ almacena_380_lunes_activo_2:
                                 If IsDBNull(dbs_fuera_apert.Fields("vie_ci2").Value) = False AndAlso Format(DateTime.Parse(dbs_fuera_apert.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(dbs_fuera_apert.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(dbs_fuera_apert.Fields("vie_ap2").Value) = True Or Format(DateTime.Parse(dbs_fuera_apert.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
+                                If IsDBNull(dbs_fuera_apert.Fields("vie_ap2").Value) = True OrElse Format(DateTime.Parse(dbs_fuera_apert.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
                                     dbs_fuera_apert.Close()
                                     dbs_fuera_apert = Nothing
                                     Return True
@@ -398,7 +413,7 @@ almacena_380_lunes_activo_2:
                                 If IsDBNull(dbs_fuera_apert.Fields("sab_ci2").Value) = False AndAlso Format(DateTime.Parse(dbs_fuera_apert.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(dbs_fuera_apert.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(dbs_fuera_apert.Fields("sab_ap2").Value) = True Or Format(DateTime.Parse(dbs_fuera_apert.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
+                                If IsDBNull(dbs_fuera_apert.Fields("sab_ap2").Value) = True OrElse Format(DateTime.Parse(dbs_fuera_apert.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
                                     dbs_fuera_apert.Close()
                                     dbs_fuera_apert = Nothing
                                     Return True
@@ -420,7 +435,7 @@ almacena_380_lunes_activo_2:
                                 If IsDBNull(dbs_fuera_apert.Fields("dom_ci2").Value) = False AndAlso Format(DateTime.Parse(dbs_fuera_apert.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(dbs_fuera_apert.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(dbs_fuera_apert.Fields("dom_ap2").Value) = True Or Format(DateTime.Parse(dbs_fuera_apert.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
+                                If IsDBNull(dbs_fuera_apert.Fields("dom_ap2").Value) = True OrElse Format(DateTime.Parse(dbs_fuera_apert.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap > hora_ac Or hora_ci < hora_ac Then
                                     dbs_fuera_apert.Close()
                                     dbs_fuera_apert = Nothing
                                     Return True

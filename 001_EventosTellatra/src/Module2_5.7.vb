@@ -58,6 +58,7 @@ Partial Module Module2_5
                     ' time after midnight satisfies fin < hora_actual.
                     Dim inicio As DateTime = Nothing
                     Dim fin As DateTime = Nothing
+                    Dim dentro1 As Boolean = False
                     ' The first window is evaluated only when activo1 is present and its text is
                     ' exactly "True". A null, "False" or any other text skips straight to the
                     ' second-window section at the label.
@@ -119,6 +120,7 @@ Partial Module Module2_5
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
 
 
                                 Catch ex As Exception
@@ -168,6 +170,7 @@ Partial Module Module2_5
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
 
 
                                 Catch ex As Exception
@@ -216,6 +219,7 @@ Partial Module Module2_5
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     ' The error is logged and the Wednesday check is abandoned. If
                                     ' inicio or fin were already set, they keep their values for
@@ -265,6 +269,7 @@ Partial Module Module2_5
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     ' The failure is logged with "dia 4" and evaluation continues
                                     ' at the second-window label.
@@ -309,6 +314,7 @@ Partial Module Module2_5
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
 
                                 Catch ex As Exception
                                     ' Friday errors are logged and do not stop the function.
@@ -357,6 +363,7 @@ Partial Module Module2_5
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
 
                                 Catch ex As Exception
                                     ' Saturday failures are logged with "dia 6".
@@ -402,6 +409,7 @@ Partial Module Module2_5
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
 
                                 Catch ex As Exception
                                     ' Sunday failures are logged and execution continues to the
@@ -412,8 +420,15 @@ Partial Module Module2_5
                             End If
                         End If
                     End If
+                    ' A time inside today's first window is inside schedule; the second window is
+                    ' not consulted.
+                    If dentro1 Then
+                        rs3.Close()
+                        rs3 = Nothing
+                        Exit Function
+                    End If
 ' Reached by the GoTo from a first-window test, or by falling through once the first-window
-' section ends. inicio and fin still hold whatever the first window assigned, and a second-window
+' section ends with the first window off or its check failed. inicio and fin still hold whatever the first window assigned, and a second-window
 ' column that is null or midnight leaves them unchanged.
 evalua_seg_activo:
                     ' The second window is evaluated only when activo2 is present and its text is

@@ -43,6 +43,7 @@ Partial Module Module2_5
                     ' Likewise, a close that is never assigned stays at 00:00:00, so every later
                     ' time is past it.
                     Dim hora_final As DateTime = Nothing
+                    Dim dentro1 As Boolean = False
 
                     ' activo1 is compared as text and must render exactly as "True", as a Boolean
                     ' field does. Any other value, null included, skips schedule 1 entirely.
@@ -73,7 +74,7 @@ Partial Module Module2_5
                                 ' at 00:00:00, so any moment after midnight meets the last test.
                                 ' For example, with opening 08:00, no close and a current time of
                                 ' 10:00, the day is outside.
-                                If (IsDBNull(rs_m5.Fields("lun_ap1").Value) = True Or Format(DateTime.Parse(rs_m5.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
+                                If (IsDBNull(rs_m5.Fields("lun_ap1").Value) = True OrElse Format(DateTime.Parse(rs_m5.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
                                     'Si cierre Temporal 2 esta activo y es mayor al cierre temporal 1, continuo al activo 2, sino salgo
                                     If (IsDBNull(rs_m5.Fields("activo2").Value) = False) AndAlso rs_m5.Fields("activo2").Value.ToString = "True" AndAlso hora_final < hora_local_server Then
                                         Exit Try
@@ -84,6 +85,7 @@ Partial Module Module2_5
                                         fuera_apert = True : Exit Function
                                     End If
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 ' A field or parse failure for this day is logged and swallowed,
                                 ' and this block returns nothing. Processing goes on to schedule
@@ -110,7 +112,7 @@ Partial Module Module2_5
                                 If (IsDBNull(rs_m5.Fields("mar_ci1").Value) = False) AndAlso Format(DateTime.Parse(rs_m5.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_final = Format(DateTime.Parse(rs_m5.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If (IsDBNull(rs_m5.Fields("mar_ap1").Value) = True Or Format(DateTime.Parse(rs_m5.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
+                                If (IsDBNull(rs_m5.Fields("mar_ap1").Value) = True OrElse Format(DateTime.Parse(rs_m5.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
                                     'Si cierre Temporal 2 esta activo y es mayor al cierre temporal 1, continuo al activo 2, sino salgo
                                     If (IsDBNull(rs_m5.Fields("activo2").Value) = False) AndAlso rs_m5.Fields("activo2").Value.ToString = "True" AndAlso hora_final < hora_local_server Then
                                         Exit Try
@@ -119,6 +121,7 @@ Partial Module Module2_5
                                         fuera_apert = True : Exit Function
                                     End If
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - Fuerta Apert - activo 1 - dia 2 - " & cuenta_m5 & " -  num_part: " & num_part_m5)
@@ -138,7 +141,7 @@ Partial Module Module2_5
                                 If (IsDBNull(rs_m5.Fields("mie_ci1").Value) = False) AndAlso Format(DateTime.Parse(rs_m5.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_final = Format(DateTime.Parse(rs_m5.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If (IsDBNull(rs_m5.Fields("mie_ap1").Value) = True Or Format(DateTime.Parse(rs_m5.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
+                                If (IsDBNull(rs_m5.Fields("mie_ap1").Value) = True OrElse Format(DateTime.Parse(rs_m5.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
                                     'Si cierre Temporal 2 esta activo y es mayor al cierre temporal 1, continuo al activo 2, sino salgo
                                     If (IsDBNull(rs_m5.Fields("activo2").Value) = False) AndAlso rs_m5.Fields("activo2").Value.ToString = "True" AndAlso hora_final < hora_local_server Then
                                         Exit Try
@@ -147,6 +150,7 @@ Partial Module Module2_5
                                         fuera_apert = True : Exit Function
                                     End If
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - Fuerta Apert - activo 1 - dia 3 - " & cuenta_m5 & " -  num_part: " & num_part_m5)
@@ -166,7 +170,7 @@ Partial Module Module2_5
                                 If (IsDBNull(rs_m5.Fields("jue_ci1").Value) = False) AndAlso Format(DateTime.Parse(rs_m5.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_final = Format(DateTime.Parse(rs_m5.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If (IsDBNull(rs_m5.Fields("jue_ap1").Value) = True Or Format(DateTime.Parse(rs_m5.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
+                                If (IsDBNull(rs_m5.Fields("jue_ap1").Value) = True OrElse Format(DateTime.Parse(rs_m5.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
                                     'Si cierre Temporal 2 esta activo y es mayor al cierre temporal 1, continuo al activo 2, sino salgo
                                     If (IsDBNull(rs_m5.Fields("activo2").Value) = False) AndAlso rs_m5.Fields("activo2").Value.ToString = "True" AndAlso hora_final < hora_local_server Then
                                         Exit Try
@@ -175,6 +179,7 @@ Partial Module Module2_5
                                         fuera_apert = True : Exit Function
                                     End If
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - Fuerta Apert - activo 1 - dia 4 - " & cuenta_m5 & " -  num_part: " & num_part_m5)
@@ -194,7 +199,7 @@ Partial Module Module2_5
                                 If (IsDBNull(rs_m5.Fields("vie_ci1").Value) = False) AndAlso Format(DateTime.Parse(rs_m5.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_final = Format(DateTime.Parse(rs_m5.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If (IsDBNull(rs_m5.Fields("vie_ap1").Value) = True Or Format(DateTime.Parse(rs_m5.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
+                                If (IsDBNull(rs_m5.Fields("vie_ap1").Value) = True OrElse Format(DateTime.Parse(rs_m5.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
                                     'Si cierre Temporal 2 esta activo y es mayor al cierre temporal 1, continuo al activo 2, sino salgo
                                     If (IsDBNull(rs_m5.Fields("activo2").Value) = False) AndAlso rs_m5.Fields("activo2").Value.ToString = "True" AndAlso hora_final < hora_local_server Then
                                         Exit Try
@@ -203,6 +208,7 @@ Partial Module Module2_5
                                         fuera_apert = True : Exit Function
                                     End If
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - Fuerta Apert - activo 1 - dia 5 - " & cuenta_m5 & " -  num_part: " & num_part_m5)
@@ -222,7 +228,7 @@ Partial Module Module2_5
                                 If (IsDBNull(rs_m5.Fields("sab_ci1").Value) = False) AndAlso Format(DateTime.Parse(rs_m5.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_final = Format(DateTime.Parse(rs_m5.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If (IsDBNull(rs_m5.Fields("sab_ap1").Value) = True Or Format(DateTime.Parse(rs_m5.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
+                                If (IsDBNull(rs_m5.Fields("sab_ap1").Value) = True OrElse Format(DateTime.Parse(rs_m5.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
                                     'Si cierre Temporal 2 esta activo y es mayor al cierre temporal 1, continuo al activo 2, sino salgo
                                     If (IsDBNull(rs_m5.Fields("activo2").Value) = False) AndAlso rs_m5.Fields("activo2").Value.ToString = "True" AndAlso hora_final < hora_local_server Then
                                         Exit Try
@@ -231,6 +237,7 @@ Partial Module Module2_5
                                         fuera_apert = True : Exit Function
                                     End If
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - Fuerta Apert - activo 1 - dia 6 - " & cuenta_m5 & " -  num_part: " & num_part_m5)
@@ -250,7 +257,7 @@ Partial Module Module2_5
                                 If (IsDBNull(rs_m5.Fields("dom_ci1").Value) = False) AndAlso Format(DateTime.Parse(rs_m5.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_final = Format(DateTime.Parse(rs_m5.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If (IsDBNull(rs_m5.Fields("dom_ap1").Value) = True Or Format(DateTime.Parse(rs_m5.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
+                                If (IsDBNull(rs_m5.Fields("dom_ap1").Value) = True OrElse Format(DateTime.Parse(rs_m5.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
                                     'Si cierre Temporal 2 esta activo y es mayor al cierre temporal 1, continuo al activo 2, sino salgo
                                     If (IsDBNull(rs_m5.Fields("activo2").Value) = False) AndAlso rs_m5.Fields("activo2").Value.ToString = "True" AndAlso hora_final < hora_local_server Then
                                         Exit Try
@@ -259,11 +266,17 @@ Partial Module Module2_5
                                         fuera_apert = True : Exit Function
                                     End If
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - Fuerta Apert - activo 1- dia 7 - " & cuenta_m5 & " -  num_part: " & num_part_m5)
                             End Try
                         End If
+                    End If
+                    ' A time inside today's schedule 1 is inside hours; schedule 2 is not consulted.
+                    If dentro1 Then
+                        rs_m5.Close() : rs_m5 = Nothing
+                        Exit Function
                     End If
 
                     'HORARIO 2
@@ -289,7 +302,7 @@ Partial Module Module2_5
                                 End If
                                 ' Unlike window 1, there is no Exit Try path here. A current time
                                 ' outside window 2 returns True at once.
-                                If (IsDBNull(rs_m5.Fields("lun_ap2").Value) = True Or Format(DateTime.Parse(rs_m5.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
+                                If (IsDBNull(rs_m5.Fields("lun_ap2").Value) = True OrElse Format(DateTime.Parse(rs_m5.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
                                     ' Closed before leaving, since Exit Function bypasses the
                                     ' cleanup after the outer Try.
                                     rs_m5.Close() : rs_m5 = Nothing
@@ -318,7 +331,7 @@ Partial Module Module2_5
                                 If (IsDBNull(rs_m5.Fields("mar_ci2").Value) = False) AndAlso Format(DateTime.Parse(rs_m5.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_final = Format(DateTime.Parse(rs_m5.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If (IsDBNull(rs_m5.Fields("mar_ap2").Value) = True Or Format(DateTime.Parse(rs_m5.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
+                                If (IsDBNull(rs_m5.Fields("mar_ap2").Value) = True OrElse Format(DateTime.Parse(rs_m5.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
                                     rs_m5.Close() : rs_m5 = Nothing
                                     fuera_apert = True : Exit Function
                                 End If
@@ -341,7 +354,7 @@ Partial Module Module2_5
                                 If (IsDBNull(rs_m5.Fields("mie_ci2").Value) = False) AndAlso Format(DateTime.Parse(rs_m5.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_final = Format(DateTime.Parse(rs_m5.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If (IsDBNull(rs_m5.Fields("mie_ap2").Value) = True Or Format(DateTime.Parse(rs_m5.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
+                                If (IsDBNull(rs_m5.Fields("mie_ap2").Value) = True OrElse Format(DateTime.Parse(rs_m5.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
                                     rs_m5.Close() : rs_m5 = Nothing
                                     fuera_apert = True : Exit Function
                                 End If
@@ -364,7 +377,7 @@ Partial Module Module2_5
                                 If (IsDBNull(rs_m5.Fields("jue_ci2").Value) = False) AndAlso Format(DateTime.Parse(rs_m5.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_final = Format(DateTime.Parse(rs_m5.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If (IsDBNull(rs_m5.Fields("jue_ap2").Value) = True Or Format(DateTime.Parse(rs_m5.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
+                                If (IsDBNull(rs_m5.Fields("jue_ap2").Value) = True OrElse Format(DateTime.Parse(rs_m5.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
                                     rs_m5.Close() : rs_m5 = Nothing
                                     fuera_apert = True : Exit Function
                                 End If
@@ -387,7 +400,7 @@ Partial Module Module2_5
                                 If (IsDBNull(rs_m5.Fields("vie_ci2").Value) = False) AndAlso Format(DateTime.Parse(rs_m5.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_final = Format(DateTime.Parse(rs_m5.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If (IsDBNull(rs_m5.Fields("vie_ap2").Value) = True Or Format(DateTime.Parse(rs_m5.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
+                                If (IsDBNull(rs_m5.Fields("vie_ap2").Value) = True OrElse Format(DateTime.Parse(rs_m5.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
                                     rs_m5.Close() : rs_m5 = Nothing
                                     fuera_apert = True : Exit Function
                                 End If
@@ -410,7 +423,7 @@ Partial Module Module2_5
                                 If (IsDBNull(rs_m5.Fields("sab_ci2").Value) = False) AndAlso Format(DateTime.Parse(rs_m5.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_final = Format(DateTime.Parse(rs_m5.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If (IsDBNull(rs_m5.Fields("sab_ap2").Value) = True Or Format(DateTime.Parse(rs_m5.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
+                                If (IsDBNull(rs_m5.Fields("sab_ap2").Value) = True OrElse Format(DateTime.Parse(rs_m5.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
                                     rs_m5.Close() : rs_m5 = Nothing
                                     fuera_apert = True : Exit Function
                                 End If
@@ -433,7 +446,7 @@ Partial Module Module2_5
                                 If (IsDBNull(rs_m5.Fields("dom_ci2").Value) = False) AndAlso Format(DateTime.Parse(rs_m5.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_final = Format(DateTime.Parse(rs_m5.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If (IsDBNull(rs_m5.Fields("dom_ap2").Value) = True Or Format(DateTime.Parse(rs_m5.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
+                                If (IsDBNull(rs_m5.Fields("dom_ap2").Value) = True OrElse Format(DateTime.Parse(rs_m5.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or hora_inicio > hora_local_server Or hora_final < hora_local_server Then
                                     rs_m5.Close() : rs_m5 = Nothing
                                     fuera_apert = True : Exit Function
                                 End If

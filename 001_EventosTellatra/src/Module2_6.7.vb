@@ -54,6 +54,7 @@ Partial Module Module2_6
                 ' set in shift 1 stays in force in shift 2 unless a shift-2 column overwrites it.
                 Dim fecha1 As Date = Nothing
                 Dim fecha2 As Date = Nothing
+                Dim dentro1 As Boolean = False
 
 
                 ' An exception that escapes the per-day handlers lands in this Try's Catch, is
@@ -116,7 +117,7 @@ Partial Module Module2_6
                                     ' are strict, so times equal to the opening or the closing
                                     ' count as inside. Example: with 09:00–13:00, 08:45 is outside
                                     ' and 13:00:00 is inside.
-                                    If IsDBNull(rst.Fields("lun_ap1").Value) = True Or Format(Date.Parse(rst.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
+                                    If IsDBNull(rst.Fields("lun_ap1").Value) = True OrElse Format(Date.Parse(rst.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
 
                                         ' Shift 1 alone would report outside, but when activo2 is
                                         ' "True" and the time is past the shift-1 close, the
@@ -147,6 +148,7 @@ Partial Module Module2_6
                                         GoTo terminar
 
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     ' A parse or field error in this day block is logged with the
                                     ' day number, account and partition. Execution then continues
@@ -194,7 +196,7 @@ Partial Module Module2_6
                                     ' Example: with 10:00–18:00 on Tuesday and no margin, 18:05 is
                                     ' outside because 18:00 is before 18:05, and 10:00 exactly is
                                     ' inside.
-                                    If IsDBNull(rst.Fields("mar_ap1").Value) = True Or Format(Date.Parse(rst.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
+                                    If IsDBNull(rst.Fields("mar_ap1").Value) = True OrElse Format(Date.Parse(rst.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
                                         If Not (IsDBNull(rst.Fields("activo2").Value)) Then
                                             If rst.Fields("activo2").Value.ToString = "True" Then
                                                 ' Jumps to the shift-2 test only for times after the
@@ -214,6 +216,7 @@ Partial Module Module2_6
                                         GoTo terminar
 
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     ' The log context names shift 1 and day 2 so entries can be
@@ -261,7 +264,7 @@ Partial Module Module2_6
 
                                     ' The opening column is read twice: once to assign fecha1 and
                                     ' again here to detect an unset opening directly.
-                                    If IsDBNull(rst.Fields("mie_ap1").Value) = True Or Format(Date.Parse(rst.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
+                                    If IsDBNull(rst.Fields("mie_ap1").Value) = True OrElse Format(Date.Parse(rst.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
                                         If Not (IsDBNull(rst.Fields("activo2").Value)) Then
                                             If rst.Fields("activo2").Value.ToString = "True" Then
                                                 ' The hand-over to shift 2 happens only when activo2
@@ -282,6 +285,7 @@ Partial Module Module2_6
                                         GoTo terminar
 
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     ' Wednesday shift-1 errors are logged here, and control
@@ -329,7 +333,7 @@ Partial Module Module2_6
                                     ' Example: with 07:30–15:30 on Thursday, 06:59 is outside
                                     ' through the opening test and 16:00 is outside through the
                                     ' closing test.
-                                    If IsDBNull(rst.Fields("jue_ap1").Value) = True Or Format(Date.Parse(rst.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
+                                    If IsDBNull(rst.Fields("jue_ap1").Value) = True OrElse Format(Date.Parse(rst.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
                                         If Not (IsDBNull(rst.Fields("activo2").Value)) Then
                                             If rst.Fields("activo2").Value.ToString = "True" Then
                                                 If (fecha2 < hora_actual) Then
@@ -350,6 +354,7 @@ Partial Module Module2_6
                                         GoTo terminar
 
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     ' Thursday shift-1 failures are logged here, and the method
@@ -398,7 +403,7 @@ Partial Module Module2_6
                                     ' Example: with 09:00–14:00 on Friday, 14:00:01 is outside
                                     ' because 14:00:00 is before it. With shift 2 active, that
                                     ' case goes to siguiente instead of returning here.
-                                    If IsDBNull(rst.Fields("vie_ap1").Value) = True Or Format(Date.Parse(rst.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
+                                    If IsDBNull(rst.Fields("vie_ap1").Value) = True OrElse Format(Date.Parse(rst.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
                                         If Not (IsDBNull(rst.Fields("activo2").Value)) Then
                                             If rst.Fields("activo2").Value.ToString = "True" Then
                                                 ' Only the past-close case is handed over. A time
@@ -419,6 +424,7 @@ Partial Module Module2_6
                                         GoTo terminar
 
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     ' Friday shift-1 errors are logged here, and execution falls
@@ -464,7 +470,7 @@ Partial Module Module2_6
 
                                     ' Example: with 10:00–13:00 on Saturday, 12:59:59 is inside
                                     ' and 13:00:01 is outside.
-                                    If IsDBNull(rst.Fields("sab_ap1").Value) = True Or Format(Date.Parse(rst.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
+                                    If IsDBNull(rst.Fields("sab_ap1").Value) = True OrElse Format(Date.Parse(rst.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
                                         If Not (IsDBNull(rst.Fields("activo2").Value)) Then
                                             If rst.Fields("activo2").Value.ToString = "True" Then
                                                 ' With shift 2 active, a time after 13:00 in that
@@ -485,6 +491,7 @@ Partial Module Module2_6
                                         GoTo terminar
 
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     ' Saturday shift-1 errors are logged here, and the remaining
@@ -532,7 +539,7 @@ Partial Module Module2_6
 
                                     ' A null or midnight dom_ap1 returns True whatever the current
                                     ' time, unless the shift-2 hand-over below applies.
-                                    If IsDBNull(rst.Fields("dom_ap1").Value) = True Or Format(Date.Parse(rst.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
+                                    If IsDBNull(rst.Fields("dom_ap1").Value) = True OrElse Format(Date.Parse(rst.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
                                         If Not (IsDBNull(rst.Fields("activo2").Value)) Then
                                             If rst.Fields("activo2").Value.ToString = "True" Then
                                                 If (fecha2 < hora_actual) Then
@@ -551,6 +558,7 @@ Partial Module Module2_6
                                         GoTo terminar
 
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     ' Sunday shift-1 errors are logged here, and control continues
@@ -562,8 +570,14 @@ Partial Module Module2_6
 
                         End If
                     End If
+                    ' A time inside today's shift 1 is inside the window; shift 2 is not tested.
+                    If dentro1 Then
+                        rst.Close()
+                        rst = Nothing
+                        Exit Function
+                    End If
 ' siguiente is reached by the shift-1 hand-over jumps, by falling through when activo1 is null or
-' not "True", and by falling through after a shift-1 block finishes without returning.
+' not "True", and by falling through after a shift-1 block logged an error.
 siguiente:
                     ' Shift 2 is tested only when activo2 is non-null and its text is exactly
                     ' "True". Otherwise control goes to the cleanup and False.
@@ -611,7 +625,7 @@ siguiente:
                                     ' condition returns True. Example: with shift 2 at
                                     ' 16:00–20:00, 15:59 and 20:01 are outside, and 16:00 and
                                     ' 20:00 are inside.
-                                    If IsDBNull(rst.Fields("lun_ap2").Value) = True Or Format(Date.Parse(rst.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
+                                    If IsDBNull(rst.Fields("lun_ap2").Value) = True OrElse Format(Date.Parse(rst.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
                                         ' The same close-release-True-jump sequence as in shift 1.
                                         rst.Close()
                                         rst = Nothing
@@ -666,7 +680,7 @@ siguiente:
 
                                     ' Example: with shift 2 at 15:00–19:00, 14:30 returns True
                                     ' because fecha1 (15:00) is after 14:30.
-                                    If IsDBNull(rst.Fields("mar_ap2").Value) = True Or Format(Date.Parse(rst.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
+                                    If IsDBNull(rst.Fields("mar_ap2").Value) = True OrElse Format(Date.Parse(rst.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
                                         rst.Close()
                                         rst = Nothing
                                         ' True is set only after the recordset is released, and
@@ -723,7 +737,7 @@ siguiente:
 
                                     ' Any of the four conditions is enough to return True for
                                     ' Wednesday.
-                                    If IsDBNull(rst.Fields("mie_ap2").Value) = True Or Format(Date.Parse(rst.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
+                                    If IsDBNull(rst.Fields("mie_ap2").Value) = True OrElse Format(Date.Parse(rst.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
                                         ' The recordset is released because the jump bypasses the
                                         ' shared cleanup.
                                         rst.Close()
@@ -777,7 +791,7 @@ siguiente:
 
                                     ' Example: with shift 2 at 17:00–21:00, 21:00:00 is inside and
                                     ' 21:00:30 is outside.
-                                    If IsDBNull(rst.Fields("jue_ap2").Value) = True Or Format(Date.Parse(rst.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
+                                    If IsDBNull(rst.Fields("jue_ap2").Value) = True OrElse Format(Date.Parse(rst.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
                                         ' Closing and releasing here keeps the cursor from staying
                                         ' open after the jump.
                                         rst.Close()
@@ -833,7 +847,7 @@ siguiente:
 
                                     ' Times strictly between fecha1 and fecha2, or equal to
                                     ' either, fall through as inside.
-                                    If IsDBNull(rst.Fields("vie_ap2").Value) = True Or Format(Date.Parse(rst.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
+                                    If IsDBNull(rst.Fields("vie_ap2").Value) = True OrElse Format(Date.Parse(rst.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
                                         ' Each True exit owns the recordset cleanup.
                                         rst.Close()
                                         rst = Nothing
@@ -889,7 +903,7 @@ siguiente:
 
                                     ' Example: with shift 2 at 18:00–22:00, 17:00 is outside and
                                     ' 19:15 is inside.
-                                    If IsDBNull(rst.Fields("sab_ap2").Value) = True Or Format(Date.Parse(rst.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
+                                    If IsDBNull(rst.Fields("sab_ap2").Value) = True OrElse Format(Date.Parse(rst.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
                                         ' Release before the jump, as on every other True path.
                                         rst.Close()
                                         rst = Nothing
@@ -944,7 +958,7 @@ siguiente:
 
                                     ' The last outside-window test in the method. When it does not
                                     ' fire, the time counts as inside.
-                                    If IsDBNull(rst.Fields("dom_ap2").Value) = True Or Format(Date.Parse(rst.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
+                                    If IsDBNull(rst.Fields("dom_ap2").Value) = True OrElse Format(Date.Parse(rst.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or fecha1 > hora_actual Or fecha2 < hora_actual Then
                                         ' The recordset is closed before the final True exit.
                                         rst.Close()
                                         rst = Nothing

@@ -46,6 +46,7 @@ Partial Module Module2_6
                     ' Nothing for a Date is midnight on Date's default day. This is the same value
                     ' that an unset closing leaves in h.
                     h = Nothing
+                    Dim dentro1 As Boolean = False
 
                     'verifica rango activo 1
                     If Not IsDBNull(conx.Fields("activo1").Value) Then
@@ -94,7 +95,7 @@ Partial Module Module2_6
                                     ' now 19:15, h < k holds and the event is out of hours. With
                                     ' no closing set, h stays at midnight, so h < k holds for any
                                     ' time after 00:00:00.
-                                    If IsDBNull(conx.Fields("lun_ap1").Value) Or Format(Date.Parse(conx.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
+                                    If IsDBNull(conx.Fields("lun_ap1").Value) OrElse Format(Date.Parse(conx.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
 
                                         ' With range 2 active, a time past range 1's closing (h <
                                         ' k) jumps to the range 2 check instead of returning True.
@@ -117,6 +118,7 @@ Partial Module Module2_6
                                         conx = Nothing
                                         Return True
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     ' A failure in one day's check is logged with its range and
                                     ' day and then dropped. Execution goes on to the range 2 check
@@ -146,7 +148,7 @@ Partial Module Module2_6
                                         End If
                                     End If
 
-                                    If IsDBNull(conx.Fields("mar_ap1").Value) Or Format(Date.Parse(conx.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
+                                    If IsDBNull(conx.Fields("mar_ap1").Value) OrElse Format(Date.Parse(conx.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
 
                                         If Not IsDBNull(conx.Fields("activo2").Value) Then
                                             If conx.Fields("activo2").Value.ToString = "True" Then
@@ -160,6 +162,7 @@ Partial Module Module2_6
                                         conx = Nothing
                                         Return True
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.6 - Fuerta Apert - activo 1 - dia 2 - " & cuenta_m6 & " -  num_part: " & num_part_m6)
@@ -186,7 +189,7 @@ Partial Module Module2_6
                                         End If
                                     End If
 
-                                    If IsDBNull(conx.Fields("mie_ap1").Value) Or Format(Date.Parse(conx.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
+                                    If IsDBNull(conx.Fields("mie_ap1").Value) OrElse Format(Date.Parse(conx.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
 
                                         If Not IsDBNull(conx.Fields("activo2").Value) Then
                                             If conx.Fields("activo2").Value.ToString = "True" Then
@@ -200,6 +203,7 @@ Partial Module Module2_6
                                         conx = Nothing
                                         Return True
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.6 - Fuerta Apert - activo 1 - dia 3 - " & cuenta_m6 & " -  num_part: " & num_part_m6)
@@ -226,7 +230,7 @@ Partial Module Module2_6
                                         End If
                                     End If
 
-                                    If IsDBNull(conx.Fields("jue_ap1").Value) Or Format(Date.Parse(conx.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
+                                    If IsDBNull(conx.Fields("jue_ap1").Value) OrElse Format(Date.Parse(conx.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
 
                                         If Not IsDBNull(conx.Fields("activo2").Value) Then
                                             If conx.Fields("activo2").Value.ToString = "True" Then
@@ -240,6 +244,7 @@ Partial Module Module2_6
                                         conx = Nothing
                                         Return True
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.6 - Fuerta Apert - activo 1 - dia 4 - " & cuenta_m6 & " -  num_part: " & num_part_m6)
@@ -266,7 +271,7 @@ Partial Module Module2_6
                                         End If
                                     End If
 
-                                    If IsDBNull(conx.Fields("vie_ap1").Value) Or Format(Date.Parse(conx.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
+                                    If IsDBNull(conx.Fields("vie_ap1").Value) OrElse Format(Date.Parse(conx.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
 
                                         If Not IsDBNull(conx.Fields("activo2").Value) Then
                                             If conx.Fields("activo2").Value.ToString = "True" Then
@@ -280,6 +285,7 @@ Partial Module Module2_6
                                         conx = Nothing
                                         Return True
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.6 - Fuerta Apert - activo 1 - dia 5 - " & cuenta_m6 & " -  num_part: " & num_part_m6)
@@ -306,7 +312,7 @@ Partial Module Module2_6
                                         End If
                                     End If
 
-                                    If IsDBNull(conx.Fields("sab_ap1").Value) Or Format(Date.Parse(conx.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
+                                    If IsDBNull(conx.Fields("sab_ap1").Value) OrElse Format(Date.Parse(conx.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
 
                                         If Not IsDBNull(conx.Fields("activo2").Value) Then
                                             If conx.Fields("activo2").Value.ToString = "True" Then
@@ -320,6 +326,7 @@ Partial Module Module2_6
                                         conx = Nothing
                                         Return True
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.6 - Fuerta Apert - activo 1 - dia 6 - " & cuenta_m6 & " -  num_part: " & num_part_m6)
@@ -346,7 +353,7 @@ Partial Module Module2_6
                                         End If
                                     End If
 
-                                    If IsDBNull(conx.Fields("dom_ap1").Value) Or Format(Date.Parse(conx.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
+                                    If IsDBNull(conx.Fields("dom_ap1").Value) OrElse Format(Date.Parse(conx.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
 
                                         If Not IsDBNull(conx.Fields("activo2").Value) Then
                                             If conx.Fields("activo2").Value.ToString = "True" Then
@@ -360,6 +367,7 @@ Partial Module Module2_6
                                         conx = Nothing
                                         Return True
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.6 - Fuerta Apert - activo 1- dia 7 - " & cuenta_m6 & " -  num_part: " & num_part_m6)
@@ -367,8 +375,14 @@ Partial Module Module2_6
                             End If
                         End If
                     End If
+                    ' A time inside today's range 1 is within hours; range 2 is not checked.
+                    If dentro1 Then
+                        conx.Close()
+                        conx = Nothing
+                        Return False
+                    End If
 ' Reached by GoTo from a range 1 check, and also by falling through when range 1 is inactive or
-' did not return.
+' its check failed.
 pasa:
 
                     ' Range 2 is checked whenever activo2 is "True", whether or not range 1 is
@@ -398,7 +412,7 @@ pasa:
 
                                     ' Unlike range 1, being out of range 2 returns True with no
                                     ' further check.
-                                    If IsDBNull(conx.Fields("lun_ap2").Value) Or Format(Date.Parse(conx.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
+                                    If IsDBNull(conx.Fields("lun_ap2").Value) OrElse Format(Date.Parse(conx.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
 
                                         conx.Close()
                                         conx = Nothing
@@ -430,7 +444,7 @@ pasa:
                                         End If
                                     End If
 
-                                    If IsDBNull(conx.Fields("mar_ap2").Value) Or Format(Date.Parse(conx.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
+                                    If IsDBNull(conx.Fields("mar_ap2").Value) OrElse Format(Date.Parse(conx.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
 
                                         conx.Close()
                                         conx = Nothing
@@ -462,7 +476,7 @@ pasa:
                                         End If
                                     End If
 
-                                    If IsDBNull(conx.Fields("mie_ap2").Value) Or Format(Date.Parse(conx.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
+                                    If IsDBNull(conx.Fields("mie_ap2").Value) OrElse Format(Date.Parse(conx.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
 
                                         conx.Close()
                                         conx = Nothing
@@ -494,7 +508,7 @@ pasa:
                                         End If
                                     End If
 
-                                    If IsDBNull(conx.Fields("jue_ap2").Value) Or Format(Date.Parse(conx.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
+                                    If IsDBNull(conx.Fields("jue_ap2").Value) OrElse Format(Date.Parse(conx.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
 
                                         conx.Close()
                                         conx = Nothing
@@ -527,7 +541,7 @@ pasa:
 
                                     End If
 
-                                    If IsDBNull(conx.Fields("vie_ap2").Value) Or Format(Date.Parse(conx.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
+                                    If IsDBNull(conx.Fields("vie_ap2").Value) OrElse Format(Date.Parse(conx.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
 
                                         conx.Close()
                                         conx = Nothing
@@ -559,7 +573,7 @@ pasa:
                                         End If
                                     End If
 
-                                    If IsDBNull(conx.Fields("sab_ap2").Value) Or Format(Date.Parse(conx.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
+                                    If IsDBNull(conx.Fields("sab_ap2").Value) OrElse Format(Date.Parse(conx.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
 
                                         conx.Close()
                                         conx = Nothing
@@ -591,7 +605,7 @@ pasa:
                                         End If
                                     End If
 
-                                    If IsDBNull(conx.Fields("dom_ap2").Value) Or Format(Date.Parse(conx.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
+                                    If IsDBNull(conx.Fields("dom_ap2").Value) OrElse Format(Date.Parse(conx.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or m > k Or h < k Then
 
                                         conx.Close()
                                         conx = Nothing

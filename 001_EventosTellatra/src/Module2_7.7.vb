@@ -54,6 +54,7 @@ Partial Module Module2_7
                     ' ci1 < ahora true, so the event counts as after closing.
                     ap1 = DateTime.MinValue
                     ci1 = DateTime.MinValue
+                    Dim dentro1 As Boolean = False
                     ' Window 1 is only checked when activo1 is not null and its text is exactly
                     ' "True", which is how a Boolean field prints. A null, False or any other text
                     ' skips straight to the window-2 section.
@@ -105,8 +106,8 @@ Partial Module Module2_7
                                     ' when now is after the closing (ci1 < ahora). A time exactly
                                     ' on either edge counts as inside. Example: with opening
                                     ' 08:00, closing 13:00 and now 12:59:59, every test fails and
-                                    ' flow moves on to the window-2 section.
-                                    If IsDBNull(Dbs1.Fields("lun_ap1").Value) Or Format(DateTime.Parse(Dbs1.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
+                                    ' the event is inside window 1.
+                                    If IsDBNull(Dbs1.Fields("lun_ap1").Value) OrElse Format(DateTime.Parse(Dbs1.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
                                         ' When window 2 is active and the event came after window
                                         ' 1 closed, the decision is handed to window 2 instead of
                                         ' returning True here.
@@ -136,6 +137,7 @@ Partial Module Module2_7
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     ' Clears the Err object that Visual Basic fills in when the
                                     ' exception is caught, before the failure is logged.
@@ -173,7 +175,7 @@ Partial Module Module2_7
                                     ' The same outside test as Monday. With mar_ci1 at 18:00 and
                                     ' now 18:00:01, ci1 < ahora is true, so the event is after
                                     ' window 1 closes.
-                                    If IsDBNull(Dbs1.Fields("mar_ap1").Value) Or Format(DateTime.Parse(Dbs1.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
+                                    If IsDBNull(Dbs1.Fields("mar_ap1").Value) OrElse Format(DateTime.Parse(Dbs1.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
                                         If Not IsDBNull(Dbs1.Fields("activo2").Value) Then
                                             If Dbs1.Fields("activo2").Value.ToString = "True" Then
                                                 ' Only an event after closing is handed to window 2.
@@ -192,6 +194,7 @@ Partial Module Module2_7
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
 
                                 Catch ex As Exception
 
@@ -228,7 +231,7 @@ Partial Module Module2_7
                                     ' second test true, so the day has no window-1 opening, and
                                     ' the event counts as outside unless it is handed on to window
                                     ' 2.
-                                    If IsDBNull(Dbs1.Fields("mie_ap1").Value) Or Format(DateTime.Parse(Dbs1.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
+                                    If IsDBNull(Dbs1.Fields("mie_ap1").Value) OrElse Format(DateTime.Parse(Dbs1.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
                                         If Not IsDBNull(Dbs1.Fields("activo2").Value) Then
                                             If Dbs1.Fields("activo2").Value.ToString = "True" Then
                                                 If ci1 < ahora Then
@@ -246,6 +249,7 @@ Partial Module Module2_7
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
 
                                 Catch ex As Exception
 
@@ -281,7 +285,7 @@ Partial Module Module2_7
                                     ' Example: with jue_ap1 07:00, jue_ci1 15:00, no margin and
                                     ' now 06:59, ap1 > ahora is true, so the event is before the
                                     ' opening and outside window 1.
-                                    If IsDBNull(Dbs1.Fields("jue_ap1").Value) Or Format(DateTime.Parse(Dbs1.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
+                                    If IsDBNull(Dbs1.Fields("jue_ap1").Value) OrElse Format(DateTime.Parse(Dbs1.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
                                         If Not IsDBNull(Dbs1.Fields("activo2").Value) Then
                                             If Dbs1.Fields("activo2").Value.ToString = "True" Then
                                                 If ci1 < ahora Then
@@ -298,6 +302,7 @@ Partial Module Module2_7
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
 
                                 Catch ex As Exception
 
@@ -332,7 +337,7 @@ Partial Module Module2_7
                                     ' Example: if vie_ci1 is null, ci1 stays at MinValue, so ci1 <
                                     ' ahora is true for any time of day and the Friday event is
                                     ' always after closing for window 1.
-                                    If IsDBNull(Dbs1.Fields("vie_ap1").Value) Or Format(DateTime.Parse(Dbs1.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
+                                    If IsDBNull(Dbs1.Fields("vie_ap1").Value) OrElse Format(DateTime.Parse(Dbs1.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
                                         If Not IsDBNull(Dbs1.Fields("activo2").Value) Then
                                             If Dbs1.Fields("activo2").Value.ToString = "True" Then
                                                 If ci1 < ahora Then
@@ -349,6 +354,7 @@ Partial Module Module2_7
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
 
                                 Catch ex As Exception
                                     Err.Clear()
@@ -378,7 +384,7 @@ Partial Module Module2_7
                                     End If
                                     ' The same four-way outside test as the other days, applied to
                                     ' the Saturday values.
-                                    If IsDBNull(Dbs1.Fields("sab_ap1").Value) Or Format(DateTime.Parse(Dbs1.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
+                                    If IsDBNull(Dbs1.Fields("sab_ap1").Value) OrElse Format(DateTime.Parse(Dbs1.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
                                         If Not IsDBNull(Dbs1.Fields("activo2").Value) Then
                                             If Dbs1.Fields("activo2").Value.ToString = "True" Then
                                                 If ci1 < ahora Then
@@ -395,6 +401,7 @@ Partial Module Module2_7
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
 
                                 Catch ex As Exception
                                     Err.Clear()
@@ -423,7 +430,7 @@ Partial Module Module2_7
                                         End If
                                     End If
                                     ' The same outside test, applied to the Sunday values.
-                                    If IsDBNull(Dbs1.Fields("dom_ap1").Value) Or Format(DateTime.Parse(Dbs1.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
+                                    If IsDBNull(Dbs1.Fields("dom_ap1").Value) OrElse Format(DateTime.Parse(Dbs1.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
                                         If Not IsDBNull(Dbs1.Fields("activo2").Value) Then
                                             If Dbs1.Fields("activo2").Value.ToString = "True" Then
                                                 If ci1 < ahora Then
@@ -440,6 +447,7 @@ Partial Module Module2_7
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
 
                                 Catch ex As Exception
                                     Err.Clear()
@@ -451,13 +459,18 @@ Partial Module Module2_7
 
                         End If
                     End If
+                    ' An event inside today's window 1 is inside hours; window 2 is not checked.
+                    If dentro1 Then
+                        Dbs1.Close()
+                        Dbs1 = Nothing
+                        Exit Function
+                    End If
                     'end de parcional 1
                     ' inicio de parcional 2
                     If Not IsDBNull(Dbs1.Fields("activo2").Value) Then
                         ' Window 2 runs whenever activo2 reads "True", for every event that window
-                        ' 1 did not return True for: events handed on, events inside window 1, and
-                        ' events where window 1 was inactive or failed. Its outcome is final, with
-                        ' no further hand-off.
+                        ' 1 did not decide: events handed on, and events where window 1 was
+                        ' inactive or failed. Its outcome is final, with no further hand-off.
                         If Dbs1.Fields("activo2").Value.ToString = "True" Then
 
 
@@ -495,7 +508,7 @@ Partial Module Module2_7
                                     ' lun_ci2 20:00 and no margin, now 20:30 gives ci1 < ahora and
                                     ' returns True, while now 18:00 passes every test and returns
                                     ' False.
-                                    If IsDBNull(Dbs1.Fields("lun_ap2").Value) Or Format(DateTime.Parse(Dbs1.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
+                                    If IsDBNull(Dbs1.Fields("lun_ap2").Value) OrElse Format(DateTime.Parse(Dbs1.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
 
                                         ' The recordset must be closed here because Exit Function
                                         ' skips the cleanup at the end.
@@ -532,7 +545,7 @@ Partial Module Module2_7
                                     End If
                                     ' Example: with mar_ap2 15:00, mar_ci2 19:00 and now 14:00,
                                     ' ap1 > ahora is true and the event is reported as outside.
-                                    If IsDBNull(Dbs1.Fields("mar_ap2").Value) Or Format(DateTime.Parse(Dbs1.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
+                                    If IsDBNull(Dbs1.Fields("mar_ap2").Value) OrElse Format(DateTime.Parse(Dbs1.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
 
                                         ' Closes the recordset and returns True for Tuesday's
                                         ' window 2.
@@ -570,7 +583,7 @@ Partial Module Module2_7
                                     End If
                                     ' A Wednesday event between the second opening and closing
                                     ' passes every test and ends as False.
-                                    If IsDBNull(Dbs1.Fields("mie_ap2").Value) Or Format(DateTime.Parse(Dbs1.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
+                                    If IsDBNull(Dbs1.Fields("mie_ap2").Value) OrElse Format(DateTime.Parse(Dbs1.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
 
                                         ' Closes the recordset and returns True for Wednesday's
                                         ' window 2.
@@ -608,7 +621,7 @@ Partial Module Module2_7
                                     End If
                                     ' A midnight jue_ap2 makes the second test true, so Thursday
                                     ' has no second window and the event is outside.
-                                    If IsDBNull(Dbs1.Fields("jue_ap2").Value) Or Format(DateTime.Parse(Dbs1.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
+                                    If IsDBNull(Dbs1.Fields("jue_ap2").Value) OrElse Format(DateTime.Parse(Dbs1.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
 
                                         ' Closes the recordset and returns True for Thursday's
                                         ' window 2.
@@ -644,7 +657,7 @@ Partial Module Module2_7
                                         End If
                                     End If
                                     ' The same outside test, applied to the second Friday window.
-                                    If IsDBNull(Dbs1.Fields("vie_ap2").Value) Or Format(DateTime.Parse(Dbs1.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
+                                    If IsDBNull(Dbs1.Fields("vie_ap2").Value) OrElse Format(DateTime.Parse(Dbs1.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
 
                                         ' Closes the recordset and returns True for Friday's
                                         ' window 2.
@@ -681,7 +694,7 @@ Partial Module Module2_7
                                     End If
                                     ' The same outside test, applied to the second Saturday
                                     ' window.
-                                    If IsDBNull(Dbs1.Fields("sab_ap2").Value) Or Format(DateTime.Parse(Dbs1.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
+                                    If IsDBNull(Dbs1.Fields("sab_ap2").Value) OrElse Format(DateTime.Parse(Dbs1.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
 
                                         ' Closes the recordset and returns True for Saturday's
                                         ' window 2.
@@ -717,7 +730,7 @@ Partial Module Module2_7
                                         End If
                                     End If
                                     ' The same outside test, applied to the second Sunday window.
-                                    If IsDBNull(Dbs1.Fields("dom_ap2").Value) Or Format(DateTime.Parse(Dbs1.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
+                                    If IsDBNull(Dbs1.Fields("dom_ap2").Value) OrElse Format(DateTime.Parse(Dbs1.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or ap1 > ahora Or ci1 < ahora Then
 
                                         ' Closes the recordset and returns True for Sunday's
                                         ' window 2.

@@ -15,6 +15,7 @@ Partial Module Module2_7
         Dim AccessRecordSet As ADODB.Recordset
         Dim min_ini As Date
         Dim min_fin As Date
+        Dim dentro1 As Boolean
         Try
             fuera_apert = False
             ' With Monday as first day this yields 1 for Monday through 7 for Sunday, so on a
@@ -71,10 +72,9 @@ Partial Module Module2_7
                                 ' Out of window means a null or midnight opening, before min_ini,
                                 ' or after min_fin. Both ends are inclusive: with 08:00:00 to
                                 ' 14:00:00, the time 14:00:00 is inside and 14:00:01 is outside.
-                                ' Or evaluates every operand, so a null opening still reaches
-                                ' Date.Parse("") and raises. The Catch below then logs it and
-                                ' execution falls through to activo2.
-                                If IsDBNull(AccessRecordSet.Fields("lun_ap1").Value) = True Or Format(Date.Parse(AccessRecordSet.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
+                                ' OrElse stops at a null opening, so Date.Parse("") is not
+                                ' reached.
+                                If IsDBNull(AccessRecordSet.Fields("lun_ap1").Value) = True OrElse Format(Date.Parse(AccessRecordSet.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
                                     ' Slot 2 is consulted only when the time is after slot 1's
                                     ' close and activo2 is "True". Being before slot 1's opening
                                     ' returns True directly.
@@ -89,6 +89,7 @@ Partial Module Module2_7
                                         GoTo fuera_apert_salir
                                     End If
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 ' A failure in this day's block is logged and swallowed. Execution
                                 ' continues to the activo2 label with min_ini and min_fin as far
@@ -110,7 +111,7 @@ Partial Module Module2_7
                                 If IsDBNull(AccessRecordSet.Fields("mar_ci1").Value) = False AndAlso Format(Date.Parse(AccessRecordSet.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     min_fin = Format(Date.Parse(AccessRecordSet.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(AccessRecordSet.Fields("mar_ap1").Value) = True Or Format(Date.Parse(AccessRecordSet.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
+                                If IsDBNull(AccessRecordSet.Fields("mar_ap1").Value) = True OrElse Format(Date.Parse(AccessRecordSet.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
                                     If IsDBNull(AccessRecordSet.Fields("activo2").Value) = False AndAlso AccessRecordSet.Fields("activo2").Value.ToString = "True" AndAlso min_fin < horaUTC Then
                                         GoTo activo2
                                     Else
@@ -120,6 +121,7 @@ Partial Module Module2_7
                                         GoTo fuera_apert_salir
                                     End If
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servicio Eventos - Module2.7 - Fuerta Apert - activo 1 - dia 2 - " & cuenta_m7 & " - " & " num_part: " & num_part_m7)
@@ -140,7 +142,7 @@ Partial Module Module2_7
                                 If IsDBNull(AccessRecordSet.Fields("mie_ci1").Value) = False AndAlso AccessRecordSet.Fields("mie_ci1").Value.ToString <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     min_fin = Format(Date.Parse(AccessRecordSet.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(AccessRecordSet.Fields("mie_ap1").Value) = True Or Format(Date.Parse(AccessRecordSet.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
+                                If IsDBNull(AccessRecordSet.Fields("mie_ap1").Value) = True OrElse Format(Date.Parse(AccessRecordSet.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
                                     If IsDBNull(AccessRecordSet.Fields("activo2").Value) = False AndAlso AccessRecordSet.Fields("activo2").Value.ToString = "True" AndAlso min_fin < horaUTC Then
                                         GoTo activo2
                                     Else
@@ -150,6 +152,7 @@ Partial Module Module2_7
                                         GoTo fuera_apert_salir
                                     End If
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servicio Eventos - Module2.7 - Fuerta Apert - activo 1 - dia 3 - " & cuenta_m7 & " - " & " num_part: " & num_part_m7)
@@ -168,7 +171,7 @@ Partial Module Module2_7
                                 If IsDBNull(AccessRecordSet.Fields("jue_ci1").Value) = False AndAlso Format(Date.Parse(AccessRecordSet.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     min_fin = Format(Date.Parse(AccessRecordSet.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(AccessRecordSet.Fields("jue_ap1").Value) = True Or Format(Date.Parse(AccessRecordSet.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
+                                If IsDBNull(AccessRecordSet.Fields("jue_ap1").Value) = True OrElse Format(Date.Parse(AccessRecordSet.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
                                     If IsDBNull(AccessRecordSet.Fields("activo2").Value) = False AndAlso AccessRecordSet.Fields("activo2").Value.ToString = "True" AndAlso min_fin < horaUTC Then
                                         GoTo activo2
                                     Else
@@ -178,6 +181,7 @@ Partial Module Module2_7
                                         GoTo fuera_apert_salir
                                     End If
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servicio Eventos - Module2.7 - Fuerta Apert - activo 1 - dia 4 - " & cuenta_m7 & " - " & " num_part: " & num_part_m7)
@@ -196,7 +200,7 @@ Partial Module Module2_7
                                 If IsDBNull(AccessRecordSet.Fields("vie_ci1").Value) = False AndAlso Format(Date.Parse(AccessRecordSet.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     min_fin = Format(Date.Parse(AccessRecordSet.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(AccessRecordSet.Fields("vie_ap1").Value) = True Or Format(Date.Parse(AccessRecordSet.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
+                                If IsDBNull(AccessRecordSet.Fields("vie_ap1").Value) = True OrElse Format(Date.Parse(AccessRecordSet.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
                                     If IsDBNull(AccessRecordSet.Fields("activo2").Value) = False AndAlso AccessRecordSet.Fields("activo2").Value.ToString = "True" AndAlso min_fin < horaUTC Then
                                         GoTo activo2
                                     Else
@@ -206,6 +210,7 @@ Partial Module Module2_7
                                         GoTo fuera_apert_salir
                                     End If
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servicio Eventos - Module2.7 - Fuerta Apert - activo 1 - dia 5 - " & cuenta_m7 & " - " & " num_part: " & num_part_m7)
@@ -224,7 +229,7 @@ Partial Module Module2_7
                                 If IsDBNull(AccessRecordSet.Fields("sab_ci1").Value) = False AndAlso Format(Date.Parse(AccessRecordSet.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     min_fin = Format(Date.Parse(AccessRecordSet.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(AccessRecordSet.Fields("sab_ap1").Value) = True Or Format(Date.Parse(AccessRecordSet.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
+                                If IsDBNull(AccessRecordSet.Fields("sab_ap1").Value) = True OrElse Format(Date.Parse(AccessRecordSet.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
                                     If IsDBNull(AccessRecordSet.Fields("activo2").Value) = False AndAlso AccessRecordSet.Fields("activo2").Value.ToString = "True" AndAlso min_fin < horaUTC Then
                                         GoTo activo2
                                     Else
@@ -234,6 +239,7 @@ Partial Module Module2_7
                                         GoTo fuera_apert_salir
                                     End If
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servicio Eventos - Module2.7 - Fuerta Apert - activo 1 - dia 6 - " & cuenta_m7 & " - " & " num_part: " & num_part_m7)
@@ -252,7 +258,7 @@ Partial Module Module2_7
                                 If IsDBNull(AccessRecordSet.Fields("dom_ci1").Value) = False AndAlso Format(Date.Parse(AccessRecordSet.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     min_fin = Format(Date.Parse(AccessRecordSet.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(AccessRecordSet.Fields("dom_ap1").Value) = True Or Format(Date.Parse(AccessRecordSet.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
+                                If IsDBNull(AccessRecordSet.Fields("dom_ap1").Value) = True OrElse Format(Date.Parse(AccessRecordSet.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
                                     If IsDBNull(AccessRecordSet.Fields("activo2").Value) = False AndAlso AccessRecordSet.Fields("activo2").Value.ToString = "True" AndAlso min_fin < horaUTC Then
                                         GoTo activo2
                                     Else
@@ -262,15 +268,22 @@ Partial Module Module2_7
                                         GoTo fuera_apert_salir
                                     End If
                                 End If
+                                dentro1 = True
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servicio Eventos - Module2.7 - Fuerta Apert - activo 1- dia 7 - " & cuenta_m7 & " - " & " num_part: " & num_part_m7)
                             End Try
                         End If
                     End If
+                    ' A time inside today's slot 1 is inside the window; slot 2 is not consulted.
+                    If dentro1 Then
+                        AccessRecordSet.Close()
+                        AccessRecordSet = Nothing
+                        Exit Function
+                    End If
 ' This label is reached by the jumps above and also by plain fall-through. Fall-through happens
-' when slot 1 is disabled, when its check raised, and when slot 1 found the time inside its
-' window. Whenever activo2 is "True", slot 2 alone then decides the result.
+' when slot 1 is disabled and when its check raised. Whenever activo2 is "True", slot 2 alone then
+' decides the result.
 activo2:
                     ' min_ini and min_fin are not reset before slot 2. A slot-2 opening or close
                     ' that is null or midnight therefore keeps the value left by slot 1.
@@ -292,7 +305,7 @@ activo2:
                                 End If
                                 ' Same inclusive bounds as slot 1. A null opening raises inside
                                 ' Date.Parse and lands in the Catch, leaving the result False.
-                                If IsDBNull(AccessRecordSet.Fields("lun_ap2").Value) = True Or Format(Date.Parse(AccessRecordSet.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
+                                If IsDBNull(AccessRecordSet.Fields("lun_ap2").Value) = True OrElse Format(Date.Parse(AccessRecordSet.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
                                     ' The recordset is closed here because the jump to
                                     ' fuera_apert_salir bypasses the cleanup below.
                                     AccessRecordSet.Close()
@@ -318,7 +331,7 @@ activo2:
                                 If IsDBNull(AccessRecordSet.Fields("mar_ci2").Value) = False AndAlso Format(Date.Parse(AccessRecordSet.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     min_fin = Format(Date.Parse(AccessRecordSet.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(AccessRecordSet.Fields("mar_ap2").Value) = True Or Format(Date.Parse(AccessRecordSet.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
+                                If IsDBNull(AccessRecordSet.Fields("mar_ap2").Value) = True OrElse Format(Date.Parse(AccessRecordSet.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
                                     AccessRecordSet.Close()
                                     AccessRecordSet = Nothing
                                     fuera_apert = True
@@ -340,7 +353,7 @@ activo2:
                                 If IsDBNull(AccessRecordSet.Fields("mie_ci2").Value) = False AndAlso Format(Date.Parse(AccessRecordSet.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     min_fin = Format(Date.Parse(AccessRecordSet.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(AccessRecordSet.Fields("mie_ap2").Value) = True Or Format(Date.Parse(AccessRecordSet.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
+                                If IsDBNull(AccessRecordSet.Fields("mie_ap2").Value) = True OrElse Format(Date.Parse(AccessRecordSet.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
                                     AccessRecordSet.Close()
                                     AccessRecordSet = Nothing
                                     fuera_apert = True
@@ -362,7 +375,7 @@ activo2:
                                 If IsDBNull(AccessRecordSet.Fields("jue_ci2").Value) = False AndAlso Format(Date.Parse(AccessRecordSet.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     min_fin = Format(Date.Parse(AccessRecordSet.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(AccessRecordSet.Fields("jue_ap2").Value) = True Or Format(Date.Parse(AccessRecordSet.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
+                                If IsDBNull(AccessRecordSet.Fields("jue_ap2").Value) = True OrElse Format(Date.Parse(AccessRecordSet.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
                                     AccessRecordSet.Close()
                                     AccessRecordSet = Nothing
                                     fuera_apert = True
@@ -384,7 +397,7 @@ activo2:
                                 If IsDBNull(AccessRecordSet.Fields("vie_ci2").Value) = False AndAlso Format(Date.Parse(AccessRecordSet.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     min_fin = Format(Date.Parse(AccessRecordSet.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(AccessRecordSet.Fields("vie_ap2").Value) = True Or Format(Date.Parse(AccessRecordSet.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
+                                If IsDBNull(AccessRecordSet.Fields("vie_ap2").Value) = True OrElse Format(Date.Parse(AccessRecordSet.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
                                     AccessRecordSet.Close()
                                     AccessRecordSet = Nothing
                                     fuera_apert = True
@@ -406,7 +419,7 @@ activo2:
                                 If IsDBNull(AccessRecordSet.Fields("sab_ci2").Value) = False AndAlso Format(Date.Parse(AccessRecordSet.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     min_fin = Format(Date.Parse(AccessRecordSet.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(AccessRecordSet.Fields("sab_ap2").Value) = True Or Format(Date.Parse(AccessRecordSet.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
+                                If IsDBNull(AccessRecordSet.Fields("sab_ap2").Value) = True OrElse Format(Date.Parse(AccessRecordSet.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
                                     AccessRecordSet.Close()
                                     AccessRecordSet = Nothing
                                     fuera_apert = True
@@ -428,7 +441,7 @@ activo2:
                                 If IsDBNull(AccessRecordSet.Fields("dom_ci2").Value) = False AndAlso Format(Date.Parse(AccessRecordSet.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     min_fin = Format(Date.Parse(AccessRecordSet.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(AccessRecordSet.Fields("dom_ap2").Value) = True Or Format(Date.Parse(AccessRecordSet.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
+                                If IsDBNull(AccessRecordSet.Fields("dom_ap2").Value) = True OrElse Format(Date.Parse(AccessRecordSet.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
                                     AccessRecordSet.Close()
                                     AccessRecordSet = Nothing
                                     fuera_apert = True

@@ -52,6 +52,7 @@ Partial Module Module2_8
                     ' hora_local is true for any time after midnight.
                     Dim hora_ini As DateTime = Nothing
                     Dim hora_fin As DateTime = Nothing
+                    Dim dentro1 As Boolean = False
                     ' activo1 switches shift 1 on. Its text must read exactly "True". Any other
                     ' text, or a null, skips every shift 1 block and leads straight to the shift 2
                     ' check at Continuar.
@@ -113,6 +114,7 @@ Partial Module Module2_8
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     ' A parse or field error in this block is logged and
                                     ' swallowed. The remaining day blocks do not match, so
@@ -160,6 +162,7 @@ Partial Module Module2_8
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     ' The context text carries the shift and day numbers, "activo
@@ -207,6 +210,7 @@ Partial Module Module2_8
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - Fuerta Apert - activo 1 - dia 3 - " & cuenta_m8 & " -  num_part: " & num_part_m8)
@@ -252,6 +256,7 @@ Partial Module Module2_8
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     ' Swallowing the error here means a bad Thursday value for
                                     ' shift 1 does not stop the shift 2 check from running.
@@ -297,6 +302,7 @@ Partial Module Module2_8
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - Fuerta Apert - activo 1 - dia 5 - " & cuenta_m8 & " -  num_part: " & num_part_m8)
@@ -338,6 +344,7 @@ Partial Module Module2_8
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - Fuerta Apert - activo 1 - dia 6 - " & cuenta_m8 & " -  num_part: " & num_part_m8)
@@ -378,6 +385,7 @@ Partial Module Module2_8
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - Fuerta Apert - activo 1- dia 7 - " & cuenta_m8 & " -  num_part: " & num_part_m8)
@@ -386,9 +394,14 @@ Partial Module Module2_8
 
                         End If
                     End If
+                    ' A time inside today's shift 1 is inside hours; shift 2 is not consulted.
+                    If dentro1 Then
+                        rs2.Close()
+                        rs2 = Nothing
+                        Exit Function
+                    End If
 ' Continuar is reached by the jump from a shift 1 block. It is also reached by falling through:
-' when activo1 is not "True", when the shift 1 test was false, or after a shift 1 error was
-' logged.
+' when activo1 is not "True", or after a shift 1 error was logged.
 Continuar:
 
                     ' activo2 switches shift 2 on under the same exact-"True" rule. When it is not

@@ -38,6 +38,7 @@ Partial Module Module2_8
                     ' so any later time of day counts as past closing.
                     Dim ap_time1 As Date : ap_time1 = Nothing
                     Dim ci_time1 As Date : ci_time1 = Nothing
+                    Dim dentro1 As Boolean = False
 
 
                     ' Throughout, a zero time (00:00:00) in an open, close or entry-delay column
@@ -74,7 +75,7 @@ Partial Module Module2_8
                                     ' outside. A slot whose close is earlier than its open, such
                                     ' as 22:00 to 06:00, meets one of the two time tests at every
                                     ' hour, so the whole day counts as outside.
-                                    If IsDBNull(RS_t.Fields("lun_ap1").Value) Or Format(Date.Parse(RS_t.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
+                                    If IsDBNull(RS_t.Fields("lun_ap1").Value) OrElse Format(Date.Parse(RS_t.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
                                         If Not IsDBNull(RS_t.Fields("activo2").Value) Then
                                             If RS_t.Fields("activo2").Value.ToString = "True" Then
                                                 ' Slot 2 is checked from here only when now is past
@@ -95,6 +96,7 @@ Partial Module Module2_8
                                         ' below.
                                         GoTo salir
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     ' A failure in one day's block is logged and not rethrown.
                                     ' Execution continues to the slot 2 check, and if nothing else
@@ -123,7 +125,7 @@ Partial Module Module2_8
                                             ci_time1 = Format(Date.Parse(RS_t.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(RS_t.Fields("mar_ap1").Value) Or Format(Date.Parse(RS_t.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
+                                    If IsDBNull(RS_t.Fields("mar_ap1").Value) OrElse Format(Date.Parse(RS_t.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
                                         If Not IsDBNull(RS_t.Fields("activo2").Value) Then
                                             If RS_t.Fields("activo2").Value.ToString = "True" Then
                                                 If ci_time1 < horaTemp Then
@@ -136,6 +138,7 @@ Partial Module Module2_8
                                         fuera_apert = True
                                         GoTo salir
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - Fuerta Apert - activo 1 - dia 2 - " & cuenta_m8 & " -  num_part: " & num_part_m8)
@@ -161,7 +164,7 @@ Partial Module Module2_8
                                             ci_time1 = Format(Date.Parse(RS_t.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(RS_t.Fields("mie_ap1").Value) Or (Format(Date.Parse(RS_t.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
+                                    If IsDBNull(RS_t.Fields("mie_ap1").Value) OrElse (Format(Date.Parse(RS_t.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
                                         If Not IsDBNull(RS_t.Fields("activo2").Value) Then
                                             If RS_t.Fields("activo2").Value.ToString = "True" Then
                                                 If ci_time1 < horaTemp Then
@@ -174,6 +177,7 @@ Partial Module Module2_8
                                         fuera_apert = True
                                         GoTo salir
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - Fuerta Apert - activo 1 - dia 3 - " & cuenta_m8 & " -  num_part: " & num_part_m8)
@@ -199,7 +203,7 @@ Partial Module Module2_8
                                             ci_time1 = Format(Date.Parse(RS_t.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(RS_t.Fields("jue_ap1").Value) Or (Format(Date.Parse(RS_t.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
+                                    If IsDBNull(RS_t.Fields("jue_ap1").Value) OrElse (Format(Date.Parse(RS_t.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
                                         If Not IsDBNull(RS_t.Fields("activo2").Value) Then
                                             If RS_t.Fields("activo2").Value.ToString = "True" Then
                                                 If ci_time1 < horaTemp Then
@@ -212,6 +216,7 @@ Partial Module Module2_8
                                         fuera_apert = True
                                         GoTo salir
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - Fuerta Apert - activo 1 - dia 4 - " & cuenta_m8 & " -  num_part: " & num_part_m8)
@@ -237,7 +242,7 @@ Partial Module Module2_8
                                             ci_time1 = Format(Date.Parse(RS_t.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(RS_t.Fields("vie_ap1").Value) Or (Format(Date.Parse(RS_t.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
+                                    If IsDBNull(RS_t.Fields("vie_ap1").Value) OrElse (Format(Date.Parse(RS_t.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
                                         If Not IsDBNull(RS_t.Fields("activo2").Value) Then
                                             If RS_t.Fields("activo2").Value.ToString = "True" Then
                                                 If ci_time1 < horaTemp Then
@@ -250,6 +255,7 @@ Partial Module Module2_8
                                         fuera_apert = True
                                         GoTo salir
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - Fuerta Apert - activo 1 - dia 5 - " & cuenta_m8 & " -  num_part: " & num_part_m8)
@@ -275,7 +281,7 @@ Partial Module Module2_8
                                             ci_time1 = Format(Date.Parse(RS_t.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(RS_t.Fields("sab_ap1").Value) Or (Format(Date.Parse(RS_t.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
+                                    If IsDBNull(RS_t.Fields("sab_ap1").Value) OrElse (Format(Date.Parse(RS_t.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
                                         If Not IsDBNull(RS_t.Fields("activo2").Value) Then
                                             If RS_t.Fields("activo2").Value.ToString = "True" Then
                                                 If ci_time1 < horaTemp Then
@@ -288,6 +294,7 @@ Partial Module Module2_8
                                         fuera_apert = True
                                         GoTo salir
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - Fuerta Apert - activo 1 - dia 6 - " & cuenta_m8 & " -  num_part: " & num_part_m8)
@@ -313,7 +320,7 @@ Partial Module Module2_8
                                             ci_time1 = Format(Date.Parse(RS_t.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(RS_t.Fields("dom_ap1").Value) Or (Format(Date.Parse(RS_t.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
+                                    If IsDBNull(RS_t.Fields("dom_ap1").Value) OrElse (Format(Date.Parse(RS_t.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
                                         If Not IsDBNull(RS_t.Fields("activo2").Value) Then
                                             If RS_t.Fields("activo2").Value.ToString = "True" Then
                                                 If ci_time1 < horaTemp Then
@@ -326,6 +333,7 @@ Partial Module Module2_8
                                         fuera_apert = True
                                         GoTo salir
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - Fuerta Apert - activo 1- dia 7 - " & cuenta_m8 & " -  num_part: " & num_part_m8)
@@ -333,8 +341,14 @@ Partial Module Module2_8
                             End If
                         End If
                     End If
-' Execution reaches this point in two ways: by falling through after slot 1, or by the jump when
-' now is past slot 1's close. Slot 2 reuses ap_time1 and ci_time1. A null or midnight slot-2 open
+                    ' A time inside today's slot 1 is inside the schedule; slot 2 is not checked.
+                    If dentro1 Then
+                        RS_t.Close()
+                        RS_t = Nothing
+                        Exit Function
+                    End If
+' Execution reaches this point in two ways: by falling through after slot 1 when it is off or its
+' check failed, or by the jump when now is past slot 1's close. Slot 2 reuses ap_time1 and ci_time1. A null or midnight slot-2 open
 ' or close therefore leaves the slot-1 value (or the 00:00:00 start value) in place.
 revisa_2:
                     If Not IsDBNull(RS_t.Fields("activo2").Value) Then
@@ -361,7 +375,7 @@ revisa_2:
                                     End If
                                     ' This is the same outside test as slot 1. Since no further
                                     ' slot exists, a match returns True directly.
-                                    If IsDBNull(RS_t.Fields("lun_ap2").Value) Or Format(Date.Parse(RS_t.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
+                                    If IsDBNull(RS_t.Fields("lun_ap2").Value) OrElse Format(Date.Parse(RS_t.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
                                         RS_t.Close()
                                         RS_t = Nothing
                                         fuera_apert = True
@@ -394,7 +408,7 @@ revisa_2:
                                             ci_time1 = Format(Date.Parse(RS_t.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(RS_t.Fields("mar_ap2").Value) Or (Format(Date.Parse(RS_t.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
+                                    If IsDBNull(RS_t.Fields("mar_ap2").Value) OrElse (Format(Date.Parse(RS_t.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
                                         RS_t.Close()
                                         RS_t = Nothing
                                         fuera_apert = True
@@ -423,7 +437,7 @@ revisa_2:
                                             ci_time1 = Format(Date.Parse(RS_t.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(RS_t.Fields("mie_ap2").Value) Or (Format(Date.Parse(RS_t.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
+                                    If IsDBNull(RS_t.Fields("mie_ap2").Value) OrElse (Format(Date.Parse(RS_t.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
                                         RS_t.Close()
                                         RS_t = Nothing
                                         fuera_apert = True
@@ -452,7 +466,7 @@ revisa_2:
                                             ci_time1 = Format(Date.Parse(RS_t.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(RS_t.Fields("jue_ap2").Value) Or (Format(Date.Parse(RS_t.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
+                                    If IsDBNull(RS_t.Fields("jue_ap2").Value) OrElse (Format(Date.Parse(RS_t.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
                                         RS_t.Close()
                                         RS_t = Nothing
                                         fuera_apert = True
@@ -481,7 +495,7 @@ revisa_2:
                                             ci_time1 = Format(Date.Parse(RS_t.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(RS_t.Fields("vie_ap2").Value) Or (Format(Date.Parse(RS_t.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
+                                    If IsDBNull(RS_t.Fields("vie_ap2").Value) OrElse (Format(Date.Parse(RS_t.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
                                         RS_t.Close()
                                         RS_t = Nothing
                                         fuera_apert = True
@@ -510,7 +524,7 @@ revisa_2:
                                             ci_time1 = Format(Date.Parse(RS_t.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(RS_t.Fields("sab_ap2").Value) Or (Format(Date.Parse(RS_t.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
+                                    If IsDBNull(RS_t.Fields("sab_ap2").Value) OrElse (Format(Date.Parse(RS_t.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
                                         RS_t.Close()
                                         RS_t = Nothing
                                         fuera_apert = True
@@ -539,7 +553,7 @@ revisa_2:
                                             ci_time1 = Format(Date.Parse(RS_t.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                         End If
                                     End If
-                                    If IsDBNull(RS_t.Fields("dom_ap2").Value) Or (Format(Date.Parse(RS_t.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
+                                    If IsDBNull(RS_t.Fields("dom_ap2").Value) OrElse (Format(Date.Parse(RS_t.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss")) Or (ap_time1 > horaTemp) Or (ci_time1 < horaTemp) Then
                                         RS_t.Close()
                                         RS_t = Nothing
                                         fuera_apert = True

@@ -57,6 +57,7 @@ Partial Module Module2_9
                     Dim ap1, ci1 As DateTime
                     ap1 = Nothing
                     ci1 = Nothing
+                    Dim dentro1 As Boolean = False
                     ' Window 1 is only considered when activo1 is non-null and its text is exactly
                     ' "True", which is what a Boolean column gives through ToString. A DBNull,
                     ' "False" or any other text skips window 1, and evaluation moves on to window
@@ -107,7 +108,7 @@ Partial Module Module2_9
                                     ' as inside. Example: with ap1 08:00 and ci1 13:00, 07:30
                                     ' fails the first comparison and 15:00 fails the second, while
                                     ' 10:00 passes both and skips this block.
-                                    If IsDBNull(rs.Fields("lun_ap1").Value) Or Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
+                                    If IsDBNull(rs.Fields("lun_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
                                         If Not (IsDBNull(rs.Fields("activo2").Value)) Then
                                             ' The empty Then branch is deliberate. When window 2
                                             ' is active and now is after window 1's close, the
@@ -134,6 +135,8 @@ Partial Module Module2_9
                                             fuera_apert = True
                                             GoTo final
                                         End If
+                                    Else
+                                        dentro1 = True
                                     End If
                                 Catch ex As Exception
                                     ' Err.Clear resets the Visual Basic Err object. The log text
@@ -172,7 +175,7 @@ Partial Module Module2_9
                                     ' Example for Tuesday: mar_ap1 09:00, mar_ci1 18:00 and now
                                     ' 18:30 gives Compare(ci1, now) negative, so the activo2 check
                                     ' below decides between deferring and returning True.
-                                    If IsDBNull(rs.Fields("mar_ap1").Value) Or Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
+                                    If IsDBNull(rs.Fields("mar_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
                                         If Not (IsDBNull(rs.Fields("activo2").Value)) Then
                                             If rs.Fields("activo2").Value.ToString = "True" And DateTime.Compare(ci1, hora_actual) < 0 Then
                                             Else
@@ -187,6 +190,8 @@ Partial Module Module2_9
                                             fuera_apert = True
                                             GoTo final
                                         End If
+                                    Else
+                                        dentro1 = True
                                     End If
                                 Catch ex As Exception
                                     Err.Clear()
@@ -223,7 +228,7 @@ Partial Module Module2_9
                                     End If
                                     ' The same three-way test as the other days. A Wednesday with
                                     ' mie_ap1 null counts as outside window 1 whatever the time.
-                                    If IsDBNull(rs.Fields("mie_ap1").Value) Or Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
+                                    If IsDBNull(rs.Fields("mie_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
                                         If Not (IsDBNull(rs.Fields("activo2").Value)) Then
                                             If rs.Fields("activo2").Value.ToString = "True" And DateTime.Compare(ci1, hora_actual) < 0 Then
                                             Else
@@ -238,6 +243,8 @@ Partial Module Module2_9
                                             fuera_apert = True
                                             GoTo final
                                         End If
+                                    Else
+                                        dentro1 = True
                                     End If
                                 Catch ex As Exception
                                     Err.Clear()
@@ -273,7 +280,7 @@ Partial Module Module2_9
                                     ' RestarHoras yield 06:45, jue_ci1 12:00 and now 06:50.
                                     ' Compare(06:45, 06:50) is negative and 12:00 is later, so the
                                     ' time is inside and this block is skipped.
-                                    If IsDBNull(rs.Fields("jue_ap1").Value) Or Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
+                                    If IsDBNull(rs.Fields("jue_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
                                         If Not (IsDBNull(rs.Fields("activo2").Value)) Then
                                             If rs.Fields("activo2").Value.ToString = "True" And DateTime.Compare(ci1, hora_actual) < 0 Then
                                             Else
@@ -288,6 +295,8 @@ Partial Module Module2_9
                                             fuera_apert = True
                                             GoTo final
                                         End If
+                                    Else
+                                        dentro1 = True
                                     End If
                                 Catch ex As Exception
                                     Err.Clear()
@@ -321,7 +330,7 @@ Partial Module Module2_9
                                     ' The last operand is then true for every time after midnight,
                                     ' so the partition counts as after closing all day unless
                                     ' window 2 takes over.
-                                    If IsDBNull(rs.Fields("vie_ap1").Value) Or Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
+                                    If IsDBNull(rs.Fields("vie_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
                                         If Not (IsDBNull(rs.Fields("activo2").Value)) Then
                                             If rs.Fields("activo2").Value.ToString = "True" And DateTime.Compare(ci1, hora_actual) < 0 Then
                                             Else
@@ -336,6 +345,8 @@ Partial Module Module2_9
                                             fuera_apert = True
                                             GoTo final
                                         End If
+                                    Else
+                                        dentro1 = True
                                     End If
                                 Catch ex As Exception
                                     Err.Clear()
@@ -368,7 +379,7 @@ Partial Module Module2_9
                                     ' opening is later than now, so this is outside. Because that
                                     ' is not after closing, the activo2 check returns True even
                                     ' when window 2 is active.
-                                    If IsDBNull(rs.Fields("sab_ap1").Value) Or Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
+                                    If IsDBNull(rs.Fields("sab_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
                                         If Not (IsDBNull(rs.Fields("activo2").Value)) Then
                                             If rs.Fields("activo2").Value.ToString = "True" And DateTime.Compare(ci1, hora_actual) < 0 Then
                                             Else
@@ -383,6 +394,8 @@ Partial Module Module2_9
                                             fuera_apert = True
                                             GoTo final
                                         End If
+                                    Else
+                                        dentro1 = True
                                     End If
                                 Catch ex As Exception
                                     Err.Clear()
@@ -414,7 +427,7 @@ Partial Module Module2_9
                                     End If
                                     ' Same test as the other days. A null dom_ap1 alone is enough
                                     ' to mark Sunday outside window 1.
-                                    If IsDBNull(rs.Fields("dom_ap1").Value) Or Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
+                                    If IsDBNull(rs.Fields("dom_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
                                         If Not (IsDBNull(rs.Fields("activo2").Value)) Then
                                             If rs.Fields("activo2").Value.ToString = "True" And DateTime.Compare(ci1, hora_actual) < 0 Then
                                             Else
@@ -429,6 +442,8 @@ Partial Module Module2_9
                                             fuera_apert = True
                                             GoTo final
                                         End If
+                                    Else
+                                        dentro1 = True
                                     End If
                                 Catch ex As Exception
                                     Err.Clear()
@@ -438,9 +453,16 @@ Partial Module Module2_9
                             End If
                         End If
                     End If
-                    ' The window-2 block runs whenever activo2 is "True", whatever window 1
-                    ' decided, as long as no earlier jump to final happened. A DBNull or
-                    ' non-"True" activo2 skips it, and the function ends with False.
+                    ' A time inside today's window 1 is inside the schedule; window 2 is not
+                    ' checked.
+                    If dentro1 Then
+                        rs.Close()
+                        rs = Nothing
+                        Exit Function
+                    End If
+                    ' The window-2 block runs whenever activo2 is "True", as long as no earlier
+                    ' jump to final or exit happened. A DBNull or non-"True" activo2 skips it,
+                    ' and the function ends with False.
                     If Not (IsDBNull(rs.Fields("activo2").Value)) Then
                         If rs.Fields("activo2").Value.ToString = "True" Then
                             ' Window 2 reuses ap1 and ci1. A null or midnight lun_ci2 therefore
@@ -474,7 +496,7 @@ Partial Module Module2_9
                                     ' window exists to defer to. Example: lun_ap2 16:00, lun_ci2
                                     ' 20:00 and now 21:00 gives True; now 17:00 passes, and the
                                     ' function falls through to return False.
-                                    If IsDBNull(rs.Fields("lun_ap2").Value) Or Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
+                                    If IsDBNull(rs.Fields("lun_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
                                         rs.Close()
                                         rs = Nothing
                                         fuera_apert = True
@@ -512,7 +534,7 @@ Partial Module Module2_9
                                     ' A Tuesday with mar_ap2 stored as 00:00:00 is outside window
                                     ' 2 at every time, so the result is True whenever this block
                                     ' is reached.
-                                    If IsDBNull(rs.Fields("mar_ap2").Value) Or Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
+                                    If IsDBNull(rs.Fields("mar_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
                                         rs.Close()
                                         rs = Nothing
                                         fuera_apert = True
@@ -547,7 +569,7 @@ Partial Module Module2_9
                                     End If
                                     ' Same final test as the other days; passing it lets control
                                     ' reach the common cleanup.
-                                    If IsDBNull(rs.Fields("mie_ap2").Value) Or Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
+                                    If IsDBNull(rs.Fields("mie_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
                                         rs.Close()
                                         rs = Nothing
                                         fuera_apert = True
@@ -581,7 +603,7 @@ Partial Module Module2_9
                                     End If
                                     ' Example: jue_ap2 15:00, jue_ci2 19:00 and now 14:00 gives
                                     ' Compare(15:00, 14:00) positive, so the result is True.
-                                    If IsDBNull(rs.Fields("jue_ap2").Value) Or Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
+                                    If IsDBNull(rs.Fields("jue_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
                                         rs.Close()
                                         rs = Nothing
                                         fuera_apert = True
@@ -616,7 +638,7 @@ Partial Module Module2_9
                                     ' If vie_ci2 is null, ci1 still holds vie_ci1 from window 1
                                     ' (or MinValue), and that value is what the closing comparison
                                     ' uses.
-                                    If IsDBNull(rs.Fields("vie_ap2").Value) Or Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
+                                    If IsDBNull(rs.Fields("vie_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
                                         rs.Close()
                                         rs = Nothing
                                         fuera_apert = True
@@ -650,7 +672,7 @@ Partial Module Module2_9
                                     End If
                                     ' A time equal to the adjusted opening or to the closing is
                                     ' inside, because both comparisons are strict.
-                                    If IsDBNull(rs.Fields("sab_ap2").Value) Or Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
+                                    If IsDBNull(rs.Fields("sab_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
                                         rs.Close()
                                         rs = Nothing
                                         fuera_apert = True
@@ -686,7 +708,7 @@ Partial Module Module2_9
                                     End If
                                     ' Passing this test on Sunday, or on any day, leads to the
                                     ' cleanup and a False result.
-                                    If IsDBNull(rs.Fields("dom_ap2").Value) Or Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
+                                    If IsDBNull(rs.Fields("dom_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or DateTime.Compare(ap1, hora_actual) > 0 Or DateTime.Compare(ci1, hora_actual) < 0 Then
                                         rs.Close()
                                         rs = Nothing
                                         fuera_apert = True

@@ -43,6 +43,7 @@ Partial Module Module2_9
                     ' counts as already closed.
                     Dim min_ap As System.DateTime = System.DateTime.MinValue
                     Dim max_ci As System.DateTime = System.DateTime.MinValue
+                    Dim dentro1 As Boolean = False
                     ' activo1 and activo2 are compared through ToString with "True". Any value
                     ' that does not render exactly as "True" leaves that window inactive.
                     If IsDBNull(rs9.Fields("activo1").Value) = False Then
@@ -76,9 +77,8 @@ Partial Module Module2_9
                                     ' close. Both bounds are inclusive. Example: opening 09:00:00,
                                     ' close 18:00:00, no allowance. Then 08:59:59 is outside,
                                     ' 09:00:00 and 18:00:00 are inside, and 18:00:01 is outside.
-                                    ' These are non-short-circuit Or terms, so every term is
-                                    ' evaluated.
-                                    If ((IsDBNull(rs9.Fields("lun_ap1").Value) = True) Or (Format(System.DateTime.Parse(rs9.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
+                                    ' OrElse skips the parse when the opening is null.
+                                    If ((IsDBNull(rs9.Fields("lun_ap1").Value) = True) OrElse (Format(System.DateTime.Parse(rs9.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
                                         If IsDBNull(rs9.Fields("activo2").Value) = False Then
                                             ' Window 2 is consulted only when it is active and the
                                             ' time is past window 1's close. Being before window
@@ -95,6 +95,7 @@ Partial Module Module2_9
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch exc As Exception
                                     Err.Clear()
                                     ' A parse or field failure in this block is logged and
@@ -114,7 +115,7 @@ Partial Module Module2_9
                                     If (IsDBNull(rs9.Fields("mar_ci1").Value) = False) AndAlso (Format(System.DateTime.Parse(rs9.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         max_ci = Format(System.DateTime.Parse(rs9.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs9.Fields("mar_ap1").Value) = True) Or (Format(System.DateTime.Parse(rs9.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
+                                    If ((IsDBNull(rs9.Fields("mar_ap1").Value) = True) OrElse (Format(System.DateTime.Parse(rs9.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
                                         If IsDBNull(rs9.Fields("activo2").Value) = False Then
                                             If (rs9.Fields("activo2").Value.ToString = "True") AndAlso (max_ci < hora_actual9) Then
                                                 GoTo sgte0
@@ -125,6 +126,7 @@ Partial Module Module2_9
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch exc As Exception
                                     Err.Clear()
                                     errors_log(exc.Message, "Servicio Eventos - Module2.9 - Fuerta Apert - activo 1 - dia 2 - " & cuenta_m9 & " -  num_part: " & num_part_m9)
@@ -144,7 +146,7 @@ Partial Module Module2_9
                                     If (IsDBNull(rs9.Fields("mie_ci1").Value) = False) AndAlso (rs9.Fields("mie_ci1").Value.ToString <> Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         max_ci = Format(System.DateTime.Parse(rs9.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs9.Fields("mie_ap1").Value) = True) Or (Format(System.DateTime.Parse(rs9.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
+                                    If ((IsDBNull(rs9.Fields("mie_ap1").Value) = True) OrElse (Format(System.DateTime.Parse(rs9.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
                                         If IsDBNull(rs9.Fields("activo2").Value) = False Then
                                             If (rs9.Fields("activo2").Value.ToString = "True") AndAlso (max_ci < hora_actual9) Then
                                                 GoTo sgte0
@@ -155,6 +157,7 @@ Partial Module Module2_9
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch exc As Exception
                                     Err.Clear()
                                     errors_log(exc.Message, "Servicio Eventos - Module2.9 - Fuerta Apert - activo 1 - dia 3 - " & cuenta_m9 & " -  num_part: " & num_part_m9)
@@ -171,7 +174,7 @@ Partial Module Module2_9
                                     If (IsDBNull(rs9.Fields("jue_ci1").Value) = False) AndAlso (Format(System.DateTime.Parse(rs9.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         max_ci = Format(System.DateTime.Parse(rs9.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs9.Fields("jue_ap1").Value) = True) Or (Format(System.DateTime.Parse(rs9.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
+                                    If ((IsDBNull(rs9.Fields("jue_ap1").Value) = True) OrElse (Format(System.DateTime.Parse(rs9.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
                                         If IsDBNull(rs9.Fields("activo2").Value) = False Then
                                             If (rs9.Fields("activo2").Value.ToString = "True") AndAlso (max_ci < hora_actual9) Then
                                                 GoTo sgte0
@@ -182,6 +185,7 @@ Partial Module Module2_9
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch exc As Exception
                                     Err.Clear()
                                     errors_log(exc.Message, "Servicio Eventos - Module2.9 - Fuerta Apert - activo 1 - dia 4 - " & cuenta_m9 & " -  num_part: " & num_part_m9)
@@ -198,7 +202,7 @@ Partial Module Module2_9
                                     If (IsDBNull(rs9.Fields("vie_ci1").Value) = False) AndAlso (Format(System.DateTime.Parse(rs9.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         max_ci = Format(System.DateTime.Parse(rs9.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs9.Fields("vie_ap1").Value) = True) Or (Format(System.DateTime.Parse(rs9.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
+                                    If ((IsDBNull(rs9.Fields("vie_ap1").Value) = True) OrElse (Format(System.DateTime.Parse(rs9.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
                                         If IsDBNull(rs9.Fields("activo2").Value) = False Then
                                             If (rs9.Fields("activo2").Value.ToString = "True") AndAlso (max_ci < hora_actual9) Then
                                                 GoTo sgte0
@@ -209,6 +213,7 @@ Partial Module Module2_9
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch exc As Exception
                                     Err.Clear()
                                     errors_log(exc.Message, "Servicio Eventos - Module2.9 - Fuerta Apert - activo 1 - dia 5 - " & cuenta_m9 & " -  num_part: " & num_part_m9)
@@ -225,7 +230,7 @@ Partial Module Module2_9
                                     If (IsDBNull(rs9.Fields("sab_ci1").Value) = False) AndAlso (Format(System.DateTime.Parse(rs9.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         max_ci = Format(System.DateTime.Parse(rs9.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs9.Fields("sab_ap1").Value) = True) Or (Format(System.DateTime.Parse(rs9.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
+                                    If ((IsDBNull(rs9.Fields("sab_ap1").Value) = True) OrElse (Format(System.DateTime.Parse(rs9.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
                                         If IsDBNull(rs9.Fields("activo2").Value) = False Then
                                             If (rs9.Fields("activo2").Value.ToString = "True") AndAlso (max_ci < hora_actual9) Then
                                                 GoTo sgte0
@@ -236,6 +241,7 @@ Partial Module Module2_9
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch exc As Exception
                                     Err.Clear()
                                     errors_log(exc.Message, "Servicio Eventos - Module2.9 - Fuerta Apert - activo 1 - dia 6 - " & cuenta_m9 & " -  num_part: " & num_part_m9)
@@ -252,7 +258,7 @@ Partial Module Module2_9
                                     If (IsDBNull(rs9.Fields("dom_ci1").Value) = False) AndAlso (Format(System.DateTime.Parse(rs9.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         max_ci = Format(System.DateTime.Parse(rs9.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs9.Fields("dom_ap1").Value) = True) Or (Format(System.DateTime.Parse(rs9.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
+                                    If ((IsDBNull(rs9.Fields("dom_ap1").Value) = True) OrElse (Format(System.DateTime.Parse(rs9.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
                                         If IsDBNull(rs9.Fields("activo2").Value) = False Then
                                             If (rs9.Fields("activo2").Value.ToString = "True") AndAlso (max_ci < hora_actual9) Then
                                                 GoTo sgte0
@@ -263,6 +269,7 @@ Partial Module Module2_9
                                         fuera_apert = True
                                         Exit Function
                                     End If
+                                    dentro1 = True
                                 Catch exc As Exception
                                     Err.Clear()
                                     errors_log(exc.Message, "Servicio Eventos - Module2.9 - Fuerta Apert - activo 1- dia 7 - " & cuenta_m9 & " -  num_part: " & num_part_m9)
@@ -270,8 +277,14 @@ Partial Module Module2_9
                             End If
                         End If
                     End If
+                    ' A time inside today's window 1 is inside hours; window 2 is not evaluated.
+                    If dentro1 Then
+                        rs9.Close()
+                        rs9 = Nothing
+                        Exit Function
+                    End If
 ' Reached in two ways: by the jump from a window 1 block, or by falling through whenever window 1
-' is inactive, not outside, or failed to parse. In both cases window 2 is evaluated next.
+' is inactive or failed to parse. In both cases window 2 is evaluated next.
 sgte0:
                     ' Window 2 is the last window. If it finds the time outside, it returns True
                     ' directly, with no further fallback.
@@ -296,7 +309,7 @@ sgte0:
                                     End If
                                     ' The same inclusive bounds as window 1, but measured against
                                     ' the window 2 values and any carried-over ones.
-                                    If ((IsDBNull(rs9.Fields("lun_ap2").Value) = True) Or (Format(System.DateTime.Parse(rs9.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
+                                    If ((IsDBNull(rs9.Fields("lun_ap2").Value) = True) OrElse (Format(System.DateTime.Parse(rs9.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
                                         rs9.Close()
                                         rs9 = Nothing
                                         fuera_apert = True
@@ -320,7 +333,7 @@ sgte0:
                                     If (IsDBNull(rs9.Fields("mar_ci2").Value) = False) AndAlso (Format(System.DateTime.Parse(rs9.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         max_ci = Format(System.DateTime.Parse(rs9.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs9.Fields("mar_ap2").Value) = True) Or (Format(System.DateTime.Parse(rs9.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
+                                    If ((IsDBNull(rs9.Fields("mar_ap2").Value) = True) OrElse (Format(System.DateTime.Parse(rs9.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
                                         rs9.Close()
                                         rs9 = Nothing
                                         fuera_apert = True
@@ -342,7 +355,7 @@ sgte0:
                                     If (IsDBNull(rs9.Fields("mie_ci2").Value) = False) AndAlso (Format(System.DateTime.Parse(rs9.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         max_ci = Format(System.DateTime.Parse(rs9.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs9.Fields("mie_ap2").Value) = True) Or (Format(System.DateTime.Parse(rs9.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
+                                    If ((IsDBNull(rs9.Fields("mie_ap2").Value) = True) OrElse (Format(System.DateTime.Parse(rs9.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
                                         rs9.Close()
                                         rs9 = Nothing
                                         fuera_apert = True
@@ -364,7 +377,7 @@ sgte0:
                                     If (IsDBNull(rs9.Fields("jue_ci2").Value) = False) AndAlso (Format(System.DateTime.Parse(rs9.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         max_ci = Format(System.DateTime.Parse(rs9.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs9.Fields("jue_ap2").Value) = True) Or (Format(System.DateTime.Parse(rs9.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
+                                    If ((IsDBNull(rs9.Fields("jue_ap2").Value) = True) OrElse (Format(System.DateTime.Parse(rs9.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
                                         rs9.Close()
                                         rs9 = Nothing
                                         fuera_apert = True
@@ -386,7 +399,7 @@ sgte0:
                                     If (IsDBNull(rs9.Fields("vie_ci2").Value) = False) AndAlso (Format(System.DateTime.Parse(rs9.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         max_ci = Format(System.DateTime.Parse(rs9.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs9.Fields("vie_ap2").Value) = True) Or (Format(System.DateTime.Parse(rs9.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
+                                    If ((IsDBNull(rs9.Fields("vie_ap2").Value) = True) OrElse (Format(System.DateTime.Parse(rs9.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
                                         rs9.Close()
                                         rs9 = Nothing
                                         fuera_apert = True
@@ -408,7 +421,7 @@ sgte0:
                                     If (IsDBNull(rs9.Fields("sab_ci2").Value) = False) AndAlso (Format(System.DateTime.Parse(rs9.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         max_ci = Format(System.DateTime.Parse(rs9.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs9.Fields("sab_ap2").Value) = True) Or (Format(System.DateTime.Parse(rs9.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
+                                    If ((IsDBNull(rs9.Fields("sab_ap2").Value) = True) OrElse (Format(System.DateTime.Parse(rs9.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
                                         rs9.Close()
                                         rs9 = Nothing
                                         fuera_apert = True
@@ -430,7 +443,7 @@ sgte0:
                                     If (IsDBNull(rs9.Fields("dom_ci2").Value) = False) AndAlso (Format(System.DateTime.Parse(rs9.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         max_ci = Format(System.DateTime.Parse(rs9.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs9.Fields("dom_ap2").Value) = True) Or (Format(System.DateTime.Parse(rs9.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
+                                    If ((IsDBNull(rs9.Fields("dom_ap2").Value) = True) OrElse (Format(System.DateTime.Parse(rs9.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(System.DateTime.Parse("00:00:00"), "HH:mm:ss"))) Or (min_ap > hora_actual9) Or (max_ci < hora_actual9) Then
                                         rs9.Close()
                                         rs9 = Nothing
                                         fuera_apert = True

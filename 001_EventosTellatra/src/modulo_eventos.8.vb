@@ -35,6 +35,7 @@ Partial Public Class modulo_eventos
                 Try
                     Dim ma1 As DateTime
                     Dim ci1 As DateTime
+                    Dim dentro1 As Boolean = False
                     ' DateTime.MinValue is midnight on the same base date as the time-only values.
                     ' If a closing field is null or 00:00:00, ci1 stays at MinValue, and any
                     ' signal after 00:00:00 then counts as past closing.
@@ -70,7 +71,7 @@ Partial Public Class modulo_eventos
                                     ' an opening of 08:00:00, a closing of 13:00:00 and no
                                     ' tolerance, a signal at 14:10:00 gives ci1 < hora_em2, which
                                     ' is outside slot 1.
-                                    If ((IsDBNull(rs.Fields("lun_ap1").Value)) Or (Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
+                                    If ((IsDBNull(rs.Fields("lun_ap1").Value)) OrElse (Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
                                         ' Only a signal after the slot 1 closing goes on to slot
                                         ' 2, and only when activo2 is exactly "True". A signal
                                         ' before the slot 1 opening returns True without slot 2
@@ -89,6 +90,7 @@ Partial Public Class modulo_eventos
                                             Return True
                                         End If
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     ' A failure inside one day's block is logged with its slot and
                                     ' day number. Execution then continues with the code after
@@ -110,7 +112,7 @@ Partial Public Class modulo_eventos
                                     If ((Not IsDBNull(rs.Fields("mar_ci1").Value)) AndAlso Not Format(DateTime.Parse(rs.Fields("mar_ci1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         ci1 = Format(DateTime.Parse(rs.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs.Fields("mar_ap1").Value)) Or (Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
+                                    If ((IsDBNull(rs.Fields("mar_ap1").Value)) OrElse (Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
                                         If ((Not IsDBNull(rs.Fields("activo2").Value)) AndAlso rs.Fields("activo2").Value.ToString = "True" AndAlso ci1 < hora_em2) Then
                                             GoTo activo2_horario
                                         Else
@@ -123,6 +125,7 @@ Partial Public Class modulo_eventos
                                             Return True
                                         End If
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - Fuerta Apert - activo 1 - dia 2 - " & cuenta_m2 & " -  num_part: " & num_part_m2)
@@ -144,7 +147,7 @@ Partial Public Class modulo_eventos
                                     If ((Not IsDBNull(rs.Fields("mie_ci1").Value)) AndAlso rs.Fields("mie_ci1").Value.ToString <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         ci1 = Format(DateTime.Parse(rs.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs.Fields("mie_ap1").Value)) Or (Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
+                                    If ((IsDBNull(rs.Fields("mie_ap1").Value)) OrElse (Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
                                         If ((Not IsDBNull(rs.Fields("activo2").Value)) AndAlso rs.Fields("activo2").Value.ToString = "True" AndAlso ci1 < hora_em2) Then
                                             GoTo activo2_horario
                                         Else
@@ -157,6 +160,7 @@ Partial Public Class modulo_eventos
                                             Return True
                                         End If
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - Fuerta Apert - activo 1 - dia 3 - " & cuenta_m2 & " -  num_part: " & num_part_m2)
@@ -175,7 +179,7 @@ Partial Public Class modulo_eventos
                                     If ((Not IsDBNull(rs.Fields("jue_ci1").Value)) AndAlso Not Format(DateTime.Parse(rs.Fields("jue_ci1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         ci1 = Format(DateTime.Parse(rs.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs.Fields("jue_ap1").Value)) Or (Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
+                                    If ((IsDBNull(rs.Fields("jue_ap1").Value)) OrElse (Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
                                         If ((Not IsDBNull(rs.Fields("activo2").Value)) AndAlso rs.Fields("activo2").Value.ToString = "True" AndAlso ci1 < hora_em2) Then
                                             GoTo activo2_horario
                                         Else
@@ -188,6 +192,7 @@ Partial Public Class modulo_eventos
                                             Return True
                                         End If
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - Fuerta Apert - activo 1 - dia 4 - " & cuenta_m2 & " -  num_part: " & num_part_m2)
@@ -206,7 +211,7 @@ Partial Public Class modulo_eventos
                                     If ((Not IsDBNull(rs.Fields("vie_ci1").Value)) AndAlso Not Format(DateTime.Parse(rs.Fields("vie_ci1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         ci1 = Format(DateTime.Parse(rs.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs.Fields("vie_ap1").Value)) Or (Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
+                                    If ((IsDBNull(rs.Fields("vie_ap1").Value)) OrElse (Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
                                         If ((Not IsDBNull(rs.Fields("activo2").Value)) AndAlso rs.Fields("activo2").Value.ToString = "True" AndAlso ci1 < hora_em2) Then
                                             GoTo activo2_horario
                                         Else
@@ -219,6 +224,7 @@ Partial Public Class modulo_eventos
                                             Return True
                                         End If
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - Fuerta Apert - activo 1 - dia 5 - " & cuenta_m2 & " -  num_part: " & num_part_m2)
@@ -237,7 +243,7 @@ Partial Public Class modulo_eventos
                                     If ((Not IsDBNull(rs.Fields("sab_ci1").Value)) AndAlso Not Format(DateTime.Parse(rs.Fields("sab_ci1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         ci1 = Format(DateTime.Parse(rs.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs.Fields("sab_ap1").Value)) Or (Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
+                                    If ((IsDBNull(rs.Fields("sab_ap1").Value)) OrElse (Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
                                         If ((Not IsDBNull(rs.Fields("activo2").Value)) AndAlso rs.Fields("activo2").Value.ToString = "True" AndAlso ci1 < hora_em2) Then
                                             GoTo activo2_horario
                                         Else
@@ -250,6 +256,7 @@ Partial Public Class modulo_eventos
                                             Return True
                                         End If
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - Fuerta Apert - activo 1 - dia 6 - " & cuenta_m2 & " -  num_part: " & num_part_m2)
@@ -268,7 +275,7 @@ Partial Public Class modulo_eventos
                                     If ((Not IsDBNull(rs.Fields("dom_ci1").Value)) AndAlso Not Format(DateTime.Parse(rs.Fields("dom_ci1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         ci1 = Format(DateTime.Parse(rs.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs.Fields("dom_ap1").Value)) Or (Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
+                                    If ((IsDBNull(rs.Fields("dom_ap1").Value)) OrElse (Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
                                         If ((Not IsDBNull(rs.Fields("activo2").Value)) AndAlso rs.Fields("activo2").Value.ToString = "True" AndAlso ci1 < hora_em2) Then
                                             GoTo activo2_horario
                                         Else
@@ -281,6 +288,7 @@ Partial Public Class modulo_eventos
                                             Return True
                                         End If
                                     End If
+                                    dentro1 = True
                                 Catch ex As Exception
                                     Err.Clear()
                                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - Fuerta Apert - activo 1- dia 7 - " & cuenta_m2 & " -  num_part: " & num_part_m2)
@@ -288,8 +296,14 @@ Partial Public Class modulo_eventos
                             End If
                         End If
                     End If
+                    ' A signal inside today's slot 1 is inside the schedule; slot 2 is not checked.
+                    If dentro1 Then
+                        rs.Close()
+                        rs = Nothing
+                        Return False
+                    End If
 ' This label is reached by the GoTo above. It is also reached by falling through when activo1 is
-' null or not "True", when no slot 1 block returned, or after a slot 1 block logged an error.
+' null or not "True", or after a slot 1 block logged an error.
 activo2_horario:
                     ' Slot 2 is checked whenever activo2 is exactly "True", whichever way this
                     ' label was reached.
@@ -317,7 +331,7 @@ activo2_horario:
                                     ' from 16:00:00 to 20:00:00, a signal at 14:10:00 passes slot
                                     ' 1's closing, and ma1 = 16:00:00 > 14:10:00 gives True. A
                                     ' signal at 17:00:00 does not return here and ends as False.
-                                    If ((IsDBNull(rs.Fields("lun_ap2").Value)) Or (Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
+                                    If ((IsDBNull(rs.Fields("lun_ap2").Value)) OrElse (Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
                                         ' The recordset is closed here because Return skips the
                                         ' cleanup at the end of the function.
                                         If (Not (rs Is Nothing)) Then
@@ -346,7 +360,7 @@ activo2_horario:
                                     If ((Not IsDBNull(rs.Fields("mar_ci2").Value)) AndAlso Not Format(DateTime.Parse(rs.Fields("mar_ci2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         ci1 = Format(DateTime.Parse(rs.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs.Fields("mar_ap2").Value)) Or (Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
+                                    If ((IsDBNull(rs.Fields("mar_ap2").Value)) OrElse (Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
                                         If (Not (rs Is Nothing)) Then
                                             If rs.State > 0 Then
                                                 rs.Close()
@@ -373,7 +387,7 @@ activo2_horario:
                                     If ((Not IsDBNull(rs.Fields("mie_ci2").Value)) AndAlso Not Format(DateTime.Parse(rs.Fields("mie_ci2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         ci1 = Format(DateTime.Parse(rs.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs.Fields("mie_ap2").Value)) Or (Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
+                                    If ((IsDBNull(rs.Fields("mie_ap2").Value)) OrElse (Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
                                         If (Not (rs Is Nothing)) Then
                                             If rs.State > 0 Then
                                                 rs.Close()
@@ -400,7 +414,7 @@ activo2_horario:
                                     If ((Not IsDBNull(rs.Fields("jue_ci2").Value)) AndAlso Not Format(DateTime.Parse(rs.Fields("jue_ci2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         ci1 = Format(DateTime.Parse(rs.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs.Fields("jue_ap2").Value)) Or (Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
+                                    If ((IsDBNull(rs.Fields("jue_ap2").Value)) OrElse (Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
                                         If (Not (rs Is Nothing)) Then
                                             If rs.State > 0 Then
                                                 rs.Close()
@@ -427,7 +441,7 @@ activo2_horario:
                                     If ((Not IsDBNull(rs.Fields("vie_ci2").Value)) AndAlso Not Format(DateTime.Parse(rs.Fields("vie_ci2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         ci1 = Format(DateTime.Parse(rs.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs.Fields("vie_ap2").Value)) Or (Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
+                                    If ((IsDBNull(rs.Fields("vie_ap2").Value)) OrElse (Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
                                         If (Not (rs Is Nothing)) Then
                                             If rs.State > 0 Then
                                                 rs.Close()
@@ -454,7 +468,7 @@ activo2_horario:
                                     If ((Not IsDBNull(rs.Fields("sab_ci2").Value)) AndAlso Not Format(DateTime.Parse(rs.Fields("sab_ci2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         ci1 = Format(DateTime.Parse(rs.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs.Fields("sab_ap2").Value)) Or (Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
+                                    If ((IsDBNull(rs.Fields("sab_ap2").Value)) OrElse (Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
                                         If (Not (rs Is Nothing)) Then
                                             If rs.State > 0 Then
                                                 rs.Close()
@@ -481,7 +495,7 @@ activo2_horario:
                                     If ((Not IsDBNull(rs.Fields("dom_ci2").Value)) AndAlso Not Format(DateTime.Parse(rs.Fields("dom_ci2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                         ci1 = Format(DateTime.Parse(rs.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                     End If
-                                    If ((IsDBNull(rs.Fields("dom_ap2").Value)) Or (Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
+                                    If ((IsDBNull(rs.Fields("dom_ap2").Value)) OrElse (Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (ma1 > hora_em2) Or (ci1 < hora_em2)) Then
                                         If (Not (rs Is Nothing)) Then
                                             If rs.State > 0 Then
                                                 rs.Close()
