@@ -48,12 +48,11 @@ Partial Module Module2_1
                     If dia = 1 Then
                         ' Each day block has its own Try, so a bad value only abandons today's
                         ' shift 1 check: it is logged and control falls through to the shift 2
-                        ' checks. The null tests in the opening and closing conditions use And,
-                        ' which evaluates both sides, so a null field becomes an empty string that
-                        ' DateTime.Parse rejects, and the exception lands in this Catch.
+                        ' checks. AndAlso in the opening and closing conditions keeps a null field
+                        ' from being parsed, so it counts like midnight.
                         Try
                             'check hora de apertura
-                            If (IsDBNull(horario.Fields("lun_ap1").Value) = False) And Format(DateTime.Parse(horario.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("lun_ap1").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 ' Formatting to HH:mm:ss drops any date stored with the time, so a
                                 ' stored value carrying a date and 08:00:00 becomes just 08:00:00.
                                 lunes_ape = Format(DateTime.Parse(horario.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
@@ -73,14 +72,12 @@ Partial Module Module2_1
                             End If
 
                             'check hora de cierre
-                            If (IsDBNull(horario.Fields("lun_ci1").Value) = False) And Format(DateTime.Parse(horario.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
-                                ' A null closing field also throws here because of the And, which
-                                ' sends control to the Catch and then on to shift 2.
+                            If (IsDBNull(horario.Fields("lun_ci1").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 lunes_cie = Format(DateTime.Parse(horario.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
                             End If
 
                             'check if closed
-                            If (IsDBNull(horario.Fields("lun_ap1").Value) = True) Or (Format(DateTime.Parse(horario.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
+                            If (IsDBNull(horario.Fields("lun_ap1").Value) = True) OrElse (Format(DateTime.Parse(horario.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
                                 ' Reached when the opening is null or midnight, or the effective
                                 ' opening or the closing is already earlier than now. With shift 2
                                 ' active and shift 1 already closed, shift 2 decides: for shift 1
@@ -121,7 +118,7 @@ Partial Module Module2_1
                         ' call.
                         Try
                             'check hora de apertura
-                            If (IsDBNull(horario.Fields("mar_ap1").Value) = False) And Format(DateTime.Parse(horario.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("mar_ap1").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 ' With mar_ap1 at 09:00 and no retention, lunes_ape is 09:00
                                 ' unless the ret_ape_mar branch below replaces it.
                                 lunes_ape = Format(DateTime.Parse(horario.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
@@ -137,14 +134,14 @@ Partial Module Module2_1
                             End If
 
                             'check hora de cierre
-                            If (IsDBNull(horario.Fields("mar_ci1").Value) = False) And Format(DateTime.Parse(horario.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("mar_ci1").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 ' A mar_ci1 of 00:00:00 leaves lunes_cie at midnight, which the
                                 ' test below treats as already passed.
                                 lunes_cie = Format(DateTime.Parse(horario.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                             End If
 
                             'check if closed
-                            If (IsDBNull(horario.Fields("mar_ap1").Value) = True) Or (Format(DateTime.Parse(horario.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
+                            If (IsDBNull(horario.Fields("mar_ap1").Value) = True) OrElse (Format(DateTime.Parse(horario.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
                                 ' With shift 2 off, mar_ap1 09:00 and mar_ci1 17:00 give True at
                                 ' 18:00. At 08:00 neither time has passed, the condition is false,
                                 ' and control falls through to shift 2's checks.
@@ -169,7 +166,7 @@ Partial Module Module2_1
                         ' other days.
                         Try
                             'check hora de apertura
-                            If (IsDBNull(horario.Fields("mie_ap1").Value) = False) And Format(DateTime.Parse(horario.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("mie_ap1").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 ' An opening field that parses to midnight skips this assignment,
                                 ' and the closed test below catches it through its second clause.
                                 lunes_ape = Format(DateTime.Parse(horario.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
@@ -182,7 +179,7 @@ Partial Module Module2_1
                             End If
 
                             'check hora de cierre
-                            If (IsDBNull(horario.Fields("mie_ci1").Value) = False) And Format(DateTime.Parse(horario.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("mie_ci1").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 ' If mie_ci1 is midnight, lunes_cie keeps its default, so after
                                 ' 00:00:00 the closing counts as passed and, with shift 2 active,
                                 ' control moves to shift 2.
@@ -190,7 +187,7 @@ Partial Module Module2_1
                             End If
 
                             'check if closed
-                            If (IsDBNull(horario.Fields("mie_ap1").Value) = True) Or (Format(DateTime.Parse(horario.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
+                            If (IsDBNull(horario.Fields("mie_ap1").Value) = True) OrElse (Format(DateTime.Parse(horario.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
                                 If (horario.Fields("activo2").Value.ToString = "True") AndAlso (lunes_cie < ahora) Then
                                     GoTo jump_active2
                                 Else
@@ -214,7 +211,7 @@ Partial Module Module2_1
                         ' The Thursday block reads the jue_ fields.
                         Try
                             'check hora de apertura
-                            If (IsDBNull(horario.Fields("jue_ap1").Value) = False) And Format(DateTime.Parse(horario.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("jue_ap1").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 lunes_ape = Format(DateTime.Parse(horario.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                 'por si tiene configurado la retencion de la alarma de apertura a un tiempo despues de la apertura pero antes de la hora de cierre
                                 If (IsDBNull(horario.Fields("ret_ape_jue").Value) = False) And horario.Fields("ret_ape_jue").Value.ToString <> "" Then
@@ -228,14 +225,14 @@ Partial Module Module2_1
                             End If
 
                             'check hora de cierre
-                            If (IsDBNull(horario.Fields("jue_ci1").Value) = False) And Format(DateTime.Parse(horario.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("jue_ci1").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 ' jue_ci1 is read as a bare time of day, so a closing before the
                                 ' opening is compared as given, with no rollover past midnight.
                                 lunes_cie = Format(DateTime.Parse(horario.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                             End If
 
                             'check if closed
-                            If (IsDBNull(horario.Fields("jue_ap1").Value) = True) Or (Format(DateTime.Parse(horario.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
+                            If (IsDBNull(horario.Fields("jue_ap1").Value) = True) OrElse (Format(DateTime.Parse(horario.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
                                 ' activo2 is tested here without a null check; a null converts to
                                 ' empty text, which fails the comparison and leads to the True
                                 ' branch.
@@ -261,7 +258,7 @@ Partial Module Module2_1
                         ' The Friday block reads the vie_ fields.
                         Try
                             'check hora de apertura
-                            If (IsDBNull(horario.Fields("vie_ap1").Value) = False) And Format(DateTime.Parse(horario.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("vie_ap1").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 lunes_ape = Format(DateTime.Parse(horario.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                 'por si tiene configurado la retencion de la alarma de apertura a un tiempo despues de la apertura pero antes de la hora de cierre
                                 If (IsDBNull(horario.Fields("ret_ape_vie").Value) = False) And horario.Fields("ret_ape_vie").Value.ToString <> "" Then
@@ -275,14 +272,14 @@ Partial Module Module2_1
                             End If
 
                             'check hora de cierre
-                            If (IsDBNull(horario.Fields("vie_ci1").Value) = False) And Format(DateTime.Parse(horario.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("vie_ci1").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 ' When vie_ci1 is set, it replaces the default midnight, so the
                                 ' closing clause only holds once that time has gone by.
                                 lunes_cie = Format(DateTime.Parse(horario.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                             End If
 
                             'check if closed
-                            If (IsDBNull(horario.Fields("vie_ap1").Value) = True) Or (Format(DateTime.Parse(horario.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
+                            If (IsDBNull(horario.Fields("vie_ap1").Value) = True) OrElse (Format(DateTime.Parse(horario.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
                                 ' Example: vie_ap1 08:00, vie_ci1 12:00, shift 2 active, now 12:30
                                 ' jumps to shift 2; at 11:00 it returns True from shift 1.
                                 If (horario.Fields("activo2").Value.ToString = "True") AndAlso (lunes_cie < ahora) Then
@@ -304,7 +301,7 @@ Partial Module Module2_1
                         ' The Saturday block reads the sab_ fields.
                         Try
                             'check hora de apertura
-                            If (IsDBNull(horario.Fields("sab_ap1").Value) = False) And Format(DateTime.Parse(horario.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("sab_ap1").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 lunes_ape = Format(DateTime.Parse(horario.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                 'por si tiene configurado la retencion de la alarma de apertura a un tiempo despues de la apertura pero antes de la hora de cierre
                                 If (IsDBNull(horario.Fields("ret_ape_sab").Value) = False) And horario.Fields("ret_ape_sab").Value.ToString <> "" Then
@@ -317,7 +314,7 @@ Partial Module Module2_1
                             End If
 
                             'check hora de cierre
-                            If (IsDBNull(horario.Fields("sab_ci1").Value) = False) And Format(DateTime.Parse(horario.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("sab_ci1").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 ' With no Saturday closing, lunes_cie stays midnight, so shift 1
                                 ' counts as closed at any time after midnight whenever the opening
                                 ' test is reached.
@@ -325,14 +322,12 @@ Partial Module Module2_1
                             End If
 
                             'check if closed
-                            If (IsDBNull(horario.Fields("sab_ap1").Value) = True) Or (Format(DateTime.Parse(horario.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
+                            If (IsDBNull(horario.Fields("sab_ap1").Value) = True) OrElse (Format(DateTime.Parse(horario.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
                                 ' If the shift 1 opening is midnight and shift 2 is active, the
                                 ' default midnight closing sends control to shift 2.
                                 If (horario.Fields("activo2").Value.ToString = "True") AndAlso (lunes_cie < ahora) Then
                                     GoTo jump_active2
                                 Else
-                                    ' Example: sab_ap1 null would never get here, because the And
-                                    ' in the opening test throws first and the Catch logs it.
                                     pasada_apert = True
                                     GoTo return_bool
                                 End If
@@ -350,7 +345,7 @@ Partial Module Module2_1
                         ' returns with a Monday start.
                         Try
                             'check hora de apertura
-                            If (IsDBNull(horario.Fields("dom_ap1").Value) = False) And Format(DateTime.Parse(horario.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("dom_ap1").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 lunes_ape = Format(DateTime.Parse(horario.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                 'por si tiene configurado la retencion de la alarma de apertura a un tiempo despues de la apertura pero antes de la hora de cierre
                                 If (IsDBNull(horario.Fields("ret_ape_dom").Value) = False) And horario.Fields("ret_ape_dom").Value.ToString <> "" Then
@@ -363,14 +358,14 @@ Partial Module Module2_1
                             End If
 
                             'check hora de cierre
-                            If (IsDBNull(horario.Fields("dom_ci1").Value) = False) And Format(DateTime.Parse(horario.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("dom_ci1").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 ' dom_ci1 is written into lunes_cie only when it is set and not
                                 ' midnight.
                                 lunes_cie = Format(DateTime.Parse(horario.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                             End If
 
                             'check if closed
-                            If (IsDBNull(horario.Fields("dom_ap1").Value) = True) Or (Format(DateTime.Parse(horario.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
+                            If (IsDBNull(horario.Fields("dom_ap1").Value) = True) OrElse (Format(DateTime.Parse(horario.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
                                 ' Example: dom_ap1 10:00, dom_ci1 14:00, shift 2 active, now 16:00
                                 ' jumps to shift 2; with shift 2 off, it returns True.
                                 If (horario.Fields("activo2").Value.ToString = "True") AndAlso (lunes_cie < ahora) Then
@@ -404,7 +399,7 @@ jump_active2:
                         ' returns True directly, and anything else ends in False.
                         Try
                             'check hora de apertura
-                            If (IsDBNull(horario.Fields("lun_ap2").Value) = False) And Format(DateTime.Parse(horario.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("lun_ap2").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 ' lunes_ape is overwritten with shift 2's opening, so shift 1's
                                 ' value matters here only if this assignment is skipped.
                                 lunes_ape = Format(DateTime.Parse(horario.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
@@ -419,7 +414,7 @@ jump_active2:
                             End If
 
                             'check hora de cierre
-                            If (IsDBNull(horario.Fields("lun_ci2").Value) = False) And Format(DateTime.Parse(horario.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("lun_ci2").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 ' If lun_ci2 is midnight, lunes_cie keeps shift 1's closing or the
                                 ' default midnight, so the closing clause may already hold from
                                 ' shift 1's value.
@@ -427,7 +422,7 @@ jump_active2:
                             End If
 
                             'check if closed
-                            If (IsDBNull(horario.Fields("lun_ap2").Value) = True) Or (Format(DateTime.Parse(horario.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
+                            If (IsDBNull(horario.Fields("lun_ap2").Value) = True) OrElse (Format(DateTime.Parse(horario.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
                                 ' Example: shift 2 at 15:00-19:00 and now 16:00 gives True,
                                 ' because 15:00 is earlier than 16:00; at 14:00 neither clause
                                 ' holds and the function returns False.
@@ -448,7 +443,7 @@ jump_active2:
                         ' The Tuesday block of shift 2 reads mar_ap2 and mar_ci2.
                         Try
                             'check hora de apertura
-                            If (IsDBNull(horario.Fields("mar_ap2").Value) = False) And Format(DateTime.Parse(horario.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("mar_ap2").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 lunes_ape = Format(DateTime.Parse(horario.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                 'por si tiene configurado la retencion de la alarma de apertura a un tiempo despues de la apertura pero antes de la hora de cierre
                                 If (IsDBNull(horario.Fields("ret_ape_mar").Value) = False) And horario.Fields("ret_ape_mar").Value.ToString <> "" Then
@@ -461,14 +456,12 @@ jump_active2:
                             End If
 
                             'check hora de cierre
-                            If (IsDBNull(horario.Fields("mar_ci2").Value) = False) And Format(DateTime.Parse(horario.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
-                                ' A null mar_ci2 throws here because of the And, so the Catch ends
-                                ' this block and the result is False.
+                            If (IsDBNull(horario.Fields("mar_ci2").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 lunes_cie = Format(DateTime.Parse(horario.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                             End If
 
                             'check if closed
-                            If (IsDBNull(horario.Fields("mar_ap2").Value) = True) Or (Format(DateTime.Parse(horario.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
+                            If (IsDBNull(horario.Fields("mar_ap2").Value) = True) OrElse (Format(DateTime.Parse(horario.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
                                 ' A mar_ap2 of 00:00:00 counts as closed for shift 2 and returns
                                 ' True at any hour.
                                 pasada_apert = True
@@ -487,7 +480,7 @@ jump_active2:
                         ' The Wednesday block of shift 2 reads mie_ap2 and mie_ci2.
                         Try
                             'check hora de apertura
-                            If (IsDBNull(horario.Fields("mie_ap2").Value) = False) And Format(DateTime.Parse(horario.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("mie_ap2").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 ' Example: mie_ap2 16:00 with no retention gives lunes_ape 16:00,
                                 ' and at 15:59 the opening clause below is false.
                                 lunes_ape = Format(DateTime.Parse(horario.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
@@ -500,14 +493,14 @@ jump_active2:
                             End If
 
                             'check hora de cierre
-                            If (IsDBNull(horario.Fields("mie_ci2").Value) = False) And Format(DateTime.Parse(horario.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("mie_ci2").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 ' Without mie_ci2, the closing comparison uses whatever lunes_cie
                                 ' already holds.
                                 lunes_cie = Format(DateTime.Parse(horario.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                             End If
 
                             'check if closed
-                            If (IsDBNull(horario.Fields("mie_ap2").Value) = True) Or (Format(DateTime.Parse(horario.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
+                            If (IsDBNull(horario.Fields("mie_ap2").Value) = True) OrElse (Format(DateTime.Parse(horario.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
                                 ' True here means shift 2's opening or closing has gone by, or it
                                 ' has no opening.
                                 pasada_apert = True
@@ -525,7 +518,7 @@ jump_active2:
                         ' The Thursday block of shift 2 reads jue_ap2 and jue_ci2.
                         Try
                             'check hora de apertura
-                            If (IsDBNull(horario.Fields("jue_ap2").Value) = False) And Format(DateTime.Parse(horario.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("jue_ap2").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 lunes_ape = Format(DateTime.Parse(horario.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                 'por si tiene configurado la retencion de la alarma de apertura a un tiempo despues de la apertura pero antes de la hora de cierre
                                 If (IsDBNull(horario.Fields("ret_ape_jue").Value) = False) And horario.Fields("ret_ape_jue").Value.ToString <> "" Then
@@ -538,14 +531,14 @@ jump_active2:
                             End If
 
                             'check hora de cierre
-                            If (IsDBNull(horario.Fields("jue_ci2").Value) = False) And Format(DateTime.Parse(horario.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("jue_ci2").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 ' When jue_ci2 is set, shift 1's closing is overwritten and no
                                 ' longer affects the result.
                                 lunes_cie = Format(DateTime.Parse(horario.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                             End If
 
                             'check if closed
-                            If (IsDBNull(horario.Fields("jue_ap2").Value) = True) Or (Format(DateTime.Parse(horario.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
+                            If (IsDBNull(horario.Fields("jue_ap2").Value) = True) OrElse (Format(DateTime.Parse(horario.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
                                 ' Example: jue_ap2 14:00 and jue_ci2 18:00 at 19:00 gives True
                                 ' through both clauses.
                                 pasada_apert = True
@@ -563,7 +556,7 @@ jump_active2:
                         ' The Friday block of shift 2 reads vie_ap2 and vie_ci2.
                         Try
                             'check hora de apertura
-                            If (IsDBNull(horario.Fields("vie_ap2").Value) = False) And Format(DateTime.Parse(horario.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("vie_ap2").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 lunes_ape = Format(DateTime.Parse(horario.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                 'por si tiene configurado la retencion de la alarma de apertura a un tiempo despues de la apertura pero antes de la hora de cierre
                                 If (IsDBNull(horario.Fields("ret_ape_vie").Value) = False) And horario.Fields("ret_ape_vie").Value.ToString <> "" Then
@@ -575,13 +568,13 @@ jump_active2:
                             End If
 
                             'check hora de cierre
-                            If (IsDBNull(horario.Fields("vie_ci2").Value) = False) And Format(DateTime.Parse(horario.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("vie_ci2").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 ' A vie_ci2 of midnight leaves lunes_cie unchanged from shift 1.
                                 lunes_cie = Format(DateTime.Parse(horario.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                             End If
 
                             'check if closed
-                            If (IsDBNull(horario.Fields("vie_ap2").Value) = True) Or (Format(DateTime.Parse(horario.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
+                            If (IsDBNull(horario.Fields("vie_ap2").Value) = True) OrElse (Format(DateTime.Parse(horario.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
                                 ' Returns True when Friday's second opening is unset, midnight or
                                 ' past.
                                 pasada_apert = True
@@ -599,7 +592,7 @@ jump_active2:
                         ' The Saturday block of shift 2 reads sab_ap2 and sab_ci2.
                         Try
                             'check hora de apertura
-                            If (IsDBNull(horario.Fields("sab_ap2").Value) = False) And Format(DateTime.Parse(horario.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("sab_ap2").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 lunes_ape = Format(DateTime.Parse(horario.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                 'por si tiene configurado la retencion de la alarma de apertura a un tiempo despues de la apertura pero antes de la hora de cierre
                                 If (IsDBNull(horario.Fields("ret_ape_sab").Value) = False) And horario.Fields("ret_ape_sab").Value.ToString <> "" Then
@@ -612,14 +605,14 @@ jump_active2:
                             End If
 
                             'check hora de cierre
-                            If (IsDBNull(horario.Fields("sab_ci2").Value) = False) And Format(DateTime.Parse(horario.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("sab_ci2").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 ' sab_ci2 is compared as a bare time of day, like every other
                                 ' closing.
                                 lunes_cie = Format(DateTime.Parse(horario.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                             End If
 
                             'check if closed
-                            If (IsDBNull(horario.Fields("sab_ap2").Value) = True) Or (Format(DateTime.Parse(horario.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
+                            If (IsDBNull(horario.Fields("sab_ap2").Value) = True) OrElse (Format(DateTime.Parse(horario.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
                                 ' Example: sab_ap2 00:00:00 returns True at any hour, because
                                 ' midnight means no opening.
                                 pasada_apert = True
@@ -638,7 +631,7 @@ jump_active2:
                         ' check before the default result.
                         Try
                             'check hora de apertura
-                            If (IsDBNull(horario.Fields("dom_ap2").Value) = False) And Format(DateTime.Parse(horario.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("dom_ap2").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 lunes_ape = Format(DateTime.Parse(horario.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                 'por si tiene configurado la retencion de la alarma de apertura a un tiempo despues de la apertura pero antes de la hora de cierre
                                 If (IsDBNull(horario.Fields("ret_ape_dom").Value) = False) And horario.Fields("ret_ape_dom").Value.ToString <> "" Then
@@ -651,14 +644,14 @@ jump_active2:
                             End If
 
                             'check hora de cierre
-                            If (IsDBNull(horario.Fields("dom_ci2").Value) = False) And Format(DateTime.Parse(horario.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                            If (IsDBNull(horario.Fields("dom_ci2").Value) = False) AndAlso Format(DateTime.Parse(horario.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                 ' If dom_ci2 is unset, lunes_cie keeps shift 1's closing or the
                                 ' default midnight.
                                 lunes_cie = Format(DateTime.Parse(horario.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                             End If
 
                             'check if closed
-                            If (IsDBNull(horario.Fields("dom_ap2").Value) = True) Or (Format(DateTime.Parse(horario.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
+                            If (IsDBNull(horario.Fields("dom_ap2").Value) = True) OrElse (Format(DateTime.Parse(horario.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or lunes_ape < ahora Or lunes_cie < ahora Then
                                 ' Returns True when Sunday's second opening is unset, midnight or
                                 ' past.
                                 pasada_apert = True
@@ -687,11 +680,11 @@ jump_active2:
             Err.Clear()
 
             'manejador de errores
-            horario.Filter = ""
             ' Only an open recordset is closed, which excludes one whose Open call itself failed.
             If Not horario Is Nothing Then
                 ' A State above zero means the recordset is open; zero is the closed state.
                 If horario.State > 0 Then
+                    horario.Filter = ""
                     horario.Close()
                 End If
                 ' The reference is released, so this local recordset is not used again.
@@ -703,8 +696,9 @@ jump_active2:
             errors_log(ex.Message, "Servicio Eventos - Module2.1 - pasada_apert")
         End Try
 ' Both the True jumps and the normal and error paths end here; the function returns whatever
-' pasada_apert holds.
+' pasada_apert holds. Only the True jumps arrive with the recordset still open.
 return_bool:
+        If Not horario Is Nothing AndAlso horario.State > 0 Then horario.Close()
     End Function
 
 End Module

@@ -58,11 +58,9 @@ Partial Module Module2_1
                                 Try
                                     ' Midnight is the "not set" marker. Comparing HH:mm:ss strings
                                     ' ignores any date part, so any stored value whose time is
-                                    ' 00:00:00 counts as no opening. And evaluates both sides. On
-                                    ' a DBNull value, Date.Parse therefore still receives the
-                                    ' empty string from DBNull.ToString, and the Catch below logs
-                                    ' the resulting exception.
-                                    If (Not IsDBNull(.Fields("lun_ap1").Value)) And Format(Date.Parse(.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    ' 00:00:00 counts as no opening. AndAlso skips Date.Parse on
+                                    ' a DBNull value, which then counts as no opening too.
+                                    If (Not IsDBNull(.Fields("lun_ap1").Value)) AndAlso Format(Date.Parse(.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ap1 = Format(Date.Parse(.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
                                         If Not IsDBNull(.Fields("ret_ape_lun").Value) And .Fields("ret_ape_lun").Value.ToString <> "" Then
                                             If Format(Date.Parse(.Fields("ret_ape_lun").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -80,7 +78,7 @@ Partial Module Module2_1
 
                                     ' If the closing is unset, lun_ci1 keeps its previous value,
                                     ' which is the default midnight in shift 1.
-                                    If (Not IsDBNull(.Fields("lun_ci1").Value)) And Format(Date.Parse(.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("lun_ci1").Value)) AndAlso Format(Date.Parse(.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ci1 = Format(Date.Parse(.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
                                     End If
 
@@ -92,7 +90,7 @@ Partial Module Module2_1
                                     ' that satisfies the last test at any time except exactly
                                     ' 00:00:00. A closing earlier than the opening also reports
                                     ' once the closing time of day has passed.
-                                    If IsDBNull(.Fields("lun_ap1").Value) Or Format(Date.Parse(.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
+                                    If IsDBNull(.Fields("lun_ap1").Value) OrElse Format(Date.Parse(.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
                                         lun_ap1 < hora_actual Or lun_ci1 < hora_actual Then
                                         ' When shift 2 is also active and shift 1 has already
                                         ' closed, shift 2 decides instead of returning True here.
@@ -110,7 +108,7 @@ Partial Module Module2_1
                                         End If
                                         ' Reached when shift 2 is inactive or shift 1 is still
                                         ' before its closing time. Leaving here skips the Close at
-                                        ' the end of the With block.
+                                        ' the end of the With block; the Finally closes it.
                                         pasada_apert = True
                                         Exit Function
                                     End If
@@ -125,7 +123,7 @@ Partial Module Module2_1
 
                             If dia_de_semana = 2 Then
                                 Try
-                                    If (Not IsDBNull(.Fields("mar_ap1").Value)) And Format(Date.Parse(.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("mar_ap1").Value)) AndAlso Format(Date.Parse(.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ap1 = Format(Date.Parse(.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                         If Not IsDBNull(.Fields("ret_ape_mar").Value) And .Fields("ret_ape_mar").Value.ToString <> "" Then
                                             If Format(Date.Parse(.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -134,11 +132,11 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    If (Not IsDBNull(.Fields("mar_ci1").Value)) And Format(Date.Parse(.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("mar_ci1").Value)) AndAlso Format(Date.Parse(.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ci1 = Format(Date.Parse(.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                     End If
 
-                                    If IsDBNull(.Fields("mar_ap1").Value) Or Format(Date.Parse(.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
+                                    If IsDBNull(.Fields("mar_ap1").Value) OrElse Format(Date.Parse(.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
                                         lun_ap1 < hora_actual Or lun_ci1 < hora_actual Then
 
 
@@ -158,7 +156,7 @@ Partial Module Module2_1
 
                             If dia_de_semana = 3 Then
                                 Try
-                                    If (Not IsDBNull(.Fields("mie_ap1").Value)) And Format(Date.Parse(.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("mie_ap1").Value)) AndAlso Format(Date.Parse(.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ap1 = Format(Date.Parse(.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                         If Not IsDBNull(.Fields("ret_ape_mie").Value) And .Fields("ret_ape_mie").Value.ToString <> "" Then
                                             If Format(Date.Parse(.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -167,11 +165,11 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    If (Not IsDBNull(.Fields("mie_ci1").Value)) And Format(Date.Parse(.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("mie_ci1").Value)) AndAlso Format(Date.Parse(.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ci1 = Format(Date.Parse(.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                     End If
 
-                                    If IsDBNull(.Fields("mie_ap1").Value) Or Format(Date.Parse(.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
+                                    If IsDBNull(.Fields("mie_ap1").Value) OrElse Format(Date.Parse(.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
                                         lun_ap1 < hora_actual Or lun_ci1 < hora_actual Then
 
 
@@ -191,7 +189,7 @@ Partial Module Module2_1
 
                             If dia_de_semana = 4 Then
                                 Try
-                                    If (Not IsDBNull(.Fields("jue_ap1").Value)) And Format(Date.Parse(.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("jue_ap1").Value)) AndAlso Format(Date.Parse(.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ap1 = Format(Date.Parse(.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                         If Not IsDBNull(.Fields("ret_ape_jue").Value) And .Fields("ret_ape_jue").Value.ToString <> "" Then
                                             If Format(Date.Parse(.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -200,11 +198,11 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    If (Not IsDBNull(.Fields("jue_ci1").Value)) And Format(Date.Parse(.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("jue_ci1").Value)) AndAlso Format(Date.Parse(.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ci1 = Format(Date.Parse(.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                     End If
 
-                                    If IsDBNull(.Fields("jue_ap1").Value) Or Format(Date.Parse(.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
+                                    If IsDBNull(.Fields("jue_ap1").Value) OrElse Format(Date.Parse(.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
                                         lun_ap1 < hora_actual Or lun_ci1 < hora_actual Then
 
                                         If .Fields("activo2").Value.ToString = "True" Then
@@ -224,7 +222,7 @@ Partial Module Module2_1
 
                             If dia_de_semana = 5 Then
                                 Try
-                                    If (Not IsDBNull(.Fields("vie_ap1").Value)) And Format(Date.Parse(.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("vie_ap1").Value)) AndAlso Format(Date.Parse(.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ap1 = Format(Date.Parse(.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                         If Not IsDBNull(.Fields("ret_ape_vie").Value) And .Fields("ret_ape_vie").Value.ToString <> "" Then
                                             If Format(Date.Parse(.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -234,11 +232,11 @@ Partial Module Module2_1
                                     End If
 
 
-                                    If (Not IsDBNull(.Fields("vie_ci1").Value)) And Format(Date.Parse(.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("vie_ci1").Value)) AndAlso Format(Date.Parse(.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ci1 = Format(Date.Parse(.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                     End If
 
-                                    If IsDBNull(.Fields("vie_ap1").Value) Or Format(Date.Parse(.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
+                                    If IsDBNull(.Fields("vie_ap1").Value) OrElse Format(Date.Parse(.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
                                         lun_ap1 < hora_actual Or lun_ci1 < hora_actual Then
 
                                         If .Fields("activo2").Value.ToString = "True" Then
@@ -258,7 +256,7 @@ Partial Module Module2_1
 
                             If dia_de_semana = 6 Then
                                 Try
-                                    If (Not IsDBNull(.Fields("sab_ap1").Value)) And Format(Date.Parse(.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("sab_ap1").Value)) AndAlso Format(Date.Parse(.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ap1 = Format(Date.Parse(.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                         If Not IsDBNull(.Fields("ret_ape_sab").Value) And .Fields("ret_ape_sab").Value.ToString <> "" Then
                                             If Format(Date.Parse(.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -267,11 +265,11 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    If (Not IsDBNull(.Fields("sab_ci1").Value)) And Format(Date.Parse(.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("sab_ci1").Value)) AndAlso Format(Date.Parse(.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ci1 = Format(Date.Parse(.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                     End If
 
-                                    If IsDBNull(.Fields("sab_ap1").Value) Or Format(Date.Parse(.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
+                                    If IsDBNull(.Fields("sab_ap1").Value) OrElse Format(Date.Parse(.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
                                         lun_ap1 < hora_actual Or lun_ci1 < hora_actual Then
 
                                         If .Fields("activo2").Value.ToString = "True" Then
@@ -291,7 +289,7 @@ Partial Module Module2_1
 
                             If dia_de_semana = 7 Then
                                 Try
-                                    If (Not IsDBNull(.Fields("dom_ap1").Value)) And Format(Date.Parse(.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("dom_ap1").Value)) AndAlso Format(Date.Parse(.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ap1 = Format(Date.Parse(.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                         If Not IsDBNull(.Fields("ret_ape_dom").Value) And .Fields("ret_ape_dom").Value.ToString <> "" Then
                                             If Format(Date.Parse(.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -300,11 +298,11 @@ Partial Module Module2_1
                                         End If
                                     End If
 
-                                    If (Not IsDBNull(.Fields("dom_ci1").Value)) And Format(Date.Parse(.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("dom_ci1").Value)) AndAlso Format(Date.Parse(.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ci1 = Format(Date.Parse(.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                     End If
 
-                                    If IsDBNull(.Fields("dom_ap1").Value) Or Format(Date.Parse(.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
+                                    If IsDBNull(.Fields("dom_ap1").Value) OrElse Format(Date.Parse(.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
                                         lun_ap1 < hora_actual Or lun_ci1 < hora_actual Then
 
                                         If .Fields("activo2").Value.ToString = "True" Then
@@ -339,7 +337,7 @@ seg:
                                     ' Shift 2 follows the same steps as shift 1 with the *_ap2 and
                                     ' *_ci2 fields. It reuses the same per-day allowance field,
                                     ' ret_ape_*, as shift 1.
-                                    If (Not IsDBNull(.Fields("lun_ap2").Value)) And Format(Date.Parse(.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("lun_ap2").Value)) AndAlso Format(Date.Parse(.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ap1 = Format(Date.Parse(.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                         ' The allowance applies to both shifts of the same day, so
                                         ' changing ret_ape_* moves both effective openings.
@@ -352,18 +350,18 @@ seg:
 
                                     ' An unset shift-2 closing keeps lun_ci1 from shift 1, or the
                                     ' default midnight when shift 1 never set it.
-                                    If (Not IsDBNull(.Fields("lun_ci2").Value)) And Format(Date.Parse(.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("lun_ci2").Value)) AndAlso Format(Date.Parse(.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ci1 = Format(Date.Parse(.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                     End If
 
                                     ' Same test as shift 1, but without a further fallback. Any
                                     ' match returns True, and a non-match lets the function end
                                     ' with False.
-                                    If IsDBNull(.Fields("lun_ap2").Value) Or Format(Date.Parse(.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
+                                    If IsDBNull(.Fields("lun_ap2").Value) OrElse Format(Date.Parse(.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
                                         lun_ap1 < hora_actual Or lun_ci1 < hora_actual Then
 
                                         ' Leaving here skips the Close at the end of the With
-                                        ' block.
+                                        ' block; the Finally closes it.
                                         pasada_apert = True
                                         Exit Function
                                     End If
@@ -378,7 +376,7 @@ seg:
 
                             If dia_de_semana = 2 Then
                                 Try
-                                    If (Not IsDBNull(.Fields("mar_ap2").Value)) And Format(Date.Parse(.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("mar_ap2").Value)) AndAlso Format(Date.Parse(.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ap1 = Format(Date.Parse(.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                         If Not IsDBNull(.Fields("ret_ape_mar").Value) And .Fields("ret_ape_mar").Value.ToString <> "" Then
                                             If Format(Date.Parse(.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -388,11 +386,11 @@ seg:
                                     End If
 
 
-                                    If (Not IsDBNull(.Fields("mar_ci2").Value)) And Format(Date.Parse(.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("mar_ci2").Value)) AndAlso Format(Date.Parse(.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ci1 = Format(Date.Parse(.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                     End If
 
-                                    If IsDBNull(.Fields("mar_ap2").Value) Or Format(Date.Parse(.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
+                                    If IsDBNull(.Fields("mar_ap2").Value) OrElse Format(Date.Parse(.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
                                         lun_ap1 < hora_actual Or lun_ci1 < hora_actual Then
 
                                         pasada_apert = True
@@ -407,7 +405,7 @@ seg:
 
                             If dia_de_semana = 3 Then
                                 Try
-                                    If (Not IsDBNull(.Fields("mie_ap2").Value)) And Format(Date.Parse(.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("mie_ap2").Value)) AndAlso Format(Date.Parse(.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ap1 = Format(Date.Parse(.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                         If Not IsDBNull(.Fields("ret_ape_mie").Value) And .Fields("ret_ape_mie").Value.ToString <> "" Then
                                             If Format(Date.Parse(.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -416,11 +414,11 @@ seg:
                                         End If
                                     End If
 
-                                    If (Not IsDBNull(.Fields("mie_ci2").Value)) And Format(Date.Parse(.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("mie_ci2").Value)) AndAlso Format(Date.Parse(.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ci1 = Format(Date.Parse(.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                     End If
 
-                                    If IsDBNull(.Fields("mie_ap2").Value) Or Format(Date.Parse(.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
+                                    If IsDBNull(.Fields("mie_ap2").Value) OrElse Format(Date.Parse(.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
                                         lun_ap1 < hora_actual Or lun_ci1 < hora_actual Then
 
                                         pasada_apert = True
@@ -435,7 +433,7 @@ seg:
 
                             If dia_de_semana = 4 Then
                                 Try
-                                    If (Not IsDBNull(.Fields("jue_ap2").Value)) And Format(Date.Parse(.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("jue_ap2").Value)) AndAlso Format(Date.Parse(.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ap1 = Format(Date.Parse(.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                         If Not IsDBNull(.Fields("ret_ape_jue").Value) And .Fields("ret_ape_jue").Value.ToString <> "" Then
                                             If Format(Date.Parse(.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -444,11 +442,11 @@ seg:
                                         End If
                                     End If
 
-                                    If (Not IsDBNull(.Fields("jue_ci2").Value)) And Format(Date.Parse(.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("jue_ci2").Value)) AndAlso Format(Date.Parse(.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ci1 = Format(Date.Parse(.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                     End If
 
-                                    If IsDBNull(.Fields("jue_ap2").Value) Or Format(Date.Parse(.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
+                                    If IsDBNull(.Fields("jue_ap2").Value) OrElse Format(Date.Parse(.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
                                         lun_ap1 < hora_actual Or lun_ci1 < hora_actual Then
 
                                         pasada_apert = True
@@ -463,7 +461,7 @@ seg:
 
                             If dia_de_semana = 5 Then
                                 Try
-                                    If (Not IsDBNull(.Fields("vie_ap2").Value)) And Format(Date.Parse(.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("vie_ap2").Value)) AndAlso Format(Date.Parse(.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ap1 = Format(Date.Parse(.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                         If Not IsDBNull(.Fields("ret_ape_vie").Value) And .Fields("ret_ape_vie").Value.ToString <> "" Then
                                             If Format(Date.Parse(.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -472,11 +470,11 @@ seg:
                                         End If
                                     End If
 
-                                    If (Not IsDBNull(.Fields("vie_ci2").Value)) And Format(Date.Parse(.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("vie_ci2").Value)) AndAlso Format(Date.Parse(.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ci1 = Format(Date.Parse(.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                     End If
 
-                                    If IsDBNull(.Fields("vie_ap2").Value) Or Format(Date.Parse(.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
+                                    If IsDBNull(.Fields("vie_ap2").Value) OrElse Format(Date.Parse(.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
                                         lun_ap1 < hora_actual Or lun_ci1 < hora_actual Then
 
                                         pasada_apert = True
@@ -491,7 +489,7 @@ seg:
 
                             If dia_de_semana = 6 Then
                                 Try
-                                    If (Not IsDBNull(.Fields("sab_ap2").Value)) And Format(Date.Parse(.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("sab_ap2").Value)) AndAlso Format(Date.Parse(.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ap1 = Format(Date.Parse(.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                         If Not IsDBNull(.Fields("ret_ape_sab").Value) And .Fields("ret_ape_sab").Value.ToString <> "" Then
                                             If Format(Date.Parse(.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -500,11 +498,11 @@ seg:
                                         End If
                                     End If
 
-                                    If (Not IsDBNull(.Fields("sab_ci2").Value)) And Format(Date.Parse(.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("sab_ci2").Value)) AndAlso Format(Date.Parse(.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ci1 = Format(Date.Parse(.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                     End If
 
-                                    If IsDBNull(.Fields("sab_ap2").Value) Or Format(Date.Parse(.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
+                                    If IsDBNull(.Fields("sab_ap2").Value) OrElse Format(Date.Parse(.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
                                         lun_ap1 < hora_actual Or lun_ci1 < hora_actual Then
 
                                         pasada_apert = True
@@ -519,7 +517,7 @@ seg:
 
                             If dia_de_semana = 7 Then
                                 Try
-                                    If (Not IsDBNull(.Fields("dom_ap2").Value)) And Format(Date.Parse(.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("dom_ap2").Value)) AndAlso Format(Date.Parse(.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ap1 = Format(Date.Parse(.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                         If Not IsDBNull(.Fields("ret_ape_dom").Value) And .Fields("ret_ape_dom").Value.ToString <> "" Then
                                             If Format(Date.Parse(.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -528,11 +526,11 @@ seg:
                                         End If
                                     End If
 
-                                    If (Not IsDBNull(.Fields("dom_ci2").Value)) And Format(Date.Parse(.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                    If (Not IsDBNull(.Fields("dom_ci2").Value)) AndAlso Format(Date.Parse(.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         lun_ci1 = Format(Date.Parse(.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                     End If
 
-                                    If IsDBNull(.Fields("dom_ap2").Value) Or Format(Date.Parse(.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
+                                    If IsDBNull(.Fields("dom_ap2").Value) OrElse Format(Date.Parse(.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or
                                         lun_ap1 < hora_actual Or lun_ci1 < hora_actual Then
 
                                         pasada_apert = True
@@ -563,11 +561,11 @@ seg:
             ' Handles errors outside the per-day Try blocks, such as opening the query or reading
             ' activo1 or activo2. The result stays False from the first assignment.
             Err.Clear()
-            rst_ascensor.Filter = ""
             If Not rst_ascensor Is Nothing Then
                 ' Close only a recordset that is still open. Closing one that is already closed
                 ' would raise another error inside this handler.
                 If rst_ascensor.State > ADODB.ObjectStateEnum.adStateClosed Then
+                    rst_ascensor.Filter = ""
                     rst_ascensor.Close()
                 End If
                 rst_ascensor = Nothing
@@ -576,6 +574,8 @@ seg:
             ' The log entry carries no account or partition, unlike the per-day entries, which
             ' include cuenta_m1 and num_part_m1.
             errors_log(ex.Message, "Servicio Eventos - Module2.1 - pasada_apert")
+        Finally
+            If Not rst_ascensor Is Nothing AndAlso rst_ascensor.State > ADODB.ObjectStateEnum.adStateClosed Then rst_ascensor.Close()
         End Try
     End Function
 

@@ -62,7 +62,7 @@ Partial Module Module2_2
                                 ' hora_inicio is then left untouched. Both sides are compared as
                                 ' HH:mm:ss strings, so any date part stored in the field is
                                 ' ignored.
-                                If IsDBNull(rec_horario.Fields("lun_ap1").Value) = False And Format(Date.Parse(rec_horario.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("lun_ap1").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Reformatting to HH:mm:ss and converting back strips the
                                     ' date, so this opening can be compared directly with
                                     ' hora_inicio_sys.
@@ -81,7 +81,7 @@ Partial Module Module2_2
                                 End If
                                 ' The closing is taken only when present and not 00:00:00.
                                 ' Otherwise hora_fin stays at the Date default of 00:00:00.
-                                If IsDBNull(rec_horario.Fields("lun_ci1").Value) = False And Format(Date.Parse(rec_horario.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("lun_ci1").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = CDate(Format(Date.Parse(rec_horario.Fields("lun_ci1").Value.ToString), "HH:mm:ss"))
                                 End If
                                 ' Three ways the shift counts as passed: no opening (00:00:00),
@@ -91,7 +91,7 @@ Partial Module Module2_2
                                 ' two; at 09:00 the opening test is true. With no closing set,
                                 ' hora_fin is 00:00:00 and the last test holds at any time after
                                 ' midnight.
-                                If IsDBNull(rec_horario.Fields("lun_ap1").Value) = True Or Format(Date.Parse(rec_horario.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
+                                If IsDBNull(rec_horario.Fields("lun_ap1").Value) = True OrElse Format(Date.Parse(rec_horario.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
                                     ' A null activo2 gives an empty string here, which is not
                                     ' "True", so shift one's result is returned directly.
                                     If rec_horario.Fields("activo2").Value.ToString = "True" Then
@@ -130,7 +130,7 @@ Partial Module Module2_2
                         ' follow the Monday rules.
                         If int_hora = 2 Then
                             Try
-                                If IsDBNull(rec_horario.Fields("mar_ap1").Value) = False And Format(Date.Parse(rec_horario.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("mar_ap1").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = CDate(Format(Date.Parse(rec_horario.Fields("mar_ap1").Value.ToString), "HH:mm:ss"))
                                     If IsDBNull(rec_horario.Fields("ret_ape_mar").Value) = False And rec_horario.Fields("ret_ape_mar").Value.ToString <> "" AndAlso Format(Date.Parse(rec_horario.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         ' With mar_ap1 09:00:00 and ret_ape_mar 00:30:00, the
@@ -138,13 +138,13 @@ Partial Module Module2_2
                                         hora_inicio = CDate(Format(Date.Parse(SumarHoras(rec_horario.Fields("mar_ap1").Value.ToString, rec_horario.Fields("ret_ape_mar").Value.ToString)), "HH:mm:ss"))
                                     End If
                                 End If
-                                If IsDBNull(rec_horario.Fields("mar_ci1").Value) = False And Format(Date.Parse(rec_horario.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("mar_ci1").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = CDate(Format(Date.Parse(rec_horario.Fields("mar_ci1").Value.ToString), "HH:mm:ss"))
                                 End If
                                 ' Example: opening 09:30, closing 13:00, now 11:00. The opening
                                 ' test is true, and with activo2 "True" the closing 13:00 is still
                                 ' ahead, so True is returned without looking at shift two.
-                                If IsDBNull(rec_horario.Fields("mar_ap1").Value) = True Or Format(Date.Parse(rec_horario.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
+                                If IsDBNull(rec_horario.Fields("mar_ap1").Value) = True OrElse Format(Date.Parse(rec_horario.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
                                     If rec_horario.Fields("activo2").Value.ToString = "True" Then
                                         If hora_fin < hora_inicio_sys Then
                                             GoTo CONT_AC_2
@@ -161,19 +161,19 @@ Partial Module Module2_2
                         ' Wednesday reads mie_ap1, mie_ci1 and the ret_ape_mie delay.
                         If int_hora = 3 Then
                             Try
-                                If IsDBNull(rec_horario.Fields("mie_ap1").Value) = False And Format(Date.Parse(rec_horario.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("mie_ap1").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = CDate(Format(Date.Parse(rec_horario.Fields("mie_ap1").Value.ToString), "HH:mm:ss"))
                                     If IsDBNull(rec_horario.Fields("ret_ape_mie").Value) = False And rec_horario.Fields("ret_ape_mie").Value.ToString <> "" AndAlso Format(Date.Parse(rec_horario.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio = CDate(Format(Date.Parse(SumarHoras(rec_horario.Fields("mie_ap1").Value.ToString, rec_horario.Fields("ret_ape_mie").Value.ToString)), "HH:mm:ss"))
                                     End If
                                 End If
-                                If IsDBNull(rec_horario.Fields("mie_ci1").Value) = False And Format(Date.Parse(rec_horario.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("mie_ci1").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = CDate(Format(Date.Parse(rec_horario.Fields("mie_ci1").Value.ToString), "HH:mm:ss"))
                                 End If
                                 ' If mie_ap1 is stored as 00:00:00, the second test alone makes
                                 ' the day count as passed, even at 06:00. Unless shift two is
                                 ' active and the closing is behind now, True is returned here.
-                                If IsDBNull(rec_horario.Fields("mie_ap1").Value) = True Or Format(Date.Parse(rec_horario.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
+                                If IsDBNull(rec_horario.Fields("mie_ap1").Value) = True OrElse Format(Date.Parse(rec_horario.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
                                     If rec_horario.Fields("activo2").Value.ToString = "True" Then
                                         If hora_fin < hora_inicio_sys Then
                                             GoTo CONT_AC_2
@@ -190,19 +190,19 @@ Partial Module Module2_2
                         ' Thursday reads jue_ap1, jue_ci1 and the ret_ape_jue delay.
                         If int_hora = 4 Then
                             Try
-                                If IsDBNull(rec_horario.Fields("jue_ap1").Value) = False And Format(Date.Parse(rec_horario.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("jue_ap1").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = CDate(Format(Date.Parse(rec_horario.Fields("jue_ap1").Value.ToString), "HH:mm:ss"))
                                     If IsDBNull(rec_horario.Fields("ret_ape_jue").Value) = False And rec_horario.Fields("ret_ape_jue").Value.ToString <> "" AndAlso Format(Date.Parse(rec_horario.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio = CDate(Format(Date.Parse(SumarHoras(rec_horario.Fields("jue_ap1").Value.ToString, rec_horario.Fields("ret_ape_jue").Value.ToString)), "HH:mm:ss"))
                                     End If
                                 End If
-                                If IsDBNull(rec_horario.Fields("jue_ci1").Value) = False And Format(Date.Parse(rec_horario.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("jue_ci1").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = CDate(Format(Date.Parse(rec_horario.Fields("jue_ci1").Value.ToString), "HH:mm:ss"))
                                 End If
                                 ' Example: jue_ap1 10:00 with ret_ape_jue 01:00 gives an opening
                                 ' of 11:00. At 10:30, with closing 19:00, every test is false, so
                                 ' shift one returns nothing and shift two is evaluated next.
-                                If IsDBNull(rec_horario.Fields("jue_ap1").Value) = True Or Format(Date.Parse(rec_horario.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
+                                If IsDBNull(rec_horario.Fields("jue_ap1").Value) = True OrElse Format(Date.Parse(rec_horario.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
                                     If rec_horario.Fields("activo2").Value.ToString = "True" Then
                                         If hora_fin < hora_inicio_sys Then
                                             GoTo CONT_AC_2
@@ -219,20 +219,20 @@ Partial Module Module2_2
                         ' Friday reads vie_ap1, vie_ci1 and the ret_ape_vie delay.
                         If int_hora = 5 Then
                             Try
-                                If IsDBNull(rec_horario.Fields("vie_ap1").Value) = False And Format(Date.Parse(rec_horario.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("vie_ap1").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = CDate(Format(Date.Parse(rec_horario.Fields("vie_ap1").Value.ToString), "HH:mm:ss"))
                                     If IsDBNull(rec_horario.Fields("ret_ape_vie").Value) = False And rec_horario.Fields("ret_ape_vie").Value.ToString <> "" AndAlso Format(Date.Parse(rec_horario.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio = CDate(Format(Date.Parse(SumarHoras(rec_horario.Fields("vie_ap1").Value.ToString, rec_horario.Fields("ret_ape_vie").Value.ToString)), "HH:mm:ss"))
                                     End If
                                 End If
-                                If IsDBNull(rec_horario.Fields("vie_ci1").Value) = False And Format(Date.Parse(rec_horario.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("vie_ci1").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = CDate(Format(Date.Parse(rec_horario.Fields("vie_ci1").Value.ToString), "HH:mm:ss"))
                                 End If
                                 ' Example with no closing: vie_ap1 15:00, vie_ci1 unset, now
                                 ' 12:00. The opening test is false, but hora_fin is 00:00:00, so
                                 ' the closing test is true. With activo2 "True", the same closing
                                 ' test then sends control to shift two.
-                                If IsDBNull(rec_horario.Fields("vie_ap1").Value) = True Or Format(Date.Parse(rec_horario.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
+                                If IsDBNull(rec_horario.Fields("vie_ap1").Value) = True OrElse Format(Date.Parse(rec_horario.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
                                     If rec_horario.Fields("activo2").Value.ToString = "True" Then
                                         If hora_fin < hora_inicio_sys Then
                                             GoTo CONT_AC_2
@@ -249,19 +249,19 @@ Partial Module Module2_2
                         ' Saturday reads sab_ap1, sab_ci1 and the ret_ape_sab delay.
                         If int_hora = 6 Then
                             Try
-                                If IsDBNull(rec_horario.Fields("sab_ap1").Value) = False And Format(Date.Parse(rec_horario.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("sab_ap1").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = CDate(Format(Date.Parse(rec_horario.Fields("sab_ap1").Value.ToString), "HH:mm:ss"))
                                     If IsDBNull(rec_horario.Fields("ret_ape_sab").Value) = False And rec_horario.Fields("ret_ape_sab").Value.ToString <> "" AndAlso Format(Date.Parse(rec_horario.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio = CDate(Format(Date.Parse(SumarHoras(rec_horario.Fields("sab_ap1").Value.ToString, rec_horario.Fields("ret_ape_sab").Value.ToString)), "HH:mm:ss"))
                                     End If
                                 End If
-                                If IsDBNull(rec_horario.Fields("sab_ci1").Value) = False And Format(Date.Parse(rec_horario.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("sab_ci1").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = CDate(Format(Date.Parse(rec_horario.Fields("sab_ci1").Value.ToString), "HH:mm:ss"))
                                 End If
                                 ' The comparisons are strict: with an opening of 08:00:00 and a
                                 ' later closing, the shift is not yet passed at exactly 08:00:00
                                 ' and is passed from 08:00:01.
-                                If IsDBNull(rec_horario.Fields("sab_ap1").Value) = True Or Format(Date.Parse(rec_horario.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
+                                If IsDBNull(rec_horario.Fields("sab_ap1").Value) = True OrElse Format(Date.Parse(rec_horario.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
                                     If rec_horario.Fields("activo2").Value.ToString = "True" Then
                                         If hora_fin < hora_inicio_sys Then
                                             GoTo CONT_AC_2
@@ -279,18 +279,18 @@ Partial Module Module2_2
                         ' dom_ap1, dom_ci1 and the ret_ape_dom delay.
                         If int_hora = 7 Then
                             Try
-                                If IsDBNull(rec_horario.Fields("dom_ap1").Value) = False And Format(Date.Parse(rec_horario.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("dom_ap1").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = CDate(Format(Date.Parse(rec_horario.Fields("dom_ap1").Value.ToString), "HH:mm:ss"))
                                     If IsDBNull(rec_horario.Fields("ret_ape_dom").Value) = False And rec_horario.Fields("ret_ape_dom").Value.ToString <> "" AndAlso Format(Date.Parse(rec_horario.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio = CDate(Format(Date.Parse(SumarHoras(rec_horario.Fields("dom_ap1").Value.ToString, rec_horario.Fields("ret_ape_dom").Value.ToString)), "HH:mm:ss"))
                                     End If
                                 End If
-                                If IsDBNull(rec_horario.Fields("dom_ci1").Value) = False And Format(Date.Parse(rec_horario.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("dom_ci1").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = CDate(Format(Date.Parse(rec_horario.Fields("dom_ci1").Value.ToString), "HH:mm:ss"))
                                 End If
                                 ' Same three tests with the Sunday values. hora_fin may still be
                                 ' the 00:00:00 default if dom_ci1 is unset.
-                                If IsDBNull(rec_horario.Fields("dom_ap1").Value) = True Or Format(Date.Parse(rec_horario.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
+                                If IsDBNull(rec_horario.Fields("dom_ap1").Value) = True OrElse Format(Date.Parse(rec_horario.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
                                     If rec_horario.Fields("activo2").Value.ToString = "True" Then
                                         If hora_fin < hora_inicio_sys Then
                                             GoTo CONT_AC_2
@@ -321,7 +321,7 @@ CONT_AC_2:
                                 ' If lun_ap2 is null or 00:00:00, hora_inicio keeps shift one's
                                 ' opening or the default, so the opening test below compares that
                                 ' older value.
-                                If IsDBNull(rec_horario.Fields("lun_ap2").Value) = False And Format(Date.Parse(rec_horario.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("lun_ap2").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = CDate(Format(Date.Parse(rec_horario.Fields("lun_ap2").Value.ToString), "HH:mm:ss"))
                                     If IsDBNull(rec_horario.Fields("ret_ape_lun").Value) = False And rec_horario.Fields("ret_ape_lun").Value.ToString <> "" AndAlso Format(Date.Parse(rec_horario.Fields("ret_ape_lun").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         ' With lun_ap2 16:00:00 and ret_ape_lun 00:15:00, the
@@ -331,13 +331,13 @@ CONT_AC_2:
                                 End If
                                 ' An unset lun_ci2 leaves shift one's closing in hora_fin. For
                                 ' example 14:00 would count as behind now at any time after 14:00.
-                                If IsDBNull(rec_horario.Fields("lun_ci2").Value) = False And Format(Date.Parse(rec_horario.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("lun_ci2").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = CDate(Format(Date.Parse(rec_horario.Fields("lun_ci2").Value.ToString), "HH:mm:ss"))
                                 End If
                                 ' Example: shift two from 16:15 to 20:00. At 15:00 every test is
                                 ' false and the method returns False; at 16:30 the opening test is
                                 ' true.
-                                If IsDBNull(rec_horario.Fields("lun_ap2").Value) = True Or Format(Date.Parse(rec_horario.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
+                                If IsDBNull(rec_horario.Fields("lun_ap2").Value) = True OrElse Format(Date.Parse(rec_horario.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
                                     ' True is also returned once now is after shift two's closing,
                                     ' for example at 21:00 with a closing of 20:00.
                                     pasada_apert = True
@@ -354,18 +354,18 @@ CONT_AC_2:
                         ' delay shared with shift one.
                         If int_hora = 2 Then
                             Try
-                                If IsDBNull(rec_horario.Fields("mar_ap2").Value) = False And Format(Date.Parse(rec_horario.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("mar_ap2").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = CDate(Format(Date.Parse(rec_horario.Fields("mar_ap2").Value.ToString), "HH:mm:ss"))
                                     If IsDBNull(rec_horario.Fields("ret_ape_mar").Value) = False And rec_horario.Fields("ret_ape_mar").Value.ToString <> "" AndAlso Format(Date.Parse(rec_horario.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio = CDate(Format(Date.Parse(SumarHoras(rec_horario.Fields("mar_ap2").Value.ToString, rec_horario.Fields("ret_ape_mar").Value.ToString)), "HH:mm:ss"))
                                     End If
                                 End If
-                                If IsDBNull(rec_horario.Fields("mar_ci2").Value) = False And Format(Date.Parse(rec_horario.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("mar_ci2").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = CDate(Format(Date.Parse(rec_horario.Fields("mar_ci2").Value.ToString), "HH:mm:ss"))
                                 End If
                                 ' Example: mar_ap2 17:00, mar_ci2 21:00, now 16:59:59 gives False.
                                 ' From 17:00:01 the method returns True.
-                                If IsDBNull(rec_horario.Fields("mar_ap2").Value) = True Or Format(Date.Parse(rec_horario.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
+                                If IsDBNull(rec_horario.Fields("mar_ap2").Value) = True OrElse Format(Date.Parse(rec_horario.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -378,18 +378,18 @@ CONT_AC_2:
                         ' delay.
                         If int_hora = 3 Then
                             Try
-                                If IsDBNull(rec_horario.Fields("mie_ap2").Value) = False And Format(Date.Parse(rec_horario.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("mie_ap2").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = CDate(Format(Date.Parse(rec_horario.Fields("mie_ap2").Value.ToString), "HH:mm:ss"))
                                     If IsDBNull(rec_horario.Fields("ret_ape_mie").Value) = False And rec_horario.Fields("ret_ape_mie").Value.ToString <> "" AndAlso Format(Date.Parse(rec_horario.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio = CDate(Format(Date.Parse(SumarHoras(rec_horario.Fields("mie_ap2").Value.ToString, rec_horario.Fields("ret_ape_mie").Value.ToString)), "HH:mm:ss"))
                                     End If
                                 End If
-                                If IsDBNull(rec_horario.Fields("mie_ci2").Value) = False And Format(Date.Parse(rec_horario.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("mie_ci2").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = CDate(Format(Date.Parse(rec_horario.Fields("mie_ci2").Value.ToString), "HH:mm:ss"))
                                 End If
                                 ' A mie_ap2 of 00:00:00 makes this test true at any hour, so an
                                 ' active second shift without an opening always yields True.
-                                If IsDBNull(rec_horario.Fields("mie_ap2").Value) = True Or Format(Date.Parse(rec_horario.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
+                                If IsDBNull(rec_horario.Fields("mie_ap2").Value) = True OrElse Format(Date.Parse(rec_horario.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -402,18 +402,18 @@ CONT_AC_2:
                         ' delay.
                         If int_hora = 4 Then
                             Try
-                                If IsDBNull(rec_horario.Fields("jue_ap2").Value) = False And Format(Date.Parse(rec_horario.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("jue_ap2").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = CDate(Format(Date.Parse(rec_horario.Fields("jue_ap2").Value.ToString), "HH:mm:ss"))
                                     If IsDBNull(rec_horario.Fields("ret_ape_jue").Value) = False And rec_horario.Fields("ret_ape_jue").Value.ToString <> "" AndAlso Format(Date.Parse(rec_horario.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio = CDate(Format(Date.Parse(SumarHoras(rec_horario.Fields("jue_ap2").Value.ToString, rec_horario.Fields("ret_ape_jue").Value.ToString)), "HH:mm:ss"))
                                     End If
                                 End If
-                                If IsDBNull(rec_horario.Fields("jue_ci2").Value) = False And Format(Date.Parse(rec_horario.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("jue_ci2").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = CDate(Format(Date.Parse(rec_horario.Fields("jue_ci2").Value.ToString), "HH:mm:ss"))
                                 End If
                                 ' Example: jue_ap2 15:00 plus a 01:00 delay gives 16:00. At 15:30,
                                 ' with jue_ci2 20:00, the result is False.
-                                If IsDBNull(rec_horario.Fields("jue_ap2").Value) = True Or Format(Date.Parse(rec_horario.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
+                                If IsDBNull(rec_horario.Fields("jue_ap2").Value) = True OrElse Format(Date.Parse(rec_horario.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -426,19 +426,19 @@ CONT_AC_2:
                         ' delay.
                         If int_hora = 5 Then
                             Try
-                                If IsDBNull(rec_horario.Fields("vie_ap2").Value) = False And Format(Date.Parse(rec_horario.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("vie_ap2").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = CDate(Format(Date.Parse(rec_horario.Fields("vie_ap2").Value.ToString), "HH:mm:ss"))
                                     If IsDBNull(rec_horario.Fields("ret_ape_vie").Value) = False And rec_horario.Fields("ret_ape_vie").Value.ToString <> "" AndAlso Format(Date.Parse(rec_horario.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio = CDate(Format(Date.Parse(SumarHoras(rec_horario.Fields("vie_ap2").Value.ToString, rec_horario.Fields("ret_ape_vie").Value.ToString)), "HH:mm:ss"))
                                     End If
                                 End If
-                                If IsDBNull(rec_horario.Fields("vie_ci2").Value) = False And Format(Date.Parse(rec_horario.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("vie_ci2").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = CDate(Format(Date.Parse(rec_horario.Fields("vie_ci2").Value.ToString), "HH:mm:ss"))
                                 End If
                                 ' Example: vie_ap2 18:00 with no vie_ci2 after a shift-one closing
                                 ' of 13:00. At 14:00 the carried-over 13:00 closing makes this
                                 ' test true, so True is returned before 18:00.
-                                If IsDBNull(rec_horario.Fields("vie_ap2").Value) = True Or Format(Date.Parse(rec_horario.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
+                                If IsDBNull(rec_horario.Fields("vie_ap2").Value) = True OrElse Format(Date.Parse(rec_horario.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -451,18 +451,18 @@ CONT_AC_2:
                         ' delay.
                         If int_hora = 6 Then
                             Try
-                                If IsDBNull(rec_horario.Fields("sab_ap2").Value) = False And Format(Date.Parse(rec_horario.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("sab_ap2").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = CDate(Format(Date.Parse(rec_horario.Fields("sab_ap2").Value.ToString), "HH:mm:ss"))
                                     If IsDBNull(rec_horario.Fields("ret_ape_sab").Value) = False And rec_horario.Fields("ret_ape_sab").Value.ToString <> "" AndAlso Format(Date.Parse(rec_horario.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio = CDate(Format(Date.Parse(SumarHoras(rec_horario.Fields("sab_ap2").Value.ToString, rec_horario.Fields("ret_ape_sab").Value.ToString)), "HH:mm:ss"))
                                     End If
                                 End If
-                                If IsDBNull(rec_horario.Fields("sab_ci2").Value) = False And Format(Date.Parse(rec_horario.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("sab_ci2").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = CDate(Format(Date.Parse(rec_horario.Fields("sab_ci2").Value.ToString), "HH:mm:ss"))
                                 End If
                                 ' The same three tests apply to the Saturday values. Any of them
                                 ' being true returns True.
-                                If IsDBNull(rec_horario.Fields("sab_ap2").Value) = True Or Format(Date.Parse(rec_horario.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
+                                If IsDBNull(rec_horario.Fields("sab_ap2").Value) = True OrElse Format(Date.Parse(rec_horario.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -475,18 +475,18 @@ CONT_AC_2:
                         ' delay.
                         If int_hora = 7 Then
                             Try
-                                If IsDBNull(rec_horario.Fields("dom_ap2").Value) = False And Format(Date.Parse(rec_horario.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("dom_ap2").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = CDate(Format(Date.Parse(rec_horario.Fields("dom_ap2").Value.ToString), "HH:mm:ss"))
                                     If IsDBNull(rec_horario.Fields("ret_ape_dom").Value) = False And rec_horario.Fields("ret_ape_dom").Value.ToString <> "" AndAlso Format(Date.Parse(rec_horario.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio = CDate(Format(Date.Parse(SumarHoras(rec_horario.Fields("dom_ap2").Value.ToString, rec_horario.Fields("ret_ape_dom").Value.ToString)), "HH:mm:ss"))
                                     End If
                                 End If
-                                If IsDBNull(rec_horario.Fields("dom_ci2").Value) = False And Format(Date.Parse(rec_horario.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rec_horario.Fields("dom_ci2").Value) = False AndAlso Format(Date.Parse(rec_horario.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = CDate(Format(Date.Parse(rec_horario.Fields("dom_ci2").Value.ToString), "HH:mm:ss"))
                                 End If
                                 ' This is the last test that can return True. If it is false,
                                 ' control leaves all the shift blocks and reaches the close below.
-                                If IsDBNull(rec_horario.Fields("dom_ap2").Value) = True Or Format(Date.Parse(rec_horario.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
+                                If IsDBNull(rec_horario.Fields("dom_ap2").Value) = True OrElse Format(Date.Parse(rec_horario.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio < hora_inicio_sys Or hora_fin < hora_inicio_sys Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -507,13 +507,11 @@ CONT_AC_2:
             ' Catches errors outside the per-day Try blocks, such as a failed Open or a failed
             ' read of activo1 or activo2 at the shift gates.
             Err.Clear()
-            ' Runs before the Nothing check. That is possible only because the recordset was
-            ' created with New and is never Nothing at this point.
-            rec_horario.Filter = ""
             If Not rec_horario Is Nothing Then
                 ' A State above adStateClosed means the recordset is open or busy. Close is called
                 ' only then, because Open may have failed and left it closed.
                 If rec_horario.State > ADODB.ObjectStateEnum.adStateClosed Then
+                    rec_horario.Filter = ""
                     rec_horario.Close()
                 End If
                 ' The recordset is released. The result stays False, because True is only ever set
@@ -523,6 +521,8 @@ CONT_AC_2:
             ' This entry carries only the method name, not the account or partition, unlike the
             ' per-day entries.
             errors_log(ex.Message, "Servicio Eventos - Module2.2 - pasada_apert")
+        Finally
+            If Not rec_horario Is Nothing AndAlso rec_horario.State > ADODB.ObjectStateEnum.adStateClosed Then rec_horario.Close()
         End Try
     End Function
 End Module

@@ -49,11 +49,9 @@ Partial Module Module2_2
                         ' continues at siguienteRegistro01 with the second shift.
                         If diadehoy = 1 Then
                             Try
-                                ' Because And evaluates both sides, a null lun_ap1 still reaches
-                                ' Date.Parse on an empty string and throws. The Catch below logs
-                                ' it, and the first shift is skipped for today. A stored midnight
-                                ' opening is treated as "no opening set".
-                                If IsDBNull(lista_user.Fields("lun_ap1").Value) = False And Format(Date.Parse(lista_user.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                ' AndAlso keeps a null lun_ap1 away from Date.Parse. A null or
+                                ' stored midnight opening is treated as "no opening set".
+                                If IsDBNull(lista_user.Fields("lun_ap1").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horaentrada = Format(Date.Parse(lista_user.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
                                     ' And binds tighter than AndAlso. This groups the test as (not
                                     ' null And not empty) AndAlso parse, so the delay is only
@@ -69,16 +67,16 @@ Partial Module Module2_2
                                 ' If lun_ci1 is null or midnight, horasalida keeps its earlier
                                 ' value. Before any assignment that is the Date default, 00:00:00,
                                 ' which is less than any later time of day.
-                                If IsDBNull(lista_user.Fields("lun_ci1").Value) = False And Format(Date.Parse(lista_user.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("lun_ci1").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horasalida = Format(Date.Parse(lista_user.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' This is true when no usable opening is set, when now is after
                                 ' the opening plus delay, or when now is after the closing.
                                 ' Example: opening 09:00:00, delay giving 09:15:00, closing
                                 ' 18:00:00. At 10:00:00 the test is true; at 08:30:00 it is false
-                                ' and the second shift is checked. Because Or evaluates every
-                                ' operand, a null lun_ap1 throws here as on the opening test.
-                                If IsDBNull(lista_user.Fields("lun_ap1").Value) = True Or Format(Date.Parse(lista_user.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
+                                ' and the second shift is checked. OrElse skips the parse for a
+                                ' null lun_ap1, which counts as no usable opening.
+                                If IsDBNull(lista_user.Fields("lun_ap1").Value) = True OrElse Format(Date.Parse(lista_user.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
                                     ' A null activo2 gives empty text, so it never matches "True".
                                     If lista_user.Fields("activo2").Value.ToString = "True" Then
                                         ' When a second shift is active and the first shift's
@@ -110,18 +108,17 @@ Partial Module Module2_2
                         ' blocks and in the seven second-shift blocks.
                         If diadehoy = 2 Then
                             Try
-                                If IsDBNull(lista_user.Fields("mar_ap1").Value) = False And Format(Date.Parse(lista_user.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("mar_ap1").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horaentrada = Format(Date.Parse(lista_user.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(lista_user.Fields("ret_ape_mar").Value) = False And lista_user.Fields("ret_ape_mar").Value.ToString <> "" AndAlso Format(Date.Parse(lista_user.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         horaentrada = Format(Date.Parse(SumarHoras(lista_user.Fields("mar_ap1").Value.ToString, lista_user.Fields("ret_ape_mar").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(lista_user.Fields("mar_ci1").Value) = False And Format(Date.Parse(lista_user.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("mar_ci1").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horasalida = Format(Date.Parse(lista_user.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                ' Same test as Monday. A null mar_ap1 throws here and is logged
-                                ' with "dia 2".
-                                If IsDBNull(lista_user.Fields("mar_ap1").Value) = True Or Format(Date.Parse(lista_user.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
+                                ' Same test as Monday.
+                                If IsDBNull(lista_user.Fields("mar_ap1").Value) = True OrElse Format(Date.Parse(lista_user.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
                                     If lista_user.Fields("activo2").Value.ToString = "True" Then
                                         If horasalida < unHora Then
                                             GoTo siguienteRegistro01
@@ -139,16 +136,16 @@ Partial Module Module2_2
                         ' Wednesday uses the mie fields and ret_ape_mie.
                         If diadehoy = 3 Then
                             Try
-                                If IsDBNull(lista_user.Fields("mie_ap1").Value) = False And Format(Date.Parse(lista_user.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("mie_ap1").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horaentrada = Format(Date.Parse(lista_user.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(lista_user.Fields("ret_ape_mie").Value) = False And lista_user.Fields("ret_ape_mie").Value.ToString <> "" AndAlso Format(Date.Parse(lista_user.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         horaentrada = Format(Date.Parse(SumarHoras(lista_user.Fields("mie_ap1").Value.ToString, lista_user.Fields("ret_ape_mie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(lista_user.Fields("mie_ci1").Value) = False And Format(Date.Parse(lista_user.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("mie_ci1").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horasalida = Format(Date.Parse(lista_user.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(lista_user.Fields("mie_ap1").Value) = True Or Format(Date.Parse(lista_user.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
+                                If IsDBNull(lista_user.Fields("mie_ap1").Value) = True OrElse Format(Date.Parse(lista_user.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
                                     If lista_user.Fields("activo2").Value.ToString = "True" Then
                                         If horasalida < unHora Then
                                             GoTo siguienteRegistro01
@@ -166,16 +163,16 @@ Partial Module Module2_2
                         ' Thursday uses the jue fields and ret_ape_jue.
                         If diadehoy = 4 Then
                             Try
-                                If IsDBNull(lista_user.Fields("jue_ap1").Value) = False And Format(Date.Parse(lista_user.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("jue_ap1").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horaentrada = Format(Date.Parse(lista_user.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(lista_user.Fields("ret_ape_jue").Value) = False And lista_user.Fields("ret_ape_jue").Value.ToString <> "" AndAlso Format(Date.Parse(lista_user.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         horaentrada = Format(Date.Parse(SumarHoras(lista_user.Fields("jue_ap1").Value.ToString, lista_user.Fields("ret_ape_jue").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(lista_user.Fields("jue_ci1").Value) = False And Format(Date.Parse(lista_user.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("jue_ci1").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horasalida = Format(Date.Parse(lista_user.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(lista_user.Fields("jue_ap1").Value) = True Or Format(Date.Parse(lista_user.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
+                                If IsDBNull(lista_user.Fields("jue_ap1").Value) = True OrElse Format(Date.Parse(lista_user.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
                                     If lista_user.Fields("activo2").Value.ToString = "True" Then
                                         If horasalida < unHora Then
                                             GoTo siguienteRegistro01
@@ -193,16 +190,16 @@ Partial Module Module2_2
                         ' Friday uses the vie fields and ret_ape_vie.
                         If diadehoy = 5 Then
                             Try
-                                If IsDBNull(lista_user.Fields("vie_ap1").Value) = False And Format(Date.Parse(lista_user.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("vie_ap1").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horaentrada = Format(Date.Parse(lista_user.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(lista_user.Fields("ret_ape_vie").Value) = False And lista_user.Fields("ret_ape_vie").Value.ToString <> "" AndAlso Format(Date.Parse(lista_user.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         horaentrada = Format(Date.Parse(SumarHoras(lista_user.Fields("vie_ap1").Value.ToString, lista_user.Fields("ret_ape_vie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(lista_user.Fields("vie_ci1").Value) = False And Format(Date.Parse(lista_user.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("vie_ci1").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horasalida = Format(Date.Parse(lista_user.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(lista_user.Fields("vie_ap1").Value) = True Or Format(Date.Parse(lista_user.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
+                                If IsDBNull(lista_user.Fields("vie_ap1").Value) = True OrElse Format(Date.Parse(lista_user.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
                                     If lista_user.Fields("activo2").Value.ToString = "True" Then
                                         If horasalida < unHora Then
                                             GoTo siguienteRegistro01
@@ -219,16 +216,16 @@ Partial Module Module2_2
                         ' Saturday uses the sab fields and ret_ape_sab.
                         If diadehoy = 6 Then
                             Try
-                                If IsDBNull(lista_user.Fields("sab_ap1").Value) = False And Format(Date.Parse(lista_user.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("sab_ap1").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horaentrada = Format(Date.Parse(lista_user.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(lista_user.Fields("ret_ape_sab").Value) = False And lista_user.Fields("ret_ape_sab").Value.ToString <> "" AndAlso Format(Date.Parse(lista_user.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         horaentrada = Format(Date.Parse(SumarHoras(lista_user.Fields("sab_ap1").Value.ToString, lista_user.Fields("ret_ape_sab").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(lista_user.Fields("sab_ci1").Value) = False And Format(Date.Parse(lista_user.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("sab_ci1").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horasalida = Format(Date.Parse(lista_user.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(lista_user.Fields("sab_ap1").Value) = True Or Format(Date.Parse(lista_user.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
+                                If IsDBNull(lista_user.Fields("sab_ap1").Value) = True OrElse Format(Date.Parse(lista_user.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
                                     If lista_user.Fields("activo2").Value.ToString = "True" Then
                                         If horasalida < unHora Then
                                             GoTo siguienteRegistro01
@@ -245,16 +242,16 @@ Partial Module Module2_2
                         ' Sunday uses the dom fields and ret_ape_dom.
                         If diadehoy = 7 Then
                             Try
-                                If IsDBNull(lista_user.Fields("dom_ap1").Value) = False And Format(Date.Parse(lista_user.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("dom_ap1").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horaentrada = Format(Date.Parse(lista_user.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(lista_user.Fields("ret_ape_dom").Value) = False And lista_user.Fields("ret_ape_dom").Value.ToString <> "" AndAlso Format(Date.Parse(lista_user.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         horaentrada = Format(Date.Parse(SumarHoras(lista_user.Fields("dom_ap1").Value.ToString, lista_user.Fields("ret_ape_dom").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(lista_user.Fields("dom_ci1").Value) = False And Format(Date.Parse(lista_user.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("dom_ci1").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horasalida = Format(Date.Parse(lista_user.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(lista_user.Fields("dom_ap1").Value) = True Or Format(Date.Parse(lista_user.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
+                                If IsDBNull(lista_user.Fields("dom_ap1").Value) = True OrElse Format(Date.Parse(lista_user.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
                                     If lista_user.Fields("activo2").Value.ToString = "True" Then
                                         If horasalida < unHora Then
                                             GoTo siguienteRegistro01
@@ -283,7 +280,7 @@ siguienteRegistro01:
                                 ' If lun_ap2 is null or midnight, horaentrada keeps whatever the
                                 ' first shift assigned, or the 00:00:00 default if nothing was
                                 ' assigned.
-                                If IsDBNull(lista_user.Fields("lun_ap2").Value) = False And Format(Date.Parse(lista_user.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("lun_ap2").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horaentrada = Format(Date.Parse(lista_user.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                     ' The second shift uses the same day's delay field as the
                                     ' first shift. There is no separate tolerance per shift.
@@ -294,14 +291,14 @@ siguienteRegistro01:
                                 ' If lun_ci2 is null or midnight, horasalida keeps the first
                                 ' shift's closing or the 00:00:00 default. In that case the test
                                 ' below is true as soon as now is later than that value.
-                                If IsDBNull(lista_user.Fields("lun_ci2").Value) = False And Format(Date.Parse(lista_user.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("lun_ci2").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horasalida = Format(Date.Parse(lista_user.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Unlike the first shift, there is no further shift to defer to.
                                 ' Being outside this window returns True directly. Example:
                                 ' opening 15:00:00, closing 20:00:00. At 21:00:00 both comparisons
                                 ' are true; at 16:00:00 only the opening one is.
-                                If IsDBNull(lista_user.Fields("lun_ap2").Value) = True Or Format(Date.Parse(lista_user.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
+                                If IsDBNull(lista_user.Fields("lun_ap2").Value) = True OrElse Format(Date.Parse(lista_user.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
                                     ' Every True result leaves through saleConPasada_apert, so it
                                     ' skips the Close and the reset to False below.
                                     pasada_apert = True
@@ -318,16 +315,16 @@ siguienteRegistro01:
                         ' Tuesday uses mar_ap2, mar_ci2 and ret_ape_mar.
                         If diadehoy = 2 Then
                             Try
-                                If IsDBNull(lista_user.Fields("mar_ap2").Value) = False And Format(Date.Parse(lista_user.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("mar_ap2").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horaentrada = Format(Date.Parse(lista_user.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(lista_user.Fields("ret_ape_mar").Value) = False And lista_user.Fields("ret_ape_mar").Value.ToString <> "" AndAlso Format(Date.Parse(lista_user.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         horaentrada = Format(Date.Parse(SumarHoras(lista_user.Fields("mar_ap2").Value.ToString, lista_user.Fields("ret_ape_mar").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(lista_user.Fields("mar_ci2").Value) = False And Format(Date.Parse(lista_user.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("mar_ci2").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horasalida = Format(Date.Parse(lista_user.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(lista_user.Fields("mar_ap2").Value) = True Or Format(Date.Parse(lista_user.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
+                                If IsDBNull(lista_user.Fields("mar_ap2").Value) = True OrElse Format(Date.Parse(lista_user.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
                                     pasada_apert = True
                                     GoTo saleConPasada_apert
                                 End If
@@ -340,16 +337,16 @@ siguienteRegistro01:
                         ' Wednesday uses mie_ap2, mie_ci2 and ret_ape_mie.
                         If diadehoy = 3 Then
                             Try
-                                If IsDBNull(lista_user.Fields("mie_ap2").Value) = False And Format(Date.Parse(lista_user.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("mie_ap2").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horaentrada = Format(Date.Parse(lista_user.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(lista_user.Fields("ret_ape_mie").Value) = False And lista_user.Fields("ret_ape_mie").Value.ToString <> "" AndAlso Format(Date.Parse(lista_user.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         horaentrada = Format(Date.Parse(SumarHoras(lista_user.Fields("mie_ap2").Value.ToString, lista_user.Fields("ret_ape_mie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(lista_user.Fields("mie_ci2").Value) = False And Format(Date.Parse(lista_user.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("mie_ci2").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horasalida = Format(Date.Parse(lista_user.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(lista_user.Fields("mie_ap2").Value) = True Or Format(Date.Parse(lista_user.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
+                                If IsDBNull(lista_user.Fields("mie_ap2").Value) = True OrElse Format(Date.Parse(lista_user.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
                                     pasada_apert = True
                                     GoTo saleConPasada_apert
                                 End If
@@ -361,16 +358,16 @@ siguienteRegistro01:
                         ' Thursday uses jue_ap2, jue_ci2 and ret_ape_jue.
                         If diadehoy = 4 Then
                             Try
-                                If IsDBNull(lista_user.Fields("jue_ap2").Value) = False And Format(Date.Parse(lista_user.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("jue_ap2").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horaentrada = Format(Date.Parse(lista_user.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(lista_user.Fields("ret_ape_jue").Value) = False And lista_user.Fields("ret_ape_jue").Value.ToString <> "" AndAlso Format(Date.Parse(lista_user.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         horaentrada = Format(Date.Parse(SumarHoras(lista_user.Fields("jue_ap2").Value.ToString, lista_user.Fields("ret_ape_jue").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(lista_user.Fields("jue_ci2").Value) = False And Format(Date.Parse(lista_user.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("jue_ci2").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horasalida = Format(Date.Parse(lista_user.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(lista_user.Fields("jue_ap2").Value) = True Or Format(Date.Parse(lista_user.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
+                                If IsDBNull(lista_user.Fields("jue_ap2").Value) = True OrElse Format(Date.Parse(lista_user.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
                                     pasada_apert = True
                                     GoTo saleConPasada_apert
                                 End If
@@ -383,16 +380,16 @@ siguienteRegistro01:
                         ' Friday uses vie_ap2, vie_ci2 and ret_ape_vie.
                         If diadehoy = 5 Then
                             Try
-                                If IsDBNull(lista_user.Fields("vie_ap2").Value) = False And Format(Date.Parse(lista_user.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("vie_ap2").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horaentrada = Format(Date.Parse(lista_user.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(lista_user.Fields("ret_ape_vie").Value) = False And lista_user.Fields("ret_ape_vie").Value.ToString <> "" AndAlso Format(Date.Parse(lista_user.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         horaentrada = Format(Date.Parse(SumarHoras(lista_user.Fields("vie_ap2").Value.ToString, lista_user.Fields("ret_ape_vie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(lista_user.Fields("vie_ci2").Value) = False And Format(Date.Parse(lista_user.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("vie_ci2").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horasalida = Format(Date.Parse(lista_user.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(lista_user.Fields("vie_ap2").Value) = True Or Format(Date.Parse(lista_user.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
+                                If IsDBNull(lista_user.Fields("vie_ap2").Value) = True OrElse Format(Date.Parse(lista_user.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
                                     pasada_apert = True
                                     GoTo saleConPasada_apert
                                 End If
@@ -404,16 +401,16 @@ siguienteRegistro01:
                         ' Saturday uses sab_ap2, sab_ci2 and ret_ape_sab.
                         If diadehoy = 6 Then
                             Try
-                                If IsDBNull(lista_user.Fields("sab_ap2").Value) = False And Format(Date.Parse(lista_user.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("sab_ap2").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horaentrada = Format(Date.Parse(lista_user.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(lista_user.Fields("ret_ape_sab").Value) = False And lista_user.Fields("ret_ape_sab").Value.ToString <> "" AndAlso Format(Date.Parse(lista_user.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         horaentrada = Format(Date.Parse(SumarHoras(lista_user.Fields("sab_ap2").Value.ToString, lista_user.Fields("ret_ape_sab").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(lista_user.Fields("sab_ci2").Value) = False And Format(Date.Parse(lista_user.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("sab_ci2").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horasalida = Format(Date.Parse(lista_user.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(lista_user.Fields("sab_ap2").Value) = True Or Format(Date.Parse(lista_user.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
+                                If IsDBNull(lista_user.Fields("sab_ap2").Value) = True OrElse Format(Date.Parse(lista_user.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
                                     pasada_apert = True
                                     GoTo saleConPasada_apert
                                 End If
@@ -425,16 +422,16 @@ siguienteRegistro01:
                         ' Sunday uses dom_ap2, dom_ci2 and ret_ape_dom.
                         If diadehoy = 7 Then
                             Try
-                                If IsDBNull(lista_user.Fields("dom_ap2").Value) = False And Format(Date.Parse(lista_user.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("dom_ap2").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horaentrada = Format(Date.Parse(lista_user.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(lista_user.Fields("ret_ape_dom").Value) = False And lista_user.Fields("ret_ape_dom").Value.ToString <> "" AndAlso Format(Date.Parse(lista_user.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         horaentrada = Format(Date.Parse(SumarHoras(lista_user.Fields("dom_ap2").Value.ToString, lista_user.Fields("ret_ape_dom").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(lista_user.Fields("dom_ci2").Value) = False And Format(Date.Parse(lista_user.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(lista_user.Fields("dom_ci2").Value) = False AndAlso Format(Date.Parse(lista_user.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     horasalida = Format(Date.Parse(lista_user.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(lista_user.Fields("dom_ap2").Value) = True Or Format(Date.Parse(lista_user.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
+                                If IsDBNull(lista_user.Fields("dom_ap2").Value) = True OrElse Format(Date.Parse(lista_user.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or horaentrada < unHora Or horasalida < unHora Then
                                     pasada_apert = True
                                     GoTo saleConPasada_apert
                                 End If
@@ -459,11 +456,11 @@ siguienteRegistro01:
             ' pasada_apert is still False here, since every True assignment is followed by a jump,
             ' so the function returns False.
             Err.Clear()
-            lista_user.Filter = ""
             If Not lista_user Is Nothing Then
                 ' A State greater than zero means the recordset is open. Closing an unopened
                 ' recordset would raise a new error inside the handler.
                 If lista_user.State > 0 Then
+                    lista_user.Filter = ""
                     lista_user.Close()
                 End If
                 lista_user = Nothing
@@ -473,7 +470,8 @@ siguienteRegistro01:
         End Try
 saleConPasada_apert:
         ' This is the only exit. It returns True only when reached by one of the jumps after
-        ' pasada_apert was set to True.
+        ' pasada_apert was set to True; only those jumps arrive with the recordset still open.
+        If Not lista_user Is Nothing AndAlso lista_user.State > 0 Then lista_user.Close()
         Return pasada_apert
     End Function
 

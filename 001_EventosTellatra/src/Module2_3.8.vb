@@ -71,7 +71,7 @@ Partial Module Module2_3
                             ' shift and weekday and does not reach the outer handler.
                             Try
                                 'lunes
-                                If IsDBNull(rs_mst3.Fields("lun_ap1").Value) = False And Format(Date.Parse(rs_mst3.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("lun_ap1").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' The opening column is used only when it parses to something
                                     ' other than 00:00:00, so midnight means "no opening time"
                                     ' rather than an opening at midnight.
@@ -89,7 +89,7 @@ Partial Module Module2_3
                                 End If
                                 ' The closing time follows the same rule, where midnight means
                                 ' unset; otherwise hora_lun_ci1 keeps its earlier value.
-                                If IsDBNull(rs_mst3.Fields("lun_ci1").Value) = False And Format(Date.Parse(rs_mst3.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("lun_ci1").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Only the closing time is set here; there is no delay for
                                     ' closing.
                                     hora_lun_ci1 = Format(Date.Parse(rs_mst3.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
@@ -101,7 +101,7 @@ Partial Module Module2_3
                                 ' current time of 09:30, 08:00 < 09:30, so the branch is taken. At
                                 ' 07:00 neither time is past, and control falls through to
                                 ' activo2.
-                                If IsDBNull(rs_mst3.Fields("lun_ap1").Value) = True Or Format(Date.Parse(rs_mst3.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
+                                If IsDBNull(rs_mst3.Fields("lun_ap1").Value) = True OrElse Format(Date.Parse(rs_mst3.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
                                     ' Only a passed closing time hands over to shift 2, and only
                                     ' when activo2 is "True". Example: with an opening of 08:00, a
                                     ' closing of 14:00, a current time of 15:00 and activo2
@@ -134,16 +134,16 @@ Partial Module Module2_3
                         If dia_sem = 2 Then
                             Try
                                 'martes
-                                If IsDBNull(rs_mst3.Fields("mar_ap1").Value) = False And Format(Date.Parse(rs_mst3.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("mar_ap1").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ap1 = Format(Date.Parse(rs_mst3.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_mst3.Fields("ret_ape_mar").Value) = False And rs_mst3.Fields("ret_ape_mar").Value.ToString <> "" AndAlso Format(Date.Parse(rs_mst3.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_lun_ap1 = Format(Date.Parse(SumarHoras(rs_mst3.Fields("mar_ap1").Value.ToString, rs_mst3.Fields("ret_ape_mar").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_mst3.Fields("mar_ci1").Value) = False And Format(Date.Parse(rs_mst3.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("mar_ci1").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ci1 = Format(Date.Parse(rs_mst3.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_mst3.Fields("mar_ap1").Value) = True Or Format(Date.Parse(rs_mst3.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
+                                If IsDBNull(rs_mst3.Fields("mar_ap1").Value) = True OrElse Format(Date.Parse(rs_mst3.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
                                     If rs_mst3.Fields("activo2").Value.ToString = "True" AndAlso hora_lun_ci1 < hora_actu Then
                                         GoTo activo2
                                     Else
@@ -160,17 +160,17 @@ Partial Module Module2_3
                         If dia_sem = 3 Then
                             Try
                                 'miercoles
-                                If IsDBNull(rs_mst3.Fields("mie_ap1").Value) = False And Format(Date.Parse(rs_mst3.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("mie_ap1").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ap1 = Format(Date.Parse(rs_mst3.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_mst3.Fields("ret_ape_mie").Value) = False And rs_mst3.Fields("ret_ape_mie").Value.ToString <> "" AndAlso Format(Date.Parse(rs_mst3.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_lun_ap1 = Format(Date.Parse(SumarHoras(rs_mst3.Fields("mie_ap1").Value.ToString, rs_mst3.Fields("ret_ape_mie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_mst3.Fields("mie_ci1").Value) = False And Format(Date.Parse(rs_mst3.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("mie_ci1").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ci1 = Format(Date.Parse(rs_mst3.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs_mst3.Fields("mie_ap1").Value) = True Or Format(Date.Parse(rs_mst3.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
+                                If IsDBNull(rs_mst3.Fields("mie_ap1").Value) = True OrElse Format(Date.Parse(rs_mst3.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
                                     If rs_mst3.Fields("activo2").Value.ToString = "True" AndAlso hora_lun_ci1 < hora_actu Then
                                         GoTo activo2
                                     Else
@@ -189,17 +189,17 @@ Partial Module Module2_3
                         If dia_sem = 4 Then
                             Try
                                 'jueves
-                                If IsDBNull(rs_mst3.Fields("jue_ap1").Value) = False And Format(Date.Parse(rs_mst3.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("jue_ap1").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ap1 = Format(Date.Parse(rs_mst3.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_mst3.Fields("ret_ape_jue").Value) = False And rs_mst3.Fields("ret_ape_jue").Value.ToString <> "" AndAlso Format(Date.Parse(rs_mst3.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_lun_ap1 = Format(Date.Parse(SumarHoras(rs_mst3.Fields("jue_ap1").Value.ToString, rs_mst3.Fields("ret_ape_jue").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_mst3.Fields("jue_ci1").Value) = False And Format(Date.Parse(rs_mst3.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("jue_ci1").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ci1 = Format(Date.Parse(rs_mst3.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs_mst3.Fields("jue_ap1").Value) = True Or Format(Date.Parse(rs_mst3.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
+                                If IsDBNull(rs_mst3.Fields("jue_ap1").Value) = True OrElse Format(Date.Parse(rs_mst3.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
                                     If rs_mst3.Fields("activo2").Value.ToString = "True" AndAlso hora_lun_ci1 < hora_actu Then
                                         GoTo activo2
                                     Else
@@ -216,17 +216,17 @@ Partial Module Module2_3
                         If dia_sem = 5 Then
                             Try
                                 'viernes
-                                If IsDBNull(rs_mst3.Fields("vie_ap1").Value) = False And Format(Date.Parse(rs_mst3.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("vie_ap1").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ap1 = Format(Date.Parse(rs_mst3.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_mst3.Fields("ret_ape_vie").Value) = False And rs_mst3.Fields("ret_ape_vie").Value.ToString <> "" AndAlso Format(Date.Parse(rs_mst3.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_lun_ap1 = Format(Date.Parse(SumarHoras(rs_mst3.Fields("vie_ap1").Value.ToString, rs_mst3.Fields("ret_ape_vie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_mst3.Fields("vie_ci1").Value) = False And Format(Date.Parse(rs_mst3.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("vie_ci1").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ci1 = Format(Date.Parse(rs_mst3.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs_mst3.Fields("vie_ap1").Value) = True Or Format(Date.Parse(rs_mst3.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
+                                If IsDBNull(rs_mst3.Fields("vie_ap1").Value) = True OrElse Format(Date.Parse(rs_mst3.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
                                     If rs_mst3.Fields("activo2").Value.ToString = "True" AndAlso hora_lun_ci1 < hora_actu Then
                                         GoTo activo2
                                     Else
@@ -243,17 +243,17 @@ Partial Module Module2_3
                         If dia_sem = 6 Then
                             Try
                                 'sabado
-                                If IsDBNull(rs_mst3.Fields("sab_ap1").Value) = False And Format(Date.Parse(rs_mst3.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("sab_ap1").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ap1 = Format(Date.Parse(rs_mst3.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_mst3.Fields("ret_ape_sab").Value) = False And rs_mst3.Fields("ret_ape_sab").Value.ToString <> "" AndAlso Format(Date.Parse(rs_mst3.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_lun_ap1 = Format(Date.Parse(SumarHoras(rs_mst3.Fields("sab_ap1").Value.ToString, rs_mst3.Fields("ret_ape_sab").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_mst3.Fields("sab_ci1").Value) = False And Format(Date.Parse(rs_mst3.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("sab_ci1").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ci1 = Format(Date.Parse(rs_mst3.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs_mst3.Fields("sab_ap1").Value) = True Or Format(Date.Parse(rs_mst3.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
+                                If IsDBNull(rs_mst3.Fields("sab_ap1").Value) = True OrElse Format(Date.Parse(rs_mst3.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
                                     If rs_mst3.Fields("activo2").Value.ToString = "True" AndAlso hora_lun_ci1 < hora_actu Then
                                         GoTo activo2
                                     Else
@@ -271,16 +271,16 @@ Partial Module Module2_3
                         If dia_sem = 7 Then
                             Try
                                 'domingo
-                                If IsDBNull(rs_mst3.Fields("dom_ap1").Value) = False And Format(Date.Parse(rs_mst3.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("dom_ap1").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ap1 = Format(Date.Parse(rs_mst3.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_mst3.Fields("ret_ape_dom").Value) = False And rs_mst3.Fields("ret_ape_dom").Value.ToString <> "" AndAlso Format(Date.Parse(rs_mst3.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_lun_ap1 = Format(Date.Parse(SumarHoras(rs_mst3.Fields("dom_ap1").Value.ToString, rs_mst3.Fields("ret_ape_dom").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_mst3.Fields("dom_ci1").Value) = False And Format(Date.Parse(rs_mst3.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("dom_ci1").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ci1 = Format(Date.Parse(rs_mst3.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_mst3.Fields("dom_ap1").Value) = True Or Format(Date.Parse(rs_mst3.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
+                                If IsDBNull(rs_mst3.Fields("dom_ap1").Value) = True OrElse Format(Date.Parse(rs_mst3.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
                                     If rs_mst3.Fields("activo2").Value.ToString = "True" AndAlso hora_lun_ci1 < hora_actu Then
                                         GoTo activo2
                                     Else
@@ -309,7 +309,7 @@ activo2:
                         If dia_sem = 1 Then
                             Try
                                 'lunes
-                                If IsDBNull(rs_mst3.Fields("lun_ap2").Value) = False And Format(Date.Parse(rs_mst3.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("lun_ap2").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' The second opening time uses the same delay column as shift
                                     ' 1 (ret_ape_lun); there is no separate delay per shift.
                                     hora_lun_ap1 = Format(Date.Parse(rs_mst3.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
@@ -323,7 +323,7 @@ activo2:
                                 ' When lun_ci2 is null or midnight, hora_lun_ci1 still holds shift
                                 ' 1's closing time or the default, and that value is what gets
                                 ' compared below.
-                                If IsDBNull(rs_mst3.Fields("lun_ci2").Value) = False And Format(Date.Parse(rs_mst3.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("lun_ci2").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ci1 = Format(Date.Parse(rs_mst3.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -331,7 +331,7 @@ activo2:
                                 ' a current time of 15:00 after a shift-1 close of 14:00, both
                                 ' times are later than now, so the function ends with False. At
                                 ' 16:30 it returns True.
-                                If IsDBNull(rs_mst3.Fields("lun_ap2").Value) = True Or Format(Date.Parse(rs_mst3.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
+                                If IsDBNull(rs_mst3.Fields("lun_ap2").Value) = True OrElse Format(Date.Parse(rs_mst3.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
                                     ' True here means today's second shift has been passed.
                                     pasada_apert = True
                                     Exit Function
@@ -347,17 +347,17 @@ activo2:
                         If dia_sem = 2 Then
                             Try
                                 'martes
-                                If IsDBNull(rs_mst3.Fields("mar_ap2").Value) = False And Format(Date.Parse(rs_mst3.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("mar_ap2").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ap1 = Format(Date.Parse(rs_mst3.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_mst3.Fields("ret_ape_mar").Value) = False And rs_mst3.Fields("ret_ape_mar").Value.ToString <> "" AndAlso Format(Date.Parse(rs_mst3.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_lun_ap1 = Format(Date.Parse(SumarHoras(rs_mst3.Fields("mar_ap2").Value.ToString, rs_mst3.Fields("ret_ape_mar").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_mst3.Fields("mar_ci2").Value) = False And Format(Date.Parse(rs_mst3.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("mar_ci2").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ci1 = Format(Date.Parse(rs_mst3.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs_mst3.Fields("mar_ap2").Value) = True Or Format(Date.Parse(rs_mst3.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
+                                If IsDBNull(rs_mst3.Fields("mar_ap2").Value) = True OrElse Format(Date.Parse(rs_mst3.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -370,17 +370,17 @@ activo2:
                         If dia_sem = 3 Then
                             Try
                                 'miercoles
-                                If IsDBNull(rs_mst3.Fields("mie_ap2").Value) = False And Format(Date.Parse(rs_mst3.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("mie_ap2").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ap1 = Format(Date.Parse(rs_mst3.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_mst3.Fields("ret_ape_mie").Value) = False And rs_mst3.Fields("ret_ape_mie").Value.ToString <> "" AndAlso Format(Date.Parse(rs_mst3.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_lun_ap1 = Format(Date.Parse(SumarHoras(rs_mst3.Fields("mie_ap2").Value.ToString, rs_mst3.Fields("ret_ape_mie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_mst3.Fields("mie_ci2").Value) = False And Format(Date.Parse(rs_mst3.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("mie_ci2").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ci1 = Format(Date.Parse(rs_mst3.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs_mst3.Fields("mie_ap2").Value) = True Or Format(Date.Parse(rs_mst3.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
+                                If IsDBNull(rs_mst3.Fields("mie_ap2").Value) = True OrElse Format(Date.Parse(rs_mst3.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -394,17 +394,17 @@ activo2:
                         If dia_sem = 4 Then
                             Try
                                 'jueves
-                                If IsDBNull(rs_mst3.Fields("jue_ap2").Value) = False And Format(Date.Parse(rs_mst3.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("jue_ap2").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ap1 = Format(Date.Parse(rs_mst3.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_mst3.Fields("ret_ape_jue").Value) = False And rs_mst3.Fields("ret_ape_jue").Value.ToString <> "" AndAlso Format(Date.Parse(rs_mst3.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_lun_ap1 = Format(Date.Parse(SumarHoras(rs_mst3.Fields("jue_ap2").Value.ToString, rs_mst3.Fields("ret_ape_jue").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_mst3.Fields("jue_ci2").Value) = False And Format(Date.Parse(rs_mst3.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("jue_ci2").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ci1 = Format(Date.Parse(rs_mst3.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs_mst3.Fields("jue_ap2").Value) = True Or Format(Date.Parse(rs_mst3.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
+                                If IsDBNull(rs_mst3.Fields("jue_ap2").Value) = True OrElse Format(Date.Parse(rs_mst3.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -417,17 +417,17 @@ activo2:
                         If dia_sem = 5 Then
                             Try
                                 'viernes
-                                If IsDBNull(rs_mst3.Fields("vie_ap2").Value) = False And Format(Date.Parse(rs_mst3.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("vie_ap2").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ap1 = Format(Date.Parse(rs_mst3.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_mst3.Fields("ret_ape_vie").Value) = False And rs_mst3.Fields("ret_ape_vie").Value.ToString <> "" AndAlso Format(Date.Parse(rs_mst3.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_lun_ap1 = Format(Date.Parse(SumarHoras(rs_mst3.Fields("vie_ap2").Value.ToString, rs_mst3.Fields("ret_ape_vie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_mst3.Fields("vie_ci2").Value) = False And Format(Date.Parse(rs_mst3.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("vie_ci2").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ci1 = Format(Date.Parse(rs_mst3.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs_mst3.Fields("vie_ap2").Value) = True Or Format(Date.Parse(rs_mst3.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
+                                If IsDBNull(rs_mst3.Fields("vie_ap2").Value) = True OrElse Format(Date.Parse(rs_mst3.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -440,17 +440,17 @@ activo2:
                         If dia_sem = 6 Then
                             Try
                                 'sabado
-                                If IsDBNull(rs_mst3.Fields("sab_ap2").Value) = False And Format(Date.Parse(rs_mst3.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("sab_ap2").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ap1 = Format(Date.Parse(rs_mst3.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_mst3.Fields("ret_ape_sab").Value) = False And rs_mst3.Fields("ret_ape_sab").Value.ToString <> "" AndAlso Format(Date.Parse(rs_mst3.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_lun_ap1 = Format(Date.Parse(SumarHoras(rs_mst3.Fields("sab_ap2").Value.ToString, rs_mst3.Fields("ret_ape_sab").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_mst3.Fields("sab_ci2").Value) = False And Format(Date.Parse(rs_mst3.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("sab_ci2").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ci1 = Format(Date.Parse(rs_mst3.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs_mst3.Fields("sab_ap2").Value) = True Or Format(Date.Parse(rs_mst3.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
+                                If IsDBNull(rs_mst3.Fields("sab_ap2").Value) = True OrElse Format(Date.Parse(rs_mst3.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -464,17 +464,17 @@ activo2:
                         If dia_sem = 7 Then
                             Try
                                 'domingo
-                                If IsDBNull(rs_mst3.Fields("dom_ap2").Value) = False And Format(Date.Parse(rs_mst3.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("dom_ap2").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ap1 = Format(Date.Parse(rs_mst3.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_mst3.Fields("ret_ape_dom").Value) = False And rs_mst3.Fields("ret_ape_dom").Value.ToString <> "" AndAlso Format(Date.Parse(rs_mst3.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_lun_ap1 = Format(Date.Parse(SumarHoras(rs_mst3.Fields("dom_ap2").Value.ToString, rs_mst3.Fields("ret_ape_dom").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_mst3.Fields("dom_ci2").Value) = False And Format(Date.Parse(rs_mst3.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_mst3.Fields("dom_ci2").Value) = False AndAlso Format(Date.Parse(rs_mst3.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_lun_ci1 = Format(Date.Parse(rs_mst3.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rs_mst3.Fields("dom_ap2").Value) = True Or Format(Date.Parse(rs_mst3.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
+                                If IsDBNull(rs_mst3.Fields("dom_ap2").Value) = True OrElse Format(Date.Parse(rs_mst3.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_lun_ap1 < hora_actu Or hora_lun_ci1 < hora_actu Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -496,11 +496,11 @@ activo2:
             ' Anything raised outside the weekday Try blocks ends here, including the query, the
             ' activo1 and activo2 field reads, and the Close call.
             Err.Clear()
-            rs_mst3.Filter = ""
             If Not rs_mst3 Is Nothing Then
                 ' A State above 0 means the recordset is open, since ADO's closed state is 0, so
                 ' Close is called only on an open recordset.
                 If rs_mst3.State > 0 Then
+                    rs_mst3.Filter = ""
                     rs_mst3.Close()
                 End If
                 ' Releases the reference; the function result stays False.
@@ -509,6 +509,8 @@ activo2:
             ' This message carries only the function name, without the account and partition that
             ' the per-day messages include.
             errors_log(ex.Message, "Servicio Eventos - Module2.3 - pasada_apert")
+        Finally
+            If Not rs_mst3 Is Nothing AndAlso rs_mst3.State > 0 Then rs_mst3.Close()
         End Try
     End Function
 

@@ -53,7 +53,7 @@ Partial Module Module2_3
                                 ' as a null field. Stored values go through ToString and
                                 ' DateTime.Parse, both under the current culture, and only the
                                 ' time part is kept.
-                                If Not IsDBNull(rs_horario.Fields("lun_ap1").Value) And Format(DateTime.Parse(rs_horario.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("lun_ap1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' hora_ant_h holds the time by which the opening is expected.
                                     ' It starts as the plain opening time and is replaced below
                                     ' when a delay applies.
@@ -74,7 +74,7 @@ Partial Module Module2_3
                                 ' When the closing is 00:00:00, fecha_h keeps its earlier value.
                                 ' On the first schedule that is the default Date at midnight,
                                 ' which compares as earlier than any later time of day.
-                                If Not IsDBNull(rs_horario.Fields("lun_ci1").Value) And Format(DateTime.Parse(rs_horario.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("lun_ci1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' fecha_h holds the closing time of the schedule being
                                     ' checked. Once it is earlier than the current time, the
                                     ' opening counts as overdue.
@@ -85,7 +85,7 @@ Partial Module Module2_3
                                 ' At 08:29:00 it is not overdue unless the closing time has
                                 ' already passed. A missing or 00:00:00 opening always counts as
                                 ' overdue.
-                                If IsDBNull(rs_horario.Fields("lun_ap1").Value) Or Format(DateTime.Parse(rs_horario.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
+                                If IsDBNull(rs_horario.Fields("lun_ap1").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
                                     'Hay que comprobar ahora el horario 2, si aplica...
                                     If rs_horario.Fields("activo2").Value.ToString = "True" AndAlso fecha_h < hora_sis_h Then
                                         ' The jump only skips the first schedule's remaining day
@@ -113,7 +113,7 @@ Partial Module Module2_3
                         ' in every day block.
                         If dia_trab = 2 Then
                             Try
-                                If Not IsDBNull(rs_horario.Fields("mar_ap1").Value) And Format(DateTime.Parse(rs_horario.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("mar_ap1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ant_h = Format(DateTime.Parse(rs_horario.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                     'Sumar Horas de Retardo a Hora de Apertura si aplica....
                                     If Not IsDBNull(rs_horario.Fields("ret_ape_mar").Value) And rs_horario.Fields("ret_ape_mar").Value.ToString <> "" Then
@@ -122,10 +122,10 @@ Partial Module Module2_3
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("mar_ci1").Value) And Format(DateTime.Parse(rs_horario.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("mar_ci1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha_h = Format(DateTime.Parse(rs_horario.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_horario.Fields("mar_ap1").Value) Or Format(DateTime.Parse(rs_horario.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
+                                If IsDBNull(rs_horario.Fields("mar_ap1").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
                                     'Hay que comprobar ahora el horario 2, si aplica...
                                     If rs_horario.Fields("activo2").Value.ToString = "True" AndAlso fecha_h < hora_sis_h Then
                                         GoTo sigue_ver_hora2 'salta al segundo horario...
@@ -141,7 +141,7 @@ Partial Module Module2_3
                         End If
                         If dia_trab = 3 Then
                             Try
-                                If Not IsDBNull(rs_horario.Fields("mie_ap1").Value) And Format(DateTime.Parse(rs_horario.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("mie_ap1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ant_h = Format(DateTime.Parse(rs_horario.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                     'Sumar Horas de Retardo a Hora de Apertura si aplica....
                                     If Not IsDBNull(rs_horario.Fields("ret_ape_mie").Value) And rs_horario.Fields("ret_ape_mie").Value.ToString <> "" Then
@@ -150,10 +150,10 @@ Partial Module Module2_3
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("mie_ci1").Value) And Format(DateTime.Parse(rs_horario.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("mie_ci1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha_h = Format(DateTime.Parse(rs_horario.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_horario.Fields("mie_ap1").Value) Or Format(DateTime.Parse(rs_horario.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
+                                If IsDBNull(rs_horario.Fields("mie_ap1").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
                                     'Hay que comprobar ahora el horario 2, si aplica...
                                     If rs_horario.Fields("activo2").Value.ToString = "True" AndAlso fecha_h < hora_sis_h Then
                                         GoTo sigue_ver_hora2 'salta al segundo horario...
@@ -169,7 +169,7 @@ Partial Module Module2_3
                         End If
                         If dia_trab = 4 Then
                             Try
-                                If Not IsDBNull(rs_horario.Fields("jue_ap1").Value) And Format(DateTime.Parse(rs_horario.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("jue_ap1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ant_h = Format(DateTime.Parse(rs_horario.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                     'Sumar Horas de Retardo a Hora de Apertura si aplica....
                                     If Not IsDBNull(rs_horario.Fields("ret_ape_jue").Value) And rs_horario.Fields("ret_ape_jue").Value.ToString <> "" Then
@@ -178,10 +178,10 @@ Partial Module Module2_3
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("jue_ci1").Value) And Format(DateTime.Parse(rs_horario.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("jue_ci1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha_h = Format(DateTime.Parse(rs_horario.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_horario.Fields("jue_ap1").Value) Or Format(DateTime.Parse(rs_horario.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
+                                If IsDBNull(rs_horario.Fields("jue_ap1").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
                                     'Hay que comprobar ahora el horario 2, si aplica...
                                     If rs_horario.Fields("activo2").Value.ToString = "True" AndAlso fecha_h < hora_sis_h Then
                                         GoTo sigue_ver_hora2 'salta al segundo horario...
@@ -197,7 +197,7 @@ Partial Module Module2_3
                         End If
                         If dia_trab = 5 Then
                             Try
-                                If Not IsDBNull(rs_horario.Fields("vie_ap1").Value) And Format(DateTime.Parse(rs_horario.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("vie_ap1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ant_h = Format(DateTime.Parse(rs_horario.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                     'Sumar Horas de Retardo a Hora de Apertura si aplica....
                                     If Not IsDBNull(rs_horario.Fields("ret_ape_vie").Value) And rs_horario.Fields("ret_ape_vie").Value.ToString <> "" Then
@@ -206,10 +206,10 @@ Partial Module Module2_3
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("vie_ci1").Value) And Format(DateTime.Parse(rs_horario.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("vie_ci1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha_h = Format(DateTime.Parse(rs_horario.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_horario.Fields("vie_ap1").Value) Or Format(DateTime.Parse(rs_horario.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
+                                If IsDBNull(rs_horario.Fields("vie_ap1").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
                                     'Hay que comprobar ahora el horario 2, si aplica...
                                     If rs_horario.Fields("activo2").Value.ToString = "True" AndAlso fecha_h < hora_sis_h Then
                                         GoTo sigue_ver_hora2 'salta al segundo horario...
@@ -225,7 +225,7 @@ Partial Module Module2_3
                         End If
                         If dia_trab = 6 Then
                             Try
-                                If Not IsDBNull(rs_horario.Fields("sab_ap1").Value) And Format(DateTime.Parse(rs_horario.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("sab_ap1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ant_h = Format(DateTime.Parse(rs_horario.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                     'Sumar Horas de Retardo a Hora de Apertura si aplica....
                                     If Not IsDBNull(rs_horario.Fields("ret_ape_sab").Value) And rs_horario.Fields("ret_ape_sab").Value.ToString <> "" Then
@@ -234,10 +234,10 @@ Partial Module Module2_3
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("sab_ci1").Value) And Format(DateTime.Parse(rs_horario.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("sab_ci1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha_h = Format(DateTime.Parse(rs_horario.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_horario.Fields("sab_ap1").Value) Or Format(DateTime.Parse(rs_horario.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
+                                If IsDBNull(rs_horario.Fields("sab_ap1").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
                                     'Hay que comprobar ahora el horario 2, si aplica...
                                     If rs_horario.Fields("activo2").Value.ToString = "True" AndAlso fecha_h < hora_sis_h Then
                                         GoTo sigue_ver_hora2 'salta al segundo horario...
@@ -253,7 +253,7 @@ Partial Module Module2_3
                         End If
                         If dia_trab = 7 Then
                             Try
-                                If Not IsDBNull(rs_horario.Fields("dom_ap1").Value) And Format(DateTime.Parse(rs_horario.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("dom_ap1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ant_h = Format(DateTime.Parse(rs_horario.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                     'Sumar Horas de Retardo a Hora de Apertura si aplica....
                                     If Not IsDBNull(rs_horario.Fields("ret_ape_dom").Value) And rs_horario.Fields("ret_ape_dom").Value.ToString <> "" Then
@@ -262,10 +262,10 @@ Partial Module Module2_3
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("dom_ci1").Value) And Format(DateTime.Parse(rs_horario.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("dom_ci1").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha_h = Format(DateTime.Parse(rs_horario.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_horario.Fields("dom_ap1").Value) Or Format(DateTime.Parse(rs_horario.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
+                                If IsDBNull(rs_horario.Fields("dom_ap1").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
                                     'Hay que comprobar ahora el horario 2, si aplica...
                                     If rs_horario.Fields("activo2").Value.ToString = "True" AndAlso fecha_h < hora_sis_h Then
                                         GoTo sigue_ver_hora2 'salta al segundo horario...
@@ -297,7 +297,7 @@ sigue_ver_hora2:
                         ' to, so a met condition returns True at once.
                         If dia_trab = 1 Then
                             Try
-                                If Not IsDBNull(rs_horario.Fields("lun_ap2").Value) And Format(DateTime.Parse(rs_horario.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("lun_ap2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ant_h = Format(DateTime.Parse(rs_horario.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                     'Sumar Horas de Retardo a Hora de Apertura si aplica....
                                     If Not IsDBNull(rs_horario.Fields("ret_ape_lun").Value) And rs_horario.Fields("ret_ape_lun").Value.ToString <> "" Then
@@ -306,13 +306,13 @@ sigue_ver_hora2:
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("lun_ci2").Value) And Format(DateTime.Parse(rs_horario.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("lun_ci2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha_h = Format(DateTime.Parse(rs_horario.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' The test matches the first schedule's. For example, with a
                                 ' second opening of 16:00:00 and no delay, 16:05:00 gives True. At
                                 ' 15:55:00 with a closing of 20:00:00 the result stays False.
-                                If IsDBNull(rs_horario.Fields("lun_ap2").Value) Or Format(DateTime.Parse(rs_horario.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
+                                If IsDBNull(rs_horario.Fields("lun_ap2").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
                                     resultado = True
                                     GoTo SALIR
                                 End If
@@ -325,7 +325,7 @@ sigue_ver_hora2:
                         ' day's ap2, ci2 and delay columns.
                         If dia_trab = 2 Then
                             Try
-                                If Not IsDBNull(rs_horario.Fields("mar_ap2").Value) And Format(DateTime.Parse(rs_horario.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("mar_ap2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ant_h = Format(DateTime.Parse(rs_horario.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                     'Sumar Horas de Retardo a Hora de Apertura si aplica....
                                     If Not IsDBNull(rs_horario.Fields("ret_ape_mar").Value) And rs_horario.Fields("ret_ape_mar").Value.ToString <> "" Then
@@ -334,10 +334,10 @@ sigue_ver_hora2:
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("mar_ci2").Value) And Format(DateTime.Parse(rs_horario.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("mar_ci2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha_h = Format(DateTime.Parse(rs_horario.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_horario.Fields("mar_ap2").Value) Or Format(DateTime.Parse(rs_horario.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
+                                If IsDBNull(rs_horario.Fields("mar_ap2").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
                                     resultado = True
                                     GoTo SALIR
                                 End If
@@ -348,7 +348,7 @@ sigue_ver_hora2:
                         End If
                         If dia_trab = 3 Then
                             Try
-                                If Not IsDBNull(rs_horario.Fields("mie_ap2").Value) And Format(DateTime.Parse(rs_horario.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("mie_ap2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ant_h = Format(DateTime.Parse(rs_horario.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                     'Sumar Horas de Retardo a Hora de Apertura si aplica....
                                     If Not IsDBNull(rs_horario.Fields("ret_ape_mie").Value) And rs_horario.Fields("ret_ape_mie").Value.ToString <> "" Then
@@ -357,10 +357,10 @@ sigue_ver_hora2:
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("mie_ci2").Value) And Format(DateTime.Parse(rs_horario.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("mie_ci2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha_h = Format(DateTime.Parse(rs_horario.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_horario.Fields("mie_ap2").Value) Or Format(DateTime.Parse(rs_horario.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
+                                If IsDBNull(rs_horario.Fields("mie_ap2").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
                                     resultado = True
                                     GoTo SALIR
                                 End If
@@ -371,7 +371,7 @@ sigue_ver_hora2:
                         End If
                         If dia_trab = 4 Then
                             Try
-                                If Not IsDBNull(rs_horario.Fields("jue_ap2").Value) And Format(DateTime.Parse(rs_horario.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("jue_ap2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ant_h = Format(DateTime.Parse(rs_horario.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                     'Sumar Horas de Retardo a Hora de Apertura si aplica....
                                     If Not IsDBNull(rs_horario.Fields("ret_ape_jue").Value) And rs_horario.Fields("ret_ape_jue").Value.ToString <> "" Then
@@ -380,10 +380,10 @@ sigue_ver_hora2:
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("jue_ci2").Value) And Format(DateTime.Parse(rs_horario.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("jue_ci2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha_h = Format(DateTime.Parse(rs_horario.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_horario.Fields("jue_ap2").Value) Or Format(DateTime.Parse(rs_horario.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
+                                If IsDBNull(rs_horario.Fields("jue_ap2").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
                                     resultado = True
                                     GoTo SALIR
                                 End If
@@ -394,7 +394,7 @@ sigue_ver_hora2:
                         End If
                         If dia_trab = 5 Then
                             Try
-                                If Not IsDBNull(rs_horario.Fields("vie_ap2").Value) And Format(DateTime.Parse(rs_horario.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("vie_ap2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ant_h = Format(DateTime.Parse(rs_horario.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                     'Sumar Horas de Retardo a Hora de Apertura si aplica....
                                     If Not IsDBNull(rs_horario.Fields("ret_ape_vie").Value) And rs_horario.Fields("ret_ape_vie").Value.ToString <> "" Then
@@ -403,10 +403,10 @@ sigue_ver_hora2:
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("vie_ci2").Value) And Format(DateTime.Parse(rs_horario.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("vie_ci2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha_h = Format(DateTime.Parse(rs_horario.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_horario.Fields("vie_ap2").Value) Or Format(DateTime.Parse(rs_horario.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
+                                If IsDBNull(rs_horario.Fields("vie_ap2").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
                                     resultado = True
                                     GoTo SALIR
                                 End If
@@ -417,7 +417,7 @@ sigue_ver_hora2:
                         End If
                         If dia_trab = 6 Then
                             Try
-                                If Not IsDBNull(rs_horario.Fields("sab_ap2").Value) And Format(DateTime.Parse(rs_horario.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("sab_ap2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ant_h = Format(DateTime.Parse(rs_horario.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                     'Sumar Horas de Retardo a Hora de Apertura si aplica....
                                     If Not IsDBNull(rs_horario.Fields("ret_ape_sab").Value) And rs_horario.Fields("ret_ape_sab").Value.ToString <> "" Then
@@ -426,10 +426,10 @@ sigue_ver_hora2:
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("sab_ci2").Value) And Format(DateTime.Parse(rs_horario.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("sab_ci2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha_h = Format(DateTime.Parse(rs_horario.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_horario.Fields("sab_ap2").Value) Or Format(DateTime.Parse(rs_horario.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
+                                If IsDBNull(rs_horario.Fields("sab_ap2").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
                                     resultado = True
                                     GoTo SALIR
                                 End If
@@ -440,7 +440,7 @@ sigue_ver_hora2:
                         End If
                         If dia_trab = 7 Then
                             Try
-                                If Not IsDBNull(rs_horario.Fields("dom_ap2").Value) And Format(DateTime.Parse(rs_horario.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("dom_ap2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ant_h = Format(DateTime.Parse(rs_horario.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                     'Sumar Horas de Retardo a Hora de Apertura si aplica....
                                     If Not IsDBNull(rs_horario.Fields("ret_ape_dom").Value) And rs_horario.Fields("ret_ape_dom").Value.ToString <> "" Then
@@ -449,10 +449,10 @@ sigue_ver_hora2:
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_horario.Fields("dom_ci2").Value) And Format(DateTime.Parse(rs_horario.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_horario.Fields("dom_ci2").Value) AndAlso Format(DateTime.Parse(rs_horario.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha_h = Format(DateTime.Parse(rs_horario.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_horario.Fields("dom_ap2").Value) Or Format(DateTime.Parse(rs_horario.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
+                                If IsDBNull(rs_horario.Fields("dom_ap2").Value) OrElse Format(DateTime.Parse(rs_horario.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ant_h < hora_sis_h Or fecha_h < hora_sis_h Then
                                     resultado = True
                                     GoTo SALIR
                                 End If
@@ -473,9 +473,9 @@ sigue_ver_hora2:
             Err.Clear()
             ' Close is called only when State shows the recordset open, because ADO raises an
             ' error when closing an already closed recordset.
-            rs_horario.Filter = ""
             If Not rs_horario Is Nothing Then
                 If rs_horario.State > 0 Then
+                    rs_horario.Filter = ""
                     rs_horario.Close()
                 End If
                 rs_horario = Nothing
@@ -485,9 +485,9 @@ sigue_ver_hora2:
         End Try
 
 ' Every True result arrives here by GoTo, and every other path reaches here with resultado still
-' False.
+' False. Only the GoTo arrives with the recordset still open.
 SALIR:
-
+        If Not rs_horario Is Nothing AndAlso rs_horario.State > 0 Then rs_horario.Close()
         Return resultado
     End Function
 

@@ -76,7 +76,7 @@ Partial Module Module2_4
                                 ' A stored opening of 00:00:00 counts as no opening. Comparing
                                 ' formatted HH:mm:ss strings ignores any date part the column may
                                 ' carry.
-                                If IsDBNull(rst_m4.Fields("lun_ap1").Value) = False And Format(DateTime.Parse(rst_m4.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("lun_ap1").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     ' Slot-1 opening for Monday, cut to time of day so it shares
                                     ' tiemp_act's 1/1/0001 date part.
@@ -99,14 +99,14 @@ Partial Module Module2_4
                                 ' If the closing column is null or 00:00:00, cierr1 keeps its
                                 ' midnight default, which makes cierr1 < tiemp_act true at any
                                 ' time after 00:00:00.
-                                If IsDBNull(rst_m4.Fields("lun_ci1").Value) = False And Format(DateTime.Parse(rst_m4.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("lun_ci1").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     cierr1 = CDate(Format(DateTime.Parse(rst_m4.Fields("lun_ci1").Value.ToString), "HH:mm:ss"))
 
                                 End If
 
                                 'si la partición es de apertura y cierre por horario
-                                If IsDBNull(rst_m4.Fields("lun_ap1").Value) = True Or Format(DateTime.Parse(rst_m4.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
+                                If IsDBNull(rst_m4.Fields("lun_ap1").Value) = True OrElse Format(DateTime.Parse(rst_m4.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
                                     ' A slot is flagged when it has no usable opening, when the
                                     ' opening is already earlier than now, or when the closing is
                                     ' already earlier than now. Only the closing case can defer to
@@ -148,7 +148,7 @@ Partial Module Module2_4
                             Try
                                 ' The opening has to be non-null and not 00:00:00 before apert1 is
                                 ' assigned; otherwise apert1 stays at midnight of 1/1/0001.
-                                If IsDBNull(rst_m4.Fields("mar_ap1").Value) = False And Format(DateTime.Parse(rst_m4.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("mar_ap1").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     apert1 = CDate(Format(DateTime.Parse(rst_m4.Fields("mar_ap1").Value.ToString), "HH:mm:ss"))
 
@@ -165,14 +165,14 @@ Partial Module Module2_4
 
                                 ' Tuesday slot-1 closing; an unset value leaves cierr1 at
                                 ' midnight.
-                                If IsDBNull(rst_m4.Fields("mar_ci1").Value) = False And Format(DateTime.Parse(rst_m4.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("mar_ci1").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     cierr1 = CDate(Format(DateTime.Parse(rst_m4.Fields("mar_ci1").Value.ToString), "HH:mm:ss"))
 
                                 End If
 
                                 'si la partición es de apertura y cierre por horario
-                                If IsDBNull(rst_m4.Fields("mar_ap1").Value) = True Or Format(DateTime.Parse(rst_m4.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
+                                If IsDBNull(rst_m4.Fields("mar_ap1").Value) = True OrElse Format(DateTime.Parse(rst_m4.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
                                     ' When activo2 is not "True", a passed closing time is flagged
                                     ' here rather than deferred. This includes a null activo2,
                                     ' whose ToString is empty.
@@ -198,7 +198,7 @@ Partial Module Module2_4
                             ' Wednesday applies the same rules to mie_ap1, mie_ci1 and
                             ' ret_ape_mie.
                             Try
-                                If IsDBNull(rst_m4.Fields("mie_ap1").Value) = False And Format(DateTime.Parse(rst_m4.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("mie_ap1").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     apert1 = CDate(Format(DateTime.Parse(rst_m4.Fields("mie_ap1").Value.ToString), "HH:mm:ss"))
 
@@ -210,14 +210,14 @@ Partial Module Module2_4
                                     End If
                                 End If
 
-                                If IsDBNull(rst_m4.Fields("mie_ci1").Value) = False And Format(DateTime.Parse(rst_m4.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("mie_ci1").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     cierr1 = CDate(Format(DateTime.Parse(rst_m4.Fields("mie_ci1").Value.ToString), "HH:mm:ss"))
 
                                 End If
 
                                 'si la partición es de apertura y cierre por horario
-                                If IsDBNull(rst_m4.Fields("mie_ap1").Value) = True Or Format(DateTime.Parse(rst_m4.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
+                                If IsDBNull(rst_m4.Fields("mie_ap1").Value) = True OrElse Format(DateTime.Parse(rst_m4.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
                                     ' Example: Wednesday slot 1 06:00–10:00, now 05:45. Both times
                                     ' are later than now, so nothing is flagged. Control passes
                                     ' the remaining day blocks to cont1, where slot 2 is checked
@@ -240,7 +240,7 @@ Partial Module Module2_4
                         If dia = 4 Then
                             ' Thursday applies the same rules to jue_ap1, jue_ci1 and ret_ape_jue.
                             Try
-                                If IsDBNull(rst_m4.Fields("jue_ap1").Value) = False And Format(DateTime.Parse(rst_m4.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("jue_ap1").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     apert1 = CDate(Format(DateTime.Parse(rst_m4.Fields("jue_ap1").Value.ToString), "HH:mm:ss"))
 
@@ -252,14 +252,14 @@ Partial Module Module2_4
                                     End If
                                 End If
 
-                                If IsDBNull(rst_m4.Fields("jue_ci1").Value) = False And Format(DateTime.Parse(rst_m4.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("jue_ci1").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     cierr1 = CDate(Format(DateTime.Parse(rst_m4.Fields("jue_ci1").Value.ToString), "HH:mm:ss"))
 
                                 End If
 
                                 'si la partición es de apertura y cierre por horario
-                                If IsDBNull(rst_m4.Fields("jue_ap1").Value) = True Or Format(DateTime.Parse(rst_m4.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
+                                If IsDBNull(rst_m4.Fields("jue_ap1").Value) = True OrElse Format(DateTime.Parse(rst_m4.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
                                     ' If jue_ap1 is 00:00:00, the first test holds at any time of
                                     ' day. The result is True unless slot 2 is active and cierr1
                                     ' is earlier than now, in which case slot 2 decides.
@@ -281,7 +281,7 @@ Partial Module Module2_4
                         If dia = 5 Then
                             ' Friday applies the same rules to vie_ap1, vie_ci1 and ret_ape_vie.
                             Try
-                                If IsDBNull(rst_m4.Fields("vie_ap1").Value) = False And Format(DateTime.Parse(rst_m4.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("vie_ap1").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     apert1 = CDate(Format(DateTime.Parse(rst_m4.Fields("vie_ap1").Value.ToString), "HH:mm:ss"))
 
@@ -293,14 +293,14 @@ Partial Module Module2_4
                                     End If
                                 End If
 
-                                If IsDBNull(rst_m4.Fields("vie_ci1").Value) = False And Format(DateTime.Parse(rst_m4.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("vie_ci1").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     cierr1 = CDate(Format(DateTime.Parse(rst_m4.Fields("vie_ci1").Value.ToString), "HH:mm:ss"))
 
                                 End If
 
                                 'si la partición es de apertura y cierre por horario
-                                If IsDBNull(rst_m4.Fields("vie_ap1").Value) = True Or Format(DateTime.Parse(rst_m4.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
+                                If IsDBNull(rst_m4.Fields("vie_ap1").Value) = True OrElse Format(DateTime.Parse(rst_m4.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
                                     ' Example: Friday slot 1 09:00–18:00, slot 2 active, now
                                     ' 18:30. Both times are earlier than now and the closing has
                                     ' passed, so control moves to slot 2 rather than returning
@@ -323,7 +323,7 @@ Partial Module Module2_4
                         If dia = 6 Then
                             ' Saturday applies the same rules to sab_ap1, sab_ci1 and ret_ape_sab.
                             Try
-                                If IsDBNull(rst_m4.Fields("sab_ap1").Value) = False And Format(DateTime.Parse(rst_m4.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("sab_ap1").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     apert1 = CDate(Format(DateTime.Parse(rst_m4.Fields("sab_ap1").Value.ToString), "HH:mm:ss"))
 
@@ -335,14 +335,14 @@ Partial Module Module2_4
                                     End If
                                 End If
 
-                                If IsDBNull(rst_m4.Fields("sab_ci1").Value) = False And Format(DateTime.Parse(rst_m4.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("sab_ci1").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     cierr1 = CDate(Format(DateTime.Parse(rst_m4.Fields("sab_ci1").Value.ToString), "HH:mm:ss"))
 
                                 End If
 
                                 'si la partición es de apertura y cierre por horario
-                                If IsDBNull(rst_m4.Fields("sab_ap1").Value) = True Or Format(DateTime.Parse(rst_m4.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
+                                If IsDBNull(rst_m4.Fields("sab_ap1").Value) = True OrElse Format(DateTime.Parse(rst_m4.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
                                     ' Example: Saturday slot 1 10:00–14:00, slot 2 off, now 11:00.
                                     ' apert1 10:00 < 11:00 holds, the deferral needs activo2, and
                                     ' True is returned.
@@ -365,7 +365,7 @@ Partial Module Module2_4
                             ' Sunday is dia 7 because Weekday counts from Monday here; it uses
                             ' dom_ap1, dom_ci1 and ret_ape_dom.
                             Try
-                                If IsDBNull(rst_m4.Fields("dom_ap1").Value) = False And Format(DateTime.Parse(rst_m4.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("dom_ap1").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     apert1 = CDate(Format(DateTime.Parse(rst_m4.Fields("dom_ap1").Value.ToString), "HH:mm:ss"))
 
@@ -377,14 +377,14 @@ Partial Module Module2_4
                                     End If
                                 End If
 
-                                If IsDBNull(rst_m4.Fields("dom_ci1").Value) = False And Format(DateTime.Parse(rst_m4.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("dom_ci1").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     cierr1 = CDate(Format(DateTime.Parse(rst_m4.Fields("dom_ci1").Value.ToString), "HH:mm:ss"))
 
                                 End If
 
                                 'si la partición es de apertura y cierre por horario
-                                If IsDBNull(rst_m4.Fields("dom_ap1").Value) = True Or Format(DateTime.Parse(rst_m4.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
+                                If IsDBNull(rst_m4.Fields("dom_ap1").Value) = True OrElse Format(DateTime.Parse(rst_m4.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
                                     ' Same deferral rule as the other days; Sunday slot 1 with no
                                     ' closing set leaves cierr1 at midnight, so after 00:00:00 an
                                     ' active slot 2 always takes over.
@@ -425,7 +425,7 @@ cont1:
                             ' ret_ape_lun with slot 1.
                             Try
 
-                                If IsDBNull(rst_m4.Fields("lun_ap2").Value) = False And Format(DateTime.Parse(rst_m4.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("lun_ap2").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     ' Overwrites the slot-1 opening only when lun_ap2 is set and
                                     ' not 00:00:00.
@@ -442,7 +442,7 @@ cont1:
 
                                 End If
 
-                                If IsDBNull(rst_m4.Fields("lun_ci2").Value) = False And Format(DateTime.Parse(rst_m4.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("lun_ci2").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     ' If lun_ci2 is unset, cierr1 still holds slot 1's closing or
                                     ' the midnight default.
@@ -451,7 +451,7 @@ cont1:
                                 End If
 
                                 'si la partición es de apertura y cierre por horario
-                                If IsDBNull(rst_m4.Fields("lun_ap2").Value) = True Or Format(DateTime.Parse(rst_m4.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
+                                If IsDBNull(rst_m4.Fields("lun_ap2").Value) = True OrElse Format(DateTime.Parse(rst_m4.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
                                     ' Slot 2 has no later slot to defer to, so any matching
                                     ' condition returns True. Continuing the first example: slot 2
                                     ' 16:00–20:00, now 15:00. Both times are later, nothing is
@@ -474,7 +474,7 @@ cont1:
                         If dia = 2 Then
                             ' Tuesday slot 2 reads mar_ap2 and mar_ci2 with ret_ape_mar.
                             Try
-                                If IsDBNull(rst_m4.Fields("mar_ap2").Value) = False And Format(DateTime.Parse(rst_m4.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("mar_ap2").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     apert1 = CDate(Format(DateTime.Parse(rst_m4.Fields("mar_ap2").Value.ToString), "HH:mm:ss"))
 
@@ -486,14 +486,14 @@ cont1:
                                     End If
                                 End If
 
-                                If IsDBNull(rst_m4.Fields("mar_ci2").Value) = False And Format(DateTime.Parse(rst_m4.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("mar_ci2").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     cierr1 = CDate(Format(DateTime.Parse(rst_m4.Fields("mar_ci2").Value.ToString), "HH:mm:ss"))
 
                                 End If
 
                                 'si la partición es de apertura y cierre por horario
-                                If IsDBNull(rst_m4.Fields("mar_ap2").Value) = True Or Format(DateTime.Parse(rst_m4.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
+                                If IsDBNull(rst_m4.Fields("mar_ap2").Value) = True OrElse Format(DateTime.Parse(rst_m4.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
                                     ' Example: Tuesday slot 2 15:00–19:00, now 19:05. cierr1 19:00
                                     ' < 19:05 holds, so True is returned.
                                     fuera_h = True
@@ -511,7 +511,7 @@ cont1:
                         If dia = 3 Then
                             ' Wednesday slot 2 reads mie_ap2 and mie_ci2 with ret_ape_mie.
                             Try
-                                If IsDBNull(rst_m4.Fields("mie_ap2").Value) = False And Format(DateTime.Parse(rst_m4.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("mie_ap2").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     apert1 = CDate(Format(DateTime.Parse(rst_m4.Fields("mie_ap2").Value.ToString), "HH:mm:ss"))
 
@@ -523,14 +523,14 @@ cont1:
                                     End If
                                 End If
 
-                                If IsDBNull(rst_m4.Fields("mie_ci2").Value) = False And Format(DateTime.Parse(rst_m4.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("mie_ci2").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     cierr1 = CDate(Format(DateTime.Parse(rst_m4.Fields("mie_ci2").Value.ToString), "HH:mm:ss"))
 
                                 End If
 
                                 'si la partición es de apertura y cierre por horario
-                                If IsDBNull(rst_m4.Fields("mie_ap2").Value) = True Or Format(DateTime.Parse(rst_m4.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
+                                If IsDBNull(rst_m4.Fields("mie_ap2").Value) = True OrElse Format(DateTime.Parse(rst_m4.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
                                     ' Example: Wednesday slot 2 16:00–21:00, now 16:30. apert1
                                     ' 16:00 < 16:30 holds, so True is returned.
                                     fuera_h = True
@@ -548,7 +548,7 @@ cont1:
                         If dia = 4 Then
                             ' Thursday slot 2 reads jue_ap2 and jue_ci2 with ret_ape_jue.
                             Try
-                                If IsDBNull(rst_m4.Fields("jue_ap2").Value) = False And Format(DateTime.Parse(rst_m4.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("jue_ap2").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     apert1 = CDate(Format(DateTime.Parse(rst_m4.Fields("jue_ap2").Value.ToString), "HH:mm:ss"))
 
@@ -560,14 +560,14 @@ cont1:
                                     End If
                                 End If
 
-                                If IsDBNull(rst_m4.Fields("jue_ci2").Value) = False And Format(DateTime.Parse(rst_m4.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("jue_ci2").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     cierr1 = CDate(Format(DateTime.Parse(rst_m4.Fields("jue_ci2").Value.ToString), "HH:mm:ss"))
 
                                 End If
 
                                 'si la partición es de apertura y cierre por horario
-                                If IsDBNull(rst_m4.Fields("jue_ap2").Value) = True Or Format(DateTime.Parse(rst_m4.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
+                                If IsDBNull(rst_m4.Fields("jue_ap2").Value) = True OrElse Format(DateTime.Parse(rst_m4.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
                                     ' A null or midnight jue_ap2 flags at once, even when apert1
                                     ' still carries a slot-1 opening.
                                     fuera_h = True
@@ -585,7 +585,7 @@ cont1:
                         If dia = 5 Then
                             ' Friday slot 2 reads vie_ap2 and vie_ci2 with ret_ape_vie.
                             Try
-                                If IsDBNull(rst_m4.Fields("vie_ap2").Value) = False And Format(DateTime.Parse(rst_m4.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("vie_ap2").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     apert1 = CDate(Format(DateTime.Parse(rst_m4.Fields("vie_ap2").Value.ToString), "HH:mm:ss"))
 
@@ -597,14 +597,14 @@ cont1:
                                     End If
                                 End If
 
-                                If IsDBNull(rst_m4.Fields("vie_ci2").Value) = False And Format(DateTime.Parse(rst_m4.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("vie_ci2").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     cierr1 = CDate(Format(DateTime.Parse(rst_m4.Fields("vie_ci2").Value.ToString), "HH:mm:ss"))
 
                                 End If
 
                                 'si la partición es de apertura y cierre por horario
-                                If IsDBNull(rst_m4.Fields("vie_ap2").Value) = True Or Format(DateTime.Parse(rst_m4.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
+                                If IsDBNull(rst_m4.Fields("vie_ap2").Value) = True OrElse Format(DateTime.Parse(rst_m4.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
                                     ' Slot-2 flags return immediately, skipping the remaining day
                                     ' blocks.
                                     fuera_h = True
@@ -622,7 +622,7 @@ cont1:
                         If dia = 6 Then
                             ' Saturday slot 2 reads sab_ap2 and sab_ci2 with ret_ape_sab.
                             Try
-                                If IsDBNull(rst_m4.Fields("sab_ap2").Value) = False And Format(DateTime.Parse(rst_m4.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("sab_ap2").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     apert1 = CDate(Format(DateTime.Parse(rst_m4.Fields("sab_ap2").Value.ToString), "HH:mm:ss"))
 
@@ -634,14 +634,14 @@ cont1:
                                     End If
                                 End If
 
-                                If IsDBNull(rst_m4.Fields("sab_ci2").Value) = False And Format(DateTime.Parse(rst_m4.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("sab_ci2").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     cierr1 = CDate(Format(DateTime.Parse(rst_m4.Fields("sab_ci2").Value.ToString), "HH:mm:ss"))
 
                                 End If
 
                                 'si la partición es de apertura y cierre por horario
-                                If IsDBNull(rst_m4.Fields("sab_ap2").Value) = True Or Format(DateTime.Parse(rst_m4.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
+                                If IsDBNull(rst_m4.Fields("sab_ap2").Value) = True OrElse Format(DateTime.Parse(rst_m4.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
                                     ' Example: Saturday slot 2 17:00–22:00, now 16:00. Both times
                                     ' are later than now, nothing is flagged, and the function
                                     ' returns False.
@@ -660,7 +660,7 @@ cont1:
                         If dia = 7 Then
                             ' Sunday slot 2 reads dom_ap2 and dom_ci2 with ret_ape_dom.
                             Try
-                                If IsDBNull(rst_m4.Fields("dom_ap2").Value) = False And Format(DateTime.Parse(rst_m4.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("dom_ap2").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     apert1 = CDate(Format(DateTime.Parse(rst_m4.Fields("dom_ap2").Value.ToString), "HH:mm:ss"))
 
@@ -672,14 +672,14 @@ cont1:
                                     End If
                                 End If
 
-                                If IsDBNull(rst_m4.Fields("dom_ci2").Value) = False And Format(DateTime.Parse(rst_m4.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst_m4.Fields("dom_ci2").Value) = False AndAlso Format(DateTime.Parse(rst_m4.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     cierr1 = CDate(Format(DateTime.Parse(rst_m4.Fields("dom_ci2").Value.ToString), "HH:mm:ss"))
 
                                 End If
 
                                 'si la partición es de apertura y cierre por horario
-                                If IsDBNull(rst_m4.Fields("dom_ap2").Value) = True Or Format(DateTime.Parse(rst_m4.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
+                                If IsDBNull(rst_m4.Fields("dom_ap2").Value) = True OrElse Format(DateTime.Parse(rst_m4.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apert1 < tiemp_act Or cierr1 < tiemp_act Then
                                     ' Last possible flag; beyond this point only the False result
                                     ' remains.
                                     fuera_h = True
@@ -710,11 +710,11 @@ cont1:
             ' before GoTo fin.
             Err.Clear()
 
-            rst_m4.Filter = ""
             If Not rst_m4 Is Nothing Then
                 ' The recordset is closed only when its State is above zero, that is, when it is
                 ' open.
                 If rst_m4.State > 0 Then
+                    rst_m4.Filter = ""
                     rst_m4.Close()
                 End If
                 rst_m4 = Nothing
@@ -725,6 +725,8 @@ cont1:
 
 fin:
         ' Both the True jumps and every other path end here; True comes only from a flagged slot.
+        ' Only the True jumps arrive with the recordset still open.
+        If Not rst_m4 Is Nothing AndAlso rst_m4.State > 0 Then rst_m4.Close()
         Return fuera_h
 
     End Function

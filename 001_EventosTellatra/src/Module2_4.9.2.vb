@@ -41,10 +41,9 @@ Partial Module Module2_4
                             Try
                                 ' Midnight is the marker for no time set. An opening of 00:00:00
                                 ' is skipped here, and at the check below it is treated like a
-                                ' null opening. And does not short-circuit, so both operands are
-                                ' evaluated even when the field is null, and a failure in either
-                                ' goes to the Catch below.
-                                If Not IsDBNull(rsc.Fields("lun_ap1").Value) And Format(DateTime.Parse(rsc.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                ' null opening. AndAlso skips the parse when the field is null, and
+                                ' a failure in the parse goes to the Catch below.
+                                If Not IsDBNull(rsc.Fields("lun_ap1").Value) AndAlso Format(DateTime.Parse(rsc.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(DateTime.Parse(rsc.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
                                     ' The per-day delay is applied only when it is non-null,
                                     ' non-empty and not 00:00:00; otherwise hora_ap stays the
@@ -62,7 +61,7 @@ Partial Module Module2_4
                                 ' The closing time is taken only when non-null and not midnight.
                                 ' Otherwise hora_ci keeps its previous value, which is the
                                 ' DateTime default on the first schedule checked.
-                                If Not IsDBNull(rsc.Fields("lun_ci1").Value) And Format(DateTime.Parse(rsc.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("lun_ci1").Value) AndAlso Format(DateTime.Parse(rsc.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rsc.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Returns True when the opening time is null or midnight, when the
@@ -71,7 +70,7 @@ Partial Module Module2_4
                                 ' or hora_ci keeps the DateTime default, which compares earlier
                                 ' than any current time after midnight. So a day with an opening
                                 ' but no usable closing time counts as passed.
-                                If IsDBNull(rsc.Fields("lun_ap1").Value) Or Format(DateTime.Parse(rsc.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
+                                If IsDBNull(rsc.Fields("lun_ap1").Value) OrElse Format(DateTime.Parse(rsc.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
                                     ' With schedule 2 active, a passed closing time hands the
                                     ' decision to schedule 2 instead of returning True. If only
                                     ' the opening has passed, True is returned here and schedule 2
@@ -102,7 +101,7 @@ Partial Module Module2_4
                         ' and ret_ape_ columns and the same fallback to schedule 2.
                         If i_dia = 2 Then
                             Try
-                                If Not IsDBNull(rsc.Fields("mar_ap1").Value) And Format(DateTime.Parse(rsc.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("mar_ap1").Value) AndAlso Format(DateTime.Parse(rsc.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(DateTime.Parse(rsc.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsc.Fields("ret_ape_mar").Value) And rsc.Fields("ret_ape_mar").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsc.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -110,10 +109,10 @@ Partial Module Module2_4
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsc.Fields("mar_ci1").Value) And Format(DateTime.Parse(rsc.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("mar_ci1").Value) AndAlso Format(DateTime.Parse(rsc.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rsc.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rsc.Fields("mar_ap1").Value) Or Format(DateTime.Parse(rsc.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
+                                If IsDBNull(rsc.Fields("mar_ap1").Value) OrElse Format(DateTime.Parse(rsc.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
                                     If rsc.Fields("activo2").Value.ToString = "True" Then
                                         If hora_ci < hora_actual Then
                                             GoTo activo2
@@ -129,7 +128,7 @@ Partial Module Module2_4
                         End If
                         If i_dia = 3 Then
                             Try
-                                If Not IsDBNull(rsc.Fields("mie_ap1").Value) And Format(DateTime.Parse(rsc.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("mie_ap1").Value) AndAlso Format(DateTime.Parse(rsc.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(DateTime.Parse(rsc.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsc.Fields("ret_ape_mie").Value) And rsc.Fields("ret_ape_mie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsc.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -137,10 +136,10 @@ Partial Module Module2_4
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsc.Fields("mie_ci1").Value) And Format(DateTime.Parse(rsc.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("mie_ci1").Value) AndAlso Format(DateTime.Parse(rsc.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rsc.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rsc.Fields("mie_ap1").Value) Or Format(DateTime.Parse(rsc.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
+                                If IsDBNull(rsc.Fields("mie_ap1").Value) OrElse Format(DateTime.Parse(rsc.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
                                     If rsc.Fields("activo2").Value.ToString = "True" Then
                                         If hora_ci < hora_actual Then
                                             GoTo activo2
@@ -156,7 +155,7 @@ Partial Module Module2_4
                         End If
                         If i_dia = 4 Then
                             Try
-                                If Not IsDBNull(rsc.Fields("jue_ap1").Value) And Format(DateTime.Parse(rsc.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("jue_ap1").Value) AndAlso Format(DateTime.Parse(rsc.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(DateTime.Parse(rsc.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsc.Fields("ret_ape_jue").Value) And rsc.Fields("ret_ape_jue").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsc.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -164,10 +163,10 @@ Partial Module Module2_4
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsc.Fields("jue_ci1").Value) And Format(DateTime.Parse(rsc.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("jue_ci1").Value) AndAlso Format(DateTime.Parse(rsc.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rsc.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rsc.Fields("jue_ap1").Value) Or Format(DateTime.Parse(rsc.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
+                                If IsDBNull(rsc.Fields("jue_ap1").Value) OrElse Format(DateTime.Parse(rsc.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
                                     If rsc.Fields("activo2").Value.ToString = "True" Then
                                         If hora_ci < hora_actual Then
                                             GoTo activo2
@@ -183,7 +182,7 @@ Partial Module Module2_4
                         End If
                         If i_dia = 5 Then
                             Try
-                                If Not IsDBNull(rsc.Fields("vie_ap1").Value) And Format(DateTime.Parse(rsc.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("vie_ap1").Value) AndAlso Format(DateTime.Parse(rsc.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(DateTime.Parse(rsc.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsc.Fields("ret_ape_vie").Value) And rsc.Fields("ret_ape_vie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsc.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -191,10 +190,10 @@ Partial Module Module2_4
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsc.Fields("vie_ci1").Value) And Format(DateTime.Parse(rsc.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("vie_ci1").Value) AndAlso Format(DateTime.Parse(rsc.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rsc.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rsc.Fields("vie_ap1").Value) Or Format(DateTime.Parse(rsc.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
+                                If IsDBNull(rsc.Fields("vie_ap1").Value) OrElse Format(DateTime.Parse(rsc.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
                                     If rsc.Fields("activo2").Value.ToString = "True" Then
                                         If hora_ci < hora_actual Then
                                             GoTo activo2
@@ -210,7 +209,7 @@ Partial Module Module2_4
                         End If
                         If i_dia = 6 Then
                             Try
-                                If Not IsDBNull(rsc.Fields("sab_ap1").Value) And Format(DateTime.Parse(rsc.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("sab_ap1").Value) AndAlso Format(DateTime.Parse(rsc.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(DateTime.Parse(rsc.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsc.Fields("ret_ape_sab").Value) And rsc.Fields("ret_ape_sab").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsc.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -218,10 +217,10 @@ Partial Module Module2_4
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsc.Fields("sab_ci1").Value) And Format(DateTime.Parse(rsc.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("sab_ci1").Value) AndAlso Format(DateTime.Parse(rsc.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rsc.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rsc.Fields("sab_ap1").Value) Or Format(DateTime.Parse(rsc.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
+                                If IsDBNull(rsc.Fields("sab_ap1").Value) OrElse Format(DateTime.Parse(rsc.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
                                     If rsc.Fields("activo2").Value.ToString = "True" Then
                                         If hora_ci < hora_actual Then
                                             GoTo activo2
@@ -237,7 +236,7 @@ Partial Module Module2_4
                         End If
                         If i_dia = 7 Then
                             Try
-                                If Not IsDBNull(rsc.Fields("dom_ap1").Value) And Format(DateTime.Parse(rsc.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("dom_ap1").Value) AndAlso Format(DateTime.Parse(rsc.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(DateTime.Parse(rsc.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsc.Fields("ret_ape_dom").Value) And rsc.Fields("ret_ape_dom").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsc.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -245,10 +244,10 @@ Partial Module Module2_4
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsc.Fields("dom_ci1").Value) And Format(DateTime.Parse(rsc.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("dom_ci1").Value) AndAlso Format(DateTime.Parse(rsc.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rsc.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rsc.Fields("dom_ap1").Value) Or Format(DateTime.Parse(rsc.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
+                                If IsDBNull(rsc.Fields("dom_ap1").Value) OrElse Format(DateTime.Parse(rsc.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
                                     If rsc.Fields("activo2").Value.ToString = "True" Then
                                         If hora_ci < hora_actual Then
                                             GoTo activo2
@@ -274,7 +273,7 @@ activo2:        '***************************************horario 2***************
                     If rsc.Fields("activo2").Value.ToString = "True" Then
                         If i_dia = 1 Then
                             Try
-                                If Not IsDBNull(rsc.Fields("lun_ap2").Value) And Format(DateTime.Parse(rsc.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("lun_ap2").Value) AndAlso Format(DateTime.Parse(rsc.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(DateTime.Parse(rsc.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsc.Fields("ret_ape_lun").Value) And rsc.Fields("ret_ape_lun").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsc.Fields("ret_ape_lun").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -282,13 +281,13 @@ activo2:        '***************************************horario 2***************
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsc.Fields("lun_ci2").Value) And Format(DateTime.Parse(rsc.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("lun_ci2").Value) AndAlso Format(DateTime.Parse(rsc.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rsc.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Same test as in schedule 1 but with no further fallback: a
                                 ' passed opening or closing in schedule 2 returns True, otherwise
                                 ' the result is False.
-                                If IsDBNull(rsc.Fields("lun_ap2").Value) Or Format(DateTime.Parse(rsc.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
+                                If IsDBNull(rsc.Fields("lun_ap2").Value) OrElse Format(DateTime.Parse(rsc.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -301,7 +300,7 @@ activo2:        '***************************************horario 2***************
                         End If
                         If i_dia = 2 Then
                             Try
-                                If Not IsDBNull(rsc.Fields("mar_ap2").Value) And Format(DateTime.Parse(rsc.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("mar_ap2").Value) AndAlso Format(DateTime.Parse(rsc.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(DateTime.Parse(rsc.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsc.Fields("ret_ape_mar").Value) And rsc.Fields("ret_ape_mar").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsc.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -309,10 +308,10 @@ activo2:        '***************************************horario 2***************
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsc.Fields("mar_ci2").Value) And Format(DateTime.Parse(rsc.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("mar_ci2").Value) AndAlso Format(DateTime.Parse(rsc.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rsc.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rsc.Fields("mar_ap2").Value) Or Format(DateTime.Parse(rsc.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
+                                If IsDBNull(rsc.Fields("mar_ap2").Value) OrElse Format(DateTime.Parse(rsc.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -323,7 +322,7 @@ activo2:        '***************************************horario 2***************
                         End If
                         If i_dia = 3 Then
                             Try
-                                If Not IsDBNull(rsc.Fields("mie_ap2").Value) And Format(DateTime.Parse(rsc.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("mie_ap2").Value) AndAlso Format(DateTime.Parse(rsc.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(DateTime.Parse(rsc.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsc.Fields("ret_ape_mie").Value) And rsc.Fields("ret_ape_mie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsc.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -331,10 +330,10 @@ activo2:        '***************************************horario 2***************
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsc.Fields("mie_ci2").Value) And Format(DateTime.Parse(rsc.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("mie_ci2").Value) AndAlso Format(DateTime.Parse(rsc.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rsc.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rsc.Fields("mie_ap2").Value) Or Format(DateTime.Parse(rsc.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
+                                If IsDBNull(rsc.Fields("mie_ap2").Value) OrElse Format(DateTime.Parse(rsc.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -345,7 +344,7 @@ activo2:        '***************************************horario 2***************
                         End If
                         If i_dia = 4 Then
                             Try
-                                If Not IsDBNull(rsc.Fields("jue_ap2").Value) And Format(DateTime.Parse(rsc.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("jue_ap2").Value) AndAlso Format(DateTime.Parse(rsc.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(DateTime.Parse(rsc.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsc.Fields("ret_ape_jue").Value) And rsc.Fields("ret_ape_jue").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsc.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -353,10 +352,10 @@ activo2:        '***************************************horario 2***************
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsc.Fields("jue_ci2").Value) And Format(DateTime.Parse(rsc.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("jue_ci2").Value) AndAlso Format(DateTime.Parse(rsc.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rsc.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rsc.Fields("jue_ap2").Value) Or Format(DateTime.Parse(rsc.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
+                                If IsDBNull(rsc.Fields("jue_ap2").Value) OrElse Format(DateTime.Parse(rsc.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -367,7 +366,7 @@ activo2:        '***************************************horario 2***************
                         End If
                         If i_dia = 5 Then
                             Try
-                                If Not IsDBNull(rsc.Fields("vie_ap2").Value) And Format(DateTime.Parse(rsc.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("vie_ap2").Value) AndAlso Format(DateTime.Parse(rsc.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(DateTime.Parse(rsc.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsc.Fields("ret_ape_vie").Value) And rsc.Fields("ret_ape_vie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsc.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -375,10 +374,10 @@ activo2:        '***************************************horario 2***************
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsc.Fields("vie_ci2").Value) And Format(DateTime.Parse(rsc.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("vie_ci2").Value) AndAlso Format(DateTime.Parse(rsc.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rsc.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rsc.Fields("vie_ap2").Value) Or Format(DateTime.Parse(rsc.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
+                                If IsDBNull(rsc.Fields("vie_ap2").Value) OrElse Format(DateTime.Parse(rsc.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -389,7 +388,7 @@ activo2:        '***************************************horario 2***************
                         End If
                         If i_dia = 6 Then
                             Try
-                                If Not IsDBNull(rsc.Fields("sab_ap2").Value) And Format(DateTime.Parse(rsc.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("sab_ap2").Value) AndAlso Format(DateTime.Parse(rsc.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(DateTime.Parse(rsc.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsc.Fields("ret_ape_sab").Value) And rsc.Fields("ret_ape_sab").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsc.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -397,10 +396,10 @@ activo2:        '***************************************horario 2***************
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsc.Fields("sab_ci2").Value) And Format(DateTime.Parse(rsc.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("sab_ci2").Value) AndAlso Format(DateTime.Parse(rsc.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rsc.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rsc.Fields("sab_ap2").Value) Or Format(DateTime.Parse(rsc.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
+                                If IsDBNull(rsc.Fields("sab_ap2").Value) OrElse Format(DateTime.Parse(rsc.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -411,7 +410,7 @@ activo2:        '***************************************horario 2***************
                         End If
                         If i_dia = 7 Then
                             Try
-                                If Not IsDBNull(rsc.Fields("dom_ap2").Value) And Format(DateTime.Parse(rsc.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("dom_ap2").Value) AndAlso Format(DateTime.Parse(rsc.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(DateTime.Parse(rsc.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsc.Fields("ret_ape_dom").Value) And rsc.Fields("ret_ape_dom").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsc.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -419,10 +418,10 @@ activo2:        '***************************************horario 2***************
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsc.Fields("dom_ci2").Value) And Format(DateTime.Parse(rsc.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsc.Fields("dom_ci2").Value) AndAlso Format(DateTime.Parse(rsc.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rsc.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rsc.Fields("dom_ap2").Value) Or Format(DateTime.Parse(rsc.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
+                                If IsDBNull(rsc.Fields("dom_ap2").Value) OrElse Format(DateTime.Parse(rsc.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < hora_actual Or hora_ci < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -445,14 +444,18 @@ activo2:        '***************************************horario 2***************
             ' False here. Any failure outside the per-day Try blocks, such as opening the query,
             ' therefore returns False after logging.
             Err.Clear()
-            rsc.Filter = ""
             If Not rsc Is Nothing Then
-                If rsc.State > 0 Then rsc.Close()
+                If rsc.State > 0 Then
+                    rsc.Filter = ""
+                    rsc.Close()
+                End If
                 rsc = Nothing
             End If
             ' The context text here carries no schedule or day number, which separates it from the
             ' per-day log entries.
             errors_log(ex.Message, "Servicio Eventos - Module2.4 - pasada_apert")
+        Finally
+            If Not rsc Is Nothing AndAlso rsc.State > 0 Then rsc.Close()
         End Try
     End Function
 

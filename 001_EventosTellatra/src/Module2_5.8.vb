@@ -68,7 +68,7 @@ Partial Module Module2_5
                                 ' An opening stored as null or 00:00:00 means that no shift-1
                                 ' opening is configured for Monday. In that case
                                 ' horario_apert_soloh is not assigned here.
-                                If Not IsDBNull(rsretorno4_5.Fields("lun_ap1").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("lun_ap1").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Plain opening time. It is replaced just below if Monday has
                                     ' a non-zero tolerance.
                                     horario_apert_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
@@ -89,7 +89,7 @@ Partial Module Module2_5
                                 End If
                                 ' The shift-1 closing is taken from lun_ci1 only when that field
                                 ' is set and is not midnight.
-                                If Not IsDBNull(rsretorno4_5.Fields("lun_ci1").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("lun_ci1").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_cierre_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Fires when there is no opening today, when the effective opening
@@ -97,7 +97,7 @@ Partial Module Module2_5
                                 ' with an effective opening of 08:15 and lun_ci1 13:00: 08:15 is
                                 ' before 09:00, so it fires. At 07:00 none of these hold, and
                                 ' control moves on to the shift-2 pass.
-                                If IsDBNull(rsretorno4_5.Fields("lun_ap1").Value) Or Format(DateTime.Parse(rsretorno4_5.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
+                                If IsDBNull(rsretorno4_5.Fields("lun_ap1").Value) OrElse Format(DateTime.Parse(rsretorno4_5.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
                                     ' When a second shift exists, the answer depends on whether
                                     ' shift 1 has already closed. activo2 is read here without a
                                     ' null check; a null converts to an empty string and therefore
@@ -137,7 +137,7 @@ Partial Module Module2_5
                             ' Tuesday, shift 1: the same steps as Monday, using the mar_ columns
                             ' and the ret_ape_mar tolerance.
                             Try
-                                If Not IsDBNull(rsretorno4_5.Fields("mar_ap1").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("mar_ap1").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_apert_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsretorno4_5.Fields("ret_ape_mar").Value) And rsretorno4_5.Fields("ret_ape_mar").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsretorno4_5.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -147,13 +147,13 @@ Partial Module Module2_5
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsretorno4_5.Fields("mar_ci1").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("mar_ci1").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_cierre_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Same three-way condition as Monday. For example, at 12:00 with
                                 ' an effective opening of 09:40 and mar_ci1 18:00, the opening has
                                 ' passed and the condition fires.
-                                If IsDBNull(rsretorno4_5.Fields("mar_ap1").Value) Or Format(DateTime.Parse(rsretorno4_5.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
+                                If IsDBNull(rsretorno4_5.Fields("mar_ap1").Value) OrElse Format(DateTime.Parse(rsretorno4_5.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
                                     If rsretorno4_5.Fields("activo2").Value.ToString = "True" Then
                                         ' A closed shift 1 returns nothing here and leaves the
                                         ' decision to the Tuesday shift-2 block.
@@ -183,7 +183,7 @@ Partial Module Module2_5
                             ' Wednesday, shift 1: reads mie_ap1, mie_ci1 and ret_ape_mie in the
                             ' same order as the Monday block.
                             Try
-                                If Not IsDBNull(rsretorno4_5.Fields("mie_ap1").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("mie_ap1").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_apert_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsretorno4_5.Fields("ret_ape_mie").Value) And rsretorno4_5.Fields("ret_ape_mie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsretorno4_5.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -194,12 +194,12 @@ Partial Module Module2_5
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsretorno4_5.Fields("mie_ci1").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("mie_ci1").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_cierre_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Fires if Wednesday has no opening, or if the effective opening
                                 ' or the closing has already passed the current time.
-                                If IsDBNull(rsretorno4_5.Fields("mie_ap1").Value) Or Format(DateTime.Parse(rsretorno4_5.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
+                                If IsDBNull(rsretorno4_5.Fields("mie_ap1").Value) OrElse Format(DateTime.Parse(rsretorno4_5.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
                                     If rsretorno4_5.Fields("activo2").Value.ToString = "True" Then
                                         ' A shift 1 whose closing has passed defers to shift 2
                                         ' through this empty branch.
@@ -225,7 +225,7 @@ Partial Module Module2_5
                         If dia_va_pa = 4 Then
                             ' Thursday, shift 1, using the jue_ columns and ret_ape_jue.
                             Try
-                                If Not IsDBNull(rsretorno4_5.Fields("jue_ap1").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("jue_ap1").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_apert_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsretorno4_5.Fields("ret_ape_jue").Value) And rsretorno4_5.Fields("ret_ape_jue").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsretorno4_5.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -235,12 +235,12 @@ Partial Module Module2_5
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsretorno4_5.Fields("jue_ci1").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("jue_ci1").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_cierre_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Same decision as the other days: no opening, opening passed, or
                                 ' closing passed.
-                                If IsDBNull(rsretorno4_5.Fields("jue_ap1").Value) Or Format(DateTime.Parse(rsretorno4_5.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
+                                If IsDBNull(rsretorno4_5.Fields("jue_ap1").Value) OrElse Format(DateTime.Parse(rsretorno4_5.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
                                     If rsretorno4_5.Fields("activo2").Value.ToString = "True" Then
                                         ' Closing passed with shift 2 active: nothing is returned,
                                         ' and the shift-2 pass decides.
@@ -266,7 +266,7 @@ Partial Module Module2_5
                         If dia_va_pa = 5 Then
                             ' Friday, shift 1, using the vie_ columns and ret_ape_vie.
                             Try
-                                If Not IsDBNull(rsretorno4_5.Fields("vie_ap1").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("vie_ap1").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_apert_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsretorno4_5.Fields("ret_ape_vie").Value) And rsretorno4_5.Fields("ret_ape_vie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsretorno4_5.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -276,12 +276,12 @@ Partial Module Module2_5
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsretorno4_5.Fields("vie_ci1").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("vie_ci1").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_cierre_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Fires on a missing Friday opening or on an opening or closing
                                 ' that has already passed.
-                                If IsDBNull(rsretorno4_5.Fields("vie_ap1").Value) Or Format(DateTime.Parse(rsretorno4_5.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
+                                If IsDBNull(rsretorno4_5.Fields("vie_ap1").Value) OrElse Format(DateTime.Parse(rsretorno4_5.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
                                     If rsretorno4_5.Fields("activo2").Value.ToString = "True" Then
                                         ' With shift 2 active, a passed Friday closing hands
                                         ' control to the shift-2 block instead of returning True.
@@ -307,7 +307,7 @@ Partial Module Module2_5
                         If dia_va_pa = 6 Then
                             ' Saturday, shift 1, using the sab_ columns and ret_ape_sab.
                             Try
-                                If Not IsDBNull(rsretorno4_5.Fields("sab_ap1").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("sab_ap1").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_apert_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsretorno4_5.Fields("ret_ape_sab").Value) And rsretorno4_5.Fields("ret_ape_sab").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsretorno4_5.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -317,11 +317,11 @@ Partial Module Module2_5
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsretorno4_5.Fields("sab_ci1").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("sab_ci1").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_cierre_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Same three triggers as the weekday blocks.
-                                If IsDBNull(rsretorno4_5.Fields("sab_ap1").Value) Or Format(DateTime.Parse(rsretorno4_5.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
+                                If IsDBNull(rsretorno4_5.Fields("sab_ap1").Value) OrElse Format(DateTime.Parse(rsretorno4_5.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
                                     If rsretorno4_5.Fields("activo2").Value.ToString = "True" Then
                                         ' A passed Saturday closing defers to shift 2 when activo2
                                         ' is "True".
@@ -348,7 +348,7 @@ Partial Module Module2_5
                             ' Sunday, shift 1, using the dom_ columns and ret_ape_dom, with
                             ' weekday 7.
                             Try
-                                If Not IsDBNull(rsretorno4_5.Fields("dom_ap1").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("dom_ap1").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_apert_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsretorno4_5.Fields("ret_ape_dom").Value) And rsretorno4_5.Fields("ret_ape_dom").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsretorno4_5.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -358,12 +358,12 @@ Partial Module Module2_5
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsretorno4_5.Fields("dom_ci1").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("dom_ci1").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_cierre_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Fires if Sunday has no opening, or if the opening or closing is
                                 ' already behind the current time.
-                                If IsDBNull(rsretorno4_5.Fields("dom_ap1").Value) Or Format(DateTime.Parse(rsretorno4_5.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
+                                If IsDBNull(rsretorno4_5.Fields("dom_ap1").Value) OrElse Format(DateTime.Parse(rsretorno4_5.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
                                     If rsretorno4_5.Fields("activo2").Value.ToString = "True" Then
                                         ' Closing passed with a second shift active: fall through
                                         ' to the Sunday shift-2 block.
@@ -403,7 +403,7 @@ Partial Module Module2_5
                                 ' If lun_ap2 is null or midnight, horario_apert_soloh is not
                                 ' reassigned. It then keeps the value left by the shift-1 pass, or
                                 ' its default.
-                                If Not IsDBNull(rsretorno4_5.Fields("lun_ap2").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("lun_ap2").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_apert_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                     ' The shift-2 tolerance comes from the same ret_ape_lun column
                                     ' as shift 1: one tolerance per day applies to both openings.
@@ -417,7 +417,7 @@ Partial Module Module2_5
                                 End If
                                 ' The shift-2 closing replaces the shift-1 closing only when
                                 ' lun_ci2 is set and not midnight.
-                                If Not IsDBNull(rsretorno4_5.Fields("lun_ci2").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("lun_ci2").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_cierre_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Unlike shift 1, there is no later shift to defer to, so any
@@ -425,7 +425,7 @@ Partial Module Module2_5
                                 ' with an effective opening of 16:15 and lun_ci2 20:00: neither
                                 ' has passed, so the result is False. At 16:30 the opening has
                                 ' passed and the result is True.
-                                If IsDBNull(rsretorno4_5.Fields("lun_ap2").Value) Or Format(DateTime.Parse(rsretorno4_5.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
+                                If IsDBNull(rsretorno4_5.Fields("lun_ap2").Value) OrElse Format(DateTime.Parse(rsretorno4_5.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -442,7 +442,7 @@ Partial Module Module2_5
                             ' Tuesday, shift 2, using mar_ap2, mar_ci2 and the shared ret_ape_mar
                             ' tolerance.
                             Try
-                                If Not IsDBNull(rsretorno4_5.Fields("mar_ap2").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("mar_ap2").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_apert_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsretorno4_5.Fields("ret_ape_mar").Value) And rsretorno4_5.Fields("ret_ape_mar").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsretorno4_5.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -452,12 +452,12 @@ Partial Module Module2_5
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsretorno4_5.Fields("mar_ci2").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("mar_ci2").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_cierre_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Any trigger here means overdue, and the function returns True
                                 ' immediately.
-                                If IsDBNull(rsretorno4_5.Fields("mar_ap2").Value) Or Format(DateTime.Parse(rsretorno4_5.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
+                                If IsDBNull(rsretorno4_5.Fields("mar_ap2").Value) OrElse Format(DateTime.Parse(rsretorno4_5.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -473,7 +473,7 @@ Partial Module Module2_5
                         If dia_va_pa = 3 Then
                             ' Wednesday, shift 2, using the mie_ap2 and mie_ci2 columns.
                             Try
-                                If Not IsDBNull(rsretorno4_5.Fields("mie_ap2").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("mie_ap2").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_apert_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsretorno4_5.Fields("ret_ape_mie").Value) And rsretorno4_5.Fields("ret_ape_mie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsretorno4_5.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -483,12 +483,12 @@ Partial Module Module2_5
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsretorno4_5.Fields("mie_ci2").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("mie_ci2").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_cierre_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' A missing second opening, a passed opening or a passed closing
                                 ' all return True here.
-                                If IsDBNull(rsretorno4_5.Fields("mie_ap2").Value) Or Format(DateTime.Parse(rsretorno4_5.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
+                                If IsDBNull(rsretorno4_5.Fields("mie_ap2").Value) OrElse Format(DateTime.Parse(rsretorno4_5.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -504,7 +504,7 @@ Partial Module Module2_5
                         If dia_va_pa = 4 Then
                             ' Thursday, shift 2, using jue_ap2, jue_ci2 and ret_ape_jue.
                             Try
-                                If Not IsDBNull(rsretorno4_5.Fields("jue_ap2").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("jue_ap2").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_apert_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsretorno4_5.Fields("ret_ape_jue").Value) And rsretorno4_5.Fields("ret_ape_jue").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsretorno4_5.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -515,12 +515,12 @@ Partial Module Module2_5
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsretorno4_5.Fields("jue_ci2").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("jue_ci2").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_cierre_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Returns True on any of the three triggers. Otherwise control
                                 ' continues to the closing of the recordset and a False result.
-                                If IsDBNull(rsretorno4_5.Fields("jue_ap2").Value) Or Format(DateTime.Parse(rsretorno4_5.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
+                                If IsDBNull(rsretorno4_5.Fields("jue_ap2").Value) OrElse Format(DateTime.Parse(rsretorno4_5.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -536,7 +536,7 @@ Partial Module Module2_5
                         If dia_va_pa = 5 Then
                             ' Friday, shift 2, using vie_ap2, vie_ci2 and ret_ape_vie.
                             Try
-                                If Not IsDBNull(rsretorno4_5.Fields("vie_ap2").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("vie_ap2").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_apert_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsretorno4_5.Fields("ret_ape_vie").Value) And rsretorno4_5.Fields("ret_ape_vie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsretorno4_5.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -546,11 +546,11 @@ Partial Module Module2_5
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsretorno4_5.Fields("vie_ci2").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("vie_ci2").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_cierre_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Any trigger ends the function with True.
-                                If IsDBNull(rsretorno4_5.Fields("vie_ap2").Value) Or Format(DateTime.Parse(rsretorno4_5.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
+                                If IsDBNull(rsretorno4_5.Fields("vie_ap2").Value) OrElse Format(DateTime.Parse(rsretorno4_5.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -566,7 +566,7 @@ Partial Module Module2_5
                         If dia_va_pa = 6 Then
                             ' Saturday, shift 2, using sab_ap2, sab_ci2 and ret_ape_sab.
                             Try
-                                If Not IsDBNull(rsretorno4_5.Fields("sab_ap2").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("sab_ap2").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_apert_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsretorno4_5.Fields("ret_ape_sab").Value) And rsretorno4_5.Fields("ret_ape_sab").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsretorno4_5.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -576,11 +576,11 @@ Partial Module Module2_5
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsretorno4_5.Fields("sab_ci2").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("sab_ci2").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_cierre_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Same direct True on any trigger, as in the other shift-2 blocks.
-                                If IsDBNull(rsretorno4_5.Fields("sab_ap2").Value) Or Format(DateTime.Parse(rsretorno4_5.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
+                                If IsDBNull(rsretorno4_5.Fields("sab_ap2").Value) OrElse Format(DateTime.Parse(rsretorno4_5.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -596,7 +596,7 @@ Partial Module Module2_5
                         If dia_va_pa = 7 Then
                             ' Sunday, shift 2, using dom_ap2, dom_ci2 and ret_ape_dom.
                             Try
-                                If Not IsDBNull(rsretorno4_5.Fields("dom_ap2").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("dom_ap2").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_apert_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rsretorno4_5.Fields("ret_ape_dom").Value) And rsretorno4_5.Fields("ret_ape_dom").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rsretorno4_5.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -606,11 +606,11 @@ Partial Module Module2_5
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsretorno4_5.Fields("dom_ci2").Value) And Format(DateTime.Parse(rsretorno4_5.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsretorno4_5.Fields("dom_ci2").Value) AndAlso Format(DateTime.Parse(rsretorno4_5.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     horario_cierre_soloh = Format(DateTime.Parse(rsretorno4_5.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Final decision point for Sunday: any trigger returns True.
-                                If IsDBNull(rsretorno4_5.Fields("dom_ap2").Value) Or Format(DateTime.Parse(rsretorno4_5.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
+                                If IsDBNull(rsretorno4_5.Fields("dom_ap2").Value) OrElse Format(DateTime.Parse(rsretorno4_5.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or horario_apert_soloh < hora_actual_solo Or horario_cierre_soloh < hora_actual_solo Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -637,16 +637,20 @@ Partial Module Module2_5
             ' itself or reading the activo1 and activo2 fields. Clearing Err leaves the logged
             ' message below as the only record of the exception.
             Err.Clear()
-            rsretorno4_5.Filter = ""
             ' The recordset is released only if it exists. A State above 0 means it is still open,
             ' so Close is called only in that case.
             If rsretorno4_5 Is Nothing = False Then
-                If rsretorno4_5.State > 0 Then rsretorno4_5.Close()
+                If rsretorno4_5.State > 0 Then
+                    rsretorno4_5.Filter = ""
+                    rsretorno4_5.Close()
+                End If
                 rsretorno4_5 = Nothing
             End If
             ' Logged without a shift or day tag, since the failure happened outside the per-day
             ' blocks. The function then returns False.
             errors_log(ex.Message, "Servicio Eventos - Module2.5 - pasada_apert")
+        Finally
+            If Not rsretorno4_5 Is Nothing AndAlso rsretorno4_5.State > 0 Then rsretorno4_5.Close()
         End Try
 
     End Function

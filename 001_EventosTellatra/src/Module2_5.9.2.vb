@@ -45,7 +45,7 @@ Partial Module Module2_5
                                 ' A midnight opening is treated as unset, so a window cannot start
                                 ' at exactly 00:00:00. Both sides are compared as formatted
                                 ' HH:mm:ss text.
-                                If IsDBNull(rst4.Fields("lun_ap1").Value) = False And Format(DateTime.Parse(rst4.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("lun_ap1").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' The lower bound starts as the plain opening time and is
                                     ' replaced just below when a delay is set.
                                     hora_minAp2 = Format(DateTime.Parse(rst4.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
@@ -62,7 +62,7 @@ Partial Module Module2_5
                                 ' The closing is optional. When it is null or midnight,
                                 ' hora_maxAp2 is left as it was, which in the first window is
                                 ' 00:00:00.
-                                If IsDBNull(rst4.Fields("lun_ci1").Value) = False And Format(DateTime.Parse(rst4.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("lun_ci1").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_maxAp2 = Format(DateTime.Parse(rst4.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' A window counts as passed as soon as the current time is later
@@ -70,7 +70,7 @@ Partial Module Module2_5
                                 ' closing. With a lower bound of 08:15:00 and a closing of
                                 ' 14:00:00, a current time of 08:10:00 falls through and 08:20:00
                                 ' matches.
-                                If IsDBNull(rst4.Fields("lun_ap1").Value) = True Or Format(DateTime.Parse(rst4.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
+                                If IsDBNull(rst4.Fields("lun_ap1").Value) = True OrElse Format(DateTime.Parse(rst4.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
                                     ' When a second window is enabled and the first window has
                                     ' already closed, the check moves on to the second window
                                     ' instead of returning True. A null activo2 reads as empty
@@ -94,16 +94,16 @@ Partial Module Module2_5
                         ' matching second-window block.
                         If dia = 2 Then
                             Try
-                                If IsDBNull(rst4.Fields("mar_ap1").Value) = False And Format(DateTime.Parse(rst4.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("mar_ap1").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_minAp2 = Format(DateTime.Parse(rst4.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rst4.Fields("ret_ape_mar").Value) = False And rst4.Fields("ret_ape_mar").Value.ToString <> "" AndAlso Format(DateTime.Parse(rst4.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_minAp2 = Format(DateTime.Parse(SumarHoras(rst4.Fields("mar_ap1").Value.ToString, rst4.Fields("ret_ape_mar").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rst4.Fields("mar_ci1").Value) = False And Format(DateTime.Parse(rst4.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("mar_ci1").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_maxAp2 = Format(DateTime.Parse(rst4.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rst4.Fields("mar_ap1").Value) = True Or Format(DateTime.Parse(rst4.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
+                                If IsDBNull(rst4.Fields("mar_ap1").Value) = True OrElse Format(DateTime.Parse(rst4.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
                                     If rst4.Fields("activo2").Value.ToString = "True" AndAlso hora_maxAp2 < hora_actual Then
                                         GoTo activo2
                                     End If
@@ -117,16 +117,16 @@ Partial Module Module2_5
                         End If
                         If dia = 3 Then
                             Try
-                                If IsDBNull(rst4.Fields("mie_ap1").Value) = False And Format(DateTime.Parse(rst4.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("mie_ap1").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_minAp2 = Format(DateTime.Parse(rst4.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rst4.Fields("ret_ape_mie").Value) = False And rst4.Fields("ret_ape_mie").Value.ToString <> "" AndAlso Format(DateTime.Parse(rst4.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_minAp2 = Format(DateTime.Parse(SumarHoras(rst4.Fields("mie_ap1").Value.ToString, rst4.Fields("ret_ape_mie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rst4.Fields("mie_ci1").Value) = False And Format(DateTime.Parse(rst4.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("mie_ci1").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_maxAp2 = Format(DateTime.Parse(rst4.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rst4.Fields("mie_ap1").Value) = True Or Format(DateTime.Parse(rst4.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
+                                If IsDBNull(rst4.Fields("mie_ap1").Value) = True OrElse Format(DateTime.Parse(rst4.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
                                     If rst4.Fields("activo2").Value.ToString = "True" AndAlso hora_maxAp2 < hora_actual Then
                                         GoTo activo2
                                     End If
@@ -140,16 +140,16 @@ Partial Module Module2_5
                         End If
                         If dia = 4 Then
                             Try
-                                If IsDBNull(rst4.Fields("jue_ap1").Value) = False And Format(DateTime.Parse(rst4.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("jue_ap1").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_minAp2 = Format(DateTime.Parse(rst4.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rst4.Fields("ret_ape_jue").Value) = False And rst4.Fields("ret_ape_jue").Value.ToString <> "" AndAlso Format(DateTime.Parse(rst4.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_minAp2 = Format(DateTime.Parse(SumarHoras(rst4.Fields("jue_ap1").Value.ToString, rst4.Fields("ret_ape_jue").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rst4.Fields("jue_ci1").Value) = False And Format(DateTime.Parse(rst4.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("jue_ci1").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_maxAp2 = Format(DateTime.Parse(rst4.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rst4.Fields("jue_ap1").Value) = True Or Format(DateTime.Parse(rst4.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
+                                If IsDBNull(rst4.Fields("jue_ap1").Value) = True OrElse Format(DateTime.Parse(rst4.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
                                     If rst4.Fields("activo2").Value.ToString = "True" AndAlso hora_maxAp2 < hora_actual Then
                                         GoTo activo2
                                     End If
@@ -165,16 +165,16 @@ Partial Module Module2_5
                         End If
                         If dia = 5 Then
                             Try
-                                If IsDBNull(rst4.Fields("vie_ap1").Value) = False And Format(DateTime.Parse(rst4.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("vie_ap1").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_minAp2 = Format(DateTime.Parse(rst4.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rst4.Fields("ret_ape_vie").Value) = False And rst4.Fields("ret_ape_vie").Value.ToString <> "" AndAlso Format(DateTime.Parse(rst4.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_minAp2 = Format(DateTime.Parse(SumarHoras(rst4.Fields("vie_ap1").Value.ToString, rst4.Fields("ret_ape_vie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rst4.Fields("vie_ci1").Value) = False And Format(DateTime.Parse(rst4.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("vie_ci1").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_maxAp2 = Format(DateTime.Parse(rst4.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rst4.Fields("vie_ap1").Value) = True Or Format(DateTime.Parse(rst4.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
+                                If IsDBNull(rst4.Fields("vie_ap1").Value) = True OrElse Format(DateTime.Parse(rst4.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
                                     If rst4.Fields("activo2").Value.ToString = "True" AndAlso hora_maxAp2 < hora_actual Then
                                         GoTo activo2
                                     End If
@@ -188,16 +188,16 @@ Partial Module Module2_5
                         End If
                         If dia = 6 Then
                             Try
-                                If IsDBNull(rst4.Fields("sab_ap1").Value) = False And Format(DateTime.Parse(rst4.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("sab_ap1").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_minAp2 = Format(DateTime.Parse(rst4.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rst4.Fields("ret_ape_sab").Value) = False And rst4.Fields("ret_ape_sab").Value.ToString <> "" AndAlso Format(DateTime.Parse(rst4.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_minAp2 = Format(DateTime.Parse(SumarHoras(rst4.Fields("sab_ap1").Value.ToString, rst4.Fields("ret_ape_sab").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rst4.Fields("sab_ci1").Value) = False And Format(DateTime.Parse(rst4.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("sab_ci1").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_maxAp2 = Format(DateTime.Parse(rst4.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rst4.Fields("sab_ap1").Value) = True Or Format(DateTime.Parse(rst4.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
+                                If IsDBNull(rst4.Fields("sab_ap1").Value) = True OrElse Format(DateTime.Parse(rst4.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
                                     If rst4.Fields("activo2").Value.ToString = "True" AndAlso hora_maxAp2 < hora_actual Then
                                         GoTo activo2
                                     End If
@@ -211,16 +211,16 @@ Partial Module Module2_5
                         End If
                         If dia = 7 Then
                             Try
-                                If IsDBNull(rst4.Fields("dom_ap1").Value) = False And Format(DateTime.Parse(rst4.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("dom_ap1").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_minAp2 = Format(DateTime.Parse(rst4.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rst4.Fields("ret_ape_dom").Value) = False And rst4.Fields("ret_ape_dom").Value.ToString <> "" AndAlso Format(DateTime.Parse(rst4.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_minAp2 = Format(DateTime.Parse(SumarHoras(rst4.Fields("dom_ap1").Value.ToString, rst4.Fields("ret_ape_dom").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rst4.Fields("dom_ci1").Value) = False And Format(DateTime.Parse(rst4.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("dom_ci1").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_maxAp2 = Format(DateTime.Parse(rst4.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rst4.Fields("dom_ap1").Value) = True Or Format(DateTime.Parse(rst4.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
+                                If IsDBNull(rst4.Fields("dom_ap1").Value) = True OrElse Format(DateTime.Parse(rst4.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
                                     If rst4.Fields("activo2").Value.ToString = "True" AndAlso hora_maxAp2 < hora_actual Then
                                         GoTo activo2
                                     End If
@@ -251,7 +251,7 @@ activo2:
                                 ' assignments are skipped and hora_minAp2 and hora_maxAp2 keep the
                                 ' values the first window left. If the first window never set
                                 ' them, they stay at 00:00:00.
-                                If IsDBNull(rst4.Fields("lun_ap2").Value) = False And Format(DateTime.Parse(rst4.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("lun_ap2").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_minAp2 = Format(DateTime.Parse(rst4.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                     ' The delay column is shared by both windows of a day, so the
                                     ' same offset is added to whichever opening is being checked.
@@ -259,12 +259,12 @@ activo2:
                                         hora_minAp2 = Format(DateTime.Parse(SumarHoras(rst4.Fields("lun_ap2").Value.ToString, rst4.Fields("ret_ape_lun").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rst4.Fields("lun_ci2").Value) = False And Format(DateTime.Parse(rst4.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("lun_ci2").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_maxAp2 = Format(DateTime.Parse(rst4.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' The second window has no further hand-off, so a match here
                                 ' returns True directly.
-                                If IsDBNull(rst4.Fields("lun_ap2").Value) = True Or Format(DateTime.Parse(rst4.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
+                                If IsDBNull(rst4.Fields("lun_ap2").Value) = True OrElse Format(DateTime.Parse(rst4.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
                                     salida = True
                                     Return salida
                                 End If
@@ -277,16 +277,16 @@ activo2:
                         End If
                         If dia = 2 Then
                             Try
-                                If IsDBNull(rst4.Fields("mar_ap2").Value) = False And Format(DateTime.Parse(rst4.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("mar_ap2").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_minAp2 = Format(DateTime.Parse(rst4.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rst4.Fields("ret_ape_mar").Value) = False And rst4.Fields("ret_ape_mar").Value.ToString <> "" AndAlso Format(DateTime.Parse(rst4.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_minAp2 = Format(DateTime.Parse(SumarHoras(rst4.Fields("mar_ap2").Value.ToString, rst4.Fields("ret_ape_mar").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rst4.Fields("mar_ci2").Value) = False And Format(DateTime.Parse(rst4.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("mar_ci2").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_maxAp2 = Format(DateTime.Parse(rst4.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rst4.Fields("mar_ap2").Value) = True Or Format(DateTime.Parse(rst4.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
+                                If IsDBNull(rst4.Fields("mar_ap2").Value) = True OrElse Format(DateTime.Parse(rst4.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
                                     salida = True
                                     Return salida
                                 End If
@@ -297,16 +297,16 @@ activo2:
                         End If
                         If dia = 3 Then
                             Try
-                                If IsDBNull(rst4.Fields("mie_ap2").Value) = False And Format(DateTime.Parse(rst4.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("mie_ap2").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_minAp2 = Format(DateTime.Parse(rst4.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rst4.Fields("ret_ape_mie").Value) = False And rst4.Fields("ret_ape_mie").Value.ToString <> "" AndAlso Format(DateTime.Parse(rst4.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_minAp2 = Format(DateTime.Parse(SumarHoras(rst4.Fields("mie_ap2").Value.ToString, rst4.Fields("ret_ape_mie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rst4.Fields("mie_ci2").Value) = False And Format(DateTime.Parse(rst4.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("mie_ci2").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_maxAp2 = Format(DateTime.Parse(rst4.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rst4.Fields("mie_ap2").Value) = True Or Format(DateTime.Parse(rst4.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
+                                If IsDBNull(rst4.Fields("mie_ap2").Value) = True OrElse Format(DateTime.Parse(rst4.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
                                     salida = True
                                     Return salida
                                 End If
@@ -317,16 +317,16 @@ activo2:
                         End If
                         If dia = 4 Then
                             Try
-                                If IsDBNull(rst4.Fields("jue_ap2").Value) = False And Format(DateTime.Parse(rst4.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("jue_ap2").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_minAp2 = Format(DateTime.Parse(rst4.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rst4.Fields("ret_ape_jue").Value) = False And rst4.Fields("ret_ape_jue").Value.ToString <> "" AndAlso Format(DateTime.Parse(rst4.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_minAp2 = Format(DateTime.Parse(SumarHoras(rst4.Fields("jue_ap2").Value.ToString, rst4.Fields("ret_ape_jue").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rst4.Fields("jue_ci2").Value) = False And Format(DateTime.Parse(rst4.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("jue_ci2").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_maxAp2 = Format(DateTime.Parse(rst4.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rst4.Fields("jue_ap2").Value) = True Or Format(DateTime.Parse(rst4.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
+                                If IsDBNull(rst4.Fields("jue_ap2").Value) = True OrElse Format(DateTime.Parse(rst4.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
                                     salida = True
                                     Return salida
                                 End If
@@ -339,16 +339,16 @@ activo2:
                         End If
                         If dia = 5 Then
                             Try
-                                If IsDBNull(rst4.Fields("vie_ap2").Value) = False And Format(DateTime.Parse(rst4.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("vie_ap2").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_minAp2 = Format(DateTime.Parse(rst4.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rst4.Fields("ret_ape_vie").Value) = False And rst4.Fields("ret_ape_vie").Value.ToString <> "" AndAlso Format(DateTime.Parse(rst4.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_minAp2 = Format(DateTime.Parse(SumarHoras(rst4.Fields("vie_ap2").Value.ToString, rst4.Fields("ret_ape_vie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rst4.Fields("vie_ci2").Value) = False And Format(DateTime.Parse(rst4.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("vie_ci2").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_maxAp2 = Format(DateTime.Parse(rst4.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rst4.Fields("vie_ap2").Value) = True Or Format(DateTime.Parse(rst4.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
+                                If IsDBNull(rst4.Fields("vie_ap2").Value) = True OrElse Format(DateTime.Parse(rst4.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
                                     salida = True
                                     Return salida
                                 End If
@@ -359,16 +359,16 @@ activo2:
                         End If
                         If dia = 6 Then
                             Try
-                                If IsDBNull(rst4.Fields("sab_ap2").Value) = False And Format(DateTime.Parse(rst4.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("sab_ap2").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_minAp2 = Format(DateTime.Parse(rst4.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rst4.Fields("ret_ape_sab").Value) = False And rst4.Fields("ret_ape_sab").Value.ToString <> "" AndAlso Format(DateTime.Parse(rst4.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_minAp2 = Format(DateTime.Parse(SumarHoras(rst4.Fields("sab_ap2").Value.ToString, rst4.Fields("ret_ape_sab").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rst4.Fields("sab_ci2").Value) = False And Format(DateTime.Parse(rst4.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("sab_ci2").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_maxAp2 = Format(DateTime.Parse(rst4.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rst4.Fields("sab_ap2").Value) = True Or Format(DateTime.Parse(rst4.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
+                                If IsDBNull(rst4.Fields("sab_ap2").Value) = True OrElse Format(DateTime.Parse(rst4.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
                                     salida = True
                                     Return salida
                                 End If
@@ -379,16 +379,16 @@ activo2:
                         End If
                         If dia = 7 Then
                             Try
-                                If IsDBNull(rst4.Fields("dom_ap2").Value) = False And Format(DateTime.Parse(rst4.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("dom_ap2").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_minAp2 = Format(DateTime.Parse(rst4.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rst4.Fields("ret_ape_dom").Value) = False And rst4.Fields("ret_ape_dom").Value.ToString <> "" AndAlso Format(DateTime.Parse(rst4.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_minAp2 = Format(DateTime.Parse(SumarHoras(rst4.Fields("dom_ap2").Value.ToString, rst4.Fields("ret_ape_dom").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rst4.Fields("dom_ci2").Value) = False And Format(DateTime.Parse(rst4.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rst4.Fields("dom_ci2").Value) = False AndAlso Format(DateTime.Parse(rst4.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_maxAp2 = Format(DateTime.Parse(rst4.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rst4.Fields("dom_ap2").Value) = True Or Format(DateTime.Parse(rst4.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
+                                If IsDBNull(rst4.Fields("dom_ap2").Value) = True OrElse Format(DateTime.Parse(rst4.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_minAp2 < hora_actual Or hora_maxAp2 < hora_actual Then
                                     salida = True
                                     Return salida
                                 End If
@@ -410,11 +410,11 @@ activo2:
 
         Catch ex As Exception
             Err.Clear()
-            rst4.Filter = ""
             If Not rst4 Is Nothing Then
                 ' Only a recordset that is not closed gets closed here, since closing an already
                 ' closed ADODB recordset raises an error.
                 If rst4.State > 0 Then
+                    rst4.Filter = ""
                     rst4.Close()
                 End If
                 rst4 = Nothing
@@ -422,6 +422,8 @@ activo2:
             ' Any error outside the per-day handlers, such as a failed query, is logged here and
             ' the function returns False.
             errors_log(ex.Message, "Servicio Eventos - Module2.5 - pasada_apert")
+        Finally
+            If Not rst4 Is Nothing AndAlso rst4.State > 0 Then rst4.Close()
         End Try
         Return salida
     End Function

@@ -59,7 +59,7 @@ Partial Module Module2_6
                             Try
                                 ' An opening stored as midnight is treated as no opening, and
                                 ' hora_ap is left untouched.
-                                If IsDBNull(rstemp.Fields("lun_ap1").Value) = False And Format(Date.Parse(rstemp.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("lun_ap1").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Going through Format to a time string before assigning
                                     ' strips the date part, matching the base used for ahora.
                                     hora_ap = Format(Date.Parse(rstemp.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
@@ -81,7 +81,7 @@ Partial Module Module2_6
                                 ' The closing time follows the same rule as the opening: a stored
                                 ' midnight leaves hora_ci unchanged, which on a first pass means
                                 ' the default midnight value.
-                                If IsDBNull(rstemp.Fields("lun_ci1").Value) = False And Format(Date.Parse(rstemp.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("lun_ci1").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(Date.Parse(rstemp.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -90,7 +90,7 @@ Partial Module Module2_6
                                 ' earlier than now; for lun_ap1 08:00, lun_ci1 14:00 and ahora
                                 ' 09:10 the test holds, while at 07:30 neither time has passed and
                                 ' the code moves on toward salir.
-                                If IsDBNull(rstemp.Fields("lun_ap1").Value) = True Or Format(Date.Parse(rstemp.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
+                                If IsDBNull(rstemp.Fields("lun_ap1").Value) = True OrElse Format(Date.Parse(rstemp.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
                                     ' activo2 is read here without a null test; a null reads as
                                     ' empty text, which is not "True", so such a row takes the
                                     ' Else branch.
@@ -120,7 +120,7 @@ Partial Module Module2_6
                         ' including the shared delay ret_ape_mar.
                         If dia = 2 Then
                             Try
-                                If IsDBNull(rstemp.Fields("mar_ap1").Value) = False And Format(Date.Parse(rstemp.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("mar_ap1").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(Date.Parse(rstemp.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rstemp.Fields("ret_ape_mar").Value) = False And rstemp.Fields("ret_ape_mar").Value.ToString <> "" Then
                                         If Format(Date.Parse(rstemp.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -132,14 +132,14 @@ Partial Module Module2_6
                                     End If
                                 End If
 
-                                If IsDBNull(rstemp.Fields("mar_ci1").Value) = False And Format(Date.Parse(rstemp.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("mar_ci1").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(Date.Parse(rstemp.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' As on Monday, hora_ci still holds its default midnight when
                                 ' mar_ci1 is stored as midnight, so the closing test is true and
                                 ' the shift counts as due unless shift 2 is active.
-                                If IsDBNull(rstemp.Fields("mar_ap1").Value) = True Or Format(Date.Parse(rstemp.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
+                                If IsDBNull(rstemp.Fields("mar_ap1").Value) = True OrElse Format(Date.Parse(rstemp.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
                                     If rstemp.Fields("activo2").Value.ToString = "True" And hora_ci < ahora Then
                                         GoTo salir
                                     Else
@@ -158,7 +158,7 @@ Partial Module Module2_6
                         ' Wednesday (dia 3) reads the mie_ columns and ret_ape_mie.
                         If dia = 3 Then
                             Try
-                                If IsDBNull(rstemp.Fields("mie_ap1").Value) = False And Format(Date.Parse(rstemp.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("mie_ap1").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(Date.Parse(rstemp.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rstemp.Fields("ret_ape_mie").Value) = False And rstemp.Fields("ret_ape_mie").Value.ToString <> "" Then
                                         If Format(Date.Parse(rstemp.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -167,14 +167,14 @@ Partial Module Module2_6
                                     End If
                                 End If
 
-                                If IsDBNull(rstemp.Fields("mie_ci1").Value) = False And Format(Date.Parse(rstemp.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("mie_ci1").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(Date.Parse(rstemp.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' With mie_ap1 09:00 and no delay, mie_ci1 13:00 and ahora 12:00,
                                 ' 09:00 is earlier than 12:00, and since 13:00 has not passed the
                                 ' function returns True.
-                                If IsDBNull(rstemp.Fields("mie_ap1").Value) = True Or Format(Date.Parse(rstemp.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
+                                If IsDBNull(rstemp.Fields("mie_ap1").Value) = True OrElse Format(Date.Parse(rstemp.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
                                     If rstemp.Fields("activo2").Value.ToString = "True" And hora_ci < ahora Then
                                         GoTo salir
                                     Else
@@ -191,7 +191,7 @@ Partial Module Module2_6
                         ' Thursday (dia 4) reads the jue_ columns and ret_ape_jue.
                         If dia = 4 Then
                             Try
-                                If IsDBNull(rstemp.Fields("jue_ap1").Value) = False And Format(Date.Parse(rstemp.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("jue_ap1").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(Date.Parse(rstemp.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rstemp.Fields("ret_ape_jue").Value) = False And rstemp.Fields("ret_ape_jue").Value.ToString <> "" Then
                                         If Format(Date.Parse(rstemp.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -200,11 +200,11 @@ Partial Module Module2_6
                                     End If
                                 End If
 
-                                If IsDBNull(rstemp.Fields("jue_ci1").Value) = False And Format(Date.Parse(rstemp.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("jue_ci1").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(Date.Parse(rstemp.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rstemp.Fields("jue_ap1").Value) = True Or Format(Date.Parse(rstemp.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
+                                If IsDBNull(rstemp.Fields("jue_ap1").Value) = True OrElse Format(Date.Parse(rstemp.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
                                     If rstemp.Fields("activo2").Value.ToString = "True" And hora_ci < ahora Then
                                         GoTo salir
                                     Else
@@ -221,7 +221,7 @@ Partial Module Module2_6
                         ' Friday (dia 5) reads the vie_ columns and ret_ape_vie.
                         If dia = 5 Then
                             Try
-                                If IsDBNull(rstemp.Fields("vie_ap1").Value) = False And Format(Date.Parse(rstemp.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("vie_ap1").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(Date.Parse(rstemp.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rstemp.Fields("ret_ape_vie").Value) = False And rstemp.Fields("ret_ape_vie").Value.ToString <> "" Then
                                         If Format(Date.Parse(rstemp.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -230,11 +230,11 @@ Partial Module Module2_6
                                     End If
                                 End If
 
-                                If IsDBNull(rstemp.Fields("vie_ci1").Value) = False And Format(Date.Parse(rstemp.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("vie_ci1").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(Date.Parse(rstemp.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rstemp.Fields("vie_ap1").Value) = True Or Format(Date.Parse(rstemp.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
+                                If IsDBNull(rstemp.Fields("vie_ap1").Value) = True OrElse Format(Date.Parse(rstemp.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
                                     ' The jump keeps the Friday values: hora_ap and hora_ci stay
                                     ' set and are replaced only if the vie_ shift 2 columns hold
                                     ' non-midnight times.
@@ -254,7 +254,7 @@ Partial Module Module2_6
                         ' Saturday (dia 6) reads the sab_ columns and ret_ape_sab.
                         If dia = 6 Then
                             Try
-                                If IsDBNull(rstemp.Fields("sab_ap1").Value) = False And Format(Date.Parse(rstemp.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("sab_ap1").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(Date.Parse(rstemp.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rstemp.Fields("ret_ape_sab").Value) = False And rstemp.Fields("ret_ape_sab").Value.ToString <> "" Then
                                         If Format(Date.Parse(rstemp.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -263,13 +263,13 @@ Partial Module Module2_6
                                     End If
                                 End If
 
-                                If IsDBNull(rstemp.Fields("sab_ci1").Value) = False And Format(Date.Parse(rstemp.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("sab_ci1").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(Date.Parse(rstemp.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' Saturday applies the same three conditions, so an opening stored
                                 ' as midnight also counts as due here.
-                                If IsDBNull(rstemp.Fields("sab_ap1").Value) = True Or Format(Date.Parse(rstemp.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
+                                If IsDBNull(rstemp.Fields("sab_ap1").Value) = True OrElse Format(Date.Parse(rstemp.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
                                     If rstemp.Fields("activo2").Value.ToString = "True" And hora_ci < ahora Then
                                         GoTo salir
                                     Else
@@ -287,7 +287,7 @@ Partial Module Module2_6
                         ' and it reads the dom_ columns and ret_ape_dom.
                         If dia = 7 Then
                             Try
-                                If IsDBNull(rstemp.Fields("dom_ap1").Value) = False And Format(Date.Parse(rstemp.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("dom_ap1").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(Date.Parse(rstemp.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rstemp.Fields("ret_ape_dom").Value) = False And rstemp.Fields("ret_ape_dom").Value.ToString <> "" Then
                                         If Format(Date.Parse(rstemp.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -296,13 +296,13 @@ Partial Module Module2_6
                                     End If
                                 End If
 
-                                If IsDBNull(rstemp.Fields("dom_ci1").Value) = False And Format(Date.Parse(rstemp.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("dom_ci1").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(Date.Parse(rstemp.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' This is the last shift 1 test; if it does not hold, execution
                                 ' continues to salir just as it does after a jump.
-                                If IsDBNull(rstemp.Fields("dom_ap1").Value) = True Or Format(Date.Parse(rstemp.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
+                                If IsDBNull(rstemp.Fields("dom_ap1").Value) = True OrElse Format(Date.Parse(rstemp.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
                                     If rstemp.Fields("activo2").Value.ToString = "True" And hora_ci < ahora Then
                                         GoTo salir
                                     Else
@@ -332,7 +332,7 @@ salir:
                             Try
                                 ' If lun_ap2 is stored as midnight, hora_ap keeps whatever shift 1
                                 ' left in it, or the default when shift 1 was never evaluated.
-                                If IsDBNull(rstemp.Fields("lun_ap2").Value) = False And Format(Date.Parse(rstemp.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("lun_ap2").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(Date.Parse(rstemp.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rstemp.Fields("ret_ape_lun").Value) = False And rstemp.Fields("ret_ape_lun").Value.ToString <> "" Then
                                         If Format(Date.Parse(rstemp.Fields("ret_ape_lun").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -343,7 +343,7 @@ salir:
 
                                 ' Likewise a midnight lun_ci2 leaves the closing time from shift 1
                                 ' in hora_ci.
-                                If IsDBNull(rstemp.Fields("lun_ci2").Value) = False And Format(Date.Parse(rstemp.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("lun_ci2").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(Date.Parse(rstemp.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -351,7 +351,7 @@ salir:
                                 ' straight to True; with lun_ap2 16:00, lun_ci2 20:00 and ahora
                                 ' 15:00 neither time has passed and the function goes on to return
                                 ' False.
-                                If IsDBNull(rstemp.Fields("lun_ap2").Value) = True Or Format(Date.Parse(rstemp.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
+                                If IsDBNull(rstemp.Fields("lun_ap2").Value) = True OrElse Format(Date.Parse(rstemp.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -366,7 +366,7 @@ salir:
                         ' Tuesday shift 2 reads mar_ap2 and mar_ci2 with ret_ape_mar.
                         If dia = 2 Then
                             Try
-                                If IsDBNull(rstemp.Fields("mar_ap2").Value) = False And Format(Date.Parse(rstemp.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("mar_ap2").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(Date.Parse(rstemp.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rstemp.Fields("ret_ape_mar").Value) = False And rstemp.Fields("ret_ape_mar").Value.ToString <> "" Then
                                         If Format(Date.Parse(rstemp.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -375,13 +375,13 @@ salir:
                                     End If
                                 End If
 
-                                If IsDBNull(rstemp.Fields("mar_ci2").Value) = False And Format(Date.Parse(rstemp.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("mar_ci2").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(Date.Parse(rstemp.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' With mar_ap2 17:00 and no delay, mar_ci2 21:00 and ahora 18:30,
                                 ' 17:00 is earlier than 18:30, so the result is True.
-                                If IsDBNull(rstemp.Fields("mar_ap2").Value) = True Or Format(Date.Parse(rstemp.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
+                                If IsDBNull(rstemp.Fields("mar_ap2").Value) = True OrElse Format(Date.Parse(rstemp.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -394,7 +394,7 @@ salir:
                         ' Wednesday shift 2 reads mie_ap2 and mie_ci2 with ret_ape_mie.
                         If dia = 3 Then
                             Try
-                                If IsDBNull(rstemp.Fields("mie_ap2").Value) = False And Format(Date.Parse(rstemp.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("mie_ap2").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(Date.Parse(rstemp.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rstemp.Fields("ret_ape_mie").Value) = False And rstemp.Fields("ret_ape_mie").Value.ToString <> "" Then
                                         If Format(Date.Parse(rstemp.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -403,11 +403,11 @@ salir:
                                     End If
                                 End If
 
-                                If IsDBNull(rstemp.Fields("mie_ci2").Value) = False And Format(Date.Parse(rstemp.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("mie_ci2").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(Date.Parse(rstemp.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rstemp.Fields("mie_ap2").Value) = True Or Format(Date.Parse(rstemp.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
+                                If IsDBNull(rstemp.Fields("mie_ap2").Value) = True OrElse Format(Date.Parse(rstemp.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -420,7 +420,7 @@ salir:
                         ' Thursday shift 2 reads jue_ap2 and jue_ci2 with ret_ape_jue.
                         If dia = 4 Then
                             Try
-                                If IsDBNull(rstemp.Fields("jue_ap2").Value) = False And Format(Date.Parse(rstemp.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("jue_ap2").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(Date.Parse(rstemp.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rstemp.Fields("ret_ape_jue").Value) = False And rstemp.Fields("ret_ape_jue").Value.ToString <> "" Then
                                         If Format(Date.Parse(rstemp.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -429,11 +429,11 @@ salir:
                                     End If
                                 End If
 
-                                If IsDBNull(rstemp.Fields("jue_ci2").Value) = False And Format(Date.Parse(rstemp.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("jue_ci2").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(Date.Parse(rstemp.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rstemp.Fields("jue_ap2").Value) = True Or Format(Date.Parse(rstemp.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
+                                If IsDBNull(rstemp.Fields("jue_ap2").Value) = True OrElse Format(Date.Parse(rstemp.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -446,7 +446,7 @@ salir:
                         ' Friday shift 2 reads vie_ap2 and vie_ci2 with ret_ape_vie.
                         If dia = 5 Then
                             Try
-                                If IsDBNull(rstemp.Fields("vie_ap2").Value) = False And Format(Date.Parse(rstemp.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("vie_ap2").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(Date.Parse(rstemp.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rstemp.Fields("ret_ape_vie").Value) = False And rstemp.Fields("ret_ape_vie").Value.ToString <> "" Then
                                         If Format(Date.Parse(rstemp.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -455,11 +455,11 @@ salir:
                                     End If
                                 End If
 
-                                If IsDBNull(rstemp.Fields("vie_ci2").Value) = False And Format(Date.Parse(rstemp.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("vie_ci2").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(Date.Parse(rstemp.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rstemp.Fields("vie_ap2").Value) = True Or Format(Date.Parse(rstemp.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
+                                If IsDBNull(rstemp.Fields("vie_ap2").Value) = True OrElse Format(Date.Parse(rstemp.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -472,7 +472,7 @@ salir:
                         ' Saturday shift 2 reads sab_ap2 and sab_ci2 with ret_ape_sab.
                         If dia = 6 Then
                             Try
-                                If IsDBNull(rstemp.Fields("sab_ap2").Value) = False And Format(Date.Parse(rstemp.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("sab_ap2").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(Date.Parse(rstemp.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rstemp.Fields("ret_ape_sab").Value) = False And rstemp.Fields("ret_ape_sab").Value.ToString <> "" Then
                                         If Format(Date.Parse(rstemp.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -481,11 +481,11 @@ salir:
                                     End If
                                 End If
 
-                                If IsDBNull(rstemp.Fields("sab_ci2").Value) = False And Format(Date.Parse(rstemp.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("sab_ci2").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(Date.Parse(rstemp.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rstemp.Fields("sab_ap2").Value) = True Or Format(Date.Parse(rstemp.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
+                                If IsDBNull(rstemp.Fields("sab_ap2").Value) = True OrElse Format(Date.Parse(rstemp.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -499,7 +499,7 @@ salir:
                         ' last check before the function returns False.
                         If dia = 7 Then
                             Try
-                                If IsDBNull(rstemp.Fields("dom_ap2").Value) = False And Format(Date.Parse(rstemp.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("dom_ap2").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ap = Format(Date.Parse(rstemp.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rstemp.Fields("ret_ape_dom").Value) = False And rstemp.Fields("ret_ape_dom").Value.ToString <> "" Then
                                         If Format(Date.Parse(rstemp.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -508,11 +508,11 @@ salir:
                                     End If
                                 End If
 
-                                If IsDBNull(rstemp.Fields("dom_ci2").Value) = False And Format(Date.Parse(rstemp.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rstemp.Fields("dom_ci2").Value) = False AndAlso Format(Date.Parse(rstemp.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(Date.Parse(rstemp.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(rstemp.Fields("dom_ap2").Value) = True Or Format(Date.Parse(rstemp.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
+                                If IsDBNull(rstemp.Fields("dom_ap2").Value) = True OrElse Format(Date.Parse(rstemp.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_ap < ahora Or hora_ci < ahora Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -536,16 +536,20 @@ salir:
             ' Any failure outside the per-day Try blocks, such as the query itself failing, lands
             ' here with the result still False.
             Err.Clear()
-            rstemp.Filter = ""
             If Not rstemp Is Nothing Then
                 ' The recordset is closed only when its State shows it open, since the query may
                 ' have failed before it opened.
-                If rstemp.State > 0 Then rstemp.Close()
+                If rstemp.State > 0 Then
+                    rstemp.Filter = ""
+                    rstemp.Close()
+                End If
                 rstemp = Nothing
             End If
             ' This log entry carries no shift or day tag, which marks the failure as coming from
             ' outside the per-day checks.
             errors_log(ex.Message, "Servicio Eventos - Module2.6 - pasada_apert")
+        Finally
+            If Not rstemp Is Nothing AndAlso rstemp.State > 0 Then rstemp.Close()
         End Try
     End Function
 

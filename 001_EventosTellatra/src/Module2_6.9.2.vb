@@ -43,7 +43,7 @@ Module Module2_6
                             Try
                                 ' An opening time of 00:00:00 is treated the same as a null one,
                                 ' meaning no window 1 opening for today.
-                                If Not IsDBNull(horario_f.Fields("lun_ap1").Value) And Format(Date.Parse(horario_f.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("lun_ap1").Value) AndAlso Format(Date.Parse(horario_f.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_inicio = Format(Date.Parse(horario_f.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
 
                                     ' The delay applies only when it is non-null, non-empty and
@@ -59,7 +59,7 @@ Module Module2_6
                                 ' its default value of midnight on the default date. That sorts
                                 ' before any local time after 00:00:00, so an unset end counts as
                                 ' already passed.
-                                If Not IsDBNull(horario_f.Fields("lun_ci1").Value) And Format(Date.Parse(horario_f.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("lun_ci1").Value) AndAlso Format(Date.Parse(horario_f.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_final = Format(Date.Parse(horario_f.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -69,7 +69,7 @@ Module Module2_6
                                 ' 12:00 is not, so the result is True. At 13:00 the end 12:00 is
                                 ' earlier and activo2 is "True", so the check moves to window 2.
                                 ' There 16:00 and 20:00 are both later, so the result is False.
-                                If IsDBNull(horario_f.Fields("lun_ap1").Value) Or Format(Date.Parse(horario_f.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
+                                If IsDBNull(horario_f.Fields("lun_ap1").Value) OrElse Format(Date.Parse(horario_f.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
                                     ' A null activo2 turns into an empty string here, so it never
                                     ' equals "True" and window 1 then decides the result alone.
                                     ' The jump happens only when window 1 has already ended. When
@@ -95,7 +95,7 @@ Module Module2_6
                         ' Same steps as Monday, on the mar_* columns and ret_ape_mar.
                         If diaa = 2 Then
                             Try
-                                If Not IsDBNull(horario_f.Fields("mar_ap1").Value) And Format(Date.Parse(horario_f.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("mar_ap1").Value) AndAlso Format(Date.Parse(horario_f.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_inicio = Format(Date.Parse(horario_f.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(horario_f.Fields("ret_ape_mar").Value) And horario_f.Fields("ret_ape_mar").Value.ToString <> "" AndAlso Format(Date.Parse(horario_f.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -103,11 +103,11 @@ Module Module2_6
                                     End If
                                 End If
 
-                                If Not IsDBNull(horario_f.Fields("mar_ci1").Value) And Format(Date.Parse(horario_f.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("mar_ci1").Value) AndAlso Format(Date.Parse(horario_f.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_final = Format(Date.Parse(horario_f.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(horario_f.Fields("mar_ap1").Value) Or Format(Date.Parse(horario_f.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
+                                If IsDBNull(horario_f.Fields("mar_ap1").Value) OrElse Format(Date.Parse(horario_f.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
                                     If horario_f.Fields("activo2").Value.ToString = "True" AndAlso intervalo1_final < hora_local Then
                                         GoTo activo2
                                     Else
@@ -124,7 +124,7 @@ Module Module2_6
                         ' Same steps as Monday, on the mie_* columns and ret_ape_mie.
                         If diaa = 3 Then
                             Try
-                                If Not IsDBNull(horario_f.Fields("mie_ap1").Value) And Format(Date.Parse(horario_f.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("mie_ap1").Value) AndAlso Format(Date.Parse(horario_f.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_inicio = Format(Date.Parse(horario_f.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(horario_f.Fields("ret_ape_mie").Value) And horario_f.Fields("ret_ape_mie").Value.ToString <> "" AndAlso Format(Date.Parse(horario_f.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -132,11 +132,11 @@ Module Module2_6
                                     End If
                                 End If
 
-                                If Not IsDBNull(horario_f.Fields("mie_ci1").Value) And Format(Date.Parse(horario_f.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("mie_ci1").Value) AndAlso Format(Date.Parse(horario_f.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_final = Format(Date.Parse(horario_f.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(horario_f.Fields("mie_ap1").Value) Or Format(Date.Parse(horario_f.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
+                                If IsDBNull(horario_f.Fields("mie_ap1").Value) OrElse Format(Date.Parse(horario_f.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
                                     If horario_f.Fields("activo2").Value.ToString = "True" AndAlso intervalo1_final < hora_local Then
                                         GoTo activo2
                                     Else
@@ -153,7 +153,7 @@ Module Module2_6
                         ' Same steps as Monday, on the jue_* columns and ret_ape_jue.
                         If diaa = 4 Then
                             Try
-                                If Not IsDBNull(horario_f.Fields("jue_ap1").Value) And Format(Date.Parse(horario_f.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("jue_ap1").Value) AndAlso Format(Date.Parse(horario_f.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_inicio = Format(Date.Parse(horario_f.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(horario_f.Fields("ret_ape_jue").Value) And horario_f.Fields("ret_ape_jue").Value.ToString <> "" AndAlso Format(Date.Parse(horario_f.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -161,11 +161,11 @@ Module Module2_6
                                     End If
                                 End If
 
-                                If Not IsDBNull(horario_f.Fields("jue_ci1").Value) And Format(Date.Parse(horario_f.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("jue_ci1").Value) AndAlso Format(Date.Parse(horario_f.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_final = Format(Date.Parse(horario_f.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(horario_f.Fields("jue_ap1").Value) Or Format(Date.Parse(horario_f.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
+                                If IsDBNull(horario_f.Fields("jue_ap1").Value) OrElse Format(Date.Parse(horario_f.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
                                     If horario_f.Fields("activo2").Value.ToString = "True" AndAlso intervalo1_final < hora_local Then
                                         GoTo activo2
                                     Else
@@ -182,7 +182,7 @@ Module Module2_6
                         ' Same steps as Monday, on the vie_* columns and ret_ape_vie.
                         If diaa = 5 Then
                             Try
-                                If Not IsDBNull(horario_f.Fields("vie_ap1").Value) And Format(Date.Parse(horario_f.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("vie_ap1").Value) AndAlso Format(Date.Parse(horario_f.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_inicio = Format(Date.Parse(horario_f.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(horario_f.Fields("ret_ape_vie").Value) And horario_f.Fields("ret_ape_vie").Value.ToString <> "" AndAlso Format(Date.Parse(horario_f.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -190,11 +190,11 @@ Module Module2_6
                                     End If
                                 End If
 
-                                If Not IsDBNull(horario_f.Fields("vie_ci1").Value) And Format(Date.Parse(horario_f.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("vie_ci1").Value) AndAlso Format(Date.Parse(horario_f.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_final = Format(Date.Parse(horario_f.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(horario_f.Fields("vie_ap1").Value) Or Format(Date.Parse(horario_f.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
+                                If IsDBNull(horario_f.Fields("vie_ap1").Value) OrElse Format(Date.Parse(horario_f.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
                                     If horario_f.Fields("activo2").Value.ToString = "True" AndAlso intervalo1_final < hora_local Then
                                         GoTo activo2
                                     Else
@@ -211,7 +211,7 @@ Module Module2_6
                         ' Same steps as Monday, on the sab_* columns and ret_ape_sab.
                         If diaa = 6 Then
                             Try
-                                If Not IsDBNull(horario_f.Fields("sab_ap1").Value) And Format(Date.Parse(horario_f.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("sab_ap1").Value) AndAlso Format(Date.Parse(horario_f.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_inicio = Format(Date.Parse(horario_f.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(horario_f.Fields("ret_ape_sab").Value) And horario_f.Fields("ret_ape_sab").Value.ToString <> "" AndAlso Format(Date.Parse(horario_f.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -219,11 +219,11 @@ Module Module2_6
                                     End If
                                 End If
 
-                                If Not IsDBNull(horario_f.Fields("sab_ci1").Value) And Format(Date.Parse(horario_f.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("sab_ci1").Value) AndAlso Format(Date.Parse(horario_f.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_final = Format(Date.Parse(horario_f.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(horario_f.Fields("sab_ap1").Value) Or Format(Date.Parse(horario_f.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
+                                If IsDBNull(horario_f.Fields("sab_ap1").Value) OrElse Format(Date.Parse(horario_f.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
                                     If horario_f.Fields("activo2").Value.ToString = "True" AndAlso intervalo1_final < hora_local Then
                                         GoTo activo2
                                     Else
@@ -240,7 +240,7 @@ Module Module2_6
                         ' Same steps as Monday, on the dom_* columns and ret_ape_dom.
                         If diaa = 7 Then
                             Try
-                                If Not IsDBNull(horario_f.Fields("dom_ap1").Value) And Format(Date.Parse(horario_f.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("dom_ap1").Value) AndAlso Format(Date.Parse(horario_f.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_inicio = Format(Date.Parse(horario_f.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(horario_f.Fields("ret_ape_dom").Value) And horario_f.Fields("ret_ape_dom").Value.ToString <> "" AndAlso Format(Date.Parse(horario_f.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -248,11 +248,11 @@ Module Module2_6
                                     End If
                                 End If
 
-                                If Not IsDBNull(horario_f.Fields("dom_ci1").Value) And Format(Date.Parse(horario_f.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("dom_ci1").Value) AndAlso Format(Date.Parse(horario_f.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_final = Format(Date.Parse(horario_f.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(horario_f.Fields("dom_ap1").Value) Or Format(Date.Parse(horario_f.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
+                                If IsDBNull(horario_f.Fields("dom_ap1").Value) OrElse Format(Date.Parse(horario_f.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
                                     If horario_f.Fields("activo2").Value.ToString = "True" AndAlso intervalo1_final < hora_local Then
                                         GoTo activo2
                                     Else
@@ -278,7 +278,7 @@ activo2:
                     If horario_f.Fields("activo2").Value.ToString = "True" Then
                         If diaa = 1 Then
                             Try
-                                If Not IsDBNull(horario_f.Fields("lun_ap2").Value) And Format(Date.Parse(horario_f.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("lun_ap2").Value) AndAlso Format(Date.Parse(horario_f.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_inicio = Format(Date.Parse(horario_f.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
 
                                     ' Window 2 applies the same per-day delay column as window 1,
@@ -288,7 +288,7 @@ activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(horario_f.Fields("lun_ci2").Value) And Format(Date.Parse(horario_f.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("lun_ci2").Value) AndAlso Format(Date.Parse(horario_f.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Overwrites the window 1 end only when a window 2 close time
                                     ' is set. Otherwise the comparison below still uses the window
                                     ' 1 end.
@@ -297,7 +297,7 @@ activo2:
 
                                 ' Window 2 has no further fallback. It either returns True here or
                                 ' falls through to the reset to False.
-                                If IsDBNull(horario_f.Fields("lun_ap2").Value) Or Format(Date.Parse(horario_f.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
+                                If IsDBNull(horario_f.Fields("lun_ap2").Value) OrElse Format(Date.Parse(horario_f.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
                                     pasada_apert = True
                                     GoTo salir
                                 End If
@@ -310,7 +310,7 @@ activo2:
                         ' Same as the Monday window 2 block, on mar_ap2, mar_ci2 and ret_ape_mar.
                         If diaa = 2 Then
                             Try
-                                If Not IsDBNull(horario_f.Fields("mar_ap2").Value) And Format(Date.Parse(horario_f.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("mar_ap2").Value) AndAlso Format(Date.Parse(horario_f.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_inicio = Format(Date.Parse(horario_f.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(horario_f.Fields("ret_ape_mar").Value) And horario_f.Fields("ret_ape_mar").Value.ToString <> "" AndAlso Format(Date.Parse(horario_f.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -318,11 +318,11 @@ activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(horario_f.Fields("mar_ci2").Value) And Format(Date.Parse(horario_f.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("mar_ci2").Value) AndAlso Format(Date.Parse(horario_f.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_final = Format(Date.Parse(horario_f.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(horario_f.Fields("mar_ap2").Value) Or Format(Date.Parse(horario_f.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
+                                If IsDBNull(horario_f.Fields("mar_ap2").Value) OrElse Format(Date.Parse(horario_f.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
                                     pasada_apert = True
                                     GoTo salir
                                 End If
@@ -335,7 +335,7 @@ activo2:
                         ' Same as the Monday window 2 block, on mie_ap2, mie_ci2 and ret_ape_mie.
                         If diaa = 3 Then
                             Try
-                                If Not IsDBNull(horario_f.Fields("mie_ap2").Value) And Format(Date.Parse(horario_f.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("mie_ap2").Value) AndAlso Format(Date.Parse(horario_f.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_inicio = Format(Date.Parse(horario_f.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(horario_f.Fields("ret_ape_mie").Value) And horario_f.Fields("ret_ape_mie").Value.ToString <> "" AndAlso Format(Date.Parse(horario_f.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -343,11 +343,11 @@ activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(horario_f.Fields("mie_ci2").Value) And Format(Date.Parse(horario_f.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("mie_ci2").Value) AndAlso Format(Date.Parse(horario_f.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_final = Format(Date.Parse(horario_f.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(horario_f.Fields("mie_ap2").Value) Or Format(Date.Parse(horario_f.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
+                                If IsDBNull(horario_f.Fields("mie_ap2").Value) OrElse Format(Date.Parse(horario_f.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
                                     pasada_apert = True
                                     GoTo salir
                                 End If
@@ -360,7 +360,7 @@ activo2:
                         ' Same as the Monday window 2 block, on jue_ap2, jue_ci2 and ret_ape_jue.
                         If diaa = 4 Then
                             Try
-                                If Not IsDBNull(horario_f.Fields("jue_ap2").Value) And Format(Date.Parse(horario_f.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("jue_ap2").Value) AndAlso Format(Date.Parse(horario_f.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_inicio = Format(Date.Parse(horario_f.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(horario_f.Fields("ret_ape_jue").Value) And horario_f.Fields("ret_ape_jue").Value.ToString <> "" AndAlso Format(Date.Parse(horario_f.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -368,11 +368,11 @@ activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(horario_f.Fields("jue_ci2").Value) And Format(Date.Parse(horario_f.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("jue_ci2").Value) AndAlso Format(Date.Parse(horario_f.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_final = Format(Date.Parse(horario_f.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(horario_f.Fields("jue_ap2").Value) Or Format(Date.Parse(horario_f.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
+                                If IsDBNull(horario_f.Fields("jue_ap2").Value) OrElse Format(Date.Parse(horario_f.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
                                     pasada_apert = True
                                     GoTo salir
                                 End If
@@ -385,7 +385,7 @@ activo2:
                         ' Same as the Monday window 2 block, on vie_ap2, vie_ci2 and ret_ape_vie.
                         If diaa = 5 Then
                             Try
-                                If Not IsDBNull(horario_f.Fields("vie_ap2").Value) And Format(Date.Parse(horario_f.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("vie_ap2").Value) AndAlso Format(Date.Parse(horario_f.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_inicio = Format(Date.Parse(horario_f.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(horario_f.Fields("ret_ape_vie").Value) And horario_f.Fields("ret_ape_vie").Value.ToString <> "" AndAlso Format(Date.Parse(horario_f.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -393,11 +393,11 @@ activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(horario_f.Fields("vie_ci2").Value) And Format(Date.Parse(horario_f.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("vie_ci2").Value) AndAlso Format(Date.Parse(horario_f.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_final = Format(Date.Parse(horario_f.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(horario_f.Fields("vie_ap2").Value) Or Format(Date.Parse(horario_f.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
+                                If IsDBNull(horario_f.Fields("vie_ap2").Value) OrElse Format(Date.Parse(horario_f.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
                                     pasada_apert = True
                                     GoTo salir
                                 End If
@@ -410,7 +410,7 @@ activo2:
                         ' Same as the Monday window 2 block, on sab_ap2, sab_ci2 and ret_ape_sab.
                         If diaa = 6 Then
                             Try
-                                If Not IsDBNull(horario_f.Fields("sab_ap2").Value) And Format(Date.Parse(horario_f.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("sab_ap2").Value) AndAlso Format(Date.Parse(horario_f.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_inicio = Format(Date.Parse(horario_f.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(horario_f.Fields("ret_ape_sab").Value) And horario_f.Fields("ret_ape_sab").Value.ToString <> "" AndAlso Format(Date.Parse(horario_f.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -418,11 +418,11 @@ activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(horario_f.Fields("sab_ci2").Value) And Format(Date.Parse(horario_f.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("sab_ci2").Value) AndAlso Format(Date.Parse(horario_f.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_final = Format(Date.Parse(horario_f.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(horario_f.Fields("sab_ap2").Value) Or Format(Date.Parse(horario_f.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
+                                If IsDBNull(horario_f.Fields("sab_ap2").Value) OrElse Format(Date.Parse(horario_f.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
                                     pasada_apert = True
                                     GoTo salir
                                 End If
@@ -435,7 +435,7 @@ activo2:
                         ' Same as the Monday window 2 block, on dom_ap2, dom_ci2 and ret_ape_dom.
                         If diaa = 7 Then
                             Try
-                                If Not IsDBNull(horario_f.Fields("dom_ap2").Value) And Format(Date.Parse(horario_f.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("dom_ap2").Value) AndAlso Format(Date.Parse(horario_f.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_inicio = Format(Date.Parse(horario_f.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(horario_f.Fields("ret_ape_dom").Value) And horario_f.Fields("ret_ape_dom").Value.ToString <> "" AndAlso Format(Date.Parse(horario_f.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -443,11 +443,11 @@ activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(horario_f.Fields("dom_ci2").Value) And Format(Date.Parse(horario_f.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(horario_f.Fields("dom_ci2").Value) AndAlso Format(Date.Parse(horario_f.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     intervalo1_final = Format(Date.Parse(horario_f.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(horario_f.Fields("dom_ap2").Value) Or Format(Date.Parse(horario_f.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
+                                If IsDBNull(horario_f.Fields("dom_ap2").Value) OrElse Format(Date.Parse(horario_f.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or intervalo1_inicio < hora_local Or intervalo1_final < hora_local Then
                                     pasada_apert = True
                                     GoTo salir
                                 End If
@@ -467,11 +467,11 @@ activo2:
 
         Catch ex As Exception
             Err.Clear()
-            horario_f.Filter = ""
             If horario_f IsNot Nothing Then
                 ' State above zero means the recordset was opened. If Open itself failed, Close is
                 ' not called.
                 If horario_f.State > 0 Then
+                    horario_f.Filter = ""
                     horario_f.Close()
                 End If
                 horario_f = Nothing
@@ -480,7 +480,9 @@ activo2:
             errors_log(ex.Message, "Servicio Eventos - Module2.6 - pasada_apert")
         End Try
 
-' Shared exit for the True results, which jump here directly from the window checks.
+' Shared exit for the True results, which jump here directly from the window checks. Only
+' those jumps arrive with the recordset still open.
 salir:
+        If horario_f IsNot Nothing AndAlso horario_f.State > 0 Then horario_f.Close()
     End Function
 End Module

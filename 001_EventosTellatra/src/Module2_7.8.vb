@@ -59,10 +59,9 @@ Partial Module Module2_7
                             ' and evaluation continues with the slot-2 checks instead of aborting
                             ' the whole method.
                             Try
-                                ' 00:00:00 is treated as "no opening set". And evaluates both
-                                ' sides, so a NULL field still reaches Date.Parse with an empty
-                                ' string, which throws and sends control to this day's Catch.
-                                If IsDBNull(rs_e7.Fields("lun_ap1").Value) = False And Format(Date.Parse(rs_e7.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                ' 00:00:00 is treated as "no opening set", and so is a NULL field,
+                                ' which AndAlso keeps away from Date.Parse.
+                                If IsDBNull(rs_e7.Fields("lun_ap1").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Without a delay, the start is the configured opening time
                                     ' itself.
                                     hora_inicio_activo1 = Format(Date.Parse(rs_e7.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
@@ -78,14 +77,14 @@ Partial Module Module2_7
                                 End If
                                 ' A NULL or midnight closing time leaves hora_fin_activo1 at
                                 ' Date.MinValue, which the next test treats as already passed.
-                                If IsDBNull(rs_e7.Fields("lun_ci1").Value) = False And Format(Date.Parse(rs_e7.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("lun_ci1").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin_activo1 = Format(Date.Parse(rs_e7.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Example with lun_ap1 08:00, no delay and lun_ci1 14:00. At 09:00
                                 ' the start 08:00 < 09:00 holds, so the test is true. At 07:30
                                 ' neither 08:00 nor 14:00 is below 07:30, so there is no verdict
                                 ' and the slot-2 checks run.
-                                If IsDBNull(rs_e7.Fields("lun_ap1").Value) Or Format(Date.Parse(rs_e7.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
+                                If IsDBNull(rs_e7.Fields("lun_ap1").Value) OrElse Format(Date.Parse(rs_e7.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
                                     ' Only when slot 2 is enabled and slot 1 has already closed is
                                     ' the decision handed to slot 2. For example, at 15:00 with
                                     ' lun_ci1 14:00, 14:00 < 15:00 holds. A NULL activo2 gives ""
@@ -115,19 +114,18 @@ Partial Module Module2_7
                         ' same rules as Monday.
                         If dia_numero = 2 Then
                             Try
-                                If IsDBNull(rs_e7.Fields("mar_ap1").Value) = False And Format(Date.Parse(rs_e7.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("mar_ap1").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio_activo1 = Format(Date.Parse(rs_e7.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_e7.Fields("ret_ape_mar").Value) = False And rs_e7.Fields("ret_ape_mar").Value.ToString <> "" AndAlso Format(Date.Parse(rs_e7.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio_activo1 = Format(Date.Parse(SumarHoras(rs_e7.Fields("mar_ap1").Value.ToString, rs_e7.Fields("ret_ape_mar").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_e7.Fields("mar_ci1").Value) = False And Format(Date.Parse(rs_e7.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("mar_ci1").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin_activo1 = Format(Date.Parse(rs_e7.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                ' Same decision as Monday. Because none of the Or operands
-                                ' short-circuit, every field is parsed even when an earlier
-                                ' operand is already true.
-                                If IsDBNull(rs_e7.Fields("mar_ap1").Value) Or Format(Date.Parse(rs_e7.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
+                                ' Same decision as Monday. OrElse skips the parse when mar_ap1 is
+                                ' NULL.
+                                If IsDBNull(rs_e7.Fields("mar_ap1").Value) OrElse Format(Date.Parse(rs_e7.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
                                     If rs_e7.Fields("activo2").Value.ToString = "True" AndAlso hora_fin_activo1 < hora_actual Then
                                         Exit Try
                                     Else
@@ -144,16 +142,16 @@ Partial Module Module2_7
                         ' Wednesday, slot 1: mie_ap1, mie_ci1 and ret_ape_mie.
                         If dia_numero = 3 Then
                             Try
-                                If IsDBNull(rs_e7.Fields("mie_ap1").Value) = False And Format(Date.Parse(rs_e7.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("mie_ap1").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio_activo1 = Format(Date.Parse(rs_e7.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_e7.Fields("ret_ape_mie").Value) = False And rs_e7.Fields("ret_ape_mie").Value.ToString <> "" AndAlso Format(Date.Parse(rs_e7.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio_activo1 = Format(Date.Parse(SumarHoras(rs_e7.Fields("mie_ap1").Value.ToString, rs_e7.Fields("ret_ape_mie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_e7.Fields("mie_ci1").Value) = False And Format(Date.Parse(rs_e7.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("mie_ci1").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin_activo1 = Format(Date.Parse(rs_e7.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_e7.Fields("mie_ap1").Value) Or Format(Date.Parse(rs_e7.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
+                                If IsDBNull(rs_e7.Fields("mie_ap1").Value) OrElse Format(Date.Parse(rs_e7.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
                                     If rs_e7.Fields("activo2").Value.ToString = "True" AndAlso hora_fin_activo1 < hora_actual Then
                                         Exit Try
                                     Else
@@ -170,16 +168,16 @@ Partial Module Module2_7
                         ' Thursday, slot 1: jue_ap1, jue_ci1 and ret_ape_jue.
                         If dia_numero = 4 Then
                             Try
-                                If IsDBNull(rs_e7.Fields("jue_ap1").Value) = False And Format(Date.Parse(rs_e7.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("jue_ap1").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio_activo1 = Format(Date.Parse(rs_e7.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_e7.Fields("ret_ape_jue").Value) = False And rs_e7.Fields("ret_ape_jue").Value.ToString <> "" AndAlso Format(Date.Parse(rs_e7.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio_activo1 = Format(Date.Parse(SumarHoras(rs_e7.Fields("jue_ap1").Value.ToString, rs_e7.Fields("ret_ape_jue").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_e7.Fields("jue_ci1").Value) = False And Format(Date.Parse(rs_e7.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("jue_ci1").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin_activo1 = Format(Date.Parse(rs_e7.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_e7.Fields("jue_ap1").Value) Or Format(Date.Parse(rs_e7.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
+                                If IsDBNull(rs_e7.Fields("jue_ap1").Value) OrElse Format(Date.Parse(rs_e7.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
                                     If rs_e7.Fields("activo2").Value.ToString = "True" AndAlso hora_fin_activo1 < hora_actual Then
                                         Exit Try
                                     Else
@@ -196,16 +194,16 @@ Partial Module Module2_7
                         ' Friday, slot 1: vie_ap1, vie_ci1 and ret_ape_vie.
                         If dia_numero = 5 Then
                             Try
-                                If IsDBNull(rs_e7.Fields("vie_ap1").Value) = False And Format(Date.Parse(rs_e7.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("vie_ap1").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio_activo1 = Format(Date.Parse(rs_e7.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_e7.Fields("ret_ape_vie").Value) = False And rs_e7.Fields("ret_ape_vie").Value.ToString <> "" AndAlso Format(Date.Parse(rs_e7.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio_activo1 = Format(Date.Parse(SumarHoras(rs_e7.Fields("vie_ap1").Value.ToString, rs_e7.Fields("ret_ape_vie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_e7.Fields("vie_ci1").Value) = False And Format(Date.Parse(rs_e7.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("vie_ci1").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin_activo1 = Format(Date.Parse(rs_e7.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_e7.Fields("vie_ap1").Value) Or Format(Date.Parse(rs_e7.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
+                                If IsDBNull(rs_e7.Fields("vie_ap1").Value) OrElse Format(Date.Parse(rs_e7.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
                                     If rs_e7.Fields("activo2").Value.ToString = "True" AndAlso hora_fin_activo1 < hora_actual Then
                                         Exit Try
                                     Else
@@ -222,16 +220,16 @@ Partial Module Module2_7
                         ' Saturday, slot 1: sab_ap1, sab_ci1 and ret_ape_sab.
                         If dia_numero = 6 Then
                             Try
-                                If IsDBNull(rs_e7.Fields("sab_ap1").Value) = False And Format(Date.Parse(rs_e7.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("sab_ap1").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio_activo1 = Format(Date.Parse(rs_e7.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_e7.Fields("ret_ape_sab").Value) = False And rs_e7.Fields("ret_ape_sab").Value.ToString <> "" AndAlso Format(Date.Parse(rs_e7.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio_activo1 = Format(Date.Parse(SumarHoras(rs_e7.Fields("sab_ap1").Value.ToString, rs_e7.Fields("ret_ape_sab").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_e7.Fields("sab_ci1").Value) = False And Format(Date.Parse(rs_e7.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("sab_ci1").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin_activo1 = Format(Date.Parse(rs_e7.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_e7.Fields("sab_ap1").Value) Or Format(Date.Parse(rs_e7.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
+                                If IsDBNull(rs_e7.Fields("sab_ap1").Value) OrElse Format(Date.Parse(rs_e7.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
                                     If rs_e7.Fields("activo2").Value.ToString = "True" AndAlso hora_fin_activo1 < hora_actual Then
                                         Exit Try
                                     Else
@@ -248,16 +246,16 @@ Partial Module Module2_7
                         ' Sunday, slot 1: dom_ap1, dom_ci1 and ret_ape_dom.
                         If dia_numero = 7 Then
                             Try
-                                If IsDBNull(rs_e7.Fields("dom_ap1").Value) = False And Format(Date.Parse(rs_e7.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("dom_ap1").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio_activo1 = Format(Date.Parse(rs_e7.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_e7.Fields("ret_ape_dom").Value) = False And rs_e7.Fields("ret_ape_dom").Value.ToString <> "" AndAlso Format(Date.Parse(rs_e7.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio_activo1 = Format(Date.Parse(SumarHoras(rs_e7.Fields("dom_ap1").Value.ToString, rs_e7.Fields("ret_ape_dom").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_e7.Fields("dom_ci1").Value) = False And Format(Date.Parse(rs_e7.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("dom_ci1").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin_activo1 = Format(Date.Parse(rs_e7.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_e7.Fields("dom_ap1").Value) Or Format(Date.Parse(rs_e7.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
+                                If IsDBNull(rs_e7.Fields("dom_ap1").Value) OrElse Format(Date.Parse(rs_e7.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
                                     ' As on the other days, deferral to slot 2 happens only when
                                     ' slot 1's closing time is already below the current time.
                                     If rs_e7.Fields("activo2").Value.ToString = "True" AndAlso hora_fin_activo1 < hora_actual Then
@@ -290,7 +288,7 @@ Partial Module Module2_7
                                 ' A NULL or midnight lun_ap2 leaves hora_inicio_activo1 with
                                 ' whatever slot 1 stored, or with Date.MinValue if slot 1 set
                                 ' nothing.
-                                If IsDBNull(rs_e7.Fields("lun_ap2").Value) = False And Format(Date.Parse(rs_e7.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("lun_ap2").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio_activo1 = Format(Date.Parse(rs_e7.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_e7.Fields("ret_ape_lun").Value) = False And rs_e7.Fields("ret_ape_lun").Value.ToString <> "" AndAlso Format(Date.Parse(rs_e7.Fields("ret_ape_lun").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio_activo1 = Format(Date.Parse(SumarHoras(rs_e7.Fields("lun_ap2").Value.ToString, rs_e7.Fields("ret_ape_lun").Value.ToString)), "HH:mm:ss")
@@ -298,13 +296,13 @@ Partial Module Module2_7
                                 End If
                                 ' A NULL or midnight lun_ci2 keeps the previous closing value, so
                                 ' slot 1's closing time can decide this test.
-                                If IsDBNull(rs_e7.Fields("lun_ci2").Value) = False And Format(Date.Parse(rs_e7.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("lun_ci2").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin_activo1 = Format(Date.Parse(rs_e7.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Example with slot 2 from 16:00 to 20:00 and no delay. At 15:00
                                 ' neither 16:00 nor 20:00 is below 15:00, so the result is False.
                                 ' At 17:00, 16:00 < 17:00 holds and the method returns True.
-                                If IsDBNull(rs_e7.Fields("lun_ap2").Value) Or Format(Date.Parse(rs_e7.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
+                                If IsDBNull(rs_e7.Fields("lun_ap2").Value) OrElse Format(Date.Parse(rs_e7.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
                                     ' Unlike slot 1 there is no later slot to defer to, so any
                                     ' true test is final.
                                     pasada_apert = True
@@ -321,16 +319,16 @@ Partial Module Module2_7
                         ' Tuesday, slot 2: mar_ap2, mar_ci2 and the shared ret_ape_mar delay.
                         If dia_numero = 2 Then
                             Try
-                                If IsDBNull(rs_e7.Fields("mar_ap2").Value) = False And Format(Date.Parse(rs_e7.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("mar_ap2").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio_activo1 = Format(Date.Parse(rs_e7.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_e7.Fields("ret_ape_mar").Value) = False And rs_e7.Fields("ret_ape_mar").Value.ToString <> "" AndAlso Format(Date.Parse(rs_e7.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio_activo1 = Format(Date.Parse(SumarHoras(rs_e7.Fields("mar_ap2").Value.ToString, rs_e7.Fields("ret_ape_mar").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_e7.Fields("mar_ci2").Value) = False And Format(Date.Parse(rs_e7.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("mar_ci2").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin_activo1 = Format(Date.Parse(rs_e7.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_e7.Fields("mar_ap2").Value) Or Format(Date.Parse(rs_e7.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
+                                If IsDBNull(rs_e7.Fields("mar_ap2").Value) OrElse Format(Date.Parse(rs_e7.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -343,16 +341,16 @@ Partial Module Module2_7
                         ' Wednesday, slot 2: mie_ap2, mie_ci2 and ret_ape_mie.
                         If dia_numero = 3 Then
                             Try
-                                If IsDBNull(rs_e7.Fields("mie_ap2").Value) = False And Format(Date.Parse(rs_e7.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("mie_ap2").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio_activo1 = Format(Date.Parse(rs_e7.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_e7.Fields("ret_ape_mie").Value) = False And rs_e7.Fields("ret_ape_mie").Value.ToString <> "" AndAlso Format(Date.Parse(rs_e7.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio_activo1 = Format(Date.Parse(SumarHoras(rs_e7.Fields("mie_ap2").Value.ToString, rs_e7.Fields("ret_ape_mie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_e7.Fields("mie_ci2").Value) = False And Format(Date.Parse(rs_e7.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("mie_ci2").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin_activo1 = Format(Date.Parse(rs_e7.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_e7.Fields("mie_ap2").Value) Or Format(Date.Parse(rs_e7.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
+                                If IsDBNull(rs_e7.Fields("mie_ap2").Value) OrElse Format(Date.Parse(rs_e7.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -365,16 +363,16 @@ Partial Module Module2_7
                         ' Thursday, slot 2: jue_ap2, jue_ci2 and ret_ape_jue.
                         If dia_numero = 4 Then
                             Try
-                                If IsDBNull(rs_e7.Fields("jue_ap2").Value) = False And Format(Date.Parse(rs_e7.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("jue_ap2").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio_activo1 = Format(Date.Parse(rs_e7.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_e7.Fields("ret_ape_jue").Value) = False And rs_e7.Fields("ret_ape_jue").Value.ToString <> "" AndAlso Format(Date.Parse(rs_e7.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio_activo1 = Format(Date.Parse(SumarHoras(rs_e7.Fields("jue_ap2").Value.ToString, rs_e7.Fields("ret_ape_jue").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_e7.Fields("jue_ci2").Value) = False And Format(Date.Parse(rs_e7.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("jue_ci2").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin_activo1 = Format(Date.Parse(rs_e7.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_e7.Fields("jue_ap2").Value) Or Format(Date.Parse(rs_e7.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
+                                If IsDBNull(rs_e7.Fields("jue_ap2").Value) OrElse Format(Date.Parse(rs_e7.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -388,16 +386,16 @@ Partial Module Module2_7
                         ' Friday, slot 2: vie_ap2, vie_ci2 and ret_ape_vie.
                         If dia_numero = 5 Then
                             Try
-                                If IsDBNull(rs_e7.Fields("vie_ap2").Value) = False And Format(Date.Parse(rs_e7.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("vie_ap2").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio_activo1 = Format(Date.Parse(rs_e7.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_e7.Fields("ret_ape_vie").Value) = False And rs_e7.Fields("ret_ape_vie").Value.ToString <> "" AndAlso Format(Date.Parse(rs_e7.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio_activo1 = Format(Date.Parse(SumarHoras(rs_e7.Fields("vie_ap2").Value.ToString, rs_e7.Fields("ret_ape_vie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_e7.Fields("vie_ci2").Value) = False And Format(Date.Parse(rs_e7.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("vie_ci2").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin_activo1 = Format(Date.Parse(rs_e7.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_e7.Fields("vie_ap2").Value) Or Format(Date.Parse(rs_e7.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
+                                If IsDBNull(rs_e7.Fields("vie_ap2").Value) OrElse Format(Date.Parse(rs_e7.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -411,16 +409,16 @@ Partial Module Module2_7
                         ' Saturday, slot 2: sab_ap2, sab_ci2 and ret_ape_sab.
                         If dia_numero = 6 Then
                             Try
-                                If IsDBNull(rs_e7.Fields("sab_ap2").Value) = False And Format(Date.Parse(rs_e7.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("sab_ap2").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio_activo1 = Format(Date.Parse(rs_e7.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_e7.Fields("ret_ape_sab").Value) = False And rs_e7.Fields("ret_ape_sab").Value.ToString <> "" AndAlso Format(Date.Parse(rs_e7.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio_activo1 = Format(Date.Parse(SumarHoras(rs_e7.Fields("sab_ap2").Value.ToString, rs_e7.Fields("ret_ape_sab").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_e7.Fields("sab_ci2").Value) = False And Format(Date.Parse(rs_e7.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("sab_ci2").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin_activo1 = Format(Date.Parse(rs_e7.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_e7.Fields("sab_ap2").Value) Or Format(Date.Parse(rs_e7.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
+                                If IsDBNull(rs_e7.Fields("sab_ap2").Value) OrElse Format(Date.Parse(rs_e7.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -434,16 +432,16 @@ Partial Module Module2_7
                         ' Sunday, slot 2: dom_ap2, dom_ci2 and ret_ape_dom.
                         If dia_numero = 7 Then
                             Try
-                                If IsDBNull(rs_e7.Fields("dom_ap2").Value) = False And Format(Date.Parse(rs_e7.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("dom_ap2").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio_activo1 = Format(Date.Parse(rs_e7.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs_e7.Fields("ret_ape_dom").Value) = False And rs_e7.Fields("ret_ape_dom").Value.ToString <> "" AndAlso Format(Date.Parse(rs_e7.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_inicio_activo1 = Format(Date.Parse(SumarHoras(rs_e7.Fields("dom_ap2").Value.ToString, rs_e7.Fields("ret_ape_dom").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rs_e7.Fields("dom_ci2").Value) = False And Format(Date.Parse(rs_e7.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs_e7.Fields("dom_ci2").Value) = False AndAlso Format(Date.Parse(rs_e7.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin_activo1 = Format(Date.Parse(rs_e7.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_e7.Fields("dom_ap2").Value) Or Format(Date.Parse(rs_e7.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
+                                If IsDBNull(rs_e7.Fields("dom_ap2").Value) OrElse Format(Date.Parse(rs_e7.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or hora_inicio_activo1 < hora_actual Or hora_fin_activo1 < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -466,12 +464,12 @@ Partial Module Module2_7
             Exit Function
         Catch ex As Exception
             Err.Clear()
-            ' Clears any filter before the recordset is inspected and closed.
-            rs_e7.Filter = ""
+            ' Clears any filter and closes the recordset.
             If (Not rs_e7 Is Nothing) Then
                 ' A State of zero means the recordset is closed. Close is called only when it is
                 ' open, because Open may have failed before the recordset was ever opened.
                 If rs_e7.State > 0 Then
+                    rs_e7.Filter = ""
                     rs_e7.Close()
                 End If
                 ' Drops the recordset reference after it is closed.
@@ -480,6 +478,8 @@ Partial Module Module2_7
             ' Errors outside the per-day blocks, such as a failed query, are logged without the
             ' day, and the method returns the default False.
             errors_log(ex.Message, "Servicio Eventos - Module2.7 - pasada_apert")
+        Finally
+            If Not rs_e7 Is Nothing AndAlso rs_e7.State > 0 Then rs_e7.Close()
         End Try
     End Function
 End Module

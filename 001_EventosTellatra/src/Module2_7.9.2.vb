@@ -45,7 +45,7 @@ Partial Module Module2_7
                             Try
                                 ' An opening time of 00:00:00 is treated as not configured and
                                 ' leaves hora3 unchanged.
-                                If Not IsDBNull(rs_b.Fields("lun_ap1").Value) And Format(DateTime.Parse(rs_b.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("lun_ap1").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora3 = Format(DateTime.Parse(rs_b.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
                                     ' The delay column is per day, not per schedule; schedule 2
                                     ' reuses the same ret_ape_lun value.
@@ -62,13 +62,13 @@ Partial Module Module2_7
                                 End If
                                 ' A closing time of 00:00:00 counts as not configured. hora4 then
                                 ' stays at its default and compares as already passed.
-                                If Not IsDBNull(rs_b.Fields("lun_ci1").Value) And Format(DateTime.Parse(rs_b.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("lun_ci1").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora4 = Format(DateTime.Parse(rs_b.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Passed when the opening is unset or zero, when the deadline is
                                 ' before now, or when the closing time is before now. Any one of
                                 ' these is enough.
-                                If IsDBNull(rs_b.Fields("lun_ap1").Value) Or Format(DateTime.Parse(rs_b.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
+                                If IsDBNull(rs_b.Fields("lun_ap1").Value) OrElse Format(DateTime.Parse(rs_b.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
                                     ' When schedule 2 is active and schedule 1 has already closed,
                                     ' the first period is over, so schedule 2 decides instead of
                                     ' returning True here.
@@ -95,7 +95,7 @@ Partial Module Module2_7
                         ' and ret_ape_mar columns.
                         If dia_semana = 2 Then
                             Try
-                                If Not IsDBNull(rs_b.Fields("mar_ap1").Value) And Format(DateTime.Parse(rs_b.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("mar_ap1").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora3 = Format(DateTime.Parse(rs_b.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_b.Fields("ret_ape_mar").Value) And rs_b.Fields("ret_ape_mar").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_b.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -104,10 +104,10 @@ Partial Module Module2_7
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_b.Fields("mar_ci1").Value) And Format(DateTime.Parse(rs_b.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("mar_ci1").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora4 = Format(DateTime.Parse(rs_b.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_b.Fields("mar_ap1").Value) Or Format(DateTime.Parse(rs_b.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
+                                If IsDBNull(rs_b.Fields("mar_ap1").Value) OrElse Format(DateTime.Parse(rs_b.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
                                     If rs_b.Fields("activo2").Value.ToString = "True" Then
                                         If hora4 < hora_actual Then
                                             GoTo check_activo2
@@ -124,7 +124,7 @@ Partial Module Module2_7
                         ' Wednesday, schedule 1: the same rules on the mie_* columns.
                         If dia_semana = 3 Then
                             Try
-                                If Not IsDBNull(rs_b.Fields("mie_ap1").Value) And Format(DateTime.Parse(rs_b.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("mie_ap1").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora3 = Format(DateTime.Parse(rs_b.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_b.Fields("ret_ape_mie").Value) And rs_b.Fields("ret_ape_mie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_b.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -132,10 +132,10 @@ Partial Module Module2_7
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_b.Fields("mie_ci1").Value) And Format(DateTime.Parse(rs_b.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("mie_ci1").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora4 = Format(DateTime.Parse(rs_b.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_b.Fields("mie_ap1").Value) Or Format(DateTime.Parse(rs_b.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
+                                If IsDBNull(rs_b.Fields("mie_ap1").Value) OrElse Format(DateTime.Parse(rs_b.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
                                     If rs_b.Fields("activo2").Value.ToString = "True" Then
 
                                         If hora4 < hora_actual Then
@@ -153,7 +153,7 @@ Partial Module Module2_7
                         ' Thursday, schedule 1: the same rules on the jue_* columns.
                         If dia_semana = 4 Then
                             Try
-                                If Not IsDBNull(rs_b.Fields("jue_ap1").Value) And Format(DateTime.Parse(rs_b.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("jue_ap1").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora3 = Format(DateTime.Parse(rs_b.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_b.Fields("ret_ape_jue").Value) And rs_b.Fields("ret_ape_jue").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_b.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -161,10 +161,10 @@ Partial Module Module2_7
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_b.Fields("jue_ci1").Value) And Format(DateTime.Parse(rs_b.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("jue_ci1").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora4 = Format(DateTime.Parse(rs_b.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_b.Fields("jue_ap1").Value) Or Format(DateTime.Parse(rs_b.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
+                                If IsDBNull(rs_b.Fields("jue_ap1").Value) OrElse Format(DateTime.Parse(rs_b.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
                                     If rs_b.Fields("activo2").Value.ToString = "True" Then
                                         If hora4 < hora_actual Then
                                             GoTo check_activo2
@@ -181,7 +181,7 @@ Partial Module Module2_7
                         ' Friday, schedule 1: the same rules on the vie_* columns.
                         If dia_semana = 5 Then
                             Try
-                                If Not IsDBNull(rs_b.Fields("vie_ap1").Value) And Format(DateTime.Parse(rs_b.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("vie_ap1").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora3 = Format(DateTime.Parse(rs_b.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_b.Fields("ret_ape_vie").Value) And rs_b.Fields("ret_ape_vie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_b.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -189,10 +189,10 @@ Partial Module Module2_7
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_b.Fields("vie_ci1").Value) And Format(DateTime.Parse(rs_b.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("vie_ci1").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora4 = Format(DateTime.Parse(rs_b.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_b.Fields("vie_ap1").Value) Or Format(DateTime.Parse(rs_b.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
+                                If IsDBNull(rs_b.Fields("vie_ap1").Value) OrElse Format(DateTime.Parse(rs_b.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
                                     If rs_b.Fields("activo2").Value.ToString = "True" Then
                                         If hora4 < hora_actual Then
                                             GoTo check_activo2
@@ -209,7 +209,7 @@ Partial Module Module2_7
                         ' Saturday, schedule 1: the same rules on the sab_* columns.
                         If dia_semana = 6 Then
                             Try
-                                If Not IsDBNull(rs_b.Fields("sab_ap1").Value) And Format(DateTime.Parse(rs_b.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("sab_ap1").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora3 = Format(DateTime.Parse(rs_b.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_b.Fields("ret_ape_sab").Value) And rs_b.Fields("ret_ape_sab").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_b.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -217,10 +217,10 @@ Partial Module Module2_7
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_b.Fields("sab_ci1").Value) And Format(DateTime.Parse(rs_b.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("sab_ci1").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora4 = Format(DateTime.Parse(rs_b.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_b.Fields("sab_ap1").Value) Or Format(DateTime.Parse(rs_b.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
+                                If IsDBNull(rs_b.Fields("sab_ap1").Value) OrElse Format(DateTime.Parse(rs_b.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
                                     If rs_b.Fields("activo2").Value.ToString = "True" Then
                                         If hora4 < hora_actual Then
                                             GoTo check_activo2
@@ -237,7 +237,7 @@ Partial Module Module2_7
                         ' Sunday, schedule 1: the same rules on the dom_* columns.
                         If dia_semana = 7 Then
                             Try
-                                If Not IsDBNull(rs_b.Fields("dom_ap1").Value) And Format(DateTime.Parse(rs_b.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("dom_ap1").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora3 = Format(DateTime.Parse(rs_b.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_b.Fields("ret_ape_dom").Value) And rs_b.Fields("ret_ape_dom").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_b.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -245,10 +245,10 @@ Partial Module Module2_7
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_b.Fields("dom_ci1").Value) And Format(DateTime.Parse(rs_b.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("dom_ci1").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora4 = Format(DateTime.Parse(rs_b.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_b.Fields("dom_ap1").Value) Or Format(DateTime.Parse(rs_b.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
+                                If IsDBNull(rs_b.Fields("dom_ap1").Value) OrElse Format(DateTime.Parse(rs_b.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
                                     If rs_b.Fields("activo2").Value.ToString = "True" Then
                                         If hora4 < hora_actual Then
                                             GoTo check_activo2
@@ -277,7 +277,7 @@ check_activo2:
 
                                 ' The same zero-means-unset rule as schedule 1, on lun_ap2. If it
                                 ' is unset, hora3 keeps whatever schedule 1 left in it.
-                                If Not IsDBNull(rs_b.Fields("lun_ap2").Value) And Format(DateTime.Parse(rs_b.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("lun_ap2").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora3 = Format(DateTime.Parse(rs_b.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                     ' The delay comes from the same per-day column as schedule 1.
                                     If Not IsDBNull(rs_b.Fields("ret_ape_lun").Value) And rs_b.Fields("ret_ape_lun").Value.ToString <> "" Then
@@ -288,12 +288,12 @@ check_activo2:
                                 End If
                                 ' If lun_ci2 is unset or zero, hora4 still holds schedule 1's
                                 ' closing time, or the default.
-                                If Not IsDBNull(rs_b.Fields("lun_ci2").Value) And Format(DateTime.Parse(rs_b.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("lun_ci2").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora4 = Format(DateTime.Parse(rs_b.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' No further schedule exists, so any passed condition here returns
                                 ' True directly without the closing-time jump.
-                                If IsDBNull(rs_b.Fields("lun_ap2").Value) Or Format(DateTime.Parse(rs_b.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
+                                If IsDBNull(rs_b.Fields("lun_ap2").Value) OrElse Format(DateTime.Parse(rs_b.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -306,7 +306,7 @@ check_activo2:
                         ' Tuesday, schedule 2: the same rules on mar_ap2, mar_ci2 and ret_ape_mar.
                         If dia_semana = 2 Then
                             Try
-                                If Not IsDBNull(rs_b.Fields("mar_ap2").Value) And Format(DateTime.Parse(rs_b.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("mar_ap2").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora3 = Format(DateTime.Parse(rs_b.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_b.Fields("ret_ape_mar").Value) And rs_b.Fields("ret_ape_mar").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_b.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -314,10 +314,10 @@ check_activo2:
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_b.Fields("mar_ci2").Value) And Format(DateTime.Parse(rs_b.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("mar_ci2").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora4 = Format(DateTime.Parse(rs_b.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_b.Fields("mar_ap2").Value) Or Format(DateTime.Parse(rs_b.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
+                                If IsDBNull(rs_b.Fields("mar_ap2").Value) OrElse Format(DateTime.Parse(rs_b.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -329,7 +329,7 @@ check_activo2:
                         ' Wednesday, schedule 2: the same rules on the mie_*2 columns.
                         If dia_semana = 3 Then
                             Try
-                                If Not IsDBNull(rs_b.Fields("mie_ap2").Value) And Format(DateTime.Parse(rs_b.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("mie_ap2").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora3 = Format(DateTime.Parse(rs_b.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_b.Fields("ret_ape_mie").Value) And rs_b.Fields("ret_ape_mie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_b.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -337,10 +337,10 @@ check_activo2:
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_b.Fields("mie_ci2").Value) And Format(DateTime.Parse(rs_b.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("mie_ci2").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora4 = Format(DateTime.Parse(rs_b.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_b.Fields("mie_ap2").Value) Or Format(DateTime.Parse(rs_b.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
+                                If IsDBNull(rs_b.Fields("mie_ap2").Value) OrElse Format(DateTime.Parse(rs_b.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -352,7 +352,7 @@ check_activo2:
                         ' Thursday, schedule 2: the same rules on the jue_*2 columns.
                         If dia_semana = 4 Then
                             Try
-                                If Not IsDBNull(rs_b.Fields("jue_ap2").Value) And Format(DateTime.Parse(rs_b.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("jue_ap2").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora3 = Format(DateTime.Parse(rs_b.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_b.Fields("ret_ape_jue").Value) And rs_b.Fields("ret_ape_jue").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_b.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -360,10 +360,10 @@ check_activo2:
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_b.Fields("jue_ci2").Value) And Format(DateTime.Parse(rs_b.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("jue_ci2").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora4 = Format(DateTime.Parse(rs_b.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_b.Fields("jue_ap2").Value) Or Format(DateTime.Parse(rs_b.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
+                                If IsDBNull(rs_b.Fields("jue_ap2").Value) OrElse Format(DateTime.Parse(rs_b.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -375,7 +375,7 @@ check_activo2:
                         ' Friday, schedule 2: the same rules on the vie_*2 columns.
                         If dia_semana = 5 Then
                             Try
-                                If Not IsDBNull(rs_b.Fields("vie_ap2").Value) And Format(DateTime.Parse(rs_b.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("vie_ap2").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora3 = Format(DateTime.Parse(rs_b.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_b.Fields("ret_ape_vie").Value) And rs_b.Fields("ret_ape_vie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_b.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -383,10 +383,10 @@ check_activo2:
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_b.Fields("vie_ci2").Value) And Format(DateTime.Parse(rs_b.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("vie_ci2").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora4 = Format(DateTime.Parse(rs_b.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_b.Fields("vie_ap2").Value) Or Format(DateTime.Parse(rs_b.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
+                                If IsDBNull(rs_b.Fields("vie_ap2").Value) OrElse Format(DateTime.Parse(rs_b.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -398,7 +398,7 @@ check_activo2:
                         ' Saturday, schedule 2: the same rules on the sab_*2 columns.
                         If dia_semana = 6 Then
                             Try
-                                If Not IsDBNull(rs_b.Fields("sab_ap2").Value) And Format(DateTime.Parse(rs_b.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("sab_ap2").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora3 = Format(DateTime.Parse(rs_b.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_b.Fields("ret_ape_sab").Value) And rs_b.Fields("ret_ape_sab").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_b.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -406,10 +406,10 @@ check_activo2:
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_b.Fields("sab_ci2").Value) And Format(DateTime.Parse(rs_b.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("sab_ci2").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora4 = Format(DateTime.Parse(rs_b.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_b.Fields("sab_ap2").Value) Or Format(DateTime.Parse(rs_b.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
+                                If IsDBNull(rs_b.Fields("sab_ap2").Value) OrElse Format(DateTime.Parse(rs_b.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -421,7 +421,7 @@ check_activo2:
                         ' Sunday, schedule 2: the same rules on the dom_*2 columns.
                         If dia_semana = 7 Then
                             Try
-                                If Not IsDBNull(rs_b.Fields("dom_ap2").Value) And Format(DateTime.Parse(rs_b.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("dom_ap2").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora3 = Format(DateTime.Parse(rs_b.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_b.Fields("ret_ape_dom").Value) And rs_b.Fields("ret_ape_dom").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_b.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -429,10 +429,10 @@ check_activo2:
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_b.Fields("dom_ci2").Value) And Format(DateTime.Parse(rs_b.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_b.Fields("dom_ci2").Value) AndAlso Format(DateTime.Parse(rs_b.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora4 = Format(DateTime.Parse(rs_b.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                If IsDBNull(rs_b.Fields("dom_ap2").Value) Or Format(DateTime.Parse(rs_b.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
+                                If IsDBNull(rs_b.Fields("dom_ap2").Value) OrElse Format(DateTime.Parse(rs_b.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora3 < hora_actual Or hora4 < hora_actual Then
                                     pasada_apert = True
                                     Exit Function
                                 End If
@@ -451,17 +451,19 @@ check_activo2:
             ' Any error outside the per-day handlers, such as the query itself failing, ends here.
             ' The result stays False because True is never set before an exception can occur.
             Err.Clear()
-            rs_b.Filter = ""
             If Not rs_b Is Nothing Then
                 ' Only an open recordset (State above zero) is closed, since closing one that
                 ' never opened would raise again inside the handler.
                 If rs_b.State > 0 Then
+                    rs_b.Filter = ""
                     rs_b.Close()
                 End If
                 rs_b = Nothing
             End If
             ' This log entry carries no account or partition, unlike the per-day entries.
             Eventos_Tellatra.errors_log(exc.Message, "Servicio Eventos - Module2.7 - pasada_apert")
+        Finally
+            If Not rs_b Is Nothing AndAlso rs_b.State > 0 Then rs_b.Close()
         End Try
     End Function
 End Module

@@ -54,7 +54,7 @@ Partial Module Module2_8
                                 ' An opening stored as 00:00:00 is treated as not configured. In
                                 ' that case hora1apertura keeps the value it had when declared,
                                 ' the default Date, whose time of day is midnight.
-                                If Not IsDBNull(periodos("lun_ap1").Value) And Format(DateTime.Parse(periodos("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("lun_ap1").Value) AndAlso Format(DateTime.Parse(periodos("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' This is the Monday opening for period 1, reduced to its time
                                     ' of day so it can be compared with hora_actual.
                                     hora1apertura = Format(DateTime.Parse(periodos("lun_ap1").Value.ToString), "HH:mm:ss")
@@ -75,7 +75,7 @@ Partial Module Module2_8
                                 ' default midnight. Midnight is earlier than any later time of
                                 ' day, so the closing test below is true at every moment after
                                 ' 00:00:00.
-                                If Not IsDBNull(periodos("lun_ci1").Value) And Format(DateTime.Parse(periodos("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("lun_ci1").Value) AndAlso Format(DateTime.Parse(periodos("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1cierre = Format(DateTime.Parse(periodos("lun_ci1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Period 1 is decided here when any of these holds: the opening is
@@ -83,7 +83,7 @@ Partial Module Module2_8
                                 ' the closing is earlier than now. Example: with opening 08:15,
                                 ' closing 13:00 and now 07:00, all tests are false, so nothing is
                                 ' returned and flow reaches the period 2 section.
-                                If IsDBNull(periodos("lun_ap1").Value) Or Format(DateTime.Parse(periodos("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
+                                If IsDBNull(periodos("lun_ap1").Value) OrElse Format(DateTime.Parse(periodos("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
                                     'Revaluamos el activo 2
                                     If periodos("activo2").Value.ToString = "True" And hora1cierre < hora_actual Then
                                     Else
@@ -114,7 +114,7 @@ Partial Module Module2_8
                             Try
                                 ' Tuesday follows the same rules as Monday, using mar_ap1 and
                                 ' mar_ci1 with the delay ret_ape_mar.
-                                If Not IsDBNull(periodos("mar_ap1").Value) And Format(DateTime.Parse(periodos("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("mar_ap1").Value) AndAlso Format(DateTime.Parse(periodos("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1apertura = Format(DateTime.Parse(periodos("mar_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(periodos("ret_ape_mar").Value) And periodos("ret_ape_mar").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(periodos("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -128,13 +128,13 @@ Partial Module Module2_8
                                 End If
                                 ' If mar_ci1 is missing, hora1cierre stays at midnight, so once
                                 ' the opening has passed, the closing test is also true.
-                                If Not IsDBNull(periodos("mar_ci1").Value) And Format(DateTime.Parse(periodos("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("mar_ci1").Value) AndAlso Format(DateTime.Parse(periodos("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1cierre = Format(DateTime.Parse(periodos("mar_ci1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' When mar_ap1 is null or 00:00:00, this test is true whatever the
                                 ' time. The outcome then depends only on activo2 and on whether
                                 ' the closing has passed.
-                                If IsDBNull(periodos("mar_ap1").Value) Or Format(DateTime.Parse(periodos("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
+                                If IsDBNull(periodos("mar_ap1").Value) OrElse Format(DateTime.Parse(periodos("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
                                     'Revaluamos el activo 2
                                     If periodos("activo2").Value.ToString = "True" And hora1cierre < hora_actual Then
                                     Else
@@ -159,7 +159,7 @@ Partial Module Module2_8
                             Try
                                 ' Wednesday uses mie_ap1 and mie_ci1 with the delay ret_ape_mie,
                                 ' following the Monday rules.
-                                If Not IsDBNull(periodos("mie_ap1").Value) And Format(DateTime.Parse(periodos("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("mie_ap1").Value) AndAlso Format(DateTime.Parse(periodos("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1apertura = Format(DateTime.Parse(periodos("mie_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(periodos("ret_ape_mie").Value) And periodos("ret_ape_mie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(periodos("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -170,12 +170,12 @@ Partial Module Module2_8
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(periodos("mie_ci1").Value) And Format(DateTime.Parse(periodos("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("mie_ci1").Value) AndAlso Format(DateTime.Parse(periodos("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1cierre = Format(DateTime.Parse(periodos("mie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' The comparisons are strict, so a current time exactly equal to
                                 ' the effective opening or the closing does not meet them.
-                                If IsDBNull(periodos("mie_ap1").Value) Or Format(DateTime.Parse(periodos("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
+                                If IsDBNull(periodos("mie_ap1").Value) OrElse Format(DateTime.Parse(periodos("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
                                     'Revaluamos el activo 2
                                     If periodos("activo2").Value.ToString = "True" And hora1cierre < hora_actual Then
                                     Else
@@ -200,7 +200,7 @@ Partial Module Module2_8
                         If dia_sem = 4 Then
                             Try
                                 ' Thursday uses jue_ap1 and jue_ci1 with the delay ret_ape_jue.
-                                If Not IsDBNull(periodos("jue_ap1").Value) And Format(DateTime.Parse(periodos("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("jue_ap1").Value) AndAlso Format(DateTime.Parse(periodos("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1apertura = Format(DateTime.Parse(periodos("jue_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(periodos("ret_ape_jue").Value) And periodos("ret_ape_jue").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(periodos("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -211,14 +211,14 @@ Partial Module Module2_8
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(periodos("jue_ci1").Value) And Format(DateTime.Parse(periodos("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("jue_ci1").Value) AndAlso Format(DateTime.Parse(periodos("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' A Thursday closing of 00:00:00 behaves the same as a missing
                                     ' one and leaves hora1cierre at midnight.
                                     hora1cierre = Format(DateTime.Parse(periodos("jue_ci1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Example: opening 06:05, closing 14:00, now 15:00. Both tests are
                                 ' true, so the outcome depends on activo2.
-                                If IsDBNull(periodos("jue_ap1").Value) Or Format(DateTime.Parse(periodos("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
+                                If IsDBNull(periodos("jue_ap1").Value) OrElse Format(DateTime.Parse(periodos("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
                                     'Revaluamos el activo 2
                                     If periodos("activo2").Value.ToString = "True" And hora1cierre < hora_actual Then
                                     Else
@@ -241,7 +241,7 @@ Partial Module Module2_8
                         If dia_sem = 5 Then
                             Try
                                 ' Friday uses vie_ap1 and vie_ci1 with the delay ret_ape_vie.
-                                If Not IsDBNull(periodos("vie_ap1").Value) And Format(DateTime.Parse(periodos("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("vie_ap1").Value) AndAlso Format(DateTime.Parse(periodos("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1apertura = Format(DateTime.Parse(periodos("vie_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(periodos("ret_ape_vie").Value) And periodos("ret_ape_vie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(periodos("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -252,12 +252,12 @@ Partial Module Module2_8
                                     End If
                                 End If
                                 ' The closing is never shifted by the delay; only the opening is.
-                                If Not IsDBNull(periodos("vie_ci1").Value) And Format(DateTime.Parse(periodos("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("vie_ci1").Value) AndAlso Format(DateTime.Parse(periodos("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1cierre = Format(DateTime.Parse(periodos("vie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Example: opening 08:20, closing 12:00, now 08:10. Both tests are
                                 ' false, so nothing is returned for period 1 on this pass.
-                                If IsDBNull(periodos("vie_ap1").Value) Or Format(DateTime.Parse(periodos("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
+                                If IsDBNull(periodos("vie_ap1").Value) OrElse Format(DateTime.Parse(periodos("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
                                     'Revaluamos el activo 2
                                     If periodos("activo2").Value.ToString = "True" And hora1cierre < hora_actual Then
                                     Else
@@ -280,7 +280,7 @@ Partial Module Module2_8
                         If dia_sem = 6 Then
                             Try
                                 ' Saturday uses sab_ap1 and sab_ci1 with the delay ret_ape_sab.
-                                If Not IsDBNull(periodos("sab_ap1").Value) And Format(DateTime.Parse(periodos("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("sab_ap1").Value) AndAlso Format(DateTime.Parse(periodos("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1apertura = Format(DateTime.Parse(periodos("sab_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(periodos("ret_ape_sab").Value) And periodos("ret_ape_sab").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(periodos("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -290,14 +290,14 @@ Partial Module Module2_8
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(periodos("sab_ci1").Value) And Format(DateTime.Parse(periodos("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("sab_ci1").Value) AndAlso Format(DateTime.Parse(periodos("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' When sab_ci1 is set, it replaces the default midnight held
                                     ' by hora1cierre.
                                     hora1cierre = Format(DateTime.Parse(periodos("sab_ci1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' If Saturday has no period 1 opening, this test is true at any
                                 ' time of day.
-                                If IsDBNull(periodos("sab_ap1").Value) Or Format(DateTime.Parse(periodos("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
+                                If IsDBNull(periodos("sab_ap1").Value) OrElse Format(DateTime.Parse(periodos("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
                                     'Revaluamos el activo 2
                                     If periodos("activo2").Value.ToString = "True" And hora1cierre < hora_actual Then
                                     Else
@@ -320,7 +320,7 @@ Partial Module Module2_8
                         If dia_sem = 7 Then
                             Try
                                 ' Sunday uses dom_ap1 and dom_ci1 with the delay ret_ape_dom.
-                                If Not IsDBNull(periodos("dom_ap1").Value) And Format(DateTime.Parse(periodos("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("dom_ap1").Value) AndAlso Format(DateTime.Parse(periodos("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1apertura = Format(DateTime.Parse(periodos("dom_ap1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(periodos("ret_ape_dom").Value) And periodos("ret_ape_dom").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(periodos("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -330,14 +330,14 @@ Partial Module Module2_8
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(periodos("dom_ci1").Value) And Format(DateTime.Parse(periodos("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("dom_ci1").Value) AndAlso Format(DateTime.Parse(periodos("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' A Sunday closing earlier than now makes the test below true,
                                     ' even when the opening has not passed.
                                     hora1cierre = Format(DateTime.Parse(periodos("dom_ci1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Example: opening 09:45, closing 13:00, now 11:00. The opening
                                 ' test is true, so True is returned whatever activo2 holds.
-                                If IsDBNull(periodos("dom_ap1").Value) Or Format(DateTime.Parse(periodos("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
+                                If IsDBNull(periodos("dom_ap1").Value) OrElse Format(DateTime.Parse(periodos("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
                                     'Revaluamos el activo 2
                                     If periodos("activo2").Value.ToString = "True" And hora1cierre < hora_actual Then
                                     Else
@@ -370,7 +370,7 @@ Partial Module Module2_8
                                 ' period 2 opening or closing is not configured, the comparison
                                 ' below uses whatever is left over: the period 1 value or the
                                 ' default midnight.
-                                If Not IsDBNull(periodos("lun_ap2").Value) And Format(DateTime.Parse(periodos("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("lun_ap2").Value) AndAlso Format(DateTime.Parse(periodos("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1apertura = Format(DateTime.Parse(periodos("lun_ap2").Value.ToString), "HH:mm:ss")
                                     ' Period 2 has no delay field of its own; it shares the same
                                     ' day's ret_ape_lun with period 1.
@@ -383,14 +383,14 @@ Partial Module Module2_8
                                     End If
                                 End If
                                 ' lun_ci2 replaces whatever closing period 1 left in hora1cierre.
-                                If Not IsDBNull(periodos("lun_ci2").Value) And Format(DateTime.Parse(periodos("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("lun_ci2").Value) AndAlso Format(DateTime.Parse(periodos("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1cierre = Format(DateTime.Parse(periodos("lun_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' There is no fall-through here: any test that holds returns True.
                                 ' Example with 16:15–20:00: at 17:00 the opening has passed, so
                                 ' True is returned; at 15:00 both tests are false and the function
                                 ' ends with False.
-                                If IsDBNull(periodos("lun_ap2").Value) Or Format(DateTime.Parse(periodos("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
+                                If IsDBNull(periodos("lun_ap2").Value) OrElse Format(DateTime.Parse(periodos("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
                                     'Actividad 2 PLC no activa para este momento y no hay más actividades posibles
                                     pasada_apert = True
                                     Exit Function
@@ -411,7 +411,7 @@ Partial Module Module2_8
                             Try
                                 ' Tuesday period 2 uses mar_ap2 and mar_ci2 with the shared delay
                                 ' ret_ape_mar.
-                                If Not IsDBNull(periodos("mar_ap2").Value) And Format(DateTime.Parse(periodos("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("mar_ap2").Value) AndAlso Format(DateTime.Parse(periodos("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1apertura = Format(DateTime.Parse(periodos("mar_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(periodos("ret_ape_mar").Value) And periodos("ret_ape_mar").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(periodos("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -421,12 +421,12 @@ Partial Module Module2_8
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(periodos("mar_ci2").Value) And Format(DateTime.Parse(periodos("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("mar_ci2").Value) AndAlso Format(DateTime.Parse(periodos("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1cierre = Format(DateTime.Parse(periodos("mar_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Example: opening 15:30, closing 19:00, now 14:00. Neither test
                                 ' holds, so the function ends with False.
-                                If IsDBNull(periodos("mar_ap2").Value) Or Format(DateTime.Parse(periodos("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
+                                If IsDBNull(periodos("mar_ap2").Value) OrElse Format(DateTime.Parse(periodos("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
                                     'Actividad 2 PLC no activa para este momento y no hay más actividades posibles
                                     pasada_apert = True
                                     Exit Function
@@ -443,7 +443,7 @@ Partial Module Module2_8
                         If dia_sem = 3 Then
                             Try
                                 ' Wednesday period 2 uses mie_ap2 and mie_ci2 with ret_ape_mie.
-                                If Not IsDBNull(periodos("mie_ap2").Value) And Format(DateTime.Parse(periodos("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("mie_ap2").Value) AndAlso Format(DateTime.Parse(periodos("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1apertura = Format(DateTime.Parse(periodos("mie_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(periodos("ret_ape_mie").Value) And periodos("ret_ape_mie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(periodos("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -453,12 +453,12 @@ Partial Module Module2_8
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(periodos("mie_ci2").Value) And Format(DateTime.Parse(periodos("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("mie_ci2").Value) AndAlso Format(DateTime.Parse(periodos("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1cierre = Format(DateTime.Parse(periodos("mie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' When mie_ap2 is missing or 00:00:00, this returns True at any
                                 ' time.
-                                If IsDBNull(periodos("mie_ap2").Value) Or Format(DateTime.Parse(periodos("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
+                                If IsDBNull(periodos("mie_ap2").Value) OrElse Format(DateTime.Parse(periodos("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
                                     'Actividad 2 PLC no activa para este momento y no hay más actividades posibles
                                     pasada_apert = True
                                     Exit Function
@@ -475,7 +475,7 @@ Partial Module Module2_8
                         If dia_sem = 4 Then
                             Try
                                 ' Thursday period 2 uses jue_ap2 and jue_ci2 with ret_ape_jue.
-                                If Not IsDBNull(periodos("jue_ap2").Value) And Format(DateTime.Parse(periodos("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("jue_ap2").Value) AndAlso Format(DateTime.Parse(periodos("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1apertura = Format(DateTime.Parse(periodos("jue_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(periodos("ret_ape_jue").Value) And periodos("ret_ape_jue").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(periodos("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -485,12 +485,12 @@ Partial Module Module2_8
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(periodos("jue_ci2").Value) And Format(DateTime.Parse(periodos("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("jue_ci2").Value) AndAlso Format(DateTime.Parse(periodos("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1cierre = Format(DateTime.Parse(periodos("jue_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Example: opening 16:05, closing 21:00, now 21:30. Both tests
                                 ' hold, so True is returned.
-                                If IsDBNull(periodos("jue_ap2").Value) Or Format(DateTime.Parse(periodos("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
+                                If IsDBNull(periodos("jue_ap2").Value) OrElse Format(DateTime.Parse(periodos("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
                                     'Actividad 2 PLC no activa para este momento y no hay más actividades posibles
                                     pasada_apert = True
                                     Exit Function
@@ -507,7 +507,7 @@ Partial Module Module2_8
                         If dia_sem = 5 Then
                             Try
                                 ' Friday period 2 uses vie_ap2 and vie_ci2 with ret_ape_vie.
-                                If Not IsDBNull(periodos("vie_ap2").Value) And Format(DateTime.Parse(periodos("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("vie_ap2").Value) AndAlso Format(DateTime.Parse(periodos("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1apertura = Format(DateTime.Parse(periodos("vie_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(periodos("ret_ape_vie").Value) And periodos("ret_ape_vie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(periodos("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -517,12 +517,12 @@ Partial Module Module2_8
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(periodos("vie_ci2").Value) And Format(DateTime.Parse(periodos("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("vie_ci2").Value) AndAlso Format(DateTime.Parse(periodos("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1cierre = Format(DateTime.Parse(periodos("vie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Example: opening 15:50, closing 20:00, now 15:45. Neither test
                                 ' holds yet, so the function ends with False.
-                                If IsDBNull(periodos("vie_ap2").Value) Or Format(DateTime.Parse(periodos("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
+                                If IsDBNull(periodos("vie_ap2").Value) OrElse Format(DateTime.Parse(periodos("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
                                     'Actividad 2 PLC no activa para este momento y no hay más actividades posibles
                                     pasada_apert = True
                                     Exit Function
@@ -539,7 +539,7 @@ Partial Module Module2_8
                         If dia_sem = 6 Then
                             Try
                                 ' Saturday period 2 uses sab_ap2 and sab_ci2 with ret_ape_sab.
-                                If Not IsDBNull(periodos("sab_ap2").Value) And Format(DateTime.Parse(periodos("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("sab_ap2").Value) AndAlso Format(DateTime.Parse(periodos("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1apertura = Format(DateTime.Parse(periodos("sab_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(periodos("ret_ape_sab").Value) And periodos("ret_ape_sab").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(periodos("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -549,12 +549,12 @@ Partial Module Module2_8
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(periodos("sab_ci2").Value) And Format(DateTime.Parse(periodos("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("sab_ci2").Value) AndAlso Format(DateTime.Parse(periodos("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1cierre = Format(DateTime.Parse(periodos("sab_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Example: opening 17:10, closing 22:00, now 17:11. The opening
                                 ' has passed, so True is returned.
-                                If IsDBNull(periodos("sab_ap2").Value) Or Format(DateTime.Parse(periodos("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
+                                If IsDBNull(periodos("sab_ap2").Value) OrElse Format(DateTime.Parse(periodos("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
                                     'Actividad 2 PLC no activa para este momento y no hay más actividades posibles
                                     pasada_apert = True
                                     Exit Function
@@ -571,7 +571,7 @@ Partial Module Module2_8
                         If dia_sem = 7 Then
                             Try
                                 ' Sunday period 2 uses dom_ap2 and dom_ci2 with ret_ape_dom.
-                                If Not IsDBNull(periodos("dom_ap2").Value) And Format(DateTime.Parse(periodos("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("dom_ap2").Value) AndAlso Format(DateTime.Parse(periodos("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1apertura = Format(DateTime.Parse(periodos("dom_ap2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(periodos("ret_ape_dom").Value) And periodos("ret_ape_dom").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(periodos("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -581,12 +581,12 @@ Partial Module Module2_8
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(periodos("dom_ci2").Value) And Format(DateTime.Parse(periodos("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(periodos("dom_ci2").Value) AndAlso Format(DateTime.Parse(periodos("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1cierre = Format(DateTime.Parse(periodos("dom_ci2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Example: opening 18:45, closing 23:00, now 12:00. Neither test
                                 ' holds, so the function ends with False.
-                                If IsDBNull(periodos("dom_ap2").Value) Or Format(DateTime.Parse(periodos("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
+                                If IsDBNull(periodos("dom_ap2").Value) OrElse Format(DateTime.Parse(periodos("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora1apertura < hora_actual Or hora1cierre < hora_actual Then
                                     'Actividad 2 PLC no activa para este momento y no hay más actividades posibles
                                     pasada_apert = True
                                     Exit Function
@@ -610,11 +610,11 @@ Partial Module Module2_8
             ' The outer Catch handles failures outside the day blocks, such as opening the query.
             ' The result stays False, because True is only ever set right before returning.
             Err.Clear()
-            periodos.Filter = ""
             If Not periodos Is Nothing Then
                 ' A State greater than zero means the recordset is still open, so it is closed
                 ' before the reference is released.
                 If periodos.State > 0 Then
+                    periodos.Filter = ""
                     periodos.Close()
                 End If
                 periodos = Nothing
@@ -622,6 +622,8 @@ Partial Module Module2_8
             ' This log entry has no period or day tag, which tells it apart from failures inside
             ' the day blocks.
             errors_log(ex.Message, "Servicio Eventos - Module2.8 - pasada_apert")
+        Finally
+            If Not periodos Is Nothing AndAlso periodos.State > 0 Then periodos.Close()
         End Try
     End Function
 

@@ -41,11 +41,9 @@ Partial Module Module2_8
                If rs.Fields("activo1").Value.ToString = "True" Then
                   If i = 1 Then
                      Try
-                        ' VB's And does not short-circuit, so a null lun_ap1 still reaches
-                        ' DateTime.Parse with an empty string, which throws. The Catch below logs
-                        ' it and shift 1 gives no result for the day. A midnight opening means
-                        ' none is set, and fecha is left unchanged.
-                        If Not IsDBNull(rs.Fields("lun_ap1").Value) And Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        ' AndAlso keeps a null lun_ap1 away from DateTime.Parse. A null or
+                        ' midnight opening means none is set, and fecha is left unchanged.
+                        If Not IsDBNull(rs.Fields("lun_ap1").Value) AndAlso Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha = Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
                            ' DBNull converts to an empty string here without throwing, so a null
                            ' or empty tolerance keeps the plain opening time.
@@ -62,14 +60,14 @@ Partial Module Module2_8
                         ' A midnight closing leaves fecha3 unchanged. On first use that is the
                         ' Date default, which compares earlier than fecha2 at any time after
                         ' midnight, so the closed test below holds.
-                        If Not IsDBNull(rs.Fields("lun_ci1").Value) And Format(DateTime.Parse(rs.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("lun_ci1").Value) AndAlso Format(DateTime.Parse(rs.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha3 = Format(DateTime.Parse(rs.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
                         End If
                         ' Counts as passed when no opening is set, when the opening (with
                         ' tolerance) is earlier than now, or when the closing is earlier than now.
                         ' For example, an opening of 08:00:00 with no tolerance and a current time
                         ' of 08:20:00 makes fecha < fecha2 true.
-                        If IsDBNull(rs.Fields("lun_ap1").Value) Or Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
+                        If IsDBNull(rs.Fields("lun_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
 
                            ' If shift 2 is active and shift 1 has already closed, the decision is
                            ' left to the shift 2 block, so the empty branch falls through instead
@@ -93,7 +91,7 @@ Partial Module Module2_8
                   ' Day 2 runs the same checks as day 1, using the mar_ columns and ret_ape_mar.
                   If i = 2 Then
                      Try
-                        If Not IsDBNull(rs.Fields("mar_ap1").Value) And Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("mar_ap1").Value) AndAlso Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha = Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                            If Not IsDBNull(rs.Fields("ret_ape_mar").Value) And rs.Fields("ret_ape_mar").Value.ToString <> "" Then
                               If Format(DateTime.Parse(rs.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -101,10 +99,10 @@ Partial Module Module2_8
                               End If
                            End If
                         End If
-                        If Not IsDBNull(rs.Fields("mar_ci1").Value) And Format(DateTime.Parse(rs.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("mar_ci1").Value) AndAlso Format(DateTime.Parse(rs.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha3 = Format(DateTime.Parse(rs.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                         End If
-                        If IsDBNull(rs.Fields("mar_ap1").Value) Or Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
+                        If IsDBNull(rs.Fields("mar_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
 
                            If rs.Fields("activo2").Value.ToString = "True" And fecha3 < fecha2 Then
 
@@ -122,7 +120,7 @@ Partial Module Module2_8
                   ' Day 3 runs the same checks as day 1, using the mie_ columns and ret_ape_mie.
                   If i = 3 Then
                      Try
-                        If Not IsDBNull(rs.Fields("mie_ap1").Value) And Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("mie_ap1").Value) AndAlso Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha = Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                            If Not IsDBNull(rs.Fields("ret_ape_mie").Value) And rs.Fields("ret_ape_mie").Value.ToString <> "" Then
                               If Format(DateTime.Parse(rs.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -130,10 +128,10 @@ Partial Module Module2_8
                               End If
                            End If
                         End If
-                        If Not IsDBNull(rs.Fields("mie_ci1").Value) And Format(DateTime.Parse(rs.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("mie_ci1").Value) AndAlso Format(DateTime.Parse(rs.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha3 = Format(DateTime.Parse(rs.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                         End If
-                        If IsDBNull(rs.Fields("mie_ap1").Value) Or Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
+                        If IsDBNull(rs.Fields("mie_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
 
                            If rs.Fields("activo2").Value.ToString = "True" And fecha3 < fecha2 Then
 
@@ -151,7 +149,7 @@ Partial Module Module2_8
                   ' Day 4 runs the same checks as day 1, using the jue_ columns and ret_ape_jue.
                   If i = 4 Then
                      Try
-                        If Not IsDBNull(rs.Fields("jue_ap1").Value) And Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("jue_ap1").Value) AndAlso Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha = Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                            If Not IsDBNull(rs.Fields("ret_ape_jue").Value) And rs.Fields("ret_ape_jue").Value.ToString <> "" Then
                               If Format(DateTime.Parse(rs.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -159,10 +157,10 @@ Partial Module Module2_8
                               End If
                            End If
                         End If
-                        If Not IsDBNull(rs.Fields("jue_ci1").Value) And Format(DateTime.Parse(rs.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("jue_ci1").Value) AndAlso Format(DateTime.Parse(rs.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha3 = Format(DateTime.Parse(rs.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                         End If
-                        If IsDBNull(rs.Fields("jue_ap1").Value) Or Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
+                        If IsDBNull(rs.Fields("jue_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
 
                            If rs.Fields("activo2").Value.ToString = "True" And fecha3 < fecha2 Then
 
@@ -180,7 +178,7 @@ Partial Module Module2_8
                   ' Day 5 runs the same checks as day 1, using the vie_ columns and ret_ape_vie.
                   If i = 5 Then
                      Try
-                        If Not IsDBNull(rs.Fields("vie_ap1").Value) And Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("vie_ap1").Value) AndAlso Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha = Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                            If Not IsDBNull(rs.Fields("ret_ape_vie").Value) And rs.Fields("ret_ape_vie").Value.ToString <> "" Then
                               If Format(DateTime.Parse(rs.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -188,10 +186,10 @@ Partial Module Module2_8
                               End If
                            End If
                         End If
-                        If Not IsDBNull(rs.Fields("vie_ci1").Value) And Format(DateTime.Parse(rs.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("vie_ci1").Value) AndAlso Format(DateTime.Parse(rs.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha3 = Format(DateTime.Parse(rs.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                         End If
-                        If IsDBNull(rs.Fields("vie_ap1").Value) Or Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
+                        If IsDBNull(rs.Fields("vie_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
 
                            If rs.Fields("activo2").Value.ToString = "True" And fecha3 < fecha2 Then
 
@@ -209,7 +207,7 @@ Partial Module Module2_8
                   ' Day 6 runs the same checks as day 1, using the sab_ columns and ret_ape_sab.
                   If i = 6 Then
                      Try
-                        If Not IsDBNull(rs.Fields("sab_ap1").Value) And Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("sab_ap1").Value) AndAlso Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha = Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                            If Not IsDBNull(rs.Fields("ret_ape_sab").Value) And rs.Fields("ret_ape_sab").Value.ToString <> "" Then
                               If Format(DateTime.Parse(rs.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -217,10 +215,10 @@ Partial Module Module2_8
                               End If
                            End If
                         End If
-                        If Not IsDBNull(rs.Fields("sab_ci1").Value) And Format(DateTime.Parse(rs.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("sab_ci1").Value) AndAlso Format(DateTime.Parse(rs.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha3 = Format(DateTime.Parse(rs.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                         End If
-                        If IsDBNull(rs.Fields("sab_ap1").Value) Or Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
+                        If IsDBNull(rs.Fields("sab_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
 
                            If rs.Fields("activo2").Value.ToString = "True" And fecha3 < fecha2 Then
 
@@ -238,7 +236,7 @@ Partial Module Module2_8
                   ' Day 7 runs the same checks as day 1, using the dom_ columns and ret_ape_dom.
                   If i = 7 Then
                      Try
-                        If Not IsDBNull(rs.Fields("dom_ap1").Value) And Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("dom_ap1").Value) AndAlso Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha = Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                            If Not IsDBNull(rs.Fields("ret_ape_dom").Value) And rs.Fields("ret_ape_dom").Value.ToString <> "" Then
                               If Format(DateTime.Parse(rs.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -246,10 +244,10 @@ Partial Module Module2_8
                               End If
                            End If
                         End If
-                        If Not IsDBNull(rs.Fields("dom_ci1").Value) And Format(DateTime.Parse(rs.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("dom_ci1").Value) AndAlso Format(DateTime.Parse(rs.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha3 = Format(DateTime.Parse(rs.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                         End If
-                        If IsDBNull(rs.Fields("dom_ap1").Value) Or Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
+                        If IsDBNull(rs.Fields("dom_ap1").Value) OrElse Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
 
                            If rs.Fields("activo2").Value.ToString = "True" And fecha3 < fecha2 Then
 
@@ -272,10 +270,10 @@ Partial Module Module2_8
                If rs.Fields("activo2").Value.ToString = "True" Then
                   If i = 1 Then
                      Try
-                        ' A null opening throws in DateTime.Parse here just as in shift 1. Shift 2
+                        ' A null opening is skipped here just as in shift 1. Shift 2
                         ' reuses the day's tolerance column from shift 1; there is no separate
                         ' shift 2 tolerance.
-                        If Not IsDBNull(rs.Fields("lun_ap2").Value) And Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("lun_ap2").Value) AndAlso Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha = Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                            If Not IsDBNull(rs.Fields("ret_ape_lun").Value) And rs.Fields("ret_ape_lun").Value.ToString <> "" Then
                               If Format(DateTime.Parse(rs.Fields("ret_ape_lun").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -286,11 +284,11 @@ Partial Module Module2_8
                         ' fecha and fecha3 are shared with the shift 1 block. A midnight ap2 or
                         ' ci2 leaves them holding shift 1's values, and those values then drive
                         ' the test below.
-                        If Not IsDBNull(rs.Fields("lun_ci2").Value) And Format(DateTime.Parse(rs.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("lun_ci2").Value) AndAlso Format(DateTime.Parse(rs.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha3 = Format(DateTime.Parse(rs.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                         End If
                         ' This is the same test as in shift 1, but a match returns True directly.
-                        If IsDBNull(rs.Fields("lun_ap2").Value) Or Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
+                        If IsDBNull(rs.Fields("lun_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
                            pasada_apert = True
                            Exit Function
                         End If
@@ -303,7 +301,7 @@ Partial Module Module2_8
                   ' ret_ape_mar.
                   If i = 2 Then
                      Try
-                        If Not IsDBNull(rs.Fields("mar_ap2").Value) And Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("mar_ap2").Value) AndAlso Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha = Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                            If Not IsDBNull(rs.Fields("ret_ape_mar").Value) And rs.Fields("ret_ape_mar").Value.ToString <> "" Then
                               If Format(DateTime.Parse(rs.Fields("ret_ape_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -311,10 +309,10 @@ Partial Module Module2_8
                               End If
                            End If
                         End If
-                        If Not IsDBNull(rs.Fields("mar_ci2").Value) And Format(DateTime.Parse(rs.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("mar_ci2").Value) AndAlso Format(DateTime.Parse(rs.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha3 = Format(DateTime.Parse(rs.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                         End If
-                        If IsDBNull(rs.Fields("mar_ap2").Value) Or Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
+                        If IsDBNull(rs.Fields("mar_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
                            pasada_apert = True
                            Exit Function
                         End If
@@ -327,7 +325,7 @@ Partial Module Module2_8
                   ' ret_ape_mie.
                   If i = 3 Then
                      Try
-                        If Not IsDBNull(rs.Fields("mie_ap2").Value) And Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("mie_ap2").Value) AndAlso Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha = Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                            If Not IsDBNull(rs.Fields("ret_ape_mie").Value) And rs.Fields("ret_ape_mie").Value.ToString <> "" Then
                               If Format(DateTime.Parse(rs.Fields("ret_ape_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -335,10 +333,10 @@ Partial Module Module2_8
                               End If
                            End If
                         End If
-                        If Not IsDBNull(rs.Fields("mie_ci2").Value) And Format(DateTime.Parse(rs.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("mie_ci2").Value) AndAlso Format(DateTime.Parse(rs.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha3 = Format(DateTime.Parse(rs.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                         End If
-                        If IsDBNull(rs.Fields("mie_ap2").Value) Or Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
+                        If IsDBNull(rs.Fields("mie_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
                            pasada_apert = True
                            Exit Function
                         End If
@@ -352,7 +350,7 @@ Partial Module Module2_8
                   If i = 4 Then
 
                      Try
-                        If Not IsDBNull(rs.Fields("jue_ap2").Value) And Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("jue_ap2").Value) AndAlso Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha = Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                            If Not IsDBNull(rs.Fields("ret_ape_jue").Value) And rs.Fields("ret_ape_jue").Value.ToString <> "" Then
                               If Format(DateTime.Parse(rs.Fields("ret_ape_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -360,10 +358,10 @@ Partial Module Module2_8
                               End If
                            End If
                         End If
-                        If Not IsDBNull(rs.Fields("jue_ci2").Value) And Format(DateTime.Parse(rs.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("jue_ci2").Value) AndAlso Format(DateTime.Parse(rs.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha3 = Format(DateTime.Parse(rs.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                         End If
-                        If IsDBNull(rs.Fields("jue_ap2").Value) Or Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
+                        If IsDBNull(rs.Fields("jue_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
                            pasada_apert = True
                            Exit Function
                         End If
@@ -376,7 +374,7 @@ Partial Module Module2_8
                   ' ret_ape_vie.
                   If i = 5 Then
                      Try
-                        If Not IsDBNull(rs.Fields("vie_ap2").Value) And Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("vie_ap2").Value) AndAlso Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha = Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                            If Not IsDBNull(rs.Fields("ret_ape_vie").Value) And rs.Fields("ret_ape_vie").Value.ToString <> "" Then
                               If Format(DateTime.Parse(rs.Fields("ret_ape_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -384,10 +382,10 @@ Partial Module Module2_8
                               End If
                            End If
                         End If
-                        If Not IsDBNull(rs.Fields("vie_ci2").Value) And Format(DateTime.Parse(rs.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("vie_ci2").Value) AndAlso Format(DateTime.Parse(rs.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha3 = Format(DateTime.Parse(rs.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                         End If
-                        If IsDBNull(rs.Fields("vie_ap2").Value) Or Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
+                        If IsDBNull(rs.Fields("vie_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
                            pasada_apert = True
                            Exit Function
                         End If
@@ -400,7 +398,7 @@ Partial Module Module2_8
                   ' ret_ape_sab.
                   If i = 6 Then
                      Try
-                        If Not IsDBNull(rs.Fields("sab_ap2").Value) And Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("sab_ap2").Value) AndAlso Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha = Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                            If Not IsDBNull(rs.Fields("ret_ape_sab").Value) And rs.Fields("ret_ape_sab").Value.ToString <> "" Then
                               If Format(DateTime.Parse(rs.Fields("ret_ape_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -408,10 +406,10 @@ Partial Module Module2_8
                               End If
                            End If
                         End If
-                        If Not IsDBNull(rs.Fields("sab_ci2").Value) And Format(DateTime.Parse(rs.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("sab_ci2").Value) AndAlso Format(DateTime.Parse(rs.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha3 = Format(DateTime.Parse(rs.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                         End If
-                        If IsDBNull(rs.Fields("sab_ap2").Value) Or Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
+                        If IsDBNull(rs.Fields("sab_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
                            pasada_apert = True
                            Exit Function
                         End If
@@ -424,7 +422,7 @@ Partial Module Module2_8
                   ' ret_ape_dom.
                   If i = 7 Then
                      Try
-                        If Not IsDBNull(rs.Fields("dom_ap2").Value) And Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("dom_ap2").Value) AndAlso Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha = Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                            If Not IsDBNull(rs.Fields("ret_ape_dom").Value) And rs.Fields("ret_ape_dom").Value.ToString <> "" Then
                               If Format(DateTime.Parse(rs.Fields("ret_ape_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -432,10 +430,10 @@ Partial Module Module2_8
                               End If
                            End If
                         End If
-                        If Not IsDBNull(rs.Fields("dom_ci2").Value) And Format(DateTime.Parse(rs.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                        If Not IsDBNull(rs.Fields("dom_ci2").Value) AndAlso Format(DateTime.Parse(rs.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                            fecha3 = Format(DateTime.Parse(rs.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                         End If
-                        If IsDBNull(rs.Fields("dom_ap2").Value) Or Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
+                        If IsDBNull(rs.Fields("dom_ap2").Value) OrElse Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or fecha < fecha2 Or fecha3 < fecha2 Then
                            pasada_apert = True
                            Exit Function
                         End If
@@ -455,16 +453,18 @@ Partial Module Module2_8
          ' Every True path leaves before any statement that could throw, so the result here is
          ' always False. A failed lookup is therefore treated as not passed.
          Err.Clear()
-         rs.Filter = ""
          If Not rs Is Nothing Then
             ' The recordset is closed only when its State is above zero, meaning the Open call had
             ' succeeded.
             If rs.State > 0 Then
+               rs.Filter = ""
                rs.Close()
             End If
             rs = Nothing
          End If
          errors_log(ex.Message, "Servicio Eventos - Module2.8 - pasada_apert")
+      Finally
+         If Not rs Is Nothing AndAlso rs.State > 0 Then rs.Close()
       End Try
    End Function
 

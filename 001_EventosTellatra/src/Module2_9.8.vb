@@ -64,7 +64,7 @@ Partial Module Module2_9
                                 ' An opening of 00:00:00 is treated like no opening; formatting
                                 ' both sides to "HH:mm:ss" makes the comparison ignore any date
                                 ' stored in the column.
-                                If Not IsDBNull(rs14.Fields("lun_ap1").Value) And Format(DateTime.Parse(rs14.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("lun_ap1").Value) AndAlso Format(DateTime.Parse(rs14.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     ' Starts from the stored opening; a delay may replace it in
                                     ' the next step.
@@ -87,7 +87,7 @@ Partial Module Module2_9
 
                                 ' Close time is taken only when set and not midnight; otherwise
                                 ' hora_ci keeps its earlier value.
-                                If Not IsDBNull(rs14.Fields("lun_ci1").Value) And Format(DateTime.Parse(rs14.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("lun_ci1").Value) AndAlso Format(DateTime.Parse(rs14.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rs14.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -96,7 +96,7 @@ Partial Module Module2_9
                                 ' Example: effective opening 08:15 and close 18:00; at 08:10
                                 ' nothing matches, at 08:20 the opening has passed and this branch
                                 ' is taken.
-                                If IsDBNull(rs14.Fields("lun_ap1").Value) Or Format(DateTime.Parse(rs14.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
+                                If IsDBNull(rs14.Fields("lun_ap1").Value) OrElse Format(DateTime.Parse(rs14.Fields("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
                                     ' When a second window is active and the first has already
                                     ' closed, window 2 decides instead. Example: close 13:00, now
                                     ' 15:00, activo2 "True" leads to the window 2 check rather
@@ -128,7 +128,7 @@ Partial Module Module2_9
                             Try
                                 ' When mar_ap1 is null or midnight, hora_ap_ult is not assigned
                                 ' here, but the decision below still flags the missing opening.
-                                If Not IsDBNull(rs14.Fields("mar_ap1").Value) And Format(DateTime.Parse(rs14.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("mar_ap1").Value) AndAlso Format(DateTime.Parse(rs14.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hora_ap_ult = Format(DateTime.Parse(rs14.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
 
@@ -142,14 +142,14 @@ Partial Module Module2_9
                                 End If
 
                                 ' A close of exactly midnight is ignored, like an unset close.
-                                If Not IsDBNull(rs14.Fields("mar_ci1").Value) And Format(DateTime.Parse(rs14.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("mar_ci1").Value) AndAlso Format(DateTime.Parse(rs14.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rs14.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' Same three-way test as day 1. Example: opening 09:00, no delay,
                                 ' close 17:00, now 09:30 gives a match because 09:00 is earlier
                                 ' than 09:30.
-                                If IsDBNull(rs14.Fields("mar_ap1").Value) Or Format(DateTime.Parse(rs14.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
+                                If IsDBNull(rs14.Fields("mar_ap1").Value) OrElse Format(DateTime.Parse(rs14.Fields("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
                                     ' Deferral to window 2 happens only when the first window's
                                     ' close has passed, not when only the opening is late.
                                     If rs14.Fields("activo2").Value.ToString = "True" AndAlso hora_ci < hora_m9_hora Then
@@ -157,7 +157,7 @@ Partial Module Module2_9
                                     Else
                                         flag_apert = True
                                         ' Returning here also skips the Close call at the end of
-                                        ' the function.
+                                        ' the function; the Finally closes the recordset.
                                         Return flag_apert
                                     End If
                                 End If
@@ -171,7 +171,7 @@ Partial Module Module2_9
                         ' Day 3 reads mie_ap1, mie_ci1 and ret_ape_mie with the same rules.
                         If dia = 3 Then
                             Try
-                                If Not IsDBNull(rs14.Fields("mie_ap1").Value) And Format(DateTime.Parse(rs14.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("mie_ap1").Value) AndAlso Format(DateTime.Parse(rs14.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     ' Opening time before any delay is applied.
                                     hora_ap_ult = Format(DateTime.Parse(rs14.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
@@ -186,7 +186,7 @@ Partial Module Module2_9
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs14.Fields("mie_ci1").Value) And Format(DateTime.Parse(rs14.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("mie_ci1").Value) AndAlso Format(DateTime.Parse(rs14.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Close time for window 1 on day 3.
                                     hora_ci = Format(DateTime.Parse(rs14.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
@@ -194,7 +194,7 @@ Partial Module Module2_9
                                 ' Example: opening 07:00 with a delay that SumarHoras turns into
                                 ' 07:30, close 15:00; at 07:20 no part of the test holds and
                                 ' window 2 is checked next.
-                                If IsDBNull(rs14.Fields("mie_ap1").Value) Or Format(DateTime.Parse(rs14.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
+                                If IsDBNull(rs14.Fields("mie_ap1").Value) OrElse Format(DateTime.Parse(rs14.Fields("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
                                     If rs14.Fields("activo2").Value.ToString = "True" AndAlso hora_ci < hora_m9_hora Then
                                         ' Leaves this day's Try so the activo2 section decides the
                                         ' result.
@@ -213,7 +213,7 @@ Partial Module Module2_9
                         ' Day 4 reads jue_ap1, jue_ci1 and ret_ape_jue.
                         If dia = 4 Then
                             Try
-                                If Not IsDBNull(rs14.Fields("jue_ap1").Value) And Format(DateTime.Parse(rs14.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("jue_ap1").Value) AndAlso Format(DateTime.Parse(rs14.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hora_ap_ult = Format(DateTime.Parse(rs14.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
 
@@ -228,12 +228,12 @@ Partial Module Module2_9
 
                                 ' Close time for window 1 on day 4, kept only if set and not
                                 ' midnight.
-                                If Not IsDBNull(rs14.Fields("jue_ci1").Value) And Format(DateTime.Parse(rs14.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("jue_ci1").Value) AndAlso Format(DateTime.Parse(rs14.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rs14.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' Any one of the four conditions is enough to enter the branch.
-                                If IsDBNull(rs14.Fields("jue_ap1").Value) Or Format(DateTime.Parse(rs14.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
+                                If IsDBNull(rs14.Fields("jue_ap1").Value) OrElse Format(DateTime.Parse(rs14.Fields("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
                                     ' activo2 is compared as text here, the same way as in the
                                     ' window 2 section below.
                                     If rs14.Fields("activo2").Value.ToString = "True" AndAlso hora_ci < hora_m9_hora Then
@@ -252,7 +252,7 @@ Partial Module Module2_9
                         ' Day 5 reads vie_ap1, vie_ci1 and ret_ape_vie.
                         If dia = 5 Then
                             Try
-                                If Not IsDBNull(rs14.Fields("vie_ap1").Value) And Format(DateTime.Parse(rs14.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("vie_ap1").Value) AndAlso Format(DateTime.Parse(rs14.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hora_ap_ult = Format(DateTime.Parse(rs14.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
 
@@ -266,13 +266,13 @@ Partial Module Module2_9
                                 End If
 
                                 ' Close time for window 1 on day 5.
-                                If Not IsDBNull(rs14.Fields("vie_ci1").Value) And Format(DateTime.Parse(rs14.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("vie_ci1").Value) AndAlso Format(DateTime.Parse(rs14.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rs14.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' Example: close 12:00 and now 12:30 matches through the close
                                 ' condition even if the opening is still in the future.
-                                If IsDBNull(rs14.Fields("vie_ap1").Value) Or Format(DateTime.Parse(rs14.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
+                                If IsDBNull(rs14.Fields("vie_ap1").Value) OrElse Format(DateTime.Parse(rs14.Fields("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
                                     If rs14.Fields("activo2").Value.ToString = "True" AndAlso hora_ci < hora_m9_hora Then
                                         Exit Try
                                     Else
@@ -290,7 +290,7 @@ Partial Module Module2_9
                         ' Day 6 reads sab_ap1, sab_ci1 and ret_ape_sab.
                         If dia = 6 Then
                             Try
-                                If Not IsDBNull(rs14.Fields("sab_ap1").Value) And Format(DateTime.Parse(rs14.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("sab_ap1").Value) AndAlso Format(DateTime.Parse(rs14.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hora_ap_ult = Format(DateTime.Parse(rs14.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
 
@@ -303,13 +303,13 @@ Partial Module Module2_9
                                 End If
 
                                 ' Close time for window 1 on day 6.
-                                If Not IsDBNull(rs14.Fields("sab_ci1").Value) And Format(DateTime.Parse(rs14.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("sab_ci1").Value) AndAlso Format(DateTime.Parse(rs14.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rs14.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' Flags a missing or midnight opening as overdue regardless of the
                                 ' current time.
-                                If IsDBNull(rs14.Fields("sab_ap1").Value) Or Format(DateTime.Parse(rs14.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
+                                If IsDBNull(rs14.Fields("sab_ap1").Value) OrElse Format(DateTime.Parse(rs14.Fields("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
                                     If rs14.Fields("activo2").Value.ToString = "True" AndAlso hora_ci < hora_m9_hora Then
                                         Exit Try
                                     Else
@@ -328,7 +328,7 @@ Partial Module Module2_9
                         ' Day 7 reads dom_ap1, dom_ci1 and ret_ape_dom.
                         If dia = 7 Then
                             Try
-                                If Not IsDBNull(rs14.Fields("dom_ap1").Value) And Format(DateTime.Parse(rs14.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("dom_ap1").Value) AndAlso Format(DateTime.Parse(rs14.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hora_ap_ult = Format(DateTime.Parse(rs14.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
 
@@ -341,12 +341,12 @@ Partial Module Module2_9
                                 End If
 
                                 ' Close time for window 1 on day 7.
-                                If Not IsDBNull(rs14.Fields("dom_ci1").Value) And Format(DateTime.Parse(rs14.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("dom_ci1").Value) AndAlso Format(DateTime.Parse(rs14.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rs14.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' Same decision as the other days, applied to the day 7 values.
-                                If IsDBNull(rs14.Fields("dom_ap1").Value) Or Format(DateTime.Parse(rs14.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
+                                If IsDBNull(rs14.Fields("dom_ap1").Value) OrElse Format(DateTime.Parse(rs14.Fields("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
                                     If rs14.Fields("activo2").Value.ToString = "True" AndAlso hora_ci < hora_m9_hora Then
                                         ' Hands the decision to the window 2 section.
                                         Exit Try
@@ -376,7 +376,7 @@ Partial Module Module2_9
                             Try
                                 ' Opening for window 2; null or midnight leaves hora_ap_ult as
                                 ' window 1 left it, though the test below still flags that case.
-                                If Not IsDBNull(rs14.Fields("lun_ap2").Value) And Format(DateTime.Parse(rs14.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("lun_ap2").Value) AndAlso Format(DateTime.Parse(rs14.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     ' Second window's opening before any delay.
                                     hora_ap_ult = Format(DateTime.Parse(rs14.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
@@ -395,13 +395,13 @@ Partial Module Module2_9
 
                                 ' When lun_ci2 is null or midnight, hora_ci keeps window 1's close
                                 ' for the test below.
-                                If Not IsDBNull(rs14.Fields("lun_ci2").Value) And Format(DateTime.Parse(rs14.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("lun_ci2").Value) AndAlso Format(DateTime.Parse(rs14.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rs14.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' Unlike window 1, a match here always returns True, since no
                                 ' later window exists to defer to.
-                                If IsDBNull(rs14.Fields("lun_ap2").Value) Or Format(DateTime.Parse(rs14.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
+                                If IsDBNull(rs14.Fields("lun_ap2").Value) OrElse Format(DateTime.Parse(rs14.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
                                     flag_apert = True
                                     Return flag_apert
                                 End If
@@ -415,7 +415,7 @@ Partial Module Module2_9
                         ' Day 2 of window 2 reads mar_ap2 and mar_ci2.
                         If dia = 2 Then
                             Try
-                                If Not IsDBNull(rs14.Fields("mar_ap2").Value) And Format(DateTime.Parse(rs14.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("mar_ap2").Value) AndAlso Format(DateTime.Parse(rs14.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hora_ap_ult = Format(DateTime.Parse(rs14.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
 
@@ -427,13 +427,13 @@ Partial Module Module2_9
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs14.Fields("mar_ci2").Value) And Format(DateTime.Parse(rs14.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("mar_ci2").Value) AndAlso Format(DateTime.Parse(rs14.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rs14.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' Example: mar_ap2 15:00, mar_ci2 20:00, now 14:00 matches nothing
                                 ' and execution falls through to the end, returning False.
-                                If IsDBNull(rs14.Fields("mar_ap2").Value) Or Format(DateTime.Parse(rs14.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
+                                If IsDBNull(rs14.Fields("mar_ap2").Value) OrElse Format(DateTime.Parse(rs14.Fields("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
                                     flag_apert = True
                                     Return flag_apert
                                 End If
@@ -446,7 +446,7 @@ Partial Module Module2_9
                         ' Day 3 of window 2 reads mie_ap2 and mie_ci2.
                         If dia = 3 Then
                             Try
-                                If Not IsDBNull(rs14.Fields("mie_ap2").Value) And Format(DateTime.Parse(rs14.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("mie_ap2").Value) AndAlso Format(DateTime.Parse(rs14.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hora_ap_ult = Format(DateTime.Parse(rs14.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
 
@@ -458,12 +458,12 @@ Partial Module Module2_9
                                 End If
 
                                 ' Close time for window 2 on day 3.
-                                If Not IsDBNull(rs14.Fields("mie_ci2").Value) And Format(DateTime.Parse(rs14.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("mie_ci2").Value) AndAlso Format(DateTime.Parse(rs14.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rs14.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' Any one of the conditions returns True immediately.
-                                If IsDBNull(rs14.Fields("mie_ap2").Value) Or Format(DateTime.Parse(rs14.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
+                                If IsDBNull(rs14.Fields("mie_ap2").Value) OrElse Format(DateTime.Parse(rs14.Fields("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
                                     flag_apert = True
                                     Return flag_apert
                                 End If
@@ -476,7 +476,7 @@ Partial Module Module2_9
                         ' Day 4 of window 2 reads jue_ap2 and jue_ci2.
                         If dia = 4 Then
                             Try
-                                If Not IsDBNull(rs14.Fields("jue_ap2").Value) And Format(DateTime.Parse(rs14.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("jue_ap2").Value) AndAlso Format(DateTime.Parse(rs14.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hora_ap_ult = Format(DateTime.Parse(rs14.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
 
@@ -488,13 +488,13 @@ Partial Module Module2_9
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs14.Fields("jue_ci2").Value) And Format(DateTime.Parse(rs14.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("jue_ci2").Value) AndAlso Format(DateTime.Parse(rs14.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rs14.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' Same test as the other window 2 days, applied to the day 4
                                 ' values.
-                                If IsDBNull(rs14.Fields("jue_ap2").Value) Or Format(DateTime.Parse(rs14.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
+                                If IsDBNull(rs14.Fields("jue_ap2").Value) OrElse Format(DateTime.Parse(rs14.Fields("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
                                     flag_apert = True
                                     Return flag_apert
                                 End If
@@ -508,7 +508,7 @@ Partial Module Module2_9
                         ' Day 5 of window 2 reads vie_ap2 and vie_ci2.
                         If dia = 5 Then
                             Try
-                                If Not IsDBNull(rs14.Fields("vie_ap2").Value) And Format(DateTime.Parse(rs14.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("vie_ap2").Value) AndAlso Format(DateTime.Parse(rs14.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hora_ap_ult = Format(DateTime.Parse(rs14.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
 
@@ -520,12 +520,12 @@ Partial Module Module2_9
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs14.Fields("vie_ci2").Value) And Format(DateTime.Parse(rs14.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("vie_ci2").Value) AndAlso Format(DateTime.Parse(rs14.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rs14.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' Same test, applied to the day 5 values.
-                                If IsDBNull(rs14.Fields("vie_ap2").Value) Or Format(DateTime.Parse(rs14.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
+                                If IsDBNull(rs14.Fields("vie_ap2").Value) OrElse Format(DateTime.Parse(rs14.Fields("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
                                     flag_apert = True
                                     Return flag_apert
                                 End If
@@ -538,7 +538,7 @@ Partial Module Module2_9
                         ' Day 6 of window 2 reads sab_ap2 and sab_ci2.
                         If dia = 6 Then
                             Try
-                                If Not IsDBNull(rs14.Fields("sab_ap2").Value) And Format(DateTime.Parse(rs14.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("sab_ap2").Value) AndAlso Format(DateTime.Parse(rs14.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hora_ap_ult = Format(DateTime.Parse(rs14.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
 
@@ -550,12 +550,12 @@ Partial Module Module2_9
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs14.Fields("sab_ci2").Value) And Format(DateTime.Parse(rs14.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("sab_ci2").Value) AndAlso Format(DateTime.Parse(rs14.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rs14.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' Same test, applied to the day 6 values.
-                                If IsDBNull(rs14.Fields("sab_ap2").Value) Or Format(DateTime.Parse(rs14.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
+                                If IsDBNull(rs14.Fields("sab_ap2").Value) OrElse Format(DateTime.Parse(rs14.Fields("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
                                     flag_apert = True
                                     Return flag_apert
                                 End If
@@ -568,7 +568,7 @@ Partial Module Module2_9
                         ' Day 7 of window 2 reads dom_ap2 and dom_ci2.
                         If dia = 7 Then
                             Try
-                                If Not IsDBNull(rs14.Fields("dom_ap2").Value) And Format(DateTime.Parse(rs14.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("dom_ap2").Value) AndAlso Format(DateTime.Parse(rs14.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hora_ap_ult = Format(DateTime.Parse(rs14.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
 
@@ -580,12 +580,12 @@ Partial Module Module2_9
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs14.Fields("dom_ci2").Value) And Format(DateTime.Parse(rs14.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs14.Fields("dom_ci2").Value) AndAlso Format(DateTime.Parse(rs14.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ci = Format(DateTime.Parse(rs14.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' Same test, applied to the day 7 values.
-                                If IsDBNull(rs14.Fields("dom_ap2").Value) Or Format(DateTime.Parse(rs14.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
+                                If IsDBNull(rs14.Fields("dom_ap2").Value) OrElse Format(DateTime.Parse(rs14.Fields("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ap_ult < hora_m9_hora Or hora_ci < hora_m9_hora Then
                                     flag_apert = True
                                     Return flag_apert
                                 End If
@@ -608,11 +608,11 @@ Partial Module Module2_9
             ' Covers failures outside the per-day Try blocks, such as the query failing to open or
             ' a field name missing from the row.
             Err.Clear()
-            rs14.Filter = ""
             If Not rs14 Is Nothing Then
                 ' Closes only when the recordset is open (State greater than 0), since the failure
                 ' may have happened before Open succeeded.
                 If rs14.State > 0 Then
+                    rs14.Filter = ""
                     rs14.Close()
                 End If
                 ' Drops the reference once cleanup is done.
@@ -620,6 +620,8 @@ Partial Module Module2_9
             End If
             ' This entry has no account or partition in its context, unlike the per-day entries.
             errors_log(ex.Message, "Servicio Eventos - Module2.9 - pasada_apert")
+        Finally
+            If Not rs14 Is Nothing AndAlso rs14.State > 0 Then rs14.Close()
         End Try
         ' Returns False after the outer handler or the normal end; True results always leave
         ' earlier through their own Return.

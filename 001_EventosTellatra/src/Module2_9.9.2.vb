@@ -72,7 +72,7 @@ Module Module2_9
                             Try
                                 ' An opening stored as 00:00:00 counts as not set for today, so
                                 ' apertura is left unchanged and the delay is not applied.
-                                If Not IsDBNull(Rs_Hora("lun_ap1").Value) And Format(DateTime.Parse(Rs_Hora("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("lun_ap1").Value) AndAlso Format(DateTime.Parse(Rs_Hora("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     apertura = Format(DateTime.Parse(Rs_Hora("lun_ap1").Value.ToString), "HH:mm:ss")
 
@@ -94,7 +94,7 @@ Module Module2_9
                                 ' A closing stored as 00:00:00 counts as not set. cierre then
                                 ' keeps its earlier value, which is still 00:00:00 if nothing
                                 ' assigned it before.
-                                If Not IsDBNull(Rs_Hora("lun_ci1").Value) And Format(DateTime.Parse(Rs_Hora("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("lun_ci1").Value) AndAlso Format(DateTime.Parse(Rs_Hora("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     cierre = Format(DateTime.Parse(Rs_Hora("lun_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -103,7 +103,7 @@ Module Module2_9
                                 ' closing is earlier than now. The comparisons are strict: with an
                                 ' opening of 08:00:00, the result is not passed at exactly
                                 ' 08:00:00 and is passed at 08:00:01.
-                                If IsDBNull(Rs_Hora("lun_ap1").Value) Or Format(DateTime.Parse(Rs_Hora("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
+                                If IsDBNull(Rs_Hora("lun_ap1").Value) OrElse Format(DateTime.Parse(Rs_Hora("lun_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
                                     ' When schedule 2 is also active, a passed closing in schedule
                                     ' 1 does not decide the result. Exit Try skips the return,
                                     ' even if the opening has passed as well, and control moves on
@@ -137,7 +137,7 @@ Module Module2_9
                             ' prefix and their own delay field. A change to the rule has to be
                             ' made in all seven blocks of both schedules.
                             Try
-                                If Not IsDBNull(Rs_Hora("mar_ap1").Value) And Format(DateTime.Parse(Rs_Hora("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("mar_ap1").Value) AndAlso Format(DateTime.Parse(Rs_Hora("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     apertura = Format(DateTime.Parse(Rs_Hora("mar_ap1").Value.ToString), "HH:mm:ss")
 
 
@@ -149,11 +149,11 @@ Module Module2_9
                                     End If
 
                                 End If
-                                If Not IsDBNull(Rs_Hora("mar_ci1").Value) And Format(DateTime.Parse(Rs_Hora("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("mar_ci1").Value) AndAlso Format(DateTime.Parse(Rs_Hora("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     cierre = Format(DateTime.Parse(Rs_Hora("mar_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(Rs_Hora("mar_ap1").Value) Or Format(DateTime.Parse(Rs_Hora("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
+                                If IsDBNull(Rs_Hora("mar_ap1").Value) OrElse Format(DateTime.Parse(Rs_Hora("mar_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
                                     If Rs_Hora("activo2").Value.ToString = "True" Then
                                         If cierre < actual Then
                                             Exit Try
@@ -173,7 +173,7 @@ Module Module2_9
                         'Miércoles
                         If Dia_num = 3 Then
                             Try
-                                If Not IsDBNull(Rs_Hora("mie_ap1").Value) And Format(DateTime.Parse(Rs_Hora("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("mie_ap1").Value) AndAlso Format(DateTime.Parse(Rs_Hora("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     apertura = Format(DateTime.Parse(Rs_Hora("mie_ap1").Value.ToString), "HH:mm:ss")
 
 
@@ -185,11 +185,11 @@ Module Module2_9
                                     End If
 
                                 End If
-                                If Not IsDBNull(Rs_Hora("mie_ci1").Value) And Format(DateTime.Parse(Rs_Hora("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("mie_ci1").Value) AndAlso Format(DateTime.Parse(Rs_Hora("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     cierre = Format(DateTime.Parse(Rs_Hora("mie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(Rs_Hora("mie_ap1").Value) Or Format(DateTime.Parse(Rs_Hora("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
+                                If IsDBNull(Rs_Hora("mie_ap1").Value) OrElse Format(DateTime.Parse(Rs_Hora("mie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
                                     If Rs_Hora("activo2").Value.ToString = "True" Then
                                         If cierre < actual Then
                                             Exit Try
@@ -209,7 +209,7 @@ Module Module2_9
                         'Jueves
                         If Dia_num = 4 Then
                             Try
-                                If Not IsDBNull(Rs_Hora("jue_ap1").Value) And Format(DateTime.Parse(Rs_Hora("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("jue_ap1").Value) AndAlso Format(DateTime.Parse(Rs_Hora("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     apertura = Format(DateTime.Parse(Rs_Hora("jue_ap1").Value.ToString), "HH:mm:ss")
 
 
@@ -221,11 +221,11 @@ Module Module2_9
                                     End If
 
                                 End If
-                                If Not IsDBNull(Rs_Hora("jue_ci1").Value) And Format(DateTime.Parse(Rs_Hora("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("jue_ci1").Value) AndAlso Format(DateTime.Parse(Rs_Hora("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     cierre = Format(DateTime.Parse(Rs_Hora("jue_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(Rs_Hora("jue_ap1").Value) Or Format(DateTime.Parse(Rs_Hora("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
+                                If IsDBNull(Rs_Hora("jue_ap1").Value) OrElse Format(DateTime.Parse(Rs_Hora("jue_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
                                     If Rs_Hora("activo2").Value.ToString = "True" Then
                                         If cierre < actual Then
                                             Exit Try
@@ -245,7 +245,7 @@ Module Module2_9
                         'Viernes
                         If Dia_num = 5 Then
                             Try
-                                If Not IsDBNull(Rs_Hora("vie_ap1").Value) And Format(DateTime.Parse(Rs_Hora("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("vie_ap1").Value) AndAlso Format(DateTime.Parse(Rs_Hora("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     apertura = Format(DateTime.Parse(Rs_Hora("vie_ap1").Value.ToString), "HH:mm:ss")
 
 
@@ -257,11 +257,11 @@ Module Module2_9
                                     End If
 
                                 End If
-                                If Not IsDBNull(Rs_Hora("vie_ci1").Value) And Format(DateTime.Parse(Rs_Hora("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("vie_ci1").Value) AndAlso Format(DateTime.Parse(Rs_Hora("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     cierre = Format(DateTime.Parse(Rs_Hora("vie_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(Rs_Hora("vie_ap1").Value) Or Format(DateTime.Parse(Rs_Hora("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
+                                If IsDBNull(Rs_Hora("vie_ap1").Value) OrElse Format(DateTime.Parse(Rs_Hora("vie_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
                                     If Rs_Hora("activo2").Value.ToString = "True" Then
                                         If cierre < actual Then
                                             Exit Try
@@ -281,7 +281,7 @@ Module Module2_9
                         'Sábado
                         If Dia_num = 6 Then
                             Try
-                                If Not IsDBNull(Rs_Hora("sab_ap1").Value) And Format(DateTime.Parse(Rs_Hora("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("sab_ap1").Value) AndAlso Format(DateTime.Parse(Rs_Hora("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     apertura = Format(DateTime.Parse(Rs_Hora("sab_ap1").Value.ToString), "HH:mm:ss")
 
 
@@ -293,11 +293,11 @@ Module Module2_9
                                     End If
 
                                 End If
-                                If Not IsDBNull(Rs_Hora("sab_ci1").Value) And Format(DateTime.Parse(Rs_Hora("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("sab_ci1").Value) AndAlso Format(DateTime.Parse(Rs_Hora("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     cierre = Format(DateTime.Parse(Rs_Hora("sab_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(Rs_Hora("sab_ap1").Value) Or Format(DateTime.Parse(Rs_Hora("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
+                                If IsDBNull(Rs_Hora("sab_ap1").Value) OrElse Format(DateTime.Parse(Rs_Hora("sab_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
                                     If Rs_Hora("activo2").Value.ToString = "True" Then
                                         If cierre < actual Then
                                             Exit Try
@@ -317,7 +317,7 @@ Module Module2_9
                         'Domingo
                         If Dia_num = 7 Then
                             Try
-                                If Not IsDBNull(Rs_Hora("dom_ap1").Value) And Format(DateTime.Parse(Rs_Hora("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("dom_ap1").Value) AndAlso Format(DateTime.Parse(Rs_Hora("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     apertura = Format(DateTime.Parse(Rs_Hora("dom_ap1").Value.ToString), "HH:mm:ss")
 
 
@@ -329,11 +329,11 @@ Module Module2_9
                                     End If
 
                                 End If
-                                If Not IsDBNull(Rs_Hora("dom_ci1").Value) And Format(DateTime.Parse(Rs_Hora("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("dom_ci1").Value) AndAlso Format(DateTime.Parse(Rs_Hora("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     cierre = Format(DateTime.Parse(Rs_Hora("dom_ci1").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(Rs_Hora("dom_ap1").Value) Or Format(DateTime.Parse(Rs_Hora("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
+                                If IsDBNull(Rs_Hora("dom_ap1").Value) OrElse Format(DateTime.Parse(Rs_Hora("dom_ap1").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
                                     If Rs_Hora("activo2").Value.ToString = "True" Then
                                         If cierre < actual Then
                                             Exit Try
@@ -368,7 +368,7 @@ Module Module2_9
                                 ' At this point apertura and cierre may still hold schedule 1's
                                 ' values for today. Only a schedule 2 field that is not 00:00:00
                                 ' replaces them.
-                                If Not IsDBNull(Rs_Hora("lun_ap2").Value) And Format(DateTime.Parse(Rs_Hora("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("lun_ap2").Value) AndAlso Format(DateTime.Parse(Rs_Hora("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     apertura = Format(DateTime.Parse(Rs_Hora("lun_ap2").Value.ToString), "HH:mm:ss")
 
 
@@ -380,14 +380,14 @@ Module Module2_9
                                     End If
 
                                 End If
-                                If Not IsDBNull(Rs_Hora("lun_ci2").Value) And Format(DateTime.Parse(Rs_Hora("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("lun_ci2").Value) AndAlso Format(DateTime.Parse(Rs_Hora("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     cierre = Format(DateTime.Parse(Rs_Hora("lun_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
                                 ' Unlike schedule 1, this check has no deferral. A passed closing
                                 ' returns True directly, and if this check fails, the function
                                 ' ends with False.
-                                If IsDBNull(Rs_Hora("lun_ap2").Value) Or Format(DateTime.Parse(Rs_Hora("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
+                                If IsDBNull(Rs_Hora("lun_ap2").Value) OrElse Format(DateTime.Parse(Rs_Hora("lun_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
 
                                     pasada_apert = True
                                     Exit Function
@@ -407,7 +407,7 @@ Module Module2_9
                             ' Same steps as the Monday block of schedule 2, using the mar_ fields
                             ' and the Tuesday delay.
                             Try
-                                If Not IsDBNull(Rs_Hora("mar_ap2").Value) And Format(DateTime.Parse(Rs_Hora("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("mar_ap2").Value) AndAlso Format(DateTime.Parse(Rs_Hora("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     apertura = Format(DateTime.Parse(Rs_Hora("mar_ap2").Value.ToString), "HH:mm:ss")
 
 
@@ -419,11 +419,11 @@ Module Module2_9
                                     End If
 
                                 End If
-                                If Not IsDBNull(Rs_Hora("mar_ci2").Value) And Format(DateTime.Parse(Rs_Hora("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("mar_ci2").Value) AndAlso Format(DateTime.Parse(Rs_Hora("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     cierre = Format(DateTime.Parse(Rs_Hora("mar_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(Rs_Hora("mar_ap2").Value) Or Format(DateTime.Parse(Rs_Hora("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
+                                If IsDBNull(Rs_Hora("mar_ap2").Value) OrElse Format(DateTime.Parse(Rs_Hora("mar_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
 
                                     pasada_apert = True
                                     Exit Function
@@ -438,7 +438,7 @@ Module Module2_9
                         'Miércoles
                         If Dia_num = 3 Then
                             Try
-                                If Not IsDBNull(Rs_Hora("mie_ap2").Value) And Format(DateTime.Parse(Rs_Hora("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("mie_ap2").Value) AndAlso Format(DateTime.Parse(Rs_Hora("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     apertura = Format(DateTime.Parse(Rs_Hora("mie_ap2").Value.ToString), "HH:mm:ss")
 
 
@@ -450,11 +450,11 @@ Module Module2_9
                                     End If
 
                                 End If
-                                If Not IsDBNull(Rs_Hora("mie_ci2").Value) And Format(DateTime.Parse(Rs_Hora("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("mie_ci2").Value) AndAlso Format(DateTime.Parse(Rs_Hora("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     cierre = Format(DateTime.Parse(Rs_Hora("mie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(Rs_Hora("mie_ap2").Value) Or Format(DateTime.Parse(Rs_Hora("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
+                                If IsDBNull(Rs_Hora("mie_ap2").Value) OrElse Format(DateTime.Parse(Rs_Hora("mie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
 
                                     pasada_apert = True
                                     Exit Function
@@ -469,7 +469,7 @@ Module Module2_9
                         'Jueves
                         If Dia_num = 4 Then
                             Try
-                                If Not IsDBNull(Rs_Hora("jue_ap2").Value) And Format(DateTime.Parse(Rs_Hora("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("jue_ap2").Value) AndAlso Format(DateTime.Parse(Rs_Hora("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     apertura = Format(DateTime.Parse(Rs_Hora("jue_ap2").Value.ToString), "HH:mm:ss")
 
 
@@ -481,11 +481,11 @@ Module Module2_9
                                     End If
 
                                 End If
-                                If Not IsDBNull(Rs_Hora("jue_ci2").Value) And Format(DateTime.Parse(Rs_Hora("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("jue_ci2").Value) AndAlso Format(DateTime.Parse(Rs_Hora("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     cierre = Format(DateTime.Parse(Rs_Hora("jue_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(Rs_Hora("jue_ap2").Value) Or Format(DateTime.Parse(Rs_Hora("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
+                                If IsDBNull(Rs_Hora("jue_ap2").Value) OrElse Format(DateTime.Parse(Rs_Hora("jue_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
 
                                     pasada_apert = True
                                     Exit Function
@@ -500,7 +500,7 @@ Module Module2_9
                         'Viernes
                         If Dia_num = 5 Then
                             Try
-                                If Not IsDBNull(Rs_Hora("vie_ap2").Value) And Format(DateTime.Parse(Rs_Hora("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("vie_ap2").Value) AndAlso Format(DateTime.Parse(Rs_Hora("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     apertura = Format(DateTime.Parse(Rs_Hora("vie_ap2").Value.ToString), "HH:mm:ss")
 
 
@@ -512,11 +512,11 @@ Module Module2_9
                                     End If
 
                                 End If
-                                If Not IsDBNull(Rs_Hora("vie_ci2").Value) And Format(DateTime.Parse(Rs_Hora("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("vie_ci2").Value) AndAlso Format(DateTime.Parse(Rs_Hora("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     cierre = Format(DateTime.Parse(Rs_Hora("vie_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(Rs_Hora("vie_ap2").Value) Or Format(DateTime.Parse(Rs_Hora("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
+                                If IsDBNull(Rs_Hora("vie_ap2").Value) OrElse Format(DateTime.Parse(Rs_Hora("vie_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
 
                                     pasada_apert = True
                                     Exit Function
@@ -531,7 +531,7 @@ Module Module2_9
                         'Sábado
                         If Dia_num = 6 Then
                             Try
-                                If Not IsDBNull(Rs_Hora("sab_ap2").Value) And Format(DateTime.Parse(Rs_Hora("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("sab_ap2").Value) AndAlso Format(DateTime.Parse(Rs_Hora("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     apertura = Format(DateTime.Parse(Rs_Hora("sab_ap2").Value.ToString), "HH:mm:ss")
 
 
@@ -543,11 +543,11 @@ Module Module2_9
                                     End If
 
                                 End If
-                                If Not IsDBNull(Rs_Hora("sab_ci2").Value) And Format(DateTime.Parse(Rs_Hora("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("sab_ci2").Value) AndAlso Format(DateTime.Parse(Rs_Hora("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     cierre = Format(DateTime.Parse(Rs_Hora("sab_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(Rs_Hora("sab_ap2").Value) Or Format(DateTime.Parse(Rs_Hora("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
+                                If IsDBNull(Rs_Hora("sab_ap2").Value) OrElse Format(DateTime.Parse(Rs_Hora("sab_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
 
                                     pasada_apert = True
                                     Exit Function
@@ -562,7 +562,7 @@ Module Module2_9
                         'Domingo
                         If Dia_num = 7 Then
                             Try
-                                If Not IsDBNull(Rs_Hora("dom_ap2").Value) And Format(DateTime.Parse(Rs_Hora("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("dom_ap2").Value) AndAlso Format(DateTime.Parse(Rs_Hora("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     apertura = Format(DateTime.Parse(Rs_Hora("dom_ap2").Value.ToString), "HH:mm:ss")
 
 
@@ -574,11 +574,11 @@ Module Module2_9
                                     End If
 
                                 End If
-                                If Not IsDBNull(Rs_Hora("dom_ci2").Value) And Format(DateTime.Parse(Rs_Hora("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(Rs_Hora("dom_ci2").Value) AndAlso Format(DateTime.Parse(Rs_Hora("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     cierre = Format(DateTime.Parse(Rs_Hora("dom_ci2").Value.ToString), "HH:mm:ss")
                                 End If
 
-                                If IsDBNull(Rs_Hora("dom_ap2").Value) Or Format(DateTime.Parse(Rs_Hora("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
+                                If IsDBNull(Rs_Hora("dom_ap2").Value) OrElse Format(DateTime.Parse(Rs_Hora("dom_ap2").Value.ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or apertura < actual Or cierre < actual Then
 
                                     pasada_apert = True
                                     Exit Function
@@ -605,15 +605,19 @@ Module Module2_9
             ' recordset. The message is logged without the account or partition, and the result
             ' stays False, because True is only ever set right before returning.
             Err.Clear()
-            Rs_Hora.Filter = ""
 
             If Not Rs_Hora Is Nothing Then
                 ' A State above 0 means the recordset is open. Closing it only in that case avoids
                 ' the error ADODB raises when Close is called on a recordset that is not open.
-                If Rs_Hora.State > 0 Then Rs_Hora.Close()
+                If Rs_Hora.State > 0 Then
+                    Rs_Hora.Filter = ""
+                    Rs_Hora.Close()
+                End If
                 Rs_Hora = Nothing
             End If
             Call errors_log(ex.Message, "Servicio Eventos - Module2.9 - pasada_apert")
+        Finally
+            If Not Rs_Hora Is Nothing AndAlso Rs_Hora.State > 0 Then Rs_Hora.Close()
         End Try
 
     End Function

@@ -49,7 +49,7 @@ Partial Public Class modulo_eventos
                                 ' A time of 00:00:00 is treated as "not set". The check compares
                                 ' formatted strings, so only the time part matters, not how the
                                 ' column stores the date.
-                                If (IsDBNull(rs_horario.Fields("lun_ap1").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("lun_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("lun_ap1").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("lun_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal1 = CDate(Format(DateTime.Parse((rs_horario.Fields("lun_ap1").Value).ToString), "HH:mm:ss"))
 
                                     ' The per-day delay is applied only when it is present,
@@ -67,7 +67,7 @@ Partial Public Class modulo_eventos
                                 End If
                                 ' The closing time is read whether or not an opening time was set.
                                 ' It only replaces hhsal2 when it is non-midnight.
-                                If (IsDBNull(rs_horario.Fields("lun_ci1").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("lun_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("lun_ci1").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("lun_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal2 = CDate(Format(DateTime.Parse((rs_horario.Fields("lun_ci1").Value).ToString), "HH:mm:ss"))
 
                                 End If
@@ -77,7 +77,7 @@ Partial Public Class modulo_eventos
                                 ' closing time is earlier than now. Example: opening 08:00 with no
                                 ' delay, closing 14:00. Now 07:00 matches none of these and falls
                                 ' through; now 09:00 matches.
-                                If (IsDBNull(rs_horario.Fields("lun_ap1").Value) = True) Or (Format(DateTime.Parse((rs_horario.Fields("lun_ap1").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
+                                If (IsDBNull(rs_horario.Fields("lun_ap1").Value) = True) OrElse (Format(DateTime.Parse((rs_horario.Fields("lun_ap1").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
                                     ' Value.ToString is used without a null check here. A null
                                     ' activo2 does not render as "True", so it behaves as
                                     ' inactive.
@@ -115,7 +115,7 @@ Partial Public Class modulo_eventos
                         If dia_sem1 = 2 Then
                             ' Same steps as Monday, using the mar_* fields and ret_ape_mar.
                             Try
-                                If (IsDBNull(rs_horario.Fields("mar_ap1").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("mar_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("mar_ap1").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("mar_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal1 = CDate(Format(DateTime.Parse((rs_horario.Fields("mar_ap1").Value).ToString), "HH:mm:ss"))
 
                                     If (IsDBNull(rs_horario.Fields("ret_ape_mar").Value) = False) And (rs_horario.Fields("ret_ape_mar").Value).ToString <> "" Then
@@ -125,12 +125,12 @@ Partial Public Class modulo_eventos
                                         End If
                                     End If
                                 End If
-                                If (IsDBNull(rs_horario.Fields("mar_ci1").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("mar_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("mar_ci1").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("mar_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal2 = CDate(Format(DateTime.Parse((rs_horario.Fields("mar_ci1").Value).ToString), "HH:mm:ss"))
 
                                 End If
 
-                                If (IsDBNull(rs_horario.Fields("mar_ap1").Value) = True) Or (Format(DateTime.Parse((rs_horario.Fields("mar_ap1").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
+                                If (IsDBNull(rs_horario.Fields("mar_ap1").Value) = True) OrElse (Format(DateTime.Parse((rs_horario.Fields("mar_ap1").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
                                     If (rs_horario.Fields("activo2").Value).ToString = "True" Then
                                         If hhsal2 < hora_act Then Exit Try
                                     End If
@@ -152,7 +152,7 @@ Partial Public Class modulo_eventos
                         If dia_sem1 = 3 Then
                             ' Same steps as Monday, using the mie_* fields and ret_ape_mie.
                             Try
-                                If (IsDBNull(rs_horario.Fields("mie_ap1").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("mie_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("mie_ap1").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("mie_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal1 = CDate(Format(DateTime.Parse((rs_horario.Fields("mie_ap1").Value).ToString), "HH:mm:ss"))
 
                                     If (IsDBNull(rs_horario.Fields("ret_ape_mie").Value) = False) And (rs_horario.Fields("ret_ape_mie").Value).ToString <> "" Then
@@ -162,12 +162,12 @@ Partial Public Class modulo_eventos
                                         End If
                                     End If
                                 End If
-                                If (IsDBNull(rs_horario.Fields("mie_ci1").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("mie_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("mie_ci1").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("mie_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal2 = CDate(Format(DateTime.Parse((rs_horario.Fields("mie_ci1").Value).ToString), "HH:mm:ss"))
 
                                 End If
 
-                                If (IsDBNull(rs_horario.Fields("mie_ap1").Value) = True) Or (Format(DateTime.Parse((rs_horario.Fields("mie_ap1").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
+                                If (IsDBNull(rs_horario.Fields("mie_ap1").Value) = True) OrElse (Format(DateTime.Parse((rs_horario.Fields("mie_ap1").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
                                     If (rs_horario.Fields("activo2").Value).ToString = "True" Then
                                         If hhsal2 < hora_act Then Exit Try
                                     End If
@@ -191,7 +191,7 @@ Partial Public Class modulo_eventos
                         If dia_sem1 = 4 Then
                             ' Same steps as Monday, using the jue_* fields and ret_ape_jue.
                             Try
-                                If (IsDBNull(rs_horario.Fields("jue_ap1").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("jue_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("jue_ap1").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("jue_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal1 = CDate(Format(DateTime.Parse((rs_horario.Fields("jue_ap1").Value).ToString), "HH:mm:ss"))
 
                                     If (IsDBNull(rs_horario.Fields("ret_ape_jue").Value) = False) And (rs_horario.Fields("ret_ape_jue").Value).ToString <> "" Then
@@ -201,12 +201,12 @@ Partial Public Class modulo_eventos
                                         End If
                                     End If
                                 End If
-                                If (IsDBNull(rs_horario.Fields("jue_ci1").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("jue_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("jue_ci1").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("jue_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal2 = CDate(Format(DateTime.Parse((rs_horario.Fields("jue_ci1").Value).ToString), "HH:mm:ss"))
 
                                 End If
 
-                                If (IsDBNull(rs_horario.Fields("jue_ap1").Value) = True) Or (Format(DateTime.Parse((rs_horario.Fields("jue_ap1").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
+                                If (IsDBNull(rs_horario.Fields("jue_ap1").Value) = True) OrElse (Format(DateTime.Parse((rs_horario.Fields("jue_ap1").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
                                     If (rs_horario.Fields("activo2").Value).ToString = "True" Then
                                         If hhsal2 < hora_act Then Exit Try
                                     End If
@@ -228,7 +228,7 @@ Partial Public Class modulo_eventos
                         If dia_sem1 = 5 Then
                             ' Same steps as Monday, using the vie_* fields and ret_ape_vie.
                             Try
-                                If (IsDBNull(rs_horario.Fields("vie_ap1").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("vie_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("vie_ap1").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("vie_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal1 = CDate(Format(DateTime.Parse((rs_horario.Fields("vie_ap1").Value).ToString), "HH:mm:ss"))
 
                                     If (IsDBNull(rs_horario.Fields("ret_ape_vie").Value) = False) And (rs_horario.Fields("ret_ape_vie").Value).ToString <> "" Then
@@ -238,12 +238,12 @@ Partial Public Class modulo_eventos
                                         End If
                                     End If
                                 End If
-                                If (IsDBNull(rs_horario.Fields("vie_ci1").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("vie_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("vie_ci1").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("vie_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal2 = CDate(Format(DateTime.Parse((rs_horario.Fields("vie_ci1").Value).ToString), "HH:mm:ss"))
 
                                 End If
 
-                                If (IsDBNull(rs_horario.Fields("vie_ap1").Value) = True) Or (Format(DateTime.Parse((rs_horario.Fields("vie_ap1").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
+                                If (IsDBNull(rs_horario.Fields("vie_ap1").Value) = True) OrElse (Format(DateTime.Parse((rs_horario.Fields("vie_ap1").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
                                     If (rs_horario.Fields("activo2").Value).ToString = "True" Then
                                         If hhsal2 < hora_act Then Exit Try
                                     End If
@@ -265,7 +265,7 @@ Partial Public Class modulo_eventos
                         If dia_sem1 = 6 Then
                             ' Same steps as Monday, using the sab_* fields and ret_ape_sab.
                             Try
-                                If (IsDBNull(rs_horario.Fields("sab_ap1").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("sab_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("sab_ap1").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("sab_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal1 = CDate(Format(DateTime.Parse((rs_horario.Fields("sab_ap1").Value).ToString), "HH:mm:ss"))
 
                                     If (IsDBNull(rs_horario.Fields("ret_ape_sab").Value) = False) And (rs_horario.Fields("ret_ape_sab").Value).ToString <> "" Then
@@ -275,12 +275,12 @@ Partial Public Class modulo_eventos
                                         End If
                                     End If
                                 End If
-                                If (IsDBNull(rs_horario.Fields("sab_ci1").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("sab_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("sab_ci1").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("sab_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal2 = CDate(Format(DateTime.Parse((rs_horario.Fields("sab_ci1").Value).ToString), "HH:mm:ss"))
 
                                 End If
 
-                                If (IsDBNull(rs_horario.Fields("sab_ap1").Value) = True) Or (Format(DateTime.Parse((rs_horario.Fields("sab_ap1").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
+                                If (IsDBNull(rs_horario.Fields("sab_ap1").Value) = True) OrElse (Format(DateTime.Parse((rs_horario.Fields("sab_ap1").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
                                     If (rs_horario.Fields("activo2").Value).ToString = "True" Then
                                         If hhsal2 < hora_act Then Exit Try
                                     End If
@@ -303,7 +303,7 @@ Partial Public Class modulo_eventos
                         If dia_sem1 = 7 Then
                             ' Same steps as Monday, using the dom_* fields and ret_ape_dom.
                             Try
-                                If (IsDBNull(rs_horario.Fields("dom_ap1").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("dom_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("dom_ap1").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("dom_ap1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal1 = CDate(Format(DateTime.Parse((rs_horario.Fields("dom_ap1").Value).ToString), "HH:mm:ss"))
 
                                     If (IsDBNull(rs_horario.Fields("ret_ape_dom").Value) = False) And (rs_horario.Fields("ret_ape_dom").Value).ToString <> "" Then
@@ -313,12 +313,12 @@ Partial Public Class modulo_eventos
                                         End If
                                     End If
                                 End If
-                                If (IsDBNull(rs_horario.Fields("dom_ci1").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("dom_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("dom_ci1").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("dom_ci1").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal2 = CDate(Format(DateTime.Parse((rs_horario.Fields("dom_ci1").Value).ToString), "HH:mm:ss"))
 
                                 End If
 
-                                If (IsDBNull(rs_horario.Fields("dom_ap1").Value) = True) Or (Format(DateTime.Parse((rs_horario.Fields("dom_ap1").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
+                                If (IsDBNull(rs_horario.Fields("dom_ap1").Value) = True) OrElse (Format(DateTime.Parse((rs_horario.Fields("dom_ap1").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
                                     If (rs_horario.Fields("activo2").Value).ToString = "True" Then
                                         If hhsal2 < hora_act Then Exit Try
                                     End If
@@ -346,7 +346,7 @@ Partial Public Class modulo_eventos
                             Try
                                 ' Shift 2 uses the *_ap2 and *_ci2 times but shares the same
                                 ' per-day delay column (ret_ape_*) as shift 1.
-                                If (IsDBNull(rs_horario.Fields("lun_ap2").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("lun_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("lun_ap2").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("lun_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal1 = CDate(Format(DateTime.Parse((rs_horario.Fields("lun_ap2").Value).ToString), "HH:mm:ss"))
 
                                     If (IsDBNull(rs_horario.Fields("ret_ape_lun").Value) = False) And (rs_horario.Fields("ret_ape_lun").Value).ToString <> "" Then
@@ -356,14 +356,14 @@ Partial Public Class modulo_eventos
                                         End If
                                     End If
                                 End If
-                                If (IsDBNull(rs_horario.Fields("lun_ci2").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("lun_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("lun_ci2").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("lun_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal2 = CDate(Format(DateTime.Parse((rs_horario.Fields("lun_ci2").Value).ToString), "HH:mm:ss"))
 
                                 End If
 
                                 ' Unlike shift 1, there is no Exit Try here, so a true condition
                                 ' is final. A false one falls through to Return False.
-                                If (IsDBNull(rs_horario.Fields("lun_ap2").Value) = True) Or (Format(DateTime.Parse((rs_horario.Fields("lun_ap2").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
+                                If (IsDBNull(rs_horario.Fields("lun_ap2").Value) = True) OrElse (Format(DateTime.Parse((rs_horario.Fields("lun_ap2").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
                                     If rs_horario Is Nothing = False Then
                                         If rs_horario.State > 0 Then 'está abierto
                                             rs_horario.Close()
@@ -381,7 +381,7 @@ Partial Public Class modulo_eventos
                         'martes
                         If dia_sem1 = 2 Then
                             Try
-                                If (IsDBNull(rs_horario.Fields("mar_ap2").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("mar_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("mar_ap2").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("mar_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal1 = CDate(Format(DateTime.Parse((rs_horario.Fields("mar_ap2").Value).ToString), "HH:mm:ss"))
 
                                     If (IsDBNull(rs_horario.Fields("ret_ape_mar").Value) = False) And (rs_horario.Fields("ret_ape_mar").Value).ToString <> "" Then
@@ -391,12 +391,12 @@ Partial Public Class modulo_eventos
                                         End If
                                     End If
                                 End If
-                                If (IsDBNull(rs_horario.Fields("mar_ci2").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("mar_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("mar_ci2").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("mar_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal2 = CDate(Format(DateTime.Parse((rs_horario.Fields("mar_ci2").Value).ToString), "HH:mm:ss"))
 
                                 End If
 
-                                If (IsDBNull(rs_horario.Fields("mar_ap2").Value) = True) Or (Format(DateTime.Parse((rs_horario.Fields("mar_ap2").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
+                                If (IsDBNull(rs_horario.Fields("mar_ap2").Value) = True) OrElse (Format(DateTime.Parse((rs_horario.Fields("mar_ap2").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
                                     If rs_horario Is Nothing = False Then
                                         If rs_horario.State > 0 Then 'está abierto
                                             rs_horario.Close()
@@ -414,7 +414,7 @@ Partial Public Class modulo_eventos
                         'miercoles
                         If dia_sem1 = 3 Then
                             Try
-                                If (IsDBNull(rs_horario.Fields("mie_ap2").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("mie_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("mie_ap2").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("mie_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal1 = CDate(Format(DateTime.Parse((rs_horario.Fields("mie_ap2").Value).ToString), "HH:mm:ss"))
 
                                     If (IsDBNull(rs_horario.Fields("ret_ape_mie").Value) = False) And (rs_horario.Fields("ret_ape_mie").Value).ToString <> "" Then
@@ -424,12 +424,12 @@ Partial Public Class modulo_eventos
                                         End If
                                     End If
                                 End If
-                                If (IsDBNull(rs_horario.Fields("mie_ci2").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("mie_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("mie_ci2").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("mie_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal2 = CDate(Format(DateTime.Parse((rs_horario.Fields("mie_ci2").Value).ToString), "HH:mm:ss"))
 
                                 End If
 
-                                If (IsDBNull(rs_horario.Fields("mie_ap2").Value) = True) Or (Format(DateTime.Parse((rs_horario.Fields("mie_ap2").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
+                                If (IsDBNull(rs_horario.Fields("mie_ap2").Value) = True) OrElse (Format(DateTime.Parse((rs_horario.Fields("mie_ap2").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
                                     If rs_horario Is Nothing = False Then
                                         If rs_horario.State > 0 Then 'está abierto
                                             rs_horario.Close()
@@ -448,7 +448,7 @@ Partial Public Class modulo_eventos
                         'Jueves
                         If dia_sem1 = 4 Then
                             Try
-                                If (IsDBNull(rs_horario.Fields("jue_ap2").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("jue_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("jue_ap2").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("jue_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal1 = CDate(Format(DateTime.Parse((rs_horario.Fields("jue_ap2").Value).ToString), "HH:mm:ss"))
 
                                     If (IsDBNull(rs_horario.Fields("ret_ape_jue").Value) = False) And (rs_horario.Fields("ret_ape_jue").Value).ToString <> "" Then
@@ -458,12 +458,12 @@ Partial Public Class modulo_eventos
                                         End If
                                     End If
                                 End If
-                                If (IsDBNull(rs_horario.Fields("jue_ci2").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("jue_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("jue_ci2").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("jue_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal2 = CDate(Format(DateTime.Parse((rs_horario.Fields("jue_ci2").Value).ToString), "HH:mm:ss"))
 
                                 End If
 
-                                If (IsDBNull(rs_horario.Fields("jue_ap2").Value) = True) Or (Format(DateTime.Parse((rs_horario.Fields("jue_ap2").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
+                                If (IsDBNull(rs_horario.Fields("jue_ap2").Value) = True) OrElse (Format(DateTime.Parse((rs_horario.Fields("jue_ap2").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
                                     If rs_horario Is Nothing = False Then
                                         If rs_horario.State > 0 Then 'está abierto
                                             rs_horario.Close()
@@ -481,7 +481,7 @@ Partial Public Class modulo_eventos
                         'viernes
                         If dia_sem1 = 5 Then
                             Try
-                                If (IsDBNull(rs_horario.Fields("vie_ap2").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("vie_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("vie_ap2").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("vie_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal1 = CDate(Format(DateTime.Parse((rs_horario.Fields("vie_ap2").Value).ToString), "HH:mm:ss"))
 
                                     If (IsDBNull(rs_horario.Fields("ret_ape_vie").Value) = False) And (rs_horario.Fields("ret_ape_vie").Value).ToString <> "" Then
@@ -491,12 +491,12 @@ Partial Public Class modulo_eventos
                                         End If
                                     End If
                                 End If
-                                If (IsDBNull(rs_horario.Fields("vie_ci2").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("vie_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("vie_ci2").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("vie_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal2 = CDate(Format(DateTime.Parse((rs_horario.Fields("vie_ci2").Value).ToString), "HH:mm:ss"))
 
                                 End If
 
-                                If (IsDBNull(rs_horario.Fields("vie_ap2").Value) = True) Or (Format(DateTime.Parse((rs_horario.Fields("vie_ap2").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
+                                If (IsDBNull(rs_horario.Fields("vie_ap2").Value) = True) OrElse (Format(DateTime.Parse((rs_horario.Fields("vie_ap2").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
                                     If rs_horario Is Nothing = False Then
                                         If rs_horario.State > 0 Then 'está abierto
                                             rs_horario.Close()
@@ -514,7 +514,7 @@ Partial Public Class modulo_eventos
                         'sabado
                         If dia_sem1 = 6 Then
                             Try
-                                If (IsDBNull(rs_horario.Fields("sab_ap2").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("sab_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("sab_ap2").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("sab_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal1 = CDate(Format(DateTime.Parse((rs_horario.Fields("sab_ap2").Value).ToString), "HH:mm:ss"))
 
                                     If (IsDBNull(rs_horario.Fields("ret_ape_sab").Value) = False) And (rs_horario.Fields("ret_ape_sab").Value).ToString <> "" Then
@@ -524,12 +524,12 @@ Partial Public Class modulo_eventos
                                         End If
                                     End If
                                 End If
-                                If (IsDBNull(rs_horario.Fields("sab_ci2").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("sab_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("sab_ci2").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("sab_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal2 = CDate(Format(DateTime.Parse((rs_horario.Fields("sab_ci2").Value).ToString), "HH:mm:ss"))
 
                                 End If
 
-                                If (IsDBNull(rs_horario.Fields("sab_ap2").Value) = True) Or (Format(DateTime.Parse((rs_horario.Fields("sab_ap2").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
+                                If (IsDBNull(rs_horario.Fields("sab_ap2").Value) = True) OrElse (Format(DateTime.Parse((rs_horario.Fields("sab_ap2").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
                                     If rs_horario Is Nothing = False Then
                                         If rs_horario.State > 0 Then 'está abierto
                                             rs_horario.Close()
@@ -547,7 +547,7 @@ Partial Public Class modulo_eventos
                         'domingo
                         If dia_sem1 = 7 Then
                             Try
-                                If (IsDBNull(rs_horario.Fields("dom_ap2").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("dom_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("dom_ap2").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("dom_ap2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal1 = CDate(Format(DateTime.Parse((rs_horario.Fields("dom_ap2").Value).ToString), "HH:mm:ss"))
 
                                     If (IsDBNull(rs_horario.Fields("ret_ape_dom").Value) = False) And (rs_horario.Fields("ret_ape_dom").Value).ToString <> "" Then
@@ -557,12 +557,12 @@ Partial Public Class modulo_eventos
                                         End If
                                     End If
                                 End If
-                                If (IsDBNull(rs_horario.Fields("dom_ci2").Value) = False) And (Format(DateTime.Parse((rs_horario.Fields("dom_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If (IsDBNull(rs_horario.Fields("dom_ci2").Value) = False) AndAlso (Format(DateTime.Parse((rs_horario.Fields("dom_ci2").Value).ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hhsal2 = CDate(Format(DateTime.Parse((rs_horario.Fields("dom_ci2").Value).ToString), "HH:mm:ss"))
 
                                 End If
 
-                                If (IsDBNull(rs_horario.Fields("dom_ap2").Value) = True) Or (Format(DateTime.Parse((rs_horario.Fields("dom_ap2").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
+                                If (IsDBNull(rs_horario.Fields("dom_ap2").Value) = True) OrElse (Format(DateTime.Parse((rs_horario.Fields("dom_ap2").Value).ToString), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")) Or (hhsal1 < hora_act) Or (hhsal2 < hora_act) Then
                                     If rs_horario Is Nothing = False Then
                                         If rs_horario.State > 0 Then 'está abierto
                                             rs_horario.Close()
@@ -591,10 +591,10 @@ Partial Public Class modulo_eventos
             Return False
         Catch ex As Exception
             Err.Clear()
-            rs_horario.Filter = ""
             errors_log(ex.Message, "Servicio Eventos - Module2.2 - pasada_apert")
             If rs_horario Is Nothing = False Then
                 If rs_horario.State > 0 Then 'está abierto
+                    rs_horario.Filter = ""
                     rs_horario.Close()
                 End If
                 rs_horario = Nothing
