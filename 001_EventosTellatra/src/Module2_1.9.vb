@@ -74,7 +74,7 @@ Partial Module Module2_1
                                 ' A closing time equal to 00:00:00 counts as not set and leaves
                                 ' hora_jor_fin unchanged. A value DateTime.Parse cannot read
                                 ' throws, and the Catch of this day block logs it.
-                                If Not IsDBNull(rs.Fields("lun_ci1").Value) And Format(DateTime.Parse(rs.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("lun_ci1").Value) AndAlso Format(DateTime.Parse(rs.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Stored as time of day only; for example, a stored 18:00
                                     ' becomes 18:00:00 on the base date.
                                     hora_jor_fin = Format(DateTime.Parse(rs.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
@@ -98,7 +98,7 @@ Partial Module Module2_1
                                 ' counts as not set: hora_jor_ini keeps 00:00:00, which is never
                                 ' greater than hora_jor_fin, so the shift is handled as a same-day
                                 ' shift.
-                                If Not IsDBNull(rs.Fields("lun_ap1").Value) And Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("lun_ap1").Value) AndAlso Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_ini = Format(DateTime.Parse(rs.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' An opening time later than the closing time marks a shift that
@@ -161,7 +161,7 @@ Partial Module Module2_1
                             ' Tuesday block: the same steps with the mar columns and the
                             ' ret_sal_mar delay.
                             If dia = 2 Then
-                                If Not IsDBNull(rs.Fields("mar_ci1").Value) And Format(DateTime.Parse(rs.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("mar_ci1").Value) AndAlso Format(DateTime.Parse(rs.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_fin = Format(DateTime.Parse(rs.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs.Fields("ret_sal_mar").Value) And rs.Fields("ret_sal_mar").Value.ToString <> "" Then
                                         Format(DateTime.Parse(rs.Fields("ret_sal_mar").Value.ToString), "HH:mm:ss")
@@ -175,7 +175,7 @@ Partial Module Module2_1
                                     End If
 
                                 End If
-                                If Not IsDBNull(rs.Fields("mar_ap1").Value) And Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("mar_ap1").Value) AndAlso Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_ini = Format(DateTime.Parse(rs.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' When opening and closing are equal, for example both 09:00, this
@@ -216,7 +216,7 @@ Partial Module Module2_1
                         Try
                             ' Wednesday block, using the mie columns and ret_sal_mie.
                             If dia = 3 Then
-                                If Not IsDBNull(rs.Fields("mie_ci1").Value) And Format(DateTime.Parse(rs.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("mie_ci1").Value) AndAlso Format(DateTime.Parse(rs.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Because hora_jor_fin is only assigned when this column is
                                     ' not midnight, a shift with both columns at 00:00:00 keeps
                                     ' midnight in both variables. No test below then holds, and
@@ -229,7 +229,7 @@ Partial Module Module2_1
                                     End If
 
                                 End If
-                                If Not IsDBNull(rs.Fields("mie_ap1").Value) And Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("mie_ap1").Value) AndAlso Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_ini = Format(DateTime.Parse(rs.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' For an overnight Wednesday shift, only Wednesday's columns are
@@ -268,7 +268,7 @@ Partial Module Module2_1
                         Try
                             ' Thursday block, using the jue columns and ret_sal_jue.
                             If dia = 4 Then
-                                If Not IsDBNull(rs.Fields("jue_ci1").Value) And Format(DateTime.Parse(rs.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("jue_ci1").Value) AndAlso Format(DateTime.Parse(rs.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_fin = Format(DateTime.Parse(rs.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs.Fields("ret_sal_jue").Value) And rs.Fields("ret_sal_jue").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -282,7 +282,7 @@ Partial Module Module2_1
                                     End If
 
                                 End If
-                                If Not IsDBNull(rs.Fields("jue_ap1").Value) And Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("jue_ap1").Value) AndAlso Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_ini = Format(DateTime.Parse(rs.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' The comparison sees only times of day, so whether the shift
@@ -320,7 +320,7 @@ Partial Module Module2_1
                         Try
                             ' Friday block, using the vie columns and ret_sal_vie.
                             If dia = 5 Then
-                                If Not IsDBNull(rs.Fields("vie_ci1").Value) And Format(DateTime.Parse(rs.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("vie_ci1").Value) AndAlso Format(DateTime.Parse(rs.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' dia is recomputed on every call, so after midnight a
                                     ' same-day Friday shift is no longer checked. At 00:30 on
                                     ' Saturday the sab columns decide instead.
@@ -332,7 +332,7 @@ Partial Module Module2_1
                                     End If
 
                                 End If
-                                If Not IsDBNull(rs.Fields("vie_ap1").Value) And Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("vie_ap1").Value) AndAlso Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_ini = Format(DateTime.Parse(rs.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' A same-day shift such as 08:00–18:00 skips this branch entirely,
@@ -369,7 +369,7 @@ Partial Module Module2_1
                         Try
                             ' Saturday block, using the sab columns and ret_sal_sab.
                             If dia = 6 Then
-                                If Not IsDBNull(rs.Fields("sab_ci1").Value) And Format(DateTime.Parse(rs.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("sab_ci1").Value) AndAlso Format(DateTime.Parse(rs.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' An overnight Saturday shift is judged only on Saturday. At
                                     ' 03:00 on Sunday, dia is 7 and the dom columns decide, so the
                                     ' morning end of Saturday's shift is not seen here.
@@ -381,7 +381,7 @@ Partial Module Module2_1
                                     End If
 
                                 End If
-                                If Not IsDBNull(rs.Fields("sab_ap1").Value) And Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("sab_ap1").Value) AndAlso Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_ini = Format(DateTime.Parse(rs.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Opening 23:00 and closing 01:00 is an overnight shift. At 23:30
@@ -419,7 +419,7 @@ Partial Module Module2_1
                             ' Sunday block, the last for shift 1. After it, control reaches the
                             ' activo2 check whether shift 1 gave False, failed or was inactive.
                             If dia = 7 Then
-                                If Not IsDBNull(rs.Fields("dom_ci1").Value) And Format(DateTime.Parse(rs.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("dom_ci1").Value) AndAlso Format(DateTime.Parse(rs.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Sunday uses dom_ci1 and ret_sal_dom; a midnight closing time
                                     ' keeps the previous value of hora_jor_fin.
                                     hora_jor_fin = Format(DateTime.Parse(rs.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
@@ -430,7 +430,7 @@ Partial Module Module2_1
                                     End If
 
                                 End If
-                                If Not IsDBNull(rs.Fields("dom_ap1").Value) And Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("dom_ap1").Value) AndAlso Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_ini = Format(DateTime.Parse(rs.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' The overnight logic is identical to the other days; only the
@@ -474,7 +474,7 @@ Partial Module Module2_1
                             ' Monday for shift 2 reads lun_ci2 and lun_ap2 but applies the same
                             ' ret_sal_lun delay that shift 1 uses.
                             If dia = 1 Then
-                                If Not IsDBNull(rs.Fields("lun_ci2").Value) And Format(DateTime.Parse(rs.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("lun_ci2").Value) AndAlso Format(DateTime.Parse(rs.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' If lun_ci2 is 00:00:00, hora_jor_fin still holds shift 1's
                                     ' Monday closing time, because the variable is not reset.
                                     hora_jor_fin = Format(DateTime.Parse(rs.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
@@ -484,7 +484,7 @@ Partial Module Module2_1
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs.Fields("lun_ap2").Value) And Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("lun_ap2").Value) AndAlso Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_ini = Format(DateTime.Parse(rs.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Same overnight detection as in shift 1, for example opening
@@ -527,7 +527,7 @@ Partial Module Module2_1
                             ' Tuesday for shift 2, with the mar ...2 columns and the shared
                             ' ret_sal_mar delay.
                             If dia = 2 Then
-                                If Not IsDBNull(rs.Fields("mar_ci2").Value) And Format(DateTime.Parse(rs.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("mar_ci2").Value) AndAlso Format(DateTime.Parse(rs.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_fin = Format(DateTime.Parse(rs.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs.Fields("ret_sal_mar").Value) And rs.Fields("ret_sal_mar").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs.Fields("ret_sal_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -538,7 +538,7 @@ Partial Module Module2_1
                                     End If
 
                                 End If
-                                If Not IsDBNull(rs.Fields("mar_ap2").Value) And Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("mar_ap2").Value) AndAlso Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_ini = Format(DateTime.Parse(rs.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' An overnight Tuesday shift 2 is handled like shift 1 but returns
@@ -576,7 +576,7 @@ Partial Module Module2_1
                         Try
                             ' Wednesday for shift 2, using mie_ci2, mie_ap2 and ret_sal_mie.
                             If dia = 3 Then
-                                If Not IsDBNull(rs.Fields("mie_ci2").Value) And Format(DateTime.Parse(rs.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("mie_ci2").Value) AndAlso Format(DateTime.Parse(rs.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_fin = Format(DateTime.Parse(rs.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs.Fields("ret_sal_mie").Value) And rs.Fields("ret_sal_mie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs.Fields("ret_sal_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -585,7 +585,7 @@ Partial Module Module2_1
                                     End If
 
                                 End If
-                                If Not IsDBNull(rs.Fields("mie_ap2").Value) And Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("mie_ap2").Value) AndAlso Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_ini = Format(DateTime.Parse(rs.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' If mie_ap2 is 00:00:00, hora_jor_ini may still hold shift 1's
@@ -621,7 +621,7 @@ Partial Module Module2_1
                         Try
                             ' Thursday for shift 2, with jue_ci2, jue_ap2 and ret_sal_jue.
                             If dia = 4 Then
-                                If Not IsDBNull(rs.Fields("jue_ci2").Value) And Format(DateTime.Parse(rs.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("jue_ci2").Value) AndAlso Format(DateTime.Parse(rs.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_fin = Format(DateTime.Parse(rs.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs.Fields("ret_sal_jue").Value) And rs.Fields("ret_sal_jue").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -630,7 +630,7 @@ Partial Module Module2_1
                                     End If
 
                                 End If
-                                If Not IsDBNull(rs.Fields("jue_ap2").Value) And Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("jue_ap2").Value) AndAlso Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_ini = Format(DateTime.Parse(rs.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' With opening 18:00 and closing 02:00, 19:00 and 01:00 give
@@ -665,7 +665,7 @@ Partial Module Module2_1
                         Try
                             ' Friday for shift 2, with vie_ci2, vie_ap2 and ret_sal_vie.
                             If dia = 5 Then
-                                If Not IsDBNull(rs.Fields("vie_ci2").Value) And Format(DateTime.Parse(rs.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("vie_ci2").Value) AndAlso Format(DateTime.Parse(rs.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_fin = Format(DateTime.Parse(rs.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs.Fields("ret_sal_vie").Value) And rs.Fields("ret_sal_vie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -674,7 +674,7 @@ Partial Module Module2_1
                                     End If
 
                                 End If
-                                If Not IsDBNull(rs.Fields("vie_ap2").Value) And Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("vie_ap2").Value) AndAlso Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_ini = Format(DateTime.Parse(rs.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' The same time-of-day comparisons apply; Friday's shift 2 is
@@ -709,7 +709,7 @@ Partial Module Module2_1
                         Try
                             ' Saturday for shift 2, with sab_ci2, sab_ap2 and ret_sal_sab.
                             If dia = 6 Then
-                                If Not IsDBNull(rs.Fields("sab_ci2").Value) And Format(DateTime.Parse(rs.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("sab_ci2").Value) AndAlso Format(DateTime.Parse(rs.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_fin = Format(DateTime.Parse(rs.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs.Fields("ret_sal_sab").Value) And rs.Fields("ret_sal_sab").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs.Fields("ret_sal_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -718,7 +718,7 @@ Partial Module Module2_1
                                     End If
 
                                 End If
-                                If Not IsDBNull(rs.Fields("sab_ap2").Value) And Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("sab_ap2").Value) AndAlso Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_ini = Format(DateTime.Parse(rs.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Overnight handling is as for the other days; only Saturday's
@@ -753,7 +753,7 @@ Partial Module Module2_1
                         Try
                             ' Sunday for shift 2, with dom_ci2, dom_ap2 and ret_sal_dom.
                             If dia = 7 Then
-                                If Not IsDBNull(rs.Fields("dom_ci2").Value) And Format(DateTime.Parse(rs.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("dom_ci2").Value) AndAlso Format(DateTime.Parse(rs.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_fin = Format(DateTime.Parse(rs.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs.Fields("ret_sal_dom").Value) And rs.Fields("ret_sal_dom").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -762,7 +762,7 @@ Partial Module Module2_1
                                     End If
 
                                 End If
-                                If Not IsDBNull(rs.Fields("dom_ap2").Value) And Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs.Fields("dom_ap2").Value) AndAlso Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_jor_ini = Format(DateTime.Parse(rs.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Last overnight check of the function; any outcome below ends it.
@@ -805,10 +805,10 @@ Partial Module Module2_1
             ' Handles failures outside the day blocks, such as the query or the activo reads,
             ' before any True was set.
             Err.Clear()
-            rs.Filter = ""
             ' The recordset is closed only while its State is above zero (open), then released.
             If Not rs Is Nothing Then
                 If rs.State > 0 Then
+                    rs.Filter = ""
                     rs.Close()
                 End If
                 rs = Nothing
@@ -817,6 +817,8 @@ Partial Module Module2_1
             ' function name alone. The result remains the False default.
             errors_log(ex.Message, "Servicio Eventos - Module2.1 - Pasada Cierre -  -  Cuenta - " & cuenta_m1 & " num_part - " & num_part_m1)
             errors_log(ex.Message, "Servicio Eventos - Module2.1 - pasada_cierre")
+        Finally
+            If Not rs Is Nothing AndAlso rs.State > 0 Then rs.Close()
         End Try
     End Function
 

@@ -51,10 +51,9 @@ Partial Module Module2_2
 
                             If dia_hoy_numero = 1 Then
                                 ' A closing time of 00:00:00 means "not set", and hora2 then keeps
-                                ' its previous value (00:00:00 on the first pass). And evaluates
-                                ' both sides, so a null field is still parsed. DateTime.Parse of
-                                ' its empty text throws, and the Catch below logs it.
-                                If Not IsDBNull(rst16.Fields("lun_ci1").Value) And Format(DateTime.Parse(rst16.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                ' its previous value (00:00:00 on the first pass). AndAlso skips
+                                ' the parse on a null field, which is then treated the same way.
+                                If Not IsDBNull(rst16.Fields("lun_ci1").Value) AndAlso Format(DateTime.Parse(rst16.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora2 = Format(DateTime.Parse(rst16.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
                                     ' The grace period is optional. Null, empty or 00:00:00 leaves
                                     ' hora2 at the plain closing time. The same ret_sal_* field is
@@ -73,7 +72,7 @@ Partial Module Module2_2
                                 ' unset opening keeps hora1 at its previous value. While that is
                                 ' still 00:00:00, hora1 is never greater than hora2, so the
                                 ' cross-midnight branch is skipped.
-                                If Not IsDBNull(rst16.Fields("lun_ap1").Value) And Format(DateTime.Parse(rst16.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("lun_ap1").Value) AndAlso Format(DateTime.Parse(rst16.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1 = Format(DateTime.Parse(rst16.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -123,7 +122,7 @@ Partial Module Module2_2
                             ' Tuesday: same rules as Monday, using the mar_* fields and
                             ' ret_sal_mar.
                             If dia_hoy_numero = 2 Then
-                                If Not IsDBNull(rst16.Fields("mar_ci1").Value) And Format(DateTime.Parse(rst16.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("mar_ci1").Value) AndAlso Format(DateTime.Parse(rst16.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora2 = Format(DateTime.Parse(rst16.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rst16.Fields("ret_sal_mar").Value) And rst16.Fields("ret_sal_mar").Value.ToString <> "" Then
                                         Format(DateTime.Parse(rst16.Fields("ret_sal_mar").Value.ToString), "HH:mm:ss")
@@ -134,7 +133,7 @@ Partial Module Module2_2
                                     End If
                                 End If
 
-                                If Not IsDBNull(rst16.Fields("mar_ap1").Value) And Format(DateTime.Parse(rst16.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("mar_ap1").Value) AndAlso Format(DateTime.Parse(rst16.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1 = Format(DateTime.Parse(rst16.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -172,7 +171,7 @@ Partial Module Module2_2
                         Try
                             ' Wednesday: same rules, using the mie_* fields and ret_sal_mie.
                             If dia_hoy_numero = 3 Then
-                                If Not IsDBNull(rst16.Fields("mie_ci1").Value) And Format(DateTime.Parse(rst16.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("mie_ci1").Value) AndAlso Format(DateTime.Parse(rst16.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora2 = Format(DateTime.Parse(rst16.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rst16.Fields("ret_sal_mie").Value) And rst16.Fields("ret_sal_mie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rst16.Fields("ret_sal_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -181,7 +180,7 @@ Partial Module Module2_2
                                     End If
                                 End If
 
-                                If Not IsDBNull(rst16.Fields("mie_ap1").Value) And Format(DateTime.Parse(rst16.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("mie_ap1").Value) AndAlso Format(DateTime.Parse(rst16.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1 = Format(DateTime.Parse(rst16.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 If hora1 > hora2 Then 'si apertura es mayor que cierre
@@ -218,7 +217,7 @@ Partial Module Module2_2
                         Try
                             ' Thursday: same rules, using the jue_* fields and ret_sal_jue.
                             If dia_hoy_numero = 4 Then
-                                If Not IsDBNull(rst16.Fields("jue_ci1").Value) And Format(DateTime.Parse(rst16.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("jue_ci1").Value) AndAlso Format(DateTime.Parse(rst16.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora2 = Format(DateTime.Parse(rst16.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rst16.Fields("ret_sal_jue").Value) And rst16.Fields("ret_sal_jue").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rst16.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -228,7 +227,7 @@ Partial Module Module2_2
                                     End If
                                 End If
 
-                                If Not IsDBNull(rst16.Fields("jue_ap1").Value) And Format(DateTime.Parse(rst16.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("jue_ap1").Value) AndAlso Format(DateTime.Parse(rst16.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1 = Format(DateTime.Parse(rst16.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -266,7 +265,7 @@ Partial Module Module2_2
                         Try
                             ' Friday: same rules, using the vie_* fields and ret_sal_vie.
                             If dia_hoy_numero = 5 Then
-                                If Not IsDBNull(rst16.Fields("vie_ci1").Value) And Format(DateTime.Parse(rst16.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("vie_ci1").Value) AndAlso Format(DateTime.Parse(rst16.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora2 = Format(DateTime.Parse(rst16.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rst16.Fields("ret_sal_vie").Value) And rst16.Fields("ret_sal_vie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rst16.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -277,7 +276,7 @@ Partial Module Module2_2
                                     End If
                                 End If
 
-                                If Not IsDBNull(rst16.Fields("vie_ap1").Value) And Format(DateTime.Parse(rst16.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("vie_ap1").Value) AndAlso Format(DateTime.Parse(rst16.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1 = Format(DateTime.Parse(rst16.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -316,7 +315,7 @@ Partial Module Module2_2
                         Try
                             ' Saturday: same rules, using the sab_* fields and ret_sal_sab.
                             If dia_hoy_numero = 6 Then
-                                If Not IsDBNull(rst16.Fields("sab_ci1").Value) And Format(DateTime.Parse(rst16.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("sab_ci1").Value) AndAlso Format(DateTime.Parse(rst16.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora2 = Format(DateTime.Parse(rst16.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rst16.Fields("ret_sal_sab").Value) And rst16.Fields("ret_sal_sab").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rst16.Fields("ret_sal_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -326,7 +325,7 @@ Partial Module Module2_2
                                     End If
                                 End If
 
-                                If Not IsDBNull(rst16.Fields("sab_ap1").Value) And Format(DateTime.Parse(rst16.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("sab_ap1").Value) AndAlso Format(DateTime.Parse(rst16.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1 = Format(DateTime.Parse(rst16.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -366,7 +365,7 @@ Partial Module Module2_2
                             ' Sunday is 7 when the week starts on Monday. Same rules, using the
                             ' dom_* fields and ret_sal_dom.
                             If dia_hoy_numero = 7 Then
-                                If Not IsDBNull(rst16.Fields("dom_ci1").Value) And Format(DateTime.Parse(rst16.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("dom_ci1").Value) AndAlso Format(DateTime.Parse(rst16.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora2 = Format(DateTime.Parse(rst16.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rst16.Fields("ret_sal_dom").Value) And rst16.Fields("ret_sal_dom").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rst16.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -376,7 +375,7 @@ Partial Module Module2_2
                                     End If
                                 End If
 
-                                If Not IsDBNull(rst16.Fields("dom_ap1").Value) And Format(DateTime.Parse(rst16.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("dom_ap1").Value) AndAlso Format(DateTime.Parse(rst16.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1 = Format(DateTime.Parse(rst16.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -425,7 +424,7 @@ revisar_activo2:
                         ' instead of jumping on.
                         Try
                             If dia_hoy_numero = 1 Then
-                                If Not IsDBNull(rst16.Fields("lun_ci2").Value) And Format(DateTime.Parse(rst16.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("lun_ci2").Value) AndAlso Format(DateTime.Parse(rst16.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora2 = Format(DateTime.Parse(rst16.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                     ' Schedule 2 uses the same ret_sal_lun grace period as
                                     ' schedule 1; there is no separate grace value per schedule.
@@ -439,7 +438,7 @@ revisar_activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(rst16.Fields("lun_ap2").Value) And Format(DateTime.Parse(rst16.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("lun_ap2").Value) AndAlso Format(DateTime.Parse(rst16.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1 = Format(DateTime.Parse(rst16.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -484,7 +483,7 @@ revisar_activo2:
                             ' Tuesday, schedule 2: uses mar_ci2 and mar_ap2 with the shared
                             ' ret_sal_mar.
                             If dia_hoy_numero = 2 Then
-                                If Not IsDBNull(rst16.Fields("mar_ci2").Value) And Format(DateTime.Parse(rst16.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("mar_ci2").Value) AndAlso Format(DateTime.Parse(rst16.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora2 = Format(DateTime.Parse(rst16.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rst16.Fields("ret_sal_mar").Value) And rst16.Fields("ret_sal_mar").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rst16.Fields("ret_sal_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -494,7 +493,7 @@ revisar_activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(rst16.Fields("mar_ap2").Value) And Format(DateTime.Parse(rst16.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("mar_ap2").Value) AndAlso Format(DateTime.Parse(rst16.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1 = Format(DateTime.Parse(rst16.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -532,7 +531,7 @@ revisar_activo2:
                             ' Wednesday, schedule 2: uses mie_ci2 and mie_ap2 with the shared
                             ' ret_sal_mie.
                             If dia_hoy_numero = 3 Then
-                                If Not IsDBNull(rst16.Fields("mie_ci2").Value) And Format(DateTime.Parse(rst16.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("mie_ci2").Value) AndAlso Format(DateTime.Parse(rst16.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora2 = Format(DateTime.Parse(rst16.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rst16.Fields("ret_sal_mie").Value) And rst16.Fields("ret_sal_mie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rst16.Fields("ret_sal_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -542,7 +541,7 @@ revisar_activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(rst16.Fields("mie_ap2").Value) And Format(DateTime.Parse(rst16.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("mie_ap2").Value) AndAlso Format(DateTime.Parse(rst16.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1 = Format(DateTime.Parse(rst16.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -580,7 +579,7 @@ revisar_activo2:
                             ' Thursday, schedule 2: uses jue_ci2 and jue_ap2 with the shared
                             ' ret_sal_jue.
                             If dia_hoy_numero = 4 Then
-                                If Not IsDBNull(rst16.Fields("jue_ci2").Value) And Format(DateTime.Parse(rst16.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("jue_ci2").Value) AndAlso Format(DateTime.Parse(rst16.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora2 = Format(DateTime.Parse(rst16.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rst16.Fields("ret_sal_jue").Value) And rst16.Fields("ret_sal_jue").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rst16.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -591,7 +590,7 @@ revisar_activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(rst16.Fields("jue_ap2").Value) And Format(DateTime.Parse(rst16.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("jue_ap2").Value) AndAlso Format(DateTime.Parse(rst16.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1 = Format(DateTime.Parse(rst16.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -631,7 +630,7 @@ revisar_activo2:
                             ' Friday, schedule 2: uses vie_ci2 and vie_ap2 with the shared
                             ' ret_sal_vie.
                             If dia_hoy_numero = 5 Then
-                                If Not IsDBNull(rst16.Fields("vie_ci2").Value) And Format(DateTime.Parse(rst16.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("vie_ci2").Value) AndAlso Format(DateTime.Parse(rst16.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora2 = Format(DateTime.Parse(rst16.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rst16.Fields("ret_sal_vie").Value) And rst16.Fields("ret_sal_vie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rst16.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -641,7 +640,7 @@ revisar_activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(rst16.Fields("vie_ap2").Value) And Format(DateTime.Parse(rst16.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("vie_ap2").Value) AndAlso Format(DateTime.Parse(rst16.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1 = Format(DateTime.Parse(rst16.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -679,7 +678,7 @@ revisar_activo2:
                             ' Saturday, schedule 2: uses sab_ci2 and sab_ap2 with the shared
                             ' ret_sal_sab.
                             If dia_hoy_numero = 6 Then
-                                If Not IsDBNull(rst16.Fields("sab_ci2").Value) And Format(DateTime.Parse(rst16.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("sab_ci2").Value) AndAlso Format(DateTime.Parse(rst16.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora2 = Format(DateTime.Parse(rst16.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
 
                                     If Not IsDBNull(rst16.Fields("ret_sal_sab").Value) And rst16.Fields("ret_sal_sab").Value.ToString <> "" Then
@@ -691,7 +690,7 @@ revisar_activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(rst16.Fields("sab_ap2").Value) And Format(DateTime.Parse(rst16.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("sab_ap2").Value) AndAlso Format(DateTime.Parse(rst16.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1 = Format(DateTime.Parse(rst16.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -729,7 +728,7 @@ revisar_activo2:
                             ' Sunday, schedule 2: uses dom_ci2 and dom_ap2 with the shared
                             ' ret_sal_dom.
                             If dia_hoy_numero = 7 Then
-                                If Not IsDBNull(rst16.Fields("dom_ci2").Value) And Format(DateTime.Parse(rst16.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("dom_ci2").Value) AndAlso Format(DateTime.Parse(rst16.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora2 = Format(DateTime.Parse(rst16.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rst16.Fields("ret_sal_dom").Value) And rst16.Fields("ret_sal_dom").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rst16.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -739,7 +738,7 @@ revisar_activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(rst16.Fields("dom_ap2").Value) And Format(DateTime.Parse(rst16.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rst16.Fields("dom_ap2").Value) AndAlso Format(DateTime.Parse(rst16.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora1 = Format(DateTime.Parse(rst16.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -787,12 +786,12 @@ revisar_activo2:
         Catch ex As Exception
 
             Err.Clear()
-            rst16.Filter = ""
             'cerrar recordset
             If Not rst16 Is Nothing Then
                 ' A State above 0 means the recordset is still open (adStateClosed is 0), so Close
                 ' is only called on an open recordset.
                 If rst16.State > 0 Then
+                    rst16.Filter = ""
                     rst16.Close()
                 End If
                 rst16 = Nothing
@@ -801,6 +800,8 @@ revisar_activo2:
             ' be identified.
             errors_log(ex.Message, "Servicio Eventos - Module2.2 - Pasada Cierre -  -  Cuenta - " & cuenta_m2 & " num_part - " & num_part_m2)
             errors_log(ex.Message, "Servicio Eventos - Module2.2 - pasada_cierre")
+        Finally
+            If Not rst16 Is Nothing AndAlso rst16.State > 0 Then rst16.Close()
         End Try
 
     End Function

@@ -56,10 +56,9 @@ Partial Module Module2_2
                             If dia_sem = 1 Then
                                 ' A closing time is taken only when the column is set and not
                                 ' midnight; "00:00:00" is treated as no closing time for the day.
-                                ' Both operands of And are always evaluated, so the parse runs
-                                ' even for a null column, and any exception it raises goes to this
-                                ' day's Catch.
-                                If IsDBNull(recActM("lun_ci1").Value) = False And Format(DateTime.Parse(recActM("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                ' AndAlso skips the parse for a null column, and any exception it
+                                ' raises goes to this day's Catch.
+                                If IsDBNull(recActM("lun_ci1").Value) = False AndAlso Format(DateTime.Parse(recActM("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_cierre = Format(DateTime.Parse(recActM("lun_ci1").Value.ToString), "HH:mm:ss")
                                     ' The exit tolerance is applied only when ret_sal_lun is
                                     ' non-null, non-empty and not midnight. In that case the value
@@ -75,7 +74,7 @@ Partial Module Module2_2
                                 ' The opening time matters only for spotting a schedule that
                                 ' crosses midnight. A null or midnight lun_ap1 leaves
                                 ' hora_apertura as it was.
-                                If IsDBNull(recActM("lun_ap1").Value) = False And Format(DateTime.Parse(recActM("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("lun_ap1").Value) = False AndAlso Format(DateTime.Parse(recActM("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_apertura = Format(DateTime.Parse(recActM("lun_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' An opening later than the closing means the schedule runs past
@@ -138,7 +137,7 @@ Partial Module Module2_2
                                 ' Same rule as Monday: a null or "00:00:00" mar_ci1 leaves
                                 ' hora_cierre untouched, and a parse failure goes to the Tuesday
                                 ' Catch.
-                                If IsDBNull(recActM("mar_ci1").Value) = False And Format(DateTime.Parse(recActM("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("mar_ci1").Value) = False AndAlso Format(DateTime.Parse(recActM("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_cierre = Format(DateTime.Parse(recActM("mar_ci1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(recActM("ret_sal_mar").Value) = False And recActM("ret_sal_mar").Value.ToString <> "" Then
                                         Format(DateTime.Parse(recActM("ret_sal_mar").Value.ToString), "HH:mm:ss")
@@ -152,7 +151,7 @@ Partial Module Module2_2
                                     End If
                                 End If
                                 ' Only a set, non-midnight mar_ap1 replaces hora_apertura.
-                                If IsDBNull(recActM("mar_ap1").Value) = False And Format(DateTime.Parse(recActM("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("mar_ap1").Value) = False AndAlso Format(DateTime.Parse(recActM("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_apertura = Format(DateTime.Parse(recActM("mar_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Example of a schedule that does not cross midnight: open 09:00,
@@ -202,7 +201,7 @@ Partial Module Module2_2
                             If dia_sem = 3 Then
                                 ' A closing of "00:00:00" is not used as a real midnight close.
                                 ' With no other value, hora_cierre keeps whatever it held before.
-                                If IsDBNull(recActM("mie_ci1").Value) = False And Format(DateTime.Parse(recActM("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("mie_ci1").Value) = False AndAlso Format(DateTime.Parse(recActM("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_cierre = Format(DateTime.Parse(recActM("mie_ci1").Value.ToString), "HH:mm:ss")
                                     ' The tolerance column must be non-null and non-empty before
                                     ' its parsed value is compared with midnight.
@@ -214,7 +213,7 @@ Partial Module Module2_2
                                 End If
                                 ' A null or midnight mie_ap1 means no opening time is read, so the
                                 ' overnight test uses the earlier hora_apertura.
-                                If IsDBNull(recActM("mie_ap1").Value) = False And Format(DateTime.Parse(recActM("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("mie_ap1").Value) = False AndAlso Format(DateTime.Parse(recActM("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_apertura = Format(DateTime.Parse(recActM("mie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Example: open 20:30, close 02:15. Opening is later, so the two
@@ -257,7 +256,7 @@ Partial Module Module2_2
                             ' Thursday block for sensor 1, using jue_ci1, jue_ap1 and ret_sal_jue.
                             If dia_sem = 4 Then
                                 ' A set, non-midnight jue_ci1 becomes the base closing time.
-                                If IsDBNull(recActM("jue_ci1").Value) = False And Format(DateTime.Parse(recActM("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("jue_ci1").Value) = False AndAlso Format(DateTime.Parse(recActM("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_cierre = Format(DateTime.Parse(recActM("jue_ci1").Value.ToString), "HH:mm:ss")
                                     ' The tolerance is applied only when ret_sal_jue holds a
                                     ' non-midnight time.
@@ -269,7 +268,7 @@ Partial Module Module2_2
                                 End If
                                 ' The Thursday opening is read under the same null and midnight
                                 ' rule.
-                                If IsDBNull(recActM("jue_ap1").Value) = False And Format(DateTime.Parse(recActM("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("jue_ap1").Value) = False AndAlso Format(DateTime.Parse(recActM("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_apertura = Format(DateTime.Parse(recActM("jue_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' An overnight schedule is detected by the opening being later
@@ -311,7 +310,7 @@ Partial Module Module2_2
                             ' Friday block for sensor 1, using vie_ci1, vie_ap1 and ret_sal_vie.
                             If dia_sem = 5 Then
                                 ' A null or midnight vie_ci1 keeps the previous hora_cierre.
-                                If IsDBNull(recActM("vie_ci1").Value) = False And Format(DateTime.Parse(recActM("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("vie_ci1").Value) = False AndAlso Format(DateTime.Parse(recActM("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_cierre = Format(DateTime.Parse(recActM("vie_ci1").Value.ToString), "HH:mm:ss")
                                     ' A non-null, non-empty ret_sal_vie is checked against
                                     ' midnight before SumarHoras is used.
@@ -322,7 +321,7 @@ Partial Module Module2_2
                                     End If
                                 End If
                                 ' A set, non-midnight vie_ap1 becomes the opening time.
-                                If IsDBNull(recActM("vie_ap1").Value) = False And Format(DateTime.Parse(recActM("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("vie_ap1").Value) = False AndAlso Format(DateTime.Parse(recActM("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_apertura = Format(DateTime.Parse(recActM("vie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Overnight check, for example a Friday that opens 18:00 and
@@ -365,7 +364,7 @@ Partial Module Module2_2
                             ' Saturday block for sensor 1, using sab_ci1, sab_ap1 and ret_sal_sab.
                             If dia_sem = 6 Then
                                 ' A null or midnight sab_ci1 gives no new closing time.
-                                If IsDBNull(recActM("sab_ci1").Value) = False And Format(DateTime.Parse(recActM("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("sab_ci1").Value) = False AndAlso Format(DateTime.Parse(recActM("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_cierre = Format(DateTime.Parse(recActM("sab_ci1").Value.ToString), "HH:mm:ss")
                                     ' Applies ret_sal_sab only when it is set and not midnight.
                                     If IsDBNull(recActM("ret_sal_sab").Value) = False And recActM("ret_sal_sab").Value.ToString <> "" Then
@@ -375,7 +374,7 @@ Partial Module Module2_2
                                     End If
                                 End If
                                 ' A set, non-midnight sab_ap1 becomes the opening time.
-                                If IsDBNull(recActM("sab_ap1").Value) = False And Format(DateTime.Parse(recActM("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("sab_ap1").Value) = False AndAlso Format(DateTime.Parse(recActM("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_apertura = Format(DateTime.Parse(recActM("sab_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' The overnight branch runs only when the opening is later than
@@ -417,7 +416,7 @@ Partial Module Module2_2
                             ' It is the last block of the sensor 1 section.
                             If dia_sem = 7 Then
                                 ' A null or midnight dom_ci1 leaves hora_cierre unchanged.
-                                If IsDBNull(recActM("dom_ci1").Value) = False And Format(DateTime.Parse(recActM("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("dom_ci1").Value) = False AndAlso Format(DateTime.Parse(recActM("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_cierre = Format(DateTime.Parse(recActM("dom_ci1").Value.ToString), "HH:mm:ss")
                                     ' The Sunday tolerance is handled like the other days.
                                     If IsDBNull(recActM("ret_sal_dom").Value) = False And recActM("ret_sal_dom").Value.ToString <> "" Then
@@ -427,7 +426,7 @@ Partial Module Module2_2
                                     End If
                                 End If
                                 ' Only a set, non-midnight dom_ap1 is used as the opening.
-                                If IsDBNull(recActM("dom_ap1").Value) = False And Format(DateTime.Parse(recActM("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("dom_ap1").Value) = False AndAlso Format(DateTime.Parse(recActM("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_apertura = Format(DateTime.Parse(recActM("dom_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Overnight schedule detection for Sunday.
@@ -481,7 +480,7 @@ Partial Module Module2_2
                             ' Monday for sensor 2, using lun_ci2, lun_ap2 and ret_sal_lun.
                             If dia_sem = 1 Then
                                 'SENSOR 2
-                                If IsDBNull(recActM("lun_ci2").Value) = False And Format(DateTime.Parse(recActM("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("lun_ci2").Value) = False AndAlso Format(DateTime.Parse(recActM("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' lun_ci2 becomes the closing time when it is set and not
                                     ' midnight.
                                     hora_cierre = Format(DateTime.Parse(recActM("lun_ci2").Value.ToString), "HH:mm:ss")
@@ -494,7 +493,7 @@ Partial Module Module2_2
                                 End If
                                 ' lun_ap2 replaces the opening time only when it is set and not
                                 ' midnight.
-                                If IsDBNull(recActM("lun_ap2").Value) = False And Format(DateTime.Parse(recActM("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("lun_ap2").Value) = False AndAlso Format(DateTime.Parse(recActM("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_apertura = Format(DateTime.Parse(recActM("lun_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Overnight test on the sensor 2 times, or on values inherited
@@ -538,7 +537,7 @@ Partial Module Module2_2
                             ' Tuesday for sensor 2, using mar_ci2, mar_ap2 and ret_sal_mar.
                             If dia_sem = 2 Then
                                 'SENSOR 2
-                                If IsDBNull(recActM("mar_ci2").Value) = False And Format(DateTime.Parse(recActM("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("mar_ci2").Value) = False AndAlso Format(DateTime.Parse(recActM("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' A set, non-midnight mar_ci2 becomes the closing time.
                                     hora_cierre = Format(DateTime.Parse(recActM("mar_ci2").Value.ToString), "HH:mm:ss")
                                     ' Applies the Tuesday tolerance through SumarHoras when
@@ -550,7 +549,7 @@ Partial Module Module2_2
                                     End If
                                 End If
                                 ' A set, non-midnight mar_ap2 becomes the opening time.
-                                If IsDBNull(recActM("mar_ap2").Value) = False And Format(DateTime.Parse(recActM("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("mar_ap2").Value) = False AndAlso Format(DateTime.Parse(recActM("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_apertura = Format(DateTime.Parse(recActM("mar_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Opening later than closing means an overnight schedule.
@@ -589,7 +588,7 @@ Partial Module Module2_2
                             ' Wednesday for sensor 2, using mie_ci2, mie_ap2 and ret_sal_mie.
                             If dia_sem = 3 Then
                                 'SENSOR 2
-                                If IsDBNull(recActM("mie_ci2").Value) = False And Format(DateTime.Parse(recActM("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("mie_ci2").Value) = False AndAlso Format(DateTime.Parse(recActM("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' mie_ci2 becomes the closing time under the null and midnight
                                     ' rule.
                                     hora_cierre = Format(DateTime.Parse(recActM("mie_ci2").Value.ToString), "HH:mm:ss")
@@ -601,7 +600,7 @@ Partial Module Module2_2
                                     End If
                                 End If
                                 ' mie_ap2 becomes the opening time under the same rule.
-                                If IsDBNull(recActM("mie_ap2").Value) = False And Format(DateTime.Parse(recActM("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("mie_ap2").Value) = False AndAlso Format(DateTime.Parse(recActM("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_apertura = Format(DateTime.Parse(recActM("mie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Overnight branch for sensor 2 on Wednesday.
@@ -639,7 +638,7 @@ Partial Module Module2_2
                             ' Thursday for sensor 2, using jue_ci2, jue_ap2 and ret_sal_jue.
                             If dia_sem = 4 Then
                                 'SENSOR 2
-                                If IsDBNull(recActM("jue_ci2").Value) = False And Format(DateTime.Parse(recActM("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("jue_ci2").Value) = False AndAlso Format(DateTime.Parse(recActM("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' jue_ci2 becomes the closing time when it is set and not
                                     ' midnight.
                                     hora_cierre = Format(DateTime.Parse(recActM("jue_ci2").Value.ToString), "HH:mm:ss")
@@ -651,7 +650,7 @@ Partial Module Module2_2
                                     End If
                                 End If
                                 ' jue_ap2 replaces hora_apertura when it is set and not midnight.
-                                If IsDBNull(recActM("jue_ap2").Value) = False And Format(DateTime.Parse(recActM("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("jue_ap2").Value) = False AndAlso Format(DateTime.Parse(recActM("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_apertura = Format(DateTime.Parse(recActM("jue_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Overnight test.
@@ -689,7 +688,7 @@ Partial Module Module2_2
                             ' Friday for sensor 2, using vie_ci2, vie_ap2 and ret_sal_vie.
                             If dia_sem = 5 Then
                                 'SENSOR 2
-                                If IsDBNull(recActM("vie_ci2").Value) = False And Format(DateTime.Parse(recActM("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("vie_ci2").Value) = False AndAlso Format(DateTime.Parse(recActM("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' vie_ci2 becomes the closing time when it is set and not
                                     ' midnight.
                                     hora_cierre = Format(DateTime.Parse(recActM("vie_ci2").Value.ToString), "HH:mm:ss")
@@ -702,7 +701,7 @@ Partial Module Module2_2
                                 End If
                                 ' vie_ap2 becomes the opening time when it is set and not
                                 ' midnight.
-                                If IsDBNull(recActM("vie_ap2").Value) = False And Format(DateTime.Parse(recActM("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("vie_ap2").Value) = False AndAlso Format(DateTime.Parse(recActM("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_apertura = Format(DateTime.Parse(recActM("vie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Overnight test.
@@ -740,7 +739,7 @@ Partial Module Module2_2
                             ' Saturday for sensor 2, using sab_ci2, sab_ap2 and ret_sal_sab.
                             If dia_sem = 6 Then
                                 'SENSOR 2
-                                If IsDBNull(recActM("sab_ci2").Value) = False And Format(DateTime.Parse(recActM("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("sab_ci2").Value) = False AndAlso Format(DateTime.Parse(recActM("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' sab_ci2 becomes the closing time when it is set and not
                                     ' midnight.
                                     hora_cierre = Format(DateTime.Parse(recActM("sab_ci2").Value.ToString), "HH:mm:ss")
@@ -754,7 +753,7 @@ Partial Module Module2_2
                                 End If
                                 ' sab_ap2 becomes the opening time when it is set and not
                                 ' midnight.
-                                If IsDBNull(recActM("sab_ap2").Value) = False And Format(DateTime.Parse(recActM("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("sab_ap2").Value) = False AndAlso Format(DateTime.Parse(recActM("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_apertura = Format(DateTime.Parse(recActM("sab_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Overnight test.
@@ -793,7 +792,7 @@ Partial Module Module2_2
                             ' the last check before the common exit.
                             If dia_sem = 7 Then
                                 'SENSOR 2
-                                If IsDBNull(recActM("dom_ci2").Value) = False And Format(DateTime.Parse(recActM("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("dom_ci2").Value) = False AndAlso Format(DateTime.Parse(recActM("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' dom_ci2 becomes the closing time when it is set and not
                                     ' midnight.
                                     hora_cierre = Format(DateTime.Parse(recActM("dom_ci2").Value.ToString), "HH:mm:ss")
@@ -807,7 +806,7 @@ Partial Module Module2_2
                                 End If
                                 ' dom_ap2 becomes the opening time when it is set and not
                                 ' midnight.
-                                If IsDBNull(recActM("dom_ap2").Value) = False And Format(DateTime.Parse(recActM("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(recActM("dom_ap2").Value) = False AndAlso Format(DateTime.Parse(recActM("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_apertura = Format(DateTime.Parse(recActM("dom_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Overnight test.
@@ -853,11 +852,11 @@ Partial Module Module2_2
             ' Handles failures outside the per-day blocks, such as the query itself or reading the
             ' activo columns. The result stays False.
             Err.Clear()
-            recActM.Filter = ""
             ' The recordset is closed only when its State is non-zero, meaning it is open, and
             ' then its reference is dropped.
             If Not recActM Is Nothing Then
                 If recActM.State > 0 Then
+                    recActM.Filter = ""
                     recActM.Close()
                 End If
                 recActM = Nothing
@@ -865,6 +864,8 @@ Partial Module Module2_2
             ' Logs the error with the account and part, then again with the function name alone.
             errors_log(ex.Message, "Servicio Eventos - Module2.2 - Pasada Cierre -  -  Cuenta - " & cuenta_m2 & " num_part - " & num_part_m2)
             errors_log(ex.Message, "Servicio Eventos - Module2.2 - pasada_cierre")
+        Finally
+            If Not recActM Is Nothing AndAlso recActM.State > 0 Then recActM.Close()
         End Try
     End Function
 

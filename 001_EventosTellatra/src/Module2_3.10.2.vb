@@ -53,11 +53,10 @@ Partial Module Module2_3
                         ' num_dia does any work.
                         Try
                             If num_dia = 1 Then
-                                ' And evaluates both sides, so a null field still reaches
-                                ' DateTime.Parse. The resulting exception goes to this block's
-                                ' Catch, and Hora_Desde keeps its previous value. A stored
-                                ' 00:00:00 counts as unset and also leaves Hora_Desde unchanged.
-                                If Not IsDBNull(rshorario.Fields("lun_ci1").Value) And Format(DateTime.Parse(rshorario.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                ' AndAlso keeps a null field away from DateTime.Parse, and
+                                ' Hora_Desde keeps its previous value. A stored 00:00:00 counts
+                                ' as unset and also leaves Hora_Desde unchanged.
+                                If Not IsDBNull(rshorario.Fields("lun_ci1").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Desde = Format(DateTime.Parse(rshorario.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
                                     ' The delay applies only when the ret_sal field is non-null,
                                     ' non-empty and not 00:00:00. An empty value stops at AndAlso
@@ -74,7 +73,7 @@ Partial Module Module2_3
                                 ' Same rule as above: a null or 00:00:00 ap1 leaves Hora_Hasta at
                                 ' its previous value. In the first shift that is the default Date,
                                 ' which is midnight.
-                                If Not IsDBNull(rshorario.Fields("lun_ap1").Value) And Format(DateTime.Parse(rshorario.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("lun_ap1").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Hasta = Format(DateTime.Parse(rshorario.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -112,7 +111,7 @@ Partial Module Module2_3
                                 Else
                                     res = True
                                     ' This returns immediately with True. The second shift is then
-                                    ' never looked at, and the record set is left as it is.
+                                    ' never looked at, and the Finally closes the record set.
                                     Return res
                                 End If
 
@@ -128,9 +127,9 @@ Partial Module Module2_3
                         Try
 
                             If num_dia = 2 Then
-                                ' A null field behaves as described for Monday: the exception
-                                ' lands in the Catch, and Hora_Desde keeps its prior value.
-                                If Not IsDBNull(rshorario.Fields("mar_ci1").Value) And Format(DateTime.Parse(rshorario.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                ' A null field behaves as described for Monday: Hora_Desde keeps
+                                ' its prior value.
+                                If Not IsDBNull(rshorario.Fields("mar_ci1").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Desde = Format(DateTime.Parse(rshorario.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                     ' The delay is added only when the ret_sal_mar value is
                                     ' non-empty and parses to something other than 00:00:00.
@@ -142,7 +141,7 @@ Partial Module Module2_3
                                     End If
                                 End If
 
-                                If Not IsDBNull(rshorario.Fields("mar_ap1").Value) And Format(DateTime.Parse(rshorario.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("mar_ap1").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Hasta = Format(DateTime.Parse(rshorario.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -179,14 +178,14 @@ Partial Module Module2_3
                                 ' Same rules as the Monday block: a null or 00:00:00 ci1 leaves
                                 ' Hora_Desde unchanged, and the ret_sal delay is added only when
                                 ' present and non-zero.
-                                If Not IsDBNull(rshorario.Fields("mie_ci1").Value) And Format(DateTime.Parse(rshorario.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("mie_ci1").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Desde = Format(DateTime.Parse(rshorario.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rshorario.Fields("ret_sal_mie").Value) And rshorario.Fields("ret_sal_mie").Value.ToString <> "" AndAlso Format(DateTime.Parse(rshorario.Fields("ret_sal_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         Hora_Desde = Format(DateTime.Parse(SumarHoras(rshorario.Fields("mie_ci1").Value.ToString, rshorario.Fields("ret_sal_mie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
 
-                                If Not IsDBNull(rshorario.Fields("mie_ap1").Value) And Format(DateTime.Parse(rshorario.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("mie_ap1").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Hasta = Format(DateTime.Parse(rshorario.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -222,14 +221,14 @@ Partial Module Module2_3
                         Try
 
                             If num_dia = 4 Then
-                                If Not IsDBNull(rshorario.Fields("jue_ci1").Value) And Format(DateTime.Parse(rshorario.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("jue_ci1").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Desde = Format(DateTime.Parse(rshorario.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rshorario.Fields("ret_sal_jue").Value) And rshorario.Fields("ret_sal_jue").Value.ToString <> "" AndAlso Format(DateTime.Parse(rshorario.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         Hora_Desde = Format(DateTime.Parse(SumarHoras(rshorario.Fields("jue_ci1").Value.ToString, rshorario.Fields("ret_sal_jue").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
 
-                                If Not IsDBNull(rshorario.Fields("jue_ap1").Value) And Format(DateTime.Parse(rshorario.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("jue_ap1").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Hasta = Format(DateTime.Parse(rshorario.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -265,14 +264,14 @@ Partial Module Module2_3
                         Try
 
                             If num_dia = 5 Then
-                                If Not IsDBNull(rshorario.Fields("vie_ci1").Value) And Format(DateTime.Parse(rshorario.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("vie_ci1").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Desde = Format(DateTime.Parse(rshorario.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rshorario.Fields("ret_sal_vie").Value) And rshorario.Fields("ret_sal_vie").Value.ToString <> "" AndAlso Format(DateTime.Parse(rshorario.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         Hora_Desde = Format(DateTime.Parse(SumarHoras(rshorario.Fields("vie_ci1").Value.ToString, rshorario.Fields("ret_sal_vie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
 
-                                If Not IsDBNull(rshorario.Fields("vie_ap1").Value) And Format(DateTime.Parse(rshorario.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("vie_ap1").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Hasta = Format(DateTime.Parse(rshorario.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -307,14 +306,14 @@ Partial Module Module2_3
                         Try
 
                             If num_dia = 6 Then
-                                If Not IsDBNull(rshorario.Fields("sab_ci1").Value) And Format(DateTime.Parse(rshorario.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("sab_ci1").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Desde = Format(DateTime.Parse(rshorario.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rshorario.Fields("ret_sal_sab").Value) And rshorario.Fields("ret_sal_sab").Value.ToString <> "" AndAlso Format(DateTime.Parse(rshorario.Fields("ret_sal_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         Hora_Desde = Format(DateTime.Parse(SumarHoras(rshorario.Fields("sab_ci1").Value.ToString, rshorario.Fields("ret_sal_sab").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
 
-                                If Not IsDBNull(rshorario.Fields("sab_ap1").Value) And Format(DateTime.Parse(rshorario.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("sab_ap1").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Hasta = Format(DateTime.Parse(rshorario.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -349,14 +348,14 @@ Partial Module Module2_3
                         Try
 
                             If num_dia = 7 Then
-                                If Not IsDBNull(rshorario.Fields("dom_ci1").Value) And Format(DateTime.Parse(rshorario.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("dom_ci1").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Desde = Format(DateTime.Parse(rshorario.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rshorario.Fields("ret_sal_dom").Value) And rshorario.Fields("ret_sal_dom").Value.ToString <> "" AndAlso Format(DateTime.Parse(rshorario.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         Hora_Desde = Format(DateTime.Parse(SumarHoras(rshorario.Fields("dom_ci1").Value.ToString, rshorario.Fields("ret_sal_dom").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
 
-                                If Not IsDBNull(rshorario.Fields("dom_ap1").Value) And Format(DateTime.Parse(rshorario.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("dom_ap1").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Hasta = Format(DateTime.Parse(rshorario.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -402,7 +401,7 @@ Partial Module Module2_3
                             If num_dia = 1 Then
                                 ' A null or 00:00:00 ci2 leaves Hora_Desde at the first shift's
                                 ' value, or at midnight if that was never set.
-                                If Not IsDBNull(rshorario.Fields("lun_ci2").Value) And Format(DateTime.Parse(rshorario.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("lun_ci2").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Desde = Format(DateTime.Parse(rshorario.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                     ' The second shift reuses the same per-day ret_sal delay
                                     ' column as the first shift. There is no separate delay per
@@ -414,7 +413,7 @@ Partial Module Module2_3
 
                                 ' A null or 00:00:00 ap2 leaves Hora_Hasta at whatever the first
                                 ' shift stored.
-                                If Not IsDBNull(rshorario.Fields("lun_ap2").Value) And Format(DateTime.Parse(rshorario.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("lun_ap2").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Hasta = Format(DateTime.Parse(rshorario.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -459,14 +458,14 @@ Partial Module Module2_3
 
                             If num_dia = 2 Then
 
-                                If Not IsDBNull(rshorario.Fields("mar_ci2").Value) And Format(DateTime.Parse(rshorario.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("mar_ci2").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Desde = Format(DateTime.Parse(rshorario.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rshorario.Fields("ret_sal_mar").Value) And rshorario.Fields("ret_sal_mar").Value.ToString <> "" AndAlso Format(DateTime.Parse(rshorario.Fields("ret_sal_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         Hora_Desde = Format(DateTime.Parse(SumarHoras(rshorario.Fields("mar_ci2").Value.ToString, rshorario.Fields("ret_sal_mar").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
 
-                                If Not IsDBNull(rshorario.Fields("mar_ap2").Value) And Format(DateTime.Parse(rshorario.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("mar_ap2").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Hasta = Format(DateTime.Parse(rshorario.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -499,14 +498,14 @@ Partial Module Module2_3
 
                         Try
                             If num_dia = 3 Then
-                                If Not IsDBNull(rshorario.Fields("mie_ci2").Value) And Format(DateTime.Parse(rshorario.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("mie_ci2").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Desde = Format(DateTime.Parse(rshorario.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rshorario.Fields("ret_sal_mie").Value) And rshorario.Fields("ret_sal_mie").Value.ToString <> "" AndAlso Format(DateTime.Parse(rshorario.Fields("ret_sal_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         Hora_Desde = Format(DateTime.Parse(SumarHoras(rshorario.Fields("mie_ci2").Value.ToString, rshorario.Fields("ret_sal_mie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
 
-                                If Not IsDBNull(rshorario.Fields("mie_ap2").Value) And Format(DateTime.Parse(rshorario.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("mie_ap2").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Hasta = Format(DateTime.Parse(rshorario.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -539,14 +538,14 @@ Partial Module Module2_3
 
                         Try
                             If num_dia = 4 Then
-                                If Not IsDBNull(rshorario.Fields("jue_ci2").Value) And Format(DateTime.Parse(rshorario.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("jue_ci2").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Desde = Format(DateTime.Parse(rshorario.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rshorario.Fields("ret_sal_jue").Value) And rshorario.Fields("ret_sal_jue").Value.ToString <> "" AndAlso Format(DateTime.Parse(rshorario.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         Hora_Desde = Format(DateTime.Parse(SumarHoras(rshorario.Fields("jue_ci2").Value.ToString, rshorario.Fields("ret_sal_jue").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
 
-                                If Not IsDBNull(rshorario.Fields("jue_ap2").Value) And Format(DateTime.Parse(rshorario.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("jue_ap2").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Hasta = Format(DateTime.Parse(rshorario.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -579,14 +578,14 @@ Partial Module Module2_3
 
                         Try
                             If num_dia = 5 Then
-                                If Not IsDBNull(rshorario.Fields("vie_ci2").Value) And Format(DateTime.Parse(rshorario.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("vie_ci2").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Desde = Format(DateTime.Parse(rshorario.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rshorario.Fields("ret_sal_vie").Value) And rshorario.Fields("ret_sal_vie").Value.ToString <> "" AndAlso Format(DateTime.Parse(rshorario.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         Hora_Desde = Format(DateTime.Parse(SumarHoras(rshorario.Fields("vie_ci2").Value.ToString, rshorario.Fields("ret_sal_vie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
 
-                                If Not IsDBNull(rshorario.Fields("vie_ap2").Value) And Format(DateTime.Parse(rshorario.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("vie_ap2").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Hasta = Format(DateTime.Parse(rshorario.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -619,14 +618,14 @@ Partial Module Module2_3
 
                         Try
                             If num_dia = 6 Then
-                                If Not IsDBNull(rshorario.Fields("sab_ci2").Value) And Format(DateTime.Parse(rshorario.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("sab_ci2").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Desde = Format(DateTime.Parse(rshorario.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rshorario.Fields("ret_sal_sab").Value) And rshorario.Fields("ret_sal_sab").Value.ToString <> "" AndAlso Format(DateTime.Parse(rshorario.Fields("ret_sal_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         Hora_Desde = Format(DateTime.Parse(SumarHoras(rshorario.Fields("sab_ci2").Value.ToString, rshorario.Fields("ret_sal_sab").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
 
-                                If Not IsDBNull(rshorario.Fields("sab_ap2").Value) And Format(DateTime.Parse(rshorario.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("sab_ap2").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Hasta = Format(DateTime.Parse(rshorario.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -659,14 +658,14 @@ Partial Module Module2_3
 
                         Try
                             If num_dia = 7 Then
-                                If Not IsDBNull(rshorario.Fields("dom_ci2").Value) And Format(DateTime.Parse(rshorario.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("dom_ci2").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Desde = Format(DateTime.Parse(rshorario.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rshorario.Fields("ret_sal_dom").Value) And rshorario.Fields("ret_sal_dom").Value.ToString <> "" AndAlso Format(DateTime.Parse(rshorario.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         Hora_Desde = Format(DateTime.Parse(SumarHoras(rshorario.Fields("dom_ci2").Value.ToString, rshorario.Fields("ret_sal_dom").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
 
-                                If Not IsDBNull(rshorario.Fields("dom_ap2").Value) And Format(DateTime.Parse(rshorario.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rshorario.Fields("dom_ap2").Value) AndAlso Format(DateTime.Parse(rshorario.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     Hora_Hasta = Format(DateTime.Parse(rshorario.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -713,9 +712,9 @@ Partial Module Module2_3
             ' fields, lands here and ends with res still False. The record set is closed only if
             ' it is open before being released.
             Err.Clear()
-            rshorario.Filter = ("")
             If Not rshorario Is Nothing Then
                 If rshorario.State > ObjectStateEnum.adStateClosed Then
+                    rshorario.Filter = ("")
                     rshorario.Close()
                 End If
                 rshorario = Nothing
@@ -725,6 +724,8 @@ Partial Module Module2_3
             ' only the function name.
             errors_log(ex.Message, "Servicio Eventos - Module2.3 - Pasada Cierre -  -  Cuenta - " & cuenta_m3 & " num_part - " & num_part_m3)
             errors_log(ex.Message, "Servicio Eventos - Module2.3 - pasada_cierre")
+        Finally
+            If Not rshorario Is Nothing AndAlso rshorario.State > ObjectStateEnum.adStateClosed Then rshorario.Close()
         End Try
 
         ' True is never returned from here, because every True path returns inside the day blocks.

@@ -83,7 +83,7 @@ Partial Module Module2_3
                             If dia_semana = 1 Then 'corresponde al lunes
                                 ' A closing time of 00:00:00 means no closing time is set for the
                                 ' day, and salida is left unchanged.
-                                If Not IsDBNull(rs_3.Fields("lun_ci1").Value) And Format(DateTime.Parse(rs_3.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("lun_ci1").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Parsed and cut back to its time of day, so a stored closing
                                     ' time of 18:00 becomes 18:00:00 on the same fixed date as
                                     ' hoy.
@@ -104,7 +104,7 @@ Partial Module Module2_3
 
                                 ' The opening time is read after the closing time. A zero opening
                                 ' time leaves entrada at its previous value.
-                                If Not IsDBNull(rs_3.Fields("lun_ap1").Value) And Format(DateTime.Parse(rs_3.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("lun_ap1").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     ' Only used to detect schedules that cross midnight.
                                     entrada = Format(DateTime.Parse(rs_3.Fields("lun_ap1").Value.ToString), "HH:mm:ss") 'tomamos la entrada del dia lunes
@@ -172,7 +172,7 @@ Partial Module Module2_3
                                 ' Example: a mar_ci1 of 20:30 gives salida 20:30:00. A stored
                                 ' 00:00:00 leaves salida at whatever it held, normally the
                                 ' 00:00:00 default.
-                                If Not IsDBNull(rs_3.Fields("mar_ci1").Value) And Format(DateTime.Parse(rs_3.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("mar_ci1").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     salida = Format(DateTime.Parse(rs_3.Fields("mar_ci1").Value.ToString), "HH:mm:ss") 'tomamos la salida del dia martes
 
                                     ' The delay is only applied when a closing time was found,
@@ -190,7 +190,7 @@ Partial Module Module2_3
 
                                 ' Opening time for Tuesday's first shift, read the same way as
                                 ' Monday's.
-                                If Not IsDBNull(rs_3.Fields("mar_ap1").Value) And Format(DateTime.Parse(rs_3.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("mar_ap1").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     entrada = Format(DateTime.Parse(rs_3.Fields("mar_ap1").Value.ToString), "HH:mm:ss") 'tomamos la entrada del dia martes
                                 End If
 
@@ -242,7 +242,7 @@ Partial Module Module2_3
                             ' Wednesday, shift 1, on the mie_ columns.
                             If dia_semana = 3 Then 'corresponde al miercoles
                                 ' A null or zero mie_ci1 leaves salida at its 00:00:00 default.
-                                If Not IsDBNull(rs_3.Fields("mie_ci1").Value) And Format(DateTime.Parse(rs_3.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("mie_ci1").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     salida = Format(DateTime.Parse(rs_3.Fields("mie_ci1").Value.ToString), "HH:mm:ss") 'tomamos la salida del dia miercoles
 
                                     ' The same delay column is used again by shift 2 on this day.
@@ -257,7 +257,7 @@ Partial Module Module2_3
 
                                 ' If mie_ap1 is zero while mie_ci1 is set, entrada stays 00:00:00
                                 ' and the shift is treated as a daytime shift ending at salida.
-                                If Not IsDBNull(rs_3.Fields("mie_ap1").Value) And Format(DateTime.Parse(rs_3.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("mie_ap1").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     entrada = Format(DateTime.Parse(rs_3.Fields("mie_ap1").Value.ToString), "HH:mm:ss") 'tomamos la entrada del dia miercoles
                                 End If
 
@@ -309,7 +309,7 @@ Partial Module Module2_3
                                 ' Both sides are compared as "HH:mm:ss" text, so a closing time
                                 ' stored with a date part still counts as unset when its time is
                                 ' midnight.
-                                If Not IsDBNull(rs_3.Fields("jue_ci1").Value) And Format(DateTime.Parse(rs_3.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("jue_ci1").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     salida = Format(DateTime.Parse(rs_3.Fields("jue_ci1").Value.ToString), "HH:mm:ss") 'tomamos la salida del dia jueves
 
                                     ' An empty-string delay is skipped the same way as a null one.
@@ -324,7 +324,7 @@ Partial Module Module2_3
                                 End If
 
                                 ' Opening time for Thursday's first shift.
-                                If Not IsDBNull(rs_3.Fields("jue_ap1").Value) And Format(DateTime.Parse(rs_3.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("jue_ap1").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     entrada = Format(DateTime.Parse(rs_3.Fields("jue_ap1").Value.ToString), "HH:mm:ss") 'tomamos la entrada del dia jueves
                                 End If
 
@@ -375,7 +375,7 @@ Partial Module Module2_3
                             If dia_semana = 5 Then 'corresponde al viernes
                                 ' The closing time is checked before the opening time because the
                                 ' delay is attached to the closing time.
-                                If Not IsDBNull(rs_3.Fields("vie_ci1").Value) And Format(DateTime.Parse(rs_3.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("vie_ci1").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     salida = Format(DateTime.Parse(rs_3.Fields("vie_ci1").Value.ToString), "HH:mm:ss") 'tomamos la salida del dia viernes
 
                                     ' A delay field holding an empty string is treated like a null
@@ -389,7 +389,7 @@ Partial Module Module2_3
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs_3.Fields("vie_ap1").Value) And Format(DateTime.Parse(rs_3.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("vie_ap1").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Opening time for Friday's first shift.
                                     entrada = Format(DateTime.Parse(rs_3.Fields("vie_ap1").Value.ToString), "HH:mm:ss") 'tomamos la entrada del dia viernes
                                 End If
@@ -440,7 +440,7 @@ Partial Module Module2_3
                             ' Saturday, shift 1, on the sab_ columns.
                             If dia_semana = 6 Then 'corresponde al sabado
                                 ' When sab_ci1 is set, its time becomes the closing time below.
-                                If Not IsDBNull(rs_3.Fields("sab_ci1").Value) And Format(DateTime.Parse(rs_3.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("sab_ci1").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     ' Plain closing time, possibly replaced by the delayed time
                                     ' below.
@@ -455,7 +455,7 @@ Partial Module Module2_3
                                 End If
 
                                 ' Opening time for Saturday's first shift.
-                                If Not IsDBNull(rs_3.Fields("sab_ap1").Value) And Format(DateTime.Parse(rs_3.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("sab_ap1").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     entrada = Format(DateTime.Parse(rs_3.Fields("sab_ap1").Value.ToString), "HH:mm:ss") 'tomamos la entrada del dia sabado
                                 End If
 
@@ -503,7 +503,7 @@ Partial Module Module2_3
                             ' Sunday is 7 because of the Monday-first week set at the top.
                             If dia_semana = 7 Then 'corresponde al domingo
                                 ' Sunday's closing time, same rules as the other days.
-                                If Not IsDBNull(rs_3.Fields("dom_ci1").Value) And Format(DateTime.Parse(rs_3.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("dom_ci1").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     salida = Format(DateTime.Parse(rs_3.Fields("dom_ci1").Value.ToString), "HH:mm:ss") 'tomamos la salida del dia Domingo
 
                                     ' ret_sal_dom is Sunday's delay column.
@@ -516,7 +516,7 @@ Partial Module Module2_3
                                 End If
 
                                 ' Opening time for Sunday's first shift.
-                                If Not IsDBNull(rs_3.Fields("dom_ap1").Value) And Format(DateTime.Parse(rs_3.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("dom_ap1").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     entrada = Format(DateTime.Parse(rs_3.Fields("dom_ap1").Value.ToString), "HH:mm:ss") 'tomamos la entrada del dia domingo
                                 End If
 
@@ -577,7 +577,7 @@ Partial Module Module2_3
                             If dia_semana = 1 Then 'corresponde al lunes
                                 ' If lun_ci2 is zero, salida keeps shift 1's Monday value if one
                                 ' was read, and otherwise 00:00:00.
-                                If Not IsDBNull(rs_3.Fields("lun_ci2").Value) And Format(DateTime.Parse(rs_3.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("lun_ci2").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     salida = Format(DateTime.Parse(rs_3.Fields("lun_ci2").Value.ToString), "HH:mm:ss") 'tomamos la salida del dia lunes
                                     ' Shift 2 shares the day's single delay column, ret_sal_lun,
                                     ' with shift 1.
@@ -592,7 +592,7 @@ Partial Module Module2_3
 
                                 ' If lun_ap2 is zero, entrada keeps shift 1's Monday opening time,
                                 ' if any.
-                                If Not IsDBNull(rs_3.Fields("lun_ap2").Value) And Format(DateTime.Parse(rs_3.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("lun_ap2").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     entrada = Format(DateTime.Parse(rs_3.Fields("lun_ap2").Value.ToString), "HH:mm:ss") 'tomamos la entrada del dia lunes
                                 End If
 
@@ -642,7 +642,7 @@ Partial Module Module2_3
                             If dia_semana = 2 Then 'corresponde al martes
                                 ' A zero or null mar_ci2 keeps salida from the Tuesday shift-1
                                 ' block.
-                                If Not IsDBNull(rs_3.Fields("mar_ci2").Value) And Format(DateTime.Parse(rs_3.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("mar_ci2").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     ' Second-shift closing time for Tuesday.
                                     salida = Format(DateTime.Parse(rs_3.Fields("mar_ci2").Value.ToString), "HH:mm:ss") 'tomamos la salida del dia martes
@@ -657,7 +657,7 @@ Partial Module Module2_3
                                 End If
 
                                 ' Opening time for the second Tuesday shift.
-                                If Not IsDBNull(rs_3.Fields("mar_ap2").Value) And Format(DateTime.Parse(rs_3.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("mar_ap2").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     entrada = Format(DateTime.Parse(rs_3.Fields("mar_ap2").Value.ToString), "HH:mm:ss") 'tomamos la entrada del dia martes
                                 End If
 
@@ -702,7 +702,7 @@ Partial Module Module2_3
                             ' Wednesday, shift 2, on the mie_ columns ending in 2.
                             If dia_semana = 3 Then 'corresponde al miercoles
                                 ' Non-zero mie_ci2 sets the closing time.
-                                If Not IsDBNull(rs_3.Fields("mie_ci2").Value) And Format(DateTime.Parse(rs_3.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("mie_ci2").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     salida = Format(DateTime.Parse(rs_3.Fields("mie_ci2").Value.ToString), "HH:mm:ss") 'tomamos la salida del dia miercoles
 
                                     If Not IsDBNull(rs_3.Fields("ret_sal_mie").Value) And rs_3.Fields("ret_sal_mie").Value.ToString <> "" Then
@@ -713,7 +713,7 @@ Partial Module Module2_3
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs_3.Fields("mie_ap2").Value) And Format(DateTime.Parse(rs_3.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("mie_ap2").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Opening time for the second Wednesday shift.
                                     entrada = Format(DateTime.Parse(rs_3.Fields("mie_ap2").Value.ToString), "HH:mm:ss") 'tomamos la entrada del dia miercoles
 
@@ -760,7 +760,7 @@ Partial Module Module2_3
                             ' Thursday, shift 2, on the jue_ columns ending in 2.
                             If dia_semana = 4 Then 'corresponde al jueves
                                 ' Closing time for the second Thursday shift.
-                                If Not IsDBNull(rs_3.Fields("jue_ci2").Value) And Format(DateTime.Parse(rs_3.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("jue_ci2").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     salida = Format(DateTime.Parse(rs_3.Fields("jue_ci2").Value.ToString), "HH:mm:ss") 'tomamos la salida del dia jueves
 
                                     If Not IsDBNull(rs_3.Fields("ret_sal_jue").Value) And rs_3.Fields("ret_sal_jue").Value.ToString <> "" Then
@@ -771,7 +771,7 @@ Partial Module Module2_3
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs_3.Fields("jue_ap2").Value) And Format(DateTime.Parse(rs_3.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("jue_ap2").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Opening time for the second Thursday shift.
                                     entrada = Format(DateTime.Parse(rs_3.Fields("jue_ap2").Value.ToString), "HH:mm:ss") 'tomamos la entrada del dia jueves
                                 End If
@@ -817,7 +817,7 @@ Partial Module Module2_3
 
                                 ' A zero vie_ci2 leaves salida as the Friday shift-1 value or
                                 ' 00:00:00.
-                                If Not IsDBNull(rs_3.Fields("vie_ci2").Value) And Format(DateTime.Parse(rs_3.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("vie_ci2").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     salida = Format(DateTime.Parse(rs_3.Fields("vie_ci2").Value.ToString), "HH:mm:ss") 'tomamos la salida del dia viernes
 
                                     If Not IsDBNull(rs_3.Fields("ret_sal_vie").Value) And rs_3.Fields("ret_sal_vie").Value.ToString <> "" Then
@@ -828,7 +828,7 @@ Partial Module Module2_3
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs_3.Fields("vie_ap2").Value) And Format(DateTime.Parse(rs_3.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("vie_ap2").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Opening time for the second Friday shift.
                                     entrada = Format(DateTime.Parse(rs_3.Fields("vie_ap2").Value.ToString), "HH:mm:ss") 'tomamos la entrada del dia viernes
                                 End If
@@ -873,7 +873,7 @@ Partial Module Module2_3
                             ' Saturday, shift 2, on the sab_ columns ending in 2.
                             If dia_semana = 6 Then 'corresponde al sabado
                                 ' Closing time for the second Saturday shift.
-                                If Not IsDBNull(rs_3.Fields("sab_ci2").Value) And Format(DateTime.Parse(rs_3.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("sab_ci2").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     salida = Format(DateTime.Parse(rs_3.Fields("sab_ci2").Value.ToString), "HH:mm:ss") 'tomamos la salida del dia sabado
 
                                     If Not IsDBNull(rs_3.Fields("ret_sal_sab").Value) And rs_3.Fields("ret_sal_sab").Value.ToString <> "" Then
@@ -884,7 +884,7 @@ Partial Module Module2_3
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs_3.Fields("sab_ap2").Value) And Format(DateTime.Parse(rs_3.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("sab_ap2").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Opening time for the second Saturday shift.
                                     entrada = Format(DateTime.Parse(rs_3.Fields("sab_ap2").Value.ToString), "HH:mm:ss") 'tomamos la entrada del dia sabado
 
@@ -930,7 +930,7 @@ Partial Module Module2_3
                             ' Sunday, shift 2, the last block that can decide the result.
                             If dia_semana = 7 Then 'corresponde al domingo
                                 ' Closing time for the second Sunday shift.
-                                If Not IsDBNull(rs_3.Fields("dom_ci2").Value) And Format(DateTime.Parse(rs_3.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("dom_ci2").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     salida = Format(DateTime.Parse(rs_3.Fields("dom_ci2").Value.ToString), "HH:mm:ss") 'tomamos la salida del dia Domingo
 
@@ -942,7 +942,7 @@ Partial Module Module2_3
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs_3.Fields("dom_ap2").Value) And Format(DateTime.Parse(rs_3.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_3.Fields("dom_ap2").Value) AndAlso Format(DateTime.Parse(rs_3.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Opening time for the second Sunday shift.
                                     entrada = Format(DateTime.Parse(rs_3.Fields("dom_ap2").Value.ToString), "HH:mm:ss") 'tomamos la entrada del dia domingo
                                 End If
@@ -997,11 +997,11 @@ Partial Module Module2_3
         Catch ex As Exception
             ' Outer handler for failures outside the day blocks, such as the query itself failing.
             Err.Clear()
-            rs_3.Filter = ""
             ' The recordset is closed only when it is open: State 0 means closed, so any larger
             ' value means it was opened.
             If Not rs_3 Is Nothing Then
                 If rs_3.State > 0 Then
+                    rs_3.Filter = ""
                     rs_3.Close()
                 End If
                 ' Drops the reference to the recordset.
@@ -1013,6 +1013,8 @@ Partial Module Module2_3
             errors_log(ex.Message, "Servicio Eventos - Module2.3 - Pasada Cierre -  -  Cuenta - " & cuenta_m3 & " num_part - " & num_part_m3)
             ' No result is assigned here, so the function returns the False set at the start.
             errors_log(ex.Message, "Servicio Eventos - Module2.3 - pasada_cierre")
+        Finally
+            If Not rs_3 Is Nothing AndAlso rs_3.State > 0 Then rs_3.Close()
         End Try
 
     End Function

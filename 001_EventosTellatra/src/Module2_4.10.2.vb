@@ -44,7 +44,7 @@ Partial Module Module2_4
                                 ' Midnight is treated the same as "not configured". A closing time
                                 ' of exactly 00:00:00 therefore cannot be expressed, and
                                 ' hora_entrada keeps its previous value.
-                                If Not IsDBNull(rs_pas_cierre.Fields("lun_ci1").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("lun_ci1").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' hora_entrada takes the *_ci1 time for today. It is the value
                                     ' compared against the current time in the final decision.
                                     hora_entrada = Format(DateTime.Parse(rs_pas_cierre.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
@@ -63,7 +63,7 @@ Partial Module Module2_4
                                 ' hora_salida keeps its earlier value, which is midnight on first
                                 ' use. The test on the next line is then false, and only the final
                                 ' check applies.
-                                If Not IsDBNull(rs_pas_cierre.Fields("lun_ap1").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("lun_ap1").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_salida = Format(DateTime.Parse(rs_pas_cierre.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' This branch handles a schedule whose *_ap1 time is later than
@@ -109,7 +109,7 @@ Partial Module Module2_4
                         Try
                             ' Same steps as dia 1, using the mar_* columns and ret_sal_mar.
                             If dia_semana = 2 Then
-                                If Not IsDBNull(rs_pas_cierre.Fields("mar_ci1").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("mar_ci1").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_entrada = Format(DateTime.Parse(rs_pas_cierre.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_pas_cierre.Fields("ret_sal_mar").Value) And rs_pas_cierre.Fields("ret_sal_mar").Value.ToString <> "" Then
                                         Format(DateTime.Parse(rs_pas_cierre.Fields("ret_sal_mar").Value.ToString), "HH:mm:ss")
@@ -118,7 +118,7 @@ Partial Module Module2_4
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_pas_cierre.Fields("mar_ap1").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("mar_ap1").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_salida = Format(DateTime.Parse(rs_pas_cierre.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 If hora_salida > hora_entrada Then
@@ -143,7 +143,7 @@ Partial Module Module2_4
                         Try
                             ' Same steps as dia 1, using the mie_* columns and ret_sal_mie.
                             If dia_semana = 3 Then
-                                If Not IsDBNull(rs_pas_cierre.Fields("mie_ci1").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("mie_ci1").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_entrada = Format(DateTime.Parse(rs_pas_cierre.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_pas_cierre.Fields("ret_sal_mie").Value) And rs_pas_cierre.Fields("ret_sal_mie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_pas_cierre.Fields("ret_sal_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -151,7 +151,7 @@ Partial Module Module2_4
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_pas_cierre.Fields("mie_ap1").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("mie_ap1").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_salida = Format(DateTime.Parse(rs_pas_cierre.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 If hora_salida > hora_entrada Then
@@ -176,7 +176,7 @@ Partial Module Module2_4
                         Try
                             ' Same steps as dia 1, using the jue_* columns and ret_sal_jue.
                             If dia_semana = 4 Then
-                                If Not IsDBNull(rs_pas_cierre.Fields("jue_ci1").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("jue_ci1").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_entrada = Format(DateTime.Parse(rs_pas_cierre.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_pas_cierre.Fields("ret_sal_jue").Value) And rs_pas_cierre.Fields("ret_sal_jue").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_pas_cierre.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -184,7 +184,7 @@ Partial Module Module2_4
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_pas_cierre.Fields("jue_ap1").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("jue_ap1").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_salida = Format(DateTime.Parse(rs_pas_cierre.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 If hora_salida > hora_entrada Then
@@ -209,7 +209,7 @@ Partial Module Module2_4
                         Try
                             ' Same steps as dia 1, using the vie_* columns and ret_sal_vie.
                             If dia_semana = 5 Then
-                                If Not IsDBNull(rs_pas_cierre.Fields("vie_ci1").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("vie_ci1").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_entrada = Format(DateTime.Parse(rs_pas_cierre.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_pas_cierre.Fields("ret_sal_vie").Value) And rs_pas_cierre.Fields("ret_sal_vie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_pas_cierre.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -217,7 +217,7 @@ Partial Module Module2_4
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_pas_cierre.Fields("vie_ap1").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("vie_ap1").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_salida = Format(DateTime.Parse(rs_pas_cierre.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 If hora_salida > hora_entrada Then
@@ -242,7 +242,7 @@ Partial Module Module2_4
                         Try
                             ' Same steps as dia 1, using the sab_* columns and ret_sal_sab.
                             If dia_semana = 6 Then
-                                If Not IsDBNull(rs_pas_cierre.Fields("sab_ci1").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("sab_ci1").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_entrada = Format(DateTime.Parse(rs_pas_cierre.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_pas_cierre.Fields("ret_sal_sab").Value) And rs_pas_cierre.Fields("ret_sal_sab").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_pas_cierre.Fields("ret_sal_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -250,7 +250,7 @@ Partial Module Module2_4
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_pas_cierre.Fields("sab_ap1").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("sab_ap1").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_salida = Format(DateTime.Parse(rs_pas_cierre.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 If hora_salida > hora_entrada Then
@@ -275,7 +275,7 @@ Partial Module Module2_4
                         Try
                             ' Same steps as dia 1, using the dom_* columns and ret_sal_dom.
                             If dia_semana = 7 Then
-                                If Not IsDBNull(rs_pas_cierre.Fields("dom_ci1").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("dom_ci1").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_entrada = Format(DateTime.Parse(rs_pas_cierre.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_pas_cierre.Fields("ret_sal_dom").Value) And rs_pas_cierre.Fields("ret_sal_dom").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_pas_cierre.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -283,7 +283,7 @@ Partial Module Module2_4
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_pas_cierre.Fields("dom_ap1").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("dom_ap1").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_salida = Format(DateTime.Parse(rs_pas_cierre.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 If hora_salida > hora_entrada Then
@@ -317,7 +317,7 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                                 ' hora_entrada and hora_salida are not reset between shifts. A
                                 ' null or midnight *_ci2 leaves the shift-1 closing time, or
                                 ' midnight, in hora_entrada.
-                                If Not IsDBNull(rs_pas_cierre.Fields("lun_ci2").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("lun_ci2").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_entrada = Format(DateTime.Parse(rs_pas_cierre.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                     ' Shift 2 applies the same per-weekday ret_sal_* delay as
                                     ' shift 1.
@@ -329,7 +329,7 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                                 End If
                                 ' If lun_ap2 is null or midnight, hora_salida still holds whatever
                                 ' shift 1 stored.
-                                If Not IsDBNull(rs_pas_cierre.Fields("lun_ap2").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("lun_ap2").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_salida = Format(DateTime.Parse(rs_pas_cierre.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 If hora_salida > hora_entrada Then
@@ -361,7 +361,7 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                         Try
                             ' Same steps as shift-2 dia 1, using mar_ci2, mar_ap2 and ret_sal_mar.
                             If dia_semana = 2 Then
-                                If Not IsDBNull(rs_pas_cierre.Fields("mar_ci2").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("mar_ci2").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_entrada = Format(DateTime.Parse(rs_pas_cierre.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_pas_cierre.Fields("ret_sal_mar").Value) And rs_pas_cierre.Fields("ret_sal_mar").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_pas_cierre.Fields("ret_sal_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -369,7 +369,7 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_pas_cierre.Fields("mar_ap2").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("mar_ap2").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_salida = Format(DateTime.Parse(rs_pas_cierre.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 If hora_salida > hora_entrada Then
@@ -394,7 +394,7 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                         Try
                             ' Same steps as shift-2 dia 1, using mie_ci2, mie_ap2 and ret_sal_mie.
                             If dia_semana = 3 Then
-                                If Not IsDBNull(rs_pas_cierre.Fields("mie_ci2").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("mie_ci2").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_entrada = Format(DateTime.Parse(rs_pas_cierre.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_pas_cierre.Fields("ret_sal_mie").Value) And rs_pas_cierre.Fields("ret_sal_mie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_pas_cierre.Fields("ret_sal_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -402,7 +402,7 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_pas_cierre.Fields("mie_ap2").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("mie_ap2").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_salida = Format(DateTime.Parse(rs_pas_cierre.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 If hora_salida > hora_entrada Then
@@ -427,7 +427,7 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                         Try
                             ' Same steps as shift-2 dia 1, using jue_ci2, jue_ap2 and ret_sal_jue.
                             If dia_semana = 4 Then
-                                If Not IsDBNull(rs_pas_cierre.Fields("jue_ci2").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("jue_ci2").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_entrada = Format(DateTime.Parse(rs_pas_cierre.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_pas_cierre.Fields("ret_sal_jue").Value) And rs_pas_cierre.Fields("ret_sal_jue").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_pas_cierre.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -435,7 +435,7 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_pas_cierre.Fields("jue_ap2").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("jue_ap2").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_salida = Format(DateTime.Parse(rs_pas_cierre.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 If hora_salida > hora_entrada Then
@@ -460,7 +460,7 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                         Try
                             ' Same steps as shift-2 dia 1, using vie_ci2, vie_ap2 and ret_sal_vie.
                             If dia_semana = 5 Then
-                                If Not IsDBNull(rs_pas_cierre.Fields("vie_ci2").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("vie_ci2").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_entrada = Format(DateTime.Parse(rs_pas_cierre.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_pas_cierre.Fields("ret_sal_vie").Value) And rs_pas_cierre.Fields("ret_sal_vie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_pas_cierre.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -468,7 +468,7 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_pas_cierre.Fields("vie_ap2").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("vie_ap2").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_salida = Format(DateTime.Parse(rs_pas_cierre.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 If hora_salida > hora_entrada Then
@@ -493,7 +493,7 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                         Try
                             ' Same steps as shift-2 dia 1, using sab_ci2, sab_ap2 and ret_sal_sab.
                             If dia_semana = 6 Then
-                                If Not IsDBNull(rs_pas_cierre.Fields("sab_ci2").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("sab_ci2").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_entrada = Format(DateTime.Parse(rs_pas_cierre.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_pas_cierre.Fields("ret_sal_sab").Value) And rs_pas_cierre.Fields("ret_sal_sab").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_pas_cierre.Fields("ret_sal_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -501,7 +501,7 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_pas_cierre.Fields("sab_ap2").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("sab_ap2").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_salida = Format(DateTime.Parse(rs_pas_cierre.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 If hora_salida > hora_entrada Then
@@ -526,7 +526,7 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                         Try
                             ' Same steps as shift-2 dia 1, using dom_ci2, dom_ap2 and ret_sal_dom.
                             If dia_semana = 7 Then
-                                If Not IsDBNull(rs_pas_cierre.Fields("dom_ci2").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("dom_ci2").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_entrada = Format(DateTime.Parse(rs_pas_cierre.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_pas_cierre.Fields("ret_sal_dom").Value) And rs_pas_cierre.Fields("ret_sal_dom").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_pas_cierre.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -534,7 +534,7 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_pas_cierre.Fields("dom_ap2").Value) And Format(DateTime.Parse(rs_pas_cierre.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_pas_cierre.Fields("dom_ap2").Value) AndAlso Format(DateTime.Parse(rs_pas_cierre.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_salida = Format(DateTime.Parse(rs_pas_cierre.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 If hora_salida > hora_entrada Then
@@ -568,11 +568,11 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
             ' Handles failures outside the per-day blocks, such as the query itself or a missing
             ' activo column. The result stays False.
             Err.Clear()
-            ' The filter is cleared before the state check, and the recordset is closed only if it
-            ' is still open, because the failure may have happened before or after Open succeeded.
-            rs_pas_cierre.Filter = ("")
+            ' The filter is cleared and the recordset closed only if it is still open, because the
+            ' failure may have happened before or after Open succeeded.
             If Not rs_pas_cierre Is Nothing Then
                 If rs_pas_cierre.State > 0 Then
+                    rs_pas_cierre.Filter = ("")
                     rs_pas_cierre.Close()
                 End If
                 rs_pas_cierre = Nothing
@@ -582,8 +582,10 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
             errors_log(ex.Message, "Servicio Eventos - Module2.4 - Pasada Cierre -  -  Cuenta - " & cuenta_m4 & " num_part - " & num_part_m4)
             errors_log(ex.Message, "Servicio Eventos - Module2.4 - pasada_cierre")
         End Try
-' Common exit for every decision made inside a shift. Jumps here bypass the closing False.
+' Common exit for every decision made inside a shift. Jumps here bypass the closing False, and
+' are the only way here with the recordset still open.
 Salida2:
+        If Not rs_pas_cierre Is Nothing AndAlso rs_pas_cierre.State > 0 Then rs_pas_cierre.Close()
     End Function
 
 End Module

@@ -71,10 +71,9 @@ Partial Module Module2_5
                             If dia_semana = 1 Then
 
                                 ' Midnight stands for "not set". A closing time of 00:00:00 is
-                                ' skipped and fecha1_fin keeps its earlier value. And evaluates
-                                ' both sides, so a null closing time still reaches Date.Parse, and
-                                ' this day's block then ends in the Catch below.
-                                If Not IsDBNull(rs2.Fields("lun_ci1").Value) And Format(Date.Parse(rs2.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                ' skipped and fecha1_fin keeps its earlier value. AndAlso keeps a
+                                ' null closing time away from Date.Parse, so it is skipped too.
+                                If Not IsDBNull(rs2.Fields("lun_ci1").Value) AndAlso Format(Date.Parse(rs2.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' The field is read as text and re-read as HH:mm:ss. Any date
                                     ' stored with the time is dropped, so the value compares with
                                     ' fecha_actual as a time of day only.
@@ -94,9 +93,8 @@ Partial Module Module2_5
                                 End If
 
                                 ' Same zero rule for the opening time. A zero opening time leaves
-                                ' fecha1_inicio at its earlier value, and a null one ends in the
-                                ' Catch.
-                                If Not IsDBNull(rs2.Fields("lun_ap1").Value) And Format(Date.Parse(rs2.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                ' fecha1_inicio at its earlier value, and so does a null one.
+                                If Not IsDBNull(rs2.Fields("lun_ap1").Value) AndAlso Format(Date.Parse(rs2.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_inicio = CDate(Format(Date.Parse(rs2.Fields("lun_ap1").Value.ToString), "HH:mm:ss"))
                                 End If
 
@@ -156,8 +154,8 @@ Partial Module Module2_5
 
                             End If
                         Catch Ex As Exception
-                            ' Any parse failure in Monday's slot-1 fields lands here, such as a
-                            ' null or unreadable opening or closing time. It is logged, slot 1
+                            ' Any parse failure in Monday's slot-1 fields lands here, such as an
+                            ' unreadable opening or closing time. It is logged, slot 1
                             ' gives no answer, and the slot-2 check still runs.
                             Err.Clear()
                             errors_log(Ex.Message, "Servicio Eventos - Module2.5 - Pasada Cierre - Activo 1 -  Dia 1 -  Cuenta - " & cuenta_m5 & " num_part - " & num_part_m5)
@@ -171,7 +169,7 @@ Partial Module Module2_5
                             ' same effect as the single condition on the other days.
                             If dia_semana = 2 Then
 
-                                If Not IsDBNull(rs2.Fields("mar_ci1").Value) And Format(Date.Parse(rs2.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("mar_ci1").Value) AndAlso Format(Date.Parse(rs2.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_fin = CDate(Format(Date.Parse(rs2.Fields("mar_ci1").Value.ToString), "HH:mm:ss"))
 
                                     If Not IsDBNull(rs2.Fields("ret_sal_mar").Value) And rs2.Fields("ret_sal_mar").Value.ToString <> "" Then
@@ -184,7 +182,7 @@ Partial Module Module2_5
                                 End If
 
 
-                                If Not IsDBNull(rs2.Fields("mar_ap1").Value) And Format(Date.Parse(rs2.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("mar_ap1").Value) AndAlso Format(Date.Parse(rs2.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_inicio = CDate(Format(Date.Parse(rs2.Fields("mar_ap1").Value.ToString), "HH:mm:ss"))
                                 End If
 
@@ -237,7 +235,7 @@ Partial Module Module2_5
                             If dia_semana = 3 Then
 
 
-                                If Not IsDBNull(rs2.Fields("mie_ci1").Value) And Format(Date.Parse(rs2.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("mie_ci1").Value) AndAlso Format(Date.Parse(rs2.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_fin = CDate(Format(Date.Parse(rs2.Fields("mie_ci1").Value.ToString), "HH:mm:ss"))
 
                                     If Not IsDBNull(rs2.Fields("ret_sal_mie").Value) And rs2.Fields("ret_sal_mie").Value.ToString <> "" AndAlso Format(Date.Parse(rs2.Fields("ret_sal_mie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -245,7 +243,7 @@ Partial Module Module2_5
 
                                     End If
                                 End If
-                                If Not IsDBNull(rs2.Fields("mie_ap1").Value) And Format(Date.Parse(rs2.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("mie_ap1").Value) AndAlso Format(Date.Parse(rs2.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_inicio = CDate(Format(Date.Parse(rs2.Fields("mie_ap1").Value.ToString), "HH:mm:ss"))
                                 End If
 
@@ -297,7 +295,7 @@ Partial Module Module2_5
                             If dia_semana = 4 Then
 
 
-                                If Not IsDBNull(rs2.Fields("jue_ci1").Value) And Format(Date.Parse(rs2.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("jue_ci1").Value) AndAlso Format(Date.Parse(rs2.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_fin = CDate(Format(Date.Parse(rs2.Fields("jue_ci1").Value.ToString), "HH:mm:ss"))
 
                                     If Not IsDBNull(rs2.Fields("ret_sal_jue").Value) And rs2.Fields("ret_sal_jue").Value.ToString <> "" AndAlso Format(Date.Parse(rs2.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -305,7 +303,7 @@ Partial Module Module2_5
 
                                     End If
                                 End If
-                                If Not IsDBNull(rs2.Fields("jue_ap1").Value) And Format(Date.Parse(rs2.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("jue_ap1").Value) AndAlso Format(Date.Parse(rs2.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_inicio = CDate(Format(Date.Parse(rs2.Fields("jue_ap1").Value.ToString), "HH:mm:ss"))
                                 End If
 
@@ -355,7 +353,7 @@ Partial Module Module2_5
                             If dia_semana = 5 Then
 
 
-                                If Not IsDBNull(rs2.Fields("vie_ci1").Value) And Format(Date.Parse(rs2.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("vie_ci1").Value) AndAlso Format(Date.Parse(rs2.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_fin = CDate(Format(Date.Parse(rs2.Fields("vie_ci1").Value.ToString), "HH:mm:ss"))
 
                                     If Not IsDBNull(rs2.Fields("ret_sal_vie").Value) And rs2.Fields("ret_sal_vie").Value.ToString <> "" AndAlso Format(Date.Parse(rs2.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -363,7 +361,7 @@ Partial Module Module2_5
 
                                     End If
                                 End If
-                                If Not IsDBNull(rs2.Fields("vie_ap1").Value) And Format(Date.Parse(rs2.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("vie_ap1").Value) AndAlso Format(Date.Parse(rs2.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_inicio = CDate(Format(Date.Parse(rs2.Fields("vie_ap1").Value.ToString), "HH:mm:ss"))
                                 End If
 
@@ -415,7 +413,7 @@ Partial Module Module2_5
                             If dia_semana = 6 Then
 
 
-                                If Not IsDBNull(rs2.Fields("sab_ci1").Value) And Format(Date.Parse(rs2.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("sab_ci1").Value) AndAlso Format(Date.Parse(rs2.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_fin = CDate(Format(Date.Parse(rs2.Fields("sab_ci1").Value.ToString), "HH:mm:ss"))
 
                                     If Not IsDBNull(rs2.Fields("ret_sal_sab").Value) And rs2.Fields("ret_sal_sab").Value.ToString <> "" AndAlso Format(Date.Parse(rs2.Fields("ret_sal_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -423,7 +421,7 @@ Partial Module Module2_5
 
                                     End If
                                 End If
-                                If Not IsDBNull(rs2.Fields("sab_ap1").Value) And Format(Date.Parse(rs2.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("sab_ap1").Value) AndAlso Format(Date.Parse(rs2.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_inicio = CDate(Format(Date.Parse(rs2.Fields("sab_ap1").Value.ToString), "HH:mm:ss"))
                                 End If
 
@@ -474,7 +472,7 @@ Partial Module Module2_5
                             If dia_semana = 7 Then
 
 
-                                If Not IsDBNull(rs2.Fields("dom_ci1").Value) And Format(Date.Parse(rs2.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("dom_ci1").Value) AndAlso Format(Date.Parse(rs2.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_fin = CDate(Format(Date.Parse(rs2.Fields("dom_ci1").Value.ToString), "HH:mm:ss"))
 
                                     If Not IsDBNull(rs2.Fields("ret_sal_dom").Value) And rs2.Fields("ret_sal_dom").Value.ToString <> "" AndAlso Format(Date.Parse(rs2.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -482,7 +480,7 @@ Partial Module Module2_5
 
                                     End If
                                 End If
-                                If Not IsDBNull(rs2.Fields("dom_ap1").Value) And Format(Date.Parse(rs2.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("dom_ap1").Value) AndAlso Format(Date.Parse(rs2.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_inicio = CDate(Format(Date.Parse(rs2.Fields("dom_ap1").Value.ToString), "HH:mm:ss"))
                                 End If
 
@@ -549,7 +547,7 @@ Partial Module Module2_5
                                 ' Slot 2 has its own closing and opening fields but reuses the
                                 ' day's delay, ret_sal_lun. A zero slot-2 time leaves slot 1's
                                 ' value for today in place.
-                                If Not IsDBNull(rs2.Fields("lun_ci2").Value) And Format(Date.Parse(rs2.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("lun_ci2").Value) AndAlso Format(Date.Parse(rs2.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_fin = CDate(Format(Date.Parse(rs2.Fields("lun_ci2").Value.ToString), "HH:mm:ss"))
 
                                     If Not IsDBNull(rs2.Fields("ret_sal_lun").Value) And rs2.Fields("ret_sal_lun").Value.ToString <> "" AndAlso Format(Date.Parse(rs2.Fields("ret_sal_lun").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -557,7 +555,7 @@ Partial Module Module2_5
 
                                     End If
                                 End If
-                                If Not IsDBNull(rs2.Fields("lun_ap2").Value) And Format(Date.Parse(rs2.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("lun_ap2").Value) AndAlso Format(Date.Parse(rs2.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_inicio = CDate(Format(Date.Parse(rs2.Fields("lun_ap2").Value.ToString), "HH:mm:ss"))
                                 End If
 
@@ -616,7 +614,7 @@ Partial Module Module2_5
 
                                 ' Tuesday's slot 2 follows the same steps with mar_ci2, mar_ap2
                                 ' and the shared ret_sal_mar.
-                                If Not IsDBNull(rs2.Fields("mar_ci2").Value) And Format(Date.Parse(rs2.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("mar_ci2").Value) AndAlso Format(Date.Parse(rs2.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_fin = CDate(Format(Date.Parse(rs2.Fields("mar_ci2").Value.ToString), "HH:mm:ss"))
 
                                     If Not IsDBNull(rs2.Fields("ret_sal_mar").Value) And rs2.Fields("ret_sal_mar").Value.ToString <> "" AndAlso Format(Date.Parse(rs2.Fields("ret_sal_mar").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -624,7 +622,7 @@ Partial Module Module2_5
 
                                     End If
                                 End If
-                                If Not IsDBNull(rs2.Fields("mar_ap2").Value) And Format(Date.Parse(rs2.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("mar_ap2").Value) AndAlso Format(Date.Parse(rs2.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_inicio = CDate(Format(Date.Parse(rs2.Fields("mar_ap2").Value.ToString), "HH:mm:ss"))
                                 End If
 
@@ -676,7 +674,7 @@ Partial Module Module2_5
 
                                 ' Wednesday's slot 2 follows the same steps with mie_ci2, mie_ap2
                                 ' and the shared ret_sal_mie.
-                                If Not IsDBNull(rs2.Fields("mie_ci2").Value) And Format(Date.Parse(rs2.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("mie_ci2").Value) AndAlso Format(Date.Parse(rs2.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_fin = CDate(Format(Date.Parse(rs2.Fields("mie_ci2").Value.ToString), "HH:mm:ss"))
 
                                     If Not IsDBNull(rs2.Fields("ret_sal_mie").Value) And rs2.Fields("ret_sal_mie").Value.ToString <> "" AndAlso Format(Date.Parse(rs2.Fields("ret_sal_mie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -684,7 +682,7 @@ Partial Module Module2_5
 
                                     End If
                                 End If
-                                If Not IsDBNull(rs2.Fields("mie_ap2").Value) And Format(Date.Parse(rs2.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("mie_ap2").Value) AndAlso Format(Date.Parse(rs2.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_inicio = CDate(Format(Date.Parse(rs2.Fields("mie_ap2").Value.ToString), "HH:mm:ss"))
                                 End If
 
@@ -736,7 +734,7 @@ Partial Module Module2_5
 
                                 ' Thursday's slot 2 follows the same steps with jue_ci2, jue_ap2
                                 ' and the shared ret_sal_jue.
-                                If Not IsDBNull(rs2.Fields("jue_ci2").Value) And Format(Date.Parse(rs2.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("jue_ci2").Value) AndAlso Format(Date.Parse(rs2.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_fin = CDate(Format(Date.Parse(rs2.Fields("jue_ci2").Value.ToString), "HH:mm:ss"))
 
                                     If Not IsDBNull(rs2.Fields("ret_sal_jue").Value) And rs2.Fields("ret_sal_jue").Value.ToString <> "" AndAlso Format(Date.Parse(rs2.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -744,7 +742,7 @@ Partial Module Module2_5
 
                                     End If
                                 End If
-                                If Not IsDBNull(rs2.Fields("jue_ap2").Value) And Format(Date.Parse(rs2.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("jue_ap2").Value) AndAlso Format(Date.Parse(rs2.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_inicio = CDate(Format(Date.Parse(rs2.Fields("jue_ap2").Value.ToString), "HH:mm:ss"))
                                 End If
 
@@ -797,7 +795,7 @@ Partial Module Module2_5
 
                                 ' Friday's slot 2 follows the same steps with vie_ci2, vie_ap2 and
                                 ' the shared ret_sal_vie.
-                                If Not IsDBNull(rs2.Fields("vie_ci2").Value) And Format(Date.Parse(rs2.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("vie_ci2").Value) AndAlso Format(Date.Parse(rs2.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_fin = CDate(Format(Date.Parse(rs2.Fields("vie_ci2").Value.ToString), "HH:mm:ss"))
 
                                     If Not IsDBNull(rs2.Fields("ret_sal_vie").Value) And rs2.Fields("ret_sal_vie").Value.ToString <> "" AndAlso Format(Date.Parse(rs2.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -805,7 +803,7 @@ Partial Module Module2_5
 
                                     End If
                                 End If
-                                If Not IsDBNull(rs2.Fields("vie_ap2").Value) And Format(Date.Parse(rs2.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("vie_ap2").Value) AndAlso Format(Date.Parse(rs2.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_inicio = CDate(Format(Date.Parse(rs2.Fields("vie_ap2").Value.ToString), "HH:mm:ss"))
                                 End If
 
@@ -858,7 +856,7 @@ Partial Module Module2_5
 
                                 ' Saturday's slot 2 follows the same steps with sab_ci2, sab_ap2
                                 ' and the shared ret_sal_sab.
-                                If Not IsDBNull(rs2.Fields("sab_ci2").Value) And Format(Date.Parse(rs2.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("sab_ci2").Value) AndAlso Format(Date.Parse(rs2.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_fin = CDate(Format(Date.Parse(rs2.Fields("sab_ci2").Value.ToString), "HH:mm:ss"))
 
                                     If Not IsDBNull(rs2.Fields("ret_sal_sab").Value) And rs2.Fields("ret_sal_sab").Value.ToString <> "" AndAlso Format(Date.Parse(rs2.Fields("ret_sal_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -866,7 +864,7 @@ Partial Module Module2_5
 
                                     End If
                                 End If
-                                If Not IsDBNull(rs2.Fields("sab_ap2").Value) And Format(Date.Parse(rs2.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("sab_ap2").Value) AndAlso Format(Date.Parse(rs2.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_inicio = CDate(Format(Date.Parse(rs2.Fields("sab_ap2").Value.ToString), "HH:mm:ss"))
                                 End If
 
@@ -917,7 +915,7 @@ Partial Module Module2_5
 
                                 ' Sunday's slot 2 follows the same steps with dom_ci2, dom_ap2 and
                                 ' the shared ret_sal_dom.
-                                If Not IsDBNull(rs2.Fields("dom_ci2").Value) And Format(Date.Parse(rs2.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("dom_ci2").Value) AndAlso Format(Date.Parse(rs2.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_fin = CDate(Format(Date.Parse(rs2.Fields("dom_ci2").Value.ToString), "HH:mm:ss"))
 
                                     If Not IsDBNull(rs2.Fields("ret_sal_dom").Value) And rs2.Fields("ret_sal_dom").Value.ToString <> "" AndAlso Format(Date.Parse(rs2.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -925,7 +923,7 @@ Partial Module Module2_5
 
                                     End If
                                 End If
-                                If Not IsDBNull(rs2.Fields("dom_ap2").Value) And Format(Date.Parse(rs2.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs2.Fields("dom_ap2").Value) AndAlso Format(Date.Parse(rs2.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fecha1_inicio = CDate(Format(Date.Parse(rs2.Fields("dom_ap2").Value.ToString), "HH:mm:ss"))
                                 End If
 
@@ -994,14 +992,18 @@ Partial Module Module2_5
             ' returns False. The error is logged twice, once with the account and partition and
             ' once with only the function name.
             Err.Clear()
-            rs2.Filter = ""
             If Not rs2 Is Nothing Then
-                If rs2.State > 0 Then rs2.Close()
+                If rs2.State > 0 Then
+                    rs2.Filter = ""
+                    rs2.Close()
+                End If
                 rs2 = Nothing
             End If
             errors_log(Ex.Message, "Servicio Eventos - Module2.5 - Pasada Cierre -  -  Cuenta - " & cuenta_m5 & " num_part - " & num_part_m5)
             errors_log(Ex.Message, "Servicio Eventos - Module2.5 - pasada_cierre")
 
+        Finally
+            If Not rs2 Is Nothing AndAlso rs2.State > 0 Then rs2.Close()
         End Try
 
     End Function

@@ -66,7 +66,7 @@ Partial Module Module2_5
                                 ' A closing time stored as midnight counts as not configured, and
                                 ' hora_inicial then keeps its earlier value. Comparing formatted
                                 ' strings ignores any date part the column carries.
-                                If Not IsDBNull(Sql.Fields("lun_ci1").Value) And (Format(Date.Parse(Sql.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("lun_ci1").Value) AndAlso (Format(Date.Parse(Sql.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     ' Monday's shift 1 closing time, reduced to time of day. This
                                     ' is the value the checks below use when no tolerance applies.
                                     hora_inicial = Format(Date.Parse(Sql.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
@@ -87,7 +87,7 @@ Partial Module Module2_5
                                 ' Opening time for shift 1. When it is null or midnight, hora
                                 ' keeps its previous value, which here is still Date's default
                                 ' midnight.
-                                If Not IsDBNull(Sql.Fields("lun_ap1").Value) And (Format(Date.Parse(Sql.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("lun_ap1").Value) AndAlso (Format(Date.Parse(Sql.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hora = Format(Date.Parse(Sql.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -157,7 +157,7 @@ Partial Module Module2_5
                             ' is repeated verbatim in all fourteen day blocks, so a rule change
                             ' must be made in each of them.
                             If DiaSemana = 2 Then
-                                If Not IsDBNull(Sql.Fields("mar_ci1").Value) And (Format(Date.Parse(Sql.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("mar_ci1").Value) AndAlso (Format(Date.Parse(Sql.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     ' For example, mar_ci1 stored as 21:00 gives hora_inicial
                                     ' 21:00:00 until a tolerance replaces it.
                                     hora_inicial = Format(Date.Parse(Sql.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
@@ -171,7 +171,7 @@ Partial Module Module2_5
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(Sql.Fields("mar_ap1").Value) And (Format(Date.Parse(Sql.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("mar_ap1").Value) AndAlso (Format(Date.Parse(Sql.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     ' If mar_ap1 is null or midnight, hora stays at midnight. The
                                     ' comparison below is then false, and the closing check alone
                                     ' decides.
@@ -222,7 +222,7 @@ Partial Module Module2_5
                             ' tolerance.
                             If DiaSemana = 3 Then
 
-                                If Not IsDBNull(Sql.Fields("mie_ci1").Value) And (Format(Date.Parse(Sql.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("mie_ci1").Value) AndAlso (Format(Date.Parse(Sql.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hora_inicial = Format(Date.Parse(Sql.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                     ' In Visual Basic, And and AndAlso share one precedence level
                                     ' and evaluate left to right. The parse of ret_sal_mie
@@ -232,7 +232,7 @@ Partial Module Module2_5
                                         hora_inicial = Format(Date.Parse(SumarHoras(Sql.Fields("mie_ci1").Value.ToString, Sql.Fields("ret_sal_mie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(Sql.Fields("mie_ap1").Value) And (Format(Date.Parse(Sql.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("mie_ap1").Value) AndAlso (Format(Date.Parse(Sql.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     ' The opening time from mie_ap1 replaces hora only when it is
                                     ' set and not midnight.
                                     hora = Format(Date.Parse(Sql.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
@@ -281,7 +281,7 @@ Partial Module Module2_5
                             ' Thursday, DiaSemana 4, using the jue_ columns.
                             If DiaSemana = 4 Then
 
-                                If Not IsDBNull(Sql.Fields("jue_ci1").Value) And (Format(Date.Parse(Sql.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("jue_ci1").Value) AndAlso (Format(Date.Parse(Sql.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
 
                                     hora_inicial = Format(Date.Parse(Sql.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
 
@@ -291,7 +291,7 @@ Partial Module Module2_5
                                         hora_inicial = Format(Date.Parse(SumarHoras(Sql.Fields("jue_ci1").Value.ToString, Sql.Fields("ret_sal_jue").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(Sql.Fields("jue_ap1").Value) And (Format(Date.Parse(Sql.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("jue_ap1").Value) AndAlso (Format(Date.Parse(Sql.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     ' The opening time is taken from jue_ap1 under the same null
                                     ' and midnight rules as the closing time.
                                     hora = Format(Date.Parse(Sql.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
@@ -338,7 +338,7 @@ Partial Module Module2_5
                             ' Friday, DiaSemana 5, using the vie_ columns.
                             If DiaSemana = 5 Then
 
-                                If Not IsDBNull(Sql.Fields("vie_ci1").Value) And (Format(Date.Parse(Sql.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("vie_ci1").Value) AndAlso (Format(Date.Parse(Sql.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
 
                                     hora_inicial = Format(Date.Parse(Sql.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
 
@@ -349,7 +349,7 @@ Partial Module Module2_5
                                     End If
                                 End If
 
-                                If Not IsDBNull(Sql.Fields("vie_ap1").Value) And (Format(Date.Parse(Sql.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("vie_ap1").Value) AndAlso (Format(Date.Parse(Sql.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     ' If vie_ap1 is unset, hora keeps midnight, so a Friday
                                     ' closure with no opening behaves as a window to the end of
                                     ' the day.
@@ -398,7 +398,7 @@ Partial Module Module2_5
                             ' Saturday, DiaSemana 6, using the sab_ columns.
                             If DiaSemana = 6 Then
 
-                                If Not IsDBNull(Sql.Fields("sab_ci1").Value) And (Format(Date.Parse(Sql.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("sab_ci1").Value) AndAlso (Format(Date.Parse(Sql.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
 
                                     hora_inicial = Format(Date.Parse(Sql.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
 
@@ -408,7 +408,7 @@ Partial Module Module2_5
                                         hora_inicial = Format(Date.Parse(SumarHoras(Sql.Fields("sab_ci1").Value.ToString, Sql.Fields("ret_sal_sab").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(Sql.Fields("sab_ap1").Value) And (Format(Date.Parse(Sql.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("sab_ap1").Value) AndAlso (Format(Date.Parse(Sql.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     ' The opening time from sab_ap1 is reduced to time of day like
                                     ' the closing time.
                                     hora = Format(Date.Parse(Sql.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
@@ -455,7 +455,7 @@ Partial Module Module2_5
                             ' 1 block.
                             If DiaSemana = 7 Then
 
-                                If Not IsDBNull(Sql.Fields("dom_ci1").Value) And (Format(Date.Parse(Sql.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("dom_ci1").Value) AndAlso (Format(Date.Parse(Sql.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hora_inicial = Format(Date.Parse(Sql.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
 
                                     ' The ret_sal_dom tolerance applies to both Sunday shifts.
@@ -464,7 +464,7 @@ Partial Module Module2_5
                                     End If
                                 End If
 
-                                If Not IsDBNull(Sql.Fields("dom_ap1").Value) And (Format(Date.Parse(Sql.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("dom_ap1").Value) AndAlso (Format(Date.Parse(Sql.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     ' A dom_ap1 of midnight counts as no opening time, like every
                                     ' other time column.
                                     hora = Format(Date.Parse(Sql.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
@@ -523,7 +523,7 @@ Partial Module Module2_5
                             ' midnight leaves hora_inicial or hora holding the shift 1 value set
                             ' earlier today.
                             If DiaSemana = 1 Then
-                                If Not IsDBNull(Sql.Fields("lun_ci2").Value) And (Format(Date.Parse(Sql.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("lun_ci2").Value) AndAlso (Format(Date.Parse(Sql.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hora_inicial = Format(Date.Parse(Sql.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                     ' The same ret_sal_lun tolerance used by Monday's shift 1 is
                                     ' applied here.
@@ -531,7 +531,7 @@ Partial Module Module2_5
                                         hora_inicial = Format(Date.Parse(SumarHoras(Sql.Fields("lun_ci2").Value.ToString, Sql.Fields("ret_sal_lun").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(Sql.Fields("lun_ap2").Value) And (Format(Date.Parse(Sql.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("lun_ap2").Value) AndAlso (Format(Date.Parse(Sql.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     ' A shift 2 opening time overrides any shift 1 value still
                                     ' held in hora.
                                     hora = Format(Date.Parse(Sql.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
@@ -584,13 +584,13 @@ Partial Module Module2_5
                             ' Tuesday shift 2, using mar_ci2 and mar_ap2 with the ret_sal_mar
                             ' tolerance.
                             If DiaSemana = 2 Then
-                                If Not IsDBNull(Sql.Fields("mar_ci2").Value) And (Format(Date.Parse(Sql.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("mar_ci2").Value) AndAlso (Format(Date.Parse(Sql.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hora_inicial = Format(Date.Parse(Sql.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(Sql.Fields("ret_sal_mar").Value) And (Sql.Fields("ret_sal_mar").Value.ToString <> "") AndAlso (Format(Date.Parse(Sql.Fields("ret_sal_mar").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                         hora_inicial = Format(Date.Parse(SumarHoras(Sql.Fields("mar_ci2").Value.ToString, Sql.Fields("ret_sal_mar").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(Sql.Fields("mar_ap2").Value) And (Format(Date.Parse(Sql.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("mar_ap2").Value) AndAlso (Format(Date.Parse(Sql.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hora = Format(Date.Parse(Sql.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -633,13 +633,13 @@ Partial Module Module2_5
                             ' Wednesday shift 2, using mie_ci2 and mie_ap2 with the ret_sal_mie
                             ' tolerance.
                             If DiaSemana = 3 Then
-                                If Not IsDBNull(Sql.Fields("mie_ci2").Value) And (Format(Date.Parse(Sql.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("mie_ci2").Value) AndAlso (Format(Date.Parse(Sql.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hora_inicial = Format(Date.Parse(Sql.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(Sql.Fields("ret_sal_mie").Value) And (Sql.Fields("ret_sal_mie").Value.ToString <> "") AndAlso (Format(Date.Parse(Sql.Fields("ret_sal_mie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                         hora_inicial = Format(Date.Parse(SumarHoras(Sql.Fields("mie_ci2").Value.ToString, Sql.Fields("ret_sal_mie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(Sql.Fields("mie_ap2").Value) And (Format(Date.Parse(Sql.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("mie_ap2").Value) AndAlso (Format(Date.Parse(Sql.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hora = Format(Date.Parse(Sql.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -685,13 +685,13 @@ Partial Module Module2_5
                             ' tolerance.
                             If DiaSemana = 4 Then
 
-                                If Not IsDBNull(Sql.Fields("jue_ci2").Value) And (Format(Date.Parse(Sql.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("jue_ci2").Value) AndAlso (Format(Date.Parse(Sql.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hora_inicial = Format(Date.Parse(Sql.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(Sql.Fields("ret_sal_jue").Value) And (Sql.Fields("ret_sal_jue").Value.ToString <> "") AndAlso (Format(Date.Parse(Sql.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                         hora_inicial = Format(Date.Parse(SumarHoras(Sql.Fields("jue_ci2").Value.ToString, Sql.Fields("ret_sal_jue").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(Sql.Fields("jue_ap2").Value) And (Format(Date.Parse(Sql.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("jue_ap2").Value) AndAlso (Format(Date.Parse(Sql.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hora = Format(Date.Parse(Sql.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -735,13 +735,13 @@ Partial Module Module2_5
                             ' tolerance.
                             If DiaSemana = 5 Then
 
-                                If Not IsDBNull(Sql.Fields("vie_ci2").Value) And (Format(Date.Parse(Sql.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("vie_ci2").Value) AndAlso (Format(Date.Parse(Sql.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hora_inicial = Format(Date.Parse(Sql.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(Sql.Fields("ret_sal_vie").Value) And (Sql.Fields("ret_sal_vie").Value.ToString <> "") AndAlso (Format(Date.Parse(Sql.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                         hora_inicial = Format(Date.Parse(SumarHoras(Sql.Fields("vie_ci2").Value.ToString, Sql.Fields("ret_sal_vie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(Sql.Fields("vie_ap2").Value) And (Format(Date.Parse(Sql.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("vie_ap2").Value) AndAlso (Format(Date.Parse(Sql.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hora = Format(Date.Parse(Sql.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -783,13 +783,13 @@ Partial Module Module2_5
                             ' tolerance.
                             If DiaSemana = 6 Then
 
-                                If Not IsDBNull(Sql.Fields("sab_ci2").Value) And (Format(Date.Parse(Sql.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("sab_ci2").Value) AndAlso (Format(Date.Parse(Sql.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hora_inicial = Format(Date.Parse(Sql.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(Sql.Fields("ret_sal_sab").Value) And (Sql.Fields("ret_sal_sab").Value.ToString <> "") AndAlso (Format(Date.Parse(Sql.Fields("ret_sal_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                         hora_inicial = Format(Date.Parse(SumarHoras(Sql.Fields("sab_ci2").Value.ToString, Sql.Fields("ret_sal_sab").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(Sql.Fields("sab_ap2").Value) And (Format(Date.Parse(Sql.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("sab_ap2").Value) AndAlso (Format(Date.Parse(Sql.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hora = Format(Date.Parse(Sql.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -832,13 +832,13 @@ Partial Module Module2_5
                             ' tolerance. This is the last day block.
                             If DiaSemana = 7 Then
 
-                                If Not IsDBNull(Sql.Fields("dom_ci2").Value) And (Format(Date.Parse(Sql.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("dom_ci2").Value) AndAlso (Format(Date.Parse(Sql.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hora_inicial = Format(Date.Parse(Sql.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(Sql.Fields("ret_sal_dom").Value) And (Sql.Fields("ret_sal_dom").Value.ToString <> "") AndAlso (Format(Date.Parse(Sql.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                         hora_inicial = Format(Date.Parse(SumarHoras(Sql.Fields("dom_ci2").Value.ToString, Sql.Fields("ret_sal_dom").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If Not IsDBNull(Sql.Fields("dom_ap2").Value) And (Format(Date.Parse(Sql.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
+                                If Not IsDBNull(Sql.Fields("dom_ap2").Value) AndAlso (Format(Date.Parse(Sql.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss")) Then
                                     hora = Format(Date.Parse(Sql.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -891,11 +891,11 @@ Partial Module Module2_5
             ' reading the activo fields.
             Err.Clear()
 
-            ' Clears any filter, then closes the recordset only when State is nonzero (ADO's
+            ' Clears any filter and closes the recordset only when State is nonzero (ADO's
             ' adStateClosed is 0), and drops the reference.
-            Sql.Filter = ""
             If Not Sql Is Nothing Then
                 If Sql.State > 0 Then
+                    Sql.Filter = ""
                     Sql.Close()
                 End If
                 Sql = Nothing
@@ -905,6 +905,8 @@ Partial Module Module2_5
             ' with only the method name.
             errors_log(ex.Message, "Servicio Eventos - Module2.5 - Pasada Cierre -  -  Cuenta - " & cuenta_m5 & " num_part - " & num_part_m5)
             errors_log(ex.Message, "Servicio Eventos - Module2.5 - pasada_cierre")
+        Finally
+            If Not Sql Is Nothing AndAlso Sql.State > 0 Then Sql.Close()
         End Try
         ' Returns False on both the fall-through path and the outer Catch path. True is only ever
         ' returned from inside a day block.

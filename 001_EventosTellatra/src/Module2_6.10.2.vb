@@ -57,7 +57,7 @@ Partial Module Module2_6
                                 ' A closing time of 00:00:00 is treated as not set, and final_dia
                                 ' keeps its earlier value. On the first pass that value is the
                                 ' Date default of midnight.
-                                If IsDBNull(rsHorario.Fields("lun_ci1").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("lun_ci1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("lun_ci1").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("lun_ci1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     'traer la ultima hora,  no importa si termina en otro dia
                                     final_dia = Format(DateTime.Parse(rsHorario.Fields("lun_ci1").Value().ToString), "HH:mm:ss")
                                     ' The delay is looked at only when a closing time was taken
@@ -74,7 +74,7 @@ Partial Module Module2_6
                                 ' earlier value. If both opening and closing stay at midnight on
                                 ' the first pass, the check below reports overdue at every moment
                                 ' except midnight itself.
-                                If IsDBNull(rsHorario.Fields("lun_ap1").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("lun_ap1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("lun_ap1").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("lun_ap1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_dia = Format(DateTime.Parse(rsHorario.Fields("lun_ap1").Value().ToString), "HH:mm:ss")
                                 End If
 
@@ -134,7 +134,7 @@ Partial Module Module2_6
                             ' columns.
                             If dia_semana = 2 Then
 
-                                If IsDBNull(rsHorario.Fields("mar_ci1").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("mar_ci1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("mar_ci1").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("mar_ci1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     final_dia = Format(DateTime.Parse(rsHorario.Fields("mar_ci1").Value().ToString), "HH:mm:ss")
                                     ' Only the nested check below decides whether the delay is
                                     ' added. A null or empty delay skips both lines.
@@ -145,7 +145,7 @@ Partial Module Module2_6
                                         End If
                                     End If
                                 End If
-                                If IsDBNull(rsHorario.Fields("mar_ap1").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("mar_ap1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("mar_ap1").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("mar_ap1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_dia = Format(DateTime.Parse(rsHorario.Fields("mar_ap1").Value().ToString), "HH:mm:ss")
                                 End If
 
@@ -181,14 +181,14 @@ Partial Module Module2_6
                             ' Wednesday follows the same rules as Monday for shift 1, using the
                             ' mie_ columns.
                             If dia_semana = 3 Then  'Horarios activos 1
-                                If IsDBNull(rsHorario.Fields("mie_ci1").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("mie_ci1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("mie_ci1").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("mie_ci1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     'traer la ultima hora,  no importa si termina en otro dia
                                     final_dia = Format(DateTime.Parse(rsHorario.Fields("mie_ci1").Value().ToString), "HH:mm:ss")
                                     If IsDBNull(rsHorario.Fields("ret_sal_mie").Value()) = False And rsHorario.Fields("ret_sal_mie").Value().ToString <> "" AndAlso Format(DateTime.Parse(rsHorario.Fields("ret_sal_mie").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         final_dia = Format(DateTime.Parse(SumarHoras(rsHorario.Fields("mie_ci1").Value.ToString, rsHorario.Fields("ret_sal_mie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rsHorario.Fields("mie_ap1").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("mie_ap1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("mie_ap1").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("mie_ap1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_dia = Format(DateTime.Parse(rsHorario.Fields("mie_ap1").Value().ToString), "HH:mm:ss")
                                 End If
 
@@ -224,14 +224,14 @@ Partial Module Module2_6
                             ' Thursday follows the same rules as Monday for shift 1, using the
                             ' jue_ columns.
                             If dia_semana = 4 Then  'Horarios activos 1
-                                If IsDBNull(rsHorario.Fields("jue_ci1").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("jue_ci1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("jue_ci1").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("jue_ci1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     'traer la ultima hora,  no importa si termina en otro dia
                                     final_dia = Format(DateTime.Parse(rsHorario.Fields("jue_ci1").Value().ToString), "HH:mm:ss")
                                     If IsDBNull(rsHorario.Fields("ret_sal_jue").Value()) = False And rsHorario.Fields("ret_sal_jue").Value().ToString <> "" AndAlso Format(DateTime.Parse(rsHorario.Fields("ret_sal_jue").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         final_dia = Format(DateTime.Parse(SumarHoras(rsHorario.Fields("jue_ci1").Value.ToString, rsHorario.Fields("ret_sal_jue").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rsHorario.Fields("jue_ap1").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("jue_ap1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("jue_ap1").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("jue_ap1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_dia = Format(DateTime.Parse(rsHorario.Fields("jue_ap1").Value().ToString), "HH:mm:ss")
                                 End If
 
@@ -267,7 +267,7 @@ Partial Module Module2_6
                             ' Friday follows the same rules as Monday for shift 1, using the vie_
                             ' columns.
                             If dia_semana = 5 Then  'Horarios activos 1
-                                If IsDBNull(rsHorario.Fields("vie_ci1").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("vie_ci1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("vie_ci1").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("vie_ci1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     'traer la ultima hora,  no importa si termina en otro dia
                                     final_dia = Format(DateTime.Parse(rsHorario.Fields("vie_ci1").Value().ToString), "HH:mm:ss")
                                     If IsDBNull(rsHorario.Fields("ret_sal_vie").Value()) = False And rsHorario.Fields("ret_sal_vie").Value().ToString <> "" AndAlso Format(DateTime.Parse(rsHorario.Fields("ret_sal_vie").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -276,7 +276,7 @@ Partial Module Module2_6
                                 End If
 
 
-                                If IsDBNull(rsHorario.Fields("vie_ap1").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("vie_ap1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("vie_ap1").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("vie_ap1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_dia = Format(DateTime.Parse(rsHorario.Fields("vie_ap1").Value().ToString), "HH:mm:ss")
                                 End If
 
@@ -312,7 +312,7 @@ Partial Module Module2_6
                             ' Saturday follows the same rules as Monday for shift 1, using the
                             ' sab_ columns.
                             If dia_semana = 6 Then  'Horarios activos 1
-                                If IsDBNull(rsHorario.Fields("sab_ci1").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("sab_ci1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("sab_ci1").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("sab_ci1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     'traer la ultima hora,  no importa si termina en otro dia
                                     final_dia = Format(DateTime.Parse(rsHorario.Fields("sab_ci1").Value().ToString), "HH:mm:ss")
                                     If IsDBNull(rsHorario.Fields("ret_sal_sab").Value()) = False And rsHorario.Fields("ret_sal_sab").Value().ToString <> "" AndAlso Format(DateTime.Parse(rsHorario.Fields("ret_sal_sab").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -321,7 +321,7 @@ Partial Module Module2_6
                                 End If
 
 
-                                If IsDBNull(rsHorario.Fields("sab_ap1").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("sab_ap1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("sab_ap1").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("sab_ap1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_dia = Format(DateTime.Parse(rsHorario.Fields("sab_ap1").Value().ToString), "HH:mm:ss")
                                 End If
 
@@ -357,7 +357,7 @@ Partial Module Module2_6
                             ' Sunday follows the same rules as Monday for shift 1, using the dom_
                             ' columns.
                             If dia_semana = 7 Then  'Horarios activos 1
-                                If IsDBNull(rsHorario.Fields("dom_ci1").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("dom_ci1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("dom_ci1").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("dom_ci1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     'traer la ultima hora,  no importa si termina en otro dia
                                     final_dia = Format(DateTime.Parse(rsHorario.Fields("dom_ci1").Value().ToString), "HH:mm:ss")
                                     If IsDBNull(rsHorario.Fields("ret_sal_dom").Value()) = False And rsHorario.Fields("ret_sal_dom").Value().ToString <> "" AndAlso Format(DateTime.Parse(rsHorario.Fields("ret_sal_dom").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -366,7 +366,7 @@ Partial Module Module2_6
                                 End If
 
 
-                                If IsDBNull(rsHorario.Fields("dom_ap1").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("dom_ap1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("dom_ap1").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("dom_ap1").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_dia = Format(DateTime.Parse(rsHorario.Fields("dom_ap1").Value().ToString), "HH:mm:ss")
                                 End If
 
@@ -413,7 +413,7 @@ Partial Module Module2_6
                                 ' inicio_dia and final_dia are not reset between the shifts. If
                                 ' lun_ci2 or lun_ap2 is 00:00:00, the value shift 1 took for the
                                 ' same day is used instead.
-                                If IsDBNull(rsHorario.Fields("lun_ci2").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("lun_ci2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("lun_ci2").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("lun_ci2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     'traer la ultima hora,  no importa si termina en otro dia
                                     final_dia = Format(DateTime.Parse(rsHorario.Fields("lun_ci2").Value().ToString), "HH:mm:ss")
                                     ' Both shifts of a day read the same ret_sal_ delay column, so
@@ -422,7 +422,7 @@ Partial Module Module2_6
                                         final_dia = Format(DateTime.Parse(SumarHoras(rsHorario.Fields("lun_ci2").Value.ToString, rsHorario.Fields("ret_sal_lun").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rsHorario.Fields("lun_ap2").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("lun_ap2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("lun_ap2").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("lun_ap2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_dia = Format(DateTime.Parse(rsHorario.Fields("lun_ap2").Value().ToString), "HH:mm:ss")
                                 End If
 
@@ -465,7 +465,7 @@ Partial Module Module2_6
                             ' Monday.
                             If dia_semana = 2 Then 'HORARIOS ACTIVOS 2
 
-                                If IsDBNull(rsHorario.Fields("mar_ci2").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("mar_ci2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("mar_ci2").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("mar_ci2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     final_dia = Format(DateTime.Parse(rsHorario.Fields("mar_ci2").Value().ToString), "HH:mm:ss")
                                     If IsDBNull(rsHorario.Fields("ret_sal_mar").Value()) = False And rsHorario.Fields("ret_sal_mar").Value().ToString <> "" AndAlso Format(DateTime.Parse(rsHorario.Fields("ret_sal_mar").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
@@ -475,7 +475,7 @@ Partial Module Module2_6
 
                                 End If
 
-                                If IsDBNull(rsHorario.Fields("mar_ap2").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("mar_ap2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("mar_ap2").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("mar_ap2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_dia = Format(DateTime.Parse(rsHorario.Fields("mar_ap2").Value().ToString), "HH:mm:ss")
                                 End If
 
@@ -512,14 +512,14 @@ Partial Module Module2_6
                             ' Wednesday for shift 2 uses the mie_ columns. A 00:00:00 value again
                             ' keeps the shift 1 time for the day.
                             If dia_semana = 3 Then   'HORARIOS ACTIVOS 2
-                                If IsDBNull(rsHorario.Fields("mie_ci2").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("mie_ci2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("mie_ci2").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("mie_ci2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     'traer la ultima hora,  no importa si termina en otro dia
                                     final_dia = Format(DateTime.Parse(rsHorario.Fields("mie_ci2").Value().ToString), "HH:mm:ss")
                                     If IsDBNull(rsHorario.Fields("ret_sal_mie").Value()) = False And rsHorario.Fields("ret_sal_mie").Value().ToString <> "" AndAlso Format(DateTime.Parse(rsHorario.Fields("ret_sal_mie").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         final_dia = Format(DateTime.Parse(SumarHoras(rsHorario.Fields("mie_ci2").Value.ToString, rsHorario.Fields("ret_sal_mie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rsHorario.Fields("mie_ap2").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("mie_ap2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("mie_ap2").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("mie_ap2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_dia = Format(DateTime.Parse(rsHorario.Fields("mie_ap2").Value().ToString), "HH:mm:ss")
                                 End If
 
@@ -555,14 +555,14 @@ Partial Module Module2_6
                             ' Thursday for shift 2 uses the jue_ columns with the same rules as
                             ' Monday.
                             If dia_semana = 4 Then   'HORARIOS ACTIVOS 2
-                                If IsDBNull(rsHorario.Fields("jue_ci2").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("jue_ci2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("jue_ci2").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("jue_ci2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     'traer la ultima hora,  no importa si termina en otro dia
                                     final_dia = Format(DateTime.Parse(rsHorario.Fields("jue_ci2").Value().ToString), "HH:mm:ss")
                                     If IsDBNull(rsHorario.Fields("ret_sal_jue").Value()) = False And rsHorario.Fields("ret_sal_jue").Value().ToString <> "" AndAlso Format(DateTime.Parse(rsHorario.Fields("ret_sal_jue").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         final_dia = Format(DateTime.Parse(SumarHoras(rsHorario.Fields("jue_ci2").Value.ToString, rsHorario.Fields("ret_sal_jue").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rsHorario.Fields("jue_ap2").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("jue_ap2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("jue_ap2").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("jue_ap2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_dia = Format(DateTime.Parse(rsHorario.Fields("jue_ap2").Value().ToString), "HH:mm:ss")
                                 End If
 
@@ -598,14 +598,14 @@ Partial Module Module2_6
                             ' Friday for shift 2 uses the vie_ columns with the same rules as
                             ' Monday.
                             If dia_semana = 5 Then   'HORARIOS ACTIVOS 2
-                                If IsDBNull(rsHorario.Fields("vie_ci2").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("vie_ci2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("vie_ci2").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("vie_ci2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     'traer la ultima hora,  no importa si termina en otro dia
                                     final_dia = Format(DateTime.Parse(rsHorario.Fields("vie_ci2").Value().ToString), "HH:mm:ss")
                                     If IsDBNull(rsHorario.Fields("ret_sal_vie").Value()) = False And rsHorario.Fields("ret_sal_vie").Value().ToString <> "" AndAlso Format(DateTime.Parse(rsHorario.Fields("ret_sal_vie").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         final_dia = Format(DateTime.Parse(SumarHoras(rsHorario.Fields("vie_ci2").Value.ToString, rsHorario.Fields("ret_sal_vie").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rsHorario.Fields("vie_ap2").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("vie_ap2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("vie_ap2").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("vie_ap2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_dia = Format(DateTime.Parse(rsHorario.Fields("vie_ap2").Value().ToString), "HH:mm:ss")
                                 End If
 
@@ -642,14 +642,14 @@ Partial Module Module2_6
                             ' Monday.
                             If dia_semana = 6 Then
                                 'HORARIOS ACTIVOS 2
-                                If IsDBNull(rsHorario.Fields("sab_ci2").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("sab_ci2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("sab_ci2").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("sab_ci2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     'traer la ultima hora,  no importa si termina en otro dia
                                     final_dia = Format(DateTime.Parse(rsHorario.Fields("sab_ci2").Value().ToString), "HH:mm:ss")
                                     If IsDBNull(rsHorario.Fields("ret_sal_sab").Value()) = False And rsHorario.Fields("ret_sal_sab").Value().ToString <> "" AndAlso Format(DateTime.Parse(rsHorario.Fields("ret_sal_sab").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         final_dia = Format(DateTime.Parse(SumarHoras(rsHorario.Fields("sab_ci2").Value.ToString, rsHorario.Fields("ret_sal_sab").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
-                                If IsDBNull(rsHorario.Fields("sab_ap2").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("sab_ap2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("sab_ap2").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("sab_ap2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_dia = Format(DateTime.Parse(rsHorario.Fields("sab_ap2").Value().ToString), "HH:mm:ss")
                                 End If
 
@@ -687,7 +687,7 @@ Partial Module Module2_6
                             ' Monday.
                             If dia_semana = 7 Then
                                 'HORARIOS ACTIVOS 2
-                                If IsDBNull(rsHorario.Fields("dom_ci2").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("dom_ci2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("dom_ci2").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("dom_ci2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     'traer la ultima hora,  no importa si termina en otro dia
                                     final_dia = Format(DateTime.Parse(rsHorario.Fields("dom_ci2").Value().ToString), "HH:mm:ss")
                                     If IsDBNull(rsHorario.Fields("ret_sal_dom").Value()) = False And rsHorario.Fields("ret_sal_dom").Value().ToString <> "" AndAlso Format(DateTime.Parse(rsHorario.Fields("ret_sal_dom").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -696,7 +696,7 @@ Partial Module Module2_6
                                 End If
 
 
-                                If IsDBNull(rsHorario.Fields("dom_ap2").Value()) = False And Format(DateTime.Parse(rsHorario.Fields("dom_ap2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rsHorario.Fields("dom_ap2").Value()) = False AndAlso Format(DateTime.Parse(rsHorario.Fields("dom_ap2").Value().ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_dia = Format(DateTime.Parse(rsHorario.Fields("dom_ap2").Value().ToString), "HH:mm:ss")
                                 End If
 
@@ -740,11 +740,11 @@ Partial Module Module2_6
             ' Only errors outside the day blocks land here, such as a failed Open or field access.
             ' No True assignment can be pending at this point, so the function returns False.
             Err.Clear()
-            rsHorario.Filter = ""
             If (rsHorario Is Nothing) = False Then
                 ' Close raises when the recordset is not open, for example when Open itself
                 ' failed, so it is called only while the state is non-zero.
                 If (rsHorario.State > 0) Then
+                    rsHorario.Filter = ""
                     rsHorario.Close()
                 End If
                 rsHorario = Nothing
@@ -753,6 +753,8 @@ Partial Module Module2_6
             ' function name.
             errors_log(ex.Message(), "Servicio Eventos - Module2.6 - Pasada Cierre -  -  Cuenta - " & cuenta_m6 & " num_part - " & num_part_m6)
             errors_log(ex.Message(), "Servicio Eventos - Module2.6 - pasada_cierre")
+        Finally
+            If Not rsHorario Is Nothing AndAlso rsHorario.State > 0 Then rsHorario.Close()
         End Try
     End Function
 

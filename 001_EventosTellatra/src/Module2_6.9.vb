@@ -85,7 +85,7 @@ Partial Module Module2_6
                                 ' A closing time of exactly 00:00:00 is treated as no closing
                                 ' time. The block then keeps the current sub_hfin and goes on to
                                 ' the opening time.
-                                If Not IsDBNull(result_filtro_m6.Fields("lun_ci1").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("lun_ci1").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     ' The stored closing value is parsed and cut back to HH:mm:ss,
                                     ' so any date or fractional seconds held in the column are
@@ -108,7 +108,7 @@ Partial Module Module2_6
                                 ' The opening time follows the same rule as the closing time: a
                                 ' value of exactly 00:00:00 is ignored, and sub_hini keeps what it
                                 ' already held.
-                                If Not IsDBNull(result_filtro_m6.Fields("lun_ap1").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("lun_ap1").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' The opening time matters only when it is later than the
                                     ' closing time. Ordinary same-day shifts are decided by the
                                     ' closing time alone.
@@ -171,7 +171,7 @@ Partial Module Module2_6
                             ' delay ret_sal_mar.
                             If day = 2 Then
 
-                                If Not IsDBNull(result_filtro_m6.Fields("mar_ci1").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("mar_ci1").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hfin = Format(DateTime.Parse(result_filtro_m6.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                     ' Here the delay test is split in two: non-null and non-empty
                                     ' first, then the 00:00:00 test nested inside. The closing
@@ -189,7 +189,7 @@ Partial Module Module2_6
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(result_filtro_m6.Fields("mar_ap1").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("mar_ap1").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hini = Format(DateTime.Parse(result_filtro_m6.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -229,7 +229,7 @@ Partial Module Module2_6
                             ' with the same steps as Monday.
                             If day = 3 Then
 
-                                If Not IsDBNull(result_filtro_m6.Fields("mie_ci1").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("mie_ci1").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hfin = Format(DateTime.Parse(result_filtro_m6.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(result_filtro_m6.Fields("ret_sal_mie").Value) And result_filtro_m6.Fields("ret_sal_mie").Value.ToString <> "" AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("ret_sal_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
@@ -240,7 +240,7 @@ Partial Module Module2_6
 
                                     End If
                                 End If
-                                If Not IsDBNull(result_filtro_m6.Fields("mie_ap1").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("mie_ap1").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hini = Format(DateTime.Parse(result_filtro_m6.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -276,7 +276,7 @@ Partial Module Module2_6
                             ' Thursday block for shift 1, using jue_ap1, jue_ci1 and ret_sal_jue.
                             If day = 4 Then
 
-                                If Not IsDBNull(result_filtro_m6.Fields("jue_ci1").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("jue_ci1").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hfin = Format(DateTime.Parse(result_filtro_m6.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(result_filtro_m6.Fields("ret_sal_jue").Value) And result_filtro_m6.Fields("ret_sal_jue").Value.ToString <> "" AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
@@ -284,7 +284,7 @@ Partial Module Module2_6
 
                                     End If
                                 End If
-                                If Not IsDBNull(result_filtro_m6.Fields("jue_ap1").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("jue_ap1").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hini = Format(DateTime.Parse(result_filtro_m6.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -317,7 +317,7 @@ Partial Module Module2_6
                             ' Friday block for shift 1, using vie_ap1, vie_ci1 and ret_sal_vie.
                             If day = 5 Then
 
-                                If Not IsDBNull(result_filtro_m6.Fields("vie_ci1").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("vie_ci1").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hfin = Format(DateTime.Parse(result_filtro_m6.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(result_filtro_m6.Fields("ret_sal_vie").Value) And result_filtro_m6.Fields("ret_sal_vie").Value.ToString <> "" AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
@@ -325,7 +325,7 @@ Partial Module Module2_6
 
                                     End If
                                 End If
-                                If Not IsDBNull(result_filtro_m6.Fields("vie_ap1").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("vie_ap1").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hini = Format(DateTime.Parse(result_filtro_m6.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -359,7 +359,7 @@ Partial Module Module2_6
                             ' Saturday block for shift 1, using sab_ap1, sab_ci1 and ret_sal_sab.
                             If day = 6 Then
 
-                                If Not IsDBNull(result_filtro_m6.Fields("sab_ci1").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("sab_ci1").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hfin = Format(DateTime.Parse(result_filtro_m6.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(result_filtro_m6.Fields("ret_sal_sab").Value) And result_filtro_m6.Fields("ret_sal_sab").Value.ToString <> "" AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("ret_sal_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
@@ -367,7 +367,7 @@ Partial Module Module2_6
 
                                     End If
                                 End If
-                                If Not IsDBNull(result_filtro_m6.Fields("sab_ap1").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("sab_ap1").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hini = Format(DateTime.Parse(result_filtro_m6.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -402,7 +402,7 @@ Partial Module Module2_6
                             ' ret_sal_dom.
                             If day = 7 Then
 
-                                If Not IsDBNull(result_filtro_m6.Fields("dom_ci1").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("dom_ci1").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hfin = Format(DateTime.Parse(result_filtro_m6.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(result_filtro_m6.Fields("ret_sal_dom").Value) And result_filtro_m6.Fields("ret_sal_dom").Value.ToString <> "" AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
@@ -410,7 +410,7 @@ Partial Module Module2_6
 
                                     End If
                                 End If
-                                If Not IsDBNull(result_filtro_m6.Fields("dom_ap1").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("dom_ap1").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hini = Format(DateTime.Parse(result_filtro_m6.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -457,7 +457,7 @@ Partial Module Module2_6
                                 ' If lun_ci2 is 00:00:00, sub_hfin keeps the value shift 1 set
                                 ' earlier in this call, and the comparisons below then use shift
                                 ' 1's closing time.
-                                If Not IsDBNull(result_filtro_m6.Fields("lun_ci2").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("lun_ci2").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hfin = Format(DateTime.Parse(result_filtro_m6.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(result_filtro_m6.Fields("ret_sal_lun").Value) And result_filtro_m6.Fields("ret_sal_lun").Value.ToString <> "" AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("ret_sal_lun").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
@@ -468,7 +468,7 @@ Partial Module Module2_6
                                 ' Likewise, an lun_ap2 of 00:00:00 keeps shift 1's opening time in
                                 ' sub_hini. This can turn the check into an overnight case even
                                 ' when shift 2's own closing time is later.
-                                If Not IsDBNull(result_filtro_m6.Fields("lun_ap2").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("lun_ap2").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hini = Format(DateTime.Parse(result_filtro_m6.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -514,7 +514,7 @@ Partial Module Module2_6
                             ' Tuesday delay ret_sal_mar.
                             If day = 2 Then
 
-                                If Not IsDBNull(result_filtro_m6.Fields("mar_ci2").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("mar_ci2").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hfin = Format(DateTime.Parse(result_filtro_m6.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(result_filtro_m6.Fields("ret_sal_mar").Value) And result_filtro_m6.Fields("ret_sal_mar").Value.ToString <> "" AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("ret_sal_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
@@ -522,7 +522,7 @@ Partial Module Module2_6
 
                                     End If
                                 End If
-                                If Not IsDBNull(result_filtro_m6.Fields("mar_ap2").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("mar_ap2").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hini = Format(DateTime.Parse(result_filtro_m6.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -554,7 +554,7 @@ Partial Module Module2_6
                             ' Wednesday block for shift 2, using mie_ap2, mie_ci2 and ret_sal_mie.
                             If day = 3 Then
 
-                                If Not IsDBNull(result_filtro_m6.Fields("mie_ci2").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("mie_ci2").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hfin = Format(DateTime.Parse(result_filtro_m6.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(result_filtro_m6.Fields("ret_sal_mie").Value) And result_filtro_m6.Fields("ret_sal_mie").Value.ToString <> "" AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("ret_sal_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
@@ -562,7 +562,7 @@ Partial Module Module2_6
 
                                     End If
                                 End If
-                                If Not IsDBNull(result_filtro_m6.Fields("mie_ap2").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("mie_ap2").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hini = Format(DateTime.Parse(result_filtro_m6.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -594,7 +594,7 @@ Partial Module Module2_6
                             ' Thursday block for shift 2, using jue_ap2, jue_ci2 and ret_sal_jue.
                             If day = 4 Then
 
-                                If Not IsDBNull(result_filtro_m6.Fields("jue_ci2").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("jue_ci2").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hfin = Format(DateTime.Parse(result_filtro_m6.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(result_filtro_m6.Fields("ret_sal_jue").Value) And result_filtro_m6.Fields("ret_sal_jue").Value.ToString <> "" AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
@@ -602,7 +602,7 @@ Partial Module Module2_6
 
                                     End If
                                 End If
-                                If Not IsDBNull(result_filtro_m6.Fields("jue_ap2").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("jue_ap2").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hini = Format(DateTime.Parse(result_filtro_m6.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -633,7 +633,7 @@ Partial Module Module2_6
                             ' Friday block for shift 2, using vie_ap2, vie_ci2 and ret_sal_vie.
                             If day = 5 Then
 
-                                If Not IsDBNull(result_filtro_m6.Fields("vie_ci2").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("vie_ci2").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hfin = Format(DateTime.Parse(result_filtro_m6.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(result_filtro_m6.Fields("ret_sal_vie").Value) And result_filtro_m6.Fields("ret_sal_vie").Value.ToString <> "" AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
@@ -641,7 +641,7 @@ Partial Module Module2_6
 
                                     End If
                                 End If
-                                If Not IsDBNull(result_filtro_m6.Fields("vie_ap2").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("vie_ap2").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hini = Format(DateTime.Parse(result_filtro_m6.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -673,7 +673,7 @@ Partial Module Module2_6
                             ' Saturday block for shift 2, using sab_ap2, sab_ci2 and ret_sal_sab.
                             If day = 6 Then
 
-                                If Not IsDBNull(result_filtro_m6.Fields("sab_ci2").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("sab_ci2").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hfin = Format(DateTime.Parse(result_filtro_m6.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(result_filtro_m6.Fields("ret_sal_sab").Value) And result_filtro_m6.Fields("ret_sal_sab").Value.ToString <> "" AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("ret_sal_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
@@ -681,7 +681,7 @@ Partial Module Module2_6
 
                                     End If
                                 End If
-                                If Not IsDBNull(result_filtro_m6.Fields("sab_ap2").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("sab_ap2").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hini = Format(DateTime.Parse(result_filtro_m6.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -714,7 +714,7 @@ Partial Module Module2_6
                             ' for Weekday value 7.
                             If day = 7 Then
 
-                                If Not IsDBNull(result_filtro_m6.Fields("dom_ci2").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("dom_ci2").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hfin = Format(DateTime.Parse(result_filtro_m6.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(result_filtro_m6.Fields("ret_sal_dom").Value) And result_filtro_m6.Fields("ret_sal_dom").Value.ToString <> "" AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
@@ -722,7 +722,7 @@ Partial Module Module2_6
 
                                     End If
                                 End If
-                                If Not IsDBNull(result_filtro_m6.Fields("dom_ap2").Value) And Format(DateTime.Parse(result_filtro_m6.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(result_filtro_m6.Fields("dom_ap2").Value) AndAlso Format(DateTime.Parse(result_filtro_m6.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     sub_hini = Format(DateTime.Parse(result_filtro_m6.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -766,17 +766,21 @@ Partial Module Module2_6
             ' Reached on failures outside the per-day blocks, such as the query itself or reading
             ' an activo flag from the row.
             Err.Clear()
-            result_filtro_m6.Filter = ""
             ' The recordset is closed only if it is still open (State above 0), and the reference
             ' is then released.
             If (result_filtro_m6 Is Nothing) = False Then
-                If result_filtro_m6.State > 0 Then result_filtro_m6.Close()
+                If result_filtro_m6.State > 0 Then
+                    result_filtro_m6.Filter = ""
+                    result_filtro_m6.Close()
+                End If
                 result_filtro_m6 = Nothing
             End If
             ' The failure is logged twice, once with the account and partition and once with a
             ' short tag. The function then returns the False set at the start.
             errors_log(ex.Message, "Servicio Eventos - Module2.6 - Pasada Cierre -  -  Cuenta - " + cuenta_m6 + " num_part - " + num_part_m6)
             errors_log(ex.Message, "Servicio Eventos - Module2.6 - pasada_cierre")
+        Finally
+            If Not result_filtro_m6 Is Nothing AndAlso result_filtro_m6.State > 0 Then result_filtro_m6.Close()
         End Try
     End Function
 

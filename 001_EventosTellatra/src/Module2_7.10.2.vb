@@ -62,12 +62,11 @@ Partial Module Module2_7
                         Try
                             ' Monday, slot 1.
                             If dia_semana_m7 = 1 Then
-                                ' And evaluates both operands, so a NULL lun_ci1 still reaches
-                                ' DateTime.Parse with empty text, and the exception lands in this
-                                ' block's Catch. A closing time of 00:00:00 counts as not set, and
+                                ' AndAlso keeps a NULL lun_ci1 away from DateTime.Parse. A NULL or
+                                ' 00:00:00 closing time counts as not set, and
                                 ' hora_m7_inicio_ciclo keeps its prior value.
                                 If Not IsDBNull(rs_m7.Fields("lun_ci1").Value) _
-                                        And Format(DateTime.Parse(rs_m7.Fields("lun_ci1").Value.ToString), "HH:mm:ss") _
+                                        AndAlso Format(DateTime.Parse(rs_m7.Fields("lun_ci1").Value.ToString), "HH:mm:ss") _
                                         <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Formatting and assigning back drops the stored date part, so
                                     ' the closing time compares on the same base date as now.
@@ -96,7 +95,7 @@ Partial Module Module2_7
                                 ' 00:00:00 leaves hora_m7_fin_ciclo_ap at its prior value, which
                                 ' is midnight on first use.
                                 If Not IsDBNull(rs_m7.Fields("lun_ap1").Value) _
-                                    And Format(DateTime.Parse(rs_m7.Fields("lun_ap1").Value.ToString), "HH:mm:ss") _
+                                    AndAlso Format(DateTime.Parse(rs_m7.Fields("lun_ap1").Value.ToString), "HH:mm:ss") _
                                     <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_fin_ciclo_ap =
                                         Format(DateTime.Parse(rs_m7.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
@@ -152,7 +151,7 @@ Partial Module Module2_7
                             ' Tuesday, slot 1, with the same rules as Monday.
                             If dia_semana_m7 = 2 Then
                                 If Not IsDBNull(rs_m7.Fields("mar_ci1").Value) _
-                                    And Format(DateTime.Parse(rs_m7.Fields("mar_ci1").Value.ToString), "HH:mm:ss") _
+                                    AndAlso Format(DateTime.Parse(rs_m7.Fields("mar_ci1").Value.ToString), "HH:mm:ss") _
                                         <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_inicio_ciclo =
                                         Format(DateTime.Parse(rs_m7.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
@@ -173,7 +172,7 @@ Partial Module Module2_7
                                     End If
                                 End If
                                 If Not IsDBNull(rs_m7.Fields("mar_ap1").Value) _
-                                And Format(DateTime.Parse(rs_m7.Fields("mar_ap1").Value.ToString), "HH:mm:ss") _
+                                AndAlso Format(DateTime.Parse(rs_m7.Fields("mar_ap1").Value.ToString), "HH:mm:ss") _
                                     <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_fin_ciclo_ap =
                                         Format(DateTime.Parse(rs_m7.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
@@ -207,7 +206,7 @@ Partial Module Module2_7
                             ' Wednesday, slot 1, with the same rules as Monday.
                             If dia_semana_m7 = 3 Then
                                 If Not IsDBNull(rs_m7.Fields("mie_ci1").Value) _
-                                    And Format(DateTime.Parse(rs_m7.Fields("mie_ci1").Value.ToString), "HH:mm:ss") _
+                                    AndAlso Format(DateTime.Parse(rs_m7.Fields("mie_ci1").Value.ToString), "HH:mm:ss") _
                                         <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_inicio_ciclo =
                                         Format(DateTime.Parse(rs_m7.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
@@ -222,7 +221,7 @@ Partial Module Module2_7
 
                                 End If
                                 If Not IsDBNull(rs_m7.Fields("mie_ap1").Value) _
-                                And Format(DateTime.Parse(rs_m7.Fields("mie_ap1").Value.ToString), "HH:mm:ss") _
+                                AndAlso Format(DateTime.Parse(rs_m7.Fields("mie_ap1").Value.ToString), "HH:mm:ss") _
                                     <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_fin_ciclo_ap =
                                         Format(DateTime.Parse(rs_m7.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
@@ -256,7 +255,7 @@ Partial Module Module2_7
                             ' Thursday, slot 1, with the same rules as Monday.
                             If dia_semana_m7 = 4 Then
                                 If Not IsDBNull(rs_m7.Fields("jue_ci1").Value) _
-                                    And Format(DateTime.Parse(rs_m7.Fields("jue_ci1").Value.ToString), "HH:mm:ss") _
+                                    AndAlso Format(DateTime.Parse(rs_m7.Fields("jue_ci1").Value.ToString), "HH:mm:ss") _
                                         <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_inicio_ciclo =
                                         Format(DateTime.Parse(rs_m7.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
@@ -271,7 +270,7 @@ Partial Module Module2_7
 
                                 End If
                                 If Not IsDBNull(rs_m7.Fields("jue_ap1").Value) _
-                                And Format(DateTime.Parse(rs_m7.Fields("jue_ap1").Value.ToString), "HH:mm:ss") _
+                                AndAlso Format(DateTime.Parse(rs_m7.Fields("jue_ap1").Value.ToString), "HH:mm:ss") _
                                     <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_fin_ciclo_ap =
                                         Format(DateTime.Parse(rs_m7.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
@@ -305,7 +304,7 @@ Partial Module Module2_7
                             ' Friday, slot 1, with the same rules as Monday.
                             If dia_semana_m7 = 5 Then
                                 If Not IsDBNull(rs_m7.Fields("vie_ci1").Value) _
-                                    And Format(DateTime.Parse(rs_m7.Fields("vie_ci1").Value.ToString), "HH:mm:ss") _
+                                    AndAlso Format(DateTime.Parse(rs_m7.Fields("vie_ci1").Value.ToString), "HH:mm:ss") _
                                         <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_inicio_ciclo =
                                         Format(DateTime.Parse(rs_m7.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
@@ -320,7 +319,7 @@ Partial Module Module2_7
 
                                 End If
                                 If Not IsDBNull(rs_m7.Fields("vie_ap1").Value) _
-                                And Format(DateTime.Parse(rs_m7.Fields("vie_ap1").Value.ToString), "HH:mm:ss") _
+                                AndAlso Format(DateTime.Parse(rs_m7.Fields("vie_ap1").Value.ToString), "HH:mm:ss") _
                                     <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_fin_ciclo_ap =
                                         Format(DateTime.Parse(rs_m7.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
@@ -353,7 +352,7 @@ Partial Module Module2_7
                             ' Saturday, slot 1, with the same rules as Monday.
                             If dia_semana_m7 = 6 Then
                                 If Not IsDBNull(rs_m7.Fields("sab_ci1").Value) _
-                                    And Format(DateTime.Parse(rs_m7.Fields("sab_ci1").Value.ToString), "HH:mm:ss") _
+                                    AndAlso Format(DateTime.Parse(rs_m7.Fields("sab_ci1").Value.ToString), "HH:mm:ss") _
                                         <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_inicio_ciclo =
                                         Format(DateTime.Parse(rs_m7.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
@@ -368,7 +367,7 @@ Partial Module Module2_7
 
                                 End If
                                 If Not IsDBNull(rs_m7.Fields("sab_ap1").Value) _
-                                And Format(DateTime.Parse(rs_m7.Fields("sab_ap1").Value.ToString), "HH:mm:ss") _
+                                AndAlso Format(DateTime.Parse(rs_m7.Fields("sab_ap1").Value.ToString), "HH:mm:ss") _
                                     <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_fin_ciclo_ap =
                                         Format(DateTime.Parse(rs_m7.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
@@ -401,7 +400,7 @@ Partial Module Module2_7
                             ' Sunday, slot 1, with the same rules as Monday.
                             If dia_semana_m7 = 7 Then
                                 If Not IsDBNull(rs_m7.Fields("dom_ci1").Value) _
-                                    And Format(DateTime.Parse(rs_m7.Fields("dom_ci1").Value.ToString), "HH:mm:ss") _
+                                    AndAlso Format(DateTime.Parse(rs_m7.Fields("dom_ci1").Value.ToString), "HH:mm:ss") _
                                         <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_inicio_ciclo =
                                         Format(DateTime.Parse(rs_m7.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
@@ -416,7 +415,7 @@ Partial Module Module2_7
 
                                 End If
                                 If Not IsDBNull(rs_m7.Fields("dom_ap1").Value) _
-                                And Format(DateTime.Parse(rs_m7.Fields("dom_ap1").Value.ToString), "HH:mm:ss") _
+                                AndAlso Format(DateTime.Parse(rs_m7.Fields("dom_ap1").Value.ToString), "HH:mm:ss") _
                                     <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_fin_ciclo_ap =
                                         Format(DateTime.Parse(rs_m7.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
@@ -461,7 +460,7 @@ Partial Module Module2_7
                                 ' keeps the value slot 1 set today, or midnight if slot 1 did not
                                 ' run.
                                 If Not IsDBNull(rs_m7.Fields("lun_ci2").Value) _
-                                        And Format(DateTime.Parse(rs_m7.Fields("lun_ci2").Value.ToString), "HH:mm:ss") _
+                                        AndAlso Format(DateTime.Parse(rs_m7.Fields("lun_ci2").Value.ToString), "HH:mm:ss") _
                                         <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_inicio_ciclo =
                                         Format(DateTime.Parse(rs_m7.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
@@ -475,7 +474,7 @@ Partial Module Module2_7
                                     End If
                                 End If
                                 If Not IsDBNull(rs_m7.Fields("lun_ap2").Value) _
-                                    And Format(DateTime.Parse(rs_m7.Fields("lun_ap2").Value.ToString), "HH:mm:ss") _
+                                    AndAlso Format(DateTime.Parse(rs_m7.Fields("lun_ap2").Value.ToString), "HH:mm:ss") _
                                     <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_fin_ciclo_ap =
                                         Format(DateTime.Parse(rs_m7.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
@@ -516,7 +515,7 @@ Partial Module Module2_7
                             ' Tuesday, slot 2, with the same rules as Monday slot 2.
                             If dia_semana_m7 = 2 Then
                                 If Not IsDBNull(rs_m7.Fields("mar_ci2").Value) _
-                                    And Format(DateTime.Parse(rs_m7.Fields("mar_ci2").Value.ToString), "HH:mm:ss") _
+                                    AndAlso Format(DateTime.Parse(rs_m7.Fields("mar_ci2").Value.ToString), "HH:mm:ss") _
                                         <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_inicio_ciclo =
                                         Format(DateTime.Parse(rs_m7.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
@@ -530,7 +529,7 @@ Partial Module Module2_7
                                     End If
                                 End If
                                 If Not IsDBNull(rs_m7.Fields("mar_ap2").Value) _
-                                    And Format(DateTime.Parse(rs_m7.Fields("mar_ap2").Value.ToString), "HH:mm:ss") _
+                                    AndAlso Format(DateTime.Parse(rs_m7.Fields("mar_ap2").Value.ToString), "HH:mm:ss") _
                                     <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_fin_ciclo_ap =
                                         Format(DateTime.Parse(rs_m7.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
@@ -563,7 +562,7 @@ Partial Module Module2_7
                             ' Wednesday, slot 2, with the same rules as Monday slot 2.
                             If dia_semana_m7 = 3 Then
                                 If Not IsDBNull(rs_m7.Fields("mie_ci2").Value) _
-                                    And Format(DateTime.Parse(rs_m7.Fields("mie_ci2").Value.ToString), "HH:mm:ss") _
+                                    AndAlso Format(DateTime.Parse(rs_m7.Fields("mie_ci2").Value.ToString), "HH:mm:ss") _
                                         <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_inicio_ciclo =
                                         Format(DateTime.Parse(rs_m7.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
@@ -578,7 +577,7 @@ Partial Module Module2_7
 
                                 End If
                                 If Not IsDBNull(rs_m7.Fields("mie_ap2").Value) _
-                                And Format(DateTime.Parse(rs_m7.Fields("mie_ap2").Value.ToString), "HH:mm:ss") _
+                                AndAlso Format(DateTime.Parse(rs_m7.Fields("mie_ap2").Value.ToString), "HH:mm:ss") _
                                     <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_fin_ciclo_ap =
                                         Format(DateTime.Parse(rs_m7.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
@@ -612,7 +611,7 @@ Partial Module Module2_7
                             ' Thursday, slot 2, with the same rules as Monday slot 2.
                             If dia_semana_m7 = 4 Then
                                 If Not IsDBNull(rs_m7.Fields("jue_ci2").Value) _
-                                    And Format(DateTime.Parse(rs_m7.Fields("jue_ci2").Value.ToString), "HH:mm:ss") _
+                                    AndAlso Format(DateTime.Parse(rs_m7.Fields("jue_ci2").Value.ToString), "HH:mm:ss") _
                                         <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_inicio_ciclo =
                                         Format(DateTime.Parse(rs_m7.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
@@ -627,7 +626,7 @@ Partial Module Module2_7
 
                                 End If
                                 If Not IsDBNull(rs_m7.Fields("jue_ap2").Value) _
-                                And Format(DateTime.Parse(rs_m7.Fields("jue_ap2").Value.ToString), "HH:mm:ss") _
+                                AndAlso Format(DateTime.Parse(rs_m7.Fields("jue_ap2").Value.ToString), "HH:mm:ss") _
                                     <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_fin_ciclo_ap =
                                         Format(DateTime.Parse(rs_m7.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
@@ -661,7 +660,7 @@ Partial Module Module2_7
                             ' Friday, slot 2, with the same rules as Monday slot 2.
                             If dia_semana_m7 = 5 Then
                                 If Not IsDBNull(rs_m7.Fields("vie_ci2").Value) _
-                                    And Format(DateTime.Parse(rs_m7.Fields("vie_ci2").Value.ToString), "HH:mm:ss") _
+                                    AndAlso Format(DateTime.Parse(rs_m7.Fields("vie_ci2").Value.ToString), "HH:mm:ss") _
                                         <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_inicio_ciclo =
                                         Format(DateTime.Parse(rs_m7.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
@@ -676,7 +675,7 @@ Partial Module Module2_7
 
                                 End If
                                 If Not IsDBNull(rs_m7.Fields("vie_ap2").Value) _
-                                And Format(DateTime.Parse(rs_m7.Fields("vie_ap2").Value.ToString), "HH:mm:ss") _
+                                AndAlso Format(DateTime.Parse(rs_m7.Fields("vie_ap2").Value.ToString), "HH:mm:ss") _
                                     <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_fin_ciclo_ap =
                                         Format(DateTime.Parse(rs_m7.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
@@ -709,7 +708,7 @@ Partial Module Module2_7
                             ' Saturday, slot 2, with the same rules as Monday slot 2.
                             If dia_semana_m7 = 6 Then
                                 If Not IsDBNull(rs_m7.Fields("sab_ci2").Value) _
-                                    And Format(DateTime.Parse(rs_m7.Fields("sab_ci2").Value.ToString), "HH:mm:ss") _
+                                    AndAlso Format(DateTime.Parse(rs_m7.Fields("sab_ci2").Value.ToString), "HH:mm:ss") _
                                         <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_inicio_ciclo =
                                         Format(DateTime.Parse(rs_m7.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
@@ -724,7 +723,7 @@ Partial Module Module2_7
 
                                 End If
                                 If Not IsDBNull(rs_m7.Fields("sab_ap2").Value) _
-                                And Format(DateTime.Parse(rs_m7.Fields("sab_ap2").Value.ToString), "HH:mm:ss") _
+                                AndAlso Format(DateTime.Parse(rs_m7.Fields("sab_ap2").Value.ToString), "HH:mm:ss") _
                                     <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_fin_ciclo_ap =
                                         Format(DateTime.Parse(rs_m7.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
@@ -757,7 +756,7 @@ Partial Module Module2_7
                             ' Sunday, slot 2, with the same rules as Monday slot 2.
                             If dia_semana_m7 = 7 Then
                                 If Not IsDBNull(rs_m7.Fields("dom_ci2").Value) _
-                                    And Format(DateTime.Parse(rs_m7.Fields("dom_ci2").Value.ToString), "HH:mm:ss") _
+                                    AndAlso Format(DateTime.Parse(rs_m7.Fields("dom_ci2").Value.ToString), "HH:mm:ss") _
                                         <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_inicio_ciclo =
                                         Format(DateTime.Parse(rs_m7.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
@@ -772,7 +771,7 @@ Partial Module Module2_7
 
                                 End If
                                 If Not IsDBNull(rs_m7.Fields("dom_ap2").Value) _
-                                And Format(DateTime.Parse(rs_m7.Fields("dom_ap2").Value.ToString), "HH:mm:ss") _
+                                AndAlso Format(DateTime.Parse(rs_m7.Fields("dom_ap2").Value.ToString), "HH:mm:ss") _
                                     <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_m7_fin_ciclo_ap =
                                         Format(DateTime.Parse(rs_m7.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
@@ -814,11 +813,11 @@ Partial Module Module2_7
             ' Errors reaching here come from the query, the open, or reading activo1 or activo2.
             ' The result stays False.
             Err.Clear()
-            rs_m7.Filter = ""
             If Not rs_m7 Is Nothing Then
                 ' State above 0 means the recordset is open (adStateClosed is 0), so only an open
                 ' recordset is closed here.
                 If rs_m7.State > 0 Then
+                    rs_m7.Filter = ""
                     rs_m7.Close()
                 End If
                 rs_m7 = Nothing
@@ -827,6 +826,8 @@ Partial Module Module2_7
             ' routine name.
             errors_log(ex.Message, "Servicio Eventos - Module2.7 - Pasada Cierre -  -  Cuenta - " & cuenta_m7 & " num_part - " & num_part_m7)
             errors_log(ex.Message, "Servicio Eventos - Module2.7 - pasada_cierre")
+        Finally
+            If Not rs_m7 Is Nothing AndAlso rs_m7.State > 0 Then rs_m7.Close()
         End Try
     End Function
 End Module

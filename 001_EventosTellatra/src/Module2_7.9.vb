@@ -59,7 +59,7 @@ Partial Module Module2_7
                                 ' keeps its earlier value. The value is parsed and cut back to
                                 ' time of day, so lun_ci1 stored as 08:00 sets HoraI to 08:00:00
                                 ' whatever date part the column carries.
-                                If Not IsDBNull(rsh_m7.Fields("lun_ci1").Value) And Format(Date.Parse(rsh_m7.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("lun_ci1").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HoraI = CDate(Format(Date.Parse(rsh_m7.Fields("lun_ci1").Value.ToString), "HH:mm:ss"))
                                     ' The exit delay in ret_sal_lun is read only when the start
                                     ' time itself is set, and it is applied only when it is
@@ -78,7 +78,7 @@ Partial Module Module2_7
                                 ' lun_ap1 gives the end of the range. If it is zero, HoraF keeps
                                 ' its previous value; in slot 1 that is the default 00:00:00.
                                 ' HoraF then cannot exceed HoraI, so only the start time decides.
-                                If Not IsDBNull(rsh_m7.Fields("lun_ap1").Value) And Format(Date.Parse(rsh_m7.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("lun_ap1").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HoraF = CDate(Format(Date.Parse(rsh_m7.Fields("lun_ap1").Value.ToString), "HH:mm:ss"))
                                 End If
 
@@ -138,7 +138,7 @@ Partial Module Module2_7
                             ' Because dia_semana is fixed for the whole call, at most one of these
                             ' day tests matches.
                             If dia_semana = 2 Then
-                                If Not IsDBNull(rsh_m7.Fields("mar_ci1").Value) And Format(Date.Parse(rsh_m7.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("mar_ci1").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' If mar_ci1 is unset, HoraI keeps the default 00:00:00. The
                                     ' final comparison then returns True at any time of day.
                                     HoraI = CDate(Format(Date.Parse(rsh_m7.Fields("mar_ci1").Value.ToString), "HH:mm:ss"))
@@ -156,7 +156,7 @@ Partial Module Module2_7
                                 End If
                                 ' mar_ap1 set to zero leaves HoraF at its earlier value, so the
                                 ' range checks are skipped and only the start time matters.
-                                If Not IsDBNull(rsh_m7.Fields("mar_ap1").Value) And Format(Date.Parse(rsh_m7.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("mar_ap1").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HoraF = CDate(Format(Date.Parse(rsh_m7.Fields("mar_ap1").Value.ToString), "HH:mm:ss"))
 
                                 End If
@@ -202,7 +202,7 @@ Partial Module Module2_7
                             ' The mie_ block. It follows the same sequence: start time, optional
                             ' delay, end time, then the range and start tests.
                             If dia_semana = 3 Then
-                                If Not IsDBNull(rsh_m7.Fields("mie_ci1").Value) And Format(Date.Parse(rsh_m7.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("mie_ci1").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' The parsed start is cut to HH:mm:ss before use, so a stored
                                     ' value carrying a date part compares on its time alone.
                                     HoraI = CDate(Format(Date.Parse(rsh_m7.Fields("mie_ci1").Value.ToString), "HH:mm:ss"))
@@ -216,7 +216,7 @@ Partial Module Module2_7
                                     End If
                                 End If
 
-                                If Not IsDBNull(rsh_m7.Fields("mie_ap1").Value) And Format(Date.Parse(rsh_m7.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("mie_ap1").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' If mie_ap1 is earlier than the start, for example start
                                     ' 23:00 and end 05:00, the range checks below are skipped and
                                     ' the result depends only on whether 23:00 has been reached.
@@ -262,7 +262,7 @@ Partial Module Module2_7
                             ' The jue_ block, selected when dia_semana is 4.
                             If dia_semana = 4 Then
                                 '4TO DIA
-                                If Not IsDBNull(rsh_m7.Fields("jue_ci1").Value) And Format(Date.Parse(rsh_m7.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("jue_ci1").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' A jue_ci1 of zero leaves HoraI as it stands. In slot 1 no
                                     ' earlier block has changed it, because only one day block
                                     ' runs per call.
@@ -278,7 +278,7 @@ Partial Module Module2_7
                                     End If
                                 End If
 
-                                If Not IsDBNull(rsh_m7.Fields("jue_ap1").Value) And Format(Date.Parse(rsh_m7.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("jue_ap1").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' The end time is read regardless of whether a start time was
                                     ' set.
                                     HoraF = CDate(Format(Date.Parse(rsh_m7.Fields("jue_ap1").Value.ToString), "HH:mm:ss"))
@@ -324,7 +324,7 @@ Partial Module Module2_7
                         Try
                             ' The vie_ block, selected when dia_semana is 5.
                             If dia_semana = 5 Then
-                                If Not IsDBNull(rsh_m7.Fields("vie_ci1").Value) And Format(Date.Parse(rsh_m7.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("vie_ci1").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Only a nonzero vie_ci1 changes HoraI.
                                     HoraI = CDate(Format(Date.Parse(rsh_m7.Fields("vie_ci1").Value.ToString), "HH:mm:ss"))
                                     If Not IsDBNull(rsh_m7.Fields("ret_sal_vie").Value) And rsh_m7.Fields("ret_sal_vie").Value.ToString <> "" Then
@@ -336,7 +336,7 @@ Partial Module Module2_7
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsh_m7.Fields("vie_ap1").Value) And Format(Date.Parse(rsh_m7.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("vie_ap1").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' A vie_ap1 of zero leaves HoraF at 00:00:00 in slot 1, which
                                     ' never exceeds HoraI.
                                     HoraF = CDate(Format(Date.Parse(rsh_m7.Fields("vie_ap1").Value.ToString), "HH:mm:ss"))
@@ -381,7 +381,7 @@ Partial Module Module2_7
                         Try
                             ' The sab_ block, selected when dia_semana is 6.
                             If dia_semana = 6 Then
-                                If Not IsDBNull(rsh_m7.Fields("sab_ci1").Value) And Format(Date.Parse(rsh_m7.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("sab_ci1").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' The sab_ci1 start time is cut to HH:mm:ss, like every other
                                     ' time used here.
                                     HoraI = CDate(Format(Date.Parse(rsh_m7.Fields("sab_ci1").Value.ToString), "HH:mm:ss"))
@@ -393,7 +393,7 @@ Partial Module Module2_7
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsh_m7.Fields("sab_ap1").Value) And Format(Date.Parse(rsh_m7.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("sab_ap1").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' sab_ap1 supplies the end of the range when it is nonzero.
                                     HoraF = CDate(Format(Date.Parse(rsh_m7.Fields("sab_ap1").Value.ToString), "HH:mm:ss"))
                                 End If
@@ -423,7 +423,7 @@ Partial Module Module2_7
 
                                 Else
                                     pasada_cierre = True
-                                    ' Returns True without closing the recordset.
+                                    ' Returns True; the Finally closes the recordset.
                                     Exit Function
 
                                 End If
@@ -439,7 +439,7 @@ Partial Module Module2_7
                             ' The dom_ block, selected when dia_semana is 7. It is the last day
                             ' block of slot 1.
                             If dia_semana = 7 Then
-                                If Not IsDBNull(rsh_m7.Fields("dom_ci1").Value) And Format(Date.Parse(rsh_m7.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("dom_ci1").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Only a nonzero dom_ci1 replaces HoraI.
                                     HoraI = CDate(Format(Date.Parse(rsh_m7.Fields("dom_ci1").Value.ToString), "HH:mm:ss"))
                                     If Not IsDBNull(rsh_m7.Fields("ret_sal_dom").Value) And rsh_m7.Fields("ret_sal_dom").Value.ToString <> "" Then
@@ -449,7 +449,7 @@ Partial Module Module2_7
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rsh_m7.Fields("dom_ap1").Value) And Format(Date.Parse(rsh_m7.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("dom_ap1").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' dom_ap1 is read the same way as the other end columns.
                                     HoraF = CDate(Format(Date.Parse(rsh_m7.Fields("dom_ap1").Value.ToString), "HH:mm:ss"))
                                 End If
@@ -508,7 +508,7 @@ Partial Module Module2_7
                                 ' If lun_ci2 is zero, HoraI keeps the start time slot 1 computed
                                 ' for today, so slot 2 repeats that start test against its own end
                                 ' time.
-                                If Not IsDBNull(rsh_m7.Fields("lun_ci2").Value) And Format(Date.Parse(rsh_m7.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("lun_ci2").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     HoraI = CDate(Format(Date.Parse(rsh_m7.Fields("lun_ci2").Value.ToString), "HH:mm:ss"))
                                     ' The delay column is shared with slot 1, so the same
                                     ' ret_sal_lun delay is added to the second start time.
@@ -522,7 +522,7 @@ Partial Module Module2_7
                                     End If
                                 End If
 
-                                If Not IsDBNull(rsh_m7.Fields("lun_ap2").Value) And Format(Date.Parse(rsh_m7.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("lun_ap2").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' A zero lun_ap2 leaves HoraF at slot 1's end time for today,
                                     ' which then forms the range with the slot 2 start.
                                     HoraF = CDate(Format(Date.Parse(rsh_m7.Fields("lun_ap2").Value.ToString), "HH:mm:ss"))
@@ -565,7 +565,7 @@ Partial Module Module2_7
                         Try
                             ' The mar_ block of slot 2.
                             If dia_semana = 2 Then
-                                If Not IsDBNull(rsh_m7.Fields("mar_ci2").Value) And Format(Date.Parse(rsh_m7.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("mar_ci2").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' A nonzero mar_ci2 replaces the start inherited from slot 1.
                                     HoraI = CDate(Format(Date.Parse(rsh_m7.Fields("mar_ci2").Value.ToString), "HH:mm:ss"))
                                     If Not IsDBNull(rsh_m7.Fields("ret_sal_mar").Value) And rsh_m7.Fields("ret_sal_mar").Value.ToString <> "" Then
@@ -577,7 +577,7 @@ Partial Module Module2_7
                                     End If
                                 End If
 
-                                If Not IsDBNull(rsh_m7.Fields("mar_ap2").Value) And Format(Date.Parse(rsh_m7.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("mar_ap2").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' A nonzero mar_ap2 replaces the end inherited from slot 1.
                                     HoraF = CDate(Format(Date.Parse(rsh_m7.Fields("mar_ap2").Value.ToString), "HH:mm:ss"))
                                 End If
@@ -614,7 +614,7 @@ Partial Module Module2_7
                         Try
                             ' The mie_ block of slot 2.
                             If dia_semana = 3 Then
-                                If Not IsDBNull(rsh_m7.Fields("mie_ci2").Value) And Format(Date.Parse(rsh_m7.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("mie_ci2").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Like the other slot 2 blocks, it can only override the start
                                     ' left by slot 1.
                                     HoraI = CDate(Format(Date.Parse(rsh_m7.Fields("mie_ci2").Value.ToString), "HH:mm:ss"))
@@ -627,7 +627,7 @@ Partial Module Module2_7
                                     End If
                                 End If
 
-                                If Not IsDBNull(rsh_m7.Fields("mie_ap2").Value) And Format(Date.Parse(rsh_m7.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("mie_ap2").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' mie_ap2 overrides the end only when it is nonzero.
                                     HoraF = CDate(Format(Date.Parse(rsh_m7.Fields("mie_ap2").Value.ToString), "HH:mm:ss"))
                                 End If
@@ -663,7 +663,7 @@ Partial Module Module2_7
                         Try
                             ' The jue_ block of slot 2.
                             If dia_semana = 4 Then
-                                If Not IsDBNull(rsh_m7.Fields("jue_ci2").Value) And Format(Date.Parse(rsh_m7.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("jue_ci2").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' The jue_ci2 start is kept only when it is nonzero.
                                     HoraI = CDate(Format(Date.Parse(rsh_m7.Fields("jue_ci2").Value.ToString), "HH:mm:ss"))
                                     If Not IsDBNull(rsh_m7.Fields("ret_sal_jue").Value) And rsh_m7.Fields("ret_sal_jue").Value.ToString <> "" Then
@@ -674,7 +674,7 @@ Partial Module Module2_7
                                     End If
                                 End If
 
-                                If Not IsDBNull(rsh_m7.Fields("jue_ap2").Value) And Format(Date.Parse(rsh_m7.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("jue_ap2").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' A nonzero jue_ap2 replaces the end time.
                                     HoraF = CDate(Format(Date.Parse(rsh_m7.Fields("jue_ap2").Value.ToString), "HH:mm:ss"))
                                 End If
@@ -710,7 +710,7 @@ Partial Module Module2_7
                         Try
                             ' The vie_ block of slot 2.
                             If dia_semana = 5 Then
-                                If Not IsDBNull(rsh_m7.Fields("vie_ci2").Value) And Format(Date.Parse(rsh_m7.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("vie_ci2").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' The vie_ci2 start is used only when it is nonzero.
                                     HoraI = CDate(Format(Date.Parse(rsh_m7.Fields("vie_ci2").Value.ToString), "HH:mm:ss"))
                                     If Not IsDBNull(rsh_m7.Fields("ret_sal_vie").Value) And rsh_m7.Fields("ret_sal_vie").Value.ToString <> "" Then
@@ -722,7 +722,7 @@ Partial Module Module2_7
                                     End If
                                 End If
 
-                                If Not IsDBNull(rsh_m7.Fields("vie_ap2").Value) And Format(Date.Parse(rsh_m7.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("vie_ap2").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' A nonzero vie_ap2 sets the end of the range.
                                     HoraF = CDate(Format(Date.Parse(rsh_m7.Fields("vie_ap2").Value.ToString), "HH:mm:ss"))
                                 End If
@@ -760,7 +760,7 @@ Partial Module Module2_7
                         Try
                             ' The sab_ block of slot 2.
                             If dia_semana = 6 Then
-                                If Not IsDBNull(rsh_m7.Fields("sab_ci2").Value) And Format(Date.Parse(rsh_m7.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("sab_ci2").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' The sab_ci2 start, kept only when nonzero.
                                     HoraI = CDate(Format(Date.Parse(rsh_m7.Fields("sab_ci2").Value.ToString), "HH:mm:ss"))
                                     If Not IsDBNull(rsh_m7.Fields("ret_sal_sab").Value) And rsh_m7.Fields("ret_sal_sab").Value.ToString <> "" Then
@@ -771,7 +771,7 @@ Partial Module Module2_7
                                     End If
                                 End If
 
-                                If Not IsDBNull(rsh_m7.Fields("sab_ap2").Value) And Format(Date.Parse(rsh_m7.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("sab_ap2").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' A nonzero sab_ap2 sets the end time.
                                     HoraF = CDate(Format(Date.Parse(rsh_m7.Fields("sab_ap2").Value.ToString), "HH:mm:ss"))
                                 End If
@@ -807,7 +807,7 @@ Partial Module Module2_7
                         Try
                             ' The dom_ block of slot 2, the last day block in the method.
                             If dia_semana = 7 Then
-                                If Not IsDBNull(rsh_m7.Fields("dom_ci2").Value) And Format(Date.Parse(rsh_m7.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("dom_ci2").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' The dom_ci2 start, kept only when nonzero.
                                     HoraI = CDate(Format(Date.Parse(rsh_m7.Fields("dom_ci2").Value.ToString), "HH:mm:ss"))
                                     If Not IsDBNull(rsh_m7.Fields("ret_sal_dom").Value) And rsh_m7.Fields("ret_sal_dom").Value.ToString <> "" Then
@@ -818,7 +818,7 @@ Partial Module Module2_7
                                     End If
                                 End If
 
-                                If Not IsDBNull(rsh_m7.Fields("dom_ap2").Value) And Format(Date.Parse(rsh_m7.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rsh_m7.Fields("dom_ap2").Value) AndAlso Format(Date.Parse(rsh_m7.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' A nonzero dom_ap2 sets the end of the range.
                                     HoraF = CDate(Format(Date.Parse(rsh_m7.Fields("dom_ap2").Value.ToString), "HH:mm:ss"))
                                 End If
@@ -865,12 +865,12 @@ Partial Module Module2_7
             ' Outer failure, for example when the query cannot be opened. The result is still
             ' False here, because every True path has already returned.
             Err.Clear()
-            rsh_m7.Filter = ""
 
             If rsh_m7 Is Nothing = False Then
                 ' A State above zero means the recordset is open, so it is closed only in that
                 ' case before the reference is dropped.
                 If rsh_m7.State > 0 Then
+                    rsh_m7.Filter = ""
                     rsh_m7.Close()
                 End If
                 rsh_m7 = Nothing
@@ -880,6 +880,8 @@ Partial Module Module2_7
             ' and once with a short generic context.
             errors_log(ex.Message, "Servicio Eventos - Module2.7 - Pasada Cierre -  -  Cuenta - " & cuenta_m7 & " num_part - " & num_part_m7)
             errors_log(ex.Message, "Servicio Eventos - " & "Module2.7 - pasada_cierre")
+        Finally
+            If Not rsh_m7 Is Nothing AndAlso rsh_m7.State > 0 Then rsh_m7.Close()
         End Try
     End Function
 

@@ -56,7 +56,7 @@ Partial Module Module2_8
                                 ' unchanged. hora_fin starts at midnight, and midnight is never
                                 ' later than hora_actual. So a day with no close time reaches the
                                 ' final test as already passed.
-                                If Not IsDBNull(rs_m8.Fields("lun_ci1").Value) And Format(DateTime.Parse(rs_m8.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("lun_ci1").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs_m8.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
                                     ' The delay field belongs to the weekday, not to the schedule.
                                     ' The same ret_sal_lun is applied to lun_ci1 here and to
@@ -75,7 +75,7 @@ Partial Module Module2_8
                                 ' An open time of 00:00:00 counts as not set. The open time only
                                 ' matters when it is later than the close time, which marks a
                                 ' schedule that runs past midnight.
-                                If Not IsDBNull(rs_m8.Fields("lun_ap1").Value) And Format(DateTime.Parse(rs_m8.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("lun_ap1").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = Format(DateTime.Parse(rs_m8.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -122,7 +122,7 @@ Partial Module Module2_8
                         ' ret_sal_mar.
                         Try
                             If dia_semana = 2 Then
-                                If Not IsDBNull(rs_m8.Fields("mar_ci1").Value) And Format(DateTime.Parse(rs_m8.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("mar_ci1").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs_m8.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_m8.Fields("ret_sal_mar").Value) And rs_m8.Fields("ret_sal_mar").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_m8.Fields("ret_sal_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -131,7 +131,7 @@ Partial Module Module2_8
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs_m8.Fields("mar_ap1").Value) And Format(DateTime.Parse(rs_m8.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("mar_ap1").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = Format(DateTime.Parse(rs_m8.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -162,7 +162,7 @@ Partial Module Module2_8
                         ' Wednesday, with the same rules, using mie_ci1, mie_ap1 and ret_sal_mie.
                         Try
                             If dia_semana = 3 Then
-                                If Not IsDBNull(rs_m8.Fields("mie_ci1").Value) And Format(DateTime.Parse(rs_m8.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("mie_ci1").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs_m8.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_m8.Fields("ret_sal_mie").Value) And rs_m8.Fields("ret_sal_mie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_m8.Fields("ret_sal_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -171,7 +171,7 @@ Partial Module Module2_8
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs_m8.Fields("mie_ap1").Value) And Format(DateTime.Parse(rs_m8.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("mie_ap1").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = Format(DateTime.Parse(rs_m8.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -202,7 +202,7 @@ Partial Module Module2_8
                         ' Thursday, with the same rules, using jue_ci1, jue_ap1 and ret_sal_jue.
                         Try
                             If dia_semana = 4 Then
-                                If Not IsDBNull(rs_m8.Fields("jue_ci1").Value) And Format(DateTime.Parse(rs_m8.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("jue_ci1").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs_m8.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_m8.Fields("ret_sal_jue").Value) And rs_m8.Fields("ret_sal_jue").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_m8.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -211,7 +211,7 @@ Partial Module Module2_8
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs_m8.Fields("jue_ap1").Value) And Format(DateTime.Parse(rs_m8.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("jue_ap1").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = Format(DateTime.Parse(rs_m8.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -242,7 +242,7 @@ Partial Module Module2_8
                         ' Friday, with the same rules, using vie_ci1, vie_ap1 and ret_sal_vie.
                         Try
                             If dia_semana = 5 Then
-                                If Not IsDBNull(rs_m8.Fields("vie_ci1").Value) And Format(DateTime.Parse(rs_m8.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("vie_ci1").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs_m8.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_m8.Fields("ret_sal_vie").Value) And rs_m8.Fields("ret_sal_vie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_m8.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -251,7 +251,7 @@ Partial Module Module2_8
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs_m8.Fields("vie_ap1").Value) And Format(DateTime.Parse(rs_m8.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("vie_ap1").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = Format(DateTime.Parse(rs_m8.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -282,7 +282,7 @@ Partial Module Module2_8
                         ' Saturday, with the same rules, using sab_ci1, sab_ap1 and ret_sal_sab.
                         Try
                             If dia_semana = 6 Then
-                                If Not IsDBNull(rs_m8.Fields("sab_ci1").Value) And Format(DateTime.Parse(rs_m8.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("sab_ci1").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs_m8.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_m8.Fields("ret_sal_sab").Value) And rs_m8.Fields("ret_sal_sab").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_m8.Fields("ret_sal_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -291,7 +291,7 @@ Partial Module Module2_8
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs_m8.Fields("sab_ap1").Value) And Format(DateTime.Parse(rs_m8.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("sab_ap1").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = Format(DateTime.Parse(rs_m8.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -322,7 +322,7 @@ Partial Module Module2_8
                         ' Sunday, with the same rules, using dom_ci1, dom_ap1 and ret_sal_dom.
                         Try
                             If dia_semana = 7 Then
-                                If Not IsDBNull(rs_m8.Fields("dom_ci1").Value) And Format(DateTime.Parse(rs_m8.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("dom_ci1").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs_m8.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_m8.Fields("ret_sal_dom").Value) And rs_m8.Fields("ret_sal_dom").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_m8.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -331,7 +331,7 @@ Partial Module Module2_8
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs_m8.Fields("dom_ap1").Value) And Format(DateTime.Parse(rs_m8.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("dom_ap1").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = Format(DateTime.Parse(rs_m8.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -376,7 +376,7 @@ revisar_activo2:
                             If dia_semana = 1 Then
                                 ' Schedule 2 uses its own close and open fields but the same
                                 ' weekday delay as schedule 1.
-                                If Not IsDBNull(rs_m8.Fields("lun_ci2").Value) And Format(DateTime.Parse(rs_m8.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("lun_ci2").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs_m8.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_m8.Fields("ret_sal_lun").Value) And rs_m8.Fields("ret_sal_lun").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_m8.Fields("ret_sal_lun").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -385,7 +385,7 @@ revisar_activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs_m8.Fields("lun_ap2").Value) And Format(DateTime.Parse(rs_m8.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("lun_ap2").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = Format(DateTime.Parse(rs_m8.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -422,7 +422,7 @@ revisar_activo2:
                         ' Tuesday, using mar_ci2, mar_ap2 and ret_sal_mar.
                         Try
                             If dia_semana = 2 Then
-                                If Not IsDBNull(rs_m8.Fields("mar_ci2").Value) And Format(DateTime.Parse(rs_m8.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("mar_ci2").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs_m8.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_m8.Fields("ret_sal_mar").Value) And rs_m8.Fields("ret_sal_mar").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_m8.Fields("ret_sal_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -431,7 +431,7 @@ revisar_activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs_m8.Fields("mar_ap2").Value) And Format(DateTime.Parse(rs_m8.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("mar_ap2").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = Format(DateTime.Parse(rs_m8.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -462,7 +462,7 @@ revisar_activo2:
                         ' Wednesday, using mie_ci2, mie_ap2 and ret_sal_mie.
                         Try
                             If dia_semana = 3 Then
-                                If Not IsDBNull(rs_m8.Fields("mie_ci2").Value) And Format(DateTime.Parse(rs_m8.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("mie_ci2").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs_m8.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_m8.Fields("ret_sal_mie").Value) And rs_m8.Fields("ret_sal_mie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_m8.Fields("ret_sal_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -471,7 +471,7 @@ revisar_activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs_m8.Fields("mie_ap2").Value) And Format(DateTime.Parse(rs_m8.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("mie_ap2").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = Format(DateTime.Parse(rs_m8.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -502,7 +502,7 @@ revisar_activo2:
                         ' Thursday, using jue_ci2, jue_ap2 and ret_sal_jue.
                         Try
                             If dia_semana = 4 Then
-                                If Not IsDBNull(rs_m8.Fields("jue_ci2").Value) And Format(DateTime.Parse(rs_m8.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("jue_ci2").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs_m8.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_m8.Fields("ret_sal_jue").Value) And rs_m8.Fields("ret_sal_jue").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_m8.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -511,7 +511,7 @@ revisar_activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs_m8.Fields("jue_ap2").Value) And Format(DateTime.Parse(rs_m8.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("jue_ap2").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = Format(DateTime.Parse(rs_m8.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -542,7 +542,7 @@ revisar_activo2:
                         ' Friday, using vie_ci2, vie_ap2 and ret_sal_vie.
                         Try
                             If dia_semana = 5 Then
-                                If Not IsDBNull(rs_m8.Fields("vie_ci2").Value) And Format(DateTime.Parse(rs_m8.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("vie_ci2").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs_m8.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_m8.Fields("ret_sal_vie").Value) And rs_m8.Fields("ret_sal_vie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_m8.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -551,7 +551,7 @@ revisar_activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs_m8.Fields("vie_ap2").Value) And Format(DateTime.Parse(rs_m8.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("vie_ap2").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = Format(DateTime.Parse(rs_m8.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -582,7 +582,7 @@ revisar_activo2:
                         ' Saturday, using sab_ci2, sab_ap2 and ret_sal_sab.
                         Try
                             If dia_semana = 6 Then
-                                If Not IsDBNull(rs_m8.Fields("sab_ci2").Value) And Format(DateTime.Parse(rs_m8.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("sab_ci2").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs_m8.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_m8.Fields("ret_sal_sab").Value) And rs_m8.Fields("ret_sal_sab").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_m8.Fields("ret_sal_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -591,7 +591,7 @@ revisar_activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs_m8.Fields("sab_ap2").Value) And Format(DateTime.Parse(rs_m8.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("sab_ap2").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = Format(DateTime.Parse(rs_m8.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -622,7 +622,7 @@ revisar_activo2:
                         ' Sunday, using dom_ci2, dom_ap2 and ret_sal_dom.
                         Try
                             If dia_semana = 7 Then
-                                If Not IsDBNull(rs_m8.Fields("dom_ci2").Value) And Format(DateTime.Parse(rs_m8.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("dom_ci2").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs_m8.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_m8.Fields("ret_sal_dom").Value) And rs_m8.Fields("ret_sal_dom").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_m8.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -631,7 +631,7 @@ revisar_activo2:
                                     End If
                                 End If
 
-                                If Not IsDBNull(rs_m8.Fields("dom_ap2").Value) And Format(DateTime.Parse(rs_m8.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_m8.Fields("dom_ap2").Value) AndAlso Format(DateTime.Parse(rs_m8.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_inicio = Format(DateTime.Parse(rs_m8.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -673,16 +673,20 @@ revisar_activo2:
             ' opening the query, or reading the activo fields. pasada_cierre is still False at
             ' that point, so the caller receives not passed.
             Err.Clear()
-            rs_m8.Filter = ""
             ' Close is called only when State is nonzero, meaning the recordset is not closed.
             If Not rs_m8 Is Nothing Then
-                If rs_m8.State > 0 Then rs_m8.Close()
+                If rs_m8.State > 0 Then
+                    rs_m8.Filter = ""
+                    rs_m8.Close()
+                End If
                 rs_m8 = Nothing
             End If
             ' The first entry carries the account and partition. The second carries only the
             ' function name.
             errors_log(ex.Message, "Servicio Eventos - Module2.8 - Pasada Cierre -  -  Cuenta - " & cuenta_m8 & " num_part - " & num_part_m8)
             errors_log(ex.Message, "Servicio Eventos - Module2.8 - pasada_cierre")
+        Finally
+            If Not rs_m8 Is Nothing AndAlso rs_m8.State > 0 Then rs_m8.Close()
         End Try
 
     End Function

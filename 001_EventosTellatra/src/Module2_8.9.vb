@@ -68,7 +68,7 @@ Partial Module Module2_8
                                 ' as not set, so inicio_ventana keeps its previous value. The test
                                 ' compares formatted text, so any date part in the field is
                                 ' ignored.
-                                If IsDBNull(rs8a.Fields("lun_ci1").Value) = False And Format(Date.Parse(rs8a.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("lun_ci1").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Only the time of day is kept; a stored value of 08:00 on any
                                     ' date gives 08:00:00.
                                     inicio_ventana = Format(Date.Parse(rs8a.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
@@ -89,7 +89,7 @@ Partial Module Module2_8
                                 End If
                                 ' Like the start, an end field at midnight is ignored, so a window
                                 ' can't be set to end at 00:00:00 through this field.
-                                If IsDBNull(rs8a.Fields("lun_ap1").Value) = False And Format(Date.Parse(rs8a.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("lun_ap1").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fin_ventana = Format(Date.Parse(rs8a.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' An end later than the start is a window within one day, such as
@@ -153,7 +153,7 @@ Partial Module Module2_8
                                 ' inicio_ventana, so a mar_ci1 of 00:00:00 leaves it at the
                                 ' DateTime default. With mar_ap1 at 12:00, any time up to 12:00
                                 ' then returns True.
-                                If IsDBNull(rs8a.Fields("mar_ci1").Value) = False And Format(Date.Parse(rs8a.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("mar_ci1").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_ventana = Format(Date.Parse(rs8a.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                     ' ret_sal_mar is the Tuesday delay, the same field the second
                                     ' window's Tuesday block uses.
@@ -170,7 +170,7 @@ Partial Module Module2_8
                                 End If
                                 ' mar_ap1 sets the end of Tuesday's first window when its time
                                 ' isn't midnight.
-                                If IsDBNull(rs8a.Fields("mar_ap1").Value) = False And Format(Date.Parse(rs8a.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("mar_ap1").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fin_ventana = Format(Date.Parse(rs8a.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -211,7 +211,7 @@ Partial Module Module2_8
                             ' Wednesday is Weekday value 3, equal to DayOfWeek.Wednesday; the mie_
                             ' fields hold its schedule.
                             If dia_semana = DayOfWeek.Wednesday Then
-                                If IsDBNull(rs8a.Fields("mie_ci1").Value) = False And Format(Date.Parse(rs8a.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("mie_ci1").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_ventana = Format(Date.Parse(rs8a.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                     ' The empty-string test catches a delay stored with no text;
                                     ' nulls are caught by the IsDBNull test beside it.
@@ -225,7 +225,7 @@ Partial Module Module2_8
                                     End If
                                 End If
                                 ' mie_ap1 bounds Wednesday's first window when it's not midnight.
-                                If IsDBNull(rs8a.Fields("mie_ap1").Value) = False And Format(Date.Parse(rs8a.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("mie_ap1").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fin_ventana = Format(Date.Parse(rs8a.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 If fin_ventana > inicio_ventana Then
@@ -265,7 +265,7 @@ Partial Module Module2_8
                             ' Thursday is Weekday value 4, matching DayOfWeek.Thursday; the jue_
                             ' fields apply.
                             If dia_semana = DayOfWeek.Thursday Then
-                                If IsDBNull(rs8a.Fields("jue_ci1").Value) = False And Format(Date.Parse(rs8a.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("jue_ci1").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_ventana = Format(Date.Parse(rs8a.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs8a.Fields("ret_sal_jue").Value) = False And rs8a.Fields("ret_sal_jue").Value.ToString <> "" Then
                                         If Format(Date.Parse(rs8a.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -277,7 +277,7 @@ Partial Module Module2_8
 
                                 End If
 
-                                If IsDBNull(rs8a.Fields("jue_ap1").Value) = False And Format(Date.Parse(rs8a.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("jue_ap1").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' The end read here is compared as a time of day only, like
                                     ' the start.
                                     fin_ventana = Format(Date.Parse(rs8a.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
@@ -312,7 +312,7 @@ Partial Module Module2_8
                             ' Friday is Weekday value 5, equal to DayOfWeek.Friday; the vie_
                             ' fields apply.
                             If dia_semana = DayOfWeek.Friday Then
-                                If IsDBNull(rs8a.Fields("vie_ci1").Value) = False And Format(Date.Parse(rs8a.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("vie_ci1").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_ventana = Format(Date.Parse(rs8a.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs8a.Fields("ret_sal_vie").Value) = False And rs8a.Fields("ret_sal_vie").Value.ToString <> "" Then
 
@@ -324,7 +324,7 @@ Partial Module Module2_8
                                         End If
                                     End If
                                 End If
-                                If IsDBNull(rs8a.Fields("vie_ap1").Value) = False And Format(Date.Parse(rs8a.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("vie_ap1").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fin_ventana = Format(Date.Parse(rs8a.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 If fin_ventana > inicio_ventana Then
@@ -356,7 +356,7 @@ Partial Module Module2_8
                             ' Saturday is Weekday value 6, equal to DayOfWeek.Saturday, the last
                             ' day whose enum value lines up with Weekday.
                             If dia_semana = DayOfWeek.Saturday Then
-                                If IsDBNull(rs8a.Fields("sab_ci1").Value) = False And Format(Date.Parse(rs8a.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("sab_ci1").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_ventana = Format(Date.Parse(rs8a.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs8a.Fields("ret_sal_sab").Value) = False And rs8a.Fields("ret_sal_sab").Value.ToString <> "" Then
                                         If Format(Date.Parse(rs8a.Fields("ret_sal_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -364,7 +364,7 @@ Partial Module Module2_8
                                         End If
                                     End If
                                 End If
-                                If IsDBNull(rs8a.Fields("sab_ap1").Value) = False And Format(Date.Parse(rs8a.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("sab_ap1").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fin_ventana = Format(Date.Parse(rs8a.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' For a Saturday window of 10:00 to 14:00, a time of 12:00 passes
@@ -400,7 +400,7 @@ Partial Module Module2_8
                             ' Monday comes first, while DayOfWeek.Sunday is 0 and would never
                             ' match.
                             If dia_semana = 7 Then
-                                If IsDBNull(rs8a.Fields("dom_ci1").Value) = False And Format(Date.Parse(rs8a.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("dom_ci1").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_ventana = Format(Date.Parse(rs8a.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs8a.Fields("ret_sal_dom").Value) = False And rs8a.Fields("ret_sal_dom").Value.ToString <> "" Then
 
@@ -409,7 +409,7 @@ Partial Module Module2_8
                                         End If
                                     End If
                                 End If
-                                If IsDBNull(rs8a.Fields("dom_ap1").Value) = False And Format(Date.Parse(rs8a.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("dom_ap1").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fin_ventana = Format(Date.Parse(rs8a.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 If fin_ventana > inicio_ventana Then
@@ -453,7 +453,7 @@ Partial Module Module2_8
                         Try
                             ' Monday, second window, bounded by lun_ci2 and lun_ap2.
                             If dia_semana = DayOfWeek.Monday Then
-                                If IsDBNull(rs8a.Fields("lun_ci2").Value) = False And Format(Date.Parse(rs8a.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("lun_ci2").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_ventana = Format(Date.Parse(rs8a.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                     ' The delay is the same ret_sal_lun field the first window
                                     ' uses, so one delay per day applies to both windows.
@@ -468,7 +468,7 @@ Partial Module Module2_8
                                 ' A midnight lun_ap2 leaves fin_ventana as it was, which on a
                                 ' Monday can be the lun_ap1 end read by the first window in this
                                 ' call. A midnight lun_ci2 does the same to inicio_ventana.
-                                If IsDBNull(rs8a.Fields("lun_ap2").Value) = False And Format(Date.Parse(rs8a.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("lun_ap2").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fin_ventana = Format(Date.Parse(rs8a.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Same-day test for the second window, with the same inclusive
@@ -509,7 +509,7 @@ Partial Module Module2_8
                             ' Tuesday, second window, reading mar_ci2 and mar_ap2 with the shared
                             ' ret_sal_mar delay.
                             If dia_semana = DayOfWeek.Tuesday Then
-                                If IsDBNull(rs8a.Fields("mar_ci2").Value) = False And Format(Date.Parse(rs8a.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("mar_ci2").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_ventana = Format(Date.Parse(rs8a.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs8a.Fields("ret_sal_mar").Value) = False And rs8a.Fields("ret_sal_mar").Value.ToString <> "" Then
                                         If Format(Date.Parse(rs8a.Fields("ret_sal_mar").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -517,7 +517,7 @@ Partial Module Module2_8
                                         End If
                                     End If
                                 End If
-                                If IsDBNull(rs8a.Fields("mar_ap2").Value) = False And Format(Date.Parse(rs8a.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("mar_ap2").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fin_ventana = Format(Date.Parse(rs8a.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -551,7 +551,7 @@ Partial Module Module2_8
                         Try
                             ' Wednesday, second window, from mie_ci2 to mie_ap2.
                             If dia_semana = DayOfWeek.Wednesday Then
-                                If IsDBNull(rs8a.Fields("mie_ci2").Value) = False And Format(Date.Parse(rs8a.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("mie_ci2").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_ventana = Format(Date.Parse(rs8a.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs8a.Fields("ret_sal_mie").Value) = False And rs8a.Fields("ret_sal_mie").Value.ToString <> "" Then
                                         ' A midnight ret_sal_mie leaves the mie_ci2 start
@@ -561,7 +561,7 @@ Partial Module Module2_8
                                         End If
                                     End If
                                 End If
-                                If IsDBNull(rs8a.Fields("mie_ap2").Value) = False And Format(Date.Parse(rs8a.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("mie_ap2").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fin_ventana = Format(Date.Parse(rs8a.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 If fin_ventana > inicio_ventana Then
@@ -591,7 +591,7 @@ Partial Module Module2_8
                         Try
                             ' Thursday, second window, from jue_ci2 to jue_ap2.
                             If dia_semana = DayOfWeek.Thursday Then
-                                If IsDBNull(rs8a.Fields("jue_ci2").Value) = False And Format(Date.Parse(rs8a.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("jue_ci2").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_ventana = Format(Date.Parse(rs8a.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs8a.Fields("ret_sal_jue").Value) = False And rs8a.Fields("ret_sal_jue").Value.ToString <> "" Then
                                         If Format(Date.Parse(rs8a.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -599,7 +599,7 @@ Partial Module Module2_8
                                         End If
                                     End If
                                 End If
-                                If IsDBNull(rs8a.Fields("jue_ap2").Value) = False And Format(Date.Parse(rs8a.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("jue_ap2").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fin_ventana = Format(Date.Parse(rs8a.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' With 13:00 to 17:00, a time of 12:00 returns False at the
@@ -631,7 +631,7 @@ Partial Module Module2_8
                             ' Friday, second window, from vie_ci2 to vie_ap2 with the ret_sal_vie
                             ' delay.
                             If dia_semana = DayOfWeek.Friday Then
-                                If IsDBNull(rs8a.Fields("vie_ci2").Value) = False And Format(Date.Parse(rs8a.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("vie_ci2").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_ventana = Format(Date.Parse(rs8a.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs8a.Fields("ret_sal_vie").Value) = False And rs8a.Fields("ret_sal_vie").Value.ToString <> "" Then
                                         If Format(Date.Parse(rs8a.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -639,7 +639,7 @@ Partial Module Module2_8
                                         End If
                                     End If
                                 End If
-                                If IsDBNull(rs8a.Fields("vie_ap2").Value) = False And Format(Date.Parse(rs8a.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("vie_ap2").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fin_ventana = Format(Date.Parse(rs8a.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 If fin_ventana > inicio_ventana Then
@@ -671,7 +671,7 @@ Partial Module Module2_8
                         Try
                             ' Saturday, second window, from sab_ci2 to sab_ap2.
                             If dia_semana = DayOfWeek.Saturday Then
-                                If IsDBNull(rs8a.Fields("sab_ci2").Value) = False And Format(Date.Parse(rs8a.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("sab_ci2").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_ventana = Format(Date.Parse(rs8a.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs8a.Fields("ret_sal_sab").Value) = False And rs8a.Fields("ret_sal_sab").Value.ToString <> "" Then
                                         If Format(Date.Parse(rs8a.Fields("ret_sal_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -679,7 +679,7 @@ Partial Module Module2_8
                                         End If
                                     End If
                                 End If
-                                If IsDBNull(rs8a.Fields("sab_ap2").Value) = False And Format(Date.Parse(rs8a.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("sab_ap2").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fin_ventana = Format(Date.Parse(rs8a.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' As in the first window, an end not after the start skips the end
@@ -712,7 +712,7 @@ Partial Module Module2_8
                         ' it without returning ends at the Close below.
                         Try
                             If dia_semana = 7 Then
-                                If IsDBNull(rs8a.Fields("dom_ci2").Value) = False And Format(Date.Parse(rs8a.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("dom_ci2").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     inicio_ventana = Format(Date.Parse(rs8a.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs8a.Fields("ret_sal_dom").Value) = False And rs8a.Fields("ret_sal_dom").Value.ToString <> "" Then
                                         If Format(Date.Parse(rs8a.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -722,7 +722,7 @@ Partial Module Module2_8
                                 End If
 
                                 ' dom_ap2 is read only when its time isn't 00:00:00.
-                                If IsDBNull(rs8a.Fields("dom_ap2").Value) = False And Format(Date.Parse(rs8a.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs8a.Fields("dom_ap2").Value) = False AndAlso Format(Date.Parse(rs8a.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     fin_ventana = Format(Date.Parse(rs8a.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 If fin_ventana > inicio_ventana Then
@@ -765,11 +765,11 @@ Partial Module Module2_8
             Err.Clear()
             ' rs8a was created with New and is set to Nothing only in this block, so it is still
             ' an object here.
-            rs8a.Filter = ""
             If rs8a IsNot Nothing Then
                 ' A State above 0 means ADODB reports the recordset as open (adStateOpen is 1), so
                 ' Close is called only after a successful Open.
                 If rs8a.State > 0 Then
+                    rs8a.Filter = ""
                     rs8a.Close()
                 End If
                 ' Releases the reference; nothing later in this call uses rs8a.
@@ -779,6 +779,8 @@ Partial Module Module2_8
             errors_log(ex.Message, "Servicio Eventos - Module2.8 - Pasada Cierre -  -  Cuenta - " & cuenta_m8 & " num_part - " & num_part_m8)
             ' The second log entry repeats the same message under the function label alone.
             errors_log(ex.Message, "Servicio Eventos - Module2.8 - pasada_cierre")
+        Finally
+            If Not rs8a Is Nothing AndAlso rs8a.State > 0 Then rs8a.Close()
         End Try
     End Function
 

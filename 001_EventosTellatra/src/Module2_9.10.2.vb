@@ -60,7 +60,7 @@ Partial Module Module2_9
                                 ' A stored 00:00:00 counts as no time set, and hora_ini keeps its
                                 ' previous value, midnight by default. With hora_fin also at
                                 ' midnight, any time of day then yields True.
-                                If IsDBNull(rs9.Fields("lun_ci1").Value) = False And Format(DateTime.Parse(rs9.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("lun_ci1").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ini = Format(DateTime.Parse(rs9.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
 
                                     ' The tolerance column carries no shift number, so shifts 1
@@ -76,7 +76,7 @@ Partial Module Module2_9
                                 ' As with the _ci time, 00:00:00 means unset. hora_fin then keeps
                                 ' its previous value, midnight by default, which makes hora_fin >
                                 ' hora_ini false and skips the range checks.
-                                If IsDBNull(rs9.Fields("lun_ap1").Value) = False And Format(DateTime.Parse(rs9.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("lun_ap1").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs9.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -134,7 +134,7 @@ Partial Module Module2_9
 
                             If dia_actual = 2 Then
 
-                                If IsDBNull(rs9.Fields("mar_ci1").Value) = False And Format(DateTime.Parse(rs9.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("mar_ci1").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ini = Format(DateTime.Parse(rs9.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
 
                                     ' Same rule as the other days: an empty or 00:00:00 tolerance
@@ -148,7 +148,7 @@ Partial Module Module2_9
                                         End If
                                     End If
                                 End If
-                                If IsDBNull(rs9.Fields("mar_ap1").Value) = False And Format(DateTime.Parse(rs9.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("mar_ap1").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs9.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -184,7 +184,7 @@ Partial Module Module2_9
                         Try
 
                             If dia_actual = 3 Then
-                                If IsDBNull(rs9.Fields("mie_ci1").Value) = False And Format(DateTime.Parse(rs9.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("mie_ci1").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ini = Format(DateTime.Parse(rs9.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
 
                                     If IsDBNull(rs9.Fields("ret_sal_mie").Value) = False And rs9.Fields("ret_sal_mie").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs9.Fields("ret_sal_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -192,7 +192,7 @@ Partial Module Module2_9
                                     End If
                                 End If
 
-                                If IsDBNull(rs9.Fields("mie_ap1").Value) = False And Format(DateTime.Parse(rs9.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("mie_ap1").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs9.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -228,7 +228,7 @@ Partial Module Module2_9
                         Try
 
                             If dia_actual = 4 Then
-                                If IsDBNull(rs9.Fields("jue_ci1").Value) = False And Format(DateTime.Parse(rs9.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("jue_ci1").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ini = Format(DateTime.Parse(rs9.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
 
                                     If IsDBNull(rs9.Fields("ret_sal_jue").Value) = False And rs9.Fields("ret_sal_jue").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs9.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -237,7 +237,7 @@ Partial Module Module2_9
 
                                 End If
 
-                                If IsDBNull(rs9.Fields("jue_ap1").Value) = False And Format(DateTime.Parse(rs9.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("jue_ap1").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs9.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -273,7 +273,7 @@ Partial Module Module2_9
                         Try
 
                             If dia_actual = 5 Then
-                                If IsDBNull(rs9.Fields("vie_ci1").Value) = False And Format(DateTime.Parse(rs9.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("vie_ci1").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ini = Format(DateTime.Parse(rs9.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
 
                                     If IsDBNull(rs9.Fields("ret_sal_vie").Value) = False And rs9.Fields("ret_sal_vie").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs9.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -282,7 +282,7 @@ Partial Module Module2_9
 
                                 End If
 
-                                If IsDBNull(rs9.Fields("vie_ap1").Value) = False And Format(DateTime.Parse(rs9.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("vie_ap1").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs9.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -317,7 +317,7 @@ Partial Module Module2_9
                         Try
 
                             If dia_actual = 6 Then
-                                If IsDBNull(rs9.Fields("sab_ci1").Value) = False And Format(DateTime.Parse(rs9.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("sab_ci1").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ini = Format(DateTime.Parse(rs9.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
 
                                     If IsDBNull(rs9.Fields("ret_sal_sab").Value) = False And rs9.Fields("ret_sal_sab").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs9.Fields("ret_sal_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -326,7 +326,7 @@ Partial Module Module2_9
 
                                 End If
 
-                                If IsDBNull(rs9.Fields("sab_ap1").Value) = False And Format(DateTime.Parse(rs9.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("sab_ap1").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs9.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -362,14 +362,14 @@ Partial Module Module2_9
 
                             If dia_actual = 7 Then
 
-                                If IsDBNull(rs9.Fields("dom_ci1").Value) = False And Format(DateTime.Parse(rs9.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("dom_ci1").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ini = Format(DateTime.Parse(rs9.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs9.Fields("ret_sal_dom").Value) = False And rs9.Fields("ret_sal_dom").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs9.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                         hora_ini = Format(Date.Parse(SumarHoras(rs9.Fields("dom_ci1").Value.ToString, rs9.Fields("ret_sal_dom").Value.ToString)), "HH:mm:ss")
                                     End If
                                 End If
 
-                                If IsDBNull(rs9.Fields("dom_ap1").Value) = False And Format(DateTime.Parse(rs9.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("dom_ap1").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs9.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -416,7 +416,7 @@ Partial Module Module2_9
                                 ' shift 2 time of 00:00:00 therefore leaves in place the value set
                                 ' by shift 1 for the same day, or DateTime's default midnight if
                                 ' shift 1 set nothing.
-                                If IsDBNull(rs9.Fields("lun_ci2").Value) = False And Format(DateTime.Parse(rs9.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("lun_ci2").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_ini = Format(DateTime.Parse(rs9.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
 
                                     If IsDBNull(rs9.Fields("ret_sal_lun").Value) = False And rs9.Fields("ret_sal_lun").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs9.Fields("ret_sal_lun").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -424,7 +424,7 @@ Partial Module Module2_9
                                     End If
                                 End If
 
-                                If IsDBNull(rs9.Fields("lun_ap2").Value) = False And Format(DateTime.Parse(rs9.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("lun_ap2").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs9.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -465,7 +465,7 @@ Partial Module Module2_9
                         Try
 
                             If dia_actual = 2 Then
-                                If IsDBNull(rs9.Fields("mar_ci2").Value) = False And Format(DateTime.Parse(rs9.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("mar_ci2").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hora_ini = Format(DateTime.Parse(rs9.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
 
@@ -474,7 +474,7 @@ Partial Module Module2_9
                                     End If
                                 End If
 
-                                If IsDBNull(rs9.Fields("mar_ap2").Value) = False And Format(DateTime.Parse(rs9.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("mar_ap2").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs9.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -510,7 +510,7 @@ Partial Module Module2_9
                         Try
 
                             If dia_actual = 3 Then
-                                If IsDBNull(rs9.Fields("mie_ci2").Value) = False And Format(DateTime.Parse(rs9.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("mie_ci2").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hora_ini = Format(DateTime.Parse(rs9.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
 
@@ -520,7 +520,7 @@ Partial Module Module2_9
 
                                 End If
 
-                                If IsDBNull(rs9.Fields("mie_ap2").Value) = False And Format(DateTime.Parse(rs9.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("mie_ap2").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs9.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -556,7 +556,7 @@ Partial Module Module2_9
                         Try
 
                             If dia_actual = 4 Then
-                                If IsDBNull(rs9.Fields("jue_ci2").Value) = False And Format(DateTime.Parse(rs9.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("jue_ci2").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hora_ini = Format(DateTime.Parse(rs9.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs9.Fields("ret_sal_jue").Value) = False And rs9.Fields("ret_sal_jue").Value.ToString <> "" AndAlso Format(DateTime.Parse(rs9.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -564,7 +564,7 @@ Partial Module Module2_9
                                     End If
                                 End If
 
-                                If IsDBNull(rs9.Fields("jue_ap2").Value) = False And Format(DateTime.Parse(rs9.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("jue_ap2").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs9.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -601,7 +601,7 @@ Partial Module Module2_9
 
                             If dia_actual = 5 Then
 
-                                If IsDBNull(rs9.Fields("vie_ci2").Value) = False And Format(DateTime.Parse(rs9.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("vie_ci2").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hora_ini = Format(DateTime.Parse(rs9.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
 
@@ -611,7 +611,7 @@ Partial Module Module2_9
 
                                 End If
 
-                                If IsDBNull(rs9.Fields("vie_ap2").Value) = False And Format(DateTime.Parse(rs9.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("vie_ap2").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs9.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -647,7 +647,7 @@ Partial Module Module2_9
 
                             If dia_actual = 6 Then
 
-                                If IsDBNull(rs9.Fields("sab_ci2").Value) = False And Format(DateTime.Parse(rs9.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("sab_ci2").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hora_ini = Format(DateTime.Parse(rs9.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
 
@@ -657,7 +657,7 @@ Partial Module Module2_9
 
                                 End If
 
-                                If IsDBNull(rs9.Fields("sab_ap2").Value) = False And Format(DateTime.Parse(rs9.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("sab_ap2").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs9.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -692,7 +692,7 @@ Partial Module Module2_9
                         Try
 
                             If dia_actual = 7 Then
-                                If IsDBNull(rs9.Fields("dom_ci2").Value) = False And Format(DateTime.Parse(rs9.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("dom_ci2").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     hora_ini = Format(DateTime.Parse(rs9.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
 
@@ -702,7 +702,7 @@ Partial Module Module2_9
 
                                 End If
 
-                                If IsDBNull(rs9.Fields("dom_ap2").Value) = False And Format(DateTime.Parse(rs9.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs9.Fields("dom_ap2").Value) = False AndAlso Format(DateTime.Parse(rs9.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     hora_fin = Format(DateTime.Parse(rs9.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -752,11 +752,11 @@ Partial Module Module2_9
         Catch ex As Exception
             Err.Clear()
 
-            rs9.Filter = ""
 
             ' The recordset is closed only if it is open, which is when State is non-zero.
             If (rs9 Is Nothing) = False Then
                 If rs9.State > 0 Then
+                    rs9.Filter = ""
                     rs9.Close()
                 End If
                 rs9 = Nothing
@@ -766,6 +766,8 @@ Partial Module Module2_9
             ' only the function name.
             errors_log(ex.Message, "Servicio Eventos - Module2.9 - Pasada Cierre -  -  Cuenta - " & cuenta_m9 & " num_part - " & num_part_m9)
             errors_log(ex.Message, "Servicio Eventos - Module2.9 - pasada_cierre")
+        Finally
+            If Not rs9 Is Nothing AndAlso rs9.State > 0 Then rs9.Close()
         End Try
 
     End Function

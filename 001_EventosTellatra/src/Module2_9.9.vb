@@ -71,7 +71,7 @@ Module Module2_9
                                 ' A closing time of exactly 00:00:00 counts as not configured. In
                                 ' that case time_2 keeps its earlier value, and the comparison
                                 ' below still runs with it.
-                                If Not IsDBNull(rs_99.Fields("lun_ci1").Value) And Format(DateTime.Parse(rs_99.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("lun_ci1").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' time_2 first takes the bare closing time, so it is already
                                     ' usable when no delay applies.
                                     time_2 = Format(DateTime.Parse(rs_99.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
@@ -91,7 +91,7 @@ Module Module2_9
                                 End If
                                 ' An opening time of 00:00:00 also counts as not configured, which
                                 ' leaves time_1 as it was.
-                                If Not IsDBNull(rs_99.Fields("lun_ap1").Value) And Format(DateTime.Parse(rs_99.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("lun_ap1").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_1 = Format(DateTime.Parse(rs_99.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' An opening later than the closing means the schedule runs past
@@ -153,7 +153,7 @@ Module Module2_9
                             ' Tuesday block for schedule 1, reading mar_ci1, mar_ap1 and
                             ' ret_sal_mar. It follows the Monday steps one for one.
                             If dia = 2 Then
-                                If Not IsDBNull(rs_99.Fields("mar_ci1").Value) And Format(DateTime.Parse(rs_99.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("mar_ci1").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_2 = Format(DateTime.Parse(rs_99.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_99.Fields("ret_sal_mar").Value) And rs_99.Fields("ret_sal_mar").Value.ToString <> "" Then
                                         Dim w_mar_maxtime_2 As String = Format(DateTime.Parse(rs_99.Fields("ret_sal_mar").Value.ToString), "HH:mm:ss")
@@ -165,7 +165,7 @@ Module Module2_9
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_99.Fields("mar_ap1").Value) And Format(DateTime.Parse(rs_99.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("mar_ap1").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_1 = Format(DateTime.Parse(rs_99.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Example with 09:00 to 13:30 and no delay: at 07:45, 09:00 >
@@ -210,7 +210,7 @@ Module Module2_9
                             ' Wednesday block for schedule 1, reading mie_ci1, mie_ap1 and
                             ' ret_sal_mie.
                             If dia = 3 Then
-                                If Not IsDBNull(rs_99.Fields("mie_ci1").Value) And Format(DateTime.Parse(rs_99.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("mie_ci1").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_2 = Format(DateTime.Parse(rs_99.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_99.Fields("ret_sal_mie").Value) And rs_99.Fields("ret_sal_mie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_99.Fields("ret_sal_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -218,7 +218,7 @@ Module Module2_9
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_99.Fields("mie_ap1").Value) And Format(DateTime.Parse(rs_99.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("mie_ap1").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_1 = Format(DateTime.Parse(rs_99.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Overnight example, opening 20:00 and closing 02:00: at 21:30 the
@@ -259,7 +259,7 @@ Module Module2_9
                             ' Thursday block for schedule 1, reading jue_ci1, jue_ap1 and
                             ' ret_sal_jue.
                             If dia = 4 Then
-                                If Not IsDBNull(rs_99.Fields("jue_ci1").Value) And Format(DateTime.Parse(rs_99.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("jue_ci1").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_2 = Format(DateTime.Parse(rs_99.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_99.Fields("ret_sal_jue").Value) And rs_99.Fields("ret_sal_jue").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_99.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -270,7 +270,7 @@ Module Module2_9
                                 ' If jue_ap1 is 00:00:00, time_1 keeps Date's default midnight.
                                 ' That is never later than time_2, so the same-day branch decides
                                 ' on the closing time alone.
-                                If Not IsDBNull(rs_99.Fields("jue_ap1").Value) And Format(DateTime.Parse(rs_99.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("jue_ap1").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_1 = Format(DateTime.Parse(rs_99.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Example 07:00 to 15:00: at 15:20, 15:00 > 15:20 fails and the
@@ -311,7 +311,7 @@ Module Module2_9
                                 ' If vie_ci1 is 00:00:00 while vie_ap1 is set, time_2 keeps the
                                 ' default midnight. Any opening later than midnight then takes the
                                 ' overnight branch below.
-                                If Not IsDBNull(rs_99.Fields("vie_ci1").Value) And Format(DateTime.Parse(rs_99.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("vie_ci1").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_2 = Format(DateTime.Parse(rs_99.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_99.Fields("ret_sal_vie").Value) And rs_99.Fields("ret_sal_vie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_99.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -319,7 +319,7 @@ Module Module2_9
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_99.Fields("vie_ap1").Value) And Format(DateTime.Parse(rs_99.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("vie_ap1").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_1 = Format(DateTime.Parse(rs_99.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Trace with opening 10:00 and no closing: at 11:00 the first test
@@ -358,7 +358,7 @@ Module Module2_9
                             ' Saturday block for schedule 1, reading sab_ci1, sab_ap1 and
                             ' ret_sal_sab.
                             If dia = 6 Then
-                                If Not IsDBNull(rs_99.Fields("sab_ci1").Value) And Format(DateTime.Parse(rs_99.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("sab_ci1").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_2 = Format(DateTime.Parse(rs_99.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_99.Fields("ret_sal_sab").Value) And rs_99.Fields("ret_sal_sab").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_99.Fields("ret_sal_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -366,7 +366,7 @@ Module Module2_9
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_99.Fields("sab_ap1").Value) And Format(DateTime.Parse(rs_99.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("sab_ap1").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_1 = Format(DateTime.Parse(rs_99.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Example 10:00 to 14:00 with no delay: at 13:00 the result is
@@ -405,7 +405,7 @@ Module Module2_9
                             ' Sunday block for schedule 1 (dia 7), reading dom_ci1, dom_ap1 and
                             ' ret_sal_dom.
                             If dia = 7 Then
-                                If Not IsDBNull(rs_99.Fields("dom_ci1").Value) And Format(DateTime.Parse(rs_99.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("dom_ci1").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_2 = Format(DateTime.Parse(rs_99.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_99.Fields("ret_sal_dom").Value) And rs_99.Fields("ret_sal_dom").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_99.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -413,7 +413,7 @@ Module Module2_9
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_99.Fields("dom_ap1").Value) And Format(DateTime.Parse(rs_99.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("dom_ap1").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_1 = Format(DateTime.Parse(rs_99.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Overnight example, 23:00 to 04:00: at 23:30 and at 02:00 the
@@ -465,7 +465,7 @@ Module Module2_9
                                 ' If lun_ci2 is 00:00:00, time_2 still holds whatever the schedule
                                 ' 1 Monday block computed, when that block ran. The comparison
                                 ' below then uses schedule 1's closing time.
-                                If Not IsDBNull(rs_99.Fields("lun_ci2").Value) And Format(DateTime.Parse(rs_99.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("lun_ci2").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_2 = Format(DateTime.Parse(rs_99.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_99.Fields("ret_sal_lun").Value) And rs_99.Fields("ret_sal_lun").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_99.Fields("ret_sal_lun").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -475,7 +475,7 @@ Module Module2_9
                                 End If
                                 ' Likewise, a midnight lun_ap2 leaves time_1 at schedule 1's
                                 ' Monday opening, or at the default midnight when nothing set it.
-                                If Not IsDBNull(rs_99.Fields("lun_ap2").Value) And Format(DateTime.Parse(rs_99.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("lun_ap2").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_1 = Format(DateTime.Parse(rs_99.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Example with schedule 1 from 08:00 to 13:00 and schedule 2 from
@@ -521,7 +521,7 @@ Module Module2_9
                             ' Tuesday block for schedule 2: mar_ci2 and mar_ap2 with the shared
                             ' ret_sal_mar delay.
                             If dia = 2 Then
-                                If Not IsDBNull(rs_99.Fields("mar_ci2").Value) And Format(DateTime.Parse(rs_99.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("mar_ci2").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_2 = Format(DateTime.Parse(rs_99.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_99.Fields("ret_sal_mar").Value) And rs_99.Fields("ret_sal_mar").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_99.Fields("ret_sal_mar").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -529,7 +529,7 @@ Module Module2_9
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_99.Fields("mar_ap2").Value) And Format(DateTime.Parse(rs_99.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("mar_ap2").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_1 = Format(DateTime.Parse(rs_99.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Overnight example, 21:00 to 05:00: at 04:59, 05:00 > 04:59 gives
@@ -568,7 +568,7 @@ Module Module2_9
                             ' Wednesday block for schedule 2: mie_ci2 and mie_ap2 with the shared
                             ' ret_sal_mie delay.
                             If dia = 3 Then
-                                If Not IsDBNull(rs_99.Fields("mie_ci2").Value) And Format(DateTime.Parse(rs_99.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("mie_ci2").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_2 = Format(DateTime.Parse(rs_99.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_99.Fields("ret_sal_mie").Value) And rs_99.Fields("ret_sal_mie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_99.Fields("ret_sal_mie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -576,7 +576,7 @@ Module Module2_9
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_99.Fields("mie_ap2").Value) And Format(DateTime.Parse(rs_99.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("mie_ap2").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_1 = Format(DateTime.Parse(rs_99.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Example 14:00 to 22:00: at 13:00 the result is False, because
@@ -615,7 +615,7 @@ Module Module2_9
                             ' Thursday block for schedule 2: jue_ci2 and jue_ap2 with the shared
                             ' ret_sal_jue delay.
                             If dia = 4 Then
-                                If Not IsDBNull(rs_99.Fields("jue_ci2").Value) And Format(DateTime.Parse(rs_99.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("jue_ci2").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_2 = Format(DateTime.Parse(rs_99.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_99.Fields("ret_sal_jue").Value) And rs_99.Fields("ret_sal_jue").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_99.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -623,7 +623,7 @@ Module Module2_9
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_99.Fields("jue_ap2").Value) And Format(DateTime.Parse(rs_99.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("jue_ap2").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_1 = Format(DateTime.Parse(rs_99.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Example 18:00 to 23:30: at 23:31 the result is True. At 19:00 it
@@ -661,7 +661,7 @@ Module Module2_9
                             ' Friday block for schedule 2: vie_ci2 and vie_ap2 with the shared
                             ' ret_sal_vie delay.
                             If dia = 5 Then
-                                If Not IsDBNull(rs_99.Fields("vie_ci2").Value) And Format(DateTime.Parse(rs_99.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("vie_ci2").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_2 = Format(DateTime.Parse(rs_99.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_99.Fields("ret_sal_vie").Value) And rs_99.Fields("ret_sal_vie").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_99.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -669,7 +669,7 @@ Module Module2_9
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_99.Fields("vie_ap2").Value) And Format(DateTime.Parse(rs_99.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("vie_ap2").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_1 = Format(DateTime.Parse(rs_99.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Overnight example, 19:00 to 03:00: at 20:00 the first test gives
@@ -707,7 +707,7 @@ Module Module2_9
                             ' Saturday block for schedule 2: sab_ci2 and sab_ap2 with the shared
                             ' ret_sal_sab delay.
                             If dia = 6 Then
-                                If Not IsDBNull(rs_99.Fields("sab_ci2").Value) And Format(DateTime.Parse(rs_99.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("sab_ci2").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_2 = Format(DateTime.Parse(rs_99.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_99.Fields("ret_sal_sab").Value) And rs_99.Fields("ret_sal_sab").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_99.Fields("ret_sal_sab").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -715,7 +715,7 @@ Module Module2_9
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_99.Fields("sab_ap2").Value) And Format(DateTime.Parse(rs_99.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("sab_ap2").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_1 = Format(DateTime.Parse(rs_99.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Example 15:00 to 19:00: at 18:59:59 the result is False and at
@@ -753,7 +753,7 @@ Module Module2_9
                             ' Sunday block for schedule 2: dom_ci2 and dom_ap2 with the shared
                             ' ret_sal_dom delay.
                             If dia = 7 Then
-                                If Not IsDBNull(rs_99.Fields("dom_ci2").Value) And Format(DateTime.Parse(rs_99.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("dom_ci2").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_2 = Format(DateTime.Parse(rs_99.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                     If Not IsDBNull(rs_99.Fields("ret_sal_dom").Value) And rs_99.Fields("ret_sal_dom").Value.ToString <> "" Then
                                         If Format(DateTime.Parse(rs_99.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
@@ -761,7 +761,7 @@ Module Module2_9
                                         End If
                                     End If
                                 End If
-                                If Not IsDBNull(rs_99.Fields("dom_ap2").Value) And Format(DateTime.Parse(rs_99.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
+                                If Not IsDBNull(rs_99.Fields("dom_ap2").Value) AndAlso Format(DateTime.Parse(rs_99.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     time_1 = Format(DateTime.Parse(rs_99.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 ' Overnight example, 22:30 to 01:00: at 00:30 the second test,
@@ -815,12 +815,12 @@ Module Module2_9
             ' can throw, so this handler always returns False.
             Err.Clear()
             ' Any filter is cleared before the recordset is closed.
-            rs_99.Filter = ""
             If Not IsNothing(rs_99) Then
                 ' A State greater than zero means the recordset is open, since the closed state is
                 ' 0. Close is called only then, so closing a recordset that never opened cannot
                 ' throw again inside the handler.
                 If rs_99.State > 0 Then
+                    rs_99.Filter = ""
                     rs_99.Close()
                 End If
                 ' Releases this routine's reference to the COM recordset.
@@ -830,6 +830,8 @@ Module Module2_9
             ' only the module and function name.
             errors_log(ex.Message, "Servicio Eventos - Module2.9 - Pasada Cierre -  -  Cuenta - " & cuenta_m9 & " num_part - " & num_part_m9)
             errors_log(ex.Message, "Servicio Eventos - Module2.9 - pasada_cierre")
+        Finally
+            If Not rs_99 Is Nothing AndAlso rs_99.State > 0 Then rs_99.Close()
         End Try
     End Function
 

@@ -65,13 +65,11 @@ Partial Public Class modulo_eventos
                         Try
                             If inia = 1 Then
 
-                                ' And does not short-circuit, so Date.Parse runs even when lun_ci1
-                                ' is DBNull. DBNull.ToString gives an empty string, Date.Parse
-                                ' throws on it, and the Catch for this day logs the message and
-                                ' drops the day. The same holds for every ci and ap test below. A
+                                ' AndAlso keeps Date.Parse from running when lun_ci1 is DBNull.
+                                ' The same holds for every ci and ap test below. A DBNull or a
                                 ' stored value of "00:00:00" counts as not set, so ent keeps
                                 ' whatever it already held.
-                                If IsDBNull(rs1.Fields("lun_ci1").Value) = False And Format(Date.Parse(rs1.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("lun_ci1").Value) = False AndAlso Format(Date.Parse(rs1.Fields("lun_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ent = Format(Date.Parse(rs1.Fields("lun_ci1").Value.ToString), "HH:mm:ss")
                                     ' The tolerance is applied only when ret_sal_lun is present,
                                     ' not empty and not midnight. Otherwise ent stays at the bare
@@ -91,7 +89,7 @@ Partial Public Class modulo_eventos
                                 ' sal is set only from a non-midnight lun_ap1. Otherwise it keeps
                                 ' its earlier value, which before any assignment is the default
                                 ' midnight; sal > ent is then false and only the ent test decides.
-                                If IsDBNull(rs1.Fields("lun_ap1").Value) = False And Format(Date.Parse(rs1.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("lun_ap1").Value) = False AndAlso Format(Date.Parse(rs1.Fields("lun_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     sal = Format(Date.Parse(rs1.Fields("lun_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -157,7 +155,7 @@ Partial Public Class modulo_eventos
                             ' ret_sal_mar.
                             If inia = 2 Then
 
-                                If IsDBNull(rs1.Fields("mar_ci1").Value) = False And Format(Date.Parse(rs1.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("mar_ci1").Value) = False AndAlso Format(Date.Parse(rs1.Fields("mar_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     Dim e_s As String
                                     ent = Format(Date.Parse(rs1.Fields("mar_ci1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs1.Fields("ret_sal_mar").Value) = False And rs1.Fields("ret_sal_mar").Value.ToString <> "" Then
@@ -169,7 +167,7 @@ Partial Public Class modulo_eventos
                                     End If
                                 End If
 
-                                If IsDBNull(rs1.Fields("mar_ap1").Value) = False And Format(Date.Parse(rs1.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("mar_ap1").Value) = False AndAlso Format(Date.Parse(rs1.Fields("mar_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     sal = Format(Date.Parse(rs1.Fields("mar_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -212,7 +210,7 @@ Partial Public Class modulo_eventos
                             ' Wednesday: same rules as Monday, with mie_ci1, mie_ap1 and
                             ' ret_sal_mie.
                             If inia = 3 Then
-                                If IsDBNull(rs1.Fields("mie_ci1").Value) = False And Format(Date.Parse(rs1.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("mie_ci1").Value) = False AndAlso Format(Date.Parse(rs1.Fields("mie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ent = Format(Date.Parse(rs1.Fields("mie_ci1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs1.Fields("ret_sal_mie").Value) = False And rs1.Fields("ret_sal_mie").Value.ToString <> "" Then
                                         If Format(Date.Parse(rs1.Fields("ret_sal_mie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -221,7 +219,7 @@ Partial Public Class modulo_eventos
                                     End If
                                 End If
 
-                                If IsDBNull(rs1.Fields("mie_ap1").Value) = False And Format(Date.Parse(rs1.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("mie_ap1").Value) = False AndAlso Format(Date.Parse(rs1.Fields("mie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     sal = Format(Date.Parse(rs1.Fields("mie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -266,7 +264,7 @@ Partial Public Class modulo_eventos
                             ' Thursday: same rules as Monday, with jue_ci1, jue_ap1 and
                             ' ret_sal_jue.
                             If inia = 4 Then
-                                If IsDBNull(rs1.Fields("jue_ci1").Value) = False And Format(Date.Parse(rs1.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("jue_ci1").Value) = False AndAlso Format(Date.Parse(rs1.Fields("jue_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ent = Format(Date.Parse(rs1.Fields("jue_ci1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs1.Fields("ret_sal_jue").Value) = False And rs1.Fields("ret_sal_jue").Value.ToString <> "" Then
                                         If Format(Date.Parse(rs1.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -277,7 +275,7 @@ Partial Public Class modulo_eventos
                                     End If
                                 End If
 
-                                If IsDBNull(rs1.Fields("jue_ap1").Value) = False And Format(Date.Parse(rs1.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("jue_ap1").Value) = False AndAlso Format(Date.Parse(rs1.Fields("jue_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     sal = Format(Date.Parse(rs1.Fields("jue_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -319,7 +317,7 @@ Partial Public Class modulo_eventos
                         Try
                             ' Friday: same rules as Monday, with vie_ci1, vie_ap1 and ret_sal_vie.
                             If inia = 5 Then
-                                If IsDBNull(rs1.Fields("vie_ci1").Value) = False And Format(Date.Parse(rs1.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("vie_ci1").Value) = False AndAlso Format(Date.Parse(rs1.Fields("vie_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ent = Format(Date.Parse(rs1.Fields("vie_ci1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs1.Fields("ret_sal_vie").Value) = False And rs1.Fields("ret_sal_vie").Value.ToString <> "" Then
                                         If Format(Date.Parse(rs1.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -328,7 +326,7 @@ Partial Public Class modulo_eventos
                                     End If
                                 End If
 
-                                If IsDBNull(rs1.Fields("vie_ap1").Value) = False And Format(Date.Parse(rs1.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("vie_ap1").Value) = False AndAlso Format(Date.Parse(rs1.Fields("vie_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     sal = Format(Date.Parse(rs1.Fields("vie_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -370,7 +368,7 @@ Partial Public Class modulo_eventos
                             ' Saturday: same rules as Monday, with sab_ci1, sab_ap1 and
                             ' ret_sal_sab.
                             If inia = 6 Then
-                                If IsDBNull(rs1.Fields("sab_ci1").Value) = False And Format(Date.Parse(rs1.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("sab_ci1").Value) = False AndAlso Format(Date.Parse(rs1.Fields("sab_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
 
                                     ent = Format(Date.Parse(rs1.Fields("sab_ci1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs1.Fields("ret_sal_sab").Value) = False And rs1.Fields("ret_sal_sab").Value.ToString <> "" Then
@@ -380,7 +378,7 @@ Partial Public Class modulo_eventos
                                     End If
                                 End If
 
-                                If IsDBNull(rs1.Fields("sab_ap1").Value) = False And Format(Date.Parse(rs1.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("sab_ap1").Value) = False AndAlso Format(Date.Parse(rs1.Fields("sab_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     sal = Format(Date.Parse(rs1.Fields("sab_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -421,7 +419,7 @@ Partial Public Class modulo_eventos
                         Try
                             ' Sunday: same rules as Monday, with dom_ci1, dom_ap1 and ret_sal_dom.
                             If inia = 7 Then
-                                If IsDBNull(rs1.Fields("dom_ci1").Value) = False And Format(Date.Parse(rs1.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("dom_ci1").Value) = False AndAlso Format(Date.Parse(rs1.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ent = Format(Date.Parse(rs1.Fields("dom_ci1").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs1.Fields("ret_sal_dom").Value) = False And rs1.Fields("ret_sal_dom").Value.ToString <> "" Then
                                         If Format(Date.Parse(rs1.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -430,7 +428,7 @@ Partial Public Class modulo_eventos
                                     End If
                                 End If
 
-                                If IsDBNull(rs1.Fields("dom_ap1").Value) = False And Format(Date.Parse(rs1.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("dom_ap1").Value) = False AndAlso Format(Date.Parse(rs1.Fields("dom_ap1").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     sal = Format(Date.Parse(rs1.Fields("dom_ap1").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -480,7 +478,7 @@ Partial Public Class modulo_eventos
                             ' Schedule 2 uses the same day rules as schedule 1, with lun_ci2 and
                             ' lun_ap2.
                             If inia = 1 Then
-                                If IsDBNull(rs1.Fields("lun_ci2").Value) = False And Format(Date.Parse(rs1.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("lun_ci2").Value) = False AndAlso Format(Date.Parse(rs1.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ent = Format(Date.Parse(rs1.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                     ' Schedule 2 reads the same ret_sal_lun tolerance column as
                                     ' schedule 1; no separate tolerance exists per schedule.
@@ -491,7 +489,7 @@ Partial Public Class modulo_eventos
                                     End If
                                 End If
 
-                                If IsDBNull(rs1.Fields("lun_ap2").Value) = False And Format(Date.Parse(rs1.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("lun_ap2").Value) = False AndAlso Format(Date.Parse(rs1.Fields("lun_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     sal = Format(Date.Parse(rs1.Fields("lun_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -555,7 +553,7 @@ Partial Public Class modulo_eventos
                             ' Tuesday for schedule 2: mar_ci2 and mar_ap2 with the shared
                             ' ret_sal_mar.
                             If inia = 2 Then
-                                If IsDBNull(rs1.Fields("mar_ci2").Value) = False And Format(Date.Parse(rs1.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("mar_ci2").Value) = False AndAlso Format(Date.Parse(rs1.Fields("mar_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ent = Format(Date.Parse(rs1.Fields("mar_ci2").Value.ToString), "HH:mm:ss")
 
                                     If IsDBNull(rs1.Fields("ret_sal_mar").Value) = False And rs1.Fields("ret_sal_mar").Value.ToString <> "" Then
@@ -566,7 +564,7 @@ Partial Public Class modulo_eventos
                                     End If
                                 End If
 
-                                If IsDBNull(rs1.Fields("mar_ap2").Value) = False And Format(Date.Parse(rs1.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("mar_ap2").Value) = False AndAlso Format(Date.Parse(rs1.Fields("mar_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     sal = Format(Date.Parse(rs1.Fields("mar_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -624,7 +622,7 @@ Partial Public Class modulo_eventos
                             ' Wednesday for schedule 2: mie_ci2 and mie_ap2 with the shared
                             ' ret_sal_mie.
                             If inia = 3 Then
-                                If IsDBNull(rs1.Fields("mie_ci2").Value) = False And Format(Date.Parse(rs1.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("mie_ci2").Value) = False AndAlso Format(Date.Parse(rs1.Fields("mie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ent = Format(Date.Parse(rs1.Fields("mie_ci2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs1.Fields("ret_sal_mie").Value) = False And rs1.Fields("ret_sal_mie").Value.ToString <> "" Then
                                         If Format(Date.Parse(rs1.Fields("ret_sal_mie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -634,7 +632,7 @@ Partial Public Class modulo_eventos
                                     End If
                                 End If
 
-                                If IsDBNull(rs1.Fields("mie_ap2").Value) = False And Format(Date.Parse(rs1.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("mie_ap2").Value) = False AndAlso Format(Date.Parse(rs1.Fields("mie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     sal = Format(Date.Parse(rs1.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -692,7 +690,7 @@ Partial Public Class modulo_eventos
                             ' Thursday for schedule 2: jue_ci2 and jue_ap2 with the shared
                             ' ret_sal_jue.
                             If inia = 4 Then
-                                If IsDBNull(rs1.Fields("jue_ci2").Value) = False And Format(Date.Parse(rs1.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("jue_ci2").Value) = False AndAlso Format(Date.Parse(rs1.Fields("jue_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ent = Format(Date.Parse(rs1.Fields("jue_ci2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs1.Fields("ret_sal_jue").Value) = False And rs1.Fields("ret_sal_jue").Value.ToString <> "" Then
                                         If Format(Date.Parse(rs1.Fields("ret_sal_jue").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -701,7 +699,7 @@ Partial Public Class modulo_eventos
                                     End If
                                 End If
 
-                                If IsDBNull(rs1.Fields("jue_ap2").Value) = False And Format(Date.Parse(rs1.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("jue_ap2").Value) = False AndAlso Format(Date.Parse(rs1.Fields("jue_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     sal = Format(Date.Parse(rs1.Fields("jue_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -759,7 +757,7 @@ Partial Public Class modulo_eventos
                             ' Friday for schedule 2: vie_ci2 and vie_ap2 with the shared
                             ' ret_sal_vie.
                             If inia = 5 Then
-                                If IsDBNull(rs1.Fields("vie_ci2").Value) = False And Format(Date.Parse(rs1.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("vie_ci2").Value) = False AndAlso Format(Date.Parse(rs1.Fields("vie_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ent = Format(Date.Parse(rs1.Fields("vie_ci2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs1.Fields("ret_sal_vie").Value) = False And rs1.Fields("ret_sal_vie").Value.ToString <> "" Then
                                         If Format(Date.Parse(rs1.Fields("ret_sal_vie").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -768,7 +766,7 @@ Partial Public Class modulo_eventos
                                     End If
                                 End If
 
-                                If IsDBNull(rs1.Fields("vie_ap2").Value) = False And Format(Date.Parse(rs1.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("vie_ap2").Value) = False AndAlso Format(Date.Parse(rs1.Fields("vie_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     sal = Format(Date.Parse(rs1.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -827,7 +825,7 @@ Partial Public Class modulo_eventos
                             ' Saturday for schedule 2: sab_ci2 and sab_ap2 with the shared
                             ' ret_sal_sab.
                             If inia = 6 Then
-                                If IsDBNull(rs1.Fields("sab_ci2").Value) = False And Format(Date.Parse(rs1.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("sab_ci2").Value) = False AndAlso Format(Date.Parse(rs1.Fields("sab_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ent = Format(Date.Parse(rs1.Fields("sab_ci2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs1.Fields("ret_sal_sab").Value) = False And rs1.Fields("ret_sal_sab").Value.ToString <> "" Then
                                         If Format(Date.Parse(rs1.Fields("ret_sal_sab").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -836,7 +834,7 @@ Partial Public Class modulo_eventos
                                     End If
                                 End If
 
-                                If IsDBNull(rs1.Fields("sab_ap2").Value) = False And Format(Date.Parse(rs1.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("sab_ap2").Value) = False AndAlso Format(Date.Parse(rs1.Fields("sab_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     sal = Format(Date.Parse(rs1.Fields("sab_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -895,7 +893,7 @@ Partial Public Class modulo_eventos
                             ' Sunday for schedule 2: dom_ci2 and dom_ap2 with the shared
                             ' ret_sal_dom.
                             If inia = 7 Then
-                                If IsDBNull(rs1.Fields("dom_ci2").Value) = False And Format(Date.Parse(rs1.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("dom_ci2").Value) = False AndAlso Format(Date.Parse(rs1.Fields("dom_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     ent = Format(Date.Parse(rs1.Fields("dom_ci2").Value.ToString), "HH:mm:ss")
                                     If IsDBNull(rs1.Fields("ret_sal_dom").Value) = False And rs1.Fields("ret_sal_dom").Value.ToString <> "" Then
                                         If Format(Date.Parse(rs1.Fields("ret_sal_dom").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
@@ -905,7 +903,7 @@ Partial Public Class modulo_eventos
                                     End If
                                 End If
 
-                                If IsDBNull(rs1.Fields("dom_ap2").Value) = False And Format(Date.Parse(rs1.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
+                                If IsDBNull(rs1.Fields("dom_ap2").Value) = False AndAlso Format(Date.Parse(rs1.Fields("dom_ap2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     sal = Format(Date.Parse(rs1.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                 End If
 
@@ -977,13 +975,15 @@ Partial Public Class modulo_eventos
             ' Catches failures outside the day blocks, such as the query failing or an activo1 or
             ' activo2 column being missing. The caller always gets False from here.
             Err.Clear()
-            rs1.Filter = ""
             errors_log(ex.Message(), "Servicio Eventos - Module2.2 - Pasada Cierre -  -  Cuenta - " + cuenta_m2 + " num_part - " + num_part_m2 + "")
 
             ' The recordset is closed on the error path too. State is checked because the failure
             ' may have happened before Open succeeded.
             If Not rs1 Is Nothing Then
-                If rs1.State > 0 Then rs1.Close()
+                If rs1.State > 0 Then
+                    rs1.Filter = ""
+                    rs1.Close()
+                End If
                 rs1 = Nothing
             End If
 
