@@ -116,6 +116,7 @@ Partial Module Module2_1
             Try
                 dbs_2.Execute("insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) " & _
                        "VALUES ('" & txt_sql_m2_1(cuenta_mst) & "','" & fecha_mon & "','" & txt_sql_m2_1(prioridad) & "','" & hora_mon & "','" & txt_sql_m2_1(nombre) & "','" & txt_sql_m2_1(particion) & "','" & txt_sql_m2_1(tipo_) & "','" & txt_sql_m2_1(codigo) & "','" & txt_sql_m2_1(descrip) & "','" & txt_sql_m2_1(num_part) & "','" & hora_d_mng & "','" & fecha_d_mng & "','" & "Registro Automático del Sistema" & "','" & txt_sql_m2_1(receptor_) & "','" & txt_sql_m2_1(cant_lin) & "'" & ",'" & txt_sql_m2_1(latitud_) & "'" & ",'" & txt_sql_m2_1(longitud_) & "'" & ",'" & txt_sql_m2_1(id_disp_) & "')", , 1)
+                hist_dat_gps = True
             Catch ex As Exception
                 Err.Clear()
                 Call errors_log(ex.Message, "Servicio Eventos - Module2.1 - Hist_dat_gps - Salvar Registro -  " & cuenta_mst & " - " & nombre & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
@@ -146,9 +147,9 @@ Partial Module Module2_1
     Private Function mensaje_bosch(ByVal cuenta_mst_m1 As String, ByVal num_part_m1 As Integer, ByVal id_bosh_m1 As Integer, ByVal level_bosh_m1 As Integer, ByVal value_bosh_m1 As Integer, ByVal ph_bosch_m1 As Integer,
                              ByVal cf_bosch_m1 As Integer, ByVal rg_bosch_m1 As Integer, ByVal pi_bosch_m1 As Integer, ByVal ai_bosch_m1 As Integer, ByVal ti_bosch_m1 As Integer, ByVal pa_bosch_m1 As Integer, ByVal pt_bosch_m1 As Integer) As String
         Dim mst_ms_bosch As String = ""
+        Dim rs_m1_bosh As New ADODB.Recordset()
         Try
             If id_bosh_m1 > 0 Then ' id_bosch
-                Dim rs_m1_bosh As New ADODB.Recordset()
                 rs_m1_bosh.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m1 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs_m1_bosh.EOF = False Then
                     Dim nombre As String
@@ -196,6 +197,9 @@ Partial Module Module2_1
             mensaje_bosch = mst_ms_bosch
         Catch ex As Exception
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.1 - mensaje_bosch - " & cuenta_mst_m1)
+            If rs_m1_bosh IsNot Nothing AndAlso rs_m1_bosh.State > 0 Then rs_m1_bosh.Close()
+            Return mst_ms_bosch
 
         End Try
     End Function
@@ -236,6 +240,8 @@ Partial Module Module2_1
                         Dim id_ins As String = CStr((rs_c2.Fields("id").Value).ToString())
                         rs_c2.Close()
                         rs_c2 = Nothing
+                        rs_c1.Close()
+                        rs_c1 = Nothing
                         verifica_camera_ip_m1 = id_ins
                         Exit Function
                     Else

@@ -102,6 +102,7 @@ Partial Module Module2_2
                 ' (18 of each). fecha and hora take fecha_mon and hora_mon, while the event's own
                 ' converted date and time go to fecha_d and hora_d.
                 comando_param(cnn_h_m2, "insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)", cuenta_mst_m2, fecha_mon, prioridad_m2, hora_mon, nombre_m2, particion_m2, tipo_m2, codigo_m2, descripcion_m2, num_part_m2, horadb, fechadb, "Registro Automático del Sistema", receptor_m2, linea_m2, latitud_m2, longitud_m2, id_disp_m2).Execute()
+                hist_dat_gps = True
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.2 - Hist_dat_gps - Salvar Registro -  " & cuenta_mst_m2 & " - " & nombre_m2 & " num_part: " & num_part_m2 & " codigo: " & codigo_m2 & " particion:" & particion_m2 & " descrip: " & descripcion_m2)
@@ -169,6 +170,9 @@ Partial Module Module2_2
             Return texto_descrip
         Catch ex As Exception
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.2 - mensaje_bosch - " & cuenta_mst_m2)
+            If rs IsNot Nothing AndAlso rs.State > 0 Then rs.Close()
+            Return texto_descrip
         End Try
     End Function
     ''' <summary>
@@ -211,6 +215,8 @@ Partial Module Module2_2
                         id_chk_tmp_m2 = rs_popc_m2.Fields("id").Value.ToString
                         rs_popc_m2.Close()
                         rs_popc_m2 = Nothing
+                        rs_chip_m2.Close()
+                        rs_chip_m2 = Nothing
                         Return id_chk_tmp_m2
                     Else
                         If Not rs_popc_m2 Is Nothing Then

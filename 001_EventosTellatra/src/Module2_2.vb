@@ -178,6 +178,7 @@ Partial Module Module2_2
                 ' hora_mon values. The event's own formatted date and time go to fecha_d and
                 ' hora_d, and opr always gets the fixed system-record text.
                 cmd_parametros_m2(com, "insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)", cta_gps_m2, fecha_mon, prioridad_m2, hora_mon, npadre_gps_m2, tdc_gps_m2, tipo_bus_m2, tda_gps_m2, nombre_bus_m2, tdd_gps_m2, srt_hora_d_m2, srt_fecha_d_m2, "Registro Automático del Sistema", opr_m2, tipo_mon_m2, latitud_m2, longitud_m2, cdigo_gps_m2).Execute(, , 1)
+                hist_dat_gps = True
             Catch exyz As Exception
                 Err.Clear()
                 errors_log(exyz.Message, "Servicio Eventos - Module2.2 - Hist_dat_gps - Salvar Registro -  " & cta_gps_m2 & " - " & npadre_gps_m2 & " num_part: " & tdd_gps_m2 & " codigo: " & tda_gps_m2 & " particion:" & tdc_gps_m2 & " descrip: " & nombre_bus_m2)
@@ -210,12 +211,12 @@ Partial Module Module2_2
     ''' Builds a detail suffix from alarm panel fields, with each piece prefixed by " - ". Only the
     ''' first matching branch of the If chain contributes, checked in the order shown. For example,
     ''' with id 0, rg 2 and pi 5 the result is " - RG:2 - SDI:5". When every value is 0 or negative
-    ''' the result is an empty string; on an exception it is Nothing.
+    ''' the result is an empty string; on an exception it is logged and the text so far returned.
     ''' </summary>
     Private Function mensaje_bosch(cuenta_mst_m2 As String, num_part_m2 As Integer, id_bosh_m2 As Integer, level_bosh_m2 As Integer, value_bosh_m2 As Integer, ph_bosch_m2 As Integer, cf_bosch_m2 As Integer, rg_bosch_m2 As Integer, pi_bosch_m2 As Integer, ai_bosch_m2 As Integer, ti_bosch_m2 As Integer, pa_bosch_m2 As Integer, pt_bosch_m2 As Integer) As String '''''' pt_bosch_m2 variante modelo
+        Dim sq_bosch_m2 As String = ""
+        Dim rs_id As ADODB.Recordset
         Try
-            Dim sq_bosch_m2 As String = ""
-            Dim rs_id As ADODB.Recordset
             If id_bosh_m2 > 0 Then
                 rs_id = New ADODB.Recordset
                 ' The id is matched as quoted text against usr in usuarios on the dbs connection.
@@ -265,8 +266,10 @@ Partial Module Module2_2
             Return sq_bosch_m2
         Catch ex As Exception
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.2 - mensaje_bosch - " & cuenta_mst_m2)
+            If rs_id IsNot Nothing AndAlso rs_id.State > 0 Then rs_id.Close()
+            Return sq_bosch_m2
         End Try
-        Return Nothing
     End Function
     ''' <summary>
     ''' Looks up the camera configured for an account and zone. If its vlc_player flag is "True", it
@@ -316,6 +319,8 @@ Partial Module Module2_2
                         verifica_camera_ip_m2 = rs_lopd.Fields("id").Value.ToString
                         rs_lopd.Close()
                         rs_lopd = Nothing
+                        rs_info.Close()
+                        rs_info = Nothing
                         Exit Function
                     Else
                         If Not rs_lopd Is Nothing Then

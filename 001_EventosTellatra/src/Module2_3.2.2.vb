@@ -129,6 +129,7 @@ intento_0103:
                 ' fecha and hora take the module-level fecha_mon and hora_mon, while fecha_d and
                 ' hora_d hold the date and time from the GPS report. The value 1 is adCmdText.
                 dbs_nom.Execute("insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES ('" & escapa_sql_m3(cont_vehi) & "','" & fecha_mon & "','" & escapa_sql_m3(prioridad_gps) & "','" & hora_mon & "','" & escapa_sql_m3(nombre_gps) & "','" & escapa_sql_m3(particion_gps) & "','" & escapa_sql_m3(tipo_gps) & "','" & escapa_sql_m3(codigo_gps) & "','" & escapa_sql_m3(descripcion_gps) & "','" & escapa_sql_m3(num_part_gps) & "','" & registra_timex & "','" & registra_datex & "','" & "Registro Automático del Sistema" & "','" & escapa_sql_m3(receptor_gps) & "','" & escapa_sql_m3(linea_gps) & "','" & escapa_sql_m3(latitud_gps) & "','" & escapa_sql_m3(longitud_gps) & "','" & escapa_sql_m3(id_disp_gps) & "')", , 1)
+                hist_dat_gps = True
             Catch ex As Exception
                 Err.Clear()
                 Call errors_log(ex.Message, "Servicio Eventos - Module2.3 - Hist_dat_gps - Salvar Registro -  " & cont_vehi & " - " & nombre_gps & " num_part: " & num_part_gps & " codigo: " & codigo_gps & " particion:" & particion_gps & " descrip: " & descripcion_gps)
@@ -155,14 +156,14 @@ intento_0103:
 
     ''' <summary>
     ''' Only the first matching branch adds text, in the order ID, RG, SDI, TIME, SKED, LEVEL, PH,
-    ''' ICF, PT. When every value is 0 or less, the result is an empty string. After an exception
-    ''' the function returns Nothing.
+    ''' ICF, PT. When every value is 0 or less, the result is an empty string. After an exception,
+    ''' which is logged, the function returns the text built so far.
     ''' </summary>
     Private Function mensaje_bosch(ByVal cuenta_mst_m3 As String, ByVal num_part_m3 As Integer, ByVal id_bosh_m3 As Integer, ByVal level_bosh_m3 As Integer, ByVal value_bosh_m3 As Integer, ByVal ph_bosch_m3 As Integer, ByVal cf_bosch_m3 As Integer, ByVal rg_bosch_m3 As Integer, ByVal pi_bosch_m3 As Integer, ByVal ai_bosch_m3 As Integer, ByVal ti_bosch_m3 As Integer, ByVal pa_bosch_m3 As Integer, ByVal pt_bosch_m3 As Integer) As String
         Dim bosch_msj As String = ""
+        Dim lista_bosch As New Recordset
         Try
             If id_bosh_m3 > 0 Then
-                Dim lista_bosch As New Recordset
                 ' If the card number has no user row, the name part is skipped, but CRD is still
                 ' added below.
                 lista_bosch.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m3 & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
@@ -208,6 +209,9 @@ intento_0103:
             Return bosch_msj
         Catch ex As Exception
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.3 - mensaje_bosch - " & cuenta_mst_m3)
+            If lista_bosch IsNot Nothing AndAlso lista_bosch.State > 0 Then lista_bosch.Close()
+            Return bosch_msj
         End Try
     End Function
 
@@ -248,6 +252,8 @@ intento_0103:
                         Dim cam_ip_ids As String = lista_camera.Fields("id").Value.ToString
                         lista_camera.Close()
                         lista_camera = Nothing
+                        lista_cuenta_camera.Close()
+                        lista_cuenta_camera = Nothing
                         Return cam_ip_ids
                     Else
                         If IsNothing(lista_camera) = False Then

@@ -164,6 +164,7 @@ Partial Module Module2_3
                 ' Sistema" is a fixed value.
                 comando_parametros_sql(db_hist_dat_gps, "insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)", cuenta_hist_gps, fecha_mon, area_hist_gps, hora_mon, codigo_hist_gps, particion_hist_gps, prioridad_hist_gps, tipo_hist_gps, descrip_hist_gps, num_part_hist_gps, hora_hist_dat_gps, fecha_hist_dat_gps, "Registro Automático del Sistema", comentario_hist_gps, opr_hist_gps, consola_hist_gps, nombre_hist_gps, hist_id_master_gps).Execute()
 
+                hist_dat_gps = True
             Catch ex As Exception
 
                 Err.Clear()
@@ -219,6 +220,7 @@ Partial Module Module2_3
 
         Dim descrip_bosh As String = ""
 
+        Dim usr_bosh As New ADODB.Recordset
         Try
 
             ' The branches are ordered, so only the first present group is reported. For example,
@@ -226,7 +228,6 @@ Partial Module Module2_3
             ' - SDI:7".
             If id_bosh_m3 > 0 Then
 
-                Dim usr_bosh As New ADODB.Recordset
                 ' Cursor type 2 and lock type 1 are the ADODB dynamic cursor and read-only lock;
                 ' the card id is looked up as a user number in usuarios.
                 usr_bosh.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m3 & "'", dbs, 2, 1)
@@ -313,6 +314,9 @@ Partial Module Module2_3
         Catch ex As Exception
 
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.3 - mensaje_bosch - " & cuenta_mst_m3)
+            If usr_bosh IsNot Nothing AndAlso usr_bosh.State > 0 Then usr_bosh.Close()
+            Return descrip_bosh
 
         End Try
 
@@ -377,6 +381,8 @@ Partial Module Module2_3
                         id_popup_cam.Close()
                         id_popup_cam = Nothing
 
+                        select_camera_ip_m3.Close()
+                        select_camera_ip_m3 = Nothing
                         Return id_pop_mem_cam
 
                     Else

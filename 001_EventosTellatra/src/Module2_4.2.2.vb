@@ -153,6 +153,7 @@ Partial Module Module2_4
                 ' fecha and hora take the module's fecha_mon and hora_mon, while fecha_d and
                 ' hora_d take the event's own date and time. Option 1 is adCmdText.
                 dbc_log_m4.Execute("insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES ('" & sql_txt_m4(cuenta_mst) & "','" & fecha_mon & "','" & sql_txt_m4(tipo_us) & "','" & hora_mon & "','" & sql_txt_m4(nombre) & "','" & sql_txt_m4(particion) & "','" & sql_txt_m4(tipo_evento) & "','" & sql_txt_m4(cod_evento) & "','" & sql_txt_m4(descrip_evento) & "','" & sql_txt_m4(num_part) & "','" & horapr & "','" & fechpr & "','" & "Registro Automático del Sistema" & "','" & sql_txt_m4(receptor) & "','" & sql_txt_m4(linea) & "','" & sql_txt_m4(latitud) & "','" & sql_txt_m4(longitud) & "','" & sql_txt_m4(id_disp) & "')", , 1)
+                hist_dat_gps = True
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.4 - Hist_dat_gps - Salvar Registro -  " & cuenta_mst & " - " & nombre & " num_part: " & num_part & " codigo: " & cod_evento & " particion:" & particion & " descrip: " & descrip_evento)
@@ -180,7 +181,7 @@ Partial Module Module2_4
 
     ''' <summary>
     ''' Builds a suffix that always starts with " - ", or is empty when no field is positive. If the
-    ''' user lookup throws, it returns Nothing instead of "".
+    ''' user lookup throws, the error is logged and the text built so far is returned.
     ''' </summary>
     Private Function mensaje_bosch(ByVal cuenta_mst_m4 As String, ByVal num_part_m4 As Integer,
                             ByVal id_bosh_m4 As Integer, ByVal level_bosh_m4 As Integer,
@@ -190,13 +191,13 @@ Partial Module Module2_4
 
         Dim namebosch As String = ""
 
+        Dim rs_idbosch_m4 As New ADODB.Recordset
         Try
             ' A positive user id takes precedence. Otherwise only the first positive field in this
             ' order is used: RG, SDI, TIME, SKED, LEVEL, PH, ICF, PT. For example, id 0, rg 2 and
             ' pi 5 give " - RG:2 - SDI:5".
             If id_bosh_m4 > 0 Then
 
-                Dim rs_idbosch_m4 As New ADODB.Recordset
                 rs_idbosch_m4.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m4 & "'", dbs, 2, 1)
                 If rs_idbosch_m4.EOF = False Then
                     namebosch = namebosch & " - ID: " & rs_idbosch_m4.Fields("nombre").Value.ToString & " - " & id_bosh_m4
@@ -242,6 +243,9 @@ Partial Module Module2_4
             mensaje_bosch = namebosch
         Catch ex As Exception
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.4 - mensaje_bosch - " & cuenta_mst_m4)
+            If rs_idbosch_m4 IsNot Nothing AndAlso rs_idbosch_m4.State > 0 Then rs_idbosch_m4.Close()
+            Return namebosch
         End Try
 
 
@@ -280,6 +284,8 @@ Partial Module Module2_4
                         rs_pop_cam_id_m4.Close()
                         rs_pop_cam_id_m4 = Nothing
                         verifica_camera_ip_m4 = us_pp_id_prcs
+                        rs_pop_cam_m4.Close()
+                        rs_pop_cam_m4 = Nothing
                         Exit Function
                     Else
                         If rs_pop_cam_id_m4 IsNot Nothing Then

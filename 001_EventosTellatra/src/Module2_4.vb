@@ -182,6 +182,7 @@ Return_bascheck_m4:
                 ' free-text value passes through sql_texto_m4 before it is placed between quotes.
                 base_hst.Execute("insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES ('" & sql_texto_m4(cuentaSistema) & "','" & fecha_mon & "','" & sql_texto_m4(tmzona) & "','" & hora_mon & "','" & sql_texto_m4(tmnombre) & "','" & sql_texto_m4(part) & "','" & sql_texto_m4(tipo) & "','" & sql_texto_m4(tmcodigo) & "','" & sql_texto_m4(tmdescrip) & "','" & sql_texto_m4(num_part) & "','" & tmshora & "','" & tmsdfecha & "','" & "Registro Automático del Sistema" & "','" & sql_texto_m4(tmreceptor) & "','" & sql_texto_m4(tmlinea) & "','" & sql_texto_m4(tmlatitud) & "','" & sql_texto_m4(tmlongitud) & "','" & sql_texto_m4(tmid_disp) & "')", , ADODB.CommandTypeEnum.adCmdText)
 
+                hist_dat_gps = True
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.4 - Hist_dat_gps - Salvar Registro -  " & cuentaSistema & " - " & tmnombre & " num_part: " & num_part & " codigo: " & tmcodigo & " particion:" & part & " descrip: " & tmdescrip)
@@ -293,6 +294,9 @@ Return_bascheck_m4:
 
         Catch ex As Exception
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.4 - mensaje_bosch - " & cuenta_mst_m4)
+            If base_temporal IsNot Nothing AndAlso base_temporal.State > 0 Then base_temporal.Close()
+            Return msg_descrip
         End Try
     End Function
 
@@ -359,6 +363,8 @@ Return_bascheck_m4:
                         base_ctv_m4.Close()
                         base_ctv_m4 = Nothing
 
+                        base_camara_ip_m4.Close()
+                        base_camara_ip_m4 = Nothing
                         Return retorno_Str
 
                     Else

@@ -129,6 +129,7 @@ Partial Module Module2_5
                 ' outside this function; the event's own date and time go to fecha_d and hora_d.
                 cn.Execute("insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp" &
                           ") VALUES ('" & texto_sql_m5(cuenta_mst_m5) & "','" & fecha_mon & "','" & texto_sql_m5(operador_m5) & "','" & hora_mon & "','" & texto_sql_m5(particion_m5) & "','" & texto_sql_m5(tipo_m5) & "','" & texto_sql_m5(latitud_m5) & "','" & texto_sql_m5(consola_m5) & "','" & texto_sql_m5(longitud_m5) & "','" & texto_sql_m5(num_part_m5) & "','" & hora_transc_m5 & "','" & fecha_transc_m5 & "','" & "Registro Automático del Sistema" & "','" & texto_sql_m5(comentario_m5) & "','" & texto_sql_m5(receptor_m5) & "','" & texto_sql_m5(codigo_m5) & "','" & texto_sql_m5(descripcion_m5) & "','" & texto_sql_m5(linea_m5) & "')", , 1)
+                hist_dat_gps = True
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - Hist_dat_gps - Salvar Registro -  " & cuenta_mst_m5 & " - " & particion_m5 & " num_part: " & num_part_m5 & " codigo: " & consola_m5 & " particion:" & tipo_m5 & " descrip: " & longitud_m5)
@@ -157,10 +158,10 @@ Partial Module Module2_5
     ''' </summary>
     Private Function mensaje_bosch(ByVal cuenta_mst_m5 As String, ByVal num_part_m5 As Integer, ByVal id_bosh_m5 As Integer, ByVal level_bosh_m5 As Integer, ByVal value_bosh_m5 As Integer, ByVal ph_bosch_m5 As Integer, ByVal cf_bosch_m5 As Integer, ByVal rg_bosch_m5 As Integer, ByVal pi_bosch_m5 As Integer, ByVal ai_bosch_m5 As Integer, ByVal ti_bosch_m5 As Integer, ByVal pa_bosch_m5 As Integer, ByVal pt_bosch_m5 As Integer) As String
         Dim mensaje_d As String = ""
+        Dim rs_ms = New ADODB.Recordset
         Try
 
             If id_bosh_m5 > 0 Then
-                Dim rs_ms = New ADODB.Recordset
                 rs_ms.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m5 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs_ms.EOF Then
                     mensaje_d &= " - ID: " & rs_ms.Fields("nombre").Value.ToString & " - " & id_bosh_m5
@@ -206,11 +207,12 @@ Partial Module Module2_5
             End If
 
 
-            ' On an exception no Return runs, so the caller gets Nothing instead of the partial
-            ' text.
             Return mensaje_d
         Catch ex As Exception
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.5 - mensaje_bosch - " & cuenta_mst_m5)
+            If rs_ms IsNot Nothing AndAlso rs_ms.State > 0 Then rs_ms.Close()
+            Return mensaje_d
         End Try
 
     End Function
@@ -259,6 +261,8 @@ Partial Module Module2_5
                         rs_popupcam_m5 = Nothing
 
                         id_p_up_cam_m5 = id
+                        rs_ipcam_m5.Close()
+                        rs_ipcam_m5 = Nothing
                         Return id_p_up_cam_m5
                     Else
                         If rs_popupcam_m5 IsNot Nothing Then

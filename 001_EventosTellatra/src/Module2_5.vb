@@ -163,6 +163,7 @@ Partial Module Module2_5
                 ' The final argument 1 runs the string as SQL text.
                 conem.Execute("insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES ('" & texto_sql_m5(cuenta_mst_m5) & "','" & fecha_mon & "','" & texto_sql_m5(opr_m5) & "','" & hora_mon & "','" & texto_sql_m5(id_m5) & "','" & texto_sql_m5(particion_m5) & "','" & texto_sql_m5(tipo_m5) & "','" & texto_sql_m5(code_m5) & "','" & texto_sql_m5(descripcion_m5) & "','" & texto_sql_m5(num_part_m5) & "','" & hora_format_m5 & "','" & fecha_format_m5 & "','" & "Registro Automático del Sistema" & "','" & texto_sql_m5(receptor_m5) & "','" & texto_sql_m5(linea_m5) & "','" & texto_sql_m5(latitud_m5) & "','" & texto_sql_m5(longitud_m5) & "','" & texto_sql_m5(id_disp_m5) & "')", , 1)
 
+                hist_dat_gps = True
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - Hist_dat_gps - Salvar Registro -  " & cuenta_mst_m5 & " - " & id_m5 & " num_part: " & num_part_m5 & " codigo: " & code_m5 & " particion:" & particion_m5 & " descrip: " & descripcion_m5)
@@ -200,11 +201,11 @@ Partial Module Module2_5
 
         Dim temp_user As String = ""
 
+        Dim ra_tmp_user As New ADODB.Recordset
         Try
 
             If id_bosh_m5 > 0 Then
 
-                Dim ra_tmp_user As New ADODB.Recordset
                 ' Looks up the user's name by its number. The cursor type is 2 and the lock type
                 ' is 1, which means read-only.
                 ra_tmp_user.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m5 & "'", dbs, 2, 1)
@@ -277,9 +278,10 @@ Partial Module Module2_5
             Return temp_user
 
         Catch ex As Exception
-            ' After an exception, control leaves through here without reaching the Return, so the
-            ' caller gets Nothing.
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.5 - mensaje_bosch - " & cuenta_mst_m5)
+            If ra_tmp_user IsNot Nothing AndAlso ra_tmp_user.State > 0 Then ra_tmp_user.Close()
+            Return temp_user
         End Try
 
     End Function
@@ -338,6 +340,8 @@ Partial Module Module2_5
 
                         ra_cmr_m5_2.Close()
                         ra_cmr_m5_2 = Nothing
+                        ra_cmr_m5.Close()
+                        ra_cmr_m5 = Nothing
                         Exit Function
 
                     Else

@@ -133,6 +133,7 @@ Partial Module Module2_6
                 agregar_parametro_m6(cmd_historia, area_m6)
                 agregar_parametro_m6(cmd_historia, id_disp_m6)
                 cmd_historia.Execute()
+                hist_dat_gps = True
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.6 - Hist_dat_gps - Salvar Registro -  " & cuenta_mst_m6 & " - " & id_m6 & " num_part: " & num_part_m6 & " codigo: " & pr_m6 & " particion:" & code_m6 & " descrip: " & descr_m6)
@@ -159,14 +160,14 @@ Partial Module Module2_6
     ''' <summary>
     ''' Builds the detail suffix for an alarm panel event. Only the first branch whose field is
     ''' above zero applies, in this order: user, RG, SDI, TIME, SKED, LEVEL, PH, ICF, PT. For
-    ''' example, id 0, rg 2 and pi 5 give " - RG:2 - SDI:5". If an exception occurs, the function
-    ''' returns Nothing.
+    ''' example, id 0, rg 2 and pi 5 give " - RG:2 - SDI:5". If an exception occurs, it is logged
+    ''' and the function returns the text built so far.
     ''' </summary>
     Private Function mensaje_bosch(ByVal cuenta_mst_m6 As String, ByVal num_part_m6 As Integer, ByVal id_bosh_m6 As Integer, ByVal level_bosh_m6 As Integer, ByVal value_bosh_m6 As Integer, ByVal ph_bosch_m6 As Integer, ByVal cf_bosch_m6 As Integer, ByVal rg_bosch_m6 As Integer, ByVal pi_bosch_m6 As Integer, ByVal ai_bosch_m6 As Integer, ByVal ti_bosch_m6 As Integer, ByVal pa_bosch_m6 As Integer, ByVal pt_bosch_m6 As Integer) As String
         Dim msj_bosch As String = ""
+        Dim usr_bosch As New Recordset
         Try
             If id_bosh_m6 > 0 Then
-                Dim usr_bosch As New Recordset
                 ' When no user matches, only the CRD part is added. If user 12 is found, the text
                 ' starts " - ID: <nombre> - 12 - CRD: 12".
                 usr_bosch.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m6 & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
@@ -213,6 +214,9 @@ Partial Module Module2_6
             Return msj_bosch
         Catch ex As Exception
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.6 - mensaje_bosch - " & cuenta_mst_m6)
+            If usr_bosch IsNot Nothing AndAlso usr_bosch.State > 0 Then usr_bosch.Close()
+            Return msj_bosch
         End Try
     End Function
     ''' <summary>
@@ -276,6 +280,8 @@ Partial Module Module2_6
                         Dim vrf_popup_cam_str = vrf_popup_cam.Fields("id").Value.ToString
                         vrf_popup_cam.Close()
                         vrf_popup_cam = Nothing
+                        vrf_directorio_ip.Close()
+                        vrf_directorio_ip = Nothing
                         Return vrf_popup_cam_str
                     End If
                     If vrf_popup_cam Is Nothing = False Then

@@ -162,6 +162,7 @@ BanderaSQL1:
                 Dim cmd_insert As ADODB.Command = comando_param(base_consulta, "insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)", id, fecha_mon, prioridad, hora_mon, nombre, particion, tipo, codigo, descrip, num_part, hora, fechas, "Registro Automático del Sistema", recep, linea, latitud, longitud, id_disp)
                 cmd_insert.Execute()
 
+                hist_dat_gps = True
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.6 - Hist_dat_gps - Salvar Registro -  " & id & " - " & nombre & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
@@ -198,11 +199,11 @@ BanderaSQL1:
         ' string when all are zero.
         Dim mensaje As String = ""
 
+        Dim rs_id_bosh As New ADODB.Recordset
         Try
 
             If id_bosh_m6 > 0 Then
 
-                Dim rs_id_bosh As New ADODB.Recordset
                 ' Looks up the user name for the card id; when no user matches, only the CRD part
                 ' is added.
                 rs_id_bosh.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m6 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
@@ -256,9 +257,10 @@ BanderaSQL1:
             End If
             Return mensaje
         Catch ex As Exception
-            ' On an exception the function leaves the Try without reaching Return, so the caller
-            ' receives Nothing instead of a partial text.
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.6 - mensaje_bosch - " & cuenta_mst_m6)
+            If rs_id_bosh IsNot Nothing AndAlso rs_id_bosh.State > 0 Then rs_id_bosh.Close()
+            Return mensaje
 
         End Try
 
@@ -314,6 +316,8 @@ BanderaSQL1:
                         rs_verifica_popup = Nothing
 
                         verifica_camera_ip_m6 = popup_id
+                        rs_verifica_camaraip.Close()
+                        rs_verifica_camaraip = Nothing
                         Exit Function
                     Else
                         If rs_verifica_popup IsNot Nothing Then

@@ -127,6 +127,7 @@ Partial Module Module2_7
                 ' hora_d hold this event's own date and time. Those two are built by formatting
                 ' here, so they are not passed through sql_texto_m7.
                 dbs_hist.Execute("insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES ('" & sql_texto_m7(cuenta_mst_m7) & "','" & fecha_mon & "','" & sql_texto_m7(prioridad_m7) & "','" & hora_mon & "','" & sql_texto_m7(nombre_m7) & "','" & sql_texto_m7(particion_m7) & "','" & sql_texto_m7(tipo_m7) & "','" & sql_texto_m7(codigo_m7) & "','" & sql_texto_m7(descrip_m7) & "','" & sql_texto_m7(num_part_m7) & "','" & hora_ms_m7 & "','" & fecha_d_m7 & "','" & "Registro Automático del Sistema" & "','" & sql_texto_m7(receptor_m7) & "','" & sql_texto_m7(linea_m7) & "','" & sql_texto_m7(llt_m7) & "','" & sql_texto_m7(lng_m7) & "','" & sql_texto_m7(id_disp_m7) & "')", , ADODB.CommandTypeEnum.adCmdText)
+                hist_dat_gps = True
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.7 - Hist_dat_gps - Salvar Registro -  " & cuenta_mst_m7 & " - " & nombre_m7 & " num_part: " & num_part_m7 & " codigo: " & codigo_m7 & " particion:" & particion_m7 & " descrip: " & descrip_m7)
@@ -154,14 +155,14 @@ Partial Module Module2_7
     ''' Only the first nonzero field in this order is described: user ID, RG, SDI, TIME, SKED,
     ''' LEVEL, PH, ICF, PT. Zero or negative values count as absent. With rg 3 and pi 12 the result
     ''' is " - RG:3 - SDI:12". The text starts with " - " so callers can append it. If an exception
-    ''' occurs, the result is Nothing rather than "".
+    ''' occurs, it is logged and the text built so far is returned.
     ''' </summary>
     Private Function mensaje_bosch(ByVal cuenta_mst_m7 As String, ByVal num_part_m7 As Integer, ByVal id_bosh_m7 As Integer, ByVal level_bosh_m7 As Integer, ByVal value_bosh_m7 As Integer, ByVal ph_bosch_m7 As Integer, ByVal cf_bosch_m7 As Integer, ByVal rg_bosch_m7 As Integer, ByVal pi_bosch_m7 As Integer, ByVal ai_bosch_m7 As Integer, ByVal ti_bosch_m7 As Integer, ByVal pa_bosch_m7 As Integer, ByVal pt_bosch_m7 As Integer) As String
         Dim descrip_m7 As String
         descrip_m7 = ""
+        Dim rs_tecla_m7 As New ADODB.Recordset
         Try
             If id_bosh_m7 > 0 Then
-                Dim rs_tecla_m7 As New ADODB.Recordset
                 rs_tecla_m7.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m7 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs_tecla_m7.EOF Then
                     descrip_m7 = descrip_m7 & " - ID: " & rs_tecla_m7.Fields("nombre").Value.ToString & " - " & id_bosh_m7
@@ -206,6 +207,9 @@ Partial Module Module2_7
             Return descrip_m7
         Catch ex As Exception
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.7 - mensaje_bosch - " & cuenta_mst_m7)
+            If rs_tecla_m7 IsNot Nothing AndAlso rs_tecla_m7.State > 0 Then rs_tecla_m7.Close()
+            Return descrip_m7
         End Try
     End Function
 
@@ -251,6 +255,8 @@ Partial Module Module2_7
                         id_cam_m7 = rs_pop_up_cam.Fields("id").Value.ToString
                         rs_pop_up_cam.Close()
                         rs_pop_up_cam = Nothing
+                        rs_camaraip.Close()
+                        rs_camaraip = Nothing
                         Return id_cam_m7
                     End If
                     If rs_pop_up_cam IsNot Nothing Then

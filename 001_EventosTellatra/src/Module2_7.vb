@@ -177,6 +177,7 @@ Partial Module Module2_7
                                        sql_texto_m7(prio) & "','" &
                                        sql_texto_m7(lat) & "')", , 1)
 
+                hist_dat_gps = True
             Catch noact As Exception
                 Err.Clear()
                 errors_log(noact.Message, "Servicio Eventos - Module2.7 - Hist_dat_gps - Salvar Registro -  " & cuenta_mst_1 & " - " & descp & " num_part: " & num_part & " codigo: " & cod & " particion:" & part & " descrip: " & bus)
@@ -223,13 +224,13 @@ Partial Module Module2_7
                                    pa_bosch_m7 As Integer,
                                    pt_bosch_m7 As Integer) As String
         Dim msg_evt = ""
+        Dim rs_id_bob = New ADODB.Recordset
         Try
             ' Looks up the user's nombre in usuarios by usr. When the user is found, the ID piece
             ' shows both name and number, and CRD is appended either way, followed by TIME and
             ' SKED when they are positive. For id 12, ti 5 and no matching user the text is " -
             ' CRD: 12 - TIME:5".
             If id_bosh_m7 > 0 Then
-                Dim rs_id_bob = New ADODB.Recordset
                 ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly; the query only
                 ' reads.
                 rs_id_bob.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m7 & "'", dbs, 2, 1)
@@ -304,6 +305,9 @@ Partial Module Module2_7
             mensaje_bosch = msg_evt
         Catch ex As Exception
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.7 - mensaje_bosch - " & cuenta_mst_m7)
+            If rs_id_bob IsNot Nothing AndAlso rs_id_bob.State > 0 Then rs_id_bob.Close()
+            Return msg_evt
         End Try
     End Function
 
@@ -379,6 +383,8 @@ Partial Module Module2_7
                         cam_id = rs_cam_ip.Fields("id").Value.ToString
                         rs_cam_ip.Close()
                         rs_cam_ip = Nothing
+                        rs_me_cm.Close()
+                        rs_me_cm = Nothing
                         Return cam_id
                     Else
                         If Not rs_cam_ip Is Nothing Then

@@ -119,6 +119,7 @@ tags5:
                 ' fecha_mon and hora_mon are module-level values, not fields of the incoming
                 ' array. The opr column always receives the fixed automatic-entry text.
                 comando_m8(conn_f5, "insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)", New Object() {cuenta_mst_m8, fecha_mon, operator_m8, hora_mon, descrip_m8, tipo_m8, comentario_m8, codigo_m8, priority_m8, num_part_m8, hora_d_m8_f, fecha_d_m8_f, "Registro Automático del Sistema", linea_m8, latitud_m8, nombre_m8, particion_m8, longitud_m8}).Execute()
+                hist_dat_gps = True
             Catch ex1 As Exception
                 Err.Clear()
                 Call errors_log(ex1.Message, "Servicio Eventos - Module2.8 - Hist_dat_gps - Salvar Registro -  " & cuenta_mst_m8 & " - " & descrip_m8 & " num_part: " & num_part_m8 & " codigo: " & codigo_m8 & " particion:" & tipo_m8 & " descrip: " & priority_m8)
@@ -148,13 +149,13 @@ tags5:
     ''' and SKED when they are positive. Without an id, only the first positive field in the order
     ''' RG, SDI, TIME, SKED, LEVEL, PH, ICF, PT is shown. RG may add SDI, and LEVEL may add VALUE or
     ''' else PATH. For example, rg=2 and pi=5 gives " - RG:2 - SDI:5". All zeros give "". If an
-    ''' exception occurs, the function returns Nothing.
+    ''' exception occurs, it is logged and the function returns the text built so far.
     ''' </summary>
     Private Function mensaje_bosch(cuenta_mst_m8 As String, num_part_m8 As Integer, id_bosh_m8 As Integer, level_bosh_m8 As Integer, value_bosh_m8 As Integer, ph_bosch_m8 As Integer, cf_bosch_m8 As Integer, rg_bosch_m8 As Integer, pi_bosch_m8 As Integer, ai_bosch_m8 As Integer, ti_bosch_m8 As Integer, pa_bosch_m8 As Integer, pt_bosch_m8 As Integer) As String
         Dim mesage As String = ""
+        Dim rcd96 As New ADODB.Recordset
         Try
             If id_bosh_m8 > 0 Then
-                Dim rcd96 As New ADODB.Recordset
                 ' Cursor type 2 and lock type 1 open a dynamic, read-only recordset.
                 rcd96.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m8 & "'", dbs, 2, 1)
                 If Not rcd96.EOF Then
@@ -216,6 +217,9 @@ tags5:
             Return mesage
         Catch ex As Exception
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.8 - mensaje_bosch - " & cuenta_mst_m8)
+            If rcd96 IsNot Nothing AndAlso rcd96.State > 0 Then rcd96.Close()
+            Return mesage
         End Try
     End Function
 
@@ -255,6 +259,8 @@ tags5:
                         Dim idxx = rcd97.Fields("id").Value.ToString
                         rcd97.Close()
                         rcd97 = Nothing
+                        rcd96.Close()
+                        rcd96 = Nothing
                         Return idxx
                     Else
                         If Not rcd97 Is Nothing Then

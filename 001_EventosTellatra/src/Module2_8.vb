@@ -190,6 +190,7 @@ Partial Module Module2_8
                 comando_m8(cn_historia, "insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) " & "VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)",
                            cuenta_mst_x, fecha_mon, lon_x, hora_mon, num_part_x, codigo_x, linea_x, receptor_x, lat_x, descrip_x, type_x, infor_x, "Registro Automático del Sistema", speed_x, head_x, part_x, opr_x, alti_x).Execute(, , 1)
 
+                hist_dat_gps = True
             Catch ex As Exception
                 Err.Clear()
 
@@ -233,6 +234,7 @@ Partial Module Module2_8
 
         Dim mensaje_id As String = ""
 
+        Dim base_x61 As New ADODB.Recordset
         Try
 
             ' A positive user id looks up the name in usuarios. If the lookup finds a row, " - ID:
@@ -240,7 +242,6 @@ Partial Module Module2_8
             ' they are positive.
             If id_bosh_m8 > 0 Then
 
-                Dim base_x61 As New ADODB.Recordset
                 base_x61.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m8 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If base_x61.EOF = False Then
@@ -321,9 +322,10 @@ Partial Module Module2_8
             Return mensaje_id
 
         Catch ex As Exception
-            ' After an exception, the function ends without a Return, so the caller receives
-            ' Nothing.
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.8 - mensaje_bosch - " & cuenta_mst_m8)
+            If base_x61 IsNot Nothing AndAlso base_x61.State > 0 Then base_x61.Close()
+            Return mensaje_id
         End Try
 
     End Function
@@ -397,6 +399,8 @@ Partial Module Module2_8
                             End With
                             base90 = Nothing
 
+                            base0.Close()
+                            base0 = Nothing
                             Return val_camraip_x
                         Else
 

@@ -116,6 +116,7 @@ Partial Module Module2_9
                 ' column list and the argument list must stay in the same order and both hold 18
                 ' entries.
                 comando_m9(dbs_ext_m9, "insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)", cuenta_mst_m9, fecha_mon, prioridad_m9, hora_mon, codigo_m9, particion_m9, opr_m9, linea_m9, descrip_m9, num_part_m9, hora_dat_gps, fecha_dat_gps, "Registro Automático del Sistema", lat_m9, long_m9, tipo_protocolo_teclado, consola_teclado, receptor_m9).Execute(, , ADODB.CommandTypeEnum.adCmdText)
+                hist_dat_gps = True
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.9 - Hist_dat_gps - Salvar Registro -  " & cuenta_mst_m9 & " - " & codigo_m9 & " num_part: " & num_part_m9 & " codigo: " & linea_m9 & " particion:" & particion_m9 & " descrip: " & descrip_m9)
@@ -141,13 +142,13 @@ Partial Module Module2_9
     ''' <summary>
     ''' Builds the detail text from the first positive field in this order: id, rg, pi, ti, ai,
     ''' level, ph, cf, pt. Only the id, rg and level branches append extra fields. With every field
-    ''' zero the result is an empty string, and on an exception it is Nothing.
+    ''' zero the result is an empty string, and on an exception, which is logged, the text so far.
     ''' </summary>
     Private Function mensaje_bosch(ByVal cuenta_mst_m9 As String, ByVal num_part_m9 As Integer, ByVal id_bosh_m9 As Integer, ByVal level_bosh_m9 As Integer, ByVal value_bosh_m9 As Integer, ByVal ph_bosch_m9 As Integer, ByVal cf_bosch_m9 As Integer, ByVal rg_bosch_m9 As Integer, ByVal pi_bosch_m9 As Integer, ByVal ai_bosch_m9 As Integer, ByVal ti_bosch_m9 As Integer, ByVal pa_bosch_m9 As Integer, ByVal pt_bosch_m9 As Integer) As String
         Dim tmp_data_m9 As String = ""
+        Dim rs_id_bosch_m9 As New ADODB.Recordset
         Try
             If id_bosh_m9 > 0 Then
-                Dim rs_id_bosch_m9 As New ADODB.Recordset
                 ' When no user matches, only the CRD part is appended. For example, id 12 with no
                 ' match gives " - CRD: 12".
                 rs_id_bosch_m9.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m9 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
@@ -192,6 +193,9 @@ Partial Module Module2_9
             Return tmp_data_m9
         Catch ex As Exception
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.9 - mensaje_bosch - " & cuenta_mst_m9)
+            If rs_id_bosch_m9 IsNot Nothing AndAlso rs_id_bosch_m9.State > 0 Then rs_id_bosch_m9.Close()
+            Return tmp_data_m9
         End Try
     End Function
 #End Region
@@ -242,6 +246,8 @@ Partial Module Module2_9
                         id_pop_m9 = rs_tmp_cam_ip_m9.Fields("id").Value.ToString
                         rs_tmp_cam_ip_m9.Close()
                         rs_tmp_cam_ip_m9 = Nothing
+                        rs_verif_camera_ip_m9.Close()
+                        rs_verif_camera_ip_m9 = Nothing
                         Return id_pop_m9
                     Else
                         If rs_tmp_cam_ip_m9 IsNot Nothing Then

@@ -134,6 +134,7 @@ Partial Module Module2_9
                 ' converted date and time. opr is always the fixed system text, and comentario and
                 ' consola stay NULL.
                 comando_param_m9(conn, "insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)", cuenta_mst_m9, fecha_mon, prioridad_m9, hora_mon, nombre_m9, particion_m9, tipo_m9, codigo_m9, descrip_m9, num_part_m9, hora_disp_m9, fecha_disp_m9, "Registro Automático del Sistema", receptor_m9, linea_m9, latitud_m9, longitud_m9, id_disp_m9).Execute()
+                hist_dat_gps = True
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.9 - Hist_dat_gps - Salvar Registro -  " & cuenta_mst_m9 & " - " & nombre_m9 & " num_part: " & num_part_m9 & " codigo: " & codigo_m9 & " particion:" & particion_m9 & " descrip: " & descrip_m9)
@@ -163,9 +164,9 @@ Partial Module Module2_9
     ''' </summary>
     Private Function mensaje_bosch(ByVal cuenta_mst_m9 As String, ByVal num_part_m9 As Integer, ByVal id_bosh_m9 As Integer, ByVal level_bosh_m9 As Integer, ByVal value_bosh_m9 As Integer, ByVal ph_bosch_m9 As Integer, ByVal cf_bosch_m9 As Integer, ByVal rg_bosch_m9 As Integer, ByVal pi_bosch_m9 As Integer, ByVal ai_bosch_m9 As Integer, ByVal ti_bosch_m9 As Integer, ByVal pa_bosch_m9 As Integer, ByVal pt_bosch_m9 As Integer) As String
         Dim mensaje_bosch_rt As String = ""
+        Dim rset As New ADODB.Recordset
         Try
             If id_bosh_m9 > 0 Then
-                Dim rset As New ADODB.Recordset
                 ' When the user is found, the text reads " - ID: <nombre> - 5 - CRD: 5" for id 5,
                 ' because CRD is added whether or not the lookup finds a row.
                 rset.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m9 & "'", dbs, 2, 1)
@@ -216,9 +217,10 @@ Partial Module Module2_9
             End If
             Return mensaje_bosch_rt
         Catch ex As Exception
-            ' After an exception the function ends without a Return, so the caller receives
-            ' Nothing rather than partial text.
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.9 - mensaje_bosch - " & cuenta_mst_m9)
+            If rset IsNot Nothing AndAlso rset.State > 0 Then rset.Close()
+            Return mensaje_bosch_rt
         End Try
     End Function
 
@@ -266,6 +268,8 @@ Partial Module Module2_9
                         Resp = rset_3.Fields.Item("id").Value.ToString
                         rset_3.Close()
                         rset_3 = Nothing
+                        rset.Close()
+                        rset = Nothing
                         Return Resp
                     Else
                         If (rset_3 IsNot Nothing) Then

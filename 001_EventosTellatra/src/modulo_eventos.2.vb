@@ -103,6 +103,7 @@ Partial Public Class modulo_eventos
 
             Try
                 dbs_hist_dat_gps_m2.Execute("insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES ('" & sql_texto_m2(cuenta_mst_m2) & "','" & fecha_mon & "','" & sql_texto_m2(prioridad_m2) & "','" & hora_mon & "','" & sql_texto_m2(nombre_m2) & "','" & sql_texto_m2(particion_m2) & "','" & sql_texto_m2(tipo_m2) & "','" & sql_texto_m2(codigo_m2) & "','" & sql_texto_m2(descrip_m2) & "','" & sql_texto_m2(num_part_m2) & "','" & hora_hist_dat_gps_m2 & "','" & fecha_hist_dat_gps_m2 & "','Registro Automático del Sistema','" & sql_texto_m2(receptor_m2) & "','" & sql_texto_m2(linea_m2) & "','" & sql_texto_m2(latitud_m2) & "','" & sql_texto_m2(longitud_m2) & "','" & sql_texto_m2(id_disp_m2) & "')", , 1)
+                hist_dat_gps = True
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.2 - Hist_dat_gps - Salvar Registro -  " & cuenta_mst_m2 & " - " & nombre_m2 & " num_part: " & num_part_m2 & " codigo: " & codigo_m2 & " particion:" & particion_m2 & " descrip: " & descrip_m2)
@@ -132,11 +133,11 @@ Partial Public Class modulo_eventos
 
         Dim mensaje_bosch_m2 As String = ""
 
+        Dim rst_zn_cnt_m2 As New Recordset
         Try
 
             If id_bosh_m2 > 0 Then
 
-                Dim rst_zn_cnt_m2 As New Recordset
                 rst_zn_cnt_m2.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m2 & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
 
                 If Not rst_zn_cnt_m2.EOF Then
@@ -207,6 +208,9 @@ Partial Public Class modulo_eventos
 
         Catch ex As Exception
             Err.Clear()
+            errors_log(ex.Message, "Servicio Eventos - Module2.2 - mensaje_bosch - " & cuenta_mst_m2)
+            If rst_zn_cnt_m2 IsNot Nothing AndAlso rst_zn_cnt_m2.State > 0 Then rst_zn_cnt_m2.Close()
+            Return mensaje_bosch_m2
         End Try
 
     End Function
@@ -256,6 +260,7 @@ Partial Public Class modulo_eventos
                         crud_m2 = cam_m2.Fields("id").Value.ToString
                         cam_m2.Close()
                         cam_m2 = Nothing
+                        camrs_m2.Close()
                         verifica_camera_ip_m2 = crud_m2
                         Exit Function
                     Else
