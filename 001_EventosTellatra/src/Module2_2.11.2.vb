@@ -33,10 +33,11 @@ Partial Module Module2_2
         grupos_imei_contact_time(0) = ""
         grupos_imei_contact_time(1) = ""
         grupos_imei_contact_time(2) = ""
-        ' Set only after a matching user has been stored and notified. While it stays False, the
-        ' block after the inner Try runs and reports the event under the area text instead of a
-        ' user name.
+        ' Set as soon as a matching user's event has been stored. While it stays False, the block
+        ' after the inner Try runs and reports the event under the area text instead of a user
+        ' name.
         Dim usuario_procesado As Boolean = False
+        Dim rs_deshabilita_abierto As ADODB.Recordset = Nothing
 
         Try
 
@@ -54,8 +55,8 @@ Partial Module Module2_2
             rs_usuarios.Open("select * from usuarios where cuenta_mst = '" & Replace(Convert.ToString(id_mast), "'", "''") & "' and num_part = '" & Replace(Convert.ToString(cod_area), "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
 
             ' A failure here is logged and processing goes on. If it happens after an event was
-            ' stored but before usuario_procesado is set, the block below stores and notifies
-            ' again under the area text.
+            ' stored, usuario_procesado is already set, so the block below does not store or
+            ' notify it again.
             Try
                 ' Len of Nothing is 0, so missing additional data also enters user matching. Three
                 ' or more characters skip straight to the area-based block below.
@@ -70,6 +71,7 @@ Partial Module Module2_2
                                 ' both would be true, only after hours is reported.
                                 If fuera_apert(id_mast, cod_area) Then
                                     Dim rs_deshabilita_est As New ADODB.Recordset
+                                    rs_deshabilita_abierto = rs_deshabilita_est
                                     ' With no deshabilita_est row for this event, it becomes a
                                     ' pending event through temp_dat_id_m2. With a row, it goes
                                     ' straight to history marked as automatic dispatch. Both paths
@@ -82,6 +84,7 @@ Partial Module Module2_2
                                         Else
                                             temp_dat_id_m2(New String() {id_mast, particion_virtual, zona_virtual, "APERTURA FUERA DE HORARIO", "2", cod_event & " - (" & evento_virtual & ")", rs_usuarios.Fields("nombre").Value.ToString & " - (" & particion & ")", cod_area, descrip_event_v, "O", cod_monitor, imei_id, contacto_id, "", Nothing})
                                         End If
+                                        usuario_procesado = True
                                         ' Only the call's side effect is used here; both results
                                         ' continue the same way.
                                         If varios_apertura(id_mast, cod_area, particion_virtual, zona_virtual) Then
@@ -96,6 +99,7 @@ Partial Module Module2_2
                                         Else
                                             hist_dat_id(New String() {id_mast, cod_area, cod_event, "APERTURA FUERA DE HORARIO", "2", rs_usuarios.Fields("nombre").Value.ToString & " - (" & particion & ")", particion_virtual, zona_virtual, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", imei_id, contacto_id, Nothing})
                                         End If
+                                        usuario_procesado = True
                                         varios_apertura(id_mast, cod_area, particion_virtual, zona_virtual)
                                     End If
                                     ' Closed before the notice thread starts. The thread receives
@@ -117,13 +121,15 @@ Partial Module Module2_2
                                     End If
                                 ElseIf pasada_apert(id_mast, cod_area) Then
                                     Dim rs_deshabilita_est5 As New ADODB.Recordset
+                                    rs_deshabilita_abierto = rs_deshabilita_est5
                                     rs_deshabilita_est5.Open("select * from deshabilita_est where numero = '" & Replace(Convert.ToString(descrip_event_v), "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                                     If rs_deshabilita_est5.EOF Then
                                         If idioma = "English" Then
                                             temp_dat_id_m2(New String() {id_mast, particion_virtual, zona_virtual, "OPENING HOURS LAST", tx_zona, cod_event & " - (" & evento_virtual & ")", rs_usuarios.Fields("nombre").Value.ToString & " - (" & particion & ")", cod_area, descrip_event_v, "O", cod_monitor, imei_id, contacto_id, "", Nothing})
                                         Else
-                                            temp_dat_id_m2(New String() {id_mast, particion_virtual, zona_virtual, "APERTURA PASADA DE HORARIO", "2", cod_event & " - (" & evento_virtual & ")", rs_usuarios.Fields("nombre").Value.ToString & " - (" & particion & ")", cod_area, descrip_event_v, "O", cod_monitor, imei_id, contacto_id, "", Nothing})
+                                            temp_dat_id_m2(New String() {id_mast, particion_virtual, zona_virtual, "APERTURA PASADA DE HORARIO", tx_zona, cod_event & " - (" & evento_virtual & ")", rs_usuarios.Fields("nombre").Value.ToString & " - (" & particion & ")", cod_area, descrip_event_v, "O", cod_monitor, imei_id, contacto_id, "", Nothing})
                                         End If
+                                        usuario_procesado = True
                                         If varios_apertura(id_mast, cod_area, particion_virtual, zona_virtual) Then
                                         End If
                                     Else
@@ -132,6 +138,7 @@ Partial Module Module2_2
                                         Else
                                             hist_dat_id(New String() {id_mast, cod_area, cod_event, "APERTURA PASADA DE HORARIO", tx_zona, rs_usuarios.Fields("nombre").Value.ToString & " - (" & particion & ")", particion_virtual, zona_virtual, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", imei_id, contacto_id, Nothing})
                                         End If
+                                        usuario_procesado = True
                                         varios_apertura(id_mast, cod_area, particion_virtual, zona_virtual)
                                     End If
                                     rs_deshabilita_est5.Close()
@@ -146,11 +153,13 @@ Partial Module Module2_2
                                     ' This is neither after hours nor past hours, so the event
                                     ' keeps its own text and zone with no language switch.
                                     Dim rs_deshabilita_est10 As New ADODB.Recordset
+                                    rs_deshabilita_abierto = rs_deshabilita_est10
                                     rs_deshabilita_est10.Open("select * from deshabilita_est where numero = '" & Replace(Convert.ToString(descrip_event_v), "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                                     If rs_deshabilita_est10.EOF Then
                                         ' tx_evento and tx_zona come from the incoming event, so
                                         ' the stored text is whatever the caller sent.
                                         temp_dat_id_m2(New String() {id_mast, particion_virtual, zona_virtual, tx_evento, tx_zona, cod_event & " - (" & evento_virtual & ")", rs_usuarios.Fields("nombre").Value.ToString & " - (" & particion & ")", cod_area, descrip_event_v, "O", cod_monitor, imei_id, contacto_id, "", Nothing})
+                                        usuario_procesado = True
                                         If varios_apertura(id_mast, cod_area, particion_virtual, zona_virtual) Then
                                         End If
                                     Else
@@ -159,6 +168,7 @@ Partial Module Module2_2
                                         Else
                                             hist_dat_id(New String() {id_mast, cod_area, cod_event, tx_evento, tx_zona, rs_usuarios.Fields("nombre").Value.ToString & " - (" & particion & ")", particion_virtual, zona_virtual, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", imei_id, contacto_id, Nothing})
                                         End If
+                                        usuario_procesado = True
                                         varios_apertura(id_mast, cod_area, particion_virtual, zona_virtual)
                                     End If
                                     rs_deshabilita_est10.Close()
@@ -180,6 +190,7 @@ Partial Module Module2_2
                 ' Clears the VB Err object that the catch fills, so later Err checks in this
                 ' service do not see this failure.
                 Err.Clear()
+                If Not rs_deshabilita_abierto Is Nothing AndAlso rs_deshabilita_abierto.State > ObjectStateEnum.adStateClosed Then rs_deshabilita_abierto.Close()
                 ' The digit after aperturaCID tells which Try failed: 1 is user matching, 2 is the
                 ' after-hours block, 3 is the past-hours or plain block.
                 errors_log(ex.Message, "Servicio Eventos - Module2.2 - aperturaCID 1" & id_mast & " - " & particion_virtual & " num_part: " & cod_area & " codigo: " & cod_event & " particion:" & zona_virtual & " descrip: " & area)
@@ -192,6 +203,7 @@ Partial Module Module2_2
                 If fuera_apert(id_mast, cod_area) Then
                     Try
                         Dim rs_deshabilita_est2 As New ADODB.Recordset
+                        rs_deshabilita_abierto = rs_deshabilita_est2
                         rs_deshabilita_est2.Open("select * from deshabilita_est where numero = '" & Replace(Convert.ToString(descrip_event_v), "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                         If rs_deshabilita_est2.EOF Then
                             If idioma = "English" Then
@@ -220,6 +232,7 @@ Partial Module Module2_2
                         End If
                     Catch ex As Exception
                         Err.Clear()
+                        If Not rs_deshabilita_abierto Is Nothing AndAlso rs_deshabilita_abierto.State > ObjectStateEnum.adStateClosed Then rs_deshabilita_abierto.Close()
                         errors_log(ex.Message, "Servicio Eventos - Module2.2 - aperturaCID 2" & id_mast & " - " & particion_virtual & " num_part: " & cod_area & " codigo: " & cod_event & " particion:" & zona_virtual & " descrip: " & area)
                     End Try
                 Else
@@ -230,6 +243,7 @@ Partial Module Module2_2
                         ' order as in the user loop.
                         If pasada_apert(id_mast, cod_area) Then
                             Dim rs_deshabilita_est3 As New ADODB.Recordset
+                            rs_deshabilita_abierto = rs_deshabilita_est3
                             rs_deshabilita_est3.Open("select * from deshabilita_est where numero = '" & Replace(Convert.ToString(descrip_event_v), "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                             If rs_deshabilita_est3.EOF Then
                                 If idioma = "English" Then
@@ -259,6 +273,7 @@ Partial Module Module2_2
                             ' This is the plain opening path, again using the event's own text and
                             ' zone.
                             Dim rs_deshabilita_est4 As New ADODB.Recordset
+                            rs_deshabilita_abierto = rs_deshabilita_est4
                             rs_deshabilita_est4.Open("select * from deshabilita_est where numero = '" & Replace(Convert.ToString(descrip_event_v), "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                             If rs_deshabilita_est4.EOF Then
                                 temp_dat_id_m2(New String() {id_mast, particion_virtual, zona_virtual, tx_evento, tx_zona, cod_event & " - (" & evento_virtual & ")", area & " - (" & particion & ")", cod_area, descrip_event_v, "O", cod_monitor, imei_id, contacto_id, "", Nothing})
@@ -279,6 +294,7 @@ Partial Module Module2_2
                         End If
                     Catch ex As Exception
                         Err.Clear()
+                        If Not rs_deshabilita_abierto Is Nothing AndAlso rs_deshabilita_abierto.State > ObjectStateEnum.adStateClosed Then rs_deshabilita_abierto.Close()
                         errors_log(ex.Message, "Servicio Eventos - Module2.2 - aperturaCID 3" & id_mast & " - " & particion_virtual & " num_part: " & cod_area & " codigo: " & cod_event & " particion:" & zona_virtual & " descrip: " & area)
                     End Try
                 End If

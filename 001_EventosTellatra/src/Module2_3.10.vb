@@ -31,6 +31,8 @@ Partial Module Module2_3
         ' Declared before the Try so that the outer Catch can still close it if anything later
         ' fails.
         Dim rs1 As New Recordset
+        Dim rsp_dsh_ex_ap As Recordset
+        Dim evento_registrado As Boolean = False
         ' An upper bound of 3 gives four slots. Only the first three are set to empty strings and
         ' passed to every notification; reporte(3) stays Nothing and is never passed.
         Dim reporte(3) As String
@@ -65,7 +67,7 @@ Partial Module Module2_3
                                 ' After hours is tested before past schedule, so an opening that
                                 ' meets both conditions is reported only as after hours.
                                 If fuera_apert(cuenta_ser, num_part_ser) Then
-                                    Dim rsp_dsh_ex_ap = New Recordset
+                                    rsp_dsh_ex_ap = New Recordset
                                     ' The lookup of the abbreviation in deshabilita_est decides
                                     ' where the event is filed, not whether it is filed.
                                     rsp_dsh_ex_ap.Open("select * from deshabilita_est where numero = '" & Replace(CStr(abrev_ser), "'", "''") & "'", dbs,
@@ -90,6 +92,7 @@ Partial Module Module2_3
 
 
                                         End If
+                                        evento_registrado = True
                                         ' The Boolean result is not used. The call is made only
                                         ' for what varios_apertura itself does, like the
                                         ' unconditional calls in the history branches.
@@ -109,6 +112,7 @@ Partial Module Module2_3
 
 
                                         End If
+                                        evento_registrado = True
                                         varios_apertura(cuenta_ser, num_part_ser, tipo_ser, part_ser)
                                     End If
                                     ' Closed on both branches before notifying, so the
@@ -138,7 +142,7 @@ Partial Module Module2_3
 
 
                                 ElseIf pasada_apert(cuenta_ser, num_part_ser) Then
-                                    Dim rsp_dsh_ex_ap = New Recordset
+                                    rsp_dsh_ex_ap = New Recordset
                                     rsp_dsh_ex_ap.Open("select * from deshabilita_est where numero = '" & Replace(CStr(abrev_ser), "'", "''") & "'", dbs,
                                                         CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                                     If rsp_dsh_ex_ap.EOF Then
@@ -152,12 +156,13 @@ Partial Module Module2_3
                                                                         qty, qty1, qty2, "", Nothing})
 
                                         Else
-                                            temp_dat_id_m3(New String() {cuenta_ser, tipo_ser, part_ser, "APERTURA PASADA DE HORARIO", "2", codigo_ser & " - (" & desc_codigo_ser & ")",
+                                            temp_dat_id_m3(New String() {cuenta_ser, tipo_ser, part_ser, "APERTURA PASADA DE HORARIO", prioridad_ser, codigo_ser & " - (" & desc_codigo_ser & ")",
                                                                        rs1.Fields("nombre").Value.ToString + " - (" & zona_ser & ")", num_part_ser, abrev_ser, "O",
                                                                        qty, qty1, qty2, "", Nothing})
 
                                         End If
 
+                                        evento_registrado = True
                                         If varios_apertura(cuenta_ser, num_part_ser, tipo_ser, part_ser) Then
                                         End If
                                     Else
@@ -170,6 +175,7 @@ Partial Module Module2_3
 
 
                                         End If
+                                        evento_registrado = True
                                         varios_apertura(cuenta_ser, num_part_ser, tipo_ser, part_ser)
                                     End If
                                     rsp_dsh_ex_ap.Close()
@@ -190,7 +196,7 @@ Partial Module Module2_3
                                     ' A normal opening within schedule keeps the incoming
                                     ' evento_ser and prioridad_ser instead of a fixed label and
                                     ' priority.
-                                    Dim rsp_dsh_ex_ap = New Recordset
+                                    rsp_dsh_ex_ap = New Recordset
                                     rsp_dsh_ex_ap.Open("select * from deshabilita_est where numero = '" & Replace(CStr(abrev_ser), "'", "''") & "'", dbs,
                                                          CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                                     If rsp_dsh_ex_ap.EOF Then
@@ -199,6 +205,7 @@ Partial Module Module2_3
                                         temp_dat_id_m3(New String() {cuenta_ser, tipo_ser, part_ser, evento_ser, prioridad_ser, codigo_ser & " - (" & desc_codigo_ser & ")",
                                                                     rs1.Fields("nombre").Value.ToString + " - (" & zona_ser & ")", num_part_ser, abrev_ser, "O",
                                                                     qty, qty1, qty2, "", Nothing})
+                                        evento_registrado = True
                                         If varios_apertura(cuenta_ser, num_part_ser, tipo_ser, part_ser) Then
                                         End If
                                     Else
@@ -212,6 +219,7 @@ Partial Module Module2_3
 
 
                                         End If
+                                        evento_registrado = True
                                         varios_apertura(cuenta_ser, num_part_ser, tipo_ser, part_ser)
                                     End If
                                     rsp_dsh_ex_ap.Close()
@@ -235,14 +243,16 @@ Partial Module Module2_3
                 End If
             Catch ex As Exception
                 ' Clearing Err resets the legacy VB error state, and the exception text is still
-                ' logged below. Execution then falls through to the account-level handling, so a
-                ' failure partway through the user stage can still lead to an account-level
-                ' filing.
+                ' logged below. Unless the user's event was already filed, execution then falls
+                ' through to the account-level handling, so a failure partway through the user
+                ' stage can still lead to an account-level filing.
                 Err.Clear()
+                If Not rsp_dsh_ex_ap Is Nothing AndAlso rsp_dsh_ex_ap.State > 0 Then rsp_dsh_ex_ap.Close()
                 ' The context string joins "aperturaCID 1" directly to the account, so entries
                 ' read like "aperturaCID 1<account> - <type> num_part: ...". The suffix 1, 2 or 3
                 ' shows which stage failed.
                 errors_log(ex.Message, "Servicio Eventos - Module2.3 - aperturaCID 1" & cuenta_ser & " - " & tipo_ser & " num_part: " & num_part_ser & " codigo: " & codigo_ser & " particion:" & part_ser & " descrip: " & descrip_ser)
+                If evento_registrado Then GoTo cierre
             End Try
 
             ' Account-level handling runs when no user was matched, or when the user stage was
@@ -252,7 +262,7 @@ Partial Module Module2_3
                 Try
                     ' Each stage has its own Try, so a failure here is logged under "aperturaCID
                     ' 2" and execution still reaches cierre to close rs1.
-                    Dim rsp_dsh_ex_ap = New Recordset
+                    rsp_dsh_ex_ap = New Recordset
                     rsp_dsh_ex_ap.Open("select * from deshabilita_est where numero = '" & Replace(CStr(abrev_ser), "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
 
                     If rsp_dsh_ex_ap.EOF Then
@@ -294,6 +304,7 @@ Partial Module Module2_3
                     End If
                 Catch ex As Exception
                     Err.Clear()
+                    If Not rsp_dsh_ex_ap Is Nothing AndAlso rsp_dsh_ex_ap.State > 0 Then rsp_dsh_ex_ap.Close()
                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - aperturaCID 2" & cuenta_ser & " - " & tipo_ser & " num_part: " & num_part_ser & " codigo: " & codigo_ser & " particion:" & part_ser & " descrip: " & descrip_ser)
                 End Try
 
@@ -302,7 +313,7 @@ Partial Module Module2_3
                     ' Past schedule is checked only because fuera_apert returned False. If neither
                     ' check holds, the Else branch files the event as received.
                     If pasada_apert(cuenta_ser, num_part_ser) Then
-                        Dim rsp_dsh_ex_ap = New Recordset
+                        rsp_dsh_ex_ap = New Recordset
                         rsp_dsh_ex_ap.Open("select * from deshabilita_est where numero = '" & Replace(CStr(abrev_ser), "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                         If rsp_dsh_ex_ap.EOF Then
                             If idioma = "English" Then
@@ -344,7 +355,7 @@ Partial Module Module2_3
                     Else
                         ' A normal opening at account level passes evento_ser and prioridad_ser
                         ' through unchanged.
-                        Dim rsp_dsh_ex_ap = New Recordset
+                        rsp_dsh_ex_ap = New Recordset
                         rsp_dsh_ex_ap.Open("select * from deshabilita_est where numero = '" & Replace(CStr(abrev_ser), "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                         If rsp_dsh_ex_ap.EOF Then
                             temp_dat_id_m3(New String() {cuenta_ser, tipo_ser, part_ser, evento_ser, prioridad_ser, codigo_ser & " - (" & desc_codigo_ser & ")",
@@ -372,6 +383,7 @@ Partial Module Module2_3
 
                 Catch ex As Exception
                     Err.Clear()
+                    If Not rsp_dsh_ex_ap Is Nothing AndAlso rsp_dsh_ex_ap.State > 0 Then rsp_dsh_ex_ap.Close()
                     ' A failure in the past-schedule or normal path is logged with suffix 3, and
                     ' execution then continues to cierre.
                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - aperturaCID 3" & cuenta_ser & " - " & tipo_ser & " num_part: " & num_part_ser & " codigo: " & codigo_ser & " particion:" & part_ser & " descrip: " & descrip_ser)

@@ -16,6 +16,7 @@ Partial Module Module2_3
         Dim cadena_v, ultimo_dato, dato_aux As Object
         Dim c_zona(3) As String, existe As Boolean
         Dim rs As New ADODB.Recordset
+        Dim rs_tz As ADODB.Recordset
         Dim fecha_actual As Date
         Dim atendido As Boolean = False
         cuenta = array_apertura_m3(0)
@@ -76,7 +77,7 @@ Partial Module Module2_3
                                 ' fuera_apert is tested before pasada_apert. When both would be
                                 ' true, the event is labelled as an opening after hours.
                                 If fuera_apert(cuenta, num_part) = True Then
-                                    Dim rs_tz As New ADODB.Recordset
+                                    rs_tz = New ADODB.Recordset
                                     rs_tz.Open("select * from deshabilita_est where numero = '" & sql_texto(usuario) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                                     ' With no deshabilita_est row for this user number, the event
                                     ' is stored through temp_dat_id_m3 with "O". With a row, it
@@ -92,6 +93,7 @@ Partial Module Module2_3
                                             temp_dat_id_m3({cuenta, part_t, num_evento, "APERTURA FUERA DE HORARIO", "2", (codigo & " - (" & sintax & ")"), (rs.Fields("nombre").Value.ToString & " - (" & zona & ")"), num_part, usuario, "O", cadena_v, ultimo_dato, dato_aux, "", Nothing})
                                         End If
 
+                                        atendido = True
                                         If varios_apertura(cuenta, num_part, part_t, num_evento) = True Then
                                         End If
                                     Else
@@ -104,6 +106,7 @@ Partial Module Module2_3
                                             hist_dat_id({cuenta, num_part, codigo, "APERTURA FUERA DE HORARIO", "2", (rs.Fields("nombre").Value.ToString & " - (" & zona & ")"), part_t, num_evento, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", ultimo_dato, dato_aux, Nothing})
                                         End If
 
+                                        atendido = True
                                         varios_apertura(cuenta, num_part, part_t, num_evento)
                                     End If
                                     rs_tz.Close()
@@ -121,15 +124,16 @@ Partial Module Module2_3
                                     End If
 
                                 ElseIf pasada_apert(cuenta, num_part) = True Then
-                                    Dim rs_tz As New ADODB.Recordset
+                                    rs_tz = New ADODB.Recordset
                                     rs_tz.Open("select * from deshabilita_est where numero = '" & sql_texto(usuario) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                                     If rs_tz.EOF = True Then
                                         If idioma = "English" Then
                                             temp_dat_id_m3({cuenta, part_t, num_evento, "OPENING HOURS LAST", grupo, (codigo & " - (" & sintax & ")"), (rs.Fields("nombre").Value.ToString & " - (" & zona & ")"), num_part, usuario, "O", cadena_v, ultimo_dato, dato_aux, "", Nothing})
                                         Else
-                                            temp_dat_id_m3({cuenta, part_t, num_evento, "APERTURA PASADA DE HORARIO", "2", (codigo & " - (" & sintax & ")"), (rs.Fields("nombre").Value.ToString & " - (" & zona & ")"), num_part, usuario, "O", cadena_v, ultimo_dato, dato_aux, "", Nothing})
+                                            temp_dat_id_m3({cuenta, part_t, num_evento, "APERTURA PASADA DE HORARIO", grupo, (codigo & " - (" & sintax & ")"), (rs.Fields("nombre").Value.ToString & " - (" & zona & ")"), num_part, usuario, "O", cadena_v, ultimo_dato, dato_aux, "", Nothing})
                                         End If
 
+                                        atendido = True
                                         If varios_apertura(cuenta, num_part, part_t, num_evento) = True Then
                                         End If
                                     Else
@@ -139,6 +143,7 @@ Partial Module Module2_3
                                             hist_dat_id({cuenta, num_part, codigo, "APERTURA PASADA DE HORARIO", grupo, (rs.Fields("nombre").Value.ToString & " - (" & zona & ")"), part_t, num_evento, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", ultimo_dato, dato_aux, Nothing})
                                         End If
 
+                                        atendido = True
                                         varios_apertura(cuenta, num_part, part_t, num_evento)
                                     End If
                                     rs_tz.Close()
@@ -153,10 +158,11 @@ Partial Module Module2_3
                                     ' In this branch, where neither hours check is true, particion
                                     ' fills the description slot that the other branches give a
                                     ' fixed label.
-                                    Dim rs_tz As New ADODB.Recordset
+                                    rs_tz = New ADODB.Recordset
                                     rs_tz.Open("select * from deshabilita_est where numero = '" & sql_texto(usuario) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                                     If rs_tz.EOF = True Then
                                         temp_dat_id_m3({cuenta, part_t, num_evento, particion, grupo, (codigo & " - (" & sintax & ")"), (rs.Fields("nombre").Value.ToString & " - (" & zona & ")"), num_part, usuario, "O", cadena_v, ultimo_dato, dato_aux, "", Nothing})
+                                        atendido = True
                                         If varios_apertura(cuenta, num_part, part_t, num_evento) = True Then
                                         End If
                                     Else
@@ -166,6 +172,7 @@ Partial Module Module2_3
                                             hist_dat_id({cuenta, num_part, codigo, particion, grupo, (rs.Fields("nombre").Value.ToString & " - (" & zona & ")"), part_t, num_evento, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", ultimo_dato, dato_aux, Nothing})
                                         End If
 
+                                        atendido = True
                                         varios_apertura(cuenta, num_part, part_t, num_evento)
                                     End If
 
@@ -191,10 +198,11 @@ Partial Module Module2_3
 
             Catch ex As Exception
 
-                ' The error is logged and swallowed so that processing continues. An exception
-                ' anywhere in this block leaves atendido False. The fallback then still runs, even
-                ' if a record was already written before the failure.
+                ' The error is logged and swallowed so that processing continues. atendido is set as
+                ' soon as a record is written, so the fallback runs only when the failure came
+                ' before that.
                 Err.Clear()
+                If rs_tz IsNot Nothing AndAlso rs_tz.State > 0 Then rs_tz.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.3 - aperturaCID 1" & cuenta & " - " & part_t & " num_part: " & num_part & " codigo: " & codigo & " particion:" & num_evento & " descrip: " & zona_t)
             End Try
 
@@ -205,7 +213,7 @@ Partial Module Module2_3
                 If fuera_apert(cuenta, num_part) = True Then
                     Try
 
-                        Dim rs_tz As New ADODB.Recordset
+                        rs_tz = New ADODB.Recordset
                         rs_tz.Open("select * from deshabilita_est where numero = '" & sql_texto(usuario) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                         If rs_tz.EOF = True Then
                             If idioma = "English" Then
@@ -243,13 +251,14 @@ Partial Module Module2_3
                         ' Failures here are logged with tag "2" so they can be told apart from the
                         ' user-lookup failures tagged "1".
                         Err.Clear()
+                        If rs_tz IsNot Nothing AndAlso rs_tz.State > 0 Then rs_tz.Close()
                         errors_log(ex.Message, "Servicio Eventos - Module2.3 - aperturaCID 2" & cuenta & " - " & part_t & " num_part: " & num_part & " codigo: " & codigo & " particion:" & num_evento & " descrip: " & zona_t)
                     End Try
                 Else
                     Try
                         ' pasada_apert is only consulted once fuera_apert has returned False.
                         If pasada_apert(cuenta, num_part) = True Then
-                            Dim rs_tz As New ADODB.Recordset
+                            rs_tz = New ADODB.Recordset
                             rs_tz.Open("select * from deshabilita_est where numero = '" & sql_texto(usuario) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                             If rs_tz.EOF = True Then
                                 If idioma = "English" Then
@@ -281,7 +290,7 @@ Partial Module Module2_3
                         Else
                             ' As in the user branch, particion takes the description slot when
                             ' neither hours check holds.
-                            Dim rs_tz As New ADODB.Recordset
+                            rs_tz = New ADODB.Recordset
                             rs_tz.Open("select * from deshabilita_est where numero = '" & sql_texto(usuario) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                             If rs_tz.EOF = True Then
                                 temp_dat_id_m3({cuenta, part_t, num_evento, particion, grupo, (codigo & " - (" & sintax & ")"), (zona_t & " - (" & zona & ")"), num_part, usuario, "O", cadena_v, ultimo_dato, dato_aux, "", Nothing})
@@ -304,6 +313,7 @@ Partial Module Module2_3
                     Catch ex As Exception
 
                         Err.Clear()
+                        If rs_tz IsNot Nothing AndAlso rs_tz.State > 0 Then rs_tz.Close()
                         ' Failures here are logged with tag "3". The tag is appended directly
                         ' before the account number.
                         errors_log(ex.Message, "Servicio Eventos - Module2.3 - aperturaCID 3" & cuenta & " - " & part_t & " num_part: " & num_part & " codigo: " & codigo & " particion:" & num_evento & " descrip: " & zona_t)

@@ -25,6 +25,7 @@ Partial Module Module2_4
         Dim grupo As Object = array_apertura_m4(15)
 
         Dim rec_user As New ADODB.Recordset
+        Dim rec_desh_id As ADODB.Recordset
         ' VB array bounds are inclusive, so this holds four slots. Only the first three are passed
         ' to the notification thread, and they stay empty in this method.
         Dim phone_number(3) As String
@@ -63,7 +64,7 @@ Partial Module Module2_4
                                 ' reported for this user.
                                 If fuera_apert(cta, particion) = True Then
 
-                                    Dim rec_desh_id As New ADODB.Recordset
+                                    rec_desh_id = New ADODB.Recordset
                                     ' No row in deshabilita_est for this id means the event is
                                     ' queued for operators. A row means it goes straight to
                                     ' history as auto-dispatched.
@@ -77,6 +78,7 @@ Partial Module Module2_4
                                         Else
                                             array_temp_dat_id_m4(New String() {cta, codigo_mg, mg_forma, "APERTURA FUERA DE HORARIO", "2", codigo & " - (" & dbcode & ")", rec_user.Fields("nombre").Value.ToString & " - (" & zona_num & ")", particion, id, "O", mg_tecnologia, mg_tipo, tipo_receptor, "", Nothing})
                                         End If
+                                        usuario_encontrado = True
                                         ' varios_apertura runs in both branches, and its result
                                         ' changes nothing here.
                                         If varios_apertura(cta, particion, codigo_mg, mg_forma) = True Then
@@ -92,6 +94,7 @@ Partial Module Module2_4
                                             hist_dat_id(New String() {cta, particion, codigo, "APERTURA FUERA DE HORARIO", "2", rec_user.Fields("nombre").Value.ToString & " - (" & zona_num & ")", codigo_mg, mg_forma, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", mg_tipo, tipo_receptor, Nothing})
                                         End If
 
+                                        usuario_encontrado = True
                                         varios_apertura(cta, particion, codigo_mg, mg_forma)
                                     End If
                                     rec_desh_id.Close()
@@ -116,15 +119,16 @@ Partial Module Module2_4
 
                                     End If
                                 ElseIf pasada_apert(cta, particion) = True Then
-                                    Dim rec_desh_id As New ADODB.Recordset
+                                    rec_desh_id = New ADODB.Recordset
                                     rec_desh_id.Open("select * from deshabilita_est where numero = '" & Replace(id & "", "'", "''") & "'", dbs, 2, 1)
                                     If (rec_desh_id.EOF = True) Then
 
                                         If idioma = "English" Then
                                             array_temp_dat_id_m4(New String() {cta, codigo_mg, mg_forma, "OPENING HOURS LAST", prioridad, codigo & " - (" & dbcode & ")", rec_user.Fields("nombre").Value.ToString & " - (" & zona_num & ")", particion, id, "O", mg_tecnologia, mg_tipo, tipo_receptor, "", Nothing})
                                         Else
-                                            array_temp_dat_id_m4(New String() {cta, codigo_mg, mg_forma, "APERTURA PASADA DE HORARIO", "2", codigo & " - (" & dbcode & ")", rec_user.Fields("nombre").Value.ToString & " - (" & zona_num & ")", particion, id, "O", mg_tecnologia, mg_tipo, tipo_receptor, "", Nothing})
+                                            array_temp_dat_id_m4(New String() {cta, codigo_mg, mg_forma, "APERTURA PASADA DE HORARIO", prioridad, codigo & " - (" & dbcode & ")", rec_user.Fields("nombre").Value.ToString & " - (" & zona_num & ")", particion, id, "O", mg_tecnologia, mg_tipo, tipo_receptor, "", Nothing})
                                         End If
+                                        usuario_encontrado = True
                                         If varios_apertura(cta, particion, codigo_mg, mg_forma) = True Then
                                             'NO HACE NADA
                                         End If
@@ -134,6 +138,7 @@ Partial Module Module2_4
                                         Else
                                             hist_dat_id(New String() {cta, particion, codigo, "APERTURA PASADA DE HORARIO", prioridad, rec_user.Fields("nombre").Value.ToString & " - (" & zona_num & ")", codigo_mg, mg_forma, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", mg_tipo, tipo_receptor, Nothing})
                                         End If
+                                        usuario_encontrado = True
                                         varios_apertura(cta, particion, codigo_mg, mg_forma)
                                     End If
                                     rec_desh_id.Close()
@@ -150,13 +155,14 @@ Partial Module Module2_4
                                         thread_sms_whats.Start(New String() {cta, codigo_mg, mg_forma, "APERTURA PASADA DE HORARIO", "2", codigo, rec_user.Fields("nombre").Value.ToString & " - (" & zona_num & ")", particion, zona_num, "", "", phone_number(0), phone_number(1), phone_number(2), Nothing})
                                     End If
                                 Else
-                                    Dim rec_desh_id As New ADODB.Recordset
+                                    rec_desh_id = New ADODB.Recordset
                                     rec_desh_id.Open("select * from deshabilita_est where numero = '" & Replace(id & "", "'", "''") & "'", dbs, 2, 1)
                                     If (rec_desh_id.EOF = True) Then
 
                                         ' A normal opening keeps codden and prioridad as received,
                                         ' while the schedule cases replace the description text.
                                         array_temp_dat_id_m4(New String() {cta, codigo_mg, mg_forma, codden, prioridad, codigo & " - (" & dbcode & ")", rec_user.Fields("nombre").Value.ToString & " - (" & zona_num & ")", particion, id, "O", mg_tecnologia, mg_tipo, tipo_receptor, "", Nothing})
+                                        usuario_encontrado = True
                                         If varios_apertura(cta, particion, codigo_mg, mg_forma) = True Then
                                             'NO HACE NADA
                                         End If
@@ -166,6 +172,7 @@ Partial Module Module2_4
                                         Else
                                             hist_dat_id(New String() {cta, particion, codigo, codden, prioridad, rec_user.Fields("nombre").Value.ToString & " - (" & zona_num & ")", codigo_mg, mg_forma, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", mg_tipo, tipo_receptor, Nothing})
                                         End If
+                                        usuario_encontrado = True
                                         varios_apertura(cta, particion, codigo_mg, mg_forma)
                                     End If
                                     rec_desh_id.Close()
@@ -174,10 +181,9 @@ Partial Module Module2_4
                                     thread_sms_whats = New Threading.Thread(AddressOf verifica_group_sms_mail_notify)
                                     thread_sms_whats.Start(New String() {cta, codigo_mg, mg_forma, codden, prioridad, codigo, rec_user.Fields("nombre").Value.ToString & " - (" & zona_num & ")", particion, zona_num, "", "", phone_number(0), phone_number(1), phone_number(2), Nothing})
                                 End If
-                                ' The flag is set only after every step of the matched branch has
-                                ' run. If anything above throws, it stays False and the fallback
-                                ' below handles the event again, using des in place of the user
-                                ' name.
+                                ' The flag is set as soon as the event is queued or filed. If
+                                ' anything throws before that, it stays False and the fallback
+                                ' below handles the event, using des in place of the user name.
                                 usuario_encontrado = True
                                 Exit Do
                             End If
@@ -189,11 +195,13 @@ Partial Module Module2_4
             Catch ex As Exception
                 ' Errors in the matching path are logged and do not stop the fallback below.
                 Err.Clear()
+                If Not rec_desh_id Is Nothing AndAlso rec_desh_id.State > 0 Then rec_desh_id.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.4 - aperturaCID 1" & cta & " - " & codigo_mg & " num_part: " & particion & " codigo: " & codigo & " particion:" & mg_forma & " descrip: " & des)
             End Try
 
             ' Reached when no user matched the zone, when the event type had three or more
-            ' characters, when verifica_evento returned False, or when the matching path threw.
+            ' characters, when verifica_evento returned False, or when the matching path threw
+            ' before queueing or filing the event.
             ' des takes the place of the user name.
             If usuario_encontrado = False Then
                 ' fuera_apert is called outside the inner Try, so an exception from it goes to the
@@ -201,7 +209,7 @@ Partial Module Module2_4
                 ' notified.
                 If fuera_apert(cta, particion) = True Then
                     Try
-                        Dim rec_desh_id As New ADODB.Recordset
+                        rec_desh_id = New ADODB.Recordset
                         rec_desh_id.Open("select * from deshabilita_est where numero = '" & Replace(id & "", "'", "''") & "'", dbs, 2, 1)
                         If (rec_desh_id.EOF = True) Then
 
@@ -236,12 +244,13 @@ Partial Module Module2_4
                         End If
                     Catch ex As Exception
                         Err.Clear()
+                        If Not rec_desh_id Is Nothing AndAlso rec_desh_id.State > 0 Then rec_desh_id.Close()
                         errors_log(ex.Message, "Servicio Eventos - Module2.4 - aperturaCID 2" & cta & " - " & codigo_mg & " num_part: " & particion & " codigo: " & codigo & " particion:" & mg_forma & " descrip: " & des)
                     End Try
                 Else
                     Try
                         If pasada_apert(cta, particion) = True Then
-                            Dim rec_desh_id As New ADODB.Recordset
+                            rec_desh_id = New ADODB.Recordset
                             rec_desh_id.Open("select * from deshabilita_est where numero = '" & Replace(id & "", "'", "''") & "'", dbs, 2, 1)
 
                             If (rec_desh_id.EOF = True) Then
@@ -276,7 +285,7 @@ Partial Module Module2_4
                                 thread_sms_whats.Start(New String() {cta, codigo_mg, mg_forma, "APERTURA PASADA DE HORARIO", prioridad, codigo, des & " - (" & zona_num & ")", particion, zona_num, "", "", phone_number(0), phone_number(1), phone_number(2), Nothing})
                             End If
                         Else
-                            Dim rec_desh_id As New ADODB.Recordset
+                            rec_desh_id = New ADODB.Recordset
                             rec_desh_id.Open("select * from deshabilita_est where numero = '" & Replace(id & "", "'", "''") & "'", dbs, 2, 1)
 
                             If (rec_desh_id.EOF = True) Then
@@ -300,6 +309,7 @@ Partial Module Module2_4
                         End If
                     Catch ex As Exception
                         Err.Clear()
+                        If Not rec_desh_id Is Nothing AndAlso rec_desh_id.State > 0 Then rec_desh_id.Close()
                         errors_log(ex.Message, "Servicio Eventos - Module2.4 - aperturaCID 3" & cta & " - " & codigo_mg & " num_part: " & particion & " codigo: " & codigo & " particion:" & mg_forma & " descrip: " & des)
                     End Try
                 End If

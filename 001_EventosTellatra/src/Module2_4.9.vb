@@ -34,6 +34,8 @@ Partial Module Module2_4
             ' The user recordset is opened inside the outer Try and closed either at fin_apertura
             ' or in the outer Catch, whichever path is taken.
             Dim rs8 As New Recordset
+            Dim rs_his8 As Recordset
+            Dim evento_registrado As Boolean = False
 
             ' Only slots 0 to 2 are read later, where they become elements 11 to 13 of each
             ' notification array, so every notification built once per call carries three empty
@@ -81,7 +83,7 @@ Partial Module Module2_4
                                     ' event, call varios_apertura, then build the notification
                                     ' array and start the thread.
                                     If fuera_apert(num_evento, num_part_m) = True Then
-                                        Dim rs_his8 As New Recordset
+                                        rs_his8 = New Recordset
                                         ' A row in deshabilita_est for this reporting number
                                         ' decides the route. No row sends the event to the
                                         ' operator queue, while any row files it in history as an
@@ -100,6 +102,7 @@ Partial Module Module2_4
                                             Else
                                                 array_temp_dat_id_m4(num_evento, fecha, tiempo, "APERTURA FUERA DE HORARIO", "2", cod & " - (" & func_Aper & ")", rs8.Fields("nombre").Value.ToString() & " - (" & part_m & ")", num_part_m, tel_fun, "O", op_Aper, sup, cod_flota, "", Nothing)
                                             End If
+                                            evento_registrado = True
                                             ' varios_apertura is called on both the queue route
                                             ' and the history route, so it runs once per handled
                                             ' event whichever way the event goes.
@@ -115,6 +118,7 @@ Partial Module Module2_4
                                             Else
                                                 hist_dat_id(num_evento, num_part_m, cod, "APERTURA FUERA DE HORARIO", "2", rs8.Fields("nombre").Value.ToString() & " - (" & part_m & ")", fecha, tiempo, Format(Now.ToUniversalTime().ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", sup, cod_flota, Nothing)
                                             End If
+                                            evento_registrado = True
                                             varios_apertura(num_evento, num_part_m, fecha, tiempo)
                                         End If
                                         rs_his8.Close()
@@ -140,14 +144,15 @@ Partial Module Module2_4
                                         ' both out of hours and past its hours is labelled
                                         ' after-hours.
                                         If pasada_apert(num_evento, num_part_m) = True Then
-                                            Dim rs_his8 As New Recordset
+                                            rs_his8 = New Recordset
                                             rs_his8.Open("select * from deshabilita_est where numero = '" & Replace(tel_fun & "", "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                                             If rs_his8.EOF = True Then
                                                 If idioma = "English" Then
                                                     array_temp_dat_id_m4(num_evento, fecha, tiempo, "OPENING HOURS LAST", observ_m, cod & " - (" & func_Aper & ")", rs8.Fields("nombre").Value.ToString() & " - (" & part_m & ")", num_part_m, tel_fun, "O", op_Aper, sup, cod_flota, "", Nothing)
                                                 Else
-                                                    array_temp_dat_id_m4(num_evento, fecha, tiempo, "APERTURA PASADA DE HORARIO", "2", cod & " - (" & func_Aper & ")", rs8.Fields("nombre").Value.ToString() & " - (" & part_m & ")", num_part_m, tel_fun, "O", op_Aper, sup, cod_flota, "", Nothing)
+                                                    array_temp_dat_id_m4(num_evento, fecha, tiempo, "APERTURA PASADA DE HORARIO", observ_m, cod & " - (" & func_Aper & ")", rs8.Fields("nombre").Value.ToString() & " - (" & part_m & ")", num_part_m, tel_fun, "O", op_Aper, sup, cod_flota, "", Nothing)
                                                 End If
+                                                evento_registrado = True
                                                 If varios_apertura(num_evento, num_part_m, fecha, tiempo) = True Then
                                                 End If
                                             Else
@@ -156,6 +161,7 @@ Partial Module Module2_4
                                                 Else
                                                     hist_dat_id(num_evento, num_part_m, cod, "APERTURA PASADA DE HORARIO", observ_m, rs8.Fields("nombre").Value.ToString() & " - (" & part_m & ")", fecha, tiempo, Format(Now.ToUniversalTime().ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", sup, cod_flota, Nothing)
                                                 End If
+                                                evento_registrado = True
                                                 varios_apertura(num_evento, num_part_m, fecha, tiempo)
                                             End If
                                             rs_his8.Close()
@@ -170,7 +176,7 @@ Partial Module Module2_4
                                             ' When neither hours check applies, the event keeps
                                             ' the description and observation it arrived with
                                             ' instead of a fixed hours label.
-                                            Dim rs_his8 As New Recordset
+                                            rs_his8 = New Recordset
                                             rs_his8.Open("select * from deshabilita_est where numero = '" & Replace(tel_fun & "", "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                                             If rs_his8.EOF = True Then
                                                 ' No language switch is needed on the queue route
@@ -178,6 +184,7 @@ Partial Module Module2_4
                                                 ' The history route below still chooses the language
                                                 ' of the dispatch note.
                                                 array_temp_dat_id_m4(num_evento, fecha, tiempo, desc_m, observ_m, cod & " - (" & func_Aper & ")", rs8.Fields("nombre").Value.ToString() & " - (" & part_m & ")", num_part_m, tel_fun, "O", op_Aper, sup, cod_flota, "", Nothing)
+                                                evento_registrado = True
                                                 If varios_apertura(num_evento, num_part_m, fecha, tiempo) = True Then
                                                 End If
                                             Else
@@ -186,6 +193,7 @@ Partial Module Module2_4
                                                 Else
                                                     hist_dat_id(num_evento, num_part_m, cod, desc_m, observ_m, rs8.Fields("nombre").Value.ToString() & " - (" & part_m & ")", fecha, tiempo, Format(Now.ToUniversalTime().ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", sup, cod_flota, Nothing)
                                                 End If
+                                                evento_registrado = True
                                                 varios_apertura(num_evento, num_part_m, fecha, tiempo)
                                             End If
                                             rs_his8.Close()
@@ -212,10 +220,12 @@ Partial Module Module2_4
 
                 Catch ex As Exception
                     ' An error in the user-row search is logged with the tag "aperturaCID 1" and
-                    ' not rethrown, so processing continues with the keypad-based classification
-                    ' below.
+                    ' not rethrown, so unless the matched user's event was already queued or filed,
+                    ' processing continues with the keypad-based classification below.
                     Err.Clear()
+                    If rs_his8 IsNot Nothing AndAlso rs_his8.State > 0 Then rs_his8.Close()
                     errors_log(ex.Message, "Servicio Eventos - Module2.4 - aperturaCID 1" & num_evento & " - " & fecha & " num_part: " & num_part_m & " codigo: " & cod & " particion:" & tiempo & " descrip: " & tecla)
+                    If evento_registrado Then GoTo fin_apertura
                 End Try
 
                 ' This second pass runs when the account value is three or more characters long,
@@ -225,7 +235,7 @@ Partial Module Module2_4
 
                     Try
 
-                        Dim rs_his8 As New Recordset
+                        rs_his8 = New Recordset
                         rs_his8.Open("select * from deshabilita_est where numero = '" & Replace(tel_fun & "", "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                         If rs_his8.EOF = True Then
                             If idioma = "English" Then
@@ -266,6 +276,7 @@ Partial Module Module2_4
 
                     Catch ex As Exception
                         Err.Clear()
+                        If rs_his8 IsNot Nothing AndAlso rs_his8.State > 0 Then rs_his8.Close()
                         errors_log(ex.Message, "Servicio Eventos - Module2.4 - aperturaCID 2" & num_evento & " - " & fecha & " num_part: " & num_part_m & " codigo: " & cod & " particion:" & tiempo & " descrip: " & tecla)
                     End Try
 
@@ -275,7 +286,7 @@ Partial Module Module2_4
                         ' 2 or 3. A failure is therefore recorded against the specific branch
                         ' while still reaching fin_apertura and closing the user recordset.
                         If pasada_apert(num_evento, num_part_m) = True Then
-                            Dim rs_his8 As New Recordset
+                            rs_his8 = New Recordset
                             rs_his8.Open("select * from deshabilita_est where numero = '" & Replace(tel_fun & "", "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                             If rs_his8.EOF = True Then
                                 If idioma = "English" Then
@@ -305,7 +316,7 @@ Partial Module Module2_4
                             ' The fallback branch opens its own recordset on the same table and
                             ' number. It uses the same decision as the other branches: an empty
                             ' result means operator queue, a found row means history.
-                            Dim rs_his8 As New Recordset
+                            rs_his8 = New Recordset
                             rs_his8.Open("select * from deshabilita_est where numero = '" & Replace(tel_fun & "", "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                             If rs_his8.EOF = True Then
                                 ' The original description and observation pass through unchanged,
@@ -331,6 +342,7 @@ Partial Module Module2_4
                         End If
                     Catch ex As Exception
                         Err.Clear()
+                        If rs_his8 IsNot Nothing AndAlso rs_his8.State > 0 Then rs_his8.Close()
                         errors_log(ex.Message, "Servicio Eventos - Module2.4 - aperturaCID 3" & num_evento & " - " & fecha & " num_part: " & num_part_m & " codigo: " & cod & " particion:" & tiempo & " descrip: " & tecla)
                     End Try
 

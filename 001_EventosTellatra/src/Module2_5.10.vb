@@ -33,6 +33,8 @@ Partial Module Module2_5
         ' The usuarios recordset is shared by both paths and closed once at fin_apertura. The
         ' outer Catch also checks it, so it is declared outside the Try.
         Dim rs_apertura As New ADODB.Recordset
+        Dim rs_dese As ADODB.RecordsetClass
+        Dim evento_registrado As Boolean = False
         ' The bound 3 gives four slots, 0 to 3, but only slots 0 to 2 are set and sent to the
         ' notifier. They are always empty strings here.
         Dim hay_fuera_apert(3) As String
@@ -81,7 +83,7 @@ Partial Module Module2_5
                                 ' past schedule is still recorded as after hours.
                                 If fuera_apert(txtcuenta_apertura, txtnumpart_apertura) = True Then
 
-                                    Dim rs_dese As New ADODB.RecordsetClass
+                                    rs_dese = New ADODB.RecordsetClass
                                     ' A row in deshabilita_est for this numero decides where the
                                     ' event goes. No row sends it to the pending table. A row
                                     ' sends it straight to history marked as automatically
@@ -118,6 +120,7 @@ Partial Module Module2_5
 
                                         End If
 
+                                        evento_registrado = True
                                         ' The result of varios_apertura does not change the flow.
                                         ' The call runs for its side effects in both the pending
                                         ' and history branches.
@@ -141,6 +144,7 @@ Partial Module Module2_5
 
                                         End If
 
+                                        evento_registrado = True
                                         varios_apertura(txtcuenta_apertura, txtnumpart_apertura, txtparticion_apertura, txtdispositivo_apertura)
 
                                     End If
@@ -178,7 +182,7 @@ Partial Module Module2_5
                                     ' already out of hours.
                                     If pasada_apert(txtcuenta_apertura, txtnumpart_apertura) = True Then
 
-                                        Dim rs_dese As New ADODB.RecordsetClass
+                                        rs_dese = New ADODB.RecordsetClass
                                         rs_dese.Open("select * from deshabilita_est where numero = '" & Replace(txtnumero_apertura & "", "'", "''") & "'", dbs, 2, 1)
 
                                         If rs_dese.EOF Then
@@ -199,7 +203,7 @@ Partial Module Module2_5
 
                                                 temp_dat_id_m5(txtcuenta_apertura, txtparticion_apertura,
                                                                txtdispositivo_apertura, "APERTURA PASADA DE HORARIO",
-                                                               "2", txtcodigo_apertura & " - (" & txtnombres_apertura & ")",
+                                                               txtdescripcion_apertura, txtcodigo_apertura & " - (" & txtnombres_apertura & ")",
                                                                rs_apertura.Fields("nombre").Value.ToString & " - (" & txtusuario_apertura & ")", txtnumpart_apertura,
                                                                txtnumero_apertura, "O",
                                                                 txtnemonico_apertura, txtetiquetaevento_apertura,
@@ -207,6 +211,7 @@ Partial Module Module2_5
 
                                             End If
 
+                                            evento_registrado = True
                                             If varios_apertura(txtcuenta_apertura, txtnumpart_apertura, txtparticion_apertura, txtdispositivo_apertura) = True Then
 
                                             End If
@@ -223,6 +228,7 @@ Partial Module Module2_5
 
                                             End If
 
+                                            evento_registrado = True
                                             varios_apertura(txtcuenta_apertura, txtnumpart_apertura, txtparticion_apertura, txtdispositivo_apertura)
 
                                         End If
@@ -251,7 +257,7 @@ Partial Module Module2_5
                                         ' The event is inside the schedule by both checks. It is
                                         ' stored with its own state and description instead of a
                                         ' schedule label.
-                                        Dim rs_dese As New ADODB.RecordsetClass
+                                        rs_dese = New ADODB.RecordsetClass
                                         rs_dese.Open("select * from deshabilita_est where numero = '" & Replace(txtnumero_apertura & "", "'", "''") & "'", dbs, 2, 1)
 
                                         If rs_dese.EOF Then
@@ -264,6 +270,7 @@ Partial Module Module2_5
                                                                rs_apertura.Fields("nombre").Value.ToString & " - (" & txtusuario_apertura & ")", txtnumpart_apertura,
                                                                txtnumero_apertura, "O", txtnemonico_apertura, txtetiquetaevento_apertura, txtcategoria_apertura, "", Nothing)
 
+                                            evento_registrado = True
                                             If varios_apertura(txtcuenta_apertura, txtnumpart_apertura, txtparticion_apertura, txtdispositivo_apertura) = True Then
 
                                             End If
@@ -283,6 +290,7 @@ Partial Module Module2_5
 
                                             End If
 
+                                            evento_registrado = True
                                             varios_apertura(txtcuenta_apertura, txtnumpart_apertura, txtparticion_apertura, txtdispositivo_apertura)
 
                                         End If
@@ -316,11 +324,13 @@ Partial Module Module2_5
                 End If
 
             Catch ex As Exception
-                ' An exception anywhere in the user path is logged here, and execution then
-                ' continues into the fallback checks. Anything already written or started before
-                ' the failure is not undone.
+                ' An exception anywhere in the user path is logged here. Unless the matched user's
+                ' event was already written, execution then continues into the fallback checks.
+                ' Anything already written or started before the failure is not undone.
                 Err.Clear()
+                If Not rs_dese Is Nothing AndAlso rs_dese.State > 0 Then rs_dese.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - aperturaCID 1" & txtcuenta_apertura & " - " & txtparticion_apertura & " num_part: " & txtnumpart_apertura & " codigo: " & txtcodigo_apertura & " particion:" & txtdispositivo_apertura & " descrip: " & txtcidevento_apertura)
+                If evento_registrado Then GoTo fin_apertura
             End Try
 
             ' The fallback runs when the zone is three or more characters long, verifica_evento
@@ -331,7 +341,7 @@ Partial Module Module2_5
 
                 Try
 
-                    Dim rs_dese As New ADODB.RecordsetClass
+                    rs_dese = New ADODB.RecordsetClass
                     rs_dese.Open("select * from deshabilita_est where numero = '" & Replace(txtnumero_apertura & "", "'", "''") & "'", dbs, 2, 1)
 
                     If rs_dese.EOF Then
@@ -403,6 +413,7 @@ Partial Module Module2_5
 
                 Catch ex As Exception
                     Err.Clear()
+                    If Not rs_dese Is Nothing AndAlso rs_dese.State > 0 Then rs_dese.Close()
                     ' The context text adds account, partition, num_part, code, device and
                     ' cidevento so the failing event can be traced in the log.
                     errors_log(ex.Message, "Servicio Eventos - Module2.5 - aperturaCID 2" & txtcuenta_apertura & " - " & txtparticion_apertura & " num_part: " & txtnumpart_apertura & " codigo: " & txtcodigo_apertura & " particion:" & txtdispositivo_apertura & " descrip: " & txtcidevento_apertura)
@@ -418,7 +429,7 @@ Partial Module Module2_5
                 ' the past-schedule branch of the user path but uses the cidevento label.
                 If pasada_apert(txtcuenta_apertura, txtnumpart_apertura) = True Then
 
-                    Dim rs_dese As New ADODB.RecordsetClass
+                    rs_dese = New ADODB.RecordsetClass
                     rs_dese.Open("select * from deshabilita_est where numero = '" & Replace(txtnumero_apertura & "", "'", "''") & "'", dbs, 2, 1)
 
                     If rs_dese.EOF Then
@@ -486,7 +497,7 @@ Partial Module Module2_5
 
                     ' The event is neither out of hours nor past schedule, so it is stored with
                     ' its own state and description and the cidevento-based user label.
-                    Dim rs_dese As New ADODB.RecordsetClass
+                    rs_dese = New ADODB.RecordsetClass
                     rs_dese.Open("select * from deshabilita_est where numero = '" & Replace(txtnumero_apertura & "", "'", "''") & "'", dbs, 2, 1)
 
                     If rs_dese.EOF Then
@@ -532,6 +543,7 @@ Partial Module Module2_5
 
             Catch ex As Exception
                 Err.Clear()
+                If Not rs_dese Is Nothing AndAlso rs_dese.State > 0 Then rs_dese.Close()
                 ' This is the third logged context, separate from the first two so the log shows
                 ' which stage failed.
                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - aperturaCID 3" & txtcuenta_apertura & " - " & txtparticion_apertura & " num_part: " & txtnumpart_apertura & " codigo: " & txtcodigo_apertura & " particion:" & txtdispositivo_apertura & " descrip: " & txtcidevento_apertura)

@@ -27,6 +27,8 @@ Partial Module Module2_5
         Dim una_zona As Object = array_apertura_m5(14)
         Dim grupo_send As Object = array_apertura_m5(15)
         Dim res_users_notify As New ADODB.Recordset
+        Dim res_desh_apert As ADODB.Recordset
+        Dim evento_registrado As Boolean = False
         ' Three empty notes plus a trailing Nothing; only the first three items are passed to the
         ' notification thread.
         Dim nota_group_whats As String() = New String(3) {"", "", "", Nothing}
@@ -54,7 +56,7 @@ Partial Module Module2_5
                                 ' After-hours is tested before late opening, so an event matching
                                 ' both is reported only as after-hours.
                                 If fuera_apert(cuenta_master, num_part) = True Then
-                                    Dim res_desh_apert As New ADODB.Recordset
+                                    res_desh_apert = New ADODB.Recordset
                                     res_desh_apert.Open("select * from deshabilita_est where numero = '" & Replace(n_i & "", "'", "''") & "'", dbs, 2, 1)
                                     ' No deshabilita_est row for n_i means the event is queued for
                                     ' the operators through temp_dat_id_m5. A row means it is
@@ -66,6 +68,7 @@ Partial Module Module2_5
                                         Else
                                             temp_dat_id_m5({cuenta_master, fecha_evento, hora_evento, "APERTURA FUERA DE HORARIO", "2", codigo & " - (" & usr & ")", res_users_notify.Fields("nombre").Value.ToString & " - (" & num_zona & ")", num_part, n_i, "O", latitud_evento, longitud_evento, estado_veri, "", Nothing})
                                         End If
+                                        evento_registrado = True
                                         If varios_apertura(cuenta_master, num_part, fecha_evento, hora_evento) = True Then
                                         End If
                                     Else
@@ -77,6 +80,7 @@ Partial Module Module2_5
                                         Else
                                             hist_dat_id({cuenta_master, num_part, codigo, "APERTURA FUERA DE HORARIO", "2", res_users_notify.Fields("nombre").Value.ToString & " - (" & num_zona & ")", fecha_evento, hora_evento, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", longitud_evento, estado_veri, Nothing})
                                         End If
+                                        evento_registrado = True
                                         varios_apertura(cuenta_master, num_part, fecha_evento, hora_evento)
                                     End If
                                     res_desh_apert.Close()
@@ -94,14 +98,15 @@ Partial Module Module2_5
                                 Else
                                     ' Late opening is tested only after after-hours has failed.
                                     If pasada_apert(cuenta_master, num_part) = True Then
-                                        Dim res_desh_apert As New ADODB.Recordset
+                                        res_desh_apert = New ADODB.Recordset
                                         res_desh_apert.Open("select * from deshabilita_est where numero = '" & Replace(n_i & "", "'", "''") & "'", dbs, 2, 1)
                                         If res_desh_apert.EOF = True Then
                                             If idioma = "English" Then
                                                 temp_dat_id_m5({cuenta_master, fecha_evento, hora_evento, "OPENING HOURS LAST", descrip_zona, codigo & " - (" & usr & ")", res_users_notify.Fields("nombre").Value.ToString & " - (" & num_zona & ")", num_part, n_i, "O", latitud_evento, longitud_evento, estado_veri, "", Nothing})
                                             Else
-                                                temp_dat_id_m5({cuenta_master, fecha_evento, hora_evento, "APERTURA PASADA DE HORARIO", "2", codigo & " - (" & usr & ")", res_users_notify.Fields("nombre").Value.ToString & " - (" & num_zona & ")", num_part, n_i, "O", latitud_evento, longitud_evento, estado_veri, "", Nothing})
+                                                temp_dat_id_m5({cuenta_master, fecha_evento, hora_evento, "APERTURA PASADA DE HORARIO", descrip_zona, codigo & " - (" & usr & ")", res_users_notify.Fields("nombre").Value.ToString & " - (" & num_zona & ")", num_part, n_i, "O", latitud_evento, longitud_evento, estado_veri, "", Nothing})
                                             End If
+                                            evento_registrado = True
                                             If varios_apertura(cuenta_master, num_part, fecha_evento, hora_evento) = True Then
                                             End If
                                         Else
@@ -110,6 +115,7 @@ Partial Module Module2_5
                                             Else
                                                 hist_dat_id({cuenta_master, num_part, codigo, "APERTURA PASADA DE HORARIO", descrip_zona, res_users_notify.Fields("nombre").Value.ToString & " - (" & num_zona & ")", fecha_evento, hora_evento, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", longitud_evento, estado_veri, Nothing})
                                             End If
+                                            evento_registrado = True
                                             varios_apertura(cuenta_master, num_part, fecha_evento, hora_evento)
                                         End If
                                         res_desh_apert.Close()
@@ -124,10 +130,11 @@ Partial Module Module2_5
                                         ' Neither after-hours nor late: the event keeps its own
                                         ' descrip_evento and descrip_zona, the same in both
                                         ' languages.
-                                        Dim res_desh_apert As New ADODB.Recordset
+                                        res_desh_apert = New ADODB.Recordset
                                         res_desh_apert.Open("select * from deshabilita_est where numero = '" & Replace(n_i & "", "'", "''") & "'", dbs, 2, 1)
                                         If res_desh_apert.EOF = True Then
                                             temp_dat_id_m5({cuenta_master, fecha_evento, hora_evento, descrip_evento, descrip_zona, codigo & " - (" & usr & ")", res_users_notify.Fields("nombre").Value.ToString & " - (" & num_zona & ")", num_part, n_i, "O", latitud_evento, longitud_evento, estado_veri, "", Nothing})
+                                            evento_registrado = True
                                             If varios_apertura(cuenta_master, num_part, fecha_evento, hora_evento) = True Then
                                             End If
                                         Else
@@ -136,6 +143,7 @@ Partial Module Module2_5
                                             Else
                                                 hist_dat_id({cuenta_master, num_part, codigo, descrip_evento, descrip_zona, res_users_notify.Fields("nombre").Value.ToString & " - (" & num_zona & ")", fecha_evento, hora_evento, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", longitud_evento, estado_veri, Nothing})
                                             End If
+                                            evento_registrado = True
                                             varios_apertura(cuenta_master, num_part, fecha_evento, hora_evento)
                                         End If
                                         res_desh_apert.Close()
@@ -154,10 +162,12 @@ Partial Module Module2_5
                     End If
                 End If
             Catch ex As Exception
-                ' After logging, execution goes on to the block after the loop. This also happens
-                ' when the exception came after a record was already written above.
+                ' After logging, execution goes on to the block after the loop, unless a record was
+                ' already written above.
                 Err.Clear()
+                If Not res_desh_apert Is Nothing AndAlso res_desh_apert.State > 0 Then res_desh_apert.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - aperturaCID 1" & cuenta_master & " - " & fecha_evento & " num_part: " & num_part & " codigo: " & codigo & " particion:" & hora_evento & " descrip: " & usuario_desactiva)
+                If evento_registrado Then GoTo cierre_usuarios
             End Try
             ' Reached when the user search was skipped, found no user with access to num_zona, or
             ' failed. The name shown is usuario_desactiva rather than a name from the usuarios
@@ -165,7 +175,7 @@ Partial Module Module2_5
             ' event's own description.
             If fuera_apert(cuenta_master, num_part) = True Then
                 Try
-                    Dim res_desh_apert As New ADODB.Recordset
+                    res_desh_apert = New ADODB.Recordset
                     ' Same rule as in the loop: no deshabilita_est row for n_i means the event is
                     ' queued for the operators, a row means it is written to history.
                     res_desh_apert.Open("select * from deshabilita_est where numero = '" & Replace(n_i & "", "'", "''") & "'", dbs, 2, 1)
@@ -195,6 +205,7 @@ Partial Module Module2_5
                     End If
                 Catch ex As Exception
                     Err.Clear()
+                    If Not res_desh_apert Is Nothing AndAlso res_desh_apert.State > 0 Then res_desh_apert.Close()
                     ' A failure here is logged and the method goes on to close the user recordset.
                     ' No notice is started if the failure came before the thread.
                     errors_log(ex.Message, "Servicio Eventos - Module2.5 - aperturaCID 2" & cuenta_master & " - " & fecha_evento & " num_part: " & num_part & " codigo: " & codigo & " particion:" & hora_evento & " descrip: " & usuario_desactiva)
@@ -204,7 +215,7 @@ Partial Module Module2_5
                     ' Late opening is tested only when after-hours was false, so the two labels
                     ' never apply to the same event.
                     If pasada_apert(cuenta_master, num_part) = True Then
-                        Dim res_desh_apert As New ADODB.Recordset
+                        res_desh_apert = New ADODB.Recordset
                         res_desh_apert.Open("select * from deshabilita_est where numero = '" & Replace(n_i & "", "'", "''") & "'", dbs, 2, 1)
                         If res_desh_apert.EOF = True Then
                             If idioma = "English" Then
@@ -233,7 +244,7 @@ Partial Module Module2_5
                     Else
                         ' Neither after-hours nor late: the event keeps its own descrip_evento and
                         ' descrip_zona.
-                        Dim res_desh_apert As New ADODB.Recordset
+                        res_desh_apert = New ADODB.Recordset
                         res_desh_apert.Open("select * from deshabilita_est where numero = '" & Replace(n_i & "", "'", "''") & "'", dbs, 2, 1)
                         If res_desh_apert.EOF = True Then
                             temp_dat_id_m5({cuenta_master, fecha_evento, hora_evento, descrip_evento, descrip_zona, codigo & " - (" & usr & ")", usuario_desactiva & " - (" & num_zona & ")", num_part, n_i, "O", latitud_evento, longitud_evento, estado_veri, "", Nothing})
@@ -253,6 +264,7 @@ Partial Module Module2_5
                     End If
                 Catch ex As Exception
                     Err.Clear()
+                    If Not res_desh_apert Is Nothing AndAlso res_desh_apert.State > 0 Then res_desh_apert.Close()
                     errors_log(ex.Message, "Servicio Eventos - Module2.5 - aperturaCID 3" & cuenta_master & " - " & fecha_evento & " num_part: " & num_part & " codigo: " & codigo & " particion:" & hora_evento & " descrip: " & usuario_desactiva)
                 End Try
             End If

@@ -41,6 +41,8 @@ Partial Module Module2_6
         Dim usuario_alt = array_apertura_m6(15)
 
         Dim rs17 As New Recordset
+        Dim jj As Recordset
+        Dim evento_registrado As Boolean = False
         ' Declared with upper bound 3, so it has four slots. Only the first three are set to empty
         ' strings, and these three fill elements 11 to 13 of every notification array below. Slot
         ' 3 is never read.
@@ -82,7 +84,7 @@ Partial Module Module2_6
                             ' return True is therefore labelled only as after hours.
                             If fuera_apert(account_mst, num_part) Then
 
-                                Dim jj As New Recordset
+                                jj = New Recordset
                                 ' Looks up linea_gral in deshabilita_est. With no row, the event
                                 ' goes to temp_dat_id_m6. With a row, it goes to hist_dat_id
                                 ' together with an automatic-dispatch note and the current time
@@ -100,6 +102,7 @@ Partial Module Module2_6
                                         temp_dat_id_m6({account_mst, zona, particion, "APERTURA FUERA DE HORARIO", "2", codigo & " - (" & info_codigo & ")", rs17.Fields("nombre").Value.ToString & " - (" & usuario & ")", num_part, linea_gral, "O", tipo_mensaje, part_melviza, holiday_on, "", Nothing})
                                     End If
 
+                                    evento_registrado = True
                                     If varios_apertura(account_mst, num_part, zona, particion) Then
                                     End If
                                 Else
@@ -112,6 +115,7 @@ Partial Module Module2_6
                                         Call hist_dat_id({account_mst, num_part, codigo, "APERTURA FUERA DE HORARIO", "2", rs17.Fields("nombre").Value.ToString & " - (" & usuario & ")", zona, particion, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", part_melviza, holiday_on, Nothing})
                                     End If
 
+                                    evento_registrado = True
                                     varios_apertura(account_mst, num_part, zona, particion)
 
                                 End If
@@ -137,19 +141,19 @@ Partial Module Module2_6
                                 ' Reached only when fuera_apert returned False. A True result from
                                 ' pasada_apert selects the late-opening label.
                                 If pasada_apert(account_mst, num_part) Then
-                                    Dim jj As New Recordset
+                                    jj = New Recordset
                                     jj.Open("select * from deshabilita_est where numero = '" & texto_sql(linea_gral) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                                     If jj.EOF Then
                                         If idioma = "English" Then
-                                            ' In English, the fifth element here is the panel's
-                                            ' info_1. The Spanish call just below passes the fixed
-                                            ' "2" instead, and both notification calls in this
-                                            ' branch also pass "2".
+                                            ' In both languages the fifth element here is the
+                                            ' panel's info_1, while both notification calls in this
+                                            ' branch pass "2".
                                             temp_dat_id_m6({account_mst, zona, particion, "OPENING HOURS LAST", info_1, codigo & " - (" & info_codigo & ")", rs17.Fields("nombre").Value.ToString & " - (" & usuario & ")", num_part, linea_gral, "O", tipo_mensaje, part_melviza, holiday_on, "", Nothing})
                                         Else
-                                            temp_dat_id_m6({account_mst, zona, particion, "APERTURA PASADA DE HORARIO", "2", codigo & " - (" & info_codigo & ")", rs17.Fields("nombre").Value.ToString & " - (" & usuario & ")", num_part, linea_gral, "O", tipo_mensaje, part_melviza, holiday_on, "", Nothing})
+                                            temp_dat_id_m6({account_mst, zona, particion, "APERTURA PASADA DE HORARIO", info_1, codigo & " - (" & info_codigo & ")", rs17.Fields("nombre").Value.ToString & " - (" & usuario & ")", num_part, linea_gral, "O", tipo_mensaje, part_melviza, holiday_on, "", Nothing})
                                         End If
 
+                                        evento_registrado = True
                                         If varios_apertura(account_mst, num_part, zona, particion) Then
                                         End If
                                     Else
@@ -159,6 +163,7 @@ Partial Module Module2_6
                                             Call hist_dat_id({account_mst, num_part, codigo, "APERTURA PASADA DE HORARIO", info_1, rs17.Fields("nombre").Value.ToString & " - (" & usuario & ")", zona, particion, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", part_melviza, holiday_on, Nothing})
                                         End If
 
+                                        evento_registrado = True
                                         varios_apertura(account_mst, num_part, zona, particion)
                                     End If
                                     jj.Close()
@@ -177,10 +182,11 @@ Partial Module Module2_6
                                     ' are used unchanged. That is why this branch has no language
                                     ' switch for the queued event or the notification, only for
                                     ' the dispatch note given to hist_dat_id.
-                                    Dim jj As New Recordset
+                                    jj = New Recordset
                                     jj.Open("select * from deshabilita_est where numero = '" & texto_sql(linea_gral) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                                     If jj.EOF Then
                                         temp_dat_id_m6({account_mst, zona, particion, evento, info_1, codigo & " - (" & info_codigo & ")", rs17.Fields("nombre").Value.ToString & " - (" & usuario & ")", num_part, linea_gral, "O", tipo_mensaje, part_melviza, holiday_on, "", Nothing})
+                                        evento_registrado = True
                                         If varios_apertura(account_mst, num_part, zona, particion) Then
                                         End If
                                     Else
@@ -189,6 +195,7 @@ Partial Module Module2_6
                                         Else
                                             Call hist_dat_id({account_mst, num_part, codigo, evento, info_1, rs17.Fields("nombre").Value.ToString & " - (" & usuario & ")", zona, particion, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", part_melviza, holiday_on, Nothing})
                                         End If
+                                        evento_registrado = True
                                         varios_apertura(account_mst, num_part, zona, particion)
                                     End If
                                     jj.Close()
@@ -208,10 +215,12 @@ Partial Module Module2_6
 
             Catch ex As Exception
                 ' The failure is logged with the account, zone, partition, code and description.
-                ' Execution then continues into the second section, so the event can still be
-                ' handled from its description.
+                ' Unless the matched user's event was already recorded, execution then continues
+                ' into the second section, so the event can still be handled from its description.
                 Err.Clear()
+                If Not jj Is Nothing AndAlso jj.State > 0 Then jj.Close()
                 Call errors_log(ex.Message, "Servicio Eventos - Module2.6 - aperturaCID 1" & account_mst & " - " & zona & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                If evento_registrado Then GoTo fin_apertura
             End Try
 
 
@@ -228,7 +237,7 @@ Partial Module Module2_6
                     ' Runs the same deshabilita_est choice as the user-based branch. No row sends
                     ' the event to temp_dat_id_m6 with "O", and a row files it through hist_dat_id
                     ' as automatically dispatched.
-                    Dim jj As New Recordset
+                    jj = New Recordset
                     jj.Open("select * from deshabilita_est where numero = '" & texto_sql(linea_gral) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                     If jj.EOF Then
                         If idioma = "English" Then
@@ -262,6 +271,7 @@ Partial Module Module2_6
                     Exit Try
                 Catch ex As Exception
                     Err.Clear()
+                    If Not jj Is Nothing AndAlso jj.State > 0 Then jj.Close()
                     Call errors_log(ex.Message, "Servicio Eventos - Module2.6 - aperturaCID 2" & account_mst & " - " & zona & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
                 End Try
 
@@ -277,14 +287,14 @@ Partial Module Module2_6
                     ' changes.
                     If pasada_apert(account_mst, num_part) Then
 
-                        Dim jj As New Recordset
+                        jj = New Recordset
                         jj.Open("select * from deshabilita_est where numero = '" & texto_sql(linea_gral) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                         If jj.EOF Then
 
                             If idioma = "English" Then
-                                ' Unlike the user-based late branch, both languages here pass
-                                ' info_1 as the fifth element, in the queued event and in the
-                                ' notification alike.
+                                ' Both languages here pass info_1 as the fifth element, in the
+                                ' queued event and, unlike the user-based late branch, in the
+                                ' notification too.
                                 temp_dat_id_m6({account_mst, zona, particion, "OPENING HOURS LAST", info_1, codigo & " - (" & info_codigo & ")", descripcion & " - (" & usuario & ")", num_part, linea_gral, "O", tipo_mensaje, part_melviza, holiday_on, "", Nothing})
                             Else
                                 temp_dat_id_m6({account_mst, zona, particion, "APERTURA PASADA DE HORARIO", info_1, codigo & " - (" & info_codigo & ")", descripcion & " - (" & usuario & ")", num_part, linea_gral, "O", tipo_mensaje, part_melviza, holiday_on, "", Nothing})
@@ -314,7 +324,7 @@ Partial Module Module2_6
                         ' The fallback case uses the panel's evento and info_1 unchanged,
                         ' mirroring the user-based default branch but with descripcion as the user
                         ' text.
-                        Dim jj As New Recordset
+                        jj = New Recordset
                         jj.Open("select * from deshabilita_est where numero = '" & texto_sql(linea_gral) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                         If jj.EOF Then
                             temp_dat_id_m6({account_mst, zona, particion, evento, info_1, codigo & " - (" & info_codigo & ")", descripcion & " - (" & usuario & ")", num_part, linea_gral, "O", tipo_mensaje, part_melviza, holiday_on, "", Nothing})
@@ -337,6 +347,7 @@ Partial Module Module2_6
                     End If
                 Catch ex As Exception
                     Err.Clear()
+                    If Not jj Is Nothing AndAlso jj.State > 0 Then jj.Close()
                     Call errors_log(ex.Message, "Servicio Eventos - Module2.6 - aperturaCID 3" & account_mst & " - " & zona & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
                 End Try
             End If

@@ -28,11 +28,12 @@ Partial Module Module2_6
         Dim grupo_eve As Object = array_apertura_m6(14)
         Dim adw_id As Object = array_apertura_m6(15)
         Dim rsapert As Recordset = New Recordset
+        Dim rsdeshabilita As Recordset
         ' Slots 11 to 13 of every notification array come from here and are always empty strings
         ' in this method.
         Dim param_array(3) As String : param_array(0) = "" : param_array(1) = "" : param_array(2) = ""
-        ' Set only after a user branch has run to its end. While False, the fallback block below
-        ' handles the event.
+        ' Set as soon as a user branch has queued or filed the event. While False, the fallback
+        ' block below handles the event.
         Dim encontrado As Boolean = False
 
         Try
@@ -59,7 +60,7 @@ Partial Module Module2_6
                                 ' The after-hours test comes before the hours-passed test, so an
                                 ' event that meets both is handled as after hours.
                                 If fuera_apert(cuenta_mst, num_part) Then
-                                    Dim rsdeshabilita As Recordset = New Recordset
+                                    rsdeshabilita = New Recordset
                                     ' No matching row means the event is queued for operators. A
                                     ' matching row files it straight to history with the
                                     ' automatic-dispatch note. The lookup key is hora_sistema.
@@ -74,6 +75,7 @@ Partial Module Module2_6
                                         Else
                                             temp_dat_id_m6({cuenta_mst, ademco_id, fecha_sistema, "APERTURA FUERA DE HORARIO", "2", codigo & " - (" & grupo & ")", rsapert.Fields("nombre").Value.ToString & " - (" & particion & ")", num_part, hora_sistema, "O", forma, tecnologia_, id_server, "", Nothing})
                                         End If
+                                        encontrado = True
                                         If varios_apertura(cuenta_mst, num_part, ademco_id, fecha_sistema) Then
 
                                         End If
@@ -88,6 +90,7 @@ Partial Module Module2_6
                                         Else
                                             hist_dat_id({cuenta_mst, num_part, codigo, "APERTURA FUERA DE HORARIO", "2", rsapert.Fields("nombre").Value.ToString & " - (" & particion & ")", ademco_id, fecha_sistema, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", tecnologia_, id_server, Nothing})
                                         End If
+                                        encontrado = True
                                         ' varios_apertura runs on both paths, so it is called
                                         ' whether the event was queued or filed.
                                         varios_apertura(cuenta_mst, num_part, ademco_id, fecha_sistema)
@@ -116,16 +119,17 @@ Partial Module Module2_6
                                     End If
 
                                 ElseIf pasada_apert(cuenta_mst, num_part) Then '--------------------------- APERTURA PASADA DE HORARIO ---------------------------
-                                    Dim rsdeshabilita As Recordset = New Recordset
+                                    rsdeshabilita = New Recordset
                                     rsdeshabilita.Open("select * from deshabilita_est where numero = '" & Replace(CStr(hora_sistema), "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                                     If rsdeshabilita.EOF Then
                                         If idioma = "English" Then
-                                            ' In English the queue row carries descrip in the
-                                            ' priority slot. The Spanish row carries "2".
+                                            ' The queue row carries descrip in the priority slot
+                                            ' in both languages.
                                             temp_dat_id_m6({cuenta_mst, ademco_id, fecha_sistema, "OPENING HOURS LAST", descrip, codigo & " - (" & grupo & ")", rsapert.Fields("nombre").Value.ToString & " - (" & particion & ")", num_part, hora_sistema, "O", forma, tecnologia_, id_server, "", Nothing})
                                         Else
-                                            temp_dat_id_m6({cuenta_mst, ademco_id, fecha_sistema, "APERTURA PASADA DE HORARIO", "2", codigo & " - (" & grupo & ")", rsapert.Fields("nombre").Value.ToString & " - (" & particion & ")", num_part, hora_sistema, "O", forma, tecnologia_, id_server, "", Nothing})
+                                            temp_dat_id_m6({cuenta_mst, ademco_id, fecha_sistema, "APERTURA PASADA DE HORARIO", descrip, codigo & " - (" & grupo & ")", rsapert.Fields("nombre").Value.ToString & " - (" & particion & ")", num_part, hora_sistema, "O", forma, tecnologia_, id_server, "", Nothing})
                                         End If
+                                        encontrado = True
                                         If varios_apertura(cuenta_mst, num_part, ademco_id, fecha_sistema) Then
 
                                         End If
@@ -135,6 +139,7 @@ Partial Module Module2_6
                                         Else
                                             hist_dat_id({cuenta_mst, num_part, codigo, "APERTURA PASADA DE HORARIO", descrip, rsapert.Fields("nombre").Value.ToString & " - (" & particion & ")", ademco_id, fecha_sistema, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", tecnologia_, id_server, Nothing})
                                         End If
+                                        encontrado = True
                                         varios_apertura(cuenta_mst, num_part, ademco_id, fecha_sistema)
                                     End If
                                     rsdeshabilita.Close()
@@ -150,13 +155,14 @@ Partial Module Module2_6
                                     End If
                                 Else
                                     '-----------------------------------------DEFAULT----------------------------------------------
-                                    Dim rsdeshabilita As Recordset = New Recordset
+                                    rsdeshabilita = New Recordset
                                     rsdeshabilita.Open("select * from deshabilita_est where numero = '" & Replace(CStr(hora_sistema), "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                                     If rsdeshabilita.EOF Then
                                         ' Default case: zona goes in the label slot and descrip in
                                         ' the priority slot, with no language switch. The panel's
                                         ' own values are queued unchanged.
                                         temp_dat_id_m6({cuenta_mst, ademco_id, fecha_sistema, zona, descrip, codigo & " - (" & grupo & ")", rsapert.Fields("nombre").Value.ToString & " - (" & particion & ")", num_part, hora_sistema, "O", forma, tecnologia_, id_server, "", Nothing})
+                                        encontrado = True
                                         If varios_apertura(cuenta_mst, num_part, ademco_id, fecha_sistema) Then
 
                                         End If
@@ -166,6 +172,7 @@ Partial Module Module2_6
                                         Else
                                             hist_dat_id({cuenta_mst, num_part, codigo, zona, descrip, rsapert.Fields("nombre").Value.ToString & " - (" & particion & ")", ademco_id, fecha_sistema, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", tecnologia_, id_server, Nothing})
                                         End If
+                                        encontrado = True
                                         varios_apertura(cuenta_mst, num_part, ademco_id, fecha_sistema)
                                     End If
                                     rsdeshabilita.Close()
@@ -175,10 +182,9 @@ Partial Module Module2_6
                                     thread_sms_whats = New System.Threading.Thread(AddressOf verifica_group_sms_mail_notify)
                                     thread_sms_whats.Start(msg_to_send)
                                 End If
-                                ' Must stay after the queue/history and notification steps. An
-                                ' exception raised earlier in this branch leaves encontrado False,
-                                ' so the fallback below can queue and notify the same event a
-                                ' second time.
+                                ' encontrado is already set once the event was queued or filed,
+                                ' so an exception after that does not let the fallback below
+                                ' queue and notify the same event a second time.
                                 encontrado = True
                                 Exit Do
                             End If
@@ -190,6 +196,7 @@ Partial Module Module2_6
                 ' The error is logged and processing goes on to the fallback check, not out of the
                 ' method.
                 Err.Clear()
+                If Not rsdeshabilita Is Nothing AndAlso rsdeshabilita.State > 0 Then rsdeshabilita.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.6 - aperturaCID 1" & cuenta_mst & " - " & ademco_id & " num_part: " & num_part & " codigo: " & codigo & " particion:" & fecha_sistema & " descrip: " & evento)
             End Try
 
@@ -200,7 +207,7 @@ Partial Module Module2_6
                 ' which skips the rest of the method.
                 If fuera_apert(cuenta_mst, num_part) Then
                     Try
-                        Dim rsdeshabilita As Recordset = New Recordset
+                        rsdeshabilita = New Recordset
                         rsdeshabilita.Open("select * from deshabilita_est where numero = '" & Replace(CStr(hora_sistema), "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                         If rsdeshabilita.EOF Then
                             If idioma = "English" Then
@@ -231,6 +238,7 @@ Partial Module Module2_6
                         End If
                     Catch ex As Exception
                         Err.Clear()
+                        If Not rsdeshabilita Is Nothing AndAlso rsdeshabilita.State > 0 Then rsdeshabilita.Close()
                         errors_log(ex.Message, "Servicio Eventos - Module2.6 - aperturaCID 2" & cuenta_mst & " - " & ademco_id & " num_part: " & num_part & " codigo: " & codigo & " particion:" & fecha_sistema & " descrip: " & evento)
                     End Try
                 Else
@@ -238,12 +246,12 @@ Partial Module Module2_6
                         ' Unlike fuera_apert above, this call is inside the Try, so its exceptions
                         ' are logged as "aperturaCID 3".
                         If pasada_apert(cuenta_mst, num_part) Then
-                            Dim rsdeshabilita As Recordset = New Recordset
+                            rsdeshabilita = New Recordset
                             rsdeshabilita.Open("select * from deshabilita_est where numero = '" & Replace(CStr(hora_sistema), "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                             If rsdeshabilita.EOF Then
                                 If idioma = "English" Then
                                     ' English passes descrip as priority here, the same as the
-                                    ' Spanish row below. This differs from the user branch.
+                                    ' Spanish row below.
                                     temp_dat_id_m6({cuenta_mst, ademco_id, fecha_sistema, "OPENING HOURS LAST", descrip, codigo & " - (" & grupo & ")", evento & " - (" & particion & ")", num_part, hora_sistema, "O", forma, tecnologia_, id_server, "", Nothing})
                                 Else
                                     temp_dat_id_m6({cuenta_mst, ademco_id, fecha_sistema, "APERTURA PASADA DE HORARIO", descrip, codigo & " - (" & grupo & ")", evento & " - (" & particion & ")", num_part, hora_sistema, "O", forma, tecnologia_, id_server, "", Nothing})
@@ -272,7 +280,7 @@ Partial Module Module2_6
                                 thread_sms_whats.Start(msg_to_send)
                             End If
                         Else
-                            Dim rsdeshabilita As Recordset = New Recordset
+                            rsdeshabilita = New Recordset
                             rsdeshabilita.Open("select * from deshabilita_est where numero = '" & Replace(CStr(hora_sistema), "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                             If rsdeshabilita.EOF Then
                                 ' Same default layout as the user branch: zona as label, descrip
@@ -296,6 +304,7 @@ Partial Module Module2_6
                         End If
                     Catch ex As Exception
                         Err.Clear()
+                        If Not rsdeshabilita Is Nothing AndAlso rsdeshabilita.State > 0 Then rsdeshabilita.Close()
                         errors_log(ex.Message, "Servicio Eventos - Module2.6 - aperturaCID 3" & cuenta_mst & " - " & ademco_id & " num_part: " & num_part & " codigo: " & codigo & " particion:" & fecha_sistema & " descrip: " & evento)
                     End Try
                 End If

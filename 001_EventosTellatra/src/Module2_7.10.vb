@@ -33,6 +33,8 @@ Partial Module Module2_7
         Dim tiempo_ap_ci As Object = array_apertura_m7(15)
 
         Dim rejs9 As New ADODB.Recordset
+        Dim rej As ADODB.Recordset
+        Dim evento_registrado As Boolean = False
         ' Declared with upper bound 3, so it has four slots. Only slots 0 to 2 are set, all to
         ' empty strings, and nothing in this method changes them before they are passed to the
         ' notification thread.
@@ -72,7 +74,7 @@ Partial Module Module2_7
                                 ' time and keeps the incoming event text.
                                 If fuera_apert(empresa, num_part) = True Then
                                     'Apertura Fuera de Horario
-                                    Dim rej As New ADODB.Recordset
+                                    rej = New ADODB.Recordset
                                     ' The presence of a deshabilita_est row for abre_q_id decides
                                     ' where the event goes. With no row it is queued as pending
                                     ' through temp_dat_id_m7. With a row it is written straight to
@@ -92,6 +94,7 @@ Partial Module Module2_7
                                         Else
                                             temp_dat_id_m7(New String() {empresa, cuenta, particion, "APERTURA FUERA DE HORARIO", "2", codigo & " - (" & grupo_zona & ")", rejs9.Fields("nombre").Value.ToString & " - (" & usuario & ")", num_part, abre_q_id, "O", horario_apertura, minutos, hora_inicio, "", Nothing})
                                         End If
+                                        evento_registrado = True
                                         ' varios_apertura runs after the pending write. Its return
                                         ' value does not change what happens next.
                                         If varios_apertura(empresa, num_part, cuenta, particion) = True Then
@@ -107,6 +110,7 @@ Partial Module Module2_7
                                         Else
                                             hist_dat_id(New String() {empresa, num_part, codigo, "APERTURA FUERA DE HORARIO", "2", rejs9.Fields("nombre").Value.ToString & " - (" & usuario & ")", cuenta, particion, (Format(Now.ToUniversalTime().ToLocalTime(), "HH:mm:ss")), (Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy")), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", minutos, hora_inicio, Nothing})
                                         End If
+                                        evento_registrado = True
                                         ' Called on the history path as well, so both outcomes of
                                         ' the deshabilita_est check reach varios_apertura exactly
                                         ' once.
@@ -132,7 +136,7 @@ Partial Module Module2_7
                                     End If
                                 ElseIf pasada_apert(empresa, num_part) = True Then
                                     'Apertura Pasada de Horario
-                                    Dim rej As New ADODB.Recordset
+                                    rej = New ADODB.Recordset
                                     ' Same pending-or-history decision as the after-hours branch,
                                     ' keyed on abre_q_id.
                                     rej.Open("select * from deshabilita_est where numero = '" & Replace(abre_q_id & "", "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
@@ -144,8 +148,9 @@ Partial Module Module2_7
                                             ' case.
                                             temp_dat_id_m7(New String() {empresa, cuenta, particion, "OPENING HOURS LAST", prioridad, codigo & " - (" & grupo_zona & ")", rejs9.Fields("nombre").Value.ToString & " - (" & usuario & ")", num_part, abre_q_id, "O", horario_apertura, minutos, hora_inicio, "", Nothing})
                                         Else
-                                            temp_dat_id_m7(New String() {empresa, cuenta, particion, "APERTURA PASADA DE HORARIO", "2", codigo & " - (" & grupo_zona & ")", rejs9.Fields("nombre").Value.ToString & " - (" & usuario & ")", num_part, abre_q_id, "O", horario_apertura, minutos, hora_inicio, "", Nothing})
+                                            temp_dat_id_m7(New String() {empresa, cuenta, particion, "APERTURA PASADA DE HORARIO", prioridad, codigo & " - (" & grupo_zona & ")", rejs9.Fields("nombre").Value.ToString & " - (" & usuario & ")", num_part, abre_q_id, "O", horario_apertura, minutos, hora_inicio, "", Nothing})
                                         End If
+                                        evento_registrado = True
                                         If varios_apertura(empresa, num_part, cuenta, particion) = True Then
                                         End If
                                     Else
@@ -156,6 +161,7 @@ Partial Module Module2_7
                                         Else
                                             hist_dat_id(New String() {empresa, num_part, codigo, "APERTURA PASADA DE HORARIO", prioridad, rejs9.Fields("nombre").Value.ToString & " - (" & usuario & ")", cuenta, particion, (Format(Now.ToUniversalTime().ToLocalTime(), "HH:mm:ss")), (Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy")), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", minutos, hora_inicio, Nothing})
                                         End If
+                                        evento_registrado = True
                                         varios_apertura(empresa, num_part, cuenta, particion)
                                     End If
                                     rej.Close()
@@ -173,7 +179,7 @@ Partial Module Module2_7
 
                                     ' On-time opening. The original evento and prioridad pass
                                     ' through unchanged, with no substituted label.
-                                    Dim rej As New ADODB.Recordset
+                                    rej = New ADODB.Recordset
                                     rej.Open("select * from deshabilita_est where numero = '" & Replace(abre_q_id & "", "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                                     ' No deshabilita_est row means a pending record carrying the
                                     ' incoming event text. The record is the same in both
@@ -181,6 +187,7 @@ Partial Module Module2_7
                                     If rej.EOF = True Then
                                         'Llenar Datos de No Respuesta del Usuario
                                         temp_dat_id_m7(New String() {empresa, cuenta, particion, evento, prioridad, codigo & " - (" & grupo_zona & ")", rejs9.Fields("nombre").Value.ToString & " - (" & usuario & ")", num_part, abre_q_id, "O", horario_apertura, minutos, hora_inicio, "", Nothing})
+                                        evento_registrado = True
                                         If varios_apertura(empresa, num_part, cuenta, particion) = True Then
                                         End If
                                     Else
@@ -191,6 +198,7 @@ Partial Module Module2_7
                                         Else
                                             hist_dat_id(New String() {empresa, num_part, codigo, evento, prioridad, rejs9.Fields("nombre").Value.ToString & " - (" & usuario & ")", cuenta, particion, (Format(Now.ToUniversalTime().ToLocalTime(), "HH:mm:ss")), (Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy")), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", minutos, hora_inicio, Nothing})
                                         End If
+                                        evento_registrado = True
                                         varios_apertura(empresa, num_part, cuenta, particion)
                                     End If
                                     rej.Close()
@@ -214,16 +222,19 @@ Partial Module Module2_7
             Catch ex As Exception
                 ' Resets the VB Err object so stale error state does not carry past this handler.
                 Err.Clear()
-                ' Logs the message with account, partition, code and description for tracing. Then
-                ' execution continues into the fallback below.
+                If rej IsNot Nothing AndAlso rej.State > 0 Then rej.Close()
+                ' Logs the message with account, partition, code and description for tracing. Then,
+                ' unless the matched user's event was already recorded, execution continues into
+                ' the fallback below.
                 errors_log(ex.Message, "Servicio Eventos - Module2.7 - aperturaCID 1" & empresa & " - " & cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                If evento_registrado Then GoTo fin_apertura
             End Try
             ' Fallback, reached when the prefix has three or more characters, verifica_evento
             ' returns False, no user row matches, or the matching block threw. The schedule checks
             ' are re-run here, and descrip replaces the user's table name in the labels.
             If fuera_apert(empresa, num_part) = True Then
                 Try
-                    Dim rej As New ADODB.Recordset
+                    rej = New ADODB.Recordset
                     ' Same deshabilita_est test as above: no row means pending, a found row means
                     ' history.
                     rej.Open("select * from deshabilita_est where numero = '" & Replace(abre_q_id & "", "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
@@ -264,6 +275,7 @@ Partial Module Module2_7
                     End If
                 Catch ex As Exception
                     Err.Clear()
+                    If rej IsNot Nothing AndAlso rej.State > 0 Then rej.Close()
                     ' The log tag ends in 2 to tell this handler apart from the matching and
                     ' late/on-time handlers.
                     errors_log(ex.Message, "Servicio Eventos - Module2.7 - aperturaCID 2" & empresa & " - " & cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
@@ -276,7 +288,7 @@ Partial Module Module2_7
                     ' Only checked when fuera_apert was False, keeping the same after-hours-first
                     ' order as the matching path.
                     If pasada_apert(empresa, num_part) = True Then
-                        Dim rej As New ADODB.Recordset
+                        rej = New ADODB.Recordset
                         ' Pending-or-history decision for the fallback late case.
                         rej.Open("select * from deshabilita_est where numero = '" & Replace(abre_q_id & "", "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                         If rej.EOF = True Then
@@ -312,7 +324,7 @@ Partial Module Module2_7
                         End If
                     Else
                         'Dentro de Horario
-                        Dim rej As New ADODB.Recordset
+                        rej = New ADODB.Recordset
                         ' On-time fallback, labelled with the original evento and the description.
                         rej.Open("select * from deshabilita_est where numero = '" & Replace(abre_q_id & "", "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                         If rej.EOF = True Then
@@ -341,6 +353,7 @@ Partial Module Module2_7
 
                 Catch ex As Exception
                     Err.Clear()
+                    If rej IsNot Nothing AndAlso rej.State > 0 Then rej.Close()
                     errors_log(ex.Message, "Servicio Eventos - Module2.7 - aperturaCID 3" & empresa & " - " & cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
                 End Try
             End If

@@ -25,6 +25,8 @@ Partial Module Module2_7
         Dim cod_evento_texto = array_apertura_m7(10)
 
         Dim rs_cta As New ADODB.Recordset
+        Dim rs_eventos_deshab As ADODB.Recordset
+        Dim evento_registrado As Boolean = False
         ' Declares four slots, but only 0 to 2 are set, all to empty text. Nothing in this method
         ' changes them, so notification fields 11 to 13 always go out empty.
         Dim data_user(3) As String
@@ -72,7 +74,7 @@ Partial Module Module2_7
                                 ' changes the label, the stored field 4 and the notification.
                                 If fuera_apert(cta_central, numero_cuenta) Then ''fuera de apertura
 
-                                    Dim rs_eventos_deshab As New ADODB.Recordset
+                                    rs_eventos_deshab = New ADODB.Recordset
 
                                     rs_eventos_deshab.Open("select * from deshabilita_est where numero = '" & Replace(evento_id & "", "'", "''") & "'", dbs, 2, 1)
 
@@ -94,6 +96,7 @@ Partial Module Module2_7
                                         End If
 
 
+                                        evento_registrado = True
                                         ' Called for its side effects; the returned Boolean is not
                                         ' used. The pending and history branches each call
                                         ' varios_apertura, so it runs once per handled event.
@@ -119,6 +122,7 @@ Partial Module Module2_7
                                         End If
 
 
+                                        evento_registrado = True
                                         Call varios_apertura(cta_central, numero_cuenta, particion_texto, particion)
 
 
@@ -186,7 +190,7 @@ Partial Module Module2_7
 
                                 ElseIf pasada_apert(cta_central, numero_cuenta) Then
 
-                                    Dim rs_eventos_deshab As New ADODB.Recordset
+                                    rs_eventos_deshab = New ADODB.Recordset
 
                                     rs_eventos_deshab.Open("select * from deshabilita_est where numero = '" & Replace(evento_id & "", "'", "''") & "'", dbs, 2, 1)
 
@@ -195,9 +199,10 @@ Partial Module Module2_7
                                         If idioma = "English" Then
                                             Call temp_dat_id_m7(New String() {cta_central, particion_texto, particion, "OPENING HOURS LAST", fecha, cod_reporte & " - (" & cod_evento_texto & ")", rs_cta("nombre").Value.ToString & " - (" & num_usuario & ")", numero_cuenta, evento_id, "O", array_apertura_m7(11), array_apertura_m7(12), array_apertura_m7(13), "", Nothing})
                                         Else
-                                            Call temp_dat_id_m7(New String() {cta_central, particion_texto, particion, "APERTURA PASADA DE HORARIO", "2", cod_reporte & " - (" & cod_evento_texto & ")", rs_cta("nombre").Value.ToString & " - (" & num_usuario & ")", numero_cuenta, evento_id, "O", array_apertura_m7(11), array_apertura_m7(12), array_apertura_m7(13), "", Nothing})
+                                            Call temp_dat_id_m7(New String() {cta_central, particion_texto, particion, "APERTURA PASADA DE HORARIO", fecha, cod_reporte & " - (" & cod_evento_texto & ")", rs_cta("nombre").Value.ToString & " - (" & num_usuario & ")", numero_cuenta, evento_id, "O", array_apertura_m7(11), array_apertura_m7(12), array_apertura_m7(13), "", Nothing})
                                         End If
 
+                                        evento_registrado = True
                                         If varios_apertura(cta_central, numero_cuenta, particion_texto, particion) Then
 
 
@@ -214,6 +219,7 @@ Partial Module Module2_7
                                         End If
 
 
+                                        evento_registrado = True
                                         Call varios_apertura(cta_central, numero_cuenta, particion_texto, particion)
 
                                     End If
@@ -269,7 +275,7 @@ Partial Module Module2_7
 
                                 Else '' en apertura
 
-                                    Dim rs_eventos_deshab As New ADODB.Recordset
+                                    rs_eventos_deshab = New ADODB.Recordset
 
                                     rs_eventos_deshab.Open("select * from deshabilita_est where numero = '" & Replace(evento_id & "", "'", "''") & "'", dbs, 2, 1)
 
@@ -280,6 +286,7 @@ Partial Module Module2_7
                                         Call temp_dat_id_m7(New String() {cta_central, particion_texto, particion, cod_apert, fecha, cod_reporte & " - (" & cod_evento_texto & ")", rs_cta("nombre").Value.ToString & " - (" & num_usuario & ")", numero_cuenta, evento_id, "O", array_apertura_m7(11), array_apertura_m7(12), array_apertura_m7(13), "", Nothing})
 
 
+                                        evento_registrado = True
                                         If varios_apertura(cta_central, numero_cuenta, particion_texto, particion) Then
 
 
@@ -297,6 +304,7 @@ Partial Module Module2_7
 
                                         End If
 
+                                        evento_registrado = True
                                         Call varios_apertura(cta_central, numero_cuenta, particion_texto, particion)
 
                                     End If
@@ -340,10 +348,13 @@ Partial Module Module2_7
 
 
             Catch ex As Exception
-                ' Swallows the error so the fallback path below still runs for this event.
+                ' Swallows the error so the fallback path below still runs for this event, unless
+                ' the matched user's event was already recorded.
                 Err.Clear()
+                If Not rs_eventos_deshab Is Nothing AndAlso rs_eventos_deshab.State > 0 Then rs_eventos_deshab.Close()
 
                 Call errors_log(ex.Message, "Servicio Eventos - Module2.7 - aperturaCID 1" & cta_central & " - " & particion_texto & " num_part: " & numero_cuenta & " codigo: " & cod_reporte & " particion:" & particion & " descrip: " & user_name)
+                If evento_registrado Then GoTo fin_apertura
             End Try
 
 
@@ -356,7 +367,7 @@ Partial Module Module2_7
 
                     ' This is the same disabled-code query as in the per-user path. A change to
                     ' the deshabilita_est lookup has to be made in all six copies.
-                    Dim rs_eventos_deshab As New ADODB.Recordset
+                    rs_eventos_deshab = New ADODB.Recordset
 
                     rs_eventos_deshab.Open("select * from deshabilita_est where numero = '" & Replace(evento_id & "", "'", "''") & "'", dbs, 2, 1)
 
@@ -439,6 +450,7 @@ Partial Module Module2_7
 
                 Catch ex As Exception
                     Err.Clear()
+                    If Not rs_eventos_deshab Is Nothing AndAlso rs_eventos_deshab.State > 0 Then rs_eventos_deshab.Close()
                     ' Fallback errors are logged with tag 2 (after hours) or tag 3 (past hours or
                     ' normal), so the log shows which branch failed.
                     Call errors_log(ex.Message, "Servicio Eventos - Module2.7 - aperturaCID 2" & cta_central & " - " & particion_texto & " num_part: " & numero_cuenta & " codigo: " & cod_reporte & " particion:" & particion & " descrip: " & user_name)
@@ -451,7 +463,7 @@ Partial Module Module2_7
 
                     If pasada_apert(cta_central, numero_cuenta) Then
 
-                        Dim rs_eventos_deshab As New ADODB.Recordset
+                        rs_eventos_deshab = New ADODB.Recordset
 
                         rs_eventos_deshab.Open("select * from deshabilita_est where numero = '" & Replace(evento_id & "", "'", "''") & "'", dbs, 2, 1)
 
@@ -532,7 +544,7 @@ Partial Module Module2_7
 
                     Else
 
-                        Dim rs_eventos_deshab As New ADODB.Recordset
+                        rs_eventos_deshab = New ADODB.Recordset
 
                         rs_eventos_deshab.Open("select * from deshabilita_est where numero = '" & Replace(evento_id & "", "'", "''") & "'", dbs, 2, 1)
 
@@ -591,6 +603,7 @@ Partial Module Module2_7
 
                 Catch ex As Exception
                     Err.Clear()
+                    If Not rs_eventos_deshab Is Nothing AndAlso rs_eventos_deshab.State > 0 Then rs_eventos_deshab.Close()
                     Call errors_log(ex.Message, "Servicio Eventos - Module2.7 - aperturaCID 3" & cta_central & " - " & particion_texto & " num_part: " & numero_cuenta & " codigo: " & cod_reporte & " particion:" & particion & " descrip: " & user_name)
                 End Try
 

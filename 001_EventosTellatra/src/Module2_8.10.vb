@@ -39,6 +39,8 @@ Partial Module Module2_8
         ' rs is declared outside the Try so the outer Catch can still close it when any step
         ' fails.
         Dim rs As New Recordset
+        Dim rst As Recordset
+        Dim evento_registrado As Boolean = False
         ' Indexes 0 to 2 are set to empty strings and index 3 stays Nothing; only 0 to 2 are ever
         ' read, copied into slots 11 to 13 of every notification array.
         Dim array_procdi(0 To 3) As String
@@ -80,7 +82,7 @@ Partial Module Module2_8
                                 ' repeats station lookup, pending or history record,
                                 ' varios_apertura, then a notification thread.
                                 If fuera_apert(cn, num_parte) = True Then
-                                    Dim rst As New Recordset
+                                    rst = New Recordset
                                     ' A row in deshabilita_est for this numero_est decides where
                                     ' the event goes: no row means it is stored as pending through
                                     ' temp_dat_id_m8, a row means it goes straight to history with
@@ -101,6 +103,7 @@ Partial Module Module2_8
                                         Else
                                             temp_dat_id_m8(New String() {cn, fecha_los_reg, hora_los_reg, "APERTURA FUERA DE HORARIO", "2", partic_tab & " - (" & num_abon & ")", rs("nombre").Value.ToString & " - (" & partic & ")", num_parte, numero_est, "O", car_cod, alar_dess, descrip_code, "", Nothing})
                                         End If
+                                        evento_registrado = True
                                         ' varios_apertura runs on both the pending and the history
                                         ' outcome; its Boolean result is not used, so only its
                                         ' side effects matter.
@@ -123,6 +126,7 @@ Partial Module Module2_8
                                             hist_dat_id_m8(New String() {cn, num_parte, partic_tab, "APERTURA FUERA DE HORARIO", "2", rs("nombre").Value.ToString & " - (" & partic & ")", fecha_los_reg, hora_los_reg, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", alar_dess, descrip_code, Nothing})
                                         End If
 
+                                        evento_registrado = True
                                         varios_apertura(cn, num_parte, fecha_los_reg, hora_los_reg)
 
                                     End If
@@ -187,14 +191,15 @@ Partial Module Module2_8
                                     ' Past-hours branch, reached only when fuera_apert returned
                                     ' false; same station lookup and record choice, with the
                                     ' past-hours text.
-                                    Dim rst As New Recordset
+                                    rst = New Recordset
                                     rst.Open("select * from deshabilita_est where numero = '" & Replace(Convert.ToString(numero_est), "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                                     If rst.EOF() = True Then
                                         If idioma = "English" Then
                                             temp_dat_id_m8(New String() {cn, fecha_los_reg, hora_los_reg, "OPENING HOURS LAST", tip_even_slct, partic_tab & " - (" & num_abon & ")", rs("nombre").Value.ToString & " - (" & partic & ")", num_parte, numero_est, "O", car_cod, alar_dess, descrip_code, "", Nothing})
                                         Else
-                                            temp_dat_id_m8(New String() {cn, fecha_los_reg, hora_los_reg, "APERTURA PASADA DE HORARIO", "2", partic_tab & " - (" & num_abon & ")", rs("nombre").Value.ToString & " - (" & partic & ")", num_parte, numero_est, "O", car_cod, alar_dess, descrip_code, "", Nothing})
+                                            temp_dat_id_m8(New String() {cn, fecha_los_reg, hora_los_reg, "APERTURA PASADA DE HORARIO", tip_even_slct, partic_tab & " - (" & num_abon & ")", rs("nombre").Value.ToString & " - (" & partic & ")", num_parte, numero_est, "O", car_cod, alar_dess, descrip_code, "", Nothing})
                                         End If
+                                        evento_registrado = True
                                         If varios_apertura(cn, num_parte, fecha_los_reg, hora_los_reg) = True Then
 
                                         End If
@@ -207,6 +212,7 @@ Partial Module Module2_8
                                             hist_dat_id_m8(New String() {cn, num_parte, partic_tab, "APERTURA PASADA DE HORARIO", tip_even_slct, rs("nombre").Value.ToString & " - (" & partic & ")", fecha_los_reg, hora_los_reg, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", alar_dess, descrip_code, Nothing})
                                         End If
 
+                                        evento_registrado = True
                                         ' Called on the history outcome too, matching the pending
                                         ' outcome above.
                                         varios_apertura(cn, num_parte, fecha_los_reg, hora_los_reg)
@@ -256,7 +262,7 @@ Partial Module Module2_8
                                 Else
                                     ' Ordinary opening: the incoming descrip and tip_even_slct are
                                     ' stored unchanged.
-                                    Dim rst As New Recordset
+                                    rst = New Recordset
                                     rst.Open("select * from deshabilita_est where numero = '" & Replace(Convert.ToString(numero_est), "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
 
                                     If rst.EOF() = True Then
@@ -264,6 +270,7 @@ Partial Module Module2_8
                                         ' because every text in it comes from the input; only the
                                         ' history record's automatic-dispatch text is localised.
                                         temp_dat_id_m8(New String() {cn, fecha_los_reg, hora_los_reg, descrip, tip_even_slct, partic_tab & " - (" & num_abon & ")", rs("nombre").Value.ToString & " - (" & partic & ")", num_parte, numero_est, "O", car_cod, alar_dess, descrip_code, "", Nothing})
+                                        evento_registrado = True
                                         If varios_apertura(cn, num_parte, fecha_los_reg, hora_los_reg) = True Then
 
                                         End If
@@ -275,6 +282,7 @@ Partial Module Module2_8
                                             hist_dat_id_m8(New String() {cn, num_parte, partic_tab, descrip, tip_even_slct, rs("nombre").Value.ToString & " - (" & partic & ")", fecha_los_reg, hora_los_reg, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", alar_dess, descrip_code, Nothing})
                                         End If
 
+                                        evento_registrado = True
                                         varios_apertura(cn, num_parte, fecha_los_reg, hora_los_reg)
 
                                     End If
@@ -316,9 +324,12 @@ Partial Module Module2_8
                 End If
             Catch ex As Exception
                 ' Clears the legacy Err object and logs the failure with account, date and codes;
-                ' execution then continues into the fallback below instead of leaving the method.
+                ' unless the matched user's opening was already recorded, execution then continues
+                ' into the fallback below instead of leaving the method.
                 Err.Clear()
+                If Not rst Is Nothing AndAlso rst.State > 0 Then rst.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.8 - aperturaCID 1" & cn & " - " & fecha_los_reg & " num_part: " & num_parte & " codigo: " & partic_tab & " particion:" & hora_los_reg & " descrip: " & descrip_usr)
+                If evento_registrado Then GoTo seguir
             End Try
 
             ' Reached when no user row matched, when the message code had three or more
@@ -331,7 +342,7 @@ Partial Module Module2_8
                 ' "aperturaCID 2" and still reaches seguir, where rs is closed.
                 Try
 
-                    Dim rst As New Recordset
+                    rst = New Recordset
                     rst.Open("select * from deshabilita_est where numero = '" & Replace(Convert.ToString(numero_est), "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
 
                     If rst.EOF() = True Then
@@ -398,6 +409,7 @@ Partial Module Module2_8
 
                 Catch ex As Exception
                     Err.Clear()
+                    If Not rst Is Nothing AndAlso rst.State > 0 Then rst.Close()
                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - aperturaCID 2" & cn & " - " & fecha_los_reg & " num_part: " & num_parte & " codigo: " & partic_tab & " particion:" & hora_los_reg & " descrip: " & descrip_usr)
                 End Try
 
@@ -409,7 +421,7 @@ Partial Module Module2_8
                     ' under "aperturaCID 3" rather than by the outer handler.
                     If pasada_apert(cn, num_parte) = True Then
 
-                        Dim rst As New Recordset
+                        rst = New Recordset
                         rst.Open("select * from deshabilita_est where numero = '" & Replace(Convert.ToString(numero_est), "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                         If rst.EOF() = True Then
                             If idioma = "English" Then
@@ -474,7 +486,7 @@ Partial Module Module2_8
 
                         ' Ordinary opening in the fallback: incoming descrip and tip_even_slct are
                         ' kept as they arrive.
-                        Dim rst As New Recordset
+                        rst = New Recordset
                         rst.Open("select * from deshabilita_est where numero = '" & Replace(Convert.ToString(numero_est), "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                         If rst.EOF() = True Then
                             temp_dat_id_m8(New String() {cn, fecha_los_reg, hora_los_reg, descrip, tip_even_slct, partic_tab & " - (" & num_abon & ")", descrip_usr & " - (" & partic & ")", num_parte, numero_est, "O", car_cod, alar_dess, descrip_code, "", Nothing})
@@ -517,6 +529,7 @@ Partial Module Module2_8
 
                 Catch ex As Exception
                     Err.Clear()
+                    If Not rst Is Nothing AndAlso rst.State > 0 Then rst.Close()
                     ' Errors from the past-hours or ordinary fallback are logged here and control
                     ' still continues to seguir.
                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - aperturaCID 3" & cn & " - " & fecha_los_reg & " num_part: " & num_parte & " codigo: " & partic_tab & " particion:" & hora_los_reg & " descrip: " & descrip_usr)

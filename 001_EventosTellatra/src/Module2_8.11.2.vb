@@ -29,6 +29,8 @@ Partial Module Module2_8
         Dim zona_alterna = array_apertura_m8(15)
 
         Dim rs_usr As New Recordset
+        Dim rs_desh As Recordset
+        Dim evento_registrado As Boolean = False
         ' Four slots are declared, and slots 0 to 2 are set to empty text. They are passed as the
         ' last three data items of every notification, so notifications started here never carry
         ' SMS data.
@@ -76,7 +78,7 @@ Partial Module Module2_8
                                 ' repeats the same order.
                                 If fuera_apert(cuenta, num_part) Then
 
-                                    Dim rs_desh As New Recordset
+                                    rs_desh = New Recordset
 
                                     ' No row for this number in deshabilita_est means monitoring
                                     ' is active, and the event is recorded as pending with status
@@ -93,6 +95,7 @@ Partial Module Module2_8
                                         Else
                                             temp_dat_id_m8(New String() {cuenta, nombre_cta, particion, "APERTURA FUERA DE HORARIO", "2", codigo & " - (" & desc_codigo & ")", rs_usr.Fields("nombre").Value.ToString() & " - (" & zona & ")", num_part, numero, "O", extra_1, extra_2, extra_3, "", Nothing})
                                         End If
+                                        evento_registrado = True
                                         ' varios_apertura runs in both the pending and the history
                                         ' branch; its result does not change the flow here.
                                         If varios_apertura(cuenta, num_part, nombre_cta, particion) Then
@@ -108,6 +111,7 @@ Partial Module Module2_8
                                             hist_dat_id_m8(New String() {cuenta, num_part, codigo, "APERTURA FUERA DE HORARIO", "2", rs_usr.Fields("nombre").Value.ToString() & " - (" & zona & ")", nombre_cta, particion, Format(Now.ToUniversalTime().ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", extra_2, extra_3, Nothing})
                                         End If
 
+                                        evento_registrado = True
                                         varios_apertura(cuenta, num_part, nombre_cta, particion)
 
                                     End If
@@ -127,7 +131,7 @@ Partial Module Module2_8
 
                                 ElseIf pasada_apert(cuenta, num_part) Then
 
-                                    Dim rs_desh As New Recordset
+                                    rs_desh = New Recordset
 
                                     rs_desh.Open("select * from deshabilita_est where numero = '" & Replace(numero & "", "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
 
@@ -136,8 +140,9 @@ Partial Module Module2_8
                                         If idioma = "English" Then
                                             temp_dat_id_m8(New String() {cuenta, nombre_cta, particion, "OPENING HOURS LAST", prioridad, codigo & " - (" & desc_codigo & ")", rs_usr.Fields("nombre").Value.ToString() & " - (" & zona & ")", num_part, numero, "O", extra_1, extra_2, extra_3, "", Nothing})
                                         Else
-                                            temp_dat_id_m8(New String() {cuenta, nombre_cta, particion, "APERTURA PASADA DE HORARIO", "2", codigo & " - (" & desc_codigo & ")", rs_usr.Fields("nombre").Value.ToString() & " - (" & zona & ")", num_part, numero, "O", extra_1, extra_2, extra_3, "", Nothing})
+                                            temp_dat_id_m8(New String() {cuenta, nombre_cta, particion, "APERTURA PASADA DE HORARIO", prioridad, codigo & " - (" & desc_codigo & ")", rs_usr.Fields("nombre").Value.ToString() & " - (" & zona & ")", num_part, numero, "O", extra_1, extra_2, extra_3, "", Nothing})
                                         End If
+                                        evento_registrado = True
                                         If varios_apertura(cuenta, num_part, nombre_cta, particion) Then
 
                                         End If
@@ -148,6 +153,7 @@ Partial Module Module2_8
                                             hist_dat_id_m8(New String() {cuenta, num_part, codigo, "APERTURA PASADA DE HORARIO", prioridad, rs_usr.Fields("nombre").Value.ToString() & " - (" & zona & ")", nombre_cta, particion, Format(Now.ToUniversalTime().ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", extra_2, extra_3, Nothing})
                                         End If
 
+                                        evento_registrado = True
                                         varios_apertura(cuenta, num_part, nombre_cta, particion)
 
                                     End If
@@ -164,7 +170,7 @@ Partial Module Module2_8
                                 Else
 
 
-                                    Dim rs_desh As New Recordset
+                                    rs_desh = New Recordset
 
                                     rs_desh.Open("select * from deshabilita_est where numero = '" & Replace(numero & "", "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
 
@@ -173,6 +179,7 @@ Partial Module Module2_8
                                         ' Normal-hours openings keep the incoming event text and
                                         ' priority, and this text is not chosen by idioma.
                                         temp_dat_id_m8(New String() {cuenta, nombre_cta, particion, evento, prioridad, codigo & " - (" & desc_codigo & ")", rs_usr.Fields("nombre").Value.ToString() & " - (" & zona & ")", num_part, numero, "O", extra_1, extra_2, extra_3, "", Nothing})
+                                        evento_registrado = True
                                         If varios_apertura(cuenta, num_part, nombre_cta, particion) Then
 
                                         End If
@@ -183,6 +190,7 @@ Partial Module Module2_8
                                             hist_dat_id_m8(New String() {cuenta, num_part, codigo, evento, prioridad, rs_usr.Fields("nombre").Value.ToString() & " - (" & zona & ")", nombre_cta, particion, Format(Now.ToUniversalTime().ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", extra_2, extra_3, Nothing})
                                         End If
 
+                                        evento_registrado = True
                                         varios_apertura(cuenta, num_part, nombre_cta, particion)
 
                                     End If
@@ -204,12 +212,14 @@ Partial Module Module2_8
                 End If
             Catch ex As Exception
                 ' Clears the VB Err object so its state does not carry into later statements. An
-                ' exception in the per-user path is logged here, and execution continues into the
-                ' descrip-based path.
+                ' exception in the per-user path is logged here, and unless the user's event was
+                ' already recorded, execution continues into the descrip-based path.
                 Err().Clear()
+                If Not rs_desh Is Nothing AndAlso rs_desh.State > 0 Then rs_desh.Close()
                 ' The block number is joined to the account without a separator, so block 1 for
                 ' account 1234 logs as "aperturaCID 11234".
                 errors_log(ex.Message, "Servicio Eventos - Module2.8 - aperturaCID 1" & cuenta & " - " & nombre_cta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                If evento_registrado Then GoTo cierre_rs
             End Try
 
             ' Reached when the per-user path recorded nothing or failed. Here descrip takes the
@@ -218,7 +228,7 @@ Partial Module Module2_8
 
                 Try
 
-                    Dim rs_desh As New Recordset
+                    rs_desh = New Recordset
 
                     rs_desh.Open("select * from deshabilita_est where numero = '" & Replace(numero & "", "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
 
@@ -255,6 +265,7 @@ Partial Module Module2_8
 
                 Catch ex As Exception
                     Err().Clear()
+                    If Not rs_desh Is Nothing AndAlso rs_desh.State > 0 Then rs_desh.Close()
                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - aperturaCID 2" & cuenta & " - " & nombre_cta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
                 End Try
                 ' Skips the late and normal checks, so an after-hours opening is handled only
@@ -269,7 +280,7 @@ Partial Module Module2_8
                 ' pasada_apert is checked only when fuera_apert was false.
                 If pasada_apert(cuenta, num_part) Then 'pasada del horario
 
-                    Dim rs_desh As New Recordset
+                    rs_desh = New Recordset
 
                     rs_desh.Open("select * from deshabilita_est where numero = '" & Replace(numero & "", "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
 
@@ -304,7 +315,7 @@ Partial Module Module2_8
                     End If
                 Else
 
-                    Dim rs_desh As New Recordset
+                    rs_desh = New Recordset
 
                     rs_desh.Open("select * from deshabilita_est where numero = '" & Replace(numero & "", "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
 
@@ -334,6 +345,7 @@ Partial Module Module2_8
                 End If
             Catch ex As Exception
                 Err().Clear()
+                If Not rs_desh Is Nothing AndAlso rs_desh.State > 0 Then rs_desh.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.8 - aperturaCID 3" & cuenta & " - " & nombre_cta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
             End Try
 

@@ -56,6 +56,8 @@ Partial Module Module2_9
         Dim sector As Object
         Dim numret As Object
         Dim rs_abonado As New ADODB.Recordset
+        Dim rs_temp_estado As ADODB.Recordset
+        Dim evento_registrado As Boolean = False
         Dim teclado_gestor(3) As String
         Dim varios_sms_mail_notify() As String
 
@@ -118,7 +120,7 @@ Partial Module Module2_9
                             If us_zn1_id(CInt(rs_abonado.Fields("usr").Value.ToString), CType(zona, String)) = True Then
                                 'Inserto aquí el procedimiento:
                                 If fuera_apert(CType(evt, String), CType(numparticion, String)) = True Then
-                                    Dim rs_temp_estado = New ADODB.Recordset
+                                    rs_temp_estado = New ADODB.Recordset
                                     ' The same lookup by receiver number chooses the destination
                                     ' in every branch. No row in deshabilita_est means the event
                                     ' is stored as pending; an existing row sends it directly to
@@ -139,6 +141,7 @@ Partial Module Module2_9
                                         Else
                                             temp_dat_id_m9({CType(evt, String), CType(cuenta, String), CType(sector, String), "APERTURA FUERA DE HORARIO", "2", CType(codigo & " - (" & numreten & ")", String), CType(rs_abonado.Fields("nombre").Value.ToString & " - (" & zona & ")", String), CType(numparticion, String), CType(numret, String), "O", CType(tecreten, String), CType(ireten, String), CType(tiporeten, String), "", Nothing})
                                         End If
+                                        evento_registrado = True
                                         'Inserto aquí el procedimiento:
                                         If varios_apertura(CType(evt, String), CType(numparticion, String), CType(cuenta, String), CType(sector, String)) = True Then
                                             'Notificaciones / SMS / Mails
@@ -157,6 +160,7 @@ Partial Module Module2_9
                                         Else
                                             hist_dat_id({CType(evt, String), CType(numparticion, String), CType(codigo, String), "APERTURA FUERA DE HORARIO", "2", CType(rs_abonado.Fields("nombre").Value.ToString & " - (" & zona & ")", String), CType(cuenta, String), CType(sector, String), System.DateTime.Now.ToUniversalTime.ToLocalTime.ToString("HH:mm:ss"), System.DateTime.Now.ToUniversalTime.ToLocalTime.ToString("dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", CType(ireten, String), CType(tiporeten, String), Nothing})
                                         End If
+                                        evento_registrado = True
                                         'Inserto aquí el procedimiento:
                                         varios_apertura(CType(evt, String), CType(numparticion, String), CType(cuenta, String), CType(sector, String))
                                     End If
@@ -186,15 +190,16 @@ Partial Module Module2_9
                                     ' Reached only when fuera_apert is false; the same
                                     ' pending-or-history and notification steps run with the
                                     ' past-hours description.
-                                    Dim rs_temp_estado = New ADODB.Recordset
+                                    rs_temp_estado = New ADODB.Recordset
                                     abre_consulta_m9(rs_temp_estado, "select * from deshabilita_est where numero = ?", numret)
                                     If rs_temp_estado.EOF = True Then
 
                                         If idioma = "English" Then
                                             temp_dat_id_m9({CType(evt, String), CType(cuenta, String), CType(sector, String), "OPENING HOURS LAST", CType(descripcion_evento, String), CType(codigo & " - (" & numreten & ")", String), CType(rs_abonado.Fields("nombre").Value.ToString & " - (" & zona & ")", String), CType(numparticion, String), CType(numret, String), "O", CType(tecreten, String), CType(ireten, String), CType(tiporeten, String), "", Nothing})
                                         Else
-                                            temp_dat_id_m9({CType(evt, String), CType(cuenta, String), CType(sector, String), "APERTURA PASADA DE HORARIO", "2", CType(codigo & " - (" & numreten & ")", String), CType(rs_abonado.Fields("nombre").Value.ToString & " - (" & zona & ")", String), CType(numparticion, String), CType(numret, String), "O", CType(tecreten, String), CType(ireten, String), CType(tiporeten, String), "", Nothing})
+                                            temp_dat_id_m9({CType(evt, String), CType(cuenta, String), CType(sector, String), "APERTURA PASADA DE HORARIO", CType(descripcion_evento, String), CType(codigo & " - (" & numreten & ")", String), CType(rs_abonado.Fields("nombre").Value.ToString & " - (" & zona & ")", String), CType(numparticion, String), CType(numret, String), "O", CType(tecreten, String), CType(ireten, String), CType(tiporeten, String), "", Nothing})
                                         End If
+                                        evento_registrado = True
                                         'Inserto aquí el procedimiento:
                                         If varios_apertura(CType(evt, String), CType(numparticion, String), CType(cuenta, String), CType(sector, String)) = True Then
                                             'Notificaciones / SMS / Mails
@@ -205,6 +210,7 @@ Partial Module Module2_9
                                         Else
                                             hist_dat_id({CType(evt, String), CType(numparticion, String), CType(codigo, String), "APERTURA PASADA DE HORARIO", CType(descripcion_evento, String), CType(rs_abonado.Fields("nombre").Value.ToString & " - (" & zona & ")", String), CType(cuenta, String), CType(sector, String), System.DateTime.Now.ToUniversalTime.ToLocalTime.ToString("HH:mm:ss"), System.DateTime.Now.ToUniversalTime.ToLocalTime.ToString("dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", CType(ireten, String), CType(tiporeten, String), Nothing})
                                         End If
+                                        evento_registrado = True
                                         'Inserto aquí el procedimiento:
                                         varios_apertura(CType(evt, String), CType(numparticion, String), CType(cuenta, String), CType(sector, String))
                                     End If
@@ -222,10 +228,11 @@ Partial Module Module2_9
                                     ' When neither schedule check applies, the event keeps its own
                                     ' description and level from positions 4 and 5 of the input
                                     ' array, and the same steps follow.
-                                    Dim rs_temp_estado = New ADODB.Recordset
+                                    rs_temp_estado = New ADODB.Recordset
                                     abre_consulta_m9(rs_temp_estado, "select * from deshabilita_est where numero = ?", numret)
                                     If rs_temp_estado.EOF = True Then
                                         temp_dat_id_m9({CType(evt, String), CType(cuenta, String), CType(sector, String), CType(descrip, String), CType(descripcion_evento, String), CType(codigo & " - (" & numreten & ")", String), CType(rs_abonado.Fields("nombre").Value.ToString & " - (" & zona & ")", String), CType(numparticion, String), CType(numret, String), "O", CType(tecreten, String), CType(ireten, String), CType(tiporeten, String), "", Nothing})
+                                        evento_registrado = True
                                         'Inserto aquí el procedimiento:
                                         If varios_apertura(CType(evt, String), CType(numparticion, String), CType(cuenta, String), CType(sector, String)) = True Then
                                             'Notificaciones / SMS / Mails
@@ -236,6 +243,7 @@ Partial Module Module2_9
                                         Else
                                             hist_dat_id({CType(evt, String), CType(numparticion, String), CType(codigo, String), CType(descrip, String), CType(descripcion_evento, String), CType(rs_abonado.Fields("nombre").Value.ToString & " - (" & zona & ")", String), CType(cuenta, String), CType(sector, String), System.DateTime.Now.ToUniversalTime.ToLocalTime.ToString("HH:mm:ss"), System.DateTime.Now.ToUniversalTime.ToLocalTime.ToString("dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", CType(ireten, String), CType(tiporeten, String), Nothing})
                                         End If
+                                        evento_registrado = True
                                         'Inserto aquí el procedimiento:
                                         varios_apertura(CType(evt, String), CType(numparticion, String), CType(cuenta, String), CType(sector, String))
                                     End If
@@ -260,13 +268,15 @@ Partial Module Module2_9
                 End If
 
             Catch ex As Exception
-                ' An error during the user search is logged, and control then continues into the
-                ' fallback block, which builds its own records under the name from the input
-                ' array.
+                ' An error during the user search is logged, and unless the user's event was already
+                ' recorded, control then continues into the fallback block, which builds its own
+                ' records under the name from the input array.
                 Err.Clear()
+                If Not (rs_temp_estado Is Nothing) AndAlso rs_temp_estado.State > 0 Then rs_temp_estado.Close()
                 ' The context text joins evt, cuenta, partition, code, sector and subscriber name
                 ' so the failing event can be traced in the log.
                 errors_log(ex.Message, "Servicio Eventos - Module2.9 - aperturaCID 1" & evt & " - " & cuenta & " num_part: " & numparticion & " codigo: " & codigo & " particion:" & sector & " descrip: " & abonado)
+                If evento_registrado Then GoTo cierre
             End Try
 
             ' Fallback, used when no user matched or the search was skipped. It makes the same
@@ -276,7 +286,7 @@ Partial Module Module2_9
             ' to the outer handler.
             If fuera_apert(CType(evt, String), CType(numparticion, String)) = True Then
                 Try
-                    Dim rs_temp_estado = New ADODB.Recordset
+                    rs_temp_estado = New ADODB.Recordset
                     abre_consulta_m9(rs_temp_estado, "select * from deshabilita_est where numero = ?", numret)
                     If rs_temp_estado.EOF = True Then
                         If idioma = "English" Then
@@ -319,6 +329,7 @@ Partial Module Module2_9
                     thread_sms_whats.Start(varios_sms_mail_notify)
                 Catch ex As Exception
                     Err.Clear()
+                    If Not (rs_temp_estado Is Nothing) AndAlso rs_temp_estado.State > 0 Then rs_temp_estado.Close()
                     errors_log(ex.Message, "Servicio Eventos - Module2.9 - aperturaCID 2" & evt & " - " & cuenta & " num_part: " & numparticion & " codigo: " & codigo & " particion:" & sector & " descrip: " & abonado)
                 End Try
             Else
@@ -326,7 +337,7 @@ Partial Module Module2_9
                     ' pasada_apert is checked only when fuera_apert returned false; an error in
                     ' this check or in the steps below is logged under tag 3.
                     If pasada_apert(CType(evt, String), CType(numparticion, String)) = True Then
-                        Dim rs_temp_estado = New ADODB.Recordset
+                        rs_temp_estado = New ADODB.Recordset
                         abre_consulta_m9(rs_temp_estado, "select * from deshabilita_est where numero = ?", numret)
                         If rs_temp_estado.EOF = True Then
 
@@ -362,7 +373,7 @@ Partial Module Module2_9
                         thread_sms_whats = New Thread(AddressOf verifica_group_sms_mail_notify)
                         thread_sms_whats.Start(varios_sms_mail_notify)
                     Else
-                        Dim rs_temp_estado = New ADODB.Recordset
+                        rs_temp_estado = New ADODB.Recordset
                         abre_consulta_m9(rs_temp_estado, "select * from deshabilita_est where numero = ?", numret)
                         If rs_temp_estado.EOF = True Then
                             ' Without a schedule condition, the fallback stores the event with its
@@ -389,6 +400,7 @@ Partial Module Module2_9
                     End If
                 Catch ex As Exception
                     Err.Clear()
+                    If Not (rs_temp_estado Is Nothing) AndAlso rs_temp_estado.State > 0 Then rs_temp_estado.Close()
                     errors_log(ex.Message, "Servicio Eventos - Module2.9 - aperturaCID 3" & evt & " - " & cuenta & " num_part: " & numparticion & " codigo: " & codigo & " particion:" & sector & " descrip: " & abonado)
                 End Try
             End If

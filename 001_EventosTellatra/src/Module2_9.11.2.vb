@@ -48,6 +48,8 @@ Partial Module Module2_9
         Grupo_Evento_Apertura = array_apertura_m9(15)
 
         Dim rss_usuarios As ADODB.Recordset = New ADODB.Recordset
+        Dim rss_hab As ADODB.Recordset
+        Dim evento_registrado As Boolean = False
         ' An upper bound of 3 gives four slots. Only 0 to 2 are set, all empty, and they reach the
         ' notifier unchanged as slots 11 to 13, so no WhatsApp type, phone or text is supplied
         ' from here.
@@ -91,7 +93,6 @@ Partial Module Module2_9
                                 ' Checked before pasada_apert, so when both would hold only the
                                 ' after-hours label is used.
                                 If fuera_apert(cuenta_Apertura, num_part_Apertura) = True Then
-                                    Dim rss_hab As ADODB.Recordset
                                     rss_hab = New ADODB.Recordset
                                     ' A row in deshabilita_est for this event number changes the
                                     ' handling. With no row the event is stored as pending; with a
@@ -111,6 +112,7 @@ Partial Module Module2_9
                                         Else
                                             temp_dat_id_m9(New String() {cuenta_Apertura, Fecha_Apertura, Particion_Apertura, "APERTURA FUERA DE HORARIO", "2", Codigo_Apertura & " - (" & Descrip_Codigo_Apertura & ")", rss_usuarios.Fields("nombre").Value.ToString & " - (" & Contacto_Id_Apertura & ")", num_part_Apertura, Evento_Id_Apertura, "O", Tp_Serv_Alrm_Evento_Apertura, Hora_Evento_Apertura, Fecha_Evento_Apertura, "", Nothing})
                                         End If
+                                        evento_registrado = True
                                         ' varios_apertura runs after the event is stored. Its
                                         ' return value does not alter the flow.
                                         If varios_apertura(cuenta_Apertura, num_part_Apertura, Fecha_Apertura, Particion_Apertura) = True Then
@@ -160,6 +162,7 @@ Partial Module Module2_9
                                             datos_hist(12) = Fecha_Evento_Apertura
                                             hist_dat_id(datos_hist)
                                         End If
+                                        evento_registrado = True
                                         ' Runs after the history row, so both outcomes of the
                                         ' deshabilita_est lookup call varios_apertura once.
                                         varios_apertura(cuenta_Apertura, num_part_Apertura, Fecha_Apertura, Particion_Apertura)
@@ -219,15 +222,15 @@ Partial Module Module2_9
                                     ' Reached only when fuera_apert is False and pasada_apert is
                                     ' True. It uses the same store-or-history split as the
                                     ' after-hours branch.
-                                    Dim rss_hab As ADODB.Recordset
                                     rss_hab = New ADODB.Recordset
                                     rss_hab.Open("select * from deshabilita_est where numero = '" & Replace(Evento_Id_Apertura & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                     If rss_hab.EOF = True Then
                                         If idioma = "English" Then
                                             temp_dat_id_m9(New String() {cuenta_Apertura, Fecha_Apertura, Particion_Apertura, "OPENING HOURS LAST", Descrip_Id_Apertura, Codigo_Apertura & " - (" & Descrip_Codigo_Apertura & ")", rss_usuarios.Fields("nombre").Value.ToString & " - (" & Contacto_Id_Apertura & ")", num_part_Apertura, Evento_Id_Apertura, "O", Tp_Serv_Alrm_Evento_Apertura, Hora_Evento_Apertura, Fecha_Evento_Apertura, "", Nothing})
                                         Else
-                                            temp_dat_id_m9(New String() {cuenta_Apertura, Fecha_Apertura, Particion_Apertura, "APERTURA PASADA DE HORARIO", "2", Codigo_Apertura & " - (" & Descrip_Codigo_Apertura & ")", rss_usuarios.Fields("nombre").Value.ToString & " - (" & Contacto_Id_Apertura & ")", num_part_Apertura, Evento_Id_Apertura, "O", Tp_Serv_Alrm_Evento_Apertura, Hora_Evento_Apertura, Fecha_Evento_Apertura, "", Nothing})
+                                            temp_dat_id_m9(New String() {cuenta_Apertura, Fecha_Apertura, Particion_Apertura, "APERTURA PASADA DE HORARIO", Descrip_Id_Apertura, Codigo_Apertura & " - (" & Descrip_Codigo_Apertura & ")", rss_usuarios.Fields("nombre").Value.ToString & " - (" & Contacto_Id_Apertura & ")", num_part_Apertura, Evento_Id_Apertura, "O", Tp_Serv_Alrm_Evento_Apertura, Hora_Evento_Apertura, Fecha_Evento_Apertura, "", Nothing})
                                         End If
+                                        evento_registrado = True
                                         If varios_apertura(cuenta_Apertura, num_part_Apertura, Fecha_Apertura, Particion_Apertura) = True Then
                                         End If
                                     Else
@@ -264,6 +267,7 @@ Partial Module Module2_9
                                             datos_hist(12) = Fecha_Evento_Apertura
                                             hist_dat_id(datos_hist)
                                         End If
+                                        evento_registrado = True
                                         varios_apertura(cuenta_Apertura, num_part_Apertura, Fecha_Apertura, Particion_Apertura)
                                     End If
                                     rss_hab.Close()
@@ -309,11 +313,11 @@ Partial Module Module2_9
                                     ' Neither hours check matched, so the event keeps its own
                                     ' description and Descrip_Id_Apertura. The stored text is the
                                     ' same whatever idioma is.
-                                    Dim rss_hab As ADODB.Recordset
                                     rss_hab = New ADODB.Recordset
                                     rss_hab.Open("select * from deshabilita_est where numero = '" & Replace(Evento_Id_Apertura & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                     If rss_hab.EOF = True Then
                                         temp_dat_id_m9(New String() {cuenta_Apertura, Fecha_Apertura, Particion_Apertura, Descrip_Evento_Apertura, Descrip_Id_Apertura, Codigo_Apertura & " - (" & Descrip_Codigo_Apertura & ")", rss_usuarios.Fields("nombre").Value.ToString & " - (" & Contacto_Id_Apertura & ")", num_part_Apertura, Evento_Id_Apertura, "O", Tp_Serv_Alrm_Evento_Apertura, Hora_Evento_Apertura, Fecha_Evento_Apertura, "", Nothing})
+                                        evento_registrado = True
                                         If varios_apertura(cuenta_Apertura, num_part_Apertura, Fecha_Apertura, Particion_Apertura) = True Then
                                         End If
                                     Else
@@ -350,6 +354,7 @@ Partial Module Module2_9
                                             datos_hist(12) = Fecha_Evento_Apertura
                                             hist_dat_id(datos_hist)
                                         End If
+                                        evento_registrado = True
                                         varios_apertura(cuenta_Apertura, num_part_Apertura, Fecha_Apertura, Particion_Apertura)
                                     End If
                                     rss_hab.Close()
@@ -384,12 +389,15 @@ Partial Module Module2_9
                     End If
                 End If
             Catch ex As Exception
-                ' An exception in the user path is logged, and control then continues into the
-                ' section below, which runs the hours checks again with the contact description.
+                ' An exception in the user path is logged, and unless the user's event was already
+                ' stored, control then continues into the section below, which runs the hours
+                ' checks again with the contact description.
                 ' The digit after "aperturaCID" in the message tells which of the three blocks
                 ' failed.
                 Err.Clear()
+                If rss_hab IsNot Nothing AndAlso rss_hab.State > 0 Then rss_hab.Close()
                 errors_log(ex.Message, "Servicio Eventos - Module2.9 - aperturaCID 1" & cuenta_Apertura & " - " & Fecha_Apertura & " num_part: " & num_part_Apertura & " codigo: " & Codigo_Apertura & " particion:" & Particion_Apertura & " descrip: " & Descrip_Contacto_Apertura)
+                If evento_registrado Then GoTo cerrar_usuarios
             End Try
 
             ' Reached when no user was reported: a procedure id of three or more characters,
@@ -398,7 +406,6 @@ Partial Module Module2_9
             ' Descrip_Contacto_Apertura.
             If fuera_apert(cuenta_Apertura, num_part_Apertura) = True Then
                 Try
-                    Dim rss_hab As ADODB.Recordset
                     rss_hab = New ADODB.Recordset
                     rss_hab.Open("select * from deshabilita_est where numero = '" & Replace(Evento_Id_Apertura & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rss_hab.EOF = True Then
@@ -490,6 +497,7 @@ Partial Module Module2_9
                     ' Errors in this block are logged and swallowed, so rss_usuarios is still
                     ' closed at cerrar_usuarios.
                     Err.Clear()
+                    If rss_hab IsNot Nothing AndAlso rss_hab.State > 0 Then rss_hab.Close()
                     errors_log(ex.Message, "Servicio Eventos - Module2.9 - aperturaCID 2" & cuenta_Apertura & " - " & Fecha_Apertura & " num_part: " & num_part_Apertura & " codigo: " & Codigo_Apertura & " particion:" & Particion_Apertura & " descrip: " & Descrip_Contacto_Apertura)
                 End Try
             Else
@@ -497,7 +505,6 @@ Partial Module Module2_9
                     ' Inside its own Try, so a failure here is logged as block 3 and does not
                     ' reach the outer handler.
                     If pasada_apert(cuenta_Apertura, num_part_Apertura) = True Then
-                        Dim rss_hab As ADODB.Recordset
                         rss_hab = New ADODB.Recordset
                         rss_hab.Open("select * from deshabilita_est where numero = '" & Replace(Evento_Id_Apertura & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         ' Same deshabilita_est lookup by event number: with no row the event is
@@ -592,7 +599,6 @@ Partial Module Module2_9
                         ' Neither hours check matched, so the event description and
                         ' Descrip_Id_Apertura are kept for storage and notification, with no
                         ' language split.
-                        Dim rss_hab As ADODB.Recordset
                         rss_hab = New ADODB.Recordset
                         rss_hab.Open("select * from deshabilita_est where numero = '" & Replace(Evento_Id_Apertura & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rss_hab.EOF = True Then
@@ -658,6 +664,7 @@ Partial Module Module2_9
                     End If
                 Catch ex As Exception
                     Err.Clear()
+                    If rss_hab IsNot Nothing AndAlso rss_hab.State > 0 Then rss_hab.Close()
                     errors_log(ex.Message, "Servicio Eventos - Module2.9 - aperturaCID 3" & cuenta_Apertura & " - " & Fecha_Apertura & " num_part: " & num_part_Apertura & " codigo: " & Codigo_Apertura & " particion:" & Particion_Apertura & " descrip: " & Descrip_Contacto_Apertura)
                 End Try
             End If

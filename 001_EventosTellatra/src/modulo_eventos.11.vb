@@ -39,6 +39,7 @@ Partial Public Class modulo_eventos
         tabla_adicionales(2) = ""
 
         Dim rs_ev As ADODB.Recordset
+        Dim evento_registrado As Boolean = False
         Try
             ' Val of a blank or non-numeric zone is 0 as well. For example, zone "000" with id_usr
             ' 5 becomes 5, so us_zn1_id is matched against the user id.
@@ -84,6 +85,7 @@ Partial Public Class modulo_eventos
                                             Else
                                                 temp_dat_id_m2(New String() {numero_cuenta, hora, fecha, "APERTURA FUERA DE HORARIO", "2", codigo & " - (" & protocolo & ")", rs_usr.Fields("nombre").Value.ToString & " - (" & sector_zona & ")", numero_particion, id_evento, "O", texto, extra, desborde, "", Nothing})
                                             End If
+                                            evento_registrado = True
                                             ' varios_apertura runs after the record is written, in
                                             ' the pending and history branches alike.
                                             If varios_apertura(numero_cuenta, numero_particion, hora, fecha) Then
@@ -99,6 +101,7 @@ Partial Public Class modulo_eventos
                                             Else
                                                 hist_dat_id(New String() {numero_cuenta, numero_particion, codigo, "APERTURA FUERA DE HORARIO", "2", rs_usr.Fields("nombre").Value.ToString & " - (" & sector_zona & ")", hora, fecha, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", extra, desborde, Nothing})
                                             End If
+                                            evento_registrado = True
                                             varios_apertura(numero_cuenta, numero_particion, hora, fecha)
 
                                         End If
@@ -133,8 +136,8 @@ Partial Public Class modulo_eventos
 
 
                                     ' This branch has no Try of its own. An error here goes to the
-                                    ' handler after the loop, which logs it and continues to the
-                                    ' account-level checks.
+                                    ' handler after the loop, which logs it and, unless the event
+                                    ' was already recorded, continues to the account-level checks.
                                     rs_ev = New ADODB.Recordset
                                     rs_ev.Open("select * from deshabilita_est where numero = '" & Replace(CStr(id_evento), "'", "''") & "'", dbs, 2, 1)
                                     If rs_ev.EOF Then
@@ -143,8 +146,9 @@ Partial Public Class modulo_eventos
                                         If idioma = "English" Then
                                             temp_dat_id_m2(New String() {numero_cuenta, hora, fecha, "OPENING HOURS LAST", tipodesc, codigo & " - (" & protocolo & ")", rs_usr.Fields("nombre").Value.ToString & " - (" & sector_zona & ")", numero_particion, id_evento, "O", texto, extra, desborde, "", Nothing})
                                         Else
-                                            temp_dat_id_m2(New String() {numero_cuenta, hora, fecha, "APERTURA PASADA DE HORARIO", "2", codigo & " - (" & protocolo & ")", rs_usr.Fields("nombre").Value.ToString & " - (" & sector_zona & ")", numero_particion, id_evento, "O", texto, extra, desborde, "", Nothing})
+                                            temp_dat_id_m2(New String() {numero_cuenta, hora, fecha, "APERTURA PASADA DE HORARIO", tipodesc, codigo & " - (" & protocolo & ")", rs_usr.Fields("nombre").Value.ToString & " - (" & sector_zona & ")", numero_particion, id_evento, "O", texto, extra, desborde, "", Nothing})
                                         End If
+                                        evento_registrado = True
                                         If varios_apertura(numero_cuenta, numero_particion, hora, fecha) Then
 
                                         End If
@@ -156,6 +160,7 @@ Partial Public Class modulo_eventos
                                         Else
                                             hist_dat_id(New String() {numero_cuenta, numero_particion, codigo, "APERTURA PASADA DE HORARIO", tipodesc, rs_usr.Fields("nombre").Value.ToString & " - (" & sector_zona & ")", hora, fecha, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", extra, desborde, Nothing})
                                         End If
+                                        evento_registrado = True
                                         varios_apertura(numero_cuenta, numero_particion, hora, fecha)
                                     End If
                                     rs_ev.Close()
@@ -180,6 +185,7 @@ Partial Public Class modulo_eventos
                                             ' recorded and notified.
                                             temp_dat_id_m2(New String() {numero_cuenta, hora, fecha, tipo_evento, tipodesc, codigo & " - (" & protocolo & ")", rs_usr.Fields("nombre").Value.ToString & " - (" & sector_zona & ")", numero_particion, id_evento, "O", texto, extra, desborde, "", Nothing})
 
+                                            evento_registrado = True
                                             If varios_apertura(numero_cuenta, numero_particion, hora, fecha) Then
 
                                             End If
@@ -189,6 +195,7 @@ Partial Public Class modulo_eventos
                                             Else
                                                 hist_dat_id(New String() {numero_cuenta, numero_particion, codigo, tipo_evento, tipodesc, rs_usr.Fields("nombre").Value.ToString & " - (" & sector_zona & ")", hora, fecha, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", extra, desborde, Nothing})
                                             End If
+                                            evento_registrado = True
                                             varios_apertura(numero_cuenta, numero_particion, hora, fecha)
 
                                         End If
@@ -217,12 +224,14 @@ Partial Public Class modulo_eventos
 
                 End If
             Catch ex As Exception
-                ' The error is logged and swallowed, and control falls through to the
-                ' account-level checks below.
+                ' The error is logged and swallowed, and unless the user's event was already
+                ' recorded, control falls through to the account-level checks below.
                 Err.Clear()
+                If Not rs_ev Is Nothing Then If rs_ev.State > 0 Then rs_ev.Close()
                 ' The digit after aperturaCID tells which block failed: 1 is the user pass, 2 is
                 ' after hours, and 3 is late or normal.
                 errors_log(ex.Message, "Servicio Eventos - Module2.2 - aperturaCID 1" & numero_cuenta & " - " & hora & " num_part: " & numero_particion & " codigo: " & codigo & " particion:" & fecha & " descrip: " & descrip)
+                If evento_registrado Then GoTo salida
             End Try
 
             ' Reached when no user matched, when genera_reporte has three or more characters, when
