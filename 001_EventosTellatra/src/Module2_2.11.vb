@@ -26,6 +26,7 @@ Partial Module Module2_2
         Dim dsc_adic_nck As Object = array_apertura_m2_nt_m2_m2(13)
         Dim zona_nck As Object = array_apertura_m2_nt_m2_m2(14)
         Dim rs_nt As New ADODB.Recordset()
+        Dim registrado_ap_nt_m2 As Boolean = False
         ' The array has four slots (0 to 3), but only 0 to 2 are set and passed on, so every
         ' notification payload built here carries three empty strings from it.
         Dim nuevo_evento_apertura(3) As String
@@ -87,6 +88,7 @@ Partial Module Module2_2
                                         hist_dat_id(New String() {cuenta, num_part, codigo, _
                                             "APERTURA FUERA DE HORARIO", "2", rs_nt.Fields("nombre").Value.ToString & " - (" & zona & ")", particion, nck, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", add_eve, and_op, Nothing})
                                     End If
+                                    registrado_ap_nt_m2 = True
 
 
                                     ' In every branch of both blocks, this runs after the history
@@ -116,6 +118,7 @@ Partial Module Module2_2
                                         hist_dat_id(New String() {cuenta, num_part, codigo, _
                                             "APERTURA PASADA DE HORARIO", hora_fin, rs_nt.Fields("nombre").Value.ToString & " - (" & zona & ")", particion, nck, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", add_eve, and_op, Nothing})
                                     End If
+                                    registrado_ap_nt_m2 = True
 
                                     varios_apertura(cuenta, num_part, particion, nck)
 
@@ -137,6 +140,7 @@ Partial Module Module2_2
                                         hist_dat_id(New String() {cuenta, num_part, codigo, _
                                             hora_inicio, hora_fin, rs_nt.Fields("nombre").Value.ToString & " - (" & zona & ")", particion, nck, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", add_eve, and_op, Nothing})
                                     End If
+                                    registrado_ap_nt_m2 = True
 
 
                                     varios_apertura(cuenta, num_part, particion, nck)
@@ -159,6 +163,7 @@ Partial Module Module2_2
                 ' after the exception has been handled.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.2 - AperturaNT - codigo_SIA_ap_nt_m2 - " & cuenta & " - " & particion & " num_part: " & num_part & " codigo: " & codigo & " particion:" & nck & " descrip: " & name_evento)
+                If registrado_ap_nt_m2 Then GoTo cierre_rs
 
             End Try
 

@@ -23,6 +23,7 @@ Partial Module Module2_2
         Dim bxc As Object = array_apertura_m2_nt_m2_m2(13)
         Dim bxd As Object = array_apertura_m2_nt_m2_m2(14)
         Dim rs1 As New ADODB.Recordset
+        Dim registrado_ap_nt_m2 As Boolean = False
         Dim extra_notif(3) As String
         extra_notif(0) = ""
         extra_notif(1) = ""
@@ -66,6 +67,7 @@ Partial Module Module2_2
                                     Else
                                         hist_dat_id(New String() {usuario, num_part, codigo_SIA, "APERTURA FUERA DE HORARIO", "2", rs1.Fields("nombre").Value.ToString & " - (" & part & ")", dia_rep, hora_rep, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", add, [and], Nothing})
                                     End If
+                                    registrado_ap_nt_m2 = True
                                     ' Follow-up tasks run after the history row is written and
                                     ' before notifications start.
                                     varios_apertura(usuario, num_part, dia_rep, hora_rep)
@@ -87,6 +89,7 @@ Partial Module Module2_2
                                     Else
                                         hist_dat_id(New String() {usuario, num_part, codigo_SIA, "APERTURA PASADA DE HORARIO", evento_num, rs1.Fields("nombre").Value.ToString & " - (" & part & ")", dia_rep, hora_rep, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", add, [and], Nothing})
                                     End If
+                                    registrado_ap_nt_m2 = True
                                     varios_apertura(usuario, num_part, dia_rep, hora_rep)
                                     If idioma = "English" Then
                                         thread_sms_whats = New Thread(AddressOf verifica_group_sms_mail_notify)
@@ -103,6 +106,7 @@ Partial Module Module2_2
                                     Else
                                         hist_dat_id(New String() {usuario, num_part, codigo_SIA, don, evento_num, rs1.Fields("nombre").Value.ToString & " - (" & part & ")", dia_rep, hora_rep, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", add, [and], Nothing})
                                     End If
+                                    registrado_ap_nt_m2 = True
                                     varios_apertura(usuario, num_part, dia_rep, hora_rep)
                                     thread_sms_whats = New Thread(AddressOf verifica_group_sms_mail_notify)
                                     thread_sms_whats.Start(New String() {usuario, dia_rep, hora_rep, don, evento_num, codigo_SIA, rs1.Fields("nombre").Value.ToString & " - (" & part & ")", num_part, part, "", "", extra_notif(0), extra_notif(1), extra_notif(2), Nothing})
@@ -120,6 +124,7 @@ Partial Module Module2_2
                 ' fallback, which records the event under tip.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.2 - AperturaNT - codigo_SIA_ap_nt_m2 - " & usuario & " - " & dia_rep & " num_part: " & num_part & " codigo: " & codigo_SIA & " particion:" & hora_rep & " descrip: " & tip)
+                If registrado_ap_nt_m2 Then GoTo cerrar_rs
             End Try
 
             ' Fallback path, reached when no user matched or the lookup did not run. It applies

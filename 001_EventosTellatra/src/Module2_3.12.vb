@@ -33,6 +33,7 @@ Partial Module Module2_3
         ' Used only as a replacement zone when the reported zone is empty or zero.
         Dim cadena_ap_nt_m3 As Object = array_apertura_m3_nt_m3_m3(14)
         Dim rs_us_apert_m3_nt_m3 As New ADODB.Recordset
+        Dim registrado_ap_nt_m3 As Boolean = False
         ' These three strings go out as the last three notification slots, and this method never
         ' fills them, so they are always sent empty.
         Dim msj_sms_apert_m3() As String = {"", "", ""}
@@ -78,6 +79,7 @@ Partial Module Module2_3
                                 Else
                                     hist_dat_id(codigo_SIA_ap_nt_m3, num_part_ap_nt_m3, codigo_a_ap_nt_m3, "APERTURA FUERA DE HORARIO", "2", rs_us_apert_m3_nt_m3.Fields("nombre").Value.ToString & " - (" & zona_aper_m3 & ")", fec_ap_ini_nt_m3, particion_nt_m3, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", x_nuevo_ap_nt_m3, nuevo_pin_ap_nt_m3)
                                 End If
+                                registrado_ap_nt_m3 = True
                                 ' Called after the history row is written and before notifications
                                 ' start, in every branch of both blocks.
                                 varios_apertura(codigo_SIA_ap_nt_m3, num_part_ap_nt_m3, fec_ap_ini_nt_m3, particion_nt_m3) 'hecho 20082018
@@ -106,6 +108,7 @@ Partial Module Module2_3
                                     Else
                                         hist_dat_id(codigo_SIA_ap_nt_m3, num_part_ap_nt_m3, codigo_a_ap_nt_m3, "APERTURA PASADA DE HORARIO", fec_ap_fin_nt_m3, rs_us_apert_m3_nt_m3.Fields("nombre").Value.ToString & " - (" & zona_aper_m3 & ")", fec_ap_ini_nt_m3, particion_nt_m3, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", x_nuevo_ap_nt_m3, nuevo_pin_ap_nt_m3)
                                     End If
+                                    registrado_ap_nt_m3 = True
                                     varios_apertura(codigo_SIA_ap_nt_m3, num_part_ap_nt_m3, fec_ap_ini_nt_m3, particion_nt_m3) 'hecho 20082018
                                     If idioma = "English" Then
                                         thread_sms_whats = New Thread(AddressOf verifica_group_sms_mail_notify)
@@ -122,6 +125,7 @@ Partial Module Module2_3
                                     Else
                                         hist_dat_id(codigo_SIA_ap_nt_m3, num_part_ap_nt_m3, codigo_a_ap_nt_m3, fec_cierre_id_ap_nt_m3, fec_ap_fin_nt_m3, rs_us_apert_m3_nt_m3.Fields("nombre").Value.ToString & " - (" & zona_aper_m3 & ")", fec_ap_ini_nt_m3, particion_nt_m3, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", x_nuevo_ap_nt_m3, nuevo_pin_ap_nt_m3)
                                     End If
+                                    registrado_ap_nt_m3 = True
                                     varios_apertura(codigo_SIA_ap_nt_m3, num_part_ap_nt_m3, fec_ap_ini_nt_m3, particion_nt_m3) 'hecho 20082018
                                     thread_sms_whats = New Thread(AddressOf verifica_group_sms_mail_notify)
                                     ' No language branch is needed here, since both label slots
@@ -143,6 +147,7 @@ Partial Module Module2_3
                 ' the lookup still leaves a history row and a notification.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.3 - AperturaNT - codigo_SIA_ap_nt_m3 - " & codigo_SIA_ap_nt_m3 & " - " & fec_ap_ini_nt_m3 & " num_part: " & num_part_ap_nt_m3 & " codigo: " & codigo_a_ap_nt_m3 & " particion:" & particion_nt_m3 & " descrip: " & descrip_ap_nt_m3)
+                If registrado_ap_nt_m3 Then GoTo cierre_us_apert_m3
             End Try
             ' Fallback path: it uses the same classification and calls as the loop, but takes the
             ' description from slot 6 instead of a user's name.

@@ -25,6 +25,7 @@ Partial Module Module2_3
         Dim mi_parame_m3 = array_apertura_m3_nt_m3_m3(14)
 
         Dim rs_auto_apto_m3 As New Recordset
+        Dim registrado_ap_nt_m3 As Boolean = False
         ' Four slots are declared, but only the first three are filled and passed on, each as an
         ' empty string.
         Dim arr_codigo_ap_m3(3) As String
@@ -77,6 +78,7 @@ Re:
                                         hist_dat_id(arr_hist_ap_m3)
 
                                     End If
+                                    registrado_ap_nt_m3 = True
                                     varios_apertura(codigo_SIA_ap_nt_m3, num_part_ap_nt_m3, particion_ap_nt_m3, zona_tipo_ap_nt_m3)
 
                                     If idioma = "English" Then
@@ -106,6 +108,7 @@ Re:
                                         hist_dat_id(arr_hist_ap_m3)
 
                                     End If
+                                    registrado_ap_nt_m3 = True
                                     varios_apertura(codigo_SIA_ap_nt_m3, num_part_ap_nt_m3, particion_ap_nt_m3, zona_tipo_ap_nt_m3)
 
                                     If idioma = "English" Then
@@ -128,6 +131,7 @@ Re:
                                         hist_dat_id(arr_hist_ap_m3)
 
                                     End If
+                                    registrado_ap_nt_m3 = True
                                     varios_apertura(codigo_SIA_ap_nt_m3, num_part_ap_nt_m3, particion_ap_nt_m3, zona_tipo_ap_nt_m3)
 
                                     ' There is no language switch here, because the label is the
@@ -154,6 +158,7 @@ Re:
                 ' partition and code. Execution then continues into the generic block below.
                 Err.Clear()
                 Call errors_log(ex.Message, "Servicio Eventos - Module2.3 - AperturaNT - codigo_SIA_ap_nt_m3 - " & codigo_SIA_ap_nt_m3 & " - " & particion_ap_nt_m3 & " num_part: " & num_part_ap_nt_m3 & " codigo: " & codigo_ap_nt_m3 & " particion:" & zona_tipo_ap_nt_m3 & " descrip: " & descrip_ap_nt_m3)
+                If registrado_ap_nt_m3 Then GoTo Re_Re_Re
             End Try
 
 ' Execution gets here when the report code has three or more characters, when verifica_evento is

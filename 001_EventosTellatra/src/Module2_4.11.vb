@@ -31,6 +31,7 @@ Partial Module Module2_4
         Dim part_usr_ap_nt_m4 = array_apertura_m4_nt_m4_m4(14)
         ' The recordset is opened once and closed either at cierre_ap_nt or in the outer handler.
         Dim rs1 As New ADODB.Recordset
+        Dim registrado_ap_nt_m4 As Boolean = False
         ' Declared with upper bound 3, so it has four slots; only the first three are set, and
         ' they go into every notification array as empty action texts.
         Dim txt_act(3) As String
@@ -93,6 +94,7 @@ Partial Module Module2_4
                                                        codigo_SIA_ap_nt_m4, "APERTURA FUERA DE HORARIO", "2", rs1.Fields("nombre").Value.ToString + " - (" & ust_abr_ap_nt_rc & ")", hora_ap_nt_m4, fecha_ap_nt_m4, Format(Now().ToUniversalTime().ToLocalTime(), "HH:mm:ss"),
                                               Format(Now().ToUniversalTime().ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", id_tp_contacto, id_contacto, Nothing})
                                     End If
+                                    registrado_ap_nt_m4 = True
 
                                     ' varios_apertura runs after the history write and before the
                                     ' notification thread in every branch, and it gets the panel's
@@ -130,6 +132,7 @@ Partial Module Module2_4
                                                      codigo_SIA_ap_nt_m4, "APERTURA PASADA DE HORARIO", part_abr_ap_se_m4, rs1.Fields("nombre").Value.ToString + " - (" & ust_abr_ap_nt_rc & ")", hora_ap_nt_m4, fecha_ap_nt_m4, Format(Now().ToUniversalTime().ToLocalTime(), "HH:mm:ss"),
                                               Format(Now().ToUniversalTime().ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", id_tp_contacto, id_contacto, Nothing})
                                         End If
+                                        registrado_ap_nt_m4 = True
 
                                         varios_apertura(cuenta_SIA_ap_nt_m4, num_part_ap_nt_m4, hora_ap_nt_m4, fecha_ap_nt_m4)
                                         If idioma = "English" Then
@@ -156,6 +159,7 @@ Partial Module Module2_4
                                                     codigo_SIA_ap_nt_m4, zn_ap_nt_m4, part_abr_ap_se_m4, rs1.Fields("nombre").Value.ToString + " - (" & ust_abr_ap_nt_rc & ")", hora_ap_nt_m4, fecha_ap_nt_m4, Format(Now().ToUniversalTime().ToLocalTime(), "HH:mm:ss"),
                                              Format(Now().ToUniversalTime().ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", id_tp_contacto, id_contacto, Nothing})
                                         End If
+                                        registrado_ap_nt_m4 = True
 
                                         varios_apertura(cuenta_SIA_ap_nt_m4, num_part_ap_nt_m4, hora_ap_nt_m4, fecha_ap_nt_m4)
                                         ' The notification array is the same for both languages
@@ -190,6 +194,7 @@ Partial Module Module2_4
                 ' so the event is still recorded with desc_ev as its label.
                 Err.Clear()
                 errors_log(exc.Message, "Servicio Eventos - Module2.4 - AperturaNT - codigo_SIA_ap_nt_m4 - " & cuenta_SIA_ap_nt_m4 & " - " & hora_ap_nt_m4 & " num_part: " & num_part_ap_nt_m4 & " codigo: " & codigo_SIA_ap_nt_m4 & " particion:" & fecha_ap_nt_m4 & " descrip: " & desc_ev)
+                If registrado_ap_nt_m4 Then GoTo cierre_ap_nt
             End Try
             ' This block runs when no user matched, the reference had three or more characters,
             ' verifica_evento refused the event, or the block above threw. It repeats the same

@@ -28,6 +28,7 @@ Partial Module Module2_4
         Dim adc_id_fa_ap_nt_m4 = array_apertura_m4_nt_m4_m4(14)
 
         Dim rs_asig_ap_nt_m4 As New Recordset
+        Dim registrado_ap_nt_m4 As Boolean = False
         ' The three contact slots are passed to the notifier as empty strings.
         Dim contacto(3) As String
         contacto(0) = ""
@@ -81,6 +82,7 @@ Partial Module Module2_4
                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
                                     "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", grupo_m4_m4, particion_ap_nt_m4, Nothing})
                                     End If
+                                    registrado_ap_nt_m4 = True
 
 
                                     ' varios_apertura runs after the history row is written and
@@ -117,6 +119,7 @@ Partial Module Module2_4
                                Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
                                "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", grupo_m4_m4, particion_ap_nt_m4, Nothing})
                                     End If
+                                    registrado_ap_nt_m4 = True
 
 
 
@@ -149,6 +152,7 @@ Partial Module Module2_4
                            Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
                            "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", grupo_m4_m4, particion_ap_nt_m4, Nothing})
                                     End If
+                                    registrado_ap_nt_m4 = True
 
                                     varios_apertura(codigo_SIA_ap_nt_m4, numero_particion_ap_nt_m4, zona_ap_nt_m4, descrip_zona_ap_nt_m4)
 
@@ -175,6 +179,7 @@ Partial Module Module2_4
                 ' block below, so the event is still recorded under the partition description.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.4 - AperturaNT - codigo_SIA_ap_nt_m4 - " & codigo_SIA_ap_nt_m4 & " - " & zona_ap_nt_m4 & " num_part: " & numero_particion_ap_nt_m4 & " codigo: " & codigo_ap_nt_m4 & " particion:" & descrip_zona_ap_nt_m4 & " descrip: " & descri_particion_ap_nt_m4)
+                If registrado_ap_nt_m4 Then GoTo fin_apertura_nt
             End Try
 
             ' Reached when no user matched, the lookup was skipped, or the lookup failed. It

@@ -32,6 +32,7 @@ Partial Module Module2_5
         Dim zona_cruda_ap_nt_m5 = array_apertura_m5_nt_m5_m5(13)
         Dim cod_eve_ap_nt_m5 = array_apertura_m5_nt_m5_m5(14)
         Dim rs_ap_nt_m5 As New Recordset
+        Dim registrado_ap_nt_m5 As Boolean = False
         ' Upper bound 3 gives four slots, but only 0 to 2 are filled, and nothing below changes
         ' them, so every notification thread gets three empty strings at positions 11 to 13 of its
         ' array.
@@ -75,6 +76,7 @@ Partial Module Module2_5
                                     Else
                                         hist_dat_id({codigo_SIA_ap_nt_m5, numero_particion_ap_nt_m5, codigo_ap_nt_m5, "APERTURA FUERA DE HORARIO", "2", rs_ap_nt_m5.Fields("nombre").Value.ToString & " - (" & tipo_ap_nt_m5 & ")", nom_cli_ap_nt_m5, nom_user_ap_nt_m5, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", add_ap_nt_m5, id_rec_ap_nt_m5, Nothing})
                                     End If
+                                    registrado_ap_nt_m5 = True
                                     ' Called after the history write and before the thread starts,
                                     ' with the same four arguments in every branch.
                                     varios_apertura(codigo_SIA_ap_nt_m5, numero_particion_ap_nt_m5, nom_cli_ap_nt_m5, nom_user_ap_nt_m5)
@@ -100,6 +102,7 @@ Partial Module Module2_5
                                     Else
                                         hist_dat_id({codigo_SIA_ap_nt_m5, numero_particion_ap_nt_m5, codigo_ap_nt_m5, "APERTURA PASADA DE HORARIO", zona_ademas_ap_nt_m5, rs_ap_nt_m5.Fields("nombre").Value.ToString & " - (" & tipo_ap_nt_m5 & ")", nom_cli_ap_nt_m5, nom_user_ap_nt_m5, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", add_ap_nt_m5, id_rec_ap_nt_m5, Nothing})
                                     End If
+                                    registrado_ap_nt_m5 = True
                                     varios_apertura(codigo_SIA_ap_nt_m5, numero_particion_ap_nt_m5, nom_cli_ap_nt_m5, nom_user_ap_nt_m5)
 
 
@@ -119,6 +122,7 @@ Partial Module Module2_5
                                     Else
                                         hist_dat_id({codigo_SIA_ap_nt_m5, numero_particion_ap_nt_m5, codigo_ap_nt_m5, codigo_ademas_ap_nt_m5, zona_ademas_ap_nt_m5, rs_ap_nt_m5.Fields("nombre").Value.ToString & " - (" & tipo_ap_nt_m5 & ")", nom_cli_ap_nt_m5, nom_user_ap_nt_m5, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", add_ap_nt_m5, id_rec_ap_nt_m5, Nothing})
                                     End If
+                                    registrado_ap_nt_m5 = True
                                     varios_apertura(codigo_SIA_ap_nt_m5, numero_particion_ap_nt_m5, nom_cli_ap_nt_m5, nom_user_ap_nt_m5)
                                     thread_sms_whats = New Thread(AddressOf verifica_group_sms_mail_notify)
                                     ' The label here is codigo_ademas, not a fixed text, so one
@@ -141,6 +145,7 @@ Partial Module Module2_5
                 ' continues into the block below, which labels the event with the description.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - AperturaNT - codigo_SIA_ap_nt_m5 - " & codigo_SIA_ap_nt_m5 & " - " & nom_cli_ap_nt_m5 & " num_part: " & numero_particion_ap_nt_m5 & " codigo: " & codigo_ap_nt_m5 & " particion:" & nom_user_ap_nt_m5 & " descrip: " & descrip_ap_nt_m5)
+                If registrado_ap_nt_m5 Then GoTo l_nt_m5_ap
             End Try
             Try
                 ' Reached when no user matched, the raw zone has three or more characters,

@@ -25,6 +25,7 @@ Partial Module Module2_5
         Dim lt_user As Object = array_apertura_m5_nt_m5_m5(14)
         ' Created before the Try so the outer Catch can still close it.
         Dim bxe As New ADODB.Recordset
+        Dim registrado_ap_nt_m5 As Boolean = False
         ' Declares slots 0 to 3, but only 0 to 2 are used. They stay empty in this method, so
         ' notification slots 11 to 13 are always empty strings.
         Dim datos_extra(3) As String
@@ -98,6 +99,7 @@ Partial Module Module2_5
                                         datos_sql(12) = and_notes
                                         hist_dat_id(datos_sql)
                                     End If
+                                    registrado_ap_nt_m5 = True
                                     ' Runs only after hist_dat_id returns. If either call throws,
                                     ' the Catch skips the notification thread as well.
                                     varios_apertura(nombre, num_part, nombre_ev, l_evento)
@@ -184,6 +186,7 @@ Partial Module Module2_5
                                         datos_sql(12) = and_notes
                                         hist_dat_id(datos_sql)
                                     End If
+                                    registrado_ap_nt_m5 = True
                                     varios_apertura(nombre, num_part, nombre_ev, l_evento)
 
                                     If idioma = "English" Then
@@ -260,6 +263,7 @@ Partial Module Module2_5
                                         datos_sql(12) = and_notes
                                         hist_dat_id(datos_sql)
                                     End If
+                                    registrado_ap_nt_m5 = True
 
                                     varios_apertura(nombre, num_part, nombre_ev, l_evento)
                                     ' Built once for both languages because no slot here holds
@@ -294,10 +298,10 @@ Partial Module Module2_5
                 End If
             Catch ex As Exception
                 ' Clears the Err state that the Catch fills in. Execution then continues into the
-                ' event-level block, so a failure after a history entry was written can lead to a
-                ' second entry.
+                ' event-level block, unless a history entry was already written.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - AperturaNT - codigo_SIA_ap_nt_m5 - " & nombre & " - " & nombre_ev & " num_part: " & num_part & " codigo: " & codigo & " particion:" & l_evento & " descrip: " & num_event)
+                If registrado_ap_nt_m5 Then GoTo cerrar_rs
             End Try
             ' Reached when the code has 3 or more characters, verifica_evento returns False, no
             ' user matched, or the block above threw. It applies the same three-way split as the

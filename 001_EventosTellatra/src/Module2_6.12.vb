@@ -33,6 +33,7 @@ Partial Module Module2_6
         Dim cod_o_id_dm_am As Object = array_apertura_m6_nt_m6_m6(13)
         Dim id_usuario_m6 As Object = array_apertura_m6_nt_m6_m6(14)
         Dim consulta_m6_m6 As New ADODB.Recordset
+        Dim registrado_ap_nt_m6 As Boolean = False
         ' The array has upper bound 3, but only indices 0 to 2 are set. Those three empty strings
         ' go into positions 11 to 13 of every notification array built below.
         Dim orden_usuarios_m6_m6(3) As String
@@ -75,6 +76,7 @@ Partial Module Module2_6
                                     Else
                                         hist_dat_id(cta_m6_m6, num_part_ap_m6_m6, codigo, "APERTURA FUERA DE HORARIO", "2", consulta_m6_m6.Fields("nombre").Value.ToString & " - (" & secc & ")", zn_m6_m6, part, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", area_m6_m6, geo_fenc_id, Nothing)
                                     End If
+                                    registrado_ap_nt_m6 = True
                                     ' Follow-up opening actions run after the history row is
                                     ' written and before the notification thread starts. All six
                                     ' branches across both passes keep this order.
@@ -102,6 +104,7 @@ Partial Module Module2_6
                                         Else
                                             hist_dat_id(cta_m6_m6, num_part_ap_m6_m6, codigo, "APERTURA PASADA DE HORARIO", hora_pasada_aper, consulta_m6_m6.Fields("nombre").Value.ToString & " - (" & secc & ")", zn_m6_m6, part, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", area_m6_m6, geo_fenc_id, Nothing)
                                         End If
+                                        registrado_ap_nt_m6 = True
                                         varios_apertura(cta_m6_m6, num_part_ap_m6_m6, zn_m6_m6, part)
                                         If idioma = "English" Then
                                             thread_sms_whats = New Thread(AddressOf verifica_group_sms_mail_notify)
@@ -119,6 +122,7 @@ Partial Module Module2_6
                                         Else
                                             hist_dat_id(cta_m6_m6, num_part_ap_m6_m6, codigo, hora_aper_m6, hora_pasada_aper, consulta_m6_m6.Fields("nombre").Value.ToString & " - (" & secc & ")", zn_m6_m6, part, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", area_m6_m6, geo_fenc_id, Nothing)
                                         End If
+                                        registrado_ap_nt_m6 = True
                                         varios_apertura(cta_m6_m6, num_part_ap_m6_m6, zn_m6_m6, part)
                                         ' No idioma check is needed here because the label is
                                         ' hora_aper_m6, which is passed unchanged in either
@@ -141,9 +145,10 @@ Partial Module Module2_6
             Catch ex As Exception
                 ' An exception anywhere in the first pass is logged, including one from
                 ' hist_dat_id, varios_apertura or Thread.Start, and execution then continues with
-                ' the second pass.
+                ' the second pass, unless the history entry was already written.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.6 - AperturaNT - codigo_SIA_ap_nt_m6 - " & cta_m6_m6 & " - " & zn_m6_m6 & " num_part: " & num_part_ap_m6_m6 & " codigo: " & codigo & " particion:" & part & " descrip: " & evento_desc)
+                If registrado_ap_nt_m6 Then GoTo cerrar_consulta
             End Try
             ' This pass runs whenever the first pass did not jump to cerrar_consulta: no matching
             ' user, a code of three or more characters, a False verifica_evento, or an exception

@@ -29,6 +29,7 @@ Partial Module Module2_6
         Dim id_zona_apert_nt_m6 = array_apertura_m6_nt_m6_m6(14)
 
         Dim rs_apert_m6_NT As Recordset = New Recordset
+        Dim registrado_ap_nt_m6 As Boolean = False
         ' (3) declares four elements, 0 to 3. Only 0 to 2 are set, and they are sent as empty
         ' strings in slots 11 to 13 of the notification array.
         Dim suspension_ap_m6_nt(3) As String
@@ -84,6 +85,7 @@ Partial Module Module2_6
                                         hist_dat_id({cuenta_m6_nt_m6, num_particion_m6_nt_m6, codigo_SIA_ap_nt_m6, "APERTURA FUERA DE HORARIO", "2", CType(rs_apert_m6_NT("nombre").Value.ToString(), String) & " - (" & cod_usuario_ap_nt_m6 & ")", nombre_apert_m6_nt_m6, hora_res_apert_nt_m6, Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", prioridad_apert_nt_m6, particion_m6_nt_m6, Nothing})
 
                                     End If
+                                    registrado_ap_nt_m6 = True
 
                                     ' The history row is written before varios_apertura runs and
                                     ' before the notification thread starts.
@@ -120,6 +122,7 @@ Partial Module Module2_6
                                             hist_dat_id({cuenta_m6_nt_m6, num_particion_m6_nt_m6, codigo_SIA_ap_nt_m6, "APERTURA PASADA DE HORARIO", pasada_apert_m6_nt, CType(rs_apert_m6_NT("nombre").Value.ToString(), String) & " - (" & cod_usuario_ap_nt_m6 & ")", nombre_apert_m6_nt_m6, hora_res_apert_nt_m6, Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", prioridad_apert_nt_m6, particion_m6_nt_m6, Nothing})
 
                                         End If
+                                        registrado_ap_nt_m6 = True
 
 
                                         Call varios_apertura(cuenta_m6_nt_m6, num_particion_m6_nt_m6, nombre_apert_m6_nt_m6, hora_res_apert_nt_m6)
@@ -145,6 +148,7 @@ Partial Module Module2_6
                                         Else
                                             hist_dat_id({cuenta_m6_nt_m6, num_particion_m6_nt_m6, codigo_SIA_ap_nt_m6, hora_apertura_m6_nt_m6, pasada_apert_m6_nt, CType(rs_apert_m6_NT("nombre").Value.ToString(), String) & " - (" & cod_usuario_ap_nt_m6 & ")", nombre_apert_m6_nt_m6, hora_res_apert_nt_m6, Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", prioridad_apert_nt_m6, particion_m6_nt_m6, Nothing})
                                         End If
+                                        registrado_ap_nt_m6 = True
 
                                         Call varios_apertura(cuenta_m6_nt_m6, num_particion_m6_nt_m6, nombre_apert_m6_nt_m6, hora_res_apert_nt_m6)
 
@@ -173,6 +177,7 @@ Partial Module Module2_6
                 ' The exception is only logged, so processing goes on to the second block.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.6 - AperturaNT - codigo_SIA_ap_nt_m6 - " & cuenta_m6_nt_m6 & " - " & nombre_apert_m6_nt_m6 & " num_part: " & num_particion_m6_nt_m6 & " codigo: " & codigo_SIA_ap_nt_m6 & " particion:" & hora_res_apert_nt_m6 & " descrip: " & descripcion_apert_m6_nt_m6)
+                If registrado_ap_nt_m6 Then GoTo cierre_rs
 
             End Try
 

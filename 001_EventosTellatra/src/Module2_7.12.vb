@@ -29,6 +29,7 @@ Partial Module Module2_7
         ' The recordset is opened on dbs. It is closed at the exit label on the normal path and in
         ' the outer handler on failure.
         Dim dataset_ap_nt_m7 As ADODB.Recordset = New ADODB.Recordset
+        Dim registrado_ap_nt_m7 As Boolean = False
         ' Declared with upper bound 3, so it holds four slots. Only 0 to 2 are set to empty
         ' strings, and only those three are forwarded, as positions 11 to 13 of every notification
         ' array.
@@ -75,6 +76,7 @@ Partial Module Module2_7
                                 Else
                                     hist_dat_id(New String() {str_cta_central, str_num_part, str_codigo, "APERTURA FUERA DE HORARIO", "2", dataset_ap_nt_m7.Fields("nombre").Value.ToString & " - (" & str_area & ")", str_zona, str_part, Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", str_user_mov_id, str_id_sucscrip, Nothing})
                                 End If
+                                registrado_ap_nt_m7 = True
                                 ' In all six outcome branches, varios_apertura runs after the
                                 ' history write and before the notification thread starts.
                                 varios_apertura(str_cta_central, str_num_part, str_zona, str_part)
@@ -99,6 +101,7 @@ Partial Module Module2_7
                                 Else
                                     hist_dat_id(New String() {str_cta_central, str_num_part, str_codigo, "APERTURA PASADA DE HORARIO", str_prioridad, dataset_ap_nt_m7.Fields("nombre").Value.ToString & " - (" & str_area & ")", str_zona, str_part, Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", str_user_mov_id, str_id_sucscrip, Nothing})
                                 End If
+                                registrado_ap_nt_m7 = True
                                 varios_apertura(str_cta_central, str_num_part, str_zona, str_part)
                                 If (idioma = "English") Then
                                     thread_sms_whats = New System.Threading.Thread(AddressOf verifica_group_sms_mail_notify)
@@ -116,6 +119,7 @@ Partial Module Module2_7
                                 Else
                                     hist_dat_id(New String() {str_cta_central, str_num_part, str_codigo, str_evento, str_prioridad, dataset_ap_nt_m7.Fields("nombre").Value.ToString & " - (" & str_area & ")", str_zona, str_part, Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", str_user_mov_id, str_id_sucscrip, Nothing})
                                 End If
+                                registrado_ap_nt_m7 = True
                                 varios_apertura(str_cta_central, str_num_part, str_zona, str_part)
                                 ' No language branch is needed here, because the notification
                                 ' carries str_evento as received.
@@ -137,6 +141,7 @@ Partial Module Module2_7
                 ' event.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.7 - AperturaNT - codigo_SIA_ap_nt_m7 - " & str_cta_central & " - " & str_zona & " num_part: " & str_num_part & " codigo: " & str_codigo & " particion:" & str_part & " descrip: " & str_nom_usu)
+                If registrado_ap_nt_m7 Then GoTo salida_ap_nt_m7
             End Try
 
             ' The fallback pass is reached when no user matched, the preconditions at the lookup

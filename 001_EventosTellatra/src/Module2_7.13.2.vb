@@ -14,6 +14,7 @@ Partial Module Module2_7
         particion_apert_nt_m7 = array_apertura_m7_nt_m7_m7(8) : usr_m7_nt_m7 = array_apertura_m7_nt_m7_m7(9) : img_zn_area_m7 = array_apertura_m7_nt_m7_m7(10) : img_zn_usr_m7 = array_apertura_m7_nt_m7_m7(11) : ss_usr_m7_nt = array_apertura_m7_nt_m7_m7(12) : s_ss_usr_m7_nt = array_apertura_m7_nt_m7_m7(13) : area_m7_nt_m7 = array_apertura_m7_nt_m7_m7(14)
 
         Dim rt_apert_nt_m7_nt_m7 As New ADODB.Recordset
+        Dim registrado_ap_nt_m7 As Boolean = False
         Dim rta_misc() As String
         ' ReDim(3) gives four slots, 0 to 3. Only 0 to 2 are filled, and they are passed to the
         ' notifier as empty strings.
@@ -57,6 +58,7 @@ Partial Module Module2_7
                                     Else
                                         hist_dat_id({cuenta_m7_nt_m7, num_part_apert_nt_m7, codigo_SIA_ap_nt_m7, "APERTURA FUERA DE HORARIO", "2", (rt_apert_nt_m7_nt_m7.Fields("nombre").Value).ToString & " - (" & usr_nt_m7 & ")", zona_apert_nt_m7, particion_apert_nt_m7, Format(Now.ToUniversalTime().ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", img_zn_usr_m7, ss_usr_m7_nt, Nothing})
                                     End If
+                                    registrado_ap_nt_m7 = True
                                     ' Opening actions run after the history entry is written and
                                     ' before the notification thread starts.
                                     varios_apertura(cuenta_m7_nt_m7, num_part_apert_nt_m7, zona_apert_nt_m7, particion_apert_nt_m7)
@@ -79,6 +81,7 @@ Partial Module Module2_7
                                     Else
                                         hist_dat_id({cuenta_m7_nt_m7, num_part_apert_nt_m7, codigo_SIA_ap_nt_m7, "APERTURA PASADA DE HORARIO", descrip_apert_nt_m7, (rt_apert_nt_m7_nt_m7.Fields("nombre").Value).ToString & " - (" & usr_nt_m7 & ")", zona_apert_nt_m7, particion_apert_nt_m7, Format(Now.ToUniversalTime().ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", img_zn_usr_m7, ss_usr_m7_nt, Nothing})
                                     End If
+                                    registrado_ap_nt_m7 = True
                                     varios_apertura(cuenta_m7_nt_m7, num_part_apert_nt_m7, zona_apert_nt_m7, particion_apert_nt_m7)
 
                                     If idioma = "English" Then
@@ -97,6 +100,7 @@ Partial Module Module2_7
                                     Else
                                         hist_dat_id({cuenta_m7_nt_m7, num_part_apert_nt_m7, codigo_SIA_ap_nt_m7, m7_m7, descrip_apert_nt_m7, (rt_apert_nt_m7_nt_m7.Fields("nombre").Value).ToString & " - (" & usr_nt_m7 & ")", zona_apert_nt_m7, particion_apert_nt_m7, Format(Now.ToUniversalTime().ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", img_zn_usr_m7, ss_usr_m7_nt, Nothing})
                                     End If
+                                    registrado_ap_nt_m7 = True
                                     varios_apertura(cuenta_m7_nt_m7, num_part_apert_nt_m7, zona_apert_nt_m7, particion_apert_nt_m7)
 
                                     ' No language split here, because the event text is taken from
@@ -114,11 +118,11 @@ Partial Module Module2_7
                 End If
             Catch ex As Exception
                 ' Errors in the lookup are logged and swallowed. Control then reaches the fallback
-                ' block, which can record the event again if the failure came after the history
-                ' entry was written.
+                ' block, unless the failure came after the history entry was written.
                 Err.Clear()
                 ' The value logged after "descrip:" is zona_usr_nt_m7.
                 errors_log(ex.Message, "Servicio Eventos - Module2.7 - AperturaNT - " & "codigo_SIA_ap_nt_m7 - " & cuenta_m7_nt_m7 & " - " & zona_apert_nt_m7 & " num_part: " & num_part_apert_nt_m7 & " codigo: " & codigo_SIA_ap_nt_m7 & " particion:" & particion_apert_nt_m7 & " descrip: " & zona_usr_nt_m7)
+                If registrado_ap_nt_m7 Then GoTo fn
             End Try
             '------------------------------------------------------------------------------------------------------------------------------------------
             Try

@@ -34,6 +34,7 @@ Partial Module Module2_8
         ' Holds the users of the account and partition. The query doubles single quotes in both
         ' values, so A'1 is sent as A''1, and Convert.ToString turns Nothing into an empty string.
         Dim objrecordset As New ADODB.Recordset
+        Dim registrado_ap_nt_m8 As Boolean = False
 
         ' arr has four slots (0 to 3). Only slots 0 to 2 are set to empty strings, and they fill
         ' positions 11 to 13 of every notification array built below.
@@ -95,6 +96,7 @@ Partial Module Module2_8
                                 email_m8, sms_m8, Nothing)
 
                                     End If
+                                    registrado_ap_nt_m8 = True
 
                                     ' Every branch keeps the same order: history entry, then
                                     ' varios_apertura, then the notification thread.
@@ -143,6 +145,7 @@ Partial Module Module2_8
                                   email_m8, sms_m8, Nothing)
 
                                         End If
+                                        registrado_ap_nt_m8 = True
 
                                         varios_apertura(cuenta_mst_m8, num_part_m8, tec_acc_m8, key_tecn_m8)
 
@@ -182,6 +185,7 @@ Partial Module Module2_8
                                             Format(Now.ToUniversalTime().ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado",
                                        email_m8, sms_m8, Nothing)
                                         End If
+                                        registrado_ap_nt_m8 = True
 
                                         varios_apertura(cuenta_mst_m8, num_part_m8, tec_acc_m8, key_tecn_m8)
 
@@ -209,6 +213,7 @@ Partial Module Module2_8
                 ' failures from this stage apart from the fallback and outer ones.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.8 - AperturaNT - codigo_SIA_ap_nt_m8 - " & cuenta_mst_m8 & " - " & tec_acc_m8 & " num_part: " & num_part_m8 & " codigo: " & cod_evento_m8 & " particion:" & key_tecn_m8 & " descrip: " & descripcion_m8)
+                If registrado_ap_nt_m8 Then GoTo cerrar_rs
             End Try
 
             ' Fallback, reached when the schedule has three or more characters, verifica_evento

@@ -26,6 +26,7 @@ Partial Module Module2_8
 
         ' Closed at cierre_rs on the normal path, or in the outer Catch if it is still open.
         Dim rsaux_ap_m8_nt_m8 As Recordset = New Recordset
+        Dim registrado_ap_nt_m8 As Boolean = False
         ' Only elements 0 to 2 are read, and all three stay empty. They fill positions 11 to 13 of
         ' every notification array.
         Dim ntaux As String() = New String(3) {"", "", "", Nothing}
@@ -69,6 +70,7 @@ Partial Module Module2_8
                                 Else
                                     hist_dat_id_m8(New String(13) {cod_sia_ap_nt_m8, num_part_ap_nt_m8, codigo_ap_nt_m8, "APERTURA FUERA DE HORARIO", "2", rsaux_ap_m8_nt_m8.Fields.Item("nombre").Value.ToString() & " - (" & usuario_apert_venc_m8_ap_nt_m8 & ")", nombre_apert_venc_ap_nt_m8, cod_cliente_ap_nt_m8, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", num_variable_add_ap_nt_m8, num_variable_and_ap_nt_m8, Nothing})
                                 End If
+                                registrado_ap_nt_m8 = True
                                 ' Runs after the history record is written and before the
                                 ' notification thread starts, in every branch.
                                 varios_apertura(cod_sia_ap_nt_m8, num_part_ap_nt_m8, nombre_apert_venc_ap_nt_m8, cod_cliente_ap_nt_m8)
@@ -92,6 +94,7 @@ Partial Module Module2_8
                                 Else
                                     hist_dat_id_m8(New String(13) {cod_sia_ap_nt_m8, num_part_ap_nt_m8, codigo_ap_nt_m8, "APERTURA PASADA DE HORARIO", hora_fin_ap_nt_m8, rsaux_ap_m8_nt_m8.Fields.Item("nombre").Value.ToString() & " - (" & usuario_apert_venc_m8_ap_nt_m8 & ")", nombre_apert_venc_ap_nt_m8, cod_cliente_ap_nt_m8, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", num_variable_add_ap_nt_m8, num_variable_and_ap_nt_m8, Nothing})
                                 End If
+                                registrado_ap_nt_m8 = True
                                 varios_apertura(cod_sia_ap_nt_m8, num_part_ap_nt_m8, nombre_apert_venc_ap_nt_m8, cod_cliente_ap_nt_m8)
                                 If idioma = "English" Then
                                     thread_sms_whats = New Thread(AddressOf verifica_group_sms_mail_notify)
@@ -106,6 +109,7 @@ Partial Module Module2_8
                                 Else
                                     hist_dat_id_m8(New String(13) {cod_sia_ap_nt_m8, num_part_ap_nt_m8, codigo_ap_nt_m8, hora_ap_nt_m8, hora_fin_ap_nt_m8, rsaux_ap_m8_nt_m8.Fields.Item("nombre").Value.ToString() & " - (" & usuario_apert_venc_m8_ap_nt_m8 & ")", nombre_apert_venc_ap_nt_m8, cod_cliente_ap_nt_m8, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", num_variable_add_ap_nt_m8, num_variable_and_ap_nt_m8, Nothing})
                                 End If
+                                registrado_ap_nt_m8 = True
                                 varios_apertura(cod_sia_ap_nt_m8, num_part_ap_nt_m8, nombre_apert_venc_ap_nt_m8, cod_cliente_ap_nt_m8)
                                 ' There is no language split here because the text fields are the
                                 ' start and end hours rather than fixed labels.
@@ -124,6 +128,7 @@ Partial Module Module2_8
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.8 - AperturaNT - codigo_SIA_ap_nt_m8 - " & cod_sia_ap_nt_m8 & " - " & nombre_apert_venc_ap_nt_m8 & " num_part: " & num_part_ap_nt_m8 & " codigo: " & codigo_ap_nt_m8 & " particion:" & cod_cliente_ap_nt_m8 & " descrip: " & descrip_ap_nt_m8)
+                If registrado_ap_nt_m8 Then GoTo cierre_rs
             End Try
 
             ' Fallback for when the partition code is three or more characters long,

@@ -39,6 +39,7 @@ Partial Module Module2_9
         ' Opened by the query below and closed at fin_apertura on every normal path, or by the
         ' outer Catch after a failure.
         Dim rs As New ADODB.RecordsetClass
+        Dim registrado_ap_nt_m9 As Boolean = False
         ' Declares indexes 0 to 3, but only the first three are filled. They travel as empty
         ' strings in positions 11 to 13 of every notification array.
         Dim array_mail(3) As String
@@ -86,6 +87,7 @@ Partial Module Module2_9
                                     Else
                                         hist_dat_id(codigo_SIA_ap_nt_m9, num_part_ap_nt_m9, id_SIA_ap_nt_m9, "APERTURA FUERA DE HORARIO", "2", rs.Fields("nombre").Value.ToString & " - (" & usuario_m9 & ")", cod_protoc_p_m9, part_prob_m9, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", ident_SIA_eve_nt_m9, nombre_part_m9, Nothing)
                                     End If
+                                    registrado_ap_nt_m9 = True
                                     ' Runs after the history row is written and before the
                                     ' notification thread starts.
                                     varios_apertura(codigo_SIA_ap_nt_m9, num_part_ap_nt_m9, cod_protoc_p_m9, part_prob_m9)
@@ -113,6 +115,7 @@ Partial Module Module2_9
                                     Else
                                         hist_dat_id(codigo_SIA_ap_nt_m9, num_part_ap_nt_m9, id_SIA_ap_nt_m9, "APERTURA PASADA DE HORARIO", eve_nt_ren_m9, rs.Fields("nombre").Value.ToString & " - (" & usuario_m9 & ")", cod_protoc_p_m9, part_prob_m9, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", ident_SIA_eve_nt_m9, nombre_part_m9, Nothing)
                                     End If
+                                    registrado_ap_nt_m9 = True
                                     varios_apertura(codigo_SIA_ap_nt_m9, num_part_ap_nt_m9, cod_protoc_p_m9, part_prob_m9)
                                     If idioma = "English" Then
                                         thread_sms_whats = New Thread(AddressOf verifica_group_sms_mail_notify)
@@ -132,6 +135,7 @@ Partial Module Module2_9
                                     Else
                                         hist_dat_id(codigo_SIA_ap_nt_m9, num_part_ap_nt_m9, id_SIA_ap_nt_m9, id_SIA_eve_nt_m9, eve_nt_ren_m9, rs.Fields("nombre").Value.ToString & " - (" & usuario_m9 & ")", cod_protoc_p_m9, part_prob_m9, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", ident_SIA_eve_nt_m9, nombre_part_m9, Nothing)
                                     End If
+                                    registrado_ap_nt_m9 = True
                                     varios_apertura(codigo_SIA_ap_nt_m9, num_part_ap_nt_m9, cod_protoc_p_m9, part_prob_m9)
                                     ' No fixed label goes into this array, so one thread start
                                     ' serves both languages.
@@ -156,6 +160,7 @@ Partial Module Module2_9
                 ' description-based block below.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.9 - AperturaNT - codigo_SIA_ap_nt_m9 - " & codigo_SIA_ap_nt_m9 & " - " & cod_protoc_p_m9 & " num_part: " & num_part_ap_nt_m9 & " codigo: " & id_SIA_ap_nt_m9 & " particion:" & part_prob_m9 & " descrip: " & descrip_m9)
+                If registrado_ap_nt_m9 Then GoTo fin_apertura
 
             End Try
             ' Reached in four cases: the lookup was skipped, verifica_evento refused the event, no

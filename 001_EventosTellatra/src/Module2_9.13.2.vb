@@ -21,6 +21,7 @@ Partial Module Module2_9
         Dim num_ofi As Object = array_apertura_m9_nt_m9_m9(13)
         Dim usr_new As Object = array_apertura_m9_nt_m9_m9(14)
         Dim ADO_usr_assc As New ADODB.Recordset
+        Dim registrado_ap_nt_m9 As Boolean = False
         Dim cmd_usr_assc As New ADODB.Command
         ' usr_whats(3) creates four elements. Only 0 to 2 are set and forwarded as empty strings.
         Dim usr_whats(3) As String
@@ -60,6 +61,7 @@ Partial Module Module2_9
                                 Else
                                     Call hist_dat_id(New String() {cuenta, no_part, id_sia, "APERTURA FUERA DE HORARIO", "2", (ADO_usr_assc("nombre").Value.ToString & " - (" & place_user) & ")", user, part, Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss"), Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", cross, data, Nothing})
                                 End If
+                                registrado_ap_nt_m9 = True
                                 ' The history record is written before varios_apertura runs and
                                 ' before the notification thread starts. Only the sending runs off
                                 ' this thread.
@@ -85,6 +87,7 @@ Partial Module Module2_9
                                 Else
                                     Call hist_dat_id(New String() {cuenta, no_part, id_sia, "APERTURA PASADA DE HORARIO", invalid, (ADO_usr_assc("nombre").Value.ToString & " - (" & place_user) & ")", user, part, Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss"), Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", cross, data, Nothing})
                                 End If
+                                registrado_ap_nt_m9 = True
                                 Call varios_apertura(cuenta, no_part, user, part)
                                 If idioma = "English" Then
                                     Dim sms_datos As String() = {cuenta, user, part, "OPENING HOURS LAST", invalid, id_sia, (ADO_usr_assc("nombre").Value.ToString & " - (" & place_user) & ")", no_part, place_user, "", "", usr_whats(0), usr_whats(1), usr_whats(2), Nothing}
@@ -105,6 +108,7 @@ Partial Module Module2_9
                                 Else
                                     Call hist_dat_id(New String() {cuenta, no_part, id_sia, cod_ev, invalid, (ADO_usr_assc("nombre").Value.ToString & " - (" & place_user) & ")", user, part, Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss"), Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", cross, data, Nothing})
                                 End If
+                                registrado_ap_nt_m9 = True
                                 Call varios_apertura(cuenta, no_part, user, part)
                                 Dim sms_datos As String() = {cuenta, user, part, cod_ev, invalid, id_sia, (ADO_usr_assc("nombre").Value.ToString & " - (" & place_user) & ")", no_part, place_user, "", "", usr_whats(0), usr_whats(1), usr_whats(2), Nothing}
                                 thread_sms_whats = New Threading.Thread(AddressOf verifica_group_sms_mail_notify)
@@ -121,6 +125,7 @@ Partial Module Module2_9
             Catch ex As Exception
                 Err.Clear()
                 Call errors_log(ex.Message, "Servicio Eventos - Module2.9 - AperturaNT - codigo_SIA_ap_nt_m9 - " & cuenta & " - " & user & " num_part: " & no_part & " codigo: " & id_sia & " particion:" & part & " descrip: " & descrip)
+                If registrado_ap_nt_m9 Then GoTo salir_end2
             End Try
             ' Fallback path. It runs when no user matched, when the search was skipped, or when
             ' the search threw. It uses descrip in place of the user's name.

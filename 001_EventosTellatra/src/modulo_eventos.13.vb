@@ -21,6 +21,7 @@ Partial Public Class modulo_eventos
         Dim mini_ap_nt_m2 As Object = array_apertura_m2_nt_m2_m2(14)
         '
         Dim rsm As New ADODB.Recordset
+        Dim registrado_ap_nt_m2 As Boolean = False
         ' Only slots 0 to 2 are sent, as the three trailing dispatch fields, and here they stay
         ' empty.
         Dim datos_eve(3) As String
@@ -67,6 +68,7 @@ Partial Public Class modulo_eventos
                                     Dim nombre_evento As String() = {cuenta_mst, num_part, codigo_SIA_ap_nt_m2, "APERTURA FUERA DE HORARIO", "2", rsm.Fields("nombre").Value.ToString() & " - (" & zona_ap_nt_m2 & ")", ip_receptora_ap_nt_m2, particion_ap_nt_m2, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", nombre_rec_nt_m2, status_rec_nt_m2, Nothing}
                                     hist_dat_id(nombre_evento)
                                 End If
+                                registrado_ap_nt_m2 = True
                                 ' varios_apertura runs after the history row is written and before
                                 ' notification starts, in every branch.
                                 varios_apertura(cuenta_mst, num_part, ip_receptora_ap_nt_m2, particion_ap_nt_m2)
@@ -97,6 +99,7 @@ Partial Public Class modulo_eventos
                                     Dim nombre_evento As String() = {cuenta_mst, num_part, codigo_SIA_ap_nt_m2, "APERTURA PASADA DE HORARIO", prioridad_ap_nt_m2, rsm.Fields("nombre").Value.ToString() & " - (" & zona_ap_nt_m2 & ")", ip_receptora_ap_nt_m2, particion_ap_nt_m2, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", nombre_rec_nt_m2, status_rec_nt_m2, Nothing}
                                     hist_dat_id(nombre_evento)
                                 End If
+                                registrado_ap_nt_m2 = True
                                 varios_apertura(cuenta_mst, num_part, ip_receptora_ap_nt_m2, particion_ap_nt_m2)
                                 If idioma = "English" Then
                                     Dim datos_dispa_en As String() = {cuenta_mst, ip_receptora_ap_nt_m2, particion_ap_nt_m2, "OPENING HOURS LAST", prioridad_ap_nt_m2, codigo_SIA_ap_nt_m2, rsm.Fields("nombre").Value.ToString() & " - (" & zona_ap_nt_m2 & ")", num_part, zona_ap_nt_m2, "", "", datos_eve(0), datos_eve(1), datos_eve(2), Nothing}
@@ -115,6 +118,7 @@ Partial Public Class modulo_eventos
                                     Dim nombre_evento As String() = {cuenta_mst, num_part, codigo_SIA_ap_nt_m2, descrip_SIA_ap_nt_m2, prioridad_ap_nt_m2, rsm.Fields("nombre").Value.ToString() & " - (" & zona_ap_nt_m2 & ")", ip_receptora_ap_nt_m2, particion_ap_nt_m2, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", nombre_rec_nt_m2, status_rec_nt_m2, Nothing}
                                     hist_dat_id(nombre_evento)
                                 End If
+                                registrado_ap_nt_m2 = True
                                 varios_apertura(cuenta_mst, num_part, ip_receptora_ap_nt_m2, particion_ap_nt_m2)
                                 ' In the normal case the event's own SIA description is used for
                                 ' both languages, so no English variant is needed here.
@@ -135,11 +139,12 @@ Partial Public Class modulo_eventos
                 If rsm Is Nothing = False Then If rsm.State > 0 Then rsm.Close()
             Catch ex As Exception
                 Err.Clear()
-                ' After logging, execution continues into the fallback block. An error during the
-                ' user lookup therefore still records and notifies the event, using the panel
-                ' description.
+                ' After logging, execution continues into the fallback block unless the user's
+                ' history row was already written. An error during the user lookup therefore still
+                ' records and notifies the event, using the panel description.
                 errors_log(ex.Message, "Servicio Eventos - Module2.2 - AperturaNT - codigo_SIA_ap_nt_m2 - " & cuenta_mst & " - " & ip_receptora_ap_nt_m2 & " num_part: " & num_part & " codigo: " & codigo_SIA_ap_nt_m2 & " particion:" & particion_ap_nt_m2 & " descrip: " & descrip_ap_nt_m2)
                 If rsm Is Nothing = False Then If rsm.State > 0 Then rsm.Close()
+                If registrado_ap_nt_m2 Then GoTo fin_apertura
             Finally
                 rsm = Nothing
             End Try
