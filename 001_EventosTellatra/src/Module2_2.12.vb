@@ -52,7 +52,7 @@ Partial Module Module2_2
                     ' A failed update is logged but does not stop the history entry or the
                     ' notification that follow.
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.2 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.2 - autotest_CID update" & ex.Message)
                     Call errors_log(ex.Message, "Servicio Eventos - Module2.2 - autotest_CID update - " & cuenta_mst & " - " & part & " num_part: " & num_part & " codigo: " & codigo & " particion:" & descrip & " descrip: " & nom_abr)
                 End Try
             Else
@@ -66,7 +66,7 @@ Partial Module Module2_2
                                     texto_sql(cuenta_mst) & "','" & texto_sql(num_part) & "')")
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.2 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.2 - autotest_CID update" & ex.Message)
                     Call errors_log(ex.Message, "Servicio Eventos - Module2.2 - autotest_CID insert - " & cuenta_mst & " - " & part & " num_part: " & num_part & " codigo: " & codigo & " particion:" & descrip & " descrip: " & nom_abr)
                 End Try
 
@@ -129,7 +129,7 @@ Partial Module Module2_2
                 If rs_test.State > 0 Then rs_test.Close()
                 rs_test = Nothing
             End If
-            eventlog_control.WriteEntry("error :Module2.2 - autotest_CID " & Err.Description)
+            eventlog_control.WriteEntry("error :Module2.2 - autotest_CID " & ex.Message)
             Call errors_log(ex.Message, "Servicio Eventos - Module2.2 - autotest_CID - " & cuenta_mst & " - " & part & " num_part: " & num_part & " codigo: " & codigo & " particion:" & descrip & " descrip: " & nom_abr)
         End Try
 

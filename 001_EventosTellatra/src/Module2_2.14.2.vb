@@ -41,7 +41,7 @@ Partial Module Module2_2
                     cmd_autotest("update autotest set temp1 = '0', hor_ini = '" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "', fecha = '" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "' where cuenta_mst = ? and num_part = ?", cod_ev, cta).Execute()
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.2 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.2 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - autotest_CID update - " & cod_ev & " - " & particion & " num_part: " & cta & " codigo: " & cta_mst & " particion:" & zona & " descrip: " & dvr_cam)
                 End Try
             Else
@@ -49,7 +49,7 @@ Partial Module Module2_2
                     cmd_autotest("insert into autotest (temp1,hor_ini,fecha,cuenta_mst,num_part)values('0','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "',?,?)", cod_ev, cta).Execute()
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.2 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.2 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - autotest_CID insert - " & cod_ev & " - " & particion & " num_part: " & cta & " codigo: " & cta_mst & " particion:" & zona & " descrip: " & dvr_cam)
                 End Try
 
@@ -101,7 +101,7 @@ Partial Module Module2_2
                 If rd_m2_2.State > 0 Then rd_m2_2.Close()
                 rd_m2_2 = Nothing
             End If
-            eventlog_control.WriteEntry("error :Module2.2 - autotest_CID " & Err.Description)
+            eventlog_control.WriteEntry("error :Module2.2 - autotest_CID " & ex.Message)
             errors_log(ex.Message, "Servicio Eventos - Module2.2 - autotest_CID - " & cod_ev & " - " & particion & " num_part: " & cta & " codigo: " & cta_mst & " particion:" & zona & " descrip: " & dvr_cam)
         End Try
 

@@ -46,7 +46,7 @@ Partial Module Module2_3
                     ' An update failure is logged and swallowed, so history, timer cleanup and
                     ' notifications still run.
                     ERR.Clear()
-                    eventlog_control.WriteEntry("error :Module2.3 - autotest_CID update" & ERR.Description)
+                    eventlog_control.WriteEntry("error :Module2.3 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - autotest_CID update - " & cuenta_mst & " - " & sector & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & eve_des)
                 End Try
 
@@ -57,7 +57,7 @@ Partial Module Module2_3
                     dbs.Execute("insert into autotest (temp1,hor_ini,fecha,cuenta_mst,num_part)values('0','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & cuenta_sql & "','" & num_part_sql & "')")
                 Catch ex As Exception
                     ERR.Clear()
-                    eventlog_control.WriteEntry("error :Module2.3 - autotest_CID update" & ERR.Description)
+                    eventlog_control.WriteEntry("error :Module2.3 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - autotest_CID insert - " & cuenta_mst & " - " & sector & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & eve_des)
                 End Try
 
@@ -115,7 +115,7 @@ Partial Module Module2_3
                 End If
                 rs = Nothing
             End If
-            eventlog_control.WriteEntry("error :Module2.3 - autotest_CID " & ERR.Description)
+            eventlog_control.WriteEntry("error :Module2.3 - autotest_CID " & ex.Message)
             errors_log(ex.Message, "Servicio Eventos - Module2.3 - autotest_CID - " & cuenta_mst & " - " & sector & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & eve_des)
 
         End Try

@@ -58,7 +58,7 @@ Partial Module Module2_3
                     dbs.Execute("update autotest set temp1 = '0', hor_ini = '" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "', fecha = '" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "' where cuenta_mst = '" & Convert.ToString(cuentamst).Replace("'", "''") & "' and num_part = '" & Convert.ToString(numpart).Replace("'", "''") & "'")
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.3 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.3 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - autotest_CID update - " & cuentamst & " - " & id_gest_al & " num_part: " & numpart & " codigo: " & codigo & " particion:" & particion & " descrip: " & id_alarm_)
                 End Try
             Else
@@ -66,7 +66,7 @@ Partial Module Module2_3
                     dbs.Execute("insert into autotest (temp1,hor_ini,fecha,cuenta_mst,num_part)values('0','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Convert.ToString(cuentamst).Replace("'", "''") & "','" & Convert.ToString(numpart).Replace("'", "''") & "')")
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.3 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.3 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - autotest_CID insert - " & cuentamst & " - " & id_gest_al & " num_part: " & numpart & " codigo: " & codigo & " particion:" & particion & " descrip: " & id_alarm_)
                 End Try
             End If
@@ -101,7 +101,7 @@ Partial Module Module2_3
                 End If
                 rs = Nothing
             End If
-            eventlog_control.WriteEntry("error :Module2.3 - autotest_CID " & Err.Description)
+            eventlog_control.WriteEntry("error :Module2.3 - autotest_CID " & ex.Message)
             errors_log(ex.Message, "Servicio Eventos - Module2.3 - autotest_CID - " & cuentamst & " - " & id_gest_al & " num_part: " & numpart & " codigo: " & codigo & " particion:" & particion & " descrip: " & id_alarm_)
         End Try
     End Sub

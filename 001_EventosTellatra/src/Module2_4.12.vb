@@ -42,7 +42,7 @@ Partial Module Module2_4
                     ' A failed update is logged and swallowed, so the history entry, the
                     ' pending-item removal and the notices still run.
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.4 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.4 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.4 - autotest_CID update - " & cuenta_mst & " - " & nombre_usuario & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
                 End Try
             Else
@@ -52,7 +52,7 @@ Partial Module Module2_4
                     dbs.Execute("insert into autotest (temp1,hor_ini,fecha,cuenta_mst,num_part)values('0','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Replace(cuenta_mst & "", "'", "''") & "','" & Replace(num_part & "", "'", "''") & "')")
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.4 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.4 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.4 - autotest_CID insert - " & cuenta_mst & " - " & nombre_usuario & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
                 End Try
             End If
@@ -111,7 +111,7 @@ Partial Module Module2_4
             End If
             ' Failures are only logged, with the account and event details. Nothing is rethrown,
             ' so the caller is never told that the test handling failed.
-            eventlog_control.WriteEntry("error :Module2.4 - autotest_CID " & Err.Description)
+            eventlog_control.WriteEntry("error :Module2.4 - autotest_CID " & ex.Message)
             errors_log(ex.Message, "Servicio Eventos - Module2.4 - autotest_CID - " & cuenta_mst & " - " & nombre_usuario & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
         End Try
 

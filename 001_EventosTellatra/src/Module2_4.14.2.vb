@@ -38,7 +38,7 @@ Partial Module Module2_4
                     dbs.Execute("insert into autotest (temp1,hor_ini,fecha,cuenta_mst,num_part)values('0','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Replace(cod_prev & "", "'", "''") & "','" & Replace(num_part & "", "'", "''") & "')")
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.4 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.4 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.4 - autotest_CID insert - " & cod_prev & " - " & zona & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip_evento)
                 End Try
 
@@ -47,7 +47,7 @@ Partial Module Module2_4
                     dbs.Execute("update autotest set temp1 = '0', hor_ini = '" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "', fecha = '" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "' where cuenta_mst = '" & Replace(cod_prev & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'")
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.4 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.4 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.4 - autotest_CID update - " & cod_prev & " - " & zona & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip_evento)
                 End Try
 
@@ -103,7 +103,7 @@ Partial Module Module2_4
                 End If
                 rs = Nothing
             End If
-            eventlog_control.WriteEntry("error :Module2.4 - autotest_CID " & Err.Description)
+            eventlog_control.WriteEntry("error :Module2.4 - autotest_CID " & ex.Message)
             errors_log(ex.Message, "Servicio Eventos - Module2.4 - autotest_CID - " & cod_prev & " - " & zona & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip_evento)
         End Try
     End Sub

@@ -46,7 +46,7 @@ Partial Module Module2_5
                     dbs.Execute("update autotest set temp1 = '0', hor_ini = '" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "', fecha = '" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "' where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'")
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.5 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.5 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.5 - autotest_CID update - " & cuenta & " - " & zona & " num_part: " & num_part & " codigo: " & codigo & " particion:" & part & " descrip: " & descrip)
                 End Try
             Else
@@ -56,7 +56,7 @@ Partial Module Module2_5
                     dbs.Execute("insert into autotest (temp1,hor_ini,fecha,cuenta_mst,num_part)values('0','" + Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") + "','" + Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") + "','" & cuenta_sql & "','" & num_part_sql & "')")
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.5 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.5 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.5 - autotest_CID insert - " & cuenta & " - " & zona & " num_part: " & num_part & " codigo: " & codigo & " particion:" & part & " descrip: " & descrip)
                 End Try
             End If
@@ -101,7 +101,7 @@ Partial Module Module2_5
                 tabla_cierre = Nothing
             End If
 
-            eventlog_control.WriteEntry("error :Module2.5 - autotest_CID " & Err.Description)
+            eventlog_control.WriteEntry("error :Module2.5 - autotest_CID " & ex.Message)
             errors_log(ex.Message, "Servicio Eventos - Module2.5 - autotest_CID - " & cuenta & " - " & zona & " num_part: " & num_part & " codigo: " & codigo & " particion:" & part & " descrip: " & descrip)
         End Try
     End Sub

@@ -55,7 +55,7 @@ Partial Module Module2_5
                     comando_autotest("update autotest set temp1 = '0', hor_ini = '" + Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") + "', fecha = '" + Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") + "' where cuenta_mst = ? and num_part = ?", cuenta_mst, num_part).Execute()
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.5 - autotest_CID update" + Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.5 - autotest_CID update" + ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.5 - autotest_CID update - " & cuenta_mst & " - " & usuario & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip_cid)
                 End Try
             Else
@@ -64,7 +64,7 @@ Partial Module Module2_5
                     comando_autotest("insert into autotest (temp1,hor_ini,fecha,cuenta_mst,num_part)values('0','" + Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") + "','" + Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") + "',?,?)", cuenta_mst, num_part).Execute()
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.5 - autotest_CID update" + Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.5 - autotest_CID update" + ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.5 - autotest_CID insert - " & cuenta_mst & " - " & usuario & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip_cid)
                 End Try
             End If
@@ -116,7 +116,7 @@ Partial Module Module2_5
                 rs = Nothing
             End If
 
-            eventlog_control.WriteEntry("error :Module2.5 - autotest_CID " + Err.Description)
+            eventlog_control.WriteEntry("error :Module2.5 - autotest_CID " + ex.Message)
             errors_log(ex.Message, "Servicio Eventos - Module2.5 - autotest_CID - " & cuenta_mst & " - " & usuario & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip_cid)
         End Try
 

@@ -36,7 +36,7 @@ Partial Module Module2_6
                     comando_autotest("update autotest set temp1 = '0', hor_ini = ?, fecha = ? where cuenta_mst = ? and num_part = ?", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), cuentamst, num_part).Execute()
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.6 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.6 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.6 - autotest_CID update - " & cuentamst & " - " & cliente & " num_part: " & num_part & " codigo: " & codigo & " particion:" & key & " descrip: " & descrip)
                 End Try
             Else 'para agregar al autotest
@@ -48,7 +48,7 @@ Partial Module Module2_6
                                 cuentamst, num_part).Execute()
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.6 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.6 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.6 - autotest_CID insert - " & cuentamst & " - " & cliente & " num_part: " & num_part & " codigo: " & codigo & " particion:" & key & " descrip: " & descrip)
                 End Try
             End If
@@ -103,7 +103,7 @@ Partial Module Module2_6
                 If grupo_sms.State > 0 Then grupo_sms.Close()
                 grupo_sms = Nothing
             End If
-            eventlog_control.WriteEntry("error :Module2.6 - autotest_CID " & Err.Description)
+            eventlog_control.WriteEntry("error :Module2.6 - autotest_CID " & ex.Message)
             errors_log(ex.Message, "Servicio Eventos - Module2.6 - autotest_CID - " & cuentamst & " - " & cliente & " num_part: " & num_part & " codigo: " & codigo & " particion:" & key & " descrip: " & descrip)
 
         End Try

@@ -65,7 +65,7 @@ Partial Module Module2_6
                 Catch ex As Exception
 
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.6 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.6 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.6 - autotest_CID update - " & mon & " - " & sentido & " num_part: " & np & " codigo: " & codigo & " particion:" & par & " descrip: " & dx)
 
                 End Try
@@ -79,7 +79,7 @@ Partial Module Module2_6
                 Catch ex As Exception
 
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.6 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.6 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.6 - autotest_CID insert - " & mon & " - " & sentido & " num_part: " & np & " codigo: " & codigo & " particion:" & par & " descrip: " & dx)
 
                 End Try
@@ -127,7 +127,7 @@ Partial Module Module2_6
                 rs4_at = Nothing
             End If
 
-            eventlog_control.WriteEntry("error :Module2.6 - autotest_CID " & Err.Description)
+            eventlog_control.WriteEntry("error :Module2.6 - autotest_CID " & ex.Message)
             errors_log(ex.Message, "Servicio Eventos - Module2.6 - autotest_CID - " & mon & " - " & sentido & " num_part: " & np & " codigo: " & codigo & " particion:" & par & " descrip: " & dx)
 
         End Try

@@ -54,7 +54,7 @@ Partial Module Module2_7
                     cmd_upd.Execute()
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.7 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.7 - autotest_CID update" & ex.Message)
                     Call errors_log(ex.Message, "Servicio Eventos - Module2.7 - autotest_CID update - " & cuenta_mst & " - " & zona & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
                 End Try
             Else
@@ -69,7 +69,7 @@ Partial Module Module2_7
                     cmd_ins.Execute()
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.7 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.7 - autotest_CID update" & ex.Message)
                     Call errors_log(ex.Message, "Servicio Eventos - Module2.7 - autotest_CID insert - " & cuenta_mst & " - " & zona & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
                 End Try
             End If
@@ -127,7 +127,7 @@ Partial Module Module2_7
                 If rst_auto.State > 0 Then rst_auto.Close()
                 rst_auto = Nothing
             End If
-            eventlog_control.WriteEntry("error :Module2.7 - autotest_CID " & Err.Description)
+            eventlog_control.WriteEntry("error :Module2.7 - autotest_CID " & ex.Message)
             Call errors_log(ex.Message, "Servicio Eventos - Module2.7 - autotest_CID - " & cuenta_mst & " - " & zona & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
         End Try
 

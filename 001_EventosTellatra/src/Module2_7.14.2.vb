@@ -33,7 +33,7 @@ Partial Module Module2_7
                     dbs.Execute("update autotest set temp1 = '0', hor_ini = '" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "', fecha = '" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "' where cuenta_mst = '" & numcta_sql & "' and num_part = '" & num_part_sql & "'")
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.7 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.7 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.7 - autotest_CID update - " & numcta_m7 & " - " & descrip & " num_part: " & num_part_m7 & " codigo: " & cid_m7 & " particion:" & part_m7 & " descrip: " & chk_part1)
                 End Try
             Else
@@ -41,7 +41,7 @@ Partial Module Module2_7
                     dbs.Execute("insert into autotest (temp1,hor_ini,fecha,cuenta_mst,num_part)values('0','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & numcta_sql & "','" & num_part_sql & "')")
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.7 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.7 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.7 - autotest_CID insert - " & numcta_m7 & " - " & descrip & " num_part: " & num_part_m7 & " codigo: " & cid_m7 & " particion:" & part_m7 & " descrip: " & chk_part1)
                 End Try
 
@@ -81,7 +81,7 @@ Partial Module Module2_7
                 End If
                 rs_autotest = Nothing
             End If
-            eventlog_control.WriteEntry("error :Module2.7 - autotest_CID " & Err.Description)
+            eventlog_control.WriteEntry("error :Module2.7 - autotest_CID " & ex.Message)
             errors_log(ex.Message, "Servicio Eventos - Module2.7 - autotest_CID - " & numcta_m7 & " - " & descrip & " num_part: " & num_part_m7 & " codigo: " & cid_m7 & " particion:" & part_m7 & " descrip: " & chk_part1)
 
         End Try

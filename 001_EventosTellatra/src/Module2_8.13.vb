@@ -34,7 +34,7 @@ Partial Module Module2_8
                     dbs.Execute("update autotest set temp1 = '0', hor_ini = '" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "', fecha = '" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "' where cuenta_mst = '" & Replace(cuenta_mst & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'")
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.8 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.8 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - autotest_CID update - " & cuenta_mst & " - " & particion & " num_part: " & num_part & " codigo: " & codigo & " particion:" & abonado & " descrip: " & descrip)
                 End Try
             Else
@@ -45,7 +45,7 @@ Partial Module Module2_8
                     dbs.Execute("insert into autotest (temp1,hor_ini,fecha,cuenta_mst,num_part)values('0','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Replace(cuenta_mst & "", "'", "''") & "','" & Replace(num_part & "", "'", "''") & "')")
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.8 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.8 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - autotest_CID insert - " & cuenta_mst & " - " & particion & " num_part: " & num_part & " codigo: " & codigo & " particion:" & abonado & " descrip: " & descrip)
                 End Try
             End If
@@ -99,7 +99,7 @@ Partial Module Module2_8
                 End If
                 rs_grupo_msj = Nothing
             End If
-            eventlog_control.WriteEntry("error :Module2.8 - autotest_CID " & Err.Description)
+            eventlog_control.WriteEntry("error :Module2.8 - autotest_CID " & ex.Message)
             errors_log(ex.Message, "Servicio Eventos - Module2.8 - autotest_CID - " & cuenta_mst & " - " & particion & " num_part: " & num_part & " codigo: " & codigo & " particion:" & abonado & " descrip: " & descrip)
         End Try
     End Sub

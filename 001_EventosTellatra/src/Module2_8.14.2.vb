@@ -53,7 +53,7 @@ Partial Module Module2_8
                     dbs.Execute("update autotest set temp1 = '0', hor_ini = '" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "', fecha = '" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "' where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & part_sql & "'")
                 Catch errk As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.8 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.8 - autotest_CID update" & errk.Message)
                     errors_log(errk.Message, "Servicio Eventos - Module2.8 - autotest_CID update - " & cuenta_mst & " - " & id_central & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & evento)
                 End Try
 
@@ -62,7 +62,7 @@ Partial Module Module2_8
                     dbs.Execute("insert into autotest (temp1,hor_ini,fecha,cuenta_mst,num_part)values('0','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & cuenta_sql & "','" & part_sql & "')")
                 Catch errk As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.8 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.8 - autotest_CID update" & errk.Message)
                     errors_log(errk.Message, "Servicio Eventos - Module2.8 - autotest_CID insert - " & cuenta_mst & " - " & id_central & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & evento)
                 End Try
             End If
@@ -105,7 +105,7 @@ Partial Module Module2_8
                 If rs8.State > 0 Then rs8.Close()
                 rs8 = Nothing
             End If
-            eventlog_control.WriteEntry("error :Module2.8 - autotest_CID " & Err.Description)
+            eventlog_control.WriteEntry("error :Module2.8 - autotest_CID " & errk.Message)
             errors_log(errk.Message, "Servicio Eventos - Module2.8 - autotest_CID - " & cuenta_mst & " - " & id_central & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & evento)
         End Try
     End Sub

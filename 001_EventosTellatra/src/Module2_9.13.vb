@@ -58,7 +58,7 @@ Partial Module Module2_9
                     autotest_command("update autotest set temp1 = '0', hor_ini = '" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "', fecha = '" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "' where cuenta_mst = ? and num_part = ?", codigo, num_part).Execute()
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.9 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.9 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.9 - autotest_CID update - " & codigo & " - " & ln2 & " num_part: " & num_part & " codigo: " & cod_event & " particion:" & ln3 & " descrip: " & ln1)
                 End Try
             Else
@@ -68,7 +68,7 @@ Partial Module Module2_9
                     autotest_command("insert into autotest (temp1,hor_ini,fecha,cuenta_mst,num_part)values('0','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "',?,?)", codigo, num_part).Execute()
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.9 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.9 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.9 - autotest_CID insert - " & codigo & " - " & ln2 & " num_part: " & num_part & " codigo: " & cod_event & " particion:" & ln3 & " descrip: " & ln1)
                 End Try
             End If
@@ -108,7 +108,7 @@ Partial Module Module2_9
                 End If
                 rs00 = Nothing
             End If
-            eventlog_control.WriteEntry("error :Module2.9 - autotest_CID " & Err.Description)
+            eventlog_control.WriteEntry("error :Module2.9 - autotest_CID " & ex.Message)
             errors_log(ex.Message, "Servicio Eventos - Module2.9 - autotest_CID - " & codigo & " - " & ln2 & " num_part: " & num_part & " codigo: " & cod_event & " particion:" & ln3 & " descrip: " & ln1)
         End Try
     End Sub

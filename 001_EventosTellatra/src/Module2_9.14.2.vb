@@ -42,7 +42,7 @@ Partial Module Module2_9
                     dbs.Execute("update autotest set temp1 = '0', hor_ini = '" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "', fecha = '" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "' where cuenta_mst = '" & autotest_sql_text(account_CID) & "' and num_part = '" & autotest_sql_text(part_CID) & "'")
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.9 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.9 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.9 - autotest_CID update - " & account_CID & " - " & zone_CID & " num_part: " & part_CID & " codigo: " & code_CID & " particion:" & user_type_CID & " descrip: " & qualifier_CID)
                 End Try
             Else
@@ -50,7 +50,7 @@ Partial Module Module2_9
                     dbs.Execute("insert into autotest (temp1,hor_ini,fecha,cuenta_mst,num_part)values('0','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & autotest_sql_text(account_CID) & "','" & autotest_sql_text(part_CID) & "')")
                 Catch ex As Exception
                     Err.Clear()
-                    eventlog_control.WriteEntry("error :Module2.9 - autotest_CID update" & Err.Description)
+                    eventlog_control.WriteEntry("error :Module2.9 - autotest_CID update" & ex.Message)
                     errors_log(ex.Message, "Servicio Eventos - Module2.9 - autotest_CID insert - " & account_CID & " - " & zone_CID & " num_part: " & part_CID & " codigo: " & code_CID & " particion:" & user_type_CID & " descrip: " & qualifier_CID)
                 End Try
             End If
@@ -83,7 +83,7 @@ Partial Module Module2_9
                 If recordset_CID.State > 0 Then recordset_CID.Close()
                 recordset_CID = Nothing
             End If
-            eventlog_control.WriteEntry("error :Module2.9 - autotest_CID " & Err.Description)
+            eventlog_control.WriteEntry("error :Module2.9 - autotest_CID " & ex.Message)
             errors_log(ex.Message, "Servicio Eventos - Module2.9 - autotest_CID - " & account_CID & " - " & zone_CID & " num_part: " & part_CID & " codigo: " & code_CID & " particion:" & user_type_CID & " descrip: " & qualifier_CID)
         End Try
     End Sub
