@@ -122,7 +122,7 @@ Partial Module Module2_2
                     End If
 
                 Catch ex As Exception
-                    Err.Clear()
+                    Throw
                 Finally
                     If Not RecordSet Is Nothing Then
                         If RecordSet.State > 0 Then
@@ -160,8 +160,8 @@ Partial Module Module2_2
                 thread_app_ext.Start(array_send_url)
             Catch ex As Exception
                 Err.Clear()
-                ' A failure while preparing or starting the forwarding goes only to the Windows
-                ' event log. The event is already queued at this point.
+                ' A failure while reading the id, preparing or starting the forwarding goes only
+                ' to the Windows event log. The event is already queued at this point.
                 eventlog_control.WriteEntry("Sacar ultimo ID - temp_dat_id_m2 " & codigo_tmp1 _
                                             & " - " & ex.Message)
             End Try
@@ -197,7 +197,7 @@ Partial Module Module2_2
         Dim procedimiento_m2 As String = CStr(array_datos_m2(12))
         Dim receptor_m2 As String = CStr(array_datos_m2(13))
         Dim linea_m2 As String = CStr(array_datos_m2(14))
-        ' Slot 15 holds the text of the inserted id, "0" when the id could not be read. It is
+        ' Slot 15 holds the text of the inserted id, "0" when the query returned no row. It is
         ' converted to Double and later posted back as text in the indice field.
         Dim ultimoID_m2 As Double = CDbl(array_datos_m2(15))
 
@@ -278,6 +278,7 @@ Partial Module Module2_2
                         temp2_app_ext = Nothing
                     Catch ex As Exception
                         Err.Clear()
+                        If temp2_app_ext IsNot Nothing AndAlso temp2_app_ext.State > 0 Then temp2_app_ext.Close()
                         ' Failures here (notification aside, HTTP or address lookup) are written
                         ' to both the event log and errors_log, tagged _m2.
                         eventlog_control.WriteEntry("Servicio Eventos - Reenvio App Ext _m2")

@@ -128,7 +128,7 @@ Partial Module Module2_2
                         lastid_mon2 = Convert.ToInt64(rs_last_id_mon2.Fields("UltimoID").Value)
                     End If
                 Catch ex As Exception
-                    Err.Clear()
+                    Throw
                 Finally
                     If rs_last_id_mon2 IsNot Nothing Then
                         If rs_last_id_mon2.State > 0 Then
@@ -223,6 +223,7 @@ Partial Module Module2_2
                     ' The ServicePointManager settings below are process-wide and apply to every
                     ' later HTTP request in the service. Setting Tls12 replaces the allowed
                     ' protocols rather than adding to them.
+                    Dim rs_app_ext_web_m2 As New Recordset
                     Try
                         '===============================================================
                         System.Net.ServicePointManager.Expect100Continue = True
@@ -245,10 +246,8 @@ Partial Module Module2_2
                         values.Add("procedimiento", procedimiento_m2)
                         values.Add("receptor", receptor_m2)
                         values.Add("linea", linea_m2)
-                        ' last_id_m2 is sent as text, for example 0 when the id lookup failed.
+                        ' last_id_m2 is sent as text, for example 0 when the id lookup found no row.
                         values.Add("indice", last_id_m2)
-
-                        Dim rs_app_ext_web_m2 As New Recordset
 
                         rs_app_ext_web_m2.Open("select * from app_ext_web", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                         ' Only the first app_ext_web row is used. Posting needs a non-empty
@@ -264,6 +263,7 @@ Partial Module Module2_2
                         '=============================================================
                     Catch ex As Exception
                         Err.Clear()
+                        If rs_app_ext_web_m2 IsNot Nothing AndAlso rs_app_ext_web_m2.State > 0 Then rs_app_ext_web_m2.Close()
                         eventlog_control.WriteEntry("Servicio Eventos - Reenvio App Ext _m2")
                         errors_log(ex.Message, "Servicio Eventos - Reenvio App Ext _m2")
                         Err.Clear()

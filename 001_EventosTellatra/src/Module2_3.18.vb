@@ -143,7 +143,7 @@ Partial Module Module2_3
 
                 Dim rs As New ADODB.Recordset
 
-                ' This stays 0 if the id query fails, and the forwarded indice is then 0.
+                ' This stays 0 if the id query returns no row, and the forwarded indice is then 0.
                 Dim ultimo_ID As Long = 0
 
                 Try
@@ -160,8 +160,8 @@ Partial Module Module2_3
 
                 Catch ex As Exception
 
-                    ' Failures are ignored here so that forwarding still happens, with id 0.
-                    Err.Clear()
+                    ' A failure goes to the handler below, which logs it, and nothing is forwarded.
+                    Throw
 
                 Finally
 
@@ -322,6 +322,7 @@ Partial Module Module2_3
                         ' Post errors are handled here, so control still reaches the close of the
                         ' type lookup below.
                         Err.Clear()
+                        If rec_cta_cliente IsNot Nothing AndAlso rec_cta_cliente.State > 0 Then rec_cta_cliente.Close()
                         eventlog_control.WriteEntry("Servicio Eventos - Reenvio App Ext _m3")
                         errors_log(ex.Message, "Servicio Eventos - Reenvio App Ext _m3")
                         Err.Clear()

@@ -81,12 +81,12 @@ Partial Module Module2_3
                     rs_temp.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                     ' LAST_INSERT_ID is per connection, so this must run on dbs right after the
                     ' temporales insert, with no other insert on dbs in between. If the read
-                    ' fails, lastID stays 0 and the event is still forwarded.
+                    ' fails, the handler below logs it and the event is not forwarded.
                     rs_temp.Open("SELECT LAST_INSERT_ID() AS UltimoID", dbs, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     If Not rs_temp.EOF Then lastID = Convert.ToInt64(rs_temp.Fields("UltimoID").Value)
                 Catch ex As Exception
-                    Err.Clear()
+                    Throw
                 Finally
                     If rs_temp Is Nothing = False Then
                         If rs_temp.State > ADODB.ObjectStateEnum.adStateClosed Then
@@ -96,8 +96,8 @@ Partial Module Module2_3
                     End If
                 End Try
 
-                ' Slots 0 to 15 are filled and slot 16 stays Nothing. color is not passed on, so
-                ' slot 11 is estado. send_url_app_ext_m3 reads these positions by index, so both
+                ' Slots 0 to 15 are filled and slot 16 stays Nothing. Input slots 8 to 12 go to
+                ' slots 10 to 14. send_url_app_ext_m3 reads these positions by index, so both
                 ' sides must change together.
                 Dim array_thread_send_app_ext(16) As String
                 array_thread_send_app_ext(0) = fecha_mon
@@ -111,10 +111,10 @@ Partial Module Module2_3
                 array_thread_send_app_ext(8) = descripcion_tmp_dts_id
                 array_thread_send_app_ext(9) = num_part_tmp_dts_id
                 array_thread_send_app_ext(10) = estacion_tmp_dts_id
-                array_thread_send_app_ext(11) = estado_tmp_dts_id
-                array_thread_send_app_ext(12) = procedimiento_tmp_dts_id
-                array_thread_send_app_ext(13) = receptor_tmp_dts_id
-                array_thread_send_app_ext(14) = linea_tmp_dts_id
+                array_thread_send_app_ext(11) = color_tmp_dts_id
+                array_thread_send_app_ext(12) = estado_tmp_dts_id
+                array_thread_send_app_ext(13) = procedimiento_tmp_dts_id
+                array_thread_send_app_ext(14) = receptor_tmp_dts_id
                 array_thread_send_app_ext(15) = lastID
 
                 ' Each event starts its own thread so the HTTP post never delays recording. The
@@ -177,6 +177,7 @@ Partial Module Module2_3
                     ' The notification is logged before the post, so it is recorded even when the
                     ' endpoint fails or is disabled.
                     registro_notify_m3(array_enviar_notificaciones)
+                    Dim rs_app_ext_web As New ADODB.Recordset
                     Try
                         ' These ServicePointManager settings are process-wide and apply to every
                         ' later connection the service opens, not just this client.
@@ -200,11 +201,10 @@ Partial Module Module2_3
                         mp.Add("procedimiento", procedimiento)
                         mp.Add("receptor", receptor)
                         mp.Add("linea", linea)
-                        ' indice arrives as a Double and is sent as text. It is 0 when the
-                        ' inserted id could not be read.
+                        ' indice arrives as a Double and is sent as text. It is 0 when the id
+                        ' query found no row.
                         mp.Add("indice", indice)
 
-                        Dim rs_app_ext_web As New ADODB.Recordset
                         ' Only the first row of app_ext_web is used as the endpoint.
                         rs_app_ext_web.Open("select * from app_ext_web", dbs, 2, 1)
                         If rs_app_ext_web.EOF = False Then
@@ -222,6 +222,7 @@ Partial Module Module2_3
                         rs_app_ext_web = Nothing
                     Catch exsapp_ext As Exception
                         Err.Clear()
+                        If rs_app_ext_web IsNot Nothing AndAlso rs_app_ext_web.State > 0 Then rs_app_ext_web.Close()
                         eventlog_control.WriteEntry("Servicio Eventos - Reenvio App Ext _m3")
                         errors_log(exsapp_ext.Message, "Servicio Eventos - Reenvio App Ext _m3")
                         Err.Clear()

@@ -111,9 +111,9 @@ Partial Module Module2_5
                         id_max_linea_temp = Convert.ToInt64(rs.Fields("UltimoID").Value)
                     End If
                 Catch ex As Exception
-                    ' If reading the id fails, id_max_linea_temp keeps its default of 0, and that
-                    ' 0 is sent to the background thread.
-                    Err.Clear()
+                    ' If reading the id fails, the handler below logs it and no background thread
+                    ' is started.
+                    Throw
                 Finally
                     If (Not rs Is Nothing) Then
                         If (rs.State > 0) Then
@@ -165,8 +165,8 @@ Partial Module Module2_5
         Dim procedimiento_m5 As String = array_datos_m5(12)
         Dim receptor_m5 As String = array_datos_m5(13)
         Dim linea_m5 As String = array_datos_m5(14)
-        ' Index 15 holds the id read from LAST_INSERT_ID, or 0 if that read failed, and it is sent
-        ' as the "indice" field.
+        ' Index 15 holds the id read from LAST_INSERT_ID, or 0 if that read found no row, and it
+        ' is sent as the "indice" field.
         Dim id_pop_up_m5 As Double = array_datos_m5(15)
         Try
             Try
@@ -175,6 +175,7 @@ Partial Module Module2_5
                 rs_app_ext_tipo.Open(comando_m5(dbs, "select * from app_ext_web_tipo where cuenta = ? and tipo = ?", cuenta_m5, tipo_m5), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Not rs_app_ext_tipo.EOF Then
                     registro_notify_m5({cuenta_m5, nom_cuenta_m5, particion_m5, tipo_m5, prioridad_m5, codigo_m5, descripcion_m5, num_part_m5, Nothing})
+                    Dim rs_app_ext As ADODB.Recordset = Nothing
                     Try
                         ' These ServicePointManager settings are process-wide. Every later HTTPS
                         ' connection made by the service uses TLS 1.2 and the Expect: 100-continue
@@ -199,7 +200,6 @@ Partial Module Module2_5
                         reqparm.Add("receptor", receptor_m5)
                         reqparm.Add("linea", linea_m5)
                         reqparm.Add("indice", id_pop_up_m5)
-                        Dim rs_app_ext As ADODB.Recordset
                         rs_app_ext = New ADODB.Recordset
                         ' Only the first row of app_ext_web is read, so a single target address
                         ' serves all accounts and types.
@@ -223,13 +223,14 @@ Partial Module Module2_5
                         rs_app_ext = Nothing
                     Catch ex As Exception
                         Err.Clear()
+                        If rs_app_ext IsNot Nothing AndAlso rs_app_ext.State > 0 Then rs_app_ext.Close()
                         eventlog_control.WriteEntry("Servicio Eventos - Reenvio App Ext _m5")
                         errors_log(ex.Message, "Servicio Eventos - Reenvio App Ext _m5")
                         Err.Clear()
                     End Try
                 End If
-                ' When the inner block fails, its Catch does not close rs_app_ext, but
-                ' rs_app_ext_tipo is still closed here because the inner failure is absorbed.
+                ' When the inner block fails, its Catch closes rs_app_ext, and rs_app_ext_tipo
+                ' is still closed here because the inner failure is absorbed.
                 rs_app_ext_tipo.Close()
                 rs_app_ext_tipo = Nothing
             Catch ex As Exception

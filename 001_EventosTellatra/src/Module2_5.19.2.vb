@@ -99,9 +99,9 @@ Module Module2_5
                         ultimo_id = Convert.ToInt64(rs_ultimo_id.Fields("UltimoID").Value)
                     End If
                 Catch ex As Exception
-                    ' A failed lookup leaves ultimo_id at 0, and the event is still forwarded with
-                    ' indice "0".
-                    Err.Clear()
+                    ' A failed lookup goes to the handler below, which logs it, and the event is
+                    ' not forwarded.
+                    Throw
                 Finally
                     If rs_ultimo_id IsNot Nothing Then
                         If rs_ultimo_id.State > 0 Then
@@ -156,7 +156,7 @@ Module Module2_5
         Dim proced As String = array_datos_m5(12)
         Dim receptor As String = array_datos_m5(13)
         Dim linea As String = array_datos_m5(14)
-        ' Index 15 holds the id as text, converted here, so "0" means the id lookup failed.
+        ' Index 15 holds the id as text, converted here, so "0" means the id lookup found no row.
         Dim ind_reg As Double = array_datos_m5(15)
 
 
@@ -171,6 +171,7 @@ Module Module2_5
                     ' The notification log is written before any post, so it is recorded even if
                     ' the upload later fails.
                     registro_notify_m5(New String() {cuenta_m, nom_cuenta, particion, tipo, prioridad, codigo, descripcion, num_part, Nothing})
+                    Dim RS_tercera_m2 As New ADODB.Recordset
                     Try
                         ' Configurar el protocolo que se usará.
                         ServicePointManager.Expect100Continue = True
@@ -197,7 +198,6 @@ Module Module2_5
                         _Params.Add("linea", linea)
                         _Params.Add("indice", ind_reg)
 
-                        Dim RS_tercera_m2 As New ADODB.Recordset
                         ' Only the first row of app_ext_web is used, and the event is posted to
                         ' that single address.
                         RS_tercera_m2.Open("select * from app_ext_web", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
@@ -220,6 +220,7 @@ Module Module2_5
 
                     Catch ex As Exception
                         Err.Clear()
+                        If RS_tercera_m2 IsNot Nothing AndAlso RS_tercera_m2.State > 0 Then RS_tercera_m2.Close()
                         eventlog_control.WriteEntry("Servicio Eventos - Reenvio App Ext _m5")
                         errors_log(ex.Message, "Servicio Eventos - Reenvio App Ext _m5")
                         Err.Clear()

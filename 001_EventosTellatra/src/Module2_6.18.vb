@@ -117,8 +117,8 @@ Partial Module Module2_6
             comando_sql(dbs, "INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea,id_pop_up) VALUES(?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)", fecha_mon, hora_mon, variable_cuenta_mst_nom_id_m6, variable_nom_cuenta_id_m6, variable_particion_id_m6, variable_tipo_id_m6, variable_evento_id_m6, variable_codigo_id_m6, variable_descrip_id_m6, variable_particion_id_m6_2, variable_particion_id_m6_3, variable_particion_id_m6_4, variable_particion_id_m6_5, variable_particion_id_m6_6, variable_particion_id_m6_7, variable_particion_id_m6_8).Execute()
 
             Try
-                ' id_temp stays 0 when the id cannot be read. The notification is still sent, with
-                ' indice 0.
+                ' id_temp stays 0 when the id query returns no row. The notification is then sent
+                ' with indice 0.
                 Dim id_temp As Int64 = 0
                 Dim rs_temp_id As New ADODB.Recordset
 
@@ -132,9 +132,9 @@ Partial Module Module2_6
                         id_temp = Convert.ToInt64(rs_temp_id.Fields("UltimoID").Value)
                     End If
                 Catch ex As Exception
-                    ' A failure to read the id is swallowed, and the event still goes on to the
-                    ' notification thread with id 0.
-                    Err.Clear()
+                    ' A failure to read the id goes to the handler below, which logs it, and no
+                    ' notification thread is started.
+                    Throw
 
                 Finally
                     If rs_temp_id IsNot Nothing Then
@@ -210,6 +210,7 @@ Partial Module Module2_6
                     'Registrar Notify en historico
                     registro_notify_m6({cuenta_mst_app_ext_m6, nom_cuenta_app_ext_m6, particion_app_ext_m6, evento_app_ext_m6, zona_app_ext_m6, codigo_app_ext_m6, descripcion_app_ext_m6, v_9_app_ext_m6, Nothing})
 
+                    Dim app_ext_web_rs As New ADODB.Recordset
                     Try
                         'Envio de URL App_Ext_Web
                         System.Net.ServicePointManager.Expect100Continue = True
@@ -241,8 +242,6 @@ Partial Module Module2_6
                         ' The Double index is converted back to text when it is added to the
                         ' collection, so it is posted as the field "indice".
                         dataCollection_app_ext.Add("indice", indice_nativo)
-
-                        Dim app_ext_web_rs As New ADODB.Recordset
 
                         ' Only the first row of app_ext_web is used. It must have a non-null,
                         ' non-empty address and a non-null enable value before anything is posted.
@@ -277,6 +276,7 @@ Partial Module Module2_6
 
                     Catch ex As Exception
                         Err.Clear()
+                        If app_ext_web_rs IsNot Nothing AndAlso app_ext_web_rs.State > 0 Then app_ext_web_rs.Close()
                         eventlog_control.WriteEntry("Servicio Eventos - Reenvio App Ext _m6")
                         errors_log(ex.Message, "Servicio Eventos - Reenvio App Ext _m6")
 

@@ -94,14 +94,14 @@ Partial Module Module2_6
                     rsUltimoID.Open("SELECT LAST_INSERT_ID() AS UltimoID", dbs, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     If Not rsUltimoID.EOF Then
-                        ' ultimoID stays 0 whenever the ID cannot be read. That 0 is then sent as
-                        ' "indice".
+                        ' ultimoID stays 0 when no row comes back. That 0 is then sent as
+                        ' "indice"; a failed read is passed to the handler below instead.
                         ultimoID = Convert.ToInt64(rsUltimoID.Fields("UltimoID").Value)
                     End If
 
                 Catch exid As Exception
-                    ' Si falla la obtención del ID, continuamos.
-                    Err.Clear()
+                    ' Si falla la obtención del ID, se registra abajo y no se reenvía.
+                    Throw
                 Finally
                     If (rsUltimoID IsNot Nothing) Then
                         If rsUltimoID.State > 0 Then
@@ -173,6 +173,7 @@ Partial Module Module2_6
                     ' forwarding fails.
                     registro_notify_m6({cta_ids, nom_ids, part_ids, tipo_ids, prio_ids, code_ids, descrip_ids, numpart_ids, Nothing})
 
+                    Dim rs2 As New ADODB.Recordset
                     Try
                         ' Se utiliza el 'ultimoID' para el campo 'indice'.
                         System.Net.ServicePointManager.Expect100Continue = True
@@ -199,7 +200,6 @@ Partial Module Module2_6
                         reqparm.Add("linea", linea_ids)
                         reqparm.Add("indice", ultimoID)
 
-                        Dim rs2 As New ADODB.Recordset
                         ' Only the first row of app_ext_web is used as the destination.
                         rs2.Open("select * from app_ext_web", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                         If rs2.EOF = False Then
@@ -222,6 +222,7 @@ Partial Module Module2_6
 
                     Catch ex As Exception
                         Err.Clear()
+                        If rs2 IsNot Nothing AndAlso rs2.State > 0 Then rs2.Close()
                         eventlog_control.WriteEntry("Servicio Eventos - Reenvio App Ext _m6")
                         errors_log(ex.Message, "Servicio Eventos - Reenvio App Ext _m6")
                         Err.Clear()

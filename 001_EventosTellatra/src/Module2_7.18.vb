@@ -118,9 +118,9 @@ Partial Module Module2_7
                         last_id_m7 = Convert.ToInt64(rs_id_m7.Fields("UltimoID").Value)
                     End If
                 Catch ex As Exception
-                    ' If the id cannot be read, last_id_m7 stays 0 and the thread still starts,
-                    ' posting an index of 0.
-                    Err.Clear()
+                    ' If the id cannot be read, the handler below logs it and the thread is not
+                    ' started.
+                    Throw
                 Finally
                     If rs_id_m7 IsNot Nothing Then
                         If rs_id_m7.State > 0 Then
@@ -180,6 +180,7 @@ Partial Module Module2_7
                     ' The notification is stored before the HTTP post, so it is kept even when the
                     ' post fails.
                     registro_notify_m7({cuenta_m7, nom_cuenta_m7, particion_m7, tipo_m7, prioridad_m7, codigo_m7, descripcion_m7, num_part_m7, Nothing})
+                    Dim rs_app_ext_web_m7 As New Recordset
                     Try
                         ' These ServicePointManager settings are process-wide and also apply to
                         ' every later connection the service makes.
@@ -204,7 +205,6 @@ Partial Module Module2_7
                         collection_app_ext_web_m7.Add("linea", linea_m7)
                         collection_app_ext_web_m7.Add("indice", indice_m7)
 
-                        Dim rs_app_ext_web_m7 As New Recordset
                         ' Only the first row of app_ext_web is used as the target configuration.
                         rs_app_ext_web_m7.Open("select * from app_ext_web", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                         If rs_app_ext_web_m7.EOF = False Then
@@ -223,6 +223,7 @@ Partial Module Module2_7
                         rs_app_ext_web_m7 = Nothing
                     Catch ex As Exception
                         Err.Clear()
+                        If rs_app_ext_web_m7 IsNot Nothing AndAlso rs_app_ext_web_m7.State > 0 Then rs_app_ext_web_m7.Close()
                         ' Post errors are swallowed here, so the type-lookup recordset below still
                         ' gets closed.
                         eventlog_control.WriteEntry("Servicio Eventos - Reenvio App Ext _m7")

@@ -113,14 +113,14 @@ Partial Module Module2_7
                     cta_t_m7.CursorLocation = 3
                     ' MySQL keeps LAST_INSERT_ID per connection, so this must run on dbs straight
                     ' after the temporales insert, with no other insert on dbs in between. If it
-                    ' fails or returns no row, the index stays 0 and the event is still posted
-                    ' with indice 0.
+                    ' returns no row, the index stays 0 and the event is posted with indice 0. If
+                    ' it fails, the handler below logs it and the event is not posted.
                     cta_t_m7.Open("SELECT LAST_INSERT_ID() AS UltimoID", dbs, 3, 1)
                     If Not cta_t_m7.EOF Then
                         valor_temp_t_m7 = Convert.ToInt64(cta_t_m7.Fields("UltimoID").Value)
                     End If
                 Catch ex As Exception
-                    Err.Clear()
+                    Throw
                 Finally
                     If Not IsNothing(cta_t_m7) = True Then
                         If cta_t_m7.State > 0 Then cta_t_m7.Close()
@@ -214,6 +214,7 @@ Partial Module Module2_7
                     ' post fails. Slot 8 is not read by registro_notify_m7.
                     registro_notify_m7({array_cuenta_m7, array_nom_cuenta_m7, array_particion_m7, array_tipo_m7, array_prioridad_m7, array_codigo_m7, array_descripcion_m7, array_num_part_m7, Nothing})
 
+                    Dim dt_app_ext_m7 As New ADODB.Recordset
                     Try
 
                         ' These settings are process-wide and apply to every later HTTP connection
@@ -243,7 +244,6 @@ Partial Module Module2_7
                         mydata_m7.Add("linea", array_linea_m7)
                         mydata_m7.Add("indice", array_index_m7)
 
-                        Dim dt_app_ext_m7 As New ADODB.Recordset
                         ' Only the first app_ext_web row is used. Posting needs a non-empty
                         ' address and an enable value that CBool reads as True. A value CBool
                         ' cannot read throws and is logged below.
@@ -266,6 +266,7 @@ Partial Module Module2_7
 
                     Catch ex As Exception
                         Err.Clear()
+                        If dt_app_ext_m7 IsNot Nothing AndAlso dt_app_ext_m7.State > 0 Then dt_app_ext_m7.Close()
                         eventlog_control.WriteEntry("Servicio Eventos - Reenvio App Ext _m7")
                         errors_log(ex.Message, "Servicio Eventos - Reenvio App Ext _m7")
                         Err.Clear()

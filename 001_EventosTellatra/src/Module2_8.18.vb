@@ -136,12 +136,12 @@ Partial Module Module2_8
                                   ADODB.LockTypeEnum.adLockReadOnly)
 
                     If Not rst_ultimoID.EOF Then
-                        ' If the query fails or returns no row, ultimoID stays 0 and that value is
-                        ' sent on as the index.
+                        ' If the query returns no row, ultimoID stays 0 and that value is sent on
+                        ' as the index. A failed query goes to the handler below and is not sent.
                         ultimoID = Convert.ToInt64(rst_ultimoID.Fields("UltimoID").Value)
                     End If
                 Catch ex As Exception
-                    Err.Clear()
+                    Throw
                 Finally
                     If Not rst_ultimoID Is Nothing Then
                         If rst_ultimoID.State > 0 Then rst_ultimoID.Close()
@@ -216,7 +216,7 @@ Partial Module Module2_8
         Dim linea_m8 As String = array_datos_m8(14)
 
         ' The index arrives as text and is converted to Double here; "0" becomes 0 when the id
-        ' could not be read.
+        ' query found no row.
         Dim id_t_m8 As Double = array_datos_m8(15)
 
         Try
@@ -248,6 +248,7 @@ Partial Module Module2_8
                     ' record never stops the post.
                     registro_notify_m8(lista_mensaje)
 
+                    Dim rst_alarma_url As New ADODB.Recordset
                     Try
 
                         ' These ServicePointManager settings are process-wide. They also apply to
@@ -279,7 +280,6 @@ Partial Module Module2_8
                         ' The Double becomes text when added, so 42 is sent as "42".
                         reqString.Add("indice", id_t_m8)
 
-                        Dim rst_alarma_url As New ADODB.Recordset
                         ' Only the first row of app_ext_web is used as the target.
                         rst_alarma_url.Open("select * from app_ext_web", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rst_alarma_url.EOF Then
@@ -309,6 +309,7 @@ Partial Module Module2_8
 
                     Catch ex As Exception
                         Err.Clear()
+                        If rst_alarma_url IsNot Nothing AndAlso rst_alarma_url.State > 0 Then rst_alarma_url.Close()
                         eventlog_control.WriteEntry("Servicio Eventos - Reenvio App Ext _m8")
                         errors_log(ex.Message, "Servicio Eventos - Reenvio App Ext _m8")
                         Err.Clear()

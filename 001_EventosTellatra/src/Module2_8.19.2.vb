@@ -110,9 +110,9 @@ Partial Module Module2_8
                         ultimo_id_m8 = Convert.ToInt64(query_ultimo_id.Fields("UltimoID").Value)
                     End If
                 Catch exc As Exception
-                    ' If the id cannot be read, ultimo_id_m8 stays 0 and the event is still
-                    ' forwarded with indice 0.
-                    Err.Clear()
+                    ' If the id cannot be read, the handler below logs it and the event is not
+                    ' forwarded.
+                    Throw
                 Finally
                     If query_ultimo_id IsNot Nothing Then
                         If query_ultimo_id.State > 0 Then
@@ -181,8 +181,8 @@ Partial Module Module2_8
         Dim procedimiento_aux_m8 As String = array_datos_m8(12)
         Dim receptor_aux_m8 As String = array_datos_m8(13)
         Dim linea_aux_m8 As String = array_datos_m8(14)
-        ' The id arrives as a string, for example "0" when it could not be read, and is converted
-        ' to Double here.
+        ' The id arrives as a string, for example "0" when the query found no row, and is
+        ' converted to Double here.
         Dim indice_aux_m8 As Double = array_datos_m8(15)
 
         Try
@@ -242,6 +242,7 @@ Partial Module Module2_8
                         query_Ext_WebM8 = Nothing
                     Catch generatedExceptionName As Exception
                         Err.Clear()
+                        If query_Ext_WebM8 IsNot Nothing AndAlso query_Ext_WebM8.State > 0 Then query_Ext_WebM8.Close()
                         eventlog_control.WriteEntry("Servicio Eventos - Reenvio App Ext _m8")
                         errors_log(generatedExceptionName.Message, "Servicio Eventos - Reenvio App Ext _m8")
                         Err.Clear()

@@ -116,8 +116,8 @@ Partial Module Module2_9
                 Dim reg_temp As New ADODB.Recordset
                 ' LAST_INSERT_ID() is a MySQL function that returns the last auto-increment id
                 ' made on the same connection. It has to run on dbs right after the insert
-                ' above, before any other insert on that connection. If the query fails or
-                ' returns no row, id_pop_up stays 0.
+                ' above, before any other insert on that connection. If the query returns no
+                ' row, id_pop_up stays 0.
                 Dim sSQL_reg_hst As String = "SELECT LAST_INSERT_ID() AS UltimoID"
                 Try
                     reg_temp.Open(sSQL_reg_hst, dbs, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockReadOnly)
@@ -125,9 +125,9 @@ Partial Module Module2_9
                         id_pop_up = Convert.ToInt64(reg_temp.Fields("UltimoID").Value)
                     End If
                 Catch ex As Exception
-                    ' A failure to read the id is swallowed here, so the web post still goes
-                    ' out, with an id of 0.
-                    Err.Clear()
+                    ' A failure to read the id goes to the handler below, which logs it, and
+                    ' the web post does not go out.
+                    Throw
                 Finally
                     If Not reg_temp Is Nothing Then
                         If reg_temp.State > 0 Then
@@ -151,8 +151,8 @@ Partial Module Module2_9
 
             Catch ex As Exception
                 Err.Clear()
-                ' Reached if building the array or starting the thread fails. The event row is
-                ' already stored by then.
+                ' Reached if reading the id, building the array or starting the thread fails.
+                ' The event row is already stored by then.
                 eventlog_control.WriteEntry("Sacar ultimo ID - temp_dat_id_m9 " & codigo_total_temp_dat_id_m9 & " - " & ex.Message)
             End Try
 
@@ -214,6 +214,7 @@ Partial Module Module2_9
                     ' even when the post later fails.
                     registro_notify_m9(array_noty_m9_reg)
 
+                    Dim reg_app_ext_web As New ADODB.Recordset
                     Try
 
                         ' These ServicePointManager settings apply to the whole process, not
@@ -246,7 +247,6 @@ Partial Module Module2_9
                         ' body.
                         collection.Add("indice", estacion_interfaz)
 
-                        Dim reg_app_ext_web As New ADODB.Recordset
                         Dim sSQL_rep_app_ext_m9 As String
                         Dim name_rep_app_ext_m9 As String
                         Dim enable_rep_app_ext_m9 As String
@@ -292,6 +292,7 @@ Partial Module Module2_9
                         ' _m9. Failures of the type lookup or the notification are logged
                         ' under _m9.1.
                         Err.Clear()
+                        If reg_app_ext_web IsNot Nothing AndAlso reg_app_ext_web.State > 0 Then reg_app_ext_web.Close()
                         eventlog_control.WriteEntry("Servicio Eventos - Reenvio App Ext _m9")
                         errors_log(ex.Message, "Servicio Eventos - Reenvio App Ext _m9")
                         Err.Clear()

@@ -63,15 +63,15 @@ Module Module2_9
                 Try
                     ' LAST_INSERT_ID is kept per connection, so this must run on dbs right after
                     ' the temporales insert. That is why hist_cuenta runs before that insert and
-                    ' not after it. If this read fails, idemf_m9 stays 0 and the event is still
-                    ' forwarded with indice 0.
+                    ' not after it. If this read fails, the handler below logs it and the event
+                    ' is not forwarded.
                     rs_idp.Open("SELECT LAST_INSERT_ID() AS UltimoID", dbs, 3, 1)
                     If Not rs_idp.EOF Then
                         idemf_m9 = Convert.ToInt64(rs_idp.Fields("UltimoID").Value)
                     End If
 
                 Catch ex As Exception
-                    Err.Clear()
+                    Throw
                 Finally
                     If rs_idp IsNot Nothing Then
                         If rs_idp.State > 0 Then rs_idp.Close()
@@ -134,6 +134,7 @@ Module Module2_9
                     ' endpoint is disabled, missing or fails.
                     registro_notify_m9({cuenta_mst_app_ext_m9, nom_cuenta_app_ext_m9, particion_app_ext_m9, tipo_app_ext_m9, prioridad_app_ext_m9, codigo_app_ext_m9, descripcion_app_ext_m9, num_part_app_ext_m9, Nothing})
 
+                    Dim rses_app_ext_web As New ADODB.Recordset
                     Try
                         ' These ServicePointManager settings are process-wide and apply to every
                         ' later request the service makes.
@@ -158,7 +159,6 @@ Module Module2_9
                         reqparm.Add("linea", linea_app_ext_m9)
                         reqparm.Add("indice", indice_app_ext_m9)
 
-                        Dim rses_app_ext_web As New ADODB.Recordset
                         ' Only the first row of app_ext_web is used. A null or empty address, or a
                         ' null enable flag, means nothing is posted.
                         rses_app_ext_web.Open("select * from app_ext_web", dbs, 2, 1)
@@ -178,6 +178,7 @@ Module Module2_9
                         rses_app_ext_web = Nothing
                     Catch ex As Exception
                         Err.Clear()
+                        If rses_app_ext_web IsNot Nothing AndAlso rses_app_ext_web.State > 0 Then rses_app_ext_web.Close()
                         eventlog_control.WriteEntry("Servicio Eventos - Reenvio App Ext _m9")
                         errors_log(ex.Message, "Servicio Eventos - Reenvio App Ext _m9")
                         Err.Clear()

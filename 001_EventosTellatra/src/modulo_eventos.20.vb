@@ -58,8 +58,8 @@ Partial Public Class modulo_eventos
                     ' LAST_INSERT_ID() is kept per connection and reports the most recent
                     ' auto-increment insert on dbs. The temporales insert must stay the last
                     ' insert on dbs before this query, so hist_cuenta runs first. If the query
-                    ' fails or returns no row, ultimoId stays 0 and the event is still forwarded
-                    ' with indice 0.
+                    ' returns no row, ultimoId stays 0 and the event is forwarded with indice 0.
+                    ' If it fails, the handler below logs it and the event is not forwarded.
                     rs2_utltemp.Open("SELECT LAST_INSERT_ID() AS UltimoID", dbs, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     If Not rs2_utltemp.EOF Then
@@ -68,7 +68,7 @@ Partial Public Class modulo_eventos
                     End If
 
                 Catch ex As Exception
-                    Err.Clear()
+                    Throw
                 Finally
                     'Cerrar y liberar el Recordset
                     If Not rs2_utltemp Is Nothing Then
@@ -171,6 +171,7 @@ Partial Public Class modulo_eventos
                     ' when sending is disabled or the post fails.
                     registro_notify_m2(array_datos_notify_m2)
 
+                    Dim rs4_send_app_ext_m2 As New ADODB.Recordset
                     Try
 
                         ' These ServicePointManager settings are process-wide and apply to every
@@ -197,7 +198,6 @@ Partial Public Class modulo_eventos
                         postReqValues.Add("linea", linea_m2)
                         postReqValues.Add("indice", indice_m2)
 
-                        Dim rs4_send_app_ext_m2 As New ADODB.Recordset
                         Dim rs4_result_send_app_ext_m2 As Byte()
                         ' Only the first row of app_ext_web is used. Sending needs a non-null,
                         ' non-empty address and an enable value that CBool reads as True, such as
@@ -224,6 +224,7 @@ Partial Public Class modulo_eventos
 
                     Catch ex As Exception
                         Err.Clear()
+                        If rs4_send_app_ext_m2 IsNot Nothing AndAlso rs4_send_app_ext_m2.State > 0 Then rs4_send_app_ext_m2.Close()
                         eventlog_control.WriteEntry("Servicio Eventos - Reenvio App Ext _m2")
                         errors_log(ex.Message, "Servicio Eventos - Reenvio App Ext _m2")
                         Err.Clear()
