@@ -49,6 +49,7 @@ Partial Module Module2_2
         Dim conn_autotest As New ADODB.Recordset
         Dim nivel As String
         nivel = ""
+        Dim conn_gps_reg2 As New ADODB.Recordset
         Try
             Dim tiene_nivel As String
             tiene_nivel = ""
@@ -196,9 +197,8 @@ Partial Module Module2_2
                         conn_dis_est.Close()
 
                         thread_sms_whats = New Threading.Thread(AddressOf verifica_group_sms_mail_notify)
-                        ' Unlike the zone path, this description has no tiene_nivel suffix. The
-                        ' URL slots are still the initial empty strings here.
-                        thread_sms_whats.Start(New String(14) {cuenta_mst, nom_cuenta, particion, tipo, prioridad, codigo, descripcion & " - (" & distri & ")", num_part, distri, longitud, latitud, arre_evento_rest(0), arre_evento_rest(1), arre_evento_rest(2), Nothing})
+                        ' The URL slots are still the initial empty strings here.
+                        thread_sms_whats.Start(New String(14) {cuenta_mst, nom_cuenta, particion, tipo, prioridad, codigo, descripcion & tiene_nivel & " - (" & distri & ")", num_part, distri, longitud, latitud, arre_evento_rest(0), arre_evento_rest(1), arre_evento_rest(2), Nothing})
 
                     End If
                 End If
@@ -207,7 +207,6 @@ Partial Module Module2_2
                 ' handled it, unless the zone was inactive.
                 If longitud <> "" Then
 
-                    Dim conn_gps_reg2 As New ADODB.Recordset
                     ' The lookup key is chosen the same way as the write below: by device id when
                     ' id_disp_zn is set, otherwise by account. This gives one gps_reg row per
                     ' device, or one per account for events without a device.
@@ -274,6 +273,7 @@ Partial Module Module2_2
             ' Both recordsets get the same guarded close as the normal path, because the failure
             ' may have happened before either one was opened.
             Err.Clear()
+            If conn_gps_reg2 IsNot Nothing AndAlso conn_gps_reg2.State > 0 Then conn_gps_reg2.Close()
             If Not conn_zn2 Is Nothing Then
                 If conn_zn2.State > 0 Then
                     conn_zn2.Close()

@@ -47,6 +47,7 @@ Partial Module Module2_2
         data_cam(2) = ""
         Dim rst_at As New ADODB.Recordset
         Dim result_camera_ip = ""
+        Dim rst_unidades As New ADODB.Recordset
         Try
             Dim ss As String = ""
             Dim data_group As String()
@@ -174,7 +175,7 @@ Partial Module Module2_2
 
                 rst_estado.Close()
 
-                data_group = New String() {num_cuenta_mst, num_cuenta, particion, tipo, prioridad, codigo, descripcion & " - (" & zona & ")", num_part, zona, longitud, latitud, data_cam(0), data_cam(1), data_cam(2), Nothing}
+                data_group = New String() {num_cuenta_mst, num_cuenta, particion, tipo, prioridad, codigo, descripcion & ss & " - (" & zona & ")", num_part, zona, longitud, latitud, data_cam(0), data_cam(1), data_cam(2), Nothing}
 
                 thread_sms_whats = New System.Threading.Thread(AddressOf verifica_group_sms_mail_notify)
                 thread_sms_whats.Start(data_group)
@@ -185,7 +186,6 @@ verifica_gps:
             ' per id_disp, or per account when there is no id_disp. hist_dat_gps keeps every
             ' position.
             If longitud <> "" Then
-                Dim rst_unidades As New ADODB.Recordset
                 If id_disp <> "" Then
                     rst_unidades.Open("select id_disp from gps_reg where id_disp = '" & texto_sql_m2(id_disp) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 Else
@@ -247,6 +247,7 @@ verifica_autotest:
             ' Both recordsets are closed before logging so an error does not leave them open. The
             ' log text carries the account, partition and code to trace the event.
             Err.Clear()
+            If rst_unidades IsNot Nothing AndAlso rst_unidades.State > 0 Then rst_unidades.Close()
 
             If rst_ok Is Nothing = False Then
                 If rst_ok.State > 0 Then

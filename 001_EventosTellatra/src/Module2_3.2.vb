@@ -61,6 +61,7 @@ Partial Module Module2_3
         array_zone_pas(2) = ""
         Dim rs1 As New ADODB.Recordset
         Dim mensaje_part As String = ""
+        Dim rs_2 As New ADODB.Recordset
         Try
             Dim msg_bosch As String = ""
             ' Each helper has its own Try, so a failure leaves its text as "" and the event is
@@ -179,9 +180,9 @@ Partial Module Module2_3
                     End If
                 End If
                 rs_1.Close()
-                ' The description here has no msg_bosch, and the camera entries are always "",
-                ' because they are only filled in the zone branch, which jumps past this point.
-                Dim array_send_notification() As String = {cod_cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descrip & " - (" & zona & ")", num_part, zona, longitud, latitud, array_zone_pas(0), array_zone_pas(1), array_zone_pas(2), Nothing}
+                ' The camera entries here are always "", because they are only filled in the zone
+                ' branch, which jumps past this point.
+                Dim array_send_notification() As String = {cod_cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descrip & msg_bosch & " - (" & zona & ")", num_part, zona, longitud, latitud, array_zone_pas(0), array_zone_pas(1), array_zone_pas(2), Nothing}
                 thread_sms_whats = New Thread(AddressOf verifica_group_sms_mail_notify)
                 thread_sms_whats.Start(array_send_notification)
             End If
@@ -189,7 +190,6 @@ registro_gps:
             ' The GPS step runs only when a longitude came with the event. Latitude is not
             ' checked.
             If longitud <> "" Then
-                Dim rs_2 As New ADODB.Recordset
                 ' The lookup key is the device id when there is one, or otherwise the account.
                 ' With id_disp "", one row per account is kept and overwritten.
                 If id_disp <> "" Then
@@ -257,6 +257,7 @@ verifica_autotest:
             ' recordset was opened. The logged text includes the account and event fields to
             ' identify the event.
             Err.Clear()
+            If rs_2 IsNot Nothing AndAlso rs_2.State > 0 Then rs_2.Close()
             If rs IsNot Nothing Then
                 If rs.State > 0 Then rs.Close()
                 rs = Nothing

@@ -50,6 +50,7 @@ Partial Module Module2_3
 
         Dim verifica_instalador As String = ""
 
+        Dim rs_d_gps As New ADODB.Recordset
         Try
 
             Dim mensaje_CID As String = ""
@@ -199,9 +200,8 @@ Partial Module Module2_3
                 rs_des.Close()
 
 
-                ' On this path mytemps is never filled, so the camera fields are always "". The
-                ' text here is siglas and zone only.
-                Dim my_message_sms_whats() As String = New String() {cliente_CID, nomb_cuenta_CID, part_CID, tipo_CID, prioridad_CID, codigo_CID, siglas_CID & " - (" & zona_CID & ")", num_part_CID, zona_CID, longitud_CID, latitud_CID, mytemps(0), mytemps(1), mytemps(2), Nothing}
+                ' On this path mytemps is never filled, so the camera fields are always "".
+                Dim my_message_sms_whats() As String = New String() {cliente_CID, nomb_cuenta_CID, part_CID, tipo_CID, prioridad_CID, codigo_CID, siglas_CID & mensaje_CID & " - (" & zona_CID & ")", num_part_CID, zona_CID, longitud_CID, latitud_CID, mytemps(0), mytemps(1), mytemps(2), Nothing}
 
                 thread_sms_whats = New Threading.Thread(AddressOf verifica_group_sms_mail_notify)
                 thread_sms_whats.Start(my_message_sms_whats)
@@ -213,7 +213,6 @@ verifica_gps:
             ' or the branch above.
             If longitud_CID <> "" Then
 
-                Dim rs_d_gps As New ADODB.Recordset
 
                 ' The existing row is looked up by device id when one is known, otherwise by
                 ' account.
@@ -278,6 +277,7 @@ verifica_autotest:
             ' Errors are logged to the event log and errors_log and are never rethrown, so the
             ' caller does not see a failure.
             Err.Clear()
+            If rs_d_gps IsNot Nothing AndAlso rs_d_gps.State > 0 Then rs_d_gps.Close()
 
             If rs_d IsNot Nothing Then
                 If rs_d.State > 0 Then

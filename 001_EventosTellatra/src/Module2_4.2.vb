@@ -56,6 +56,7 @@ Partial Module Module2_4
         ' Appending "" turns Nothing or DBNull into an empty string before quotes are doubled, so
         ' a value like Joe's becomes Joe''s and stays inside its SQL literal.
         Dim sql_txt As Func(Of Object, String) = Function(valor As Object) CStr(valor & "").Replace("'", "''")
+        Dim rszt As ADODB.Recordset
         Try
             Dim msj_bosch As String = ""
             ' If any CInt conversion or mensaje_bosch itself throws, msj_bosch stays empty and
@@ -184,7 +185,7 @@ Partial Module Module2_4
                 array2(3) = id_tipo
                 array2(4) = nom_cuenta
                 array2(5) = codigo
-                array2(6) = descrip_cid & " - (" & zona & ")"
+                array2(6) = descrip_cid & msj_bosch & " - (" & zona & ")"
                 array2(7) = num_part
                 array2(8) = zona
                 array2(9) = longitude
@@ -196,7 +197,6 @@ Partial Module Module2_4
                 thread_sms_whats.Start(array2)
             End If
 registro_gps:
-            Dim rszt As ADODB.Recordset
             ' Positions are stored only when longitude is non-empty. The lookup is keyed by device
             ' id (val_s) when present, otherwise by account. A missing row is inserted; an
             ' existing one is updated under the same key.
@@ -249,6 +249,7 @@ verifica_autotest:
             ' Windows event log and to errors_log with the account, partition and code for
             ' tracing, and it is not rethrown.
             Err.Clear()
+            If rszt IsNot Nothing AndAlso rszt.State > 0 Then rszt.Close()
             If rsz_tst IsNot Nothing Then
                 If rsz_tst.State > ObjectStateEnum.adStateClosed Then rsz_tst.Close()
                 rsz_tst = Nothing

@@ -51,6 +51,7 @@ Partial Module Module2_4
         Dim res_ver_cam_ip As String = ""
         Dim campos() As String
 
+        Dim rs_gps As New ADODB.Recordset
         Try
             Dim sucursal As String = ""
             Try
@@ -180,7 +181,7 @@ Partial Module Module2_4
                 rs_dsh.Close()
 
                 ' In this path the camera fields are never filled, so all three are "".
-                campos = {cuenta_mst, lugar, particion, tipo, prioridad, codigo, num_part_clv & " - (" & zona & ")", num_part, zona, longitud, latitud, campos_camera_url_tellatra(0), campos_camera_url_tellatra(1), campos_camera_url_tellatra(2), Nothing}
+                campos = {cuenta_mst, lugar, particion, tipo, prioridad, codigo, num_part_clv & sucursal & " - (" & zona & ")", num_part, zona, longitud, latitud, campos_camera_url_tellatra(0), campos_camera_url_tellatra(1), campos_camera_url_tellatra(2), Nothing}
 
                 thread_sms_whats = New System.Threading.Thread(AddressOf verifica_group_sms_mail_notify)
                 thread_sms_whats.Start(campos)
@@ -191,7 +192,6 @@ registro_gps:
             ' The GPS record is written only when longitud is non-empty; latitud is not checked.
             If longitud <> "" Then
 
-                Dim rs_gps As New ADODB.Recordset
                 If id_disp <> "" Then
                     rs_gps.Open("select id_disp from gps_reg where id_disp = '" & sql_texto(id_disp) & "'", Module1.dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
@@ -246,6 +246,7 @@ revisa_autotest:
 
         Catch ex As Exception
             Err.Clear()
+            If rs_gps IsNot Nothing AndAlso rs_gps.State > 0 Then rs_gps.Close()
 
             If Not rs Is Nothing Then
                 If rs.State > 0 Then

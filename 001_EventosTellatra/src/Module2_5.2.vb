@@ -60,6 +60,7 @@ Partial Module Module2_5
 
         ' Declared outside the Try so that the Catch block can close it too.
         Dim rs_zn_autoTest As New ADODB.Recordset, msg_cam As String = ""
+        Dim sp_r As New ADODB.Recordset
         Try
             Dim msg_autoTest As String = ""
             Try
@@ -183,9 +184,8 @@ Partial Module Module2_5
                         End If
                     End If
                     rs_estado.Close()
-                    ' Unlike the queue and history rows, this notification text has no auto-test
-                    ' suffix, and its camera slots are always empty.
-                    Dim arrayZonas() As String = {cuenta_mst, nom_cuenta, particion, tipo, prioridad, codigo, descrip & " - (" & zona & ")", num_part, zona, longitud, latitud, zn_url(0), zn_url(1), zn_url(2), Nothing}
+                    ' This notification's camera slots are always empty.
+                    Dim arrayZonas() As String = {cuenta_mst, nom_cuenta, particion, tipo, prioridad, codigo, descrip & msg_autoTest & " - (" & zona & ")", num_part, zona, longitud, latitud, zn_url(0), zn_url(1), zn_url(2), Nothing}
                     thread_sms_whats = New System.Threading.Thread(AddressOf verifica_group_sms_mail_notify)
                     thread_sms_whats.Start(arrayZonas)
                 End If
@@ -195,7 +195,6 @@ Partial Module Module2_5
             ' non-empty longitud, whichever path handled them.
             If saltar_gps = False Then
                 If longitud <> "" Then
-                    Dim sp_r As New ADODB.Recordset
                     ' Rows are keyed by name_zona (the device id) when one is present, and by
                     ' account otherwise. The lookup decides between an insert and an update.
                     If name_zona <> "" Then
@@ -255,6 +254,7 @@ Partial Module Module2_5
             ' Closes only the two outer recordsets. It then records the exception text with the
             ' account, partition, code and description, so that a failed alarm can be traced.
             Err.Clear()
+            If sp_r IsNot Nothing AndAlso sp_r.State > 0 Then sp_r.Close()
             If rs_con IsNot Nothing Then
                 If rs_con.State > 0 Then rs_con.Close()
                 rs_con = Nothing

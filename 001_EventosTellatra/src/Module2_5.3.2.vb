@@ -56,6 +56,7 @@ Partial Module Module2_5
         Dim temp_nom_zone As String = ""
 
 
+        Dim rs_localizate_v3_v4_gps As New ADODB.Recordset
         Try
             Dim sincronico As String = ""
             Dim alarm_data() As String
@@ -197,7 +198,7 @@ Partial Module Module2_5
                 alarm_data(3) = tipo
                 alarm_data(4) = prioridad
                 alarm_data(5) = codigo
-                alarm_data(6) = descripcion & " - (" & zone_m5 & ")"
+                alarm_data(6) = descripcion & sincronico & " - (" & zone_m5 & ")"
                 alarm_data(7) = num_partition
                 alarm_data(8) = zone_m5
                 alarm_data(9) = longitud_
@@ -220,7 +221,6 @@ fin_nombre_cuenta:
             ' Only longitude is tested. An event with longitude but no latitude is still stored,
             ' with an empty latitude.
             If longitud_ <> "" Then
-                Dim rs_localizate_v3_v4_gps As New ADODB.Recordset
                 ' The device id is the preferred key, and the account is used only when no device
                 ' id is known.
                 If id_dispsitivo_alarm_mon <> "" Then
@@ -284,6 +284,7 @@ fin_gps:
             ' Any failure is swallowed after logging. The recordsets are closed here because the
             ' cleanup above is skipped.
             Err.Clear()
+            If rs_localizate_v3_v4_gps IsNot Nothing AndAlso rs_localizate_v3_v4_gps.State > 0 Then rs_localizate_v3_v4_gps.Close()
             If Not rs_carta_div Is Nothing Then
                 If rs_carta_div.State > 0 Then
                     rs_carta_div.Close()

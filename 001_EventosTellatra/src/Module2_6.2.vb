@@ -63,6 +63,7 @@ Partial Module Module2_6
 
         Dim img As String = ""
 
+        Dim rs_gps_f As New Recordset
         Try
             ' If mensaje_bosch throws, m_Sigla stays empty and every description below is built
             ' without a suffix instead of aborting the event.
@@ -213,9 +214,8 @@ Partial Module Module2_6
                     End If
                     rs_de_e.Close()
 
-                    ' Unlike the zone path, this description omits m_Sigla, and link(0) to link(2)
-                    ' are still empty strings.
-                    Dim array_sms_mail As String() = New String() {cuenta_mst_r, nom_cuenta, id_part_partition, tipo_e_r, prioridad_evento, codigo_evento, descripcion_evento & " - (" & zona & ")", num_part_r, zona, longitud, latitud, link(0), link(1), link(2), Nothing}
+                    ' link(0) to link(2) are still empty strings here.
+                    Dim array_sms_mail As String() = New String() {cuenta_mst_r, nom_cuenta, id_part_partition, tipo_e_r, prioridad_evento, codigo_evento, descripcion_evento & m_Sigla & " - (" & zona & ")", num_part_r, zona, longitud, latitud, link(0), link(1), link(2), Nothing}
 
                     thread_sms_whats = New Threading.Thread(AddressOf verifica_group_sms_mail_notify)
 
@@ -227,7 +227,6 @@ Partial Module Module2_6
             ' not checked.
             If Not zona_inactiva Then
                 If longitud <> "" Then
-                    Dim rs_gps_f As New Recordset
                     ' gps_reg is looked up by id_disp when one is known and by account otherwise.
                     ' The insert or update chosen below follows the same key.
                     If id_disp <> "" Then
@@ -296,6 +295,7 @@ Partial Module Module2_6
             ' The cleanup repeats the normal-path closing so that rs_rec and rs_auto_me are
             ' released even when a step above failed partway.
             Err.Clear()
+            If rs_gps_f IsNot Nothing AndAlso rs_gps_f.State > 0 Then rs_gps_f.Close()
             If rs_rec IsNot Nothing Then
                 If rs_rec.State > 0 Then rs_rec.Close()
                 rs_rec = Nothing

@@ -46,6 +46,7 @@ Partial Module Module2_6
         array_url(2) = ""
         Dim RS_deshabilitacion As New ADODB.Recordset
         Dim ip_cam As String = ""
+        Dim sql_param_gps As New ADODB.Recordset
         Try
             Dim num_cid As String = ""
             Dim estado_zona As Integer = 0
@@ -180,8 +181,7 @@ Partial Module Module2_6
                     array_group_2b(3) = tipo_al
                     array_group_2b(4) = prioridad
                     array_group_2b(5) = cod_al
-                    ' Unlike the matched-zone notice, this description has no num_cid part.
-                    array_group_2b(6) = descrip & " - (" & zn1 & ")"
+                    array_group_2b(6) = descrip & num_cid & " - (" & zn1 & ")"
                     array_group_2b(7) = part
                     array_group_2b(8) = zn1
                     array_group_2b(9) = lon_gps
@@ -197,7 +197,6 @@ Partial Module Module2_6
             ' a longitude is present.
             If estado_zona <> 1 Then
                 If lon_gps <> "" Then
-                    Dim sql_param_gps As New ADODB.Recordset
                     ' The lookup key is the device id when there is one, otherwise the account. A
                     ' single row per key is kept up to date.
                     If id_disp_al <> "" Then
@@ -252,6 +251,7 @@ Partial Module Module2_6
             ' Any failure ends handling for this event. The two outer recordsets are closed, and
             ' the error goes to the event log and the error log.
             Err.Clear()
+            If sql_param_gps IsNot Nothing AndAlso sql_param_gps.State > 0 Then sql_param_gps.Close()
             If Not sql_param Is Nothing Then
                 If sql_param.State > 0 Then
                     sql_param.Close()

@@ -53,6 +53,7 @@ Partial Module Module2_7
         ' suppresses the GPS step for a deactivated zone.
         Dim zona_encontrada As Boolean = False
         Dim zona_inactiva As Boolean = False
+        Dim rst_gps As ADODB.Recordset
         Try
             Dim num As String = ""
             ' If mensaje_bosch throws, num stays "" and descriptions are built without that
@@ -289,9 +290,8 @@ Partial Module Module2_7
                     datos_rec(3) = tipo
                     datos_rec(4) = prioridad
                     datos_rec(5) = codigo
-                    ' Here the description has no num suffix, e.g. "Door - (5)". data still holds
-                    ' three empty strings because no zone row was read.
-                    datos_rec(6) = descripcion & " - (" & zona & ")"
+                    ' data still holds three empty strings because no zone row was read.
+                    datos_rec(6) = descripcion & num & " - (" & zona & ")"
                     datos_rec(7) = num_part
                     datos_rec(8) = zona
                     datos_rec(9) = longitud
@@ -307,7 +307,6 @@ Partial Module Module2_7
             ' GPS is recorded only when the zone is not inactive and longitud is non-empty;
             ' latitud is not tested.
             If zona_inactiva = False Then
-                Dim rst_gps As ADODB.Recordset
                 If longitud <> "" Then
                     rst_gps = New ADODB.Recordset
                     ' With an id_proceso the gps_reg row is looked up by device, otherwise by
@@ -376,6 +375,7 @@ Partial Module Module2_7
             ' message goes to the event log and to errors_log, together with account, partition,
             ' code and description. The exception is not rethrown, so the caller returns normally.
             Err.Clear()
+            If rst_gps IsNot Nothing AndAlso rst_gps.State > 0 Then rst_gps.Close()
             If rst2 Is Nothing = False Then
                 If rst2.State > 0 Then
                     rst2.Close()

@@ -53,6 +53,7 @@ Partial Module Module2_7
         Dim rem_cam As New ADODB.Recordset
         Dim entrada_dato As String = ""
 
+        Dim rem_g As New ADODB.Recordset
         Try
 
             Dim estado As String = ""
@@ -245,7 +246,7 @@ Partial Module Module2_7
                 array_lin(3) = tipo_
                 array_lin(4) = prioridad_
                 array_lin(5) = codigo_
-                array_lin(6) = descrip_ & " - (" & zona_ & ")"
+                array_lin(6) = descrip_ & estado & " - (" & zona_ & ")"
                 array_lin(7) = num_part_m7
                 array_lin(8) = zona_
                 array_lin(9) = longitud_
@@ -267,7 +268,6 @@ salir:
             ' checked.
             If longitud_ <> "" Then
 
-                Dim rem_g As New ADODB.Recordset
 
                 ' gps_reg keeps one row per device id, or per account when there is no device id.
                 ' The lookup key must match the WHERE clause of the update below, or a second row
@@ -336,6 +336,7 @@ continuar_autotest:
             ' is written to both the event log and the error log. The exception is not passed on
             ' to the caller.
             Err.Clear()
+            If rem_g IsNot Nothing AndAlso rem_g.State > 0 Then rem_g.Close()
 
             If rem_d IsNot Nothing Then
                 If rem_d.State > 0 Then rem_d.Close()

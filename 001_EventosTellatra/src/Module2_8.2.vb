@@ -72,6 +72,7 @@ Partial Module Module2_8
 
         ' Every database step below shares this handler, so a failure in one step skips all the
         ' later ones, including the GPS update and the autotest reset.
+        Dim RsGps As New ADODB.Recordset
         Try
 
             Dim descrip_zona As String = ""
@@ -244,9 +245,7 @@ Partial Module Module2_8
                         arr_parame(3) = TIPO
                         arr_parame(4) = ZONA_INT
                         arr_parame(5) = CODIGO
-                        ' Unlike the history and queue text above, the notification description
-                        ' does not include descrip_zona.
-                        arr_parame(6) = DESCRIPCION & " - (" & ZONA & ")"
+                        arr_parame(6) = DESCRIPCION & descrip_zona & " - (" & ZONA & ")"
                         arr_parame(7) = NUM_PART
                         arr_parame(8) = ZONA
                         arr_parame(9) = LONGITUD
@@ -265,7 +264,6 @@ Partial Module Module2_8
                 '-----------------------------------------------------
                 'GpsReg
                 If LONGITUD <> "" Then
-                    Dim RsGps As New ADODB.Recordset
                     ' The row is found by device id when there is one, otherwise by account, so
                     ' one account without device ids shares a single gps_reg row.
                     If ID_DISP <> "" Then
@@ -332,6 +330,7 @@ Partial Module Module2_8
             ' Both recordsets are released here because the failing step may have opened either
             ' one, neither or both.
             Err.Clear()
+            If RsGps IsNot Nothing AndAlso RsGps.State > 0 Then RsGps.Close()
             '***** LIBERA MEMORIA ********
             If Not usr_zonas Is Nothing Then
                 If usr_zonas.State > ADODB.ObjectStateEnum.adStateClosed Then

@@ -49,6 +49,7 @@ Partial Module Module2_8
         Dim rs_cam As New ADODB.Recordset
         Dim mc1 As String = ""
 
+        Dim rs_gps_m8 As New ADODB.Recordset
         Try
             Dim tip_msg As String = ""
             Dim zona_atendida As Boolean = False
@@ -212,8 +213,7 @@ Partial Module Module2_8
                     data_m8(3) = tipo_new
                     data_m8(4) = prioridad_new
                     data_m8(5) = codigo_new
-                    ' Unlike the history or queue text, this notice text omits tip_msg.
-                    data_m8(6) = desc_new & " - (" & zona_new & ")"
+                    data_m8(6) = desc_new & tip_msg & " - (" & zona_new & ")"
                     data_m8(7) = num_part_new
                     data_m8(8) = zona_new
                     data_m8(9) = longitud_new
@@ -231,7 +231,6 @@ Partial Module Module2_8
                 ' GPS is updated only for non-inactive zones that report a longitude. The row is
                 ' keyed by device id when one is known, otherwise by account.
                 If longitud_new <> "" Then
-                    Dim rs_gps_m8 As New ADODB.Recordset
                     If id_disp_new <> "" Then
                         rs_gps_m8.Open("select id_disp from gps_reg where id_disp = '" & texto_sql_m8(id_disp_new) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Else
@@ -291,6 +290,7 @@ Partial Module Module2_8
         Catch ex As Exception
             ' Any failure ends processing here. Earlier inserts and notice threads are not undone.
             Err.Clear()
+            If rs_gps_m8 IsNot Nothing AndAlso rs_gps_m8.State > 0 Then rs_gps_m8.Close()
             If Not rs_zona Is Nothing Then
                 If rs_zona.State > 0 Then
                     rs_zona.Close()

@@ -53,6 +53,7 @@ Partial Module Module2_9
         Dim rs_temp_tst = New ADODB.Recordset
         Dim ipv4_camera1 As String = ""
 
+        Dim rs_gps As New ADODB.Recordset
         Try
             Dim temp1 As String = ""
             Dim zona_encontrada As Boolean = False
@@ -187,9 +188,8 @@ Partial Module Module2_9
                         End If
                     End If
                     rs_zn_d.Close()
-                    ' This notification text has no temp1 suffix, and the url slots are still
-                    ' empty because no zone row was read.
-                    Dim group_data_ins() As String = {ncuenta_mst, nnom_cuenta, nparticion, ntipo, nprioridad, ncodigo, ndescripcion & " - (" & nzona & ")", nnum_part, nzona, nlongitud, nlatitud, url(0), url(1), url(2), Nothing}
+                    ' The url slots are still empty because no zone row was read.
+                    Dim group_data_ins() As String = {ncuenta_mst, nnom_cuenta, nparticion, ntipo, nprioridad, ncodigo, ndescripcion & temp1 & " - (" & nzona & ")", nnum_part, nzona, nlongitud, nlatitud, url(0), url(1), url(2), Nothing}
                     thread_sms_whats = New Threading.Thread(AddressOf verifica_group_sms_mail_notify)
                     thread_sms_whats.Start(group_data_ins)
                 End If
@@ -199,7 +199,6 @@ Partial Module Module2_9
             ' is present.
             If Not zona_inactiva Then
                 If nlongitud <> "" Then
-                    Dim rs_gps As New ADODB.Recordset
 
                     ' The device id is the lookup key when set; otherwise the account is used, so
                     ' all devices without an id on one account share a single gps_reg row.
@@ -258,6 +257,7 @@ Partial Module Module2_9
             ' to the Windows event log and to errors_log along with the account, partition, code
             ' and description, so the caller never sees the exception.
             Err.Clear()
+            If rs_gps IsNot Nothing AndAlso rs_gps.State > 0 Then rs_gps.Close()
             If Not IsNothing(rs_zn) Then
                 If rs_zn.State > 0 Then
                     rs_zn.Close()

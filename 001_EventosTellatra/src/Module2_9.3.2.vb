@@ -50,6 +50,7 @@ Partial Module Module2_9
         user_cctv_url(2) = ""
         Dim rs4 As New ADODB.Recordset
         Dim v1 As String = ""
+        Dim rs_gps As New ADODB.Recordset
         Try
             Dim comment1 As String = ""
             ' If mensaje_bosch fails, comment1 stays empty and the event is still processed.
@@ -189,7 +190,7 @@ Partial Module Module2_9
                         despacho_camara(3) = tipo
                         despacho_camara(4) = prty
                         despacho_camara(5) = evento
-                        despacho_camara(6) = desc & " - (" & zona & ")"
+                        despacho_camara(6) = desc & comment1 & " - (" & zona & ")"
                         despacho_camara(7) = num_part
                         despacho_camara(8) = zona
                         despacho_camara(9) = longitud
@@ -203,7 +204,6 @@ Partial Module Module2_9
                 End If
 
                 If longitud <> "" Then
-                    Dim rs_gps As New ADODB.Recordset
                     ' The gps_reg row is keyed by device id when usuario is known, otherwise by
                     ' account. The row is inserted on the first position and overwritten on later
                     ' ones, so it always holds the latest fix.
@@ -257,6 +257,7 @@ Partial Module Module2_9
             ' The exception is logged and swallowed, so the caller never learns that this event
             ' failed.
             Err.Clear()
+            If rs_gps IsNot Nothing AndAlso rs_gps.State > 0 Then rs_gps.Close()
             If Not sql_local Is Nothing Then
                 If sql_local.State > 0 Then sql_local.Close()
                 sql_local = Nothing

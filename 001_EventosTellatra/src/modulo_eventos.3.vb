@@ -233,10 +233,9 @@ Partial Public Class modulo_eventos
 
                 'envio mensajes si hay contactos
                 '#################################################################
-                Dim cadena As String() = New String(14) {cuenta_mst, particion, add, tipo, nom_cta, codigo, descripcion & " - (" & zona & ")", num_part, zona, lat, long3, cam_info(0), cam_info(1), cam_info(2), Nothing}
+                Dim cadena As String() = New String(14) {cuenta_mst, particion, add, tipo, nom_cta, codigo, descripcion & aux11 & " - (" & zona & ")", num_part, zona, lat, long3, cam_info(0), cam_info(1), cam_info(2), Nothing}
 
-                ' The notification is sent even if the history or pending write above failed. Its
-                ' description omits aux11.
+                ' The notification is sent even if the history or pending write above failed.
                 thread_sms_whats = New Thread(AddressOf verifica_group_sms_mail_notify) 'ciclo de reintentos de envio
                 thread_sms_whats.Start(cadena)
 
@@ -283,6 +282,7 @@ fin_envio:
 
                 Catch ex As Exception
                     Err.Clear()
+                    If rsg_ps_r.State > 0 Then rsg_ps_r.Close()
                 Finally
                     rsg_ps_r = Nothing
                 End Try
