@@ -16,12 +16,12 @@ Partial Module Module2_2
     Dim thread_sms_whats As Thread
 
     ''' <summary>
-    ''' Returns False on every path, including after a caught exception, so callers cannot tell from
-    ''' the result which branch ran.
+    ''' Returns True once the event is handled and False after a caught exception.
     ''' </summary>
     Private Function baston_gprs(ByVal cuenta_bt_gprs_m2 As String, ByVal nom_cuenta_bt_gprs_m2 As String, ByVal num_part_bt_gprs_m2 As String, ByVal codigo_bt_gprs_m2 As String, ByVal us_zn_bt_gprs_m2 As String, ByVal tag_gprs_m2 As String, ByVal num_est_bt_gprs_m2 As String, ByVal tipo_bt_gprs_m2 As String, ByVal prioridad_bt_gprs_m2 As String, ByVal descripcion_bt_gprs_m2 As String, ByVal particion_bt_gprs_m2 As String, ByVal canal_bt_gprs_m2 As String, ByVal procedimiento_bt_gprs_m2 As String, ByVal receptor_bt_gprs_m2 As String, ByVal linea_bt_gprs_m2 As String, ByVal no_busca_zona_bt_gprs_m2 As String, ByVal fecha_g_bt_gprs_m2 As String, ByVal hora_g_bt_gprs_m2 As String, ByVal longitud_bt_gprs_m2 As String, ByVal latitud_bt_gprs_m2 As String) As Boolean
+        Dim bmtags1_m2 As New ADODB.Recordset
+        Dim bmest4_m2 As ADODB.Recordset = Nothing
         Try
-            Dim bmtags1_m2 As New ADODB.Recordset
             ' Single quotes are doubled before being placed in the SQL, so a tag AB'C is searched
             ' as 'AB''C'.
             bmtags1_m2.Open("select * from tag_gprs where  tag = '" & Replace(tag_gprs_m2, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
@@ -30,7 +30,7 @@ Partial Module Module2_2
                 ' Both tests must pass, so a tag whose nombre is null or blank takes the unnamed
                 ' branch below.
                 If Not IsDBNull(bmtags1_m2.Fields.Item("nombre").Value) And bmtags1_m2.Fields.Item("nombre").Value.ToString <> "" Then
-                    Dim bmest4_m2 As New ADODB.Recordset
+                    bmest4_m2 = New ADODB.Recordset
                     ' The station counts as enabled only when deshabilita_est has no row for its
                     ' number.
                     bmest4_m2.Open("select * from deshabilita_est where numero = '" & Replace(num_est_bt_gprs_m2, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
@@ -119,12 +119,18 @@ Partial Module Module2_2
             End If
 
 
-            Return False
+            Return True
         Catch ex As Exception
             Err.Clear()
             ' The log text carries the account, partition, code and description, so a failed event
             ' can be identified from the log alone.
             errors_log(ex.Message, "Servidor - Module2.2 - GRPS Event" & cuenta_bt_gprs_m2 & " - " & nom_cuenta_bt_gprs_m2 & " num_part: " & num_part_bt_gprs_m2 & " codigo: " & codigo_bt_gprs_m2 & " particion:" & particion_bt_gprs_m2 & " descrip: " & descripcion_bt_gprs_m2)
+            If Not bmest4_m2 Is Nothing Then
+                If bmest4_m2.State > 0 Then bmest4_m2.Close()
+            End If
+            If Not bmtags1_m2 Is Nothing Then
+                If bmtags1_m2.State > 0 Then bmtags1_m2.Close()
+            End If
         End Try
     End Function
 

@@ -2,15 +2,16 @@ Imports System.Threading
 Partial Module Module2_2
 
     Private Function baston_gprs(ByVal cuenta_bt_gprs_m2 As String, ByVal nom_cuenta_bt_gprs_m2 As String, ByVal num_part_bt_gprs_m2 As String, ByVal codigo_bt_gprs_m2 As String, ByVal us_zn_bt_gprs_m2 As String, ByVal tag_gprs_m2 As String, ByVal num_est_bt_gprs_m2 As String, ByVal tipo_bt_gprs_m2 As String, ByVal prioridad_bt_gprs_m2 As String, ByVal descripcion_bt_gprs_m2 As String, ByVal particion_bt_gprs_m2 As String, ByVal canal_bt_gprs_m2 As String, ByVal procedimiento_bt_gprs_m2 As String, ByVal receptor_bt_gprs_m2 As String, ByVal linea_bt_gprs_m2 As String, ByVal no_busca_zona_bt_gprs_m2 As String, ByVal fecha_g_bt_gprs_m2 As String, ByVal hora_g_bt_gprs_m2 As String, ByVal longitud_bt_gprs_m2 As String, ByVal latitud_bt_gprs_m2 As String) As Boolean
+        Dim rs As New ADODB.Recordset, rs3 As ADODB.Recordset = Nothing
         Try
-            Dim rs As New ADODB.Recordset, rs3 As ADODB.Recordset
 
             ' Single quotes are doubled so the tag fits inside the SQL string literal.
             rs.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m2, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
             ' A tag with no row still queues the alarm, just without a name (see the Else branch).
             If rs.EOF = False Then
-                ' A null or empty name means nothing is queued, sent or written to history.
+                ' A null or empty name is queued without a name, as an unknown tag is, and
+                ' nothing is sent or written to history.
                 If (IsDBNull(rs.Fields("nombre").Value) = False) And (rs.Fields("nombre").Value.ToString <> "") Then
                     rs3 = New ADODB.Recordset
                     rs3.Open("select * from deshabilita_est where numero = '" & Replace(num_est_bt_gprs_m2, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
@@ -48,6 +49,15 @@ Partial Module Module2_2
                         End If
                         rs3 = Nothing
                     End If
+                Else
+                    Try
+                        Call temp_dat_id_m2(New String() _
+                            {cuenta_bt_gprs_m2, nom_cuenta_bt_gprs_m2, particion_bt_gprs_m2, tipo_bt_gprs_m2, prioridad_bt_gprs_m2, codigo_bt_gprs_m2 & " - (" & canal_bt_gprs_m2 & ")", descripcion_bt_gprs_m2 & " - (" & us_zn_bt_gprs_m2 & ")", _
+                                num_part_bt_gprs_m2, num_est_bt_gprs_m2, "", procedimiento_bt_gprs_m2, receptor_bt_gprs_m2, linea_bt_gprs_m2, "", Nothing})
+                    Catch ex As Exception
+                        Err.Clear()
+                        Call errors_log(ex.Message, "Servidor - Module2.2 - BastronGprs TempId")
+                    End Try
                 End If
                 ' rs3 is still Nothing when the name check failed, so the Nothing test is
                 ' required.
@@ -78,11 +88,17 @@ Partial Module Module2_2
                 End If
                 rs = Nothing
             End If
-            ' Both paths return False, including after a caught error.
-            Return False
+            ' True once the event is handled; a caught error returns False.
+            Return True
         Catch ex As Exception
             Err.Clear()
             Call errors_log(ex.Message, "Servidor - Module2.2 - GRPS Event" & cuenta_bt_gprs_m2 & " - " & nom_cuenta_bt_gprs_m2 & " num_part: " & num_part_bt_gprs_m2 & " codigo: " & codigo_bt_gprs_m2 & " particion:" & particion_bt_gprs_m2 & " descrip: " & descripcion_bt_gprs_m2)
+            If (rs3 Is Nothing) = False Then
+                If rs3.State > 0 Then rs3.Close()
+            End If
+            If (rs Is Nothing) = False Then
+                If rs.State > 0 Then rs.Close()
+            End If
         End Try
     End Function
 

@@ -9,13 +9,13 @@ Partial Module Module2_3
     Private thread_sms_whats As Thread
 
     ''' <summary>
-    ''' Always returns False, whether it finishes normally or an exception is caught, because the
-    ''' Catch path reaches End Function and returns the Boolean default.
+    ''' Returns True when it finishes normally. When an exception is caught, the Catch path reaches
+    ''' End Function and returns the Boolean default False.
     ''' </summary>
     Private Function baston_gprs(cuenta_bt_gprs_m3 As String, nom_cuenta_bt_gprs_m3 As String, num_part_bt_gprs_m3 As String, codigo_bt_gprs_m3 As String, us_zn_bt_gprs_m3 As String, tag_gprs_m3 As String, num_est_bt_gprs_m3 As String, tipo_bt_gprs_m3 As String, prioridad_bt_gprs_m3 As String, descripcion_bt_gprs_m3 As String, particion_bt_gprs_m3 As String, canal_bt_gprs_m3 As String, procedimiento_bt_gprs_m3 As String, receptor_bt_gprs_m3 As String, linea_bt_gprs_m3 As String, no_busca_zona_bt_gprs_m3 As String, fecha_g_bt_gprs_m3 As String, hora_g_bt_gprs_m3 As String, longitud_bt_gprs_m3 As String, latitud_bt_gprs_m3 As String) As Boolean
+        Dim MLR_1 As New ADODB.Recordset,
+            dos1 As ADODB.Recordset = Nothing
         Try
-            Dim MLR_1 As New ADODB.Recordset,
-                dos1 As ADODB.Recordset
 
             ' Looks up the device tag. Single quotes are doubled so the value stays inside the SQL
             ' literal, for example O'Neil becomes O''Neil.
@@ -24,8 +24,8 @@ Partial Module Module2_3
             ' A tag with no matching row goes to the Else branch and is queued without a name.
             If Not MLR_1.EOF Then
 
-                ' A row whose nombre is null or empty matches neither inner branch, so the event
-                ' is neither queued nor logged.
+                ' A row whose nombre is null or empty is queued without a name, as an unknown tag
+                ' is.
                 If Not IsDBNull(MLR_1.Fields("nombre").Value) And MLR_1.Fields("nombre").Value.ToString <> "" Then
                     dos1 = New ADODB.Recordset
                     ' Any row for this station number in deshabilita_est marks the station as
@@ -62,6 +62,14 @@ Partial Module Module2_3
                         End If
                         dos1 = Nothing
                     End If
+                Else
+                    Try
+                        Call temp_dat_id_m3({cuenta_bt_gprs_m3, nom_cuenta_bt_gprs_m3, particion_bt_gprs_m3, tipo_bt_gprs_m3, prioridad_bt_gprs_m3, codigo_bt_gprs_m3 & " - (" & canal_bt_gprs_m3 & ")",
+                                        descripcion_bt_gprs_m3 & " - (" & us_zn_bt_gprs_m3 & ")", num_part_bt_gprs_m3, num_est_bt_gprs_m3, "", procedimiento_bt_gprs_m3, receptor_bt_gprs_m3, linea_bt_gprs_m3, "", Nothing})
+                    Catch ex As Exception
+                        Err.Clear()
+                        Call errors_log(ex.Message, "Servidor - Module2.3 - BastronGprs TempId")
+                    End Try
                 End If
 
                 If dos1 IsNot Nothing Then
@@ -89,12 +97,18 @@ Partial Module Module2_3
                 End If
                 MLR_1 = Nothing
             End If
-            Return False
+            Return True
         Catch ex As Exception
             Err.Clear()
             ' Writes the account, partition, code and description into the log message, so the
             ' failed event can be identified.
             Call errors_log(ex.Message, "Servidor - Module2.3 - GRPS Event" & cuenta_bt_gprs_m3 & " - " & nom_cuenta_bt_gprs_m3 & " num_part: " & num_part_bt_gprs_m3 & " codigo: " & codigo_bt_gprs_m3 & " particion:" & particion_bt_gprs_m3 & " descrip: " & descripcion_bt_gprs_m3)
+            If dos1 IsNot Nothing Then
+                If dos1.State > 0 Then dos1.Close()
+            End If
+            If MLR_1 IsNot Nothing Then
+                If MLR_1.State > 0 Then MLR_1.Close()
+            End If
         End Try
     End Function
 

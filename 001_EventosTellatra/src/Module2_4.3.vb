@@ -12,21 +12,21 @@ Partial Module Module2_4
 #Region "eventos"
 
     ''' <summary>
-    ''' The normal path returns False, and the Catch path never assigns a result, so it also returns
-    ''' the Boolean default False.
+    ''' The normal path returns True, and the Catch path never assigns a result, so it returns the
+    ''' Boolean default False.
     ''' </summary>
     Private Function baston_gprs(cuenta_bt_gprs_m4 As String, nom_cuenta_bt_gprs_m4 As String, num_part_bt_gprs_m4 As String, codigo_bt_gprs_m4 As String, us_zn_bt_gprs_m4 As String, tag_gprs_m4 As String, num_est_bt_gprs_m4 As String, tipo_bt_gprs_m4 As String, prioridad_bt_gprs_m4 As String, descripcion_bt_gprs_m4 As String, particion_bt_gprs_m4 As String, canal_bt_gprs_m4 As String, procedimiento_bt_gprs_m4 As String, receptor_bt_gprs_m4 As String, linea_bt_gprs_m4 As String, no_busca_zona_bt_gprs_m4 As String, fecha_g_bt_gprs_m4 As String, hora_g_bt_gprs_m4 As String, longitud_bt_gprs_m4 As String, latitud_bt_gprs_m4 As String) As Boolean
+        Dim rec_tagp_gprs As Recordset = Nothing
+        Dim rec_desd_gprs_update As Recordset = Nothing
         Try
-            Dim rec_tagp_gprs As Recordset
 
             rec_tagp_gprs = New Recordset
             ' Doubling single quotes keeps a tag value inside the SQL literal, so O'Neil becomes
             ' 'O''Neil'.
             rec_tagp_gprs.Open("select * from tag_gprs where  tag = '" & Replace(tag_gprs_m4, "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             If rec_tagp_gprs.EOF = False Then
-                Dim rec_desd_gprs_update As Recordset
-                ' A known tag whose nombre is null or empty gets neither a queue entry nor a
-                ' history entry, so the event is dropped.
+                ' A known tag whose nombre is null or empty is queued without a name, as an
+                ' unknown tag is.
                 If IsDBNull(rec_tagp_gprs.Fields("nombre").Value) = False And rec_tagp_gprs.Fields("nombre").Value.ToString <> "" Then
 
 
@@ -60,6 +60,13 @@ Partial Module Module2_4
                         rec_desd_gprs_update = Nothing
 
                     End If
+                Else
+                    Try
+                        array_temp_dat_id_m4({cuenta_bt_gprs_m4, nom_cuenta_bt_gprs_m4, particion_bt_gprs_m4, tipo_bt_gprs_m4, prioridad_bt_gprs_m4, codigo_bt_gprs_m4 + " - (" & canal_bt_gprs_m4 & ")", descripcion_bt_gprs_m4 + " - " & "(" & us_zn_bt_gprs_m4 & ")", num_part_bt_gprs_m4, num_est_bt_gprs_m4, "", procedimiento_bt_gprs_m4, receptor_bt_gprs_m4, linea_bt_gprs_m4, "", Nothing})
+                    Catch ex As Exception
+                        Err.Clear()
+                        errors_log(ex.Message, "Servidor - Module2.4 - BastronGprs TempId")
+                    End Try
                 End If
                 ' This check covers the path where the named-tag block was skipped. After the
                 ' inner close has set the variable to Nothing, it does nothing.
@@ -89,13 +96,19 @@ Partial Module Module2_4
                 End If
                 rec_tagp_gprs = Nothing
             End If
-            baston_gprs = False
+            baston_gprs = True
             Exit Function
         Catch ex As Exception
             Err.Clear()
             ' The log text carries the account, partition number, code, partition and description
             ' so the failing event can be traced.
             errors_log(ex.Message, "Servidor - Module2.4 - GRPS Event" + cuenta_bt_gprs_m4 + " - " + nom_cuenta_bt_gprs_m4 + " num_part: " + num_part_bt_gprs_m4 + " codigo: " + codigo_bt_gprs_m4 + " particion:" + particion_bt_gprs_m4 + " descrip: " + descripcion_bt_gprs_m4)
+            If rec_desd_gprs_update IsNot Nothing Then
+                If rec_desd_gprs_update.State > 0 Then rec_desd_gprs_update.Close()
+            End If
+            If rec_tagp_gprs IsNot Nothing Then
+                If rec_tagp_gprs.State > 0 Then rec_tagp_gprs.Close()
+            End If
         End Try
     End Function
 

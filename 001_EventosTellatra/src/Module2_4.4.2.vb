@@ -1,20 +1,20 @@
 Partial Module Module2_4
 
     ''' <summary>
-    ''' Handles one panic event from a GPS tag. Every path ends by returning False, including the
-    ''' one through the logged exception.
+    ''' Handles one panic event from a GPS tag. Returns True once handled, and False through the
+    ''' logged exception.
     ''' </summary>
     Private Function baston_gprs(ByVal cuenta_bt_gprs_m4 As String, ByVal nom_cuenta_bt_gprs_m4 As String, ByVal num_part_bt_gprs_m4 As String, ByVal codigo_bt_gprs_m4 As String, ByVal us_zn_bt_gprs_m4 As String, ByVal tag_gprs_m4 As String, ByVal num_est_bt_gprs_m4 As String, ByVal tipo_bt_gprs_m4 As String, ByVal prioridad_bt_gprs_m4 As String, ByVal descripcion_bt_gprs_m4 As String, ByVal particion_bt_gprs_m4 As String, ByVal canal_bt_gprs_m4 As String, ByVal procedimiento_bt_gprs_m4 As String, ByVal receptor_bt_gprs_m4 As String, ByVal linea_bt_gprs_m4 As String, ByVal no_busca_zona_bt_gprs_m4 As String, ByVal fecha_g_bt_gprs_m4 As String, ByVal hora_g_bt_gprs_m4 As String, ByVal longitud_bt_gprs_m4 As String, ByVal latitud_bt_gprs_m4 As String) As Boolean
         Dim rss_deshab_es As ADODB.Recordset
+        Dim rss_tags_gprs As ADODB.Recordset = Nothing
         Try
-            Dim rss_tags_gprs As ADODB.Recordset
             rss_tags_gprs = New ADODB.Recordset
             ' Apostrophes are doubled so that the tag value stays inside the SQL string literal.
             rss_tags_gprs.Open("select * from " & "tag_gprs" & " where " & "" & " tag_gprs = '" & Replace(tag_gprs_m4, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rss_tags_gprs.EOF = False Then
 
-                ' The owner name must be non-null and non-empty. Otherwise the event is neither
-                ' queued nor logged.
+                ' The owner name must be non-null and non-empty. Otherwise the event is queued
+                ' without a name, as an unknown tag is.
                 If Not IsDBNull(rss_tags_gprs.Fields("nombre").Value) And rss_tags_gprs.Fields("nombre").Value.ToString <> "" Then
 
                     rss_deshab_es = New ADODB.Recordset
@@ -57,6 +57,13 @@ Partial Module Module2_4
 
                     End If
 
+                Else
+                    Try
+                        array_temp_dat_id_m4(New String() {cuenta_bt_gprs_m4, nom_cuenta_bt_gprs_m4, particion_bt_gprs_m4, tipo_bt_gprs_m4, prioridad_bt_gprs_m4, codigo_bt_gprs_m4 & " - (" & canal_bt_gprs_m4 & ")", descripcion_bt_gprs_m4 & " - (" & us_zn_bt_gprs_m4 & ")", num_part_bt_gprs_m4, num_est_bt_gprs_m4, "", procedimiento_bt_gprs_m4, receptor_bt_gprs_m4, linea_bt_gprs_m4, "", Nothing})
+                    Catch ex As Exception
+                        Err.Clear()
+                        errors_log(ex.Message, "Servidor - Module2.4 - BastronGprs TempId")
+                    End Try
                 End If
 
                 If Not rss_deshab_es Is Nothing Then
@@ -103,12 +110,18 @@ Partial Module Module2_4
 
             End If
 
-            Return False
+            Return True
 
         Catch ex As Exception
             Err.Clear()
 
             errors_log(ex.Message, "Servidor - Module2.4 - GRPS Event" & cuenta_bt_gprs_m4 & " - " & nom_cuenta_bt_gprs_m4 & " num_part: " & num_part_bt_gprs_m4 & " codigo: " & codigo_bt_gprs_m4 & " particion:" & particion_bt_gprs_m4 & " descrip: " & descripcion_bt_gprs_m4)
+            If Not rss_deshab_es Is Nothing Then
+                If rss_deshab_es.State > 0 Then rss_deshab_es.Close()
+            End If
+            If Not rss_tags_gprs Is Nothing Then
+                If rss_tags_gprs.State > 0 Then rss_tags_gprs.Close()
+            End If
 
         End Try
 

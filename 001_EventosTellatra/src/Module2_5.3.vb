@@ -9,23 +9,20 @@ Partial Module Module2_5
     ''' </summary>
     Dim thread_sms_whats As Thread
     ''' <summary>
-    ''' Always returns False, whether the event is routed or an exception is caught. Its result
-    ''' comes from the side effects. The event is queued for operators, or written to history when
-    ''' its station is disabled.
+    ''' Returns True once the event is routed, and False when an exception is caught. The event is
+    ''' queued for operators, or written to history when its station is disabled.
     ''' </summary>
     Private Function baston_gprs(ByVal cuenta_bt_gprs_m5 As String, ByVal nom_cuenta_bt_gprs_m5 As String, ByVal num_part_bt_gprs_m5 As String, ByVal codigo_bt_gprs_m5 As String, ByVal us_zn_bt_gprs_m5 As String, ByVal tag_gprs_m5 As String, ByVal num_est_bt_gprs_m5 As String, ByVal tipo_bt_gprs_m5 As String, ByVal prioridad_bt_gprs_m5 As String, ByVal descripcion_bt_gprs_m5 As String, ByVal particion_bt_gprs_m5 As String, ByVal canal_bt_gprs_m5 As String, ByVal procedimiento_bt_gprs_m5 As String, ByVal receptor_bt_gprs_m5 As String, ByVal linea_bt_gprs_m5 As String, ByVal no_busca_zona_bt_gprs_m5 As String, ByVal fecha_g_bt_gprs_m5 As String, ByVal hora_g_bt_gprs_m5 As String, ByVal longitud_bt_gprs_m5 As String, ByVal latitud_bt_gprs_m5 As String) As Boolean
+        Dim rs_tag_gprs_baston_gprs_m5 As New ADODB.Recordset
+        Dim rs_des_est_baston_gprs_m5 As ADODB.Recordset = Nothing
         Try
-
-
-            Dim rs_tag_gprs_baston_gprs_m5 As New ADODB.Recordset
-            Dim rs_des_est_baston_gprs_m5 As ADODB.Recordset
 
             ' Looks up the device tag, with single quotes doubled. Mode 2 and lock 1 are the ADODB
             ' dynamic cursor and read-only lock.
             rs_tag_gprs_baston_gprs_m5.Open("select * from tag_gprs where  tag = '" & Replace(tag_gprs_m5, "'", "''") & "'", dbs, 2, 1)
             If Not rs_tag_gprs_baston_gprs_m5.EOF Then
-                ' A tag row with an empty or null name matches no branch below. Such an event is
-                ' neither queued nor recorded in history.
+                ' A tag row with an empty or null name is queued without a name, as an unknown tag
+                ' is, and not recorded in history.
                 If Not IsDBNull(rs_tag_gprs_baston_gprs_m5.Fields("nombre").Value) And rs_tag_gprs_baston_gprs_m5.Fields("nombre").Value.ToString <> "" Then
                     rs_des_est_baston_gprs_m5 = New ADODB.Recordset
                     ' A row in deshabilita_est for this station number means the station is
@@ -68,6 +65,13 @@ Partial Module Module2_5
                         End If
                         rs_des_est_baston_gprs_m5 = Nothing
                     End If
+                Else
+                    Try
+                        temp_dat_id_m5(New String() {cuenta_bt_gprs_m5, nom_cuenta_bt_gprs_m5, particion_bt_gprs_m5, tipo_bt_gprs_m5, prioridad_bt_gprs_m5, codigo_bt_gprs_m5 + " - (" & canal_bt_gprs_m5 & ")", descripcion_bt_gprs_m5 + " - (" + us_zn_bt_gprs_m5 + ")", num_part_bt_gprs_m5, num_est_bt_gprs_m5, "", procedimiento_bt_gprs_m5, receptor_bt_gprs_m5, linea_bt_gprs_m5, "", Nothing})
+                    Catch ex As Exception
+                        Err.Clear()
+                        errors_log(ex.Message, "Servidor - Module2.5 - BastronGprs TempId")
+                    End Try
                 End If
                 ' In the empty-name case the disabled-station recordset was never created, so this
                 ' check finds Nothing.
@@ -101,12 +105,18 @@ Partial Module Module2_5
                 rs_tag_gprs_baston_gprs_m5 = Nothing
             End If
 
-            Return False
+            Return True
         Catch ex As Exception
             ' Any error in the lookups or the routing ends up here. It is logged with the account,
             ' partition, code and description, and the function then returns False.
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.5 - GRPS Event" + cuenta_bt_gprs_m5 + " - " + nom_cuenta_bt_gprs_m5 + " num_part: " + num_part_bt_gprs_m5 + " codigo: " + codigo_bt_gprs_m5 + " particion:" + particion_bt_gprs_m5 + " descrip: " + descripcion_bt_gprs_m5)
+            If Not rs_des_est_baston_gprs_m5 Is Nothing Then
+                If rs_des_est_baston_gprs_m5.State > 0 Then rs_des_est_baston_gprs_m5.Close()
+            End If
+            If Not rs_tag_gprs_baston_gprs_m5 Is Nothing Then
+                If rs_tag_gprs_baston_gprs_m5.State > 0 Then rs_tag_gprs_baston_gprs_m5.Close()
+            End If
 
         End Try
     End Function

@@ -12,17 +12,17 @@ Partial Module Module2_5
                               no_busca_zona_bt_gprs_m5 As String, fecha_g_bt_gprs_m5 As String, hora_g_bt_gprs_m5 As String,
                               longitud_bt_gprs_m5 As String, latitud_bt_gprs_m5 As String) As Boolean
 
+        Dim rs_tag_gprs_baston_m5 As New ADODB.Recordset
+        Dim rs_est_des_baston_m5 As ADODB.Recordset = Nothing
         Try
-            Dim rs_tag_gprs_baston_m5 As New ADODB.Recordset
-            Dim rs_est_des_baston_m5 As ADODB.Recordset
 
             ' Single quotes in the tag are doubled so the value stays inside the SQL string
             ' literal.
             rs_tag_gprs_baston_m5.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m5, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
             If rs_tag_gprs_baston_m5.EOF = False Then '---------- existe tag_gprs
-                ' If the tag row has a null or empty name, the event is neither queued nor
-                ' logged.
+                ' If the tag row has a null or empty name, the event is queued without a name,
+                ' as an unknown tag is.
                 If (Not IsDBNull(rs_tag_gprs_baston_m5("nombre").Value)) And rs_tag_gprs_baston_m5("nombre").Value.ToString <> "" Then
                     rs_est_des_baston_m5 = New ADODB.Recordset
                     rs_est_des_baston_m5.Open("select * from deshabilita_est where numero = '" & Replace(num_est_bt_gprs_m5, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
@@ -78,6 +78,15 @@ Partial Module Module2_5
                         rs_est_des_baston_m5 = Nothing
                     End If
 
+                Else
+                    Try
+                        temp_dat_id_m5(cuenta_bt_gprs_m5, nom_cuenta_bt_gprs_m5, particion_bt_gprs_m5, tipo_bt_gprs_m5, prioridad_bt_gprs_m5, codigo_bt_gprs_m5 & " - (" & canal_bt_gprs_m5 & ")", _
+                      descripcion_bt_gprs_m5 & " - (" & us_zn_bt_gprs_m5 & ")", num_part_bt_gprs_m5, num_est_bt_gprs_m5, "", _
+                      procedimiento_bt_gprs_m5, receptor_bt_gprs_m5, linea_bt_gprs_m5, "", Nothing)
+                    Catch ex As Exception
+                        Err.Clear()
+                        errors_log(ex.Message, "Servidor - Module2.5 - BastronGprs TempId")
+                    End Try
                 End If
                 ' Once the block above has run, the recordset is already Nothing and this
                 ' check does nothing.
@@ -108,10 +117,9 @@ Partial Module Module2_5
             End If
 
 
-            ' Every path that finishes normally returns False, and an exception caught below
-            ' also ends with the default False, so callers cannot use the result to tell the
-            ' branches apart.
-            Return False
+            ' Every path that finishes normally returns True, and an exception caught below
+            ' ends with the default False.
+            Return True
 
 
         Catch ex As Exception
@@ -119,6 +127,12 @@ Partial Module Module2_5
             ' logging.
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.5 - GRPS Event" & cuenta_bt_gprs_m5 & " - " & nom_cuenta_bt_gprs_m5 & " num_part: " & num_part_bt_gprs_m5 & " codigo: " & codigo_bt_gprs_m5 & " particion:" & particion_bt_gprs_m5 & " descrip: " & descripcion_bt_gprs_m5)
+            If Not rs_est_des_baston_m5 Is Nothing Then
+                If rs_est_des_baston_m5.State > 0 Then rs_est_des_baston_m5.Close()
+            End If
+            If Not rs_tag_gprs_baston_m5 Is Nothing Then
+                If rs_tag_gprs_baston_m5.State > 0 Then rs_tag_gprs_baston_m5.Close()
+            End If
 
         End Try
     End Function

@@ -8,13 +8,13 @@ Partial Module Module2_6
     ''' </summary>
     Dim thread_sms_whats As Thread
     ''' <summary>
-    ''' Every path returns False: the explicit Return after cleanup, and the function's default
-    ''' value when the outer Catch logs an exception.
+    ''' Returns True after cleanup, and the function's default value False when the outer Catch
+    ''' logs an exception.
     ''' </summary>
     Private Function baston_gprs(cuenta_bt_gprs_m6 As String, nom_cuenta_bt_gprs_m6 As String, num_part_bt_gprs_m6 As String, codigo_bt_gprs_m6 As String, us_zn_bt_gprs_m6 As String, tag_gprs_m6 As String, num_est_bt_gprs_m6 As String, tipo_bt_gprs_m6 As String, prioridad_bt_gprs_m6 As String, descripcion_bt_gprs_m6 As String, particion_bt_gprs_m6 As String, canal_bt_gprs_m6 As String, procedimiento_bt_gprs_m6 As String, receptor_bt_gprs_m6 As String, linea_bt_gprs_m6 As String, no_busca_zona_bt_gprs_m6 As String, fecha_g_bt_gprs_m6 As String, hora_g_bt_gprs_m6 As String, longitud_bt_gprs_m6 As String, latitud_bt_gprs_m6 As String) As Boolean
+        Dim rec_sc_gprs_des As Recordset = Nothing
+        Dim rec_tag As Recordset = Nothing 'declara recordset
         Try
-            Dim rec_sc_gprs_des As Recordset
-            Dim rec_tag As Recordset 'declara recordset
             rec_tag = New Recordset 'crea recordset
             ' Doubling single quotes keeps the tag inside the SQL string literal; the read-only
             ' cursor is only used to test for a row and read its nombre.
@@ -23,8 +23,8 @@ Partial Module Module2_6
             If rec_tag.EOF = False Then
 
                 ' And does not short-circuit, so ToString also runs on a DBNull name and yields an
-                ' empty string. A known tag with a null or empty name skips to cleanup with
-                ' nothing queued, alerted or written to history.
+                ' empty string. A known tag with a null or empty name is queued without a name, as
+                ' an unknown tag is, with nothing alerted or written to history.
                 If IsDBNull(rec_tag.Fields.Item("nombre").Value) = False And rec_tag.Fields.Item("nombre").Value.ToString <> "" Then
 
                     rec_sc_gprs_des = New Recordset
@@ -66,6 +66,13 @@ Partial Module Module2_6
 
                         rec_sc_gprs_des = Nothing 'limpia recordset
                     End If
+                Else
+                    Try
+                        temp_dat_id_m6(cuenta_bt_gprs_m6, nom_cuenta_bt_gprs_m6, particion_bt_gprs_m6, tipo_bt_gprs_m6, prioridad_bt_gprs_m6, codigo_bt_gprs_m6 & " - (" & canal_bt_gprs_m6 & ")", descripcion_bt_gprs_m6 & " - (" & us_zn_bt_gprs_m6 & ")", num_part_bt_gprs_m6, num_est_bt_gprs_m6, "", procedimiento_bt_gprs_m6, receptor_bt_gprs_m6, linea_bt_gprs_m6, "", Nothing)
+                    Catch er_6 As Exception
+                        Err.Clear()
+                        errors_log(er_6.Message, "Servidor - Module2.6 - BastronGprs TempId")
+                    End Try
                 End If
                 If Not rec_sc_gprs_des Is Nothing Then 'valida si existe recordset
                     If rec_sc_gprs_des.State > 0 Then 'valida si esta abierto
@@ -94,12 +101,18 @@ Partial Module Module2_6
 
                 rec_tag = Nothing 'limpia recordset
             End If
-            Return False
+            Return True
         Catch er_mod2_6 As Exception
             Err.Clear()
             ' The log label carries the account, partition, code and description, so a failed
             ' event can be traced back to its source.
             errors_log(er_mod2_6.Message, "Servidor - Module2.6 - GRPS Event" & cuenta_bt_gprs_m6 & " - " & nom_cuenta_bt_gprs_m6 & " num_part: " & num_part_bt_gprs_m6 & " codigo: " & codigo_bt_gprs_m6 & " particion:" & particion_bt_gprs_m6 & " descrip: " & descripcion_bt_gprs_m6)
+            If Not rec_sc_gprs_des Is Nothing Then 'valida si existe recordset
+                If rec_sc_gprs_des.State > 0 Then rec_sc_gprs_des.Close() 'cierra recordset
+            End If
+            If Not rec_tag Is Nothing Then 'valida si existe recordset
+                If rec_tag.State > 0 Then rec_tag.Close() 'cierra recordset
+            End If
         End Try
 
     End Function

@@ -13,8 +13,8 @@ Partial Module Module2_6
             ' early.
             reg_gprs.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m6, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If reg_gprs.EOF <> True Then
-                ' A known tag whose nombre is DBNull or empty is neither queued nor written to
-                ' history.
+                ' A known tag whose nombre is DBNull or empty is queued without a name, as an
+                ' unknown tag is, and not written to history.
                 If IsDBNull(reg_gprs.Fields("nombre").Value) = False And reg_gprs.Fields("nombre").Value.ToString <> "" Then
                     reg_deshab_gprs = New ADODB.Recordset
                     reg_deshab_gprs.Open("select * from deshabilita_est where numero = '" & Replace(num_est_bt_gprs_m6, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
@@ -72,6 +72,13 @@ Partial Module Module2_6
                         End If
                         reg_deshab_gprs = Nothing
                     End If
+                Else
+                    Try
+                        Call temp_dat_id_m6(New String() {cuenta_bt_gprs_m6, nom_cuenta_bt_gprs_m6, particion_bt_gprs_m6, tipo_bt_gprs_m6, prioridad_bt_gprs_m6, codigo_bt_gprs_m6 & " - (" & canal_bt_gprs_m6 & ")", descripcion_bt_gprs_m6 & " - (" & us_zn_bt_gprs_m6 & ")", num_part_bt_gprs_m6, num_est_bt_gprs_m6, "", procedimiento_bt_gprs_m6, receptor_bt_gprs_m6, linea_bt_gprs_m6, "", Nothing})
+                    Catch ex As Exception
+                        Err.Clear()
+                        errors_log(ex.Message, "Servidor - Module2.6 - BastronGprs TempId")
+                    End Try
                 End If
 
                 If Not reg_deshab_gprs Is Nothing Then
@@ -100,11 +107,17 @@ Partial Module Module2_6
                 End If
                 reg_gprs = Nothing
             End If
-            ' The result is False on every path, including after a caught error.
-            baston_gprs = False
+            ' The result is True here, and False after a caught error.
+            baston_gprs = True
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.6 - GRPS Event" & cuenta_bt_gprs_m6 & " - " & nom_cuenta_bt_gprs_m6 & " num_part: " & num_part_bt_gprs_m6 & " codigo: " & codigo_bt_gprs_m6 & " particion:" & particion_bt_gprs_m6 & " descrip: " & descripcion_bt_gprs_m6)
+            If Not reg_deshab_gprs Is Nothing Then
+                If reg_deshab_gprs.State > 0 Then reg_deshab_gprs.Close()
+            End If
+            If Not reg_gprs Is Nothing Then
+                If reg_gprs.State > 0 Then reg_gprs.Close()
+            End If
         End Try
     End Function
 

@@ -12,7 +12,7 @@ Partial Module Module2_7
     Dim thread_sms_whats As Threading.Thread
 
     ''' <summary>
-    ''' Always returns False, whether the steps succeed or an exception is caught, since the Catch
+    ''' Returns True when the steps succeed, and False when an exception is caught, since the Catch
     ''' block has no Return and the Boolean default is False.
     ''' </summary>
     Private Function baston_gprs(ByVal cuenta_bt_gprs_m7 As String, ByVal nom_cuenta_bt_gprs_m7 As String, ByVal num_part_bt_gprs_m7 As String,
@@ -21,15 +21,15 @@ Partial Module Module2_7
                              ByVal particion_bt_gprs_m7 As String, ByVal canal_bt_gprs_m7 As String, ByVal procedimiento_bt_gprs_m7 As String,
                              ByVal receptor_bt_gprs_m7 As String, ByVal linea_bt_gprs_m7 As String, ByVal no_busca_zona_bt_gprs_m7 As String,
                              ByVal fecha_g_bt_gprs_m7 As String, ByVal hora_g_bt_gprs_m7 As String, ByVal longitud_bt_gprs_m7 As String, ByVal latitud_bt_gprs_m7 As String) As Boolean
+        Dim rec_tag As New ADODB.Recordset
+        Dim rect_est_d As ADODB.Recordset = Nothing
         Try
-            Dim rec_tag As New ADODB.Recordset
-            Dim rect_est_d As ADODB.Recordset
             ' Single quotes are doubled so a tag such as O'B becomes O''B inside the SQL literal;
             ' the station number below gets the same treatment.
             rec_tag.Open("select * from tag_gprs where  tag = '" & Replace(tag_gprs_m7, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rec_tag.EOF = False Then
-                ' A tag row with a null or empty name is neither queued nor recorded in history;
-                ' DBNull converts to an empty string, so evaluating both sides of And does not
+                ' A tag row with a null or empty name is queued without a name, as an unknown tag
+                ' is; DBNull converts to an empty string, so evaluating both sides of And does not
                 ' throw.
                 If Not IsDBNull(rec_tag.Fields("nombre").Value) And rec_tag.Fields("nombre").Value.ToString <> "" Then
                     rect_est_d = New ADODB.Recordset
@@ -77,6 +77,15 @@ Partial Module Module2_7
                         End If
                         rect_est_d = Nothing
                     End If
+                Else
+                    Try
+                        temp_dat_id_m7({cuenta_bt_gprs_m7, nom_cuenta_bt_gprs_m7,
+                                particion_bt_gprs_m7, tipo_bt_gprs_m7, prioridad_bt_gprs_m7, codigo_bt_gprs_m7 & " - (" & canal_bt_gprs_m7 & ")",
+                                descripcion_bt_gprs_m7 & " - (" & us_zn_bt_gprs_m7 & ")", num_part_bt_gprs_m7, num_est_bt_gprs_m7, "", procedimiento_bt_gprs_m7, receptor_bt_gprs_m7, linea_bt_gprs_m7, "", Nothing})
+                    Catch ex As Exception
+                        Err.Clear()
+                        errors_log(ex.Message, "Servidor - Module2.7 - BastronGprs TempId")
+                    End Try
                 End If
                 ' Also reached when the tag name was empty, where rect_est_d was never assigned
                 ' and this check does nothing.
@@ -104,12 +113,18 @@ Partial Module Module2_7
                 End If
                 rec_tag = Nothing
             End If
-            Return False
+            Return True
         Catch ex As Exception
             Err.Clear()
             ' The log entry carries account, partition, code and description so the failing event
             ' can be identified.
             errors_log(ex.Message, "Servidor - Module2.7 - GRPS Event" & cuenta_bt_gprs_m7 & " - " & nom_cuenta_bt_gprs_m7 & " num_part: " & num_part_bt_gprs_m7 & " codigo: " & codigo_bt_gprs_m7 & " particion:" & particion_bt_gprs_m7 & " descrip: " & descripcion_bt_gprs_m7)
+            If Not rect_est_d Is Nothing Then
+                If rect_est_d.State > 0 Then rect_est_d.Close()
+            End If
+            If Not rec_tag Is Nothing Then
+                If rec_tag.State > 0 Then rec_tag.Close()
+            End If
         End Try
     End Function
 

@@ -15,14 +15,14 @@ Partial Module Module2_7
 
 
     ''' <summary>
-    ''' Handles one alarm-button event from a GPS tag. Every path returns False, including failures,
-    ''' so callers cannot use the result to tell whether the event was handled.
+    ''' Handles one alarm-button event from a GPS tag. Returns True once the event is handled, and
+    ''' False on failures.
     ''' </summary>
     Private Function baston_gprs(ByVal cuenta_bt_gprs_m7 As String, ByVal nom_cuenta_bt_gprs_m7 As String, ByVal num_part_bt_gprs_m7 As String, ByVal codigo_bt_gprs_m7 As String, ByVal us_zn_bt_gprs_m7 As String, ByVal tag_gprs_m7 As String, ByVal num_est_bt_gprs_m7 As String, ByVal tipo_bt_gprs_m7 As String, ByVal prioridad_bt_gprs_m7 As String, ByVal descripcion_bt_gprs_m7 As String, ByVal particion_bt_gprs_m7 As String, ByVal canal_bt_gprs_m7 As String, ByVal procedimiento_bt_gprs_m7 As String, ByVal receptor_bt_gprs_m7 As String, ByVal linea_bt_gprs_m7 As String, ByVal no_busca_zona_bt_gprs_m7 As String, ByVal fecha_g_bt_gprs_m7 As String, ByVal hora_g_bt_gprs_m7 As String, ByVal longitud_bt_gprs_m7 As String, ByVal latitud_bt_gprs_m7 As String) As Boolean
         Dim rs_buscaestado As ADODB.Recordset = Nothing
+        Dim rs_tag_gprs_m7 As New ADODB.Recordset
         Try
 
-            Dim rs_tag_gprs_m7 As New ADODB.Recordset
             ' Single quotes are doubled so the tag text stays inside the SQL string literal.
             rs_tag_gprs_m7.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m7, "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             ' An unknown tag is still queued as a plain event, without a tag name and without any
@@ -40,8 +40,8 @@ Partial Module Module2_7
                     errors_log(ex.Message, "Servidor - Module2.7 - BastronGprs TempId")
                 End Try
             Else
-                ' A known tag with a null or blank name records nothing: it is neither queued nor
-                ' written to history.
+                ' A known tag with a null or blank name is queued without a name, as an unknown
+                ' tag is, and not written to history.
                 If Not IsDBNull(rs_tag_gprs_m7.Fields("nombre").Value) And rs_tag_gprs_m7.Fields("nombre").Value.ToString <> "" Then
 
                     rs_buscaestado = New ADODB.Recordset
@@ -70,6 +70,13 @@ Partial Module Module2_7
                         If rs_buscaestado.State > 0 Then rs_buscaestado.Close()
                         rs_buscaestado = Nothing
                     End If
+                Else
+                    Try
+                        temp_dat_id_m7(New String() {cuenta_bt_gprs_m7, nom_cuenta_bt_gprs_m7, particion_bt_gprs_m7, tipo_bt_gprs_m7, prioridad_bt_gprs_m7, codigo_bt_gprs_m7 & " - (" & canal_bt_gprs_m7 & ")", descripcion_bt_gprs_m7 & " - (" & us_zn_bt_gprs_m7 & ")", num_part_bt_gprs_m7, num_est_bt_gprs_m7, "", procedimiento_bt_gprs_m7, receptor_bt_gprs_m7, linea_bt_gprs_m7, "", Nothing})
+                    Catch ex As Exception
+                        Err.Clear()
+                        errors_log(ex.Message, "Servidor - Module2.7 - BastronGprs TempId")
+                    End Try
                 End If
                 If Not rs_buscaestado Is Nothing Then
                     If rs_buscaestado.State > 0 Then rs_buscaestado.Close()
@@ -81,13 +88,19 @@ Partial Module Module2_7
                 If rs_tag_gprs_m7.State > 0 Then rs_tag_gprs_m7.Close()
                 rs_tag_gprs_m7 = Nothing
             End If
-            baston_gprs = False
+            baston_gprs = True
 
         Catch ex As Exception
             ' Errors are logged with the account details and then swallowed, so the caller sees
             ' only False.
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.7 - GRPS Event" & cuenta_bt_gprs_m7 & " - " & nom_cuenta_bt_gprs_m7 & " num_part: " & num_part_bt_gprs_m7 & " codigo: " & codigo_bt_gprs_m7 & " particion:" & particion_bt_gprs_m7 & " descrip: " & descripcion_bt_gprs_m7)
+            If Not rs_buscaestado Is Nothing Then
+                If rs_buscaestado.State > 0 Then rs_buscaestado.Close()
+            End If
+            If Not rs_tag_gprs_m7 Is Nothing Then
+                If rs_tag_gprs_m7.State > 0 Then rs_tag_gprs_m7.Close()
+            End If
         End Try
     End Function
 End Module

@@ -11,10 +11,9 @@ Partial Module Module2_8
 
 
     ''' <summary>
-    ''' Always returns False, whichever path runs. Errors are logged here and not thrown. A tag
-    ''' found with an owner name is either queued plus alerted, or written to history. A tag not
-    ''' found is queued without a name. A tag whose name is null or empty is neither queued nor
-    ''' recorded.
+    ''' Returns True once the event is handled, and False after an error. Errors are logged here and
+    ''' not thrown. A tag found with an owner name is either queued plus alerted, or written to
+    ''' history. A tag not found, or whose name is null or empty, is queued without a name.
     ''' </summary>
     Private Function baston_gprs(cuenta_bt_gprs_m8 As String, nom_cuenta_bt_gprs_m8 As String, num_part_bt_gprs_m8 As String, codigo_bt_gprs_m8 As String, us_zn_bt_gprs_m8 As String, tag_gprs_m8 As String, num_est_bt_gprs_m8 As String, tipo_bt_gprs_m8 As String, prioridad_bt_gprs_m8 As String, _
                     descripcion_bt_gprs_m8 As String, particion_bt_gprs_m8 As String, canal_bt_gprs_m8 As String, procedimiento_bt_gprs_m8 As String, receptor_bt_gprs_m8 As String, linea_bt_gprs_m8 As String, no_busca_zona_bt_gprs_m8 As String, fecha_g_bt_gprs_m8 As String, hora_g_bt_gprs_m8 As String, longitud_bt_gprs_m8 As String, _
@@ -23,10 +22,10 @@ Partial Module Module2_8
         ' Starts as Nothing so the cleanup checks further down also work when the station lookup
         ' never runs.
         Dim rs_deshabilita_est_gprs As Recordset = Nothing
+        Dim rs_tags_gprs As New Recordset
 
         Try
 
-            Dim rs_tags_gprs As New Recordset
             ' Doubling single quotes keeps the tag inside the SQL literal; for example, O'Brien
             ' becomes 'O''Brien'.
             rs_tags_gprs.Open("select * from tag_gprs where  tag = '" & Replace(tag_gprs_m8, "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
@@ -69,6 +68,13 @@ Partial Module Module2_8
                         End If
                         rs_deshabilita_est_gprs = Nothing
                     End If
+                Else
+                    Try
+                        temp_dat_id_m8(cuenta_bt_gprs_m8, nom_cuenta_bt_gprs_m8, particion_bt_gprs_m8, tipo_bt_gprs_m8, prioridad_bt_gprs_m8, codigo_bt_gprs_m8 & " - (" & canal_bt_gprs_m8 & ")", descripcion_bt_gprs_m8 & " - (" & us_zn_bt_gprs_m8 & ")", num_part_bt_gprs_m8, num_est_bt_gprs_m8, "", procedimiento_bt_gprs_m8, receptor_bt_gprs_m8, linea_bt_gprs_m8, "", Nothing)
+                    Catch ex As Exception
+                        Err.Clear()
+                        errors_log(ex.Message, "Servidor - Module2.8 - BastronGprs TempId")
+                    End Try
                 End If
                 If rs_deshabilita_est_gprs IsNot Nothing Then
                     If rs_deshabilita_est_gprs.State > 0 Then
@@ -97,12 +103,18 @@ Partial Module Module2_8
                 rs_tags_gprs = Nothing
             End If
 
-            Return False
+            Return True
         Catch ex As Exception
             ' Clears the legacy Err object and logs the account, partition and event details so
             ' the failed event can be traced.
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.8 - GRPS Event" & cuenta_bt_gprs_m8 & " - " & nom_cuenta_bt_gprs_m8 & " num_part: " & num_part_bt_gprs_m8 & " codigo: " & codigo_bt_gprs_m8 & " particion:" & particion_bt_gprs_m8 & " descrip: " & descripcion_bt_gprs_m8)
+            If rs_deshabilita_est_gprs IsNot Nothing Then
+                If rs_deshabilita_est_gprs.State > 0 Then rs_deshabilita_est_gprs.Close()
+            End If
+            If rs_tags_gprs IsNot Nothing Then
+                If rs_tags_gprs.State > 0 Then rs_tags_gprs.Close()
+            End If
         End Try
         Return False
     End Function

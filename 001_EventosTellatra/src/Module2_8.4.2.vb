@@ -4,22 +4,21 @@ Partial Module Module2_8
 
 
     ''' <summary>
-    ''' Looks up the owner of a GPS panic-button tag. It returns False on every path, including
-    ''' after a logged exception, so callers cannot use the result to tell whether the event was
-    ''' handled.
+    ''' Looks up the owner of a GPS panic-button tag. It returns True once the event is handled, and
+    ''' False after a logged exception.
     ''' </summary>
     Private Function baston_gprs(ByVal cuenta_bt_gprs_m8 As String, ByVal nom_cuenta_bt_gprs_m8 As String, ByVal num_part_bt_gprs_m8 As String, ByVal codigo_bt_gprs_m8 As String, ByVal us_zn_bt_gprs_m8 As String, ByVal tag_gprs_m8 As String, ByVal num_est_bt_gprs_m8 As String, ByVal tipo_bt_gprs_m8 As String, ByVal prioridad_bt_gprs_m8 As String, ByVal descripcion_bt_gprs_m8 As String, ByVal particion_bt_gprs_m8 As String, ByVal canal_bt_gprs_m8 As String, ByVal procedimiento_bt_gprs_m8 As String, ByVal receptor_bt_gprs_m8 As String, ByVal linea_bt_gprs_m8 As String, ByVal no_busca_zona_bt_gprs_m8 As String, ByVal fecha_g_bt_gprs_m8 As String, ByVal hora_g_bt_gprs_m8 As String, ByVal longitud_bt_gprs_m8 As String, ByVal latitud_bt_gprs_m8 As String) As Boolean
         Dim rs_rev_habili As ADODB.Recordset
+        Dim rs_bt_gprs = New ADODB.Recordset
         Try
-            Dim rs_bt_gprs = New ADODB.Recordset
             ' Single quotes in the tag are doubled so the value stays inside the SQL string
             ' literal.
             rs_bt_gprs.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m8, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             ' An unknown tag is still queued for operators, but its description carries no owner
             ' name.
             If rs_bt_gprs.EOF = False Then
-                ' For a known tag with a null or empty owner name, the event is neither queued nor
-                ' written to history.
+                ' For a known tag with a null or empty owner name, the event is queued without a
+                ' name, as for an unknown tag, and not written to history.
                 If IsDBNull(rs_bt_gprs.Fields("nombre").Value) = False And (rs_bt_gprs.Fields("nombre").Value).ToString <> "" Then
                     rs_rev_habili = New ADODB.Recordset
                     rs_rev_habili.Open("select * from deshabilita_est where numero = '" & Replace(num_est_bt_gprs_m8, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
@@ -74,6 +73,13 @@ Partial Module Module2_8
 
                     End If
 
+                Else
+                    Try
+                        temp_dat_id_m8(cuenta_bt_gprs_m8, nom_cuenta_bt_gprs_m8, particion_bt_gprs_m8, tipo_bt_gprs_m8, prioridad_bt_gprs_m8, codigo_bt_gprs_m8 & " - (" & canal_bt_gprs_m8 & ")", descripcion_bt_gprs_m8 & " - (" & us_zn_bt_gprs_m8 & ")", num_part_bt_gprs_m8, num_est_bt_gprs_m8, "", procedimiento_bt_gprs_m8, receptor_bt_gprs_m8, linea_bt_gprs_m8, "", Nothing)
+                    Catch ex As Exception
+                        Err.Clear()
+                        errors_log(ex.Message, "Servidor - Module2.8 - BastronGprs TempId")
+                    End Try
                 End If
                 If rs_rev_habili IsNot Nothing Then
 
@@ -108,10 +114,16 @@ Partial Module Module2_8
                 rs_bt_gprs = Nothing
 
             End If
-            Return False
+            Return True
         Catch ex As Exception
             Err.Clear()
             errors_log(ex.Message, "Servidor - Module2.8 - GRPS Event" & cuenta_bt_gprs_m8 & " - " & nom_cuenta_bt_gprs_m8 & " num_part: " & num_part_bt_gprs_m8 & " codigo: " & codigo_bt_gprs_m8 & " particion:" & particion_bt_gprs_m8 & " descrip: " & descripcion_bt_gprs_m8)
+            If rs_rev_habili IsNot Nothing Then
+                If rs_rev_habili.State > 0 Then rs_rev_habili.Close()
+            End If
+            If rs_bt_gprs IsNot Nothing Then
+                If rs_bt_gprs.State > 0 Then rs_bt_gprs.Close()
+            End If
         End Try
 
     End Function

@@ -24,15 +24,15 @@ Partial Module Module2_9
                                  , ByVal hora_g_bt_gprs_m9 As String, ByVal longitud_bt_gprs_m9 As String _
                                  , ByVal latitud_bt_gprs_m9 As String) As Boolean
         Dim rs_est_bt_gprs As ADODB.Recordset
+        Dim rs_buscar_tag As ADODB.Recordset = Nothing
         Try
-            Dim rs_buscar_tag As ADODB.Recordset
             rs_buscar_tag = New ADODB.Recordset
             ' Single quotes are doubled so the tag stays inside the SQL literal, e.g. O'Brien
             ' becomes O''Brien; the station query below does the same.
             rs_buscar_tag.Open("select * from tag_gprs where  tag = '" & Replace(tag_gprs_m9, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs_buscar_tag.EOF = False Then
-                ' If the tag row has no name, the event is neither queued nor logged; only the
-                ' recordsets are closed.
+                ' If the tag row has no name, the event is queued without a name, as an unknown
+                ' tag is.
                 If Not IsDBNull(rs_buscar_tag.Fields("nombre").Value) And rs_buscar_tag.Fields("nombre").Value.ToString <> "" Then
                     rs_est_bt_gprs = New ADODB.Recordset
                     rs_est_bt_gprs.Open("select * from deshabilita_est where numero = '" & Replace(num_est_bt_gprs_m9, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
@@ -62,6 +62,13 @@ Partial Module Module2_9
                         If rs_est_bt_gprs.State > 0 Then rs_est_bt_gprs.Close()
                         rs_est_bt_gprs = Nothing
                     End If
+                Else
+                    Try
+                        temp_dat_id_m9(cuenta_bt_gprs_m9, nom_cuenta_bt_gprs_m9, particion_bt_gprs_m9, tipo_bt_gprs_m9, prioridad_bt_gprs_m9, codigo_bt_gprs_m9 & " - (" & canal_bt_gprs_m9 & ")", descripcion_bt_gprs_m9 & " - (" & us_zn_bt_gprs_m9 & ")", num_part_bt_gprs_m9, num_est_bt_gprs_m9, "", procedimiento_bt_gprs_m9, receptor_bt_gprs_m9, linea_bt_gprs_m9, "", Nothing)
+                    Catch ex_temp_id_m9 As Exception
+                        Err.Clear()
+                        errors_log(ex_temp_id_m9.Message, "Servidor - Module2.9 - BastronGprs TempId")
+                    End Try
                 End If
                 If rs_est_bt_gprs Is Nothing = False Then
                     If rs_est_bt_gprs.State > 0 Then rs_est_bt_gprs.Close()
@@ -82,13 +89,19 @@ Partial Module Module2_9
                 If rs_buscar_tag.State > 0 Then rs_buscar_tag.Close()
                 rs_buscar_tag = Nothing
             End If
-            ' The result is False on every path, including after a caught exception, since an
+            ' The result is True here; after a caught exception it is False, since an
             ' unassigned Boolean function returns its default.
-            baston_gprs = False
+            baston_gprs = True
         Catch ex_baston_gprs As Exception
             ' Clears the VB Err object before the exception message and event details are logged.
             Err.Clear()
             errors_log(ex_baston_gprs.Message, "Servidor - Module2.9 - GRPS Event" & cuenta_bt_gprs_m9 & " - " & nom_cuenta_bt_gprs_m9 & " num_part: " & num_part_bt_gprs_m9 & " codigo: " & codigo_bt_gprs_m9 & " particion:" & particion_bt_gprs_m9 & " descrip: " & descripcion_bt_gprs_m9)
+            If rs_est_bt_gprs Is Nothing = False Then
+                If rs_est_bt_gprs.State > 0 Then rs_est_bt_gprs.Close()
+            End If
+            If rs_buscar_tag Is Nothing = False Then
+                If rs_buscar_tag.State > 0 Then rs_buscar_tag.Close()
+            End If
         End Try
     End Function
 End Module

@@ -6,19 +6,20 @@ Imports System.IO.Ports
 Partial Module Module2_9
 
     ''' <summary>
-    ''' Handles one GPS panic-device event by its tag. It returns False on every path, including
-    ''' after a logged error, so callers cannot tell the outcomes apart by the result.
+    ''' Handles one GPS panic-device event by its tag. It returns True once the event is handled,
+    ''' and False after a logged error.
     ''' </summary>
     Private Function baston_gprs(ByVal cuenta_bt_gprs_m9 As String, ByVal nom_cuenta_bt_gprs_m9 As String, ByVal num_part_bt_gprs_m9 As String, ByVal codigo_bt_gprs_m9 As String, ByVal us_zn_bt_gprs_m9 As String, ByVal tag_gprs_m9 As String, ByVal num_est_bt_gprs_m9 As String, ByVal tipo_bt_gprs_m9 As String, ByVal prioridad_bt_gprs_m9 As String, ByVal descripcion_bt_gprs_m9 As String, ByVal particion_bt_gprs_m9 As String, ByVal canal_bt_gprs_m9 As String, ByVal procedimiento_bt_gprs_m9 As String, ByVal receptor_bt_gprs_m9 As String, ByVal linea_bt_gprs_m9 As String, ByVal no_busca_zona_bt_gprs_m9 As String, ByVal fecha_g_bt_gprs_m9 As String, ByVal hora_g_bt_gprs_m9 As String, ByVal longitud_bt_gprs_m9 As String, ByVal latitud_bt_gprs_m9 As String) As Boolean
         Dim rss_dis As ADODB.Recordset
+        Dim rs_dispositivos As New ADODB.Recordset
         Try
-            Dim rs_dispositivos As New ADODB.Recordset
             ' Doubling apostrophes keeps a tag containing one inside the SQL literal. Open
             ' arguments 2 and 1 are the ADO dynamic cursor and read-only lock.
             rs_dispositivos.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m9, "'", "''") & "'", dbs, 2, 1)
             If Not rs_dispositivos.EOF Then
-                ' A tag row whose name is null or empty queues nothing and sends no alert.
-                ' DBNull.ToString gives "", so the second test does not throw.
+                ' A tag row whose name is null or empty is queued without a name, as an unknown
+                ' tag is, and sends no alert. DBNull.ToString gives "", so the second test does
+                ' not throw.
                 If Not IsDBNull(rs_dispositivos.Fields("nombre").Value) And rs_dispositivos.Fields("nombre").Value.ToString <> "" Then
                     rss_dis = New ADODB.Recordset
                     ' Any deshabilita_est row for this station number marks it disabled. No row
@@ -68,6 +69,13 @@ Partial Module Module2_9
                         End If
                         rss_dis = Nothing
                     End If
+                Else
+                    Try
+                        temp_dat_id_m9(cuenta_bt_gprs_m9, nom_cuenta_bt_gprs_m9, particion_bt_gprs_m9, tipo_bt_gprs_m9, prioridad_bt_gprs_m9, codigo_bt_gprs_m9 & " - " & "(" & canal_bt_gprs_m9 & ")", descripcion_bt_gprs_m9 & " - " & "(" & us_zn_bt_gprs_m9 & ")", num_part_bt_gprs_m9, num_est_bt_gprs_m9, "", procedimiento_bt_gprs_m9, receptor_bt_gprs_m9, linea_bt_gprs_m9, "", Nothing)
+                    Catch ex As Exception
+                        Err.Clear()
+                        errors_log(ex.Message, "Servidor - Module2.9 - BastronGprs TempId")
+                    End Try
                 End If
                 If Not rss_dis Is Nothing Then
                     If rss_dis.State > 0 Then
@@ -91,7 +99,7 @@ Partial Module Module2_9
                 End If
                 rs_dispositivos = Nothing
             End If
-            baston_gprs = False
+            baston_gprs = True
 
         Catch ex As Exception
             Err.Clear()
@@ -101,6 +109,12 @@ Partial Module Module2_9
                        " codigo: " & codigo_bt_gprs_m9 &
                        " particion:" & particion_bt_gprs_m9 &
                        " descrip: " & descripcion_bt_gprs_m9)
+            If Not rss_dis Is Nothing Then
+                If rss_dis.State > 0 Then rss_dis.Close()
+            End If
+            If Not rs_dispositivos Is Nothing Then
+                If rs_dispositivos.State > 0 Then rs_dispositivos.Close()
+            End If
         End Try
     End Function
 

@@ -19,7 +19,8 @@ Partial Public Class modulo_eventos
         If conexion_gps.EOF = False Then
 
           ' And evaluates both sides, but a null name does not throw because DBNull ToString gives
-          ' an empty string. A known tag with a blank name queues nothing and sends no alert.
+          ' an empty string. A known tag with a blank name is queued without the name, as an
+          ' unknown tag is, and sends no alert.
           If IsDBNull(conexion_gps.Fields("nombre").Value) = False And conexion_gps.Fields("nombre").Value.ToString <> "" Then
 
             conexion = New ADODB.Recordset
@@ -51,6 +52,13 @@ Partial Public Class modulo_eventos
               If conexion.State > 0 Then conexion.Close()
             End If
 
+          Else
+            Try
+              temp_dat_id_m2({cuenta_bt_gprs_m2, nom_cuenta_bt_gprs_m2, particion_bt_gprs_m2, tipo_bt_gprs_m2, prioridad_bt_gprs_m2, codigo_bt_gprs_m2 & " - (" & canal_bt_gprs_m2 & ")", descripcion_bt_gprs_m2 & " - (" & us_zn_bt_gprs_m2 & ")", num_part_bt_gprs_m2, num_est_bt_gprs_m2, "", procedimiento_bt_gprs_m2, receptor_bt_gprs_m2, linea_bt_gprs_m2, "", Nothing})
+            Catch ex As Exception
+              Err.Clear()
+              errors_log(ex.Message, "Servidor - Module2.2 - BastronGprs TempId")
+            End Try
           End If
 
           ' conexion stays Nothing when the name is blank, so the State check runs only if it was
@@ -77,14 +85,20 @@ Partial Public Class modulo_eventos
           If conexion_gps.State > 0 Then conexion_gps.Close()
         End If
 
-        ' Every path returns False, so the result never tells success from failure.
-        Return False
+        ' True once the event is handled; the Catch below returns False.
+        Return True
 
       Catch ex As Exception
         Err.Clear()
         errors_log(ex.Message(), "Servidor - Module2.2 - GRPS Event" & cuenta_bt_gprs_m2 & " - " & nom_cuenta_bt_gprs_m2 & " num_part: " & num_part_bt_gprs_m2 & " codigo: " & codigo_bt_gprs_m2 & " particion:" & particion_bt_gprs_m2 & " descrip: " & descripcion_bt_gprs_m2)
         Return False
       Finally
+        If Not conexion_gps Is Nothing Then
+          If conexion_gps.State > 0 Then conexion_gps.Close()
+        End If
+        If Not conexion Is Nothing Then
+          If conexion.State > 0 Then conexion.Close()
+        End If
         conexion_gps = Nothing
         conexion = Nothing
       End Try
