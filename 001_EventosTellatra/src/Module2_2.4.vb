@@ -94,14 +94,15 @@ Partial Module Module2_2
 
             ' Account-level e-mail has its own handler. A failure here is logged, and SMS,
             ' WhatsApp and the group steps still run.
+            Dim correos_conf_val As New Recordset
+            Dim correos_tipo_val As Recordset = Nothing
             Try
-                Dim correos_conf_val As New Recordset
                 correos_conf_val.Open("select * from correos_conf where cuenta = '" & sql_valor_notif(cuenta_) & "'", dbs)
                 ' Each configured address for the account is a candidate. It gets a row only if
                 ' correos_tipo has an entry for that address's id and this event's tipo. A contact
                 ' therefore receives only the event types it was set up for.
                 Do Until correos_conf_val.EOF
-                    Dim correos_tipo_val As New Recordset
+                    correos_tipo_val = New Recordset
                     correos_tipo_val.Open("select * from correos_tipo where cuenta = '" & sql_valor_notif(cuenta_) & "' and id_mail = '" & sql_valor_notif(correos_conf_val.Fields("id").Value.ToString) & "' and tipo = '" & sql_valor_notif(tipo) & "'", dbs)
                     If correos_tipo_val.EOF = False Then
                         ' One correos row is queued per matching address, and each carries the
@@ -121,16 +122,19 @@ Partial Module Module2_2
                 ' The log text repeats the event's identifying fields so a failed mail queue can
                 ' be traced to the exact account, partition and code.
                 errors_log(ex.Message, "Servidor - Module2.2 - verifica_group_sms_mail_notify Correo" & cuenta_ & " - " & nombre_cuenta & " num_part: " & num_particion & " codigo: " & codigo & " particion:" & part & " descrip: " & descripcion)
+                If correos_tipo_val IsNot Nothing AndAlso correos_tipo_val.State > 0 Then correos_tipo_val.Close()
+                If correos_conf_val IsNot Nothing AndAlso correos_conf_val.State > 0 Then correos_conf_val.Close()
             End Try
 
             '*****************SMS*MSJ
             Dim sms_msj_conf_val As New Recordset
-            ' Account-level SMS is not wrapped in its own Try. An exception here goes straight to
-            ' the outer handler, which skips WhatsApp, Telegram and all group notices for this
-            ' event.
+            Dim sms_msj_tipo_val As Recordset = Nothing
+            ' Account-level SMS has its own handler. A failure here is logged, and WhatsApp,
+            ' Telegram and the group notices still run for this event.
+            Try
             sms_msj_conf_val.Open("select * from sms_msj_conf where cuenta = '" & sql_valor_notif(cuenta_) & "'", dbs)
             Do Until sms_msj_conf_val.EOF
-                Dim sms_msj_tipo_val As New Recordset
+                sms_msj_tipo_val = New Recordset
                 sms_msj_tipo_val.Open("select * from sms_msj_tipo where cuenta = '" & sql_valor_notif(cuenta_) & "' and id_sms = '" & sql_valor_notif(sms_msj_conf_val.Fields("id").Value.ToString) & "' and tipo = '" & sql_valor_notif(tipo) & "'", dbs)
                 If sms_msj_tipo_val.EOF = False Then
                     ' Matching SMS contacts are not queued in a table. sms_msj is called directly
@@ -142,6 +146,12 @@ Partial Module Module2_2
             Loop
             sms_msj_conf_val.Close()
             sms_msj_conf_val = Nothing
+            Catch ex As Exception
+                Err.Clear()
+                errors_log(ex.Message, "Servidor - Module2.2 - verifica_group_sms_mail_notify SMS" & cuenta_ & " - " & nombre_cuenta & " num_part: " & num_particion & " codigo: " & codigo & " particion:" & part & " descrip: " & descripcion)
+                If sms_msj_tipo_val IsNot Nothing AndAlso sms_msj_tipo_val.State > 0 Then sms_msj_tipo_val.Close()
+                If sms_msj_conf_val IsNot Nothing AndAlso sms_msj_conf_val.State > 0 Then sms_msj_conf_val.Close()
+            End Try
 
             Try
                 Dim whats_msj_conf_val As New Recordset
@@ -260,8 +270,9 @@ Partial Module Module2_2
                 End Try
 
 
+                Dim whats_msj_g_conf_val As New Recordset
+                Dim whats_msj_g_tipo_val As Recordset = Nothing
                 Try
-                    Dim whats_msj_g_conf_val As New Recordset
                     whats_msj_g_conf_val.Open("select * from whats_msj_group_conf where grupo = '" & sql_valor_notif(rec_grupos3.Fields("nombre").Value.ToString) & "'", dbs)
                     ' The service label follows the same rule as the account-level loop. WhatsApp
                     ' overrides Telegram, and an empty label is still queued.
@@ -283,7 +294,7 @@ Partial Module Module2_2
                             End If
                         End If
 
-                        Dim whats_msj_g_tipo_val As New Recordset
+                        whats_msj_g_tipo_val = New Recordset
                         whats_msj_g_tipo_val.Open("select * from whats_msj_group_tipo where grupo = '" & sql_valor_notif(rec_grupos3.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_valor_notif(whats_msj_g_conf_val.Fields("id").Value.ToString) & "' and tipo = '" & sql_valor_notif(tipo) & "'", dbs)
                         If whats_msj_g_tipo_val.EOF = False Then
                             ' Unlike the account-level path, this insert has no handler of its
@@ -301,6 +312,8 @@ Partial Module Module2_2
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - verifica_group_sms_mail_notify - grupo whats" & cuenta_ & " - " & nombre_cuenta & " num_part: " & num_particion & " codigo: " & codigo & " particion:" & part & " descrip: " & descripcion)
+                    If whats_msj_g_tipo_val IsNot Nothing AndAlso whats_msj_g_tipo_val.State > 0 Then whats_msj_g_tipo_val.Close()
+                    If whats_msj_g_conf_val IsNot Nothing AndAlso whats_msj_g_conf_val.State > 0 Then whats_msj_g_conf_val.Close()
                 End Try
 
 
@@ -312,8 +325,8 @@ Partial Module Module2_2
             rec_grupos3 = Nothing
             '*********************************************
         Catch ex As Exception
-            ' This catches anything the inner handlers do not, such as the coordinate lookup, a
-            ' date parse or account-level SMS. The error is logged with the event's details and
+            ' This catches anything the inner handlers do not, such as the coordinate lookup or a
+            ' date parse. The error is logged with the event's details and
             ' the method returns. Any snapshot thread already started keeps running.
             Err.Clear()
             errors_log(ex.Message, "Servicio Eventos - Module2.2 - verifica_group_sms_mail_notify" & cuenta_ & " - " & nombre_cuenta & " num_part: " & num_particion & " codigo: " & codigo & " particion:" & part & " descrip: " & descripcion)

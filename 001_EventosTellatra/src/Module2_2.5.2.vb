@@ -116,10 +116,13 @@ Partial Module Module2_2
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servidor - Module2.2 - verifica_group_sms_mail_notify Correo" & cue & " - " & cue_nom & " num_part: " & num_part & " codigo: " & cod & " particion:" & part & " descrip: " & descrip)
+                If rs_mail_tipo IsNot Nothing AndAlso rs_mail_tipo.State > 0 Then rs_mail_tipo.Close()
+                If rs_mail IsNot Nothing AndAlso rs_mail.State > 0 Then rs_mail.Close()
             End Try
 
-            ' This block has no Try of its own. An SMS failure goes to the outer Catch and skips
-            ' WhatsApp and all group notices.
+            ' This block has its own Try. An SMS failure is logged, and WhatsApp and all group
+            ' notices still run.
+            Try
             rs_sms_msj = New Recordset
             rs_sms_msj.Open("select * from sms_msj_conf where cuenta = '" & sql_txt(cue) & "'", dbs, 2, 1)
             Do While Not rs_sms_msj.EOF
@@ -133,6 +136,12 @@ Partial Module Module2_2
             Loop
             rs_sms_msj.Close()
             rs_sms_msj = Nothing
+            Catch ex As Exception
+                Err.Clear()
+                errors_log(ex.Message, "Servidor - Module2.2 - verifica_group_sms_mail_notify SMS" & cue & " - " & cue_nom & " num_part: " & num_part & " codigo: " & cod & " particion:" & part & " descrip: " & descrip)
+                If rs_sms_msj_tipo IsNot Nothing AndAlso rs_sms_msj_tipo.State > 0 Then rs_sms_msj_tipo.Close()
+                If rs_sms_msj IsNot Nothing AndAlso rs_sms_msj.State > 0 Then rs_sms_msj.Close()
+            End Try
 
             Try
                 rs_whats_msj = New Recordset
@@ -286,6 +295,8 @@ Partial Module Module2_2
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - verifica_group_sms_mail_notify - grupo whats" & cue & " - " & cue_nom & " num_part: " & num_part & " codigo: " & cod & " particion:" & part & " descrip: " & descrip)
+                    If rs_whats_msj_tipo IsNot Nothing AndAlso rs_whats_msj_tipo.State > 0 Then rs_whats_msj_tipo.Close()
+                    If rs_whats_msj IsNot Nothing AndAlso rs_whats_msj.State > 0 Then rs_whats_msj.Close()
                 End Try
 
                 rs_grupo1.MoveNext()

@@ -100,12 +100,14 @@ Partial Module Module2_3
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servidor - Module2.3 - verifica_group_sms_mail_notify Correo" & cid & " - " & nom_cuenta & " num_part: " & npartition & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                If rst IsNot Nothing AndAlso rst.State > 0 Then rst.Close()
+                If rst1 IsNot Nothing AndAlso rst1.State > 0 Then rst1.Close()
             End Try
 
 
-            ' Unlike the e-mail block, the account SMS loop has no Try of its own. An exception
-            ' here goes to the outer Catch, which skips messaging and all group processing for
-            ' this event.
+            ' Like the e-mail block, the account SMS loop has its own Try. An exception here is
+            ' logged, and messaging and group processing still run for this event.
+            Try
             rst2 = New ADODB.Recordset
             rst2.Open("select * from sms_msj_conf where cuenta = '" & texto_sql(cid) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While rst2.EOF = False
@@ -122,6 +124,12 @@ Partial Module Module2_3
             Loop
             rst2.Close()
             rst2 = Nothing
+            Catch ex As Exception
+                Err.Clear()
+                errors_log(ex.Message, "Servidor - Module2.3 - verifica_group_sms_mail_notify SMS" & cid & " - " & nom_cuenta & " num_part: " & npartition & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                If rst3 IsNot Nothing AndAlso rst3.State > 0 Then rst3.Close()
+                If rst2 IsNot Nothing AndAlso rst2.State > 0 Then rst2.Close()
+            End Try
             Try
                 rst4 = New ADODB.Recordset
                 rst4.Open("select * from whats_msj_conf where cuenta = '" & texto_sql(cid) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
@@ -277,6 +285,8 @@ Partial Module Module2_3
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - verifica_group_sms_mail_notify - grupo whats" & cid & " - " & nom_cuenta & " num_part: " & npartition & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rst6 IsNot Nothing AndAlso rst6.State > 0 Then rst6.Close()
+                    If rst5 IsNot Nothing AndAlso rst5.State > 0 Then rst5.Close()
                 End Try
                 ' MoveNext sits outside the three Try blocks, so the loop advances to the next
                 ' group even after a channel fails.

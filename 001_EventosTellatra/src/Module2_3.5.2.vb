@@ -100,13 +100,14 @@ Partial Module Module2_3
             End If
 
             Dim rs6 As ADODB.Recordset
+            Dim rs4b As ADODB.Recordset = Nothing
             Try
                 rs6 = New ADODB.Recordset
                 ' E-mail has its own Try, so a failure here is logged and the SMS and messaging
                 ' steps still run.
                 rs6.Open("select * from correos_conf where cuenta = '" & texto_sql(cuenta) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                 Do While rs6.EOF = False
-                    Dim rs4b As New ADODB.Recordset()
+                    rs4b = New ADODB.Recordset()
                     ' A matching correos_tipo row for this address id and event tipo acts as the
                     ' subscription. Without one, nothing is queued for that address.
                     rs4b.Open("select * from correos_tipo where cuenta = '" & texto_sql(cuenta) & "' and id_mail = '" & texto_sql(rs6.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
@@ -121,14 +122,17 @@ Partial Module Module2_3
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servidor - Module2.3 - verifica_group_sms_mail_notify Correo" & cuenta & " - " & nombre_cuenta & " num_part: " & num_partic & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                If rs4b IsNot Nothing AndAlso rs4b.State > 0 Then rs4b.Close()
+                If rs6 IsNot Nothing AndAlso rs6.State > 0 Then rs6.Close()
             End Try
 
 
             Dim rs5 As ADODB.Recordset
             Dim rs5b As ADODB.Recordset
+            ' Like the e-mail step, account SMS has its own Try. A failure here is logged and
+            ' WhatsApp/Telegram and all group notices still run for this event.
+            Try
             rs5 = New ADODB.Recordset
-            ' Unlike the e-mail step, account SMS has no Try of its own. A failure here skips
-            ' WhatsApp/Telegram and all group notices for this event.
             rs5.Open("select * from sms_msj_conf where cuenta = '" & texto_sql(cuenta) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             Do While rs5.EOF = False
                 rs5b = New ADODB.Recordset
@@ -141,6 +145,12 @@ Partial Module Module2_3
             Loop
             rs5.Close()
             rs5 = Nothing
+            Catch ex As Exception
+                Err.Clear()
+                errors_log(ex.Message, "Servidor - Module2.3 - verifica_group_sms_mail_notify SMS" & cuenta & " - " & nombre_cuenta & " num_part: " & num_partic & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                If rs5b IsNot Nothing AndAlso rs5b.State > 0 Then rs5b.Close()
+                If rs5 IsNot Nothing AndAlso rs5.State > 0 Then rs5.Close()
+            End Try
 
 
             Dim tmp_send As String = ""
@@ -212,7 +222,7 @@ Partial Module Module2_3
                     rs6 = New ADODB.Recordset
                     rs6.Open("select * from correos_group_conf where grupo = '" & texto_sql(rs2b.Fields("nombre").Value.ToString) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                     Do While rs6.EOF = False
-                        Dim rs4b As New ADODB.Recordset()
+                        rs4b = New ADODB.Recordset()
                         rs4b.Open("select * from correos_group_tipo where grupo = '" & texto_sql(rs2b.Fields("nombre").Value.ToString) & "' and id_mail = '" & texto_sql(rs6.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                         If rs4b.EOF = False Then
                             dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora,url_cam) VALUES ('" & texto_sql(cuenta) & "','" & texto_sql(nombre_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descrip) & "','" & texto_sql(num_partic) & "','" & texto_sql(maps_google) & "','" & texto_sql(rs6.Fields("mail").Value.ToString) & "','" & texto_sql(fecha_mon) & "','" & texto_sql(hora_mon) & "','" & "/images/" & texto_sql(nombre_file) & "')")
@@ -245,8 +255,9 @@ Partial Module Module2_3
                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - verifica_group_sms_mail_notify - grupo sms" & cuenta & " - " & nombre_cuenta & " num_part: " & num_partic & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
                 End Try
 
+                Dim rs33a As New ADODB.Recordset
+                Dim rs33am As ADODB.Recordset = Nothing
                 Try
-                    Dim rs33a As New ADODB.Recordset
                     rs33a.Open("select * from whats_msj_group_conf where grupo = '" & texto_sql(rs2b.Fields("nombre").Value.ToString) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                     Do While rs33a.EOF = False
                         ' Declared inside the loop, so each config row starts with no service
@@ -268,7 +279,7 @@ Partial Module Module2_3
                             End If
                         End If
 
-                        Dim rs33am As New ADODB.Recordset
+                        rs33am = New ADODB.Recordset
                         rs33am.Open("select * from whats_msj_group_tipo where grupo = '" & texto_sql(rs2b.Fields("nombre").Value.ToString) & "' and id_sms = '" & texto_sql(rs33a.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                         If rs33am.EOF = False Then
                             ' Here an insert failure goes to the group's Catch. That skips
@@ -284,6 +295,8 @@ Partial Module Module2_3
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - verifica_group_sms_mail_notify - grupo whats" & cuenta & " - " & nombre_cuenta & " num_part: " & num_partic & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rs33am IsNot Nothing AndAlso rs33am.State > 0 Then rs33am.Close()
+                    If rs33a IsNot Nothing AndAlso rs33a.State > 0 Then rs33a.Close()
                 End Try
                 rs2b.MoveNext()
             Loop

@@ -119,12 +119,15 @@ Partial Module Module2_4
                 ' steps still run.
                 Err.Clear()
                 errors_log(ex.Message, "Servidor - Module2.4 - verifica_group_sms_mail_notify Correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                If rs_mail_tipo IsNot Nothing AndAlso rs_mail_tipo.State > 0 Then rs_mail_tipo.Close()
+                If rs_mail_conf IsNot Nothing AndAlso rs_mail_conf.State > 0 Then rs_mail_conf.Close()
             End Try
 
             ' SMS for the account's own contacts uses the same subscription check against
             ' sms_msj_tipo. Unlike mail, it is sent straight through sms_msj with the contact's
-            ' number and port. This loop has no Try of its own, so a failure here goes to the
-            ' outer Catch and skips the WhatsApp and group steps.
+            ' number and port. This loop has its own Try, so a failure here is logged and the
+            ' WhatsApp and group steps still run.
+            Try
             rs_sms_conf = New Recordset
             rs_sms_conf.Open(comando_sql_m24("select * from sms_msj_conf where cuenta = ?", New Object() {cuenta}), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             Do While Not rs_sms_conf.EOF
@@ -140,6 +143,12 @@ Partial Module Module2_4
             Loop
             rs_sms_conf.Close()
             rs_sms_conf = Nothing
+            Catch ex As Exception
+                Err.Clear()
+                errors_log(ex.Message, "Servidor - Module2.4 - verifica_group_sms_mail_notify SMS" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                If rs_sms_tipo IsNot Nothing AndAlso rs_sms_tipo.State > 0 Then rs_sms_tipo.Close()
+                If rs_sms_conf IsNot Nothing AndAlso rs_sms_conf.State > 0 Then rs_sms_conf.Close()
+            End Try
             Try
                 rs_whats_conf = New Recordset
                 rs_whats_conf.Open(comando_sql_m24("select * from whats_msj_conf where cuenta = ?", New Object() {cuenta}), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
@@ -278,6 +287,8 @@ Partial Module Module2_4
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.4 - verifica_group_sms_mail_notify - grupo whats" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rs_whats_tipo IsNot Nothing AndAlso rs_whats_tipo.State > 0 Then rs_whats_tipo.Close()
+                    If rs_whats_conf IsNot Nothing AndAlso rs_whats_conf.State > 0 Then rs_whats_conf.Close()
                 End Try
 
                 ' Moving to the next group only after all three channels keeps every group handled
@@ -288,9 +299,9 @@ Partial Module Module2_4
             rs_cuenta_grupos = Nothing
 
         Catch ex As Exception
-            ' This catches any failure not handled above, including a bad customer lookup, date
-            ' parsing of fecha_mon or hora_mon, and the account SMS loop. Any steps after the
-            ' failure are dropped for this event.
+            ' This catches any failure not handled above, including a bad customer lookup or date
+            ' parsing of fecha_mon or hora_mon. Any steps after the failure are dropped for this
+            ' event.
             Err.Clear()
             errors_log(ex.Message, "Servicio Eventos - Module2.4 - verifica_group_sms_mail_notify" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
         End Try

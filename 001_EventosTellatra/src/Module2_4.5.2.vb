@@ -111,15 +111,16 @@ Partial Module Module2_4
             End If
 
             ' An e-mail failure is only logged; SMS, WhatsApp and group notices still run.
+            Dim rec_correos_conf As New ADODB.Recordset
+            Dim rec_correos_tipo As ADODB.Recordset = Nothing
             Try
 
                 '-------------------------------------correo electronico
-                Dim rec_correos_conf As New ADODB.Recordset
                 rec_correos_conf.Open(crea_comando("select * from correos_conf where cuenta = ?", cuenta), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' Each correos_conf row is one recipient, queued only when correos_tipo has a row
                 ' for this event tipo.
                 Do While rec_correos_conf.EOF = False '//while todos los correo recibir segun tipo
-                    Dim rec_correos_tipo As New ADODB.Recordset
+                    rec_correos_tipo = New ADODB.Recordset
                     rec_correos_tipo.Open(crea_comando("select * from correos_tipo where cuenta = ? and id_mail = ? and tipo = ?", cuenta, rec_correos_conf.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rec_correos_tipo.EOF = False Then
                         crea_comando("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora,url_cam) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?)", cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descripcion, num_part, urlmap, rec_correos_conf.Fields("mail").Value.ToString, fecha_mon, hora_mon, "/images/" & name_image).Execute()
@@ -132,15 +133,19 @@ Partial Module Module2_4
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servidor - Module2.4 - verifica_group_sms_mail_notify Correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                If rec_correos_tipo IsNot Nothing AndAlso rec_correos_tipo.State > 0 Then rec_correos_tipo.Close()
+                If rec_correos_conf IsNot Nothing AndAlso rec_correos_conf.State > 0 Then rec_correos_conf.Close()
             End Try
 
 
-            ' This block has no Try of its own; an error here goes to the outer Catch and skips
-            ' WhatsApp, Telegram and all group notices.
+            ' This block has its own Try; an error here is logged and WhatsApp, Telegram and all
+            ' group notices still run.
             Dim rec_msj_conf As New ADODB.Recordset
+            Dim rec_msj_tipo As ADODB.Recordset = Nothing
+            Try
             rec_msj_conf.Open(crea_comando("select * from sms_msj_conf where cuenta = ?", cuenta), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While rec_msj_conf.EOF = False
-                Dim rec_msj_tipo As New ADODB.Recordset
+                rec_msj_tipo = New ADODB.Recordset
                 rec_msj_tipo.Open(crea_comando("select * from sms_msj_tipo where cuenta = ? and id_sms = ? and tipo = ?", cuenta, rec_msj_conf.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rec_msj_tipo.EOF = False Then
                     sms_msj(cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descripcion, num_part, rec_msj_conf.Fields("num_sms").Value.ToString, rec_msj_conf.Fields("puerto").Value.ToString, urlmap)
@@ -150,6 +155,12 @@ Partial Module Module2_4
             Loop
             rec_msj_conf.Close()
             rec_msj_conf = Nothing
+            Catch ex As Exception
+                Err.Clear()
+                errors_log(ex.Message, "Servidor - Module2.4 - verifica_group_sms_mail_notify SMS" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                If rec_msj_tipo IsNot Nothing AndAlso rec_msj_tipo.State > 0 Then rec_msj_tipo.Close()
+                If rec_msj_conf IsNot Nothing AndAlso rec_msj_conf.State > 0 Then rec_msj_conf.Close()
+            End Try
 
             Dim service As String
             Try
@@ -255,8 +266,9 @@ Partial Module Module2_4
                     errors_log(ex.Message, "Servicio Eventos - Module2.4 - verifica_group_sms_mail_notify - grupo sms" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
                 End Try
 
+                Dim rec_whats_conf1 As New ADODB.Recordset
+                Dim rec_whats_tipo As ADODB.Recordset = Nothing
                 Try
-                    Dim rec_whats_conf1 As New ADODB.Recordset
                     rec_whats_conf1.Open(crea_comando("select * from whats_msj_group_conf where grupo = ?", rec_grupo.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While rec_whats_conf1.EOF = False
                         ' Same rule as the account block: WhatsApp wins over Telegram when both
@@ -277,7 +289,7 @@ Partial Module Module2_4
                             End If
                         End If
 
-                        Dim rec_whats_tipo As New ADODB.Recordset
+                        rec_whats_tipo = New ADODB.Recordset
                         rec_whats_tipo.Open(crea_comando("select * from whats_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", rec_grupo.Fields("nombre").Value.ToString, rec_whats_conf1.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rec_whats_tipo.EOF = False Then
                             ' Unlike the account block, an insert failure here skips carga_db_app
@@ -293,6 +305,8 @@ Partial Module Module2_4
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.4 - verifica_group_sms_mail_notify - grupo whats" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rec_whats_tipo IsNot Nothing AndAlso rec_whats_tipo.State > 0 Then rec_whats_tipo.Close()
+                    If rec_whats_conf1 IsNot Nothing AndAlso rec_whats_conf1.State > 0 Then rec_whats_conf1.Close()
                 End Try
 
 

@@ -140,11 +140,13 @@ Partial Module Module2_5
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servidor - Module2.5 - verifica_group_sms_mail_notify Correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                If rs_correos_tipo IsNot Nothing AndAlso rs_correos_tipo.State > 0 Then rs_correos_tipo.Close()
+                If rs_correos_conf IsNot Nothing AndAlso rs_correos_conf.State > 0 Then rs_correos_conf.Close()
             End Try
 
-            ' Unlike the other channels, the account SMS loop has no Try of its own. An exception
-            ' here jumps to the outermost Catch and skips WhatsApp, the app notification and all
-            ' group channels.
+            ' Like the other channels, the account SMS loop has its own Try. An exception here is
+            ' logged, and WhatsApp, the app notification and all group channels still run.
+            Try
             rs_sms_msj_conf = New Recordset
             rs_sms_msj_conf.Open("select * from sms_msj_conf where cuenta = '" & texto_sql(cuenta) & "'", dbs, 2, 1)
             Do While rs_sms_msj_conf.EOF = False
@@ -162,6 +164,12 @@ Partial Module Module2_5
             Loop
             rs_sms_msj_conf.Close()
             rs_sms_msj_conf = Nothing
+            Catch ex As Exception
+                Err.Clear()
+                errors_log(ex.Message, "Servidor - Module2.5 - verifica_group_sms_mail_notify SMS" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                If rs_sms_msj_tipo IsNot Nothing AndAlso rs_sms_msj_tipo.State > 0 Then rs_sms_msj_tipo.Close()
+                If rs_sms_msj_conf IsNot Nothing AndAlso rs_sms_msj_conf.State > 0 Then rs_sms_msj_conf.Close()
+            End Try
 
             Try
 
@@ -326,13 +334,15 @@ Partial Module Module2_5
                         rs_whats_conf.MoveNext()
                     Loop
                     rs_whats_conf.Close()
-                    ' This recordset is released only after a clean pass; the e-mail and SMS group
-                    ' recordsets are reassigned on the next group.
+                    ' This recordset is released here after a clean pass, or closed by the Catch;
+                    ' the e-mail and SMS group recordsets are reassigned on the next group.
                     rs_whats_conf = Nothing
 
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.5 - verifica_group_sms_mail_notify - grupo whats" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rs_whats_tipo IsNot Nothing AndAlso rs_whats_tipo.State > 0 Then rs_whats_tipo.Close()
+                    If rs_whats_conf IsNot Nothing AndAlso rs_whats_conf.State > 0 Then rs_whats_conf.Close()
                 End Try
                 ' MoveNext sits outside the channel Trys, so every group is visited even when its
                 ' channels fail.

@@ -108,9 +108,12 @@ Partial Module Module2_5
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servidor - Module2.5 - verifica_group_sms_mail_notify Correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                If rs1 IsNot Nothing AndAlso rs1.State > 0 Then rs1.Close()
+                If rs IsNot Nothing AndAlso rs.State > 0 Then rs.Close()
             End Try
-            ' The account-level SMS step has no Try of its own. A failure here jumps to the outer
-            ' Catch and skips WhatsApp and every group notification.
+            ' The account-level SMS step has its own Try. A failure here is logged, and WhatsApp
+            ' and every group notification still run.
+            Try
             rs2 = New Recordset
             rs2.Open("select * from sms_msj_conf where cuenta = '" & comillas_sql(cuenta) & "'", dbs)
             Do Until rs2.EOF
@@ -126,6 +129,12 @@ Partial Module Module2_5
             Loop
             rs2.Close()
             rs2 = Nothing
+            Catch ex As Exception
+                Err.Clear()
+                errors_log(ex.Message, "Servidor - Module2.5 - verifica_group_sms_mail_notify SMS" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                If rs3 IsNot Nothing AndAlso rs3.State > 0 Then rs3.Close()
+                If rs2 IsNot Nothing AndAlso rs2.State > 0 Then rs2.Close()
+            End Try
 
             Try
                 rs4 = New Recordset
@@ -262,6 +271,8 @@ Partial Module Module2_5
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.5 - verifica_group_sms_mail_notify - grupo whats" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rs5 IsNot Nothing AndAlso rs5.State > 0 Then rs5.Close()
+                    If rs4 IsNot Nothing AndAlso rs4.State > 0 Then rs4.Close()
                 End Try
 
                 rs8.MoveNext()

@@ -155,13 +155,16 @@ Partial Module Module2_6
                 ' rethrown.
                 Err.Clear()
                 errors_log(ex.Message, "Servidor - Module2.6 - verifica_group_sms_mail_notify Correo" & cta & " - " & nom_cta & " num_part: " & num_particion & " codigo: " & codigo & " particion:" & linea & " descrip: " & descripcion)
+                If rs_correos_tipo IsNot Nothing AndAlso rs_correos_tipo.State > 0 Then rs_correos_tipo.Close()
+                If rs_correos IsNot Nothing AndAlso rs_correos.State > 0 Then rs_correos.Close()
             End Try
 
 
             'MSJ
+            ' Account SMS has its own Try, so an error here or inside sms_msj is logged and the
+            ' WhatsApp and group steps still run.
+            Try
             rs_sms_msj = New Recordset
-            ' Account SMS has no inner Try, so an error here or inside sms_msj skips the WhatsApp
-            ' and group steps and goes to the outer catch.
             rs_sms_msj.Open("select * from sms_msj_conf where cuenta = '" & texto_sql_m6(cta) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             Do While rs_sms_msj.EOF = False
 
@@ -179,6 +182,12 @@ Partial Module Module2_6
             Loop
             rs_sms_msj.Close()
             rs_sms_msj = Nothing
+            Catch ex As Exception
+                Err.Clear()
+                errors_log(ex.Message, "Servidor - Module2.6 - verifica_group_sms_mail_notify SMS" & cta & " - " & nom_cta & " num_part: " & num_particion & " codigo: " & codigo & " particion:" & linea & " descrip: " & descripcion)
+                If rs_sms_tipo IsNot Nothing AndAlso rs_sms_tipo.State > 0 Then rs_sms_tipo.Close()
+                If rs_sms_msj IsNot Nothing AndAlso rs_sms_msj.State > 0 Then rs_sms_msj.Close()
+            End Try
 
             'TELEGRAM - WHATSAPP MSJ
             Try
@@ -364,6 +373,8 @@ Partial Module Module2_6
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.6 - verifica_group_sms_mail_notify - grupo whats" & cta & " - " & nom_cta & " num_part: " & num_particion & " codigo: " & codigo & " particion:" & linea & " descrip: " & descripcion)
+                    If rs_whats_tipo IsNot Nothing AndAlso rs_whats_tipo.State > 0 Then rs_whats_tipo.Close()
+                    If rs_whats_msj IsNot Nothing AndAlso rs_whats_msj.State > 0 Then rs_whats_msj.Close()
                 End Try
                 ' The group cursor moves forward outside the channel Try blocks, so every group is
                 ' visited even after a channel error.
@@ -373,7 +384,7 @@ Partial Module Module2_6
             rs_group = Nothing
 
         Catch ex As Exception
-            ' Catch-all for the map, camera, account SMS and group steps. The message includes the
+            ' Catch-all for the map, camera and group steps. The message includes the
             ' account, partition, code and description to identify the event.
             Err.Clear()
             errors_log(ex.Message, "Servicio Eventos - Module2.6 - verifica_group_sms_mail_notify" & cta & " - " & nom_cta & " num_part: " & num_particion & " codigo: " & codigo & " particion:" & linea & " descrip: " & descripcion)

@@ -107,10 +107,13 @@ Partial Module Module2_6
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servidor - Module2.6 - verifica_group_sms_mail_notify Correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                If rs_alarm_group_tipo IsNot Nothing AndAlso rs_alarm_group_tipo.State > 0 Then rs_alarm_group_tipo.Close()
+                If docmId IsNot Nothing AndAlso docmId.State > 0 Then docmId.Close()
             End Try
-            ' Unlike the other channels, this SMS loop has no handler of its own. An exception
-            ' here ends the method, so WhatsApp/Telegram and all group notifications are skipped
-            ' for this event.
+            ' Like the other channels, this SMS loop has a handler of its own. An exception here
+            ' is logged, and WhatsApp/Telegram and all group notifications still run for this
+            ' event.
+            Try
             rs = New ADODB.Recordset
             rs.Open("select * from sms_msj_conf where cuenta = '" & texto_sql_m26(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             While Not rs.EOF
@@ -124,6 +127,12 @@ Partial Module Module2_6
             End While
             rs.Close()
             rs = Nothing
+            Catch ex As Exception
+                Err.Clear()
+                errors_log(ex.Message, "Servidor - Module2.6 - verifica_group_sms_mail_notify SMS" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                If rs_alarm_group_tipo IsNot Nothing AndAlso rs_alarm_group_tipo.State > 0 Then rs_alarm_group_tipo.Close()
+                If rs IsNot Nothing AndAlso rs.State > 0 Then rs.Close()
+            End Try
             'notify whats
             Try
                 rs_alarm_group_tipo = New ADODB.Recordset
@@ -251,6 +260,8 @@ Partial Module Module2_6
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.6 - verifica_group_sms_mail_notify - grupo whats" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rs_group_tipo IsNot Nothing AndAlso rs_group_tipo.State > 0 Then rs_group_tipo.Close()
+                    If rs_alarm_group_tipo IsNot Nothing AndAlso rs_alarm_group_tipo.State > 0 Then rs_alarm_group_tipo.Close()
                 End Try
                 rs_group.MoveNext()
             End While

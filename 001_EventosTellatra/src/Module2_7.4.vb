@@ -41,8 +41,8 @@ Partial Module Module2_7
         Dim nom_archivo_cam As String
 
         ' This outer Try catches anything that the inner blocks don't: the client lookup, date
-        ' parsing, the thread start, the whole account SMS loop and the group query. Once it
-        ' catches, every later section is skipped for this event.
+        ' parsing, the thread start and the group query. Once it catches, every later section
+        ' is skipped for this event.
         Try
 
             Dim patron_maps_google As String = ""
@@ -138,10 +138,13 @@ Partial Module Module2_7
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servidor - Module2.7 - verifica_group_sms_mail_notify Correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                If rs1_ IsNot Nothing AndAlso rs1_.State > 0 Then rs1_.Close()
+                If rs_ IsNot Nothing AndAlso rs_.State > 0 Then rs_.Close()
             End Try
 
-            ' Unlike the e-mail and chat sections, this SMS loop has no Try of its own. An error
-            ' here goes to the outer Catch, so the WhatsApp/Telegram and group sections don't run.
+            ' Like the e-mail and chat sections, this SMS loop has its own Try. An error here is
+            ' logged, and the WhatsApp/Telegram and group sections still run.
+            Try
             rs1_ = New Recordset
             rs1_.Open("select * from sms_msj_conf where cuenta = '" & texto_sql(cuenta) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             While rs1_.EOF = False
@@ -157,6 +160,12 @@ Partial Module Module2_7
             End While
             rs1_.Close()
             rs1_ = Nothing
+            Catch ex As Exception
+                Err.Clear()
+                errors_log(ex.Message, "Servidor - Module2.7 - verifica_group_sms_mail_notify SMS" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                If rs2_ IsNot Nothing AndAlso rs2_.State > 0 Then rs2_.Close()
+                If rs1_ IsNot Nothing AndAlso rs1_.State > 0 Then rs1_.Close()
+            End Try
 
             Try
                 rs3_ = New Recordset
@@ -324,6 +333,8 @@ Partial Module Module2_7
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.7 - verifica_group_sms_mail_notify - grupo whats" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rs4_ IsNot Nothing AndAlso rs4_.State > 0 Then rs4_.Close()
+                    If rs3_ IsNot Nothing AndAlso rs3_.State > 0 Then rs3_.Close()
                 End Try
                 ' MoveNext sits outside the three Try blocks, so the group loop always advances
                 ' even when a channel fails.

@@ -86,11 +86,14 @@ Partial Module Module2_7
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servidor - Module2.7 - verifica_group_sms_mail_notify Correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                If rs2 IsNot Nothing AndAlso rs2.State > 0 Then rs2.Close()
+                If rs1 IsNot Nothing AndAlso rs1.State > 0 Then rs1.Close()
             End Try
 
 
-            ' The SMS block has no Try of its own. A failure here jumps to the outer Catch and
-            ' skips the account's WhatsApp notices and all group notices.
+            ' The SMS block has its own Try. A failure here is logged, and the account's WhatsApp
+            ' notices and all group notices still run.
+            Try
             rs3 = New ADODB.Recordset
 
             rs3.Open("select * from sms_msj_conf where cuenta = '" & sql_txt_m7(cuenta) & "'", dbs, 2, 1)
@@ -106,6 +109,12 @@ Partial Module Module2_7
             End While
             rs3.Close()
             rs3 = Nothing
+            Catch ex As Exception
+                Err.Clear()
+                errors_log(ex.Message, "Servidor - Module2.7 - verifica_group_sms_mail_notify SMS" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                If rs4 IsNot Nothing AndAlso rs4.State > 0 Then rs4.Close()
+                If rs3 IsNot Nothing AndAlso rs3.State > 0 Then rs3.Close()
+            End Try
 
             Try
                 rs5 = New ADODB.Recordset
@@ -242,6 +251,8 @@ Partial Module Module2_7
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.7 - verifica_group_sms_mail_notify - grupo whats" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rs6 IsNot Nothing AndAlso rs6.State > 0 Then rs6.Close()
+                    If rs5 IsNot Nothing AndAlso rs5.State > 0 Then rs5.Close()
                 End Try
 
                 rs.MoveNext()

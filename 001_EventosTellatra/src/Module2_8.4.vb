@@ -104,12 +104,13 @@ Partial Module Module2_8
 
             ' The e-mail pass has its own handler, so a failing query or insert here is logged and
             ' processing continues with SMS.
+            Dim rec_via As New ADODB.Recordset
+            Dim rec_via_tipo As ADODB.Recordset = Nothing
             Try
-                Dim rec_via As New ADODB.Recordset
                 rec_via.Open("select * from correos_conf where cuenta = '" & txt_sql(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 While rec_via.EOF = False
 
-                    Dim rec_via_tipo As New ADODB.Recordset
+                    rec_via_tipo = New ADODB.Recordset
                     ' A configured address gets mail only if a correos_tipo row links its id to
                     ' this event's tipo. Any number of matching rows still produces one insert per
                     ' address.
@@ -133,16 +134,20 @@ Partial Module Module2_8
                 Err.Clear()
 
                 errors_log(ex.Message, "Servidor - Module2.8 - verifica_group_sms_mail_notify Correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                If rec_via_tipo IsNot Nothing AndAlso rec_via_tipo.State > 0 Then rec_via_tipo.Close()
+                If rec_via IsNot Nothing AndAlso rec_via.State > 0 Then rec_via.Close()
 
             End Try
 
-            ' The SMS pass has no handler of its own. An exception here goes to the outer catch,
-            ' which skips the WhatsApp and group passes.
+            ' The SMS pass has its own handler. An exception here is logged, and the WhatsApp and
+            ' group passes still run.
             Dim rec_sms As New ADODB.Recordset
+            Dim rec_sms_tipo As ADODB.Recordset = Nothing
+            Try
             rec_sms.Open("select * from sms_msj_conf where cuenta = '" & txt_sql(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While rec_sms.EOF = False
 
-                Dim rec_sms_tipo As New ADODB.Recordset
+                rec_sms_tipo = New ADODB.Recordset
                 rec_sms_tipo.Open("select * from sms_msj_tipo where cuenta = '" & txt_sql(cuenta) & "' and id_sms = '" & txt_sql(rec_sms.Fields("id").Value.ToString) & "' and tipo = '" & txt_sql(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rec_sms_tipo.EOF = False Then
                     ' Each matching number and port is handed to sms_msj together with the map
@@ -155,6 +160,12 @@ Partial Module Module2_8
             End While
             rec_sms.Close()
             rec_sms = Nothing
+            Catch ex As Exception
+                Err.Clear()
+                errors_log(ex.Message, "Servidor - Module2.8 - verifica_group_sms_mail_notify SMS" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                If rec_sms_tipo IsNot Nothing AndAlso rec_sms_tipo.State > 0 Then rec_sms_tipo.Close()
+                If rec_sms IsNot Nothing AndAlso rec_sms.State > 0 Then rec_sms.Close()
+            End Try
 
             Try
                 Dim rec_whats As New ADODB.Recordset
@@ -278,9 +289,10 @@ Partial Module Module2_8
 
                 End Try
 
+                Dim rec_whats As New ADODB.Recordset
+                Dim rec_whats_tipo As ADODB.Recordset = Nothing
                 Try
 
-                    Dim rec_whats As New ADODB.Recordset
                     rec_whats.Open("select * from whats_msj_group_conf where grupo = '" & txt_sql(rec_grupos.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While rec_whats.EOF = False
                         Dim serv = ""
@@ -302,7 +314,7 @@ Partial Module Module2_8
                             End If
                         End If
 
-                        Dim rec_whats_tipo As New ADODB.Recordset
+                        rec_whats_tipo = New ADODB.Recordset
                         rec_whats_tipo.Open("select * from whats_msj_group_tipo where grupo = '" & txt_sql(rec_grupos.Fields("nombre").Value.ToString) & "' and id_sms = '" & txt_sql(rec_whats.Fields("id").Value.ToString) & "' and tipo = '" & txt_sql(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rec_whats_tipo.EOF = False Then
                             dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & txt_sql(cuenta) & "','" & txt_sql(nom_cuenta) & "','" & txt_sql(particion) & "','" & txt_sql(tipo) & "','" & txt_sql(prioridad) & "','" & txt_sql(codigo) & "','" & txt_sql(descrip) & "','" & txt_sql(num_part) & "','" & txt_sql(url_google) & "','" & txt_sql(fecha_mon) & "','" & txt_sql(hora_mon) & "','" & txt_sql(rec_whats.Fields("num_sms").Value.ToString) & "','" & serv & "','" & "/images/" & txt_sql(path_url_foto) & "')", , ADODB.CommandTypeEnum.adCmdText)
@@ -321,6 +333,8 @@ Partial Module Module2_8
                     Err.Clear()
 
                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - verifica_group_sms_mail_notify - grupo whats" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rec_whats_tipo IsNot Nothing AndAlso rec_whats_tipo.State > 0 Then rec_whats_tipo.Close()
+                    If rec_whats IsNot Nothing AndAlso rec_whats.State > 0 Then rec_whats.Close()
 
                 End Try
 
@@ -334,8 +348,8 @@ Partial Module Module2_8
         Catch ex As Exception
             Err.Clear()
 
-            ' Reached when the snapshot date parse, the cliente lookup, the SMS pass or the group
-            ' query fails. Everything not yet queued for this event is dropped, and only this log
+            ' Reached when the snapshot date parse, the cliente lookup or the group query fails.
+            ' Everything not yet queued for this event is dropped, and only this log
             ' line records it.
             errors_log(ex.Message, "Servicio Eventos - Module2.8 - verifica_group_sms_mail_notify" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
 

@@ -138,12 +138,15 @@ Partial Module Module2_8
                 ' An email failure is logged, and processing goes on to SMS.
                 Err.Clear()
                 errors_log(ex.Message, "Servidor - Module2.8 - verifica_group_sms_mail_notify Correo" & cuenta_mst & " - " & cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                If rsb1 IsNot Nothing AndAlso rsb1.State > 0 Then rsb1.Close()
+                If rsb IsNot Nothing AndAlso rsb.State > 0 Then rsb.Close()
             End Try
 
 
+            ' This SMS block has its own handler. An error here is logged, and WhatsApp and all
+            ' group notices still run.
+            Try
             rsb2 = New ADODB.Recordset
-            ' This SMS block has no handler of its own. An error here jumps to the outer handler,
-            ' which skips WhatsApp and all group notices.
             rsb2.Open(comando_sql("select * from sms_msj_conf where cuenta = ?", New Object() {cuenta_mst}), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             While Not rsb2.EOF
 
@@ -158,6 +161,12 @@ Partial Module Module2_8
             End While
             rsb2.Close()
             rsb2 = Nothing
+            Catch ex As Exception
+                Err.Clear()
+                errors_log(ex.Message, "Servidor - Module2.8 - verifica_group_sms_mail_notify SMS" & cuenta_mst & " - " & cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                If rsb3 IsNot Nothing AndAlso rsb3.State > 0 Then rsb3.Close()
+                If rsb2 IsNot Nothing AndAlso rsb2.State > 0 Then rsb2.Close()
+            End Try
 
             'WHATSAPP
             Try
@@ -315,6 +324,8 @@ Partial Module Module2_8
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - verifica_group_sms_mail_notify - grupo whats" & cuenta_mst & " - " & cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rsb5 IsNot Nothing AndAlso rsb5.State > 0 Then rsb5.Close()
+                    If rsb4 IsNot Nothing AndAlso rsb4.State > 0 Then rsb4.Close()
                 End Try
 
                 rsb7.MoveNext()
@@ -324,8 +335,8 @@ Partial Module Module2_8
 
         Catch ex As Exception
             Err.Clear()
-            ' Catches anything not handled inside, including the date parse and the SMS block. The
-            ' rest of the event's notices are then skipped.
+            ' Catches anything not handled inside, including the date parse. The rest of the
+            ' event's notices are then skipped.
             errors_log(ex.Message, "Servicio Eventos - Module2.8 - verifica_group_sms_mail_notify" & cuenta_mst & " - " & cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
         End Try
 

@@ -145,9 +145,12 @@ Partial Module Module2_9
                 ' code that checks Err.
                 Err.Clear()
                 errors_log(ex10.Message, "Servidor - Module2.9 - verifica_group_sms_mail_notify Correo" & cuenta_sms_msj_whats_mail & " - " & nom_cuenta_sms_msj_whats_mail & " num_part: " & numero_sms_msj_whats_mail & " codigo: " & codigo_sms_msj_whats_mail & " particion:" & particion_sms_msj_whats_mail & " descrip: " & descripcion_sms_msj_whats_mail)
+                If recordset_correo_group_tipo IsNot Nothing AndAlso recordset_correo_group_tipo.State > 0 Then recordset_correo_group_tipo.Close()
+                If recordset_correo_group_list IsNot Nothing AndAlso recordset_correo_group_list.State > 0 Then recordset_correo_group_list.Close()
             End Try
-            ' The account SMS stage has no Try of its own. Any error here goes to the outer catch
-            ' and skips the Telegram/WhatsApp stage and all groups.
+            ' The account SMS stage has its own Try. Any error here is logged, and the
+            ' Telegram/WhatsApp stage and all groups still run.
+            Try
             recordset_mail_notify = New Recordset
             recordset_mail_notify.Open("select * from sms_msj_conf where cuenta = '" & sql_texto_m9(cuenta_sms_msj_whats_mail) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             Do While Not recordset_mail_notify.EOF
@@ -168,6 +171,12 @@ Partial Module Module2_9
             Loop
             recordset_mail_notify.Close()
             recordset_mail_notify = Nothing
+            Catch ex10 As Exception
+                Err.Clear()
+                errors_log(ex10.Message, "Servidor - Module2.9 - verifica_group_sms_mail_notify SMS" & cuenta_sms_msj_whats_mail & " - " & nom_cuenta_sms_msj_whats_mail & " num_part: " & numero_sms_msj_whats_mail & " codigo: " & codigo_sms_msj_whats_mail & " particion:" & particion_sms_msj_whats_mail & " descrip: " & descripcion_sms_msj_whats_mail)
+                If recordset_mail_notify_tipo IsNot Nothing AndAlso recordset_mail_notify_tipo.State > 0 Then recordset_mail_notify_tipo.Close()
+                If recordset_mail_notify IsNot Nothing AndAlso recordset_mail_notify.State > 0 Then recordset_mail_notify.Close()
+            End Try
             ' This Try covers the account Telegram/WhatsApp stage. Its catch also writes to the
             ' Windows event log as well as errors_log.
             Try
@@ -332,6 +341,8 @@ Partial Module Module2_9
                 Catch ex19 As Exception
                     Err.Clear()
                     errors_log(ex19.Message, "Servicio Eventos - Module2.9 - verifica_group_sms_mail_notify - grupo whats" & cuenta_sms_msj_whats_mail & " - " & nom_cuenta_sms_msj_whats_mail & " num_part: " & numero_sms_msj_whats_mail & " codigo: " & codigo_sms_msj_whats_mail & " particion:" & particion_sms_msj_whats_mail & " descrip: " & descripcion_sms_msj_whats_mail)
+                    If recordset_whats_notify_tipo IsNot Nothing AndAlso recordset_whats_notify_tipo.State > 0 Then recordset_whats_notify_tipo.Close()
+                    If recordset_whats_notify IsNot Nothing AndAlso recordset_whats_notify.State > 0 Then recordset_whats_notify.Close()
                 End Try
 
                 ' Advances only after all three channels ran for this group, whether or not any of
@@ -342,7 +353,7 @@ Partial Module Module2_9
             rs_gr_list_group = Nothing
         Catch ex As Exception
             ' The outer catch handles errors outside the per-stage Try blocks. These include the
-            ' location lookup, snapshot naming, the account SMS stage and the group query.
+            ' location lookup, snapshot naming and the group query.
             ' Whatever remained is abandoned and only a log entry is written.
             Err.Clear()
             errors_log(ex.Message, "Servicio Eventos - Module2.9 - verifica_group_sms_mail_notify" & cuenta_sms_msj_whats_mail & " - " & nom_cuenta_sms_msj_whats_mail & " num_part: " & numero_sms_msj_whats_mail & " codigo: " & codigo_sms_msj_whats_mail & " particion:" & particion_sms_msj_whats_mail & " descrip: " & descripcion_sms_msj_whats_mail)

@@ -131,10 +131,13 @@ Partial Module Module2_9
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servidor - Module2.9 - verifica_group_sms_mail_notify Correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                If _Comando2 IsNot Nothing AndAlso _Comando2.State > 0 Then _Comando2.Close()
+                If _Comando IsNot Nothing AndAlso _Comando.State > 0 Then _Comando.Close()
             End Try
 
-            ' This SMS block has no Try of its own. An exception here jumps to the outer Catch and
-            ' skips WhatsApp/Telegram and all group notices.
+            ' This SMS block has its own Try. An exception here is logged, and WhatsApp/Telegram
+            ' and all group notices still run.
+            Try
             _Comando4 = New ADODB.Recordset
             _Consult = "select * from sms_msj_conf where cuenta = '" & sql_txt(cuenta) & "'"
             _Comando4.Open(_Consult, dbs, 2, 1)
@@ -150,6 +153,12 @@ Partial Module Module2_9
             Loop
             _Comando4.Close()
             _Comando4 = Nothing
+            Catch ex As Exception
+                Err.Clear()
+                errors_log(ex.Message, "Servidor - Module2.9 - verifica_group_sms_mail_notify SMS" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                If _Comando5 IsNot Nothing AndAlso _Comando5.State > 0 Then _Comando5.Close()
+                If _Comando4 IsNot Nothing AndAlso _Comando4.State > 0 Then _Comando4.Close()
+            End Try
 
             Try
                 Dim _ComandoWhats As New ADODB.Recordset
@@ -259,8 +268,9 @@ Partial Module Module2_9
                     errors_log(ex.Message, "Servicio Eventos - Module2.9 - verifica_group_sms_mail_notify - grupo sms" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
                 End Try
 
+                Dim _ComandoWhats As New ADODB.Recordset
+                Dim _Comandowhats2 As ADODB.Recordset = Nothing
                 Try
-                    Dim _ComandoWhats As New ADODB.Recordset
                     _Consult = "select * from whats_msj_group_conf where grupo = '" & sql_txt(_ComandoGruposMst.Fields("nombre").Value.ToString) & "'"
                     _ComandoWhats.Open(_Consult, dbs, 2, 1)
                     Do While Not _ComandoWhats.EOF
@@ -280,7 +290,7 @@ Partial Module Module2_9
                             End If
                         End If
 
-                        Dim _Comandowhats2 As New ADODB.Recordset
+                        _Comandowhats2 = New ADODB.Recordset
                         _Consult = "select * from whats_msj_group_tipo where grupo = '" & sql_txt(_ComandoGruposMst.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_txt(_ComandoWhats.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'"
                         _Comandowhats2.Open(_Consult, dbs, 2, 1)
                         If Not _Comandowhats2.EOF Then
@@ -298,6 +308,8 @@ Partial Module Module2_9
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.9 - verifica_group_sms_mail_notify - grupo whats" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If _Comandowhats2 IsNot Nothing AndAlso _Comandowhats2.State > 0 Then _Comandowhats2.Close()
+                    If _ComandoWhats IsNot Nothing AndAlso _ComandoWhats.State > 0 Then _ComandoWhats.Close()
                 End Try
 
 
@@ -309,7 +321,7 @@ Partial Module Module2_9
 
         Catch ex As Exception
             ' This is reached for failures outside the inner Try blocks, such as the client
-            ' lookup, the snapshot setup, the account SMS block or the group query. Everything
+            ' lookup, the snapshot setup or the group query. Everything
             ' after the failing step is skipped.
             Err.Clear()
             errors_log(ex.Message, "Servicio Eventos - Module2.9 - verifica_group_sms_mail_notify" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)

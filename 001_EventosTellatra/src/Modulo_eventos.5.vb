@@ -111,6 +111,7 @@ Partial Public Class modulo_eventos
 
             'SOLO CORREO-----------------------------
             Dim rs_correos_conf As ADODB.Recordset
+            Dim rs_correos_tipo As ADODB.Recordset = Nothing
             Try
                 rs_correos_conf = New ADODB.Recordset
                 ' A conf row queues a mail only when correos_tipo has a row for the same id and
@@ -119,7 +120,7 @@ Partial Public Class modulo_eventos
                 rs_correos_conf.Open(comando_sql("select * from correos_conf where cuenta = ?", cta_padre), , 2, 1)
                 While rs_correos_conf.EOF = False
                     'Verificacamos TIPO de envio-----------------------------
-                    Dim rs_correos_tipo As New ADODB.Recordset
+                    rs_correos_tipo = New ADODB.Recordset
                     rs_correos_tipo.Open(comando_sql("select * from correos_tipo where cuenta = ? and id_mail = ? and tipo = ?", cta_padre, rs_correos_conf.Fields("id").Value.ToString, tipo), , 2, 1)
                     If rs_correos_tipo.EOF = False Then
                         '----Insertando en DB
@@ -136,6 +137,9 @@ Partial Public Class modulo_eventos
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servidor - Module2.2 - verifica_group_sms_mail_notify Correo" & cta_padre & " - " & proces & " num_part: " & zona_nombre & " codigo: " & mens_codigo & " particion:" & particion & " descrip: " & zona)
+                If Not rs_correos_tipo Is Nothing Then
+                    If rs_correos_tipo.State > 0 Then rs_correos_tipo.Close()
+                End If
                 If Not rs_correos_conf Is Nothing Then
                     If rs_correos_conf.State > 0 Then rs_correos_conf.Close()
                 End If
@@ -146,12 +150,13 @@ Partial Public Class modulo_eventos
 
             'SOLO SMS-----------------------------
             Dim rs_sms_msj_conf As ADODB.Recordset
+            Dim rs_sms_msj_tipo As ADODB.Recordset = Nothing
             Try
                 rs_sms_msj_conf = New ADODB.Recordset
                 rs_sms_msj_conf.Open(comando_sql("select * from sms_msj_conf where cuenta = ?", cta_padre), , 2, 1)
                 While rs_sms_msj_conf.EOF = False
                     'Verificacamos TIPO de envio-----------------------------
-                    Dim rs_sms_msj_tipo As New ADODB.Recordset
+                    rs_sms_msj_tipo = New ADODB.Recordset
                     rs_sms_msj_tipo.Open(comando_sql("select * from sms_msj_tipo where cuenta = ? and id_sms = ? and tipo = ?", cta_padre, rs_sms_msj_conf.Fields("id").Value.ToString, tipo), , 2, 1)
                     If rs_sms_msj_tipo.EOF = False Then
                         ' SMS is handed to sms_msj rather than inserted here. num_sms and puerto
@@ -165,6 +170,9 @@ Partial Public Class modulo_eventos
             Catch ex As Exception
                 Err.Clear()
 
+                If Not rs_sms_msj_tipo Is Nothing Then
+                    If rs_sms_msj_tipo.State > 0 Then rs_sms_msj_tipo.Close()
+                End If
                 If Not rs_sms_msj_conf Is Nothing Then
                     If rs_sms_msj_conf.State > 0 Then rs_sms_msj_conf.Close()
                 End If
