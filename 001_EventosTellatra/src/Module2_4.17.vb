@@ -119,9 +119,9 @@ Partial Module Module2_4
                         last_id_temp_dat_add = Convert.ToInt64(rtuid.Fields("UltimoID").Value)
                     End If
                 Catch ex As Exception
-                    ' If the id query fails, last_id_temp_dat_add stays 0 and the event is still
-                    ' passed on with index 0.
-                    Err.Clear()
+                    ' If the id query fails, the handler below logs it and the event is not passed
+                    ' on.
+                    Throw
                 Finally
                     If Not rtuid Is Nothing Then
                         If rtuid.State > 0 Then
@@ -209,6 +209,7 @@ Partial Module Module2_4
                 If rsc_tipo.EOF = False Then
                     'hay que registrar el mensaje 
                     registro_notify_m4({m4_array_cuenta_mst, m4_array_nom_cuenta, m4_array_particion, m4_array_tipo, m4_array_prioridad, m4_array_codigo, m4_array_descripcion, m4_array_num_part, Nothing})
+                    Dim rsc_url_app_ext_m4 As New ADODB.Recordset
                     Try
                         System.Net.ServicePointManager.Expect100Continue = True
                         ' These ServicePointManager settings apply to the whole process, not just
@@ -235,7 +236,6 @@ Partial Module Module2_4
                         values.Add("linea", m4_array_linea)
                         values.Add("indice", CStr(m4_array_indice))
 
-                        Dim rsc_url_app_ext_m4 As New ADODB.Recordset
                         ' Only the first row of app_ext_web is used as the target; further rows
                         ' are ignored.
                         rsc_url_app_ext_m4.Open("select * from app_ext_web", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
@@ -263,6 +263,7 @@ Partial Module Module2_4
                         rsc_url_app_ext_m4 = Nothing
                     Catch ex As Exception
                         Err.Clear()
+                        If rsc_url_app_ext_m4 IsNot Nothing AndAlso rsc_url_app_ext_m4.State > 0 Then rsc_url_app_ext_m4.Close()
                         eventlog_control.WriteEntry("Servicio Eventos - Reenvio App Ext _m4")
                         ' A failed post is logged under "_m4", and a failed type lookup under
                         ' "_m4.1", so the two can be told apart in the logs.
