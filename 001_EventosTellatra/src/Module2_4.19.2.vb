@@ -98,9 +98,9 @@ Partial Module Module2_4
                         ultimoID = Convert.ToInt64(rs.Fields("UltimoID").Value)
                     End If
                 Catch eg As Exception
-                    ' If the id cannot be read, ultimoID stays 0 and the event is still forwarded
-                    ' with index 0.
-                    Err.Clear()
+                    ' If the id cannot be read, the handler below logs it and the event is not
+                    ' forwarded.
+                    Throw
 
                 Finally
                     If rs IsNot Nothing Then
@@ -159,8 +159,8 @@ Partial Module Module2_4
                     ' The notification row is written before the post is tried, so it is kept even
                     ' if the post fails.
                     registro_notify_m4({cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descripcion, num_part, Nothing})
+                    Dim rs_ext_w As Recordset = Nothing
                     Try
-                        Dim rs_ext_w As Recordset
                         ServicePointManager.Expect100Continue = True
                         ' These settings apply to the whole process, not just this request.
                         ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
@@ -199,6 +199,7 @@ Partial Module Module2_4
 
                     Catch ex As Exception
                         Err.Clear()
+                        If rs_ext_w IsNot Nothing AndAlso rs_ext_w.State > 0 Then rs_ext_w.Close()
                         eventlog_control.WriteEntry("Servicio Eventos - Reenvio App Ext _m4")
                         errors_log(ex.Message, "Servicio Eventos - Reenvio App Ext _m4")
                         Err.Clear()
