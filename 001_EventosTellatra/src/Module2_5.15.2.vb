@@ -257,7 +257,7 @@ Partial Module Module2_5
                             array_historico(7) = zona_m5
                             array_historico(8) = Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss")
                             array_historico(9) = Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy")
-                            array_historico(10) = "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado"
+                            array_historico(10) = "Automatic Dispatch System - No Procedure Selected Event"
                             array_historico(11) = msm_imagen
                             array_historico(12) = msm_imagen_ld
 

@@ -173,7 +173,7 @@ Partial Module Module2_9
                 Try
                     If pasada_cierre(cuenta, num_part) Then
                         If idioma = "English" Then
-                            hist_dat_id(New String() {cuenta, num_part, codigo, "CLOSING TIME PAST", id_grupo, descrip & " - (" & particion & ")", nombre_tipo, ctn, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", cas, cat, Nothing})
+                            hist_dat_id(New String() {cuenta, num_part, codigo, "CLOSING TIME PAST", id_grupo, descrip & " - (" & particion & ")", nombre_tipo, ctn, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Automatic Dispatch System - No Procedure Selected Event", cas, cat, Nothing})
                         Else
                             hist_dat_id(New String() {cuenta, num_part, codigo, "CIERRE PASADO DE HORARIO", id_grupo, descrip & " - (" & particion & ")", nombre_tipo, ctn, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", cas, cat, Nothing})
                         End If
