@@ -79,14 +79,18 @@ Public Class EventosTellatraTests
         Return Db.Scalar(sql, database)
     End Function
 
-    ' Every day: first shift active from ap1 to ci1, opening delay ret_ape.
-    Private Shared Sub Horario(ap1 As String, ci1 As String, Optional ret_ape As String = "00:00:00")
+    ' Every day: first shift active from ap1 to ci1, opening delay ret_ape; the second shift from ap2 to ci2 when given.
+    Private Shared Sub Horario(ap1 As String, ci1 As String, Optional ret_ape As String = "00:00:00", Optional ap2 As String = Nothing, Optional ci2 As String = Nothing)
         Dim columnas As String = "", valores As String = ""
         For Each d As String In {"lun", "mar", "mie", "jue", "vie", "sab", "dom"}
             columnas &= "," & d & "_ap1," & d & "_ci1,ret_ape_" & d
             valores &= ",'" & ap1 & "','" & ci1 & "','" & ret_ape & "'"
+            If ap2 IsNot Nothing Then
+                columnas &= "," & d & "_ap2," & d & "_ci2"
+                valores &= ",'" & ap2 & "','" & ci2 & "'"
+            End If
         Next
-        Db.Exec("insert into horario (cuenta_mst,num_part,activo1,activo2" & columnas & ") values ('9E01','001','True','False'" & valores & ")")
+        Db.Exec("insert into horario (cuenta_mst,num_part,activo1,activo2" & columnas & ") values ('9E01','001','True','" & (ap2 IsNot Nothing) & "'" & valores & ")")
     End Sub
 
     ' With the mobile app's schema (db_app, as 012's carga_db_app creates it) and a camera on the zone, served by the
@@ -172,6 +176,19 @@ Public Class EventosTellatraTests
         Assert.Equal("ROBO SIA|BA03 - (PM)|PUERTA PRINCIPAL - (3)", Fila("select concat_ws('|',tipo,codigo,descripcion) from temporales where cuenta_mst = '9E01'"))
     End Sub
 
+    ' A baton's report (canal SKY) whose tag row has no name is queued as an unknown tag's is, by every copy.
+    <Fact>
+    Public Sub Reporte_de_baston_sin_nombre_queda_pendiente()
+        Db.Exec("insert into tag_gprs (tag,cuenta_mst,num_part) values ('T9E01','9E01','001')")
+        Try
+            Trama("S011[#9E01|NBA05]", "9", "SKY")
+            Trama("S011[#9E01|NBA05]", "9", "SKY")
+            Assert.True(Db.WaitFor(Function() Fila("select count(*) from temporales where cuenta_mst = '9E01' and codigo = 'BA05 - (SKY)'") = "2", 20))
+        Finally
+            Db.Exec("delete from tag_gprs where tag = 'T9E01'")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub Trama_NETIO_por_su_lector()
         Db.Exec("insert into receiber_serial (trama,tipo,canal,replica) values ('9E0118113001003','16','NETIO','False')")
@@ -200,6 +217,29 @@ Public Class EventosTellatraTests
         Horario("00:00:01", "23:59:59")
         Trama("5011 189E01E40101005")
         Assert.True(Llega("select count(*) from temporales where cuenta_mst = '9E01' and tipo = 'APERTURA PASADA DE HORARIO'"))
+        ' The record keeps the code's priority (5 in the table), whatever the language.
+        Assert.Equal("5", Fila("select prioridad from temporales where cuenta_mst = '9E01'"))
+    End Sub
+
+    ' An opening inside the first shift is not out of hours because a second shift opens later in the day.
+    <Fact>
+    Public Sub Apertura_en_el_primer_turno_con_segundo_turno()
+        Horario("00:00:01", "23:59:58", ap2:="23:59:59", ci2:="23:59:59")
+        Trama("5011 189E01E40101005")
+        Assert.True(Llega("select count(*) from temporales where cuenta_mst = '9E01'"))
+        Assert.Equal("APERTURA PASADA DE HORARIO", Fila("select tipo from temporales where cuenta_mst = '9E01'"))
+    End Sub
+
+    ' An opening time left empty (NULL) counts as not set: any opening is out of hours. Two openings, as two copies of
+    ' the event module take them.
+    <Fact>
+    Public Sub Apertura_sin_hora_de_apertura_es_fuera_de_horario()
+        Horario("00:00:01", "23:59:59")
+        Db.Exec("update horario set lun_ap1 = null, mar_ap1 = null, mie_ap1 = null, jue_ap1 = null, vie_ap1 = null, sab_ap1 = null, dom_ap1 = null where cuenta_mst = '9E01'")
+        Trama("5011 189E01E40101005")
+        Trama("5011 189E01E40101005")
+        Assert.True(Db.WaitFor(Function() Fila("select count(*) from temporales where cuenta_mst = '9E01'") = "2", 20))
+        Assert.Equal("2", Fila("select count(*) from temporales where cuenta_mst = '9E01' and tipo = 'APERTURA FUERA DE HORARIO'"))
     End Sub
 
     <Fact>
@@ -207,6 +247,16 @@ Public Class EventosTellatraTests
         Horario("00:00:01", "00:00:02")
         Trama("5011 189E01R40101005")
         Assert.True(Llega("select count(*) from temporales where cuenta_mst = '9E01' and tipo = 'CIERRE PASADO DE HORARIO'"))
+    End Sub
+
+    ' With the opening time left empty (NULL), a closing past its time is still flagged.
+    <Fact>
+    Public Sub Cierre_pasado_de_horario_sin_hora_de_apertura()
+        Horario("00:00:01", "00:00:02")
+        Db.Exec("update horario set lun_ap1 = null, mar_ap1 = null, mie_ap1 = null, jue_ap1 = null, vie_ap1 = null, sab_ap1 = null, dom_ap1 = null where cuenta_mst = '9E01'")
+        Trama("5011 189E01R40101005")
+        Assert.True(Llega("select count(*) from temporales where cuenta_mst = '9E01'"))
+        Assert.Equal("CIERRE PASADO DE HORARIO", Fila("select tipo from temporales where cuenta_mst = '9E01'"))
     End Sub
 
     <Fact>
