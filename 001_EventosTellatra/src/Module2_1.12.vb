@@ -33,6 +33,7 @@ Partial Module Module2_1
         ' the notification arrays, and nothing here changes them, so those three notification
         ' slots are always empty strings.
         Dim comentario_extra_pass_ap_nt_m1 As String() = {"", "", "", Nothing}
+        Dim registrado_ap_nt_m1 As Boolean = False
 
         Try
             ' When the user id is empty or non-numeric, Val returns 0 and the zone name is used as
@@ -86,6 +87,7 @@ Partial Module Module2_1
                                     Else
                                         hist_dat_id(New String() {cuenta_mst, num_part, nombre_particion_ap_nt_m1, "APERTURA FUERA DE HORARIO", "2", CStr(rs_ap_nt_m1.Fields("nombre").Value.ToString() & " - (" & id_usuario_ap_nt_m1 & ")"), hora_sec_ap_nt_m1, hora_first_ap_nt_m1, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", comentario3_ap_nt_m1, key_entry_ap_nt_m1, Nothing})
                                     End If
+                                    registrado_ap_nt_m1 = True
 
                                     ' Runs after the history record is written and before the
                                     ' notification thread starts, so the follow-up always follows
@@ -116,6 +118,7 @@ Partial Module Module2_1
                                     Else
                                         hist_dat_id(New String() {cuenta_mst, num_part, nombre_particion_ap_nt_m1, "APERTURA PASADA DE HORARIO", nombre_evento_ap_nt_m1, CStr(rs_ap_nt_m1.Fields("nombre").Value.ToString() & " - (" & id_usuario_ap_nt_m1 & ")"), hora_sec_ap_nt_m1, hora_first_ap_nt_m1, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", comentario3_ap_nt_m1, key_entry_ap_nt_m1, Nothing})
                                     End If
+                                    registrado_ap_nt_m1 = True
 
                                     varios_apertura(cuenta_mst, num_part, hora_sec_ap_nt_m1, hora_first_ap_nt_m1)
 
@@ -136,6 +139,7 @@ Partial Module Module2_1
                                     Else
                                         hist_dat_id(New String() {cuenta_mst, num_part, nombre_particion_ap_nt_m1, codigo_SIA_ap_nt_m1, nombre_evento_ap_nt_m1, CStr(rs_ap_nt_m1.Fields("nombre").Value.ToString() & " - (" & id_usuario_ap_nt_m1 & ")"), hora_sec_ap_nt_m1, hora_first_ap_nt_m1, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", comentario3_ap_nt_m1, key_entry_ap_nt_m1, Nothing})
                                     End If
+                                    registrado_ap_nt_m1 = True
                                     varios_apertura(cuenta_mst, num_part, hora_sec_ap_nt_m1, hora_first_ap_nt_m1)
 
                                     Dim arr_notify_ap_nt_m1 As String() = {cuenta_mst, hora_sec_ap_nt_m1, hora_first_ap_nt_m1, codigo_SIA_ap_nt_m1, nombre_evento_ap_nt_m1, nombre_particion_ap_nt_m1, CStr(rs_ap_nt_m1.Fields("nombre").Value.ToString() & " - (" & id_usuario_ap_nt_m1 & ")"), num_part, id_usuario_ap_nt_m1, "", "", comentario_extra_pass_ap_nt_m1(0), comentario_extra_pass_ap_nt_m1(1), comentario_extra_pass_ap_nt_m1(2), Nothing}
@@ -156,13 +160,13 @@ Partial Module Module2_1
                 End If
             Catch ex As Exception
                 ' A failure in the lookup or in the user-named writes is only logged. Execution
-                ' then continues into the second block, which logs the event again with the
-                ' description. If the failure came after a user-named write, the event can
-                ' therefore appear twice.
+                ' then continues into the second block, which logs the event with the
+                ' description, unless a user-named history record was already written.
                 Err.Clear()
                 ' The log context carries the account, the times, the partition, its name and the
                 ' description, so a failed event can be found again.
                 errors_log(ex.Message, "Servicio Eventos - Module2.1 - AperturaNT - codigo_SIA_ap_nt_m1 - " & cuenta_mst & " - " & hora_sec_ap_nt_m1 & " num_part: " & num_part & " codigo: " & nombre_particion_ap_nt_m1 & " particion:" & hora_first_ap_nt_m1 & " descrip: " & descrip_ap_nt_m1)
+                If registrado_ap_nt_m1 Then GoTo salir_while_apert_m1
             End Try
 
             ' Reached when the zone is three or more characters long, verifica_evento returns
