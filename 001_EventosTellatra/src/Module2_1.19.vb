@@ -40,6 +40,7 @@ Partial Module Module2_1
         ' The connection is created before the main Try so that the outer Catch can check its
         ' state and close it.
         cx_hist = New ADODB.Connection
+        Dim rs101 As New ADODB.Recordset
         Try
             ' hist_cuenta runs before val_cuenta_id, so it receives the account id exactly as it
             ' arrived in the array.
@@ -50,7 +51,6 @@ Partial Module Module2_1
             id_cuenta = val_cuenta_id(id_cuenta)
             Dim tabla_h As String = tabla_hist(id_cuenta)
             Dim base_h = "hst_Tellatra"
-            Dim rs101 As New ADODB.Recordset
             ' base_h is a fixed name, so building this query by concatenation uses no outside
             ' input. An empty result means the history database does not exist yet and has to be
             ' created before carga_db is called with cx_hist.
@@ -217,7 +217,7 @@ Partial Module Module2_1
                 Dim valores() As Object = {id_cuenta,
                                fecha_h,
                                id,
-                               hora_h,
+                               If(hora_h = "", CObj(DBNull.Value), hora_h),
                                nom,
                                prioridad,
                                des,
@@ -240,9 +240,10 @@ Partial Module Module2_1
                                cent_cost}
                 For Each valor As Object In valores
                     ' Concatenating with "" turns Nothing into an empty string, so every value is
-                    ' bound as text. The database then converts it for the TIME column hora.
+                    ' bound as text. The database then converts it for the TIME column hora; an
+                    ' empty hora_h goes there as NULL, since the column refuses empty text.
                     Dim texto As String = CStr(valor & "")
-                    cmd_hist.Parameters.Append(cmd_hist.CreateParameter(, DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Math.Max(Len(texto), 1), texto))
+                    cmd_hist.Parameters.Append(cmd_hist.CreateParameter(, DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Math.Max(Len(texto), 1), If(TypeOf valor Is DBNull, valor, texto)))
                 Next
                 cmd_hist.Execute()
             Catch ex As Exception
@@ -255,6 +256,7 @@ Partial Module Module2_1
             cx_hist = Nothing
         Catch ex As Exception
             Err.Clear()
+            If rs101.State > 0 Then rs101.Close()
             If Not cx_hist Is Nothing Then
                 ' A State of 0 is adStateClosed, so Close is only called on a connection that is
                 ' not already closed.
