@@ -546,6 +546,7 @@ Module Module2
                 rst_eventos_tem.Close()
             End If
             rst_eventos_tem = Nothing
+            reg_lv1_tmp_id = True
         Catch ex As Exception
             If rst_eventos_tem.State > 0 Then rst_eventos_tem.Close()
             Err.Clear()
@@ -554,9 +555,9 @@ Module Module2
     '****************************************************************************************************************************************************************************
     Public Function elim_tmp(ByVal cuenta_mst As String, ByVal num_part As String, ByVal nom_cuenta As String, ByVal particion As String, ByVal codigo1 As String, ByVal codigo2 As String, ByVal codigo3 As String) As Boolean
         Try
-            ' reg_lv1_tmp_id handles its own errors, so the delete below runs even when copying to
-            ' history stopped part way.
-            reg_lv1_tmp_id(cuenta_mst, num_part, particion, nom_cuenta, codigo1, codigo2, codigo3)
+            ' reg_lv1_tmp_id handles its own errors and is True only when every row was copied to
+            ' history; otherwise the rows stay for the next pass.
+            If Not reg_lv1_tmp_id(cuenta_mst, num_part, particion, nom_cuenta, codigo1, codigo2, codigo3) Then Exit Function
             ' AND binds tighter than OR, so this removes rows matching any of the three account,
             ' partition and code triples. An empty code is not skipped here as it is in
             ' reg_lv1_tmp_id: with codigo3 "" the third triple matches rows whose codigo is an
