@@ -606,7 +606,7 @@ Public Class Control_Tellatra
             backup_thread.Start()
         Catch ex As Exception
             Err.Clear()
-            eventlog_control.WriteEntry("Inicia Thread Backup" & Err.Description)
+            eventlog_control.WriteEntry("Inicia Thread Backup" & ex.Message)
             backup_thread = New Thread(AddressOf backup_thread_pro)
             backup_thread.Start()
         End Try

@@ -33,7 +33,7 @@ Partial Module control
                                 intervalo = Val(rst_control.Fields("intervalo").Value.ToString())
                             Catch ex As Exception
                                 Err.Clear()
-                                eventlog_control.WriteEntry("Inicia Backup dia =" & intervalo & " - " & Err.Description)
+                                eventlog_control.WriteEntry("Inicia Backup dia =" & intervalo & " - " & ex.Message)
                             End Try
 
                             If Not IsDBNull(rst_control.Fields("fecha").Value) Then
@@ -42,7 +42,7 @@ Partial Module control
                                         fecha_ini = Date.ParseExact(rst_control.Fields("fecha").Value.ToString(), "dd/MM/yyyy", Nothing)
                                     Catch ex As Exception
                                         Err.Clear()
-                                        eventlog_control.WriteEntry("Error Backup fecha_ini =" & fecha_ini & " - " & Err.Description)
+                                        eventlog_control.WriteEntry("Error Backup fecha_ini =" & fecha_ini & " - " & ex.Message)
                                     End Try
                                 End If
                             End If
@@ -52,7 +52,7 @@ Partial Module control
                                 fecha_dif = DateDiff(DateInterval.Day, fecha_ini, fecha_actual)
                             Catch ex As Exception
                                 Err.Clear()
-                                eventlog_control.WriteEntry("Error Backup backup_db fecha_dif =" & fecha_dif & " - " & Err.Description)
+                                eventlog_control.WriteEntry("Error Backup backup_db fecha_dif =" & fecha_dif & " - " & ex.Message)
                                 errors_log(ex.Message, "Servicio Control - control - backup_db fecha_dif")
                             End Try
 
