@@ -144,10 +144,10 @@ Partial Module Module2_2
             If vvv1 = 0 Then
                 vvv1 = 1
             End If
-            ' The partition is always prefixed with "00": "5" becomes "005", "0" becomes "001" and
-            ' "12" becomes "0012". Later lookups in particiones, and the thread in cuenta_desh,
+            ' The partition is zero-padded to three digits: "5" becomes "005", "0" becomes "001"
+            ' and "12" becomes "012". Later lookups in particiones, and the thread in cuenta_desh,
             ' use this padded value.
-            num_part_evt_call0 = "00" & vvv1
+            num_part_evt_call0 = vvv1.ToString("000")
 
             ' A disabled account is matched by account number alone, so it covers every partition.
             ' It goes only to cuenta_desh and is never queued for operators.
