@@ -52,6 +52,9 @@ Partial Module Module2_2
                 carga_db(cn_hist, base)
             End If
             recordset.Close()
+            If cn_hist.State = 0 Then
+                Throw New Exception("No se pudo abrir la base historica " & base)
+            End If
             Try
 
                 ' A new table already has every column that the ALTERs below add. The backtick
