@@ -4,7 +4,7 @@ Partial Module Module2_2
         Try
             ' CStr formats the time and date using the current culture, so the text passed on
             ' depends on the service's regional settings.
-            hist_dat_id(cuenta_m2, num_part_m2, codigo_m2, tipo_m2, CStr(prioridad_m2), descripcion_m2, nom_cuenta_m2, particion_m2, CStr(hora_d_m2), CStr(fecha_d_m2), comentario_m2, receptor_m2, linea_m2, Nothing)
+            hist_dat_id(New Object() {cuenta_m2, num_part_m2, codigo_m2, tipo_m2, CStr(prioridad_m2), descripcion_m2, nom_cuenta_m2, particion_m2, CStr(hora_d_m2), CStr(fecha_d_m2), comentario_m2, receptor_m2, linea_m2, Nothing})
         Catch ex As Exception
             Err.Clear()
             ' The failure is logged with the event's fields and not rethrown, so callers never see
