@@ -105,14 +105,13 @@ Partial Module Module2_1
                                 ' runs past midnight, for example opening 22:00 and closing 06:00.
                                 ' Equal times do not enter this branch.
                                 If hora_jor_ini > hora_jor_fin Then
-                                    ' Both guarded tests below apply only while the current time
-                                    ' is before this value. At exactly 23:59:59 they are both
-                                    ' skipped and the same-day test further down decides alone.
+                                    ' Both guarded tests below apply while the current time
+                                    ' is at or before this value, so 23:59:59 is still covered.
                                     Dim time_max As DateTime = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
                                     ' Evening part of an overnight shift: with opening 22:00 and
                                     ' current time 23:10, the shift is still open, so the result
                                     ' is False.
-                                    If (time < time_max) And (hora_jor_ini < time) Then
+                                    If (time <= time_max) And (hora_jor_ini < time) Then
                                         pasada_cierre = bar_eve
                                         ' Exit Try leaves only this day block. The later shift-1
                                         ' blocks fail their dia test, so shift 2 is still
@@ -123,7 +122,7 @@ Partial Module Module2_1
                                         ' current time 03:00 fails the previous test, since 22:00
                                         ' is not before 03:00. The closing time 06:00 is still
                                         ' ahead, so the result is False.
-                                        If (time < time_max) And (hora_jor_fin > time) Then
+                                        If (time <= time_max) And (hora_jor_fin > time) Then
                                             pasada_cierre = bar_eve
                                             Exit Try
                                         End If
@@ -183,11 +182,11 @@ Partial Module Module2_1
                                 ' and as open before it.
                                 If hora_jor_ini > hora_jor_fin Then
                                     Dim time_max As DateTime = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (time < time_max) And (hora_jor_ini < time) Then
+                                    If (time <= time_max) And (hora_jor_ini < time) Then
                                         pasada_cierre = bar_eve
                                         Exit Try
                                     Else
-                                        If (time < time_max) And (hora_jor_fin > time) Then
+                                        If (time <= time_max) And (hora_jor_fin > time) Then
                                             pasada_cierre = bar_eve
                                             Exit Try
                                         End If
@@ -238,11 +237,11 @@ Partial Module Module2_1
                                 ' closing.
                                 If hora_jor_ini > hora_jor_fin Then
                                     Dim time_max As DateTime = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (time < time_max) And (hora_jor_ini < time) Then
+                                    If (time <= time_max) And (hora_jor_ini < time) Then
                                         pasada_cierre = bar_eve
                                         Exit Try
                                     Else
-                                        If (time < time_max) And (hora_jor_fin > time) Then
+                                        If (time <= time_max) And (hora_jor_fin > time) Then
                                             pasada_cierre = bar_eve
                                             Exit Try
                                         End If
@@ -290,11 +289,11 @@ Partial Module Module2_1
                                 ' the same row.
                                 If hora_jor_ini > hora_jor_fin Then
                                     Dim time_max As DateTime = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (time < time_max) And (hora_jor_ini < time) Then
+                                    If (time <= time_max) And (hora_jor_ini < time) Then
                                         pasada_cierre = bar_eve
                                         Exit Try
                                     Else
-                                        If (time < time_max) And (hora_jor_fin > time) Then
+                                        If (time <= time_max) And (hora_jor_fin > time) Then
                                             pasada_cierre = bar_eve
                                             Exit Try
                                         End If
@@ -339,11 +338,11 @@ Partial Module Module2_1
                                 ' and only the test against hora_jor_fin below matters.
                                 If hora_jor_ini > hora_jor_fin Then
                                     Dim time_max As DateTime = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (time < time_max) And (hora_jor_ini < time) Then
+                                    If (time <= time_max) And (hora_jor_ini < time) Then
                                         pasada_cierre = bar_eve
                                         Exit Try
                                     Else
-                                        If (time < time_max) And (hora_jor_fin > time) Then
+                                        If (time <= time_max) And (hora_jor_fin > time) Then
                                             pasada_cierre = bar_eve
                                             Exit Try
                                         End If
@@ -389,11 +388,11 @@ Partial Module Module2_1
                                 ' False, and at 01:30 the block returns True.
                                 If hora_jor_ini > hora_jor_fin Then
                                     Dim time_max As DateTime = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (time < time_max) And (hora_jor_ini < time) Then
+                                    If (time <= time_max) And (hora_jor_ini < time) Then
                                         pasada_cierre = bar_eve
                                         Exit Try
                                     Else
-                                        If (time < time_max) And (hora_jor_fin > time) Then
+                                        If (time <= time_max) And (hora_jor_fin > time) Then
                                             pasada_cierre = bar_eve
                                             Exit Try
                                         End If
@@ -437,11 +436,11 @@ Partial Module Module2_1
                                 ' columns differ.
                                 If hora_jor_ini > hora_jor_fin Then
                                     Dim time_max As DateTime = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (time < time_max) And (hora_jor_ini < time) Then
+                                    If (time <= time_max) And (hora_jor_ini < time) Then
                                         pasada_cierre = bar_eve
                                         Exit Try
                                     Else
-                                        If (time < time_max) And (hora_jor_fin > time) Then
+                                        If (time <= time_max) And (hora_jor_fin > time) Then
                                             pasada_cierre = bar_eve
                                             Exit Try
                                         End If
@@ -491,13 +490,13 @@ Partial Module Module2_1
                                 ' 20:00 and closing 02:00.
                                 If hora_jor_ini > hora_jor_fin Then
                                     Dim time_max As DateTime = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (time < time_max) And (hora_jor_ini < time) Then
+                                    If (time <= time_max) And (hora_jor_ini < time) Then
                                         pasada_cierre = bar_eve
                                         ' Unlike shift 1, this returns False immediately instead
                                         ' of leaving the block.
                                         Exit Function
                                     Else
-                                        If (time < time_max) And (hora_jor_fin > time) Then
+                                        If (time <= time_max) And (hora_jor_fin > time) Then
                                             pasada_cierre = bar_eve
                                             Exit Function
                                         End If
@@ -545,11 +544,11 @@ Partial Module Module2_1
                                 ' directly on every branch.
                                 If hora_jor_ini > hora_jor_fin Then
                                     Dim time_max As DateTime = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (time < time_max) And (hora_jor_ini < time) Then
+                                    If (time <= time_max) And (hora_jor_ini < time) Then
                                         pasada_cierre = bar_eve
                                         Exit Function
                                     Else
-                                        If (time < time_max) And (hora_jor_fin > time) Then
+                                        If (time <= time_max) And (hora_jor_fin > time) Then
                                             pasada_cierre = bar_eve
                                             Exit Function
                                         End If
@@ -592,11 +591,11 @@ Partial Module Module2_1
                                 ' opening time, and that value takes part in this comparison.
                                 If hora_jor_ini > hora_jor_fin Then
                                     Dim time_max As DateTime = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (time < time_max) And (hora_jor_ini < time) Then
+                                    If (time <= time_max) And (hora_jor_ini < time) Then
                                         pasada_cierre = bar_eve
                                         Exit Function
                                     Else
-                                        If (time < time_max) And (hora_jor_fin > time) Then
+                                        If (time <= time_max) And (hora_jor_fin > time) Then
                                             pasada_cierre = bar_eve
                                             Exit Function
                                         End If
@@ -637,11 +636,11 @@ Partial Module Module2_1
                                 ' False, while 03:00 gives True.
                                 If hora_jor_ini > hora_jor_fin Then
                                     Dim time_max As DateTime = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (time < time_max) And (hora_jor_ini < time) Then
+                                    If (time <= time_max) And (hora_jor_ini < time) Then
                                         pasada_cierre = bar_eve
                                         Exit Function
                                     Else
-                                        If (time < time_max) And (hora_jor_fin > time) Then
+                                        If (time <= time_max) And (hora_jor_fin > time) Then
                                             pasada_cierre = bar_eve
                                             Exit Function
                                         End If
@@ -681,11 +680,11 @@ Partial Module Module2_1
                                 ' checked only while dia is 5.
                                 If hora_jor_ini > hora_jor_fin Then
                                     Dim time_max As DateTime = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (time < time_max) And (hora_jor_ini < time) Then
+                                    If (time <= time_max) And (hora_jor_ini < time) Then
                                         pasada_cierre = bar_eve
                                         Exit Function
                                     Else
-                                        If (time < time_max) And (hora_jor_fin > time) Then
+                                        If (time <= time_max) And (hora_jor_fin > time) Then
                                             pasada_cierre = bar_eve
                                             Exit Function
                                         End If
@@ -725,11 +724,11 @@ Partial Module Module2_1
                                 ' columns are read.
                                 If hora_jor_ini > hora_jor_fin Then
                                     Dim time_max As DateTime = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (time < time_max) And (hora_jor_ini < time) Then
+                                    If (time <= time_max) And (hora_jor_ini < time) Then
                                         pasada_cierre = bar_eve
                                         Exit Function
                                     Else
-                                        If (time < time_max) And (hora_jor_fin > time) Then
+                                        If (time <= time_max) And (hora_jor_fin > time) Then
                                             pasada_cierre = bar_eve
                                             Exit Function
                                         End If
@@ -768,11 +767,11 @@ Partial Module Module2_1
                                 ' Last overnight check of the function; any outcome below ends it.
                                 If hora_jor_ini > hora_jor_fin Then
                                     Dim time_max As DateTime = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (time < time_max) And (hora_jor_ini < time) Then
+                                    If (time <= time_max) And (hora_jor_ini < time) Then
                                         pasada_cierre = bar_eve
                                         Exit Function
                                     Else
-                                        If (time < time_max) And (hora_jor_fin > time) Then
+                                        If (time <= time_max) And (hora_jor_fin > time) Then
                                             pasada_cierre = bar_eve
                                             Exit Function
                                         End If
