@@ -93,14 +93,14 @@ Partial Module Module2_2
         latitud_m2 = array_hist_dat_gps_m2(6)
         longitud_m2 = array_hist_dat_gps_m2(7)
         opr_m2 = array_hist_dat_gps_m2(12)
-        '------------------------------------------------
-        ''''Preparando datos'''
-        '------------------------------------------------
-        srt_fecha_d_m2 = fecha_format(fecha_gps_m2)
-        ' The time is parsed with the current culture and rewritten as 24-hour text. For example,
-        ' "3:07:09 PM" becomes "15:07:09" where that form parses.
-        srt_hora_d_m2 = Format(DateTime.Parse(hora_gps_m2), "HH:mm:ss")
         Try   '''Verifica cuenta, crea si no existe
+            '------------------------------------------------
+            ''''Preparando datos'''
+            '------------------------------------------------
+            srt_fecha_d_m2 = fecha_format(fecha_gps_m2)
+            ' The time is parsed with the current culture and rewritten as 24-hour text. For example,
+            ' "3:07:09 PM" becomes "15:07:09" where that form parses.
+            srt_hora_d_m2 = Format(DateTime.Parse(hora_gps_m2), "HH:mm:ss")
             hist_cuenta(srt_fecha_d_m2, srt_hora_d_m2, cta_gps_m2, npadre_gps_m2, tdc_gps_m2, tdd_gps_m2, tda_gps_m2, tipo_bus_m2, nombre_bus_m2)
             ' From here on, cta_gps_m2 holds the value returned by val_cuenta_id. Both the
             ' inserted row and the log messages use that value, not the raw array entry.
