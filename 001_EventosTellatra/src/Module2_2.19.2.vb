@@ -360,8 +360,6 @@ Partial Module Module2_2
 
         Catch ex As Exception
 
-            ' Errors here are swallowed without logging, so a failed notification leaves no entry
-            ' in the error log.
             If RecordSet1 IsNot Nothing Then
                 If RecordSet1.State > 0 Then
                     RecordSet1.Close()
@@ -375,6 +373,7 @@ Partial Module Module2_2
                 End If
                 cnn = Nothing
             End If
+            errors_log(ex.Message, "Servicio Eventos - Module2.2 - registro_notify_m2")
             Err.Clear()
         End Try
 
