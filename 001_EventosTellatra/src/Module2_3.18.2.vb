@@ -170,7 +170,7 @@ Partial Module Module2_3
                 part_evt_call0 = 1
             End If
 
-            num_part_evt_call0 = "00" + CStr(part_evt_call0)
+            num_part_evt_call0 = Format(part_evt_call0, "000")
 
             rec_dsh_rt1_evt_call0.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" + Replace(cuenta_evt_call0, "'", "''") + "'", dbs, 2, 1)
             If rec_dsh_rt1_evt_call0.EOF = False Then
