@@ -180,7 +180,7 @@ Partial Module Module2_2
     ''' <summary>
     ''' Copies every pending row for the account and partition whose code matches any of the three
     ''' codes into history with a system note. Returns True if at least one row was copied for any
-    ''' code, and False when none matched.
+    ''' code, and False when none matched or when any code's copy failed.
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m2 As String, ByVal num_part_m2 As String, ByVal particion_m2 As String, ByVal nom_cuenta_m2 As String, _
                                     ByVal codigo1_m2 As String, ByVal codigo2_m2 As String, ByVal codigo3_m2 As String) As Boolean

@@ -120,8 +120,9 @@ Partial Module Module2_2
                     End If
                 End If
             Catch ex As Exception
-                ' An error while matching users is only logged. Execution then continues into the
-                ' fallback, which records the event under tip.
+                ' An error while matching users is only logged. Unless the matched user's event was
+                ' already recorded, execution then continues into the fallback, which records the
+                ' event under tip.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.2 - AperturaNT - codigo_SIA_ap_nt_m2 - " & usuario & " - " & dia_rep & " num_part: " & num_part & " codigo: " & codigo_SIA & " particion:" & hora_rep & " descrip: " & tip)
                 If registrado_ap_nt_m2 Then GoTo cerrar_rs

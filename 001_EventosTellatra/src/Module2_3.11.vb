@@ -218,10 +218,10 @@ Partial Module Module2_3
     End Function
     ''' <summary>
     ''' Writes to history every temporales row that matches the account, the partition and any of up
-    ''' to three codes. It returns True when at least one row was passed to hist_dat_id. codigo1 is
-    ''' always queried; codigo2 and codigo3 are queried only when not empty. For example, the codes
-    ''' APNR, RPAP and "" give two queries. Note the parameter order: particion comes before
-    ''' nom_cuenta.
+    ''' to three codes. It returns True when at least one row was passed to hist_dat_id and no code's
+    ''' query or copy failed. codigo1 is always queried; codigo2 and codigo3 are queried only when
+    ''' not empty. For example, the codes APNR, RPAP and "" give two queries. Note the parameter
+    ''' order: particion comes before nom_cuenta.
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m3 As String, ByVal num_part_m3 As String, ByVal particion_m3 As String, ByVal nom_cuenta_m3 As String, ByVal codigo1_m3 As String, ByVal codigo2_m3 As String, ByVal codigo3_m3 As String) As Boolean
         ' Starts as False, so elim_tmp deletes nothing when no row matches; a failed query or copy
@@ -246,7 +246,7 @@ Partial Module Module2_3
                             Call hist_dat_id(New String() {AccessoBd.Fields("cuenta_mst").Value.ToString, AccessoBd.Fields("num_part").Value.ToString, AccessoBd.Fields("codigo").Value.ToString, AccessoBd.Fields("tipo").Value.ToString, AccessoBd.Fields("prioridad").Value.ToString, AccessoBd.Fields("descripcion").Value.ToString, AccessoBd.Fields("nom_cuenta").Value.ToString, AccessoBd.Fields("particion").Value.ToString, AccessoBd.Fields("hora").Value.ToString, AccessoBd.Fields("fecha").Value.ToString, "Registro Automático del Sistema", AccessoBd.Fields("receptor").Value.ToString, AccessoBd.Fields("linea").Value.ToString, Nothing})
                         End If
                         ' Set after each hist_dat_id call, so one copied row from any code makes
-                        ' the method return True.
+                        ' the method return True, unless a failure below is logged.
                         reg_lv1_tmp_id = True
                         ' MoveNext advances the cursor; without it, EOF would never become True
                         ' and the loop would not end.

@@ -143,8 +143,8 @@ Partial Module Module2_3
                     End While
                 End If
             Catch ex As Exception
-                ' After logging, execution continues into the fallback block, so an error during
-                ' the lookup still leaves a history row and a notification.
+                ' After logging, execution continues into the fallback block unless a history row
+                ' was already written, so an error during the lookup still leaves one history row.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.3 - AperturaNT - codigo_SIA_ap_nt_m3 - " & codigo_SIA_ap_nt_m3 & " - " & fec_ap_ini_nt_m3 & " num_part: " & num_part_ap_nt_m3 & " codigo: " & codigo_a_ap_nt_m3 & " particion:" & particion_nt_m3 & " descrip: " & descrip_ap_nt_m3)
                 If registrado_ap_nt_m3 Then GoTo cierre_us_apert_m3

@@ -155,15 +155,16 @@ Re:
 
             Catch ex As Exception
                 ' The legacy Err object is reset and the message logged with the account,
-                ' partition and code. Execution then continues into the generic block below.
+                ' partition and code. Execution then continues into the generic block below,
+                ' unless a matched user's history was already written.
                 Err.Clear()
                 Call errors_log(ex.Message, "Servicio Eventos - Module2.3 - AperturaNT - codigo_SIA_ap_nt_m3 - " & codigo_SIA_ap_nt_m3 & " - " & particion_ap_nt_m3 & " num_part: " & num_part_ap_nt_m3 & " codigo: " & codigo_ap_nt_m3 & " particion:" & zona_tipo_ap_nt_m3 & " descrip: " & descrip_ap_nt_m3)
                 If registrado_ap_nt_m3 Then GoTo Re_Re_Re
             End Try
 
 ' Execution gets here when the report code has three or more characters, when verifica_evento is
-' false, when no user row passes us_zn1_id, or when the block above threw. The opening is then
-' recorded with the event description in place of a user name.
+' false, when no user row passes us_zn1_id, or when the block above threw before a user's history
+' was written. The opening is then recorded with the event description in place of a user name.
 Re_Re:
 
             Try
