@@ -89,9 +89,9 @@ Partial Module Module2
                                 ' ------------------------------------------
                                 If dia1_termino > dia1_inicio Then
                                     Dim media_noche As Date
-                                    ' 23:59:59 is the last second of the day. hora_actual is below
-                                    ' it at every other moment, so the two window tests run at all
-                                    ' times except during that one second.
+                                    ' 23:59:59 is the last second of the day. hora_actual is at or
+                                    ' below it at every moment, so the two window tests run at all
+                                    ' times, that second included.
                                     media_noche = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
                                     ' This is reached only when the opening comes later than the
                                     ' closing on the same day, as in a midday closure. Example:
@@ -101,14 +101,14 @@ Partial Module Module2
                                     ' holds, and the check below returns True. At exactly 15:00
                                     ' the strict less-than does not fire, so that second still
                                     ' counts as closed.
-                                    If hora_actual < media_noche And dia1_termino < hora_actual Then
+                                    If hora_actual <= media_noche And dia1_termino < hora_actual Then
                                         pasada_cierre = False
                                         ' Schedule 1 uses Exit Try, not Exit Function, so this
                                         ' False is only provisional. Control continues through the
                                         ' later day blocks, whose dia tests fail, and then on to
                                         ' schedule 2.
                                         Exit Try
-                                    ElseIf hora_actual < media_noche And dia1_inicio > hora_actual Then
+                                    ElseIf hora_actual <= media_noche And dia1_inicio > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -162,10 +162,10 @@ Partial Module Module2
                                 If dia1_termino > dia1_inicio Then
                                     Dim media_noche As Date
                                     media_noche = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < media_noche And dia1_termino < hora_actual Then
+                                    If hora_actual <= media_noche And dia1_termino < hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
-                                    ElseIf hora_actual < media_noche And dia1_inicio > hora_actual Then
+                                    ElseIf hora_actual <= media_noche And dia1_inicio > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -206,10 +206,10 @@ Partial Module Module2
                                 If dia1_termino > dia1_inicio Then
                                     Dim media_noche As Date
                                     media_noche = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < media_noche And dia1_termino < hora_actual Then
+                                    If hora_actual <= media_noche And dia1_termino < hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
-                                    ElseIf hora_actual < media_noche And dia1_inicio > hora_actual Then
+                                    ElseIf hora_actual <= media_noche And dia1_inicio > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -249,10 +249,10 @@ Partial Module Module2
                                 If dia1_termino > dia1_inicio Then
                                     Dim media_noche As Date
                                     media_noche = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < media_noche And dia1_termino < hora_actual Then
+                                    If hora_actual <= media_noche And dia1_termino < hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
-                                    ElseIf hora_actual < media_noche And dia1_inicio > hora_actual Then
+                                    ElseIf hora_actual <= media_noche And dia1_inicio > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -292,10 +292,10 @@ Partial Module Module2
                                 If dia1_termino > dia1_inicio Then
                                     Dim media_noche As Date
                                     media_noche = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < media_noche And dia1_termino < hora_actual Then
+                                    If hora_actual <= media_noche And dia1_termino < hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
-                                    ElseIf hora_actual < media_noche And dia1_inicio > hora_actual Then
+                                    ElseIf hora_actual <= media_noche And dia1_inicio > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -335,10 +335,10 @@ Partial Module Module2
                                 If dia1_termino > dia1_inicio Then
                                     Dim media_noche As Date
                                     media_noche = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < media_noche And dia1_termino < hora_actual Then
+                                    If hora_actual <= media_noche And dia1_termino < hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
-                                    ElseIf hora_actual < media_noche And dia1_inicio > hora_actual Then
+                                    ElseIf hora_actual <= media_noche And dia1_inicio > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -379,10 +379,10 @@ Partial Module Module2
                                 If dia1_termino > dia1_inicio Then
                                     Dim media_noche As Date
                                     media_noche = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < media_noche And dia1_termino < hora_actual Then
+                                    If hora_actual <= media_noche And dia1_termino < hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
-                                    ElseIf hora_actual < media_noche And dia1_inicio > hora_actual Then
+                                    ElseIf hora_actual <= media_noche And dia1_inicio > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -434,12 +434,12 @@ Partial Module Module2
                                 If dia1_termino > dia1_inicio Then
                                     Dim media_noche As Date
                                     media_noche = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < media_noche And dia1_termino < hora_actual Then
+                                    If hora_actual <= media_noche And dia1_termino < hora_actual Then
                                         pasada_cierre = False
                                         ' In schedule 2 every outcome uses Exit Function, since no
                                         ' later check remains. The False returned here is final.
                                         Exit Function
-                                    ElseIf hora_actual < media_noche And dia1_inicio > hora_actual Then
+                                    ElseIf hora_actual <= media_noche And dia1_inicio > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -480,10 +480,10 @@ Partial Module Module2
                                 If dia1_termino > dia1_inicio Then
                                     Dim media_noche As Date
                                     media_noche = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < media_noche And dia1_termino < hora_actual Then
+                                    If hora_actual <= media_noche And dia1_termino < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf hora_actual < media_noche And dia1_inicio > hora_actual Then
+                                    ElseIf hora_actual <= media_noche And dia1_inicio > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -524,10 +524,10 @@ Partial Module Module2
                                 If dia1_termino > dia1_inicio Then
                                     Dim media_noche As Date
                                     media_noche = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < media_noche And dia1_termino < hora_actual Then
+                                    If hora_actual <= media_noche And dia1_termino < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf hora_actual < media_noche And dia1_inicio > hora_actual Then
+                                    ElseIf hora_actual <= media_noche And dia1_inicio > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -568,10 +568,10 @@ Partial Module Module2
                                 If dia1_termino > dia1_inicio Then
                                     Dim media_noche As Date
                                     media_noche = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < media_noche And dia1_termino < hora_actual Then
+                                    If hora_actual <= media_noche And dia1_termino < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf hora_actual < media_noche And dia1_inicio > hora_actual Then
+                                    ElseIf hora_actual <= media_noche And dia1_inicio > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -612,10 +612,10 @@ Partial Module Module2
                                 If dia1_termino > dia1_inicio Then
                                     Dim media_noche As Date
                                     media_noche = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < media_noche And dia1_termino < hora_actual Then
+                                    If hora_actual <= media_noche And dia1_termino < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf hora_actual < media_noche And dia1_inicio > hora_actual Then
+                                    ElseIf hora_actual <= media_noche And dia1_inicio > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -656,10 +656,10 @@ Partial Module Module2
                                 If dia1_termino > dia1_inicio Then
                                     Dim media_noche As Date
                                     media_noche = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < media_noche And dia1_termino < hora_actual Then
+                                    If hora_actual <= media_noche And dia1_termino < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf hora_actual < media_noche And dia1_inicio > hora_actual Then
+                                    ElseIf hora_actual <= media_noche And dia1_inicio > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -700,10 +700,10 @@ Partial Module Module2
                                 If dia1_termino > dia1_inicio Then
                                     Dim media_noche As Date
                                     media_noche = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < media_noche And dia1_termino < hora_actual Then
+                                    If hora_actual <= media_noche And dia1_termino < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf hora_actual < media_noche And dia1_inicio > hora_actual Then
+                                    ElseIf hora_actual <= media_noche And dia1_inicio > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If

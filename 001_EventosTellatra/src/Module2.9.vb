@@ -95,13 +95,13 @@ Partial Module Module2
                                     ' Evening side of a midnight-crossing span: after opening,
                                     ' today's closing is tomorrow. For example, open 22:00, close
                                     ' 06:00, now 23:10 gives False and moves on to schedule 2.
-                                    If horario_c_inicio < hora235959 And dato_ai < horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_ai < horario_c_inicio Then
                                         pasada_cierre = False
                                         GoTo siguiente_pc
                                     End If
                                     ' Morning side of a crossing span: closing not reached yet.
                                     ' For example, close 06:00 and now 05:20 gives False.
-                                    If horario_c_inicio < hora235959 And dato_c > horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_c > horario_c_inicio Then
                                         pasada_cierre = False
                                         GoTo siguiente_pc
                                     End If
@@ -154,11 +154,11 @@ Partial Module Module2
                                 If dato_ai > dato_c Then
                                     Dim hora235959 As Date
                                     hora235959 = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If horario_c_inicio < hora235959 And dato_ai < horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_ai < horario_c_inicio Then
                                         pasada_cierre = False
                                         GoTo siguiente_pc
                                     End If
-                                    If horario_c_inicio < hora235959 And dato_c > horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_c > horario_c_inicio Then
                                         pasada_cierre = False
                                         GoTo siguiente_pc
                                     End If
@@ -205,11 +205,11 @@ Partial Module Module2
                                     ' Wednesday evening after a 20:00 opening, for example at
                                     ' 21:30: the span has reopened, so the closing is not yet
                                     ' passed.
-                                    If horario_c_inicio < hora235959 And dato_ai < horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_ai < horario_c_inicio Then
                                         pasada_cierre = False
                                         GoTo siguiente_pc
                                     End If
-                                    If horario_c_inicio < hora235959 And dato_c > horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_c > horario_c_inicio Then
                                         pasada_cierre = False
                                         GoTo siguiente_pc
                                     End If
@@ -253,11 +253,11 @@ Partial Module Module2
                                 If dato_ai > dato_c Then
                                     Dim hora235959 As Date
                                     hora235959 = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If horario_c_inicio < hora235959 And dato_ai < horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_ai < horario_c_inicio Then
                                         pasada_cierre = False
                                         GoTo siguiente_pc
                                     End If
-                                    If horario_c_inicio < hora235959 And dato_c > horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_c > horario_c_inicio Then
                                         pasada_cierre = False
                                         GoTo siguiente_pc
                                     End If
@@ -296,16 +296,15 @@ Partial Module Module2
                                 If dato_ai > dato_c Then
                                     Dim hora235959 As Date
                                     hora235959 = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    ' The bound only excludes the single second 23:59:59. At
-                                    ' exactly that time, both crossing checks are skipped.
-                                    If horario_c_inicio < hora235959 And dato_ai < horario_c_inicio Then
+                                    ' The bound includes the last second, 23:59:59, so both
+                                    ' crossing checks run at every time of day.
+                                    If horario_c_inicio <= hora235959 And dato_ai < horario_c_inicio Then
                                         pasada_cierre = False
                                         GoTo siguiente_pc
                                     End If
                                     ' For example, Friday open 22:00 and close 06:00 at 23:59:59:
-                                    ' both crossing checks are skipped. The closing check fails as
-                                    ' well, so the block returns True.
-                                    If horario_c_inicio < hora235959 And dato_c > horario_c_inicio Then
+                                    ' the opening has passed, so the check above returns False.
+                                    If horario_c_inicio <= hora235959 And dato_c > horario_c_inicio Then
                                         pasada_cierre = False
                                         GoTo siguiente_pc
                                     End If
@@ -341,11 +340,11 @@ Partial Module Module2
                                 If dato_ai > dato_c Then
                                     Dim hora235959 As Date
                                     hora235959 = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If horario_c_inicio < hora235959 And dato_ai < horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_ai < horario_c_inicio Then
                                         pasada_cierre = False
                                         GoTo siguiente_pc
                                     End If
-                                    If horario_c_inicio < hora235959 And dato_c > horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_c > horario_c_inicio Then
                                         pasada_cierre = False
                                         GoTo siguiente_pc
                                     End If
@@ -385,11 +384,11 @@ Partial Module Module2
                                 If dato_ai > dato_c Then
                                     Dim hora235959 As Date
                                     hora235959 = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If horario_c_inicio < hora235959 And dato_ai < horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_ai < horario_c_inicio Then
                                         pasada_cierre = False
                                         GoTo siguiente_pc
                                     End If
-                                    If horario_c_inicio < hora235959 And dato_c > horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_c > horario_c_inicio Then
                                         pasada_cierre = False
                                         GoTo siguiente_pc
                                     End If
@@ -449,11 +448,11 @@ siguiente_pc:
                                 If dato_ai > dato_c Then
                                     Dim hora235959 As Date
                                     hora235959 = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If horario_c_inicio < hora235959 And dato_ai < horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_ai < horario_c_inicio Then
                                         ' Evening side of a crossing span: the result is False.
                                         Return False
                                     End If
-                                    If horario_c_inicio < hora235959 And dato_c > horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_c > horario_c_inicio Then
                                         ' Morning side: the closing is later today, so the closing
                                         ' has not passed.
                                         Return False
@@ -494,10 +493,10 @@ siguiente_pc:
                                 If dato_ai > dato_c Then
                                     Dim hora235959 As Date
                                     hora235959 = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If horario_c_inicio < hora235959 And dato_ai < horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_ai < horario_c_inicio Then
                                         Return False
                                     End If
-                                    If horario_c_inicio < hora235959 And dato_c > horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_c > horario_c_inicio Then
                                         Return False
                                     End If
                                 End If
@@ -531,10 +530,10 @@ siguiente_pc:
                                 If dato_ai > dato_c Then
                                     Dim hora235959 As Date
                                     hora235959 = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If horario_c_inicio < hora235959 And dato_ai < horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_ai < horario_c_inicio Then
                                         Return False
                                     End If
-                                    If horario_c_inicio < hora235959 And dato_c > horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_c > horario_c_inicio Then
                                         Return False
                                     End If
                                 End If
@@ -565,10 +564,10 @@ siguiente_pc:
                                 If dato_ai > dato_c Then
                                     Dim hora235959 As Date
                                     hora235959 = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If horario_c_inicio < hora235959 And dato_ai < horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_ai < horario_c_inicio Then
                                         Return False
                                     End If
-                                    If horario_c_inicio < hora235959 And dato_c > horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_c > horario_c_inicio Then
                                         Return False
                                     End If
                                 End If
@@ -603,10 +602,10 @@ siguiente_pc:
                                     ' For example, Friday open 19:00 and close 02:00. At 19:30 the
                                     ' opening lies behind the current time, so the result is
                                     ' False.
-                                    If horario_c_inicio < hora235959 And dato_ai < horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_ai < horario_c_inicio Then
                                         Return False
                                     End If
-                                    If horario_c_inicio < hora235959 And dato_c > horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_c > horario_c_inicio Then
                                         Return False
                                     End If
                                 End If
@@ -636,10 +635,10 @@ siguiente_pc:
                                 If dato_ai > dato_c Then
                                     Dim hora235959 As Date
                                     hora235959 = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If horario_c_inicio < hora235959 And dato_ai < horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_ai < horario_c_inicio Then
                                         Return False
                                     End If
-                                    If horario_c_inicio < hora235959 And dato_c > horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_c > horario_c_inicio Then
                                         Return False
                                     End If
                                 End If
@@ -671,10 +670,10 @@ siguiente_pc:
                                 If dato_ai > dato_c Then
                                     Dim hora235959 As Date
                                     hora235959 = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If horario_c_inicio < hora235959 And dato_ai < horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_ai < horario_c_inicio Then
                                         Return False
                                     End If
-                                    If horario_c_inicio < hora235959 And dato_c > horario_c_inicio Then
+                                    If horario_c_inicio <= hora235959 And dato_c > horario_c_inicio Then
                                         Return False
                                     End If
                                 End If

@@ -82,7 +82,7 @@ Module Module2_1
                                     ' aju is the last second of the day, on the same base date as
                                     ' hora.
                                     Dim aju As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora < aju And HFin < hora Then
+                                    If hora <= aju And HFin < hora Then
                                         pasada_cierre = False
                                         ' Exit Try leaves only this day's block. The remaining
                                         ' shift 1 blocks do not match d_week, so a False from
@@ -90,7 +90,7 @@ Module Module2_1
                                         ' shift 1 ends the method.
                                         Exit Try
                                     End If
-                                    If hora < aju And HIni > hora Then
+                                    If hora <= aju And HIni > hora Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -134,11 +134,11 @@ Module Module2_1
                                 End If
                                 If HFin > HIni Then
                                     Dim aju As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora < aju And HFin < hora Then
+                                    If hora <= aju And HFin < hora Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
-                                    If hora < aju And HIni > hora Then
+                                    If hora <= aju And HIni > hora Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -170,11 +170,11 @@ Module Module2_1
                                 End If
                                 If HFin > HIni Then
                                     Dim aju As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora < aju And HFin < hora Then
+                                    If hora <= aju And HFin < hora Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
-                                    If hora < aju And HIni > hora Then
+                                    If hora <= aju And HIni > hora Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -206,11 +206,11 @@ Module Module2_1
                                 End If
                                 If HFin > HIni Then
                                     Dim aju As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora < aju And HFin < hora Then
+                                    If hora <= aju And HFin < hora Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
-                                    If hora < aju And HIni > hora Then
+                                    If hora <= aju And HIni > hora Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -242,11 +242,11 @@ Module Module2_1
                                 End If
                                 If HFin > HIni Then
                                     Dim aju As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora < aju And HFin < hora Then
+                                    If hora <= aju And HFin < hora Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
-                                    If hora < aju And HIni > hora Then
+                                    If hora <= aju And HIni > hora Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -278,11 +278,11 @@ Module Module2_1
                                 End If
                                 If HFin > HIni Then
                                     Dim aju As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora < aju And HFin < hora Then
+                                    If hora <= aju And HFin < hora Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
-                                    If hora < aju And HIni > hora Then
+                                    If hora <= aju And HIni > hora Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -315,11 +315,11 @@ Module Module2_1
                                 End If
                                 If HFin > HIni Then
                                     Dim aju As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora < aju And HFin < hora Then
+                                    If hora <= aju And HFin < hora Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
-                                    If hora < aju And HIni > hora Then
+                                    If hora <= aju And HIni > hora Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -365,11 +365,11 @@ Module Module2_1
                                 End If
                                 If HFin > HIni Then
                                     Dim aju As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora < aju And HFin < hora Then
+                                    If hora <= aju And HFin < hora Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
-                                    If hora < aju And HIni > hora Then
+                                    If hora <= aju And HIni > hora Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -403,11 +403,11 @@ Module Module2_1
                                 End If
                                 If HFin > HIni Then
                                     Dim aju As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora < aju And HFin < hora Then
+                                    If hora <= aju And HFin < hora Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
-                                    If hora < aju And HIni > hora Then
+                                    If hora <= aju And HIni > hora Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -439,11 +439,11 @@ Module Module2_1
                                 End If
                                 If HFin > HIni Then
                                     Dim aju As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora < aju And HFin < hora Then
+                                    If hora <= aju And HFin < hora Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
-                                    If hora < aju And HIni > hora Then
+                                    If hora <= aju And HIni > hora Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -475,11 +475,11 @@ Module Module2_1
                                 End If
                                 If HFin > HIni Then
                                     Dim aju As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora < aju And HFin < hora Then
+                                    If hora <= aju And HFin < hora Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
-                                    If hora < aju And HIni > hora Then
+                                    If hora <= aju And HIni > hora Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -511,11 +511,11 @@ Module Module2_1
                                 End If
                                 If HFin > HIni Then
                                     Dim aju As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora < aju And HFin < hora Then
+                                    If hora <= aju And HFin < hora Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
-                                    If hora < aju And HIni > hora Then
+                                    If hora <= aju And HIni > hora Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -547,11 +547,11 @@ Module Module2_1
                                 End If
                                 If HFin > HIni Then
                                     Dim aju As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora < aju And HFin < hora Then
+                                    If hora <= aju And HFin < hora Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
-                                    If hora < aju And HIni > hora Then
+                                    If hora <= aju And HIni > hora Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -583,11 +583,11 @@ Module Module2_1
                                 End If
                                 If HFin > HIni Then
                                     Dim aju As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora < aju And HFin < hora Then
+                                    If hora <= aju And HFin < hora Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
-                                    If hora < aju And HIni > hora Then
+                                    If hora <= aju And HIni > hora Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If

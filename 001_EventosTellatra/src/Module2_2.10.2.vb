@@ -84,13 +84,13 @@ Partial Module Module2_2
                                 If hora1 > hora2 Then 'si apertura es mayor que cierre
                                     'hora 2 es la de cierre
                                     '-23.59
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
                                         pasada_cierre = False
                                         ' A False from schedule 1 is not final; schedule 2 still
                                         ' gets to decide. Only a True ends the call here.
                                         GoTo revisar_activo2
 
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
 
@@ -140,11 +140,11 @@ Partial Module Module2_2
                                 If hora1 > hora2 Then 'si apertura es mayor que cierre
                                     'hora 2 es la de cierre
                                     '-23.59
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
 
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
 
@@ -186,11 +186,11 @@ Partial Module Module2_2
                                 If hora1 > hora2 Then 'si apertura es mayor que cierre
                                     'hora 2 es la de cierre
                                     '-23.59
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
 
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
 
@@ -234,11 +234,11 @@ Partial Module Module2_2
                                 If hora1 > hora2 Then 'si apertura es mayor que cierre
                                     'hora 2 es la de cierre
                                     '-23.59
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
 
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
 
@@ -283,11 +283,11 @@ Partial Module Module2_2
                                 If hora1 > hora2 Then 'si apertura es mayor que cierre
                                     'hora 2 es la de cierre
                                     '-23.59
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
 
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
 
@@ -332,11 +332,11 @@ Partial Module Module2_2
                                 If hora1 > hora2 Then 'si apertura es mayor que cierre
                                     'hora 2 es la de cierre
                                     '-23.59
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
 
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
 
@@ -382,11 +382,11 @@ Partial Module Module2_2
                                 If hora1 > hora2 Then 'si apertura es mayor que cierre
                                     'hora 2 es la de cierre
                                     '-23.59
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
 
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
 
@@ -448,13 +448,13 @@ revisar_activo2:
                                 If hora1 > hora2 Then 'si apertura es mayor que cierre
                                     'hora 2 es la de cierre
                                     '-23.59
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
                                         pasada_cierre = False
                                         ' Nothing after schedule 2 can change the result, so the
                                         ' call ends here.
                                         Exit Function
 
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
@@ -500,11 +500,11 @@ revisar_activo2:
                                 If hora1 > hora2 Then 'si apertura es mayor que cierre
                                     'hora 2 es la de cierre
                                     '-23.59
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
@@ -548,11 +548,11 @@ revisar_activo2:
                                 If hora1 > hora2 Then 'si apertura es mayor que cierre
                                     'hora 2 es la de cierre
                                     '-23.59
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
@@ -597,12 +597,12 @@ revisar_activo2:
                                 If hora1 > hora2 Then 'si apertura es mayor que cierre
                                     'hora 2 es la de cierre
                                     '-23.59
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
                                         pasada_cierre = False
 
                                         Exit Function
 
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
@@ -647,11 +647,11 @@ revisar_activo2:
                                 If hora1 > hora2 Then 'si apertura es mayor que cierre
                                     'hora 2 es la de cierre
                                     '-23.59
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
@@ -697,11 +697,11 @@ revisar_activo2:
                                 If hora1 > hora2 Then 'si apertura es mayor que cierre
                                     'hora 2 es la de cierre
                                     '-23.59
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
@@ -745,11 +745,11 @@ revisar_activo2:
                                 If hora1 > hora2 Then 'si apertura es mayor que cierre
                                     'hora 2 es la de cierre
                                     '-23.59
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
 

@@ -83,14 +83,13 @@ Partial Module Module2_2
                                 ' before this morning's closing.
                                 If hora_apertura > hora_cierre Then
                                     Dim hora_final As DateTime
-                                    ' Upper bound of the evening window, compared with strict
-                                    ' less-than below, so 23:59:59 itself is not inside the
-                                    ' window.
+                                    ' Upper bound of the evening window, compared with <= below,
+                                    ' so 23:59:59 itself is inside the window.
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
                                     ' Evening side of an overnight schedule. Example: open 22:00,
                                     ' close 06:00, now 23:15. Then 23:15 < 23:59:59 and 22:00 <
                                     ' 23:15, so the result is False.
-                                    If hora_actual < hora_final And hora_apertura < hora_actual Then
+                                    If hora_actual <= hora_final And hora_apertura < hora_actual Then
                                         pasada_cierre = False
                                         ' Exit Try leaves only this day's Try, skipping the True
                                         ' below. Control then passes the remaining day blocks,
@@ -101,7 +100,7 @@ Partial Module Module2_2
                                     ' Early-morning side of an overnight schedule. Example: open
                                     ' 22:00, close 06:00, now 03:40. The closing is still ahead,
                                     ' so the result is False.
-                                    If hora_actual < hora_final And hora_cierre > hora_actual Then
+                                    If hora_actual <= hora_final And hora_cierre > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -163,7 +162,7 @@ Partial Module Module2_2
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
                                     ' Example: open 23:00, close 05:00, now 23:30. The evening
                                     ' test matches and the result is False.
-                                    If hora_actual < hora_final And hora_apertura < hora_actual Then
+                                    If hora_actual <= hora_final And hora_apertura < hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -171,7 +170,7 @@ Partial Module Module2_2
                                     ' still ahead and the result is False. At 05:00 exactly, the
                                     ' strict > fails and the same test below also fails, so the
                                     ' result is True.
-                                    If hora_actual < hora_final And hora_cierre > hora_actual Then
+                                    If hora_actual <= hora_final And hora_cierre > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -223,13 +222,13 @@ Partial Module Module2_2
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
                                     ' Example: open 20:30, close 02:15, now 21:00. Both conditions
                                     ' hold, so the result is False.
-                                    If hora_actual < hora_final And hora_apertura < hora_actual Then
+                                    If hora_actual <= hora_final And hora_apertura < hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
                                     ' Example: open 20:30, close 02:15, now 01:00. 02:15 > 01:00,
                                     ' so the result is False.
-                                    If hora_actual < hora_final And hora_cierre > hora_actual Then
+                                    If hora_actual <= hora_final And hora_cierre > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -277,13 +276,13 @@ Partial Module Module2_2
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
                                     ' Evening window test: the zone is still open.
-                                    If hora_actual < hora_final And hora_apertura < hora_actual Then
+                                    If hora_actual <= hora_final And hora_apertura < hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
                                     ' Morning window test before the closing time: the zone is
                                     ' still open.
-                                    If hora_actual < hora_final And hora_cierre > hora_actual Then
+                                    If hora_actual <= hora_final And hora_cierre > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -331,13 +330,13 @@ Partial Module Module2_2
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
                                     ' Example: open 18:00, close 03:00, now 19:00. The result is
                                     ' False.
-                                    If hora_actual < hora_final And hora_apertura < hora_actual Then
+                                    If hora_actual <= hora_final And hora_apertura < hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
                                     ' Example: open 18:00, close 03:00, now 02:30. The result is
                                     ' False.
-                                    If hora_actual < hora_final And hora_cierre > hora_actual Then
+                                    If hora_actual <= hora_final And hora_cierre > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -383,12 +382,12 @@ Partial Module Module2_2
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
                                     ' Still inside the evening window, so the result is False.
-                                    If hora_actual < hora_final And hora_apertura < hora_actual Then
+                                    If hora_actual <= hora_final And hora_apertura < hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
                                     ' Still before the morning closing, so the result is False.
-                                    If hora_actual < hora_final And hora_cierre > hora_actual Then
+                                    If hora_actual <= hora_final And hora_cierre > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -434,13 +433,13 @@ Partial Module Module2_2
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
                                     ' Evening window: the zone is not yet past closing.
-                                    If hora_actual < hora_final And hora_apertura < hora_actual Then
+                                    If hora_actual <= hora_final And hora_apertura < hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
                                     ' Morning window before closing: the zone is not yet past
                                     ' closing.
-                                    If hora_actual < hora_final And hora_cierre > hora_actual Then
+                                    If hora_actual <= hora_final And hora_cierre > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -503,13 +502,13 @@ Partial Module Module2_2
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
                                     ' Example: open 21:00, close 04:00, now 22:10. The result is
                                     ' False, and the function ends here.
-                                    If hora_actual < hora_final And hora_apertura < hora_actual Then
+                                    If hora_actual <= hora_final And hora_apertura < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
                                     ' Example: open 21:00, close 04:00, now 01:20. The result is
                                     ' False, and the function ends.
-                                    If hora_actual < hora_final And hora_cierre > hora_actual Then
+                                    If hora_actual <= hora_final And hora_cierre > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -557,12 +556,12 @@ Partial Module Module2_2
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
                                     ' Evening window: return False.
-                                    If hora_actual < hora_final And hora_apertura < hora_actual Then
+                                    If hora_actual <= hora_final And hora_apertura < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
                                     ' Before the morning closing: return False.
-                                    If hora_actual < hora_final And hora_cierre > hora_actual Then
+                                    If hora_actual <= hora_final And hora_cierre > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -608,12 +607,12 @@ Partial Module Module2_2
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
                                     ' Evening window: return False.
-                                    If hora_actual < hora_final And hora_apertura < hora_actual Then
+                                    If hora_actual <= hora_final And hora_apertura < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
                                     ' Morning window before closing: return False.
-                                    If hora_actual < hora_final And hora_cierre > hora_actual Then
+                                    If hora_actual <= hora_final And hora_cierre > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -658,12 +657,12 @@ Partial Module Module2_2
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
                                     ' Evening window: return False.
-                                    If hora_actual < hora_final And hora_apertura < hora_actual Then
+                                    If hora_actual <= hora_final And hora_apertura < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
                                     ' Morning window before closing: return False.
-                                    If hora_actual < hora_final And hora_cierre > hora_actual Then
+                                    If hora_actual <= hora_final And hora_cierre > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -709,12 +708,12 @@ Partial Module Module2_2
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
                                     ' Evening window: return False.
-                                    If hora_actual < hora_final And hora_apertura < hora_actual Then
+                                    If hora_actual <= hora_final And hora_apertura < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
                                     ' Morning window before closing: return False.
-                                    If hora_actual < hora_final And hora_cierre > hora_actual Then
+                                    If hora_actual <= hora_final And hora_cierre > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -761,12 +760,12 @@ Partial Module Module2_2
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
                                     ' Evening window: return False.
-                                    If hora_actual < hora_final And hora_apertura < hora_actual Then
+                                    If hora_actual <= hora_final And hora_apertura < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
                                     ' Morning window before closing: return False.
-                                    If hora_actual < hora_final And hora_cierre > hora_actual Then
+                                    If hora_actual <= hora_final And hora_cierre > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -814,12 +813,12 @@ Partial Module Module2_2
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
                                     ' Evening window: return False.
-                                    If hora_actual < hora_final And hora_apertura < hora_actual Then
+                                    If hora_actual <= hora_final And hora_apertura < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
                                     ' Morning window before closing: return False.
-                                    If hora_actual < hora_final And hora_cierre > hora_actual Then
+                                    If hora_actual <= hora_final And hora_cierre > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If

@@ -84,18 +84,17 @@ Partial Module Module2_3
                                 ' Hasta is not later, for example Desde 20:30 and Hasta 08:00,
                                 ' this window is skipped entirely.
                                 If Hora_Hasta > Hora_Desde Then
-                                    ' Every time of day except exactly 23:59:59 is earlier than
-                                    ' this. The two conditions below therefore hold for nearly the
-                                    ' whole day.
+                                    ' Every time of day, 23:59:59 included, is at or before
+                                    ' this. The bound therefore holds for the whole day.
                                     Dim Hora_181 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
                                     ' In the first shift, Exit Try only leaves this day's Try with
                                     ' res set to False. The other day blocks then skip, and the
                                     ' second shift is still evaluated, so this False is not final.
-                                    If fecha_actual < Hora_181 And Hora_Hasta < fecha_actual Then
+                                    If fecha_actual <= Hora_181 And Hora_Hasta < fecha_actual Then
                                         res = False
                                         Exit Try
-                                    ElseIf fecha_actual < Hora_181 And Hora_Desde > fecha_actual Then
+                                    ElseIf fecha_actual <= Hora_181 And Hora_Desde > fecha_actual Then
                                         res = False
                                         Exit Try
                                     End If
@@ -148,10 +147,10 @@ Partial Module Module2_3
                                 If Hora_Hasta > Hora_Desde Then
                                     Dim Hora_181 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If fecha_actual < Hora_181 And Hora_Hasta < fecha_actual Then
+                                    If fecha_actual <= Hora_181 And Hora_Hasta < fecha_actual Then
                                         res = False
                                         Exit Try
-                                    ElseIf fecha_actual < Hora_181 And Hora_Desde > fecha_actual Then
+                                    ElseIf fecha_actual <= Hora_181 And Hora_Desde > fecha_actual Then
                                         res = False
                                         Exit Try
                                     End If
@@ -192,10 +191,10 @@ Partial Module Module2_3
                                 If Hora_Hasta > Hora_Desde Then
                                     Dim Hora_181 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If fecha_actual < Hora_181 And Hora_Hasta < fecha_actual Then
+                                    If fecha_actual <= Hora_181 And Hora_Hasta < fecha_actual Then
                                         res = False
                                         Exit Try
-                                    ElseIf fecha_actual < Hora_181 And Hora_Desde > fecha_actual Then
+                                    ElseIf fecha_actual <= Hora_181 And Hora_Desde > fecha_actual Then
                                         res = False
                                         Exit Try
                                     End If
@@ -235,10 +234,10 @@ Partial Module Module2_3
                                 If Hora_Hasta > Hora_Desde Then
                                     Dim Hora_181 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If fecha_actual < Hora_181 And Hora_Hasta < fecha_actual Then
+                                    If fecha_actual <= Hora_181 And Hora_Hasta < fecha_actual Then
                                         res = False
                                         Exit Try
-                                    ElseIf fecha_actual < Hora_181 And Hora_Desde > fecha_actual Then
+                                    ElseIf fecha_actual <= Hora_181 And Hora_Desde > fecha_actual Then
                                         res = False
                                         Exit Try
                                     End If
@@ -278,10 +277,10 @@ Partial Module Module2_3
                                 If Hora_Hasta > Hora_Desde Then
                                     Dim Hora_181 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If fecha_actual < Hora_181 And Hora_Hasta < fecha_actual Then
+                                    If fecha_actual <= Hora_181 And Hora_Hasta < fecha_actual Then
                                         res = False
                                         Exit Try
-                                    ElseIf fecha_actual < Hora_181 And Hora_Desde > fecha_actual Then
+                                    ElseIf fecha_actual <= Hora_181 And Hora_Desde > fecha_actual Then
                                         res = False
                                         Exit Try
                                     End If
@@ -320,10 +319,10 @@ Partial Module Module2_3
                                 If Hora_Hasta > Hora_Desde Then
                                     Dim Hora_181 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If fecha_actual < Hora_181 And Hora_Hasta < fecha_actual Then
+                                    If fecha_actual <= Hora_181 And Hora_Hasta < fecha_actual Then
                                         res = False
                                         Exit Try
-                                    ElseIf fecha_actual < Hora_181 And Hora_Desde > fecha_actual Then
+                                    ElseIf fecha_actual <= Hora_181 And Hora_Desde > fecha_actual Then
                                         res = False
                                         Exit Try
                                     End If
@@ -362,10 +361,10 @@ Partial Module Module2_3
                                 If Hora_Hasta > Hora_Desde Then
                                     Dim Hora_181 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If fecha_actual < Hora_181 And Hora_Hasta < fecha_actual Then
+                                    If fecha_actual <= Hora_181 And Hora_Hasta < fecha_actual Then
                                         res = False
                                         Exit Try
-                                    ElseIf fecha_actual < Hora_181 And Hora_Desde > fecha_actual Then
+                                    ElseIf fecha_actual <= Hora_181 And Hora_Desde > fecha_actual Then
                                         res = False
                                         Exit Try
                                     End If
@@ -425,10 +424,10 @@ Partial Module Module2_3
 
                                     ' A current time after Hora_Hasta within the window check ends
                                     ' the function with False. No further blocks are evaluated.
-                                    If fecha_actual < Hora_181 And Hora_Hasta < fecha_actual Then
+                                    If fecha_actual <= Hora_181 And Hora_Hasta < fecha_actual Then
                                         res = False
                                         Return res
-                                    ElseIf fecha_actual < Hora_181 And Hora_Desde > fecha_actual Then
+                                    ElseIf fecha_actual <= Hora_181 And Hora_Desde > fecha_actual Then
                                         res = False
                                         Return res
                                     End If
@@ -472,10 +471,10 @@ Partial Module Module2_3
                                 If Hora_Hasta > Hora_Desde Then
                                     Dim Hora_181 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If fecha_actual < Hora_181 And Hora_Hasta < fecha_actual Then
+                                    If fecha_actual <= Hora_181 And Hora_Hasta < fecha_actual Then
                                         res = False
                                         Return res
-                                    ElseIf fecha_actual < Hora_181 And Hora_Desde > fecha_actual Then
+                                    ElseIf fecha_actual <= Hora_181 And Hora_Desde > fecha_actual Then
                                         res = False
                                         Return res
                                     End If
@@ -512,10 +511,10 @@ Partial Module Module2_3
                                 If Hora_Hasta > Hora_Desde Then
                                     Dim Hora_181 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If fecha_actual < Hora_181 And Hora_Hasta < fecha_actual Then
+                                    If fecha_actual <= Hora_181 And Hora_Hasta < fecha_actual Then
                                         res = False
                                         Return res
-                                    ElseIf fecha_actual < Hora_181 And Hora_Desde > fecha_actual Then
+                                    ElseIf fecha_actual <= Hora_181 And Hora_Desde > fecha_actual Then
                                         res = False
                                         Return res
                                     End If
@@ -552,10 +551,10 @@ Partial Module Module2_3
                                 If Hora_Hasta > Hora_Desde Then
                                     Dim Hora_181 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If fecha_actual < Hora_181 And Hora_Hasta < fecha_actual Then
+                                    If fecha_actual <= Hora_181 And Hora_Hasta < fecha_actual Then
                                         res = False
                                         Return res
-                                    ElseIf fecha_actual < Hora_181 And Hora_Desde > fecha_actual Then
+                                    ElseIf fecha_actual <= Hora_181 And Hora_Desde > fecha_actual Then
                                         res = False
                                         Return res
                                     End If
@@ -592,10 +591,10 @@ Partial Module Module2_3
                                 If Hora_Hasta > Hora_Desde Then
                                     Dim Hora_181 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If fecha_actual < Hora_181 And Hora_Hasta < fecha_actual Then
+                                    If fecha_actual <= Hora_181 And Hora_Hasta < fecha_actual Then
                                         res = False
                                         Return res
-                                    ElseIf fecha_actual < Hora_181 And Hora_Desde > fecha_actual Then
+                                    ElseIf fecha_actual <= Hora_181 And Hora_Desde > fecha_actual Then
                                         res = False
                                         Return res
                                     End If
@@ -632,10 +631,10 @@ Partial Module Module2_3
                                 If Hora_Hasta > Hora_Desde Then
                                     Dim Hora_181 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If fecha_actual < Hora_181 And Hora_Hasta < fecha_actual Then
+                                    If fecha_actual <= Hora_181 And Hora_Hasta < fecha_actual Then
                                         res = False
                                         Return res
-                                    ElseIf fecha_actual < Hora_181 And Hora_Desde > fecha_actual Then
+                                    ElseIf fecha_actual <= Hora_181 And Hora_Desde > fecha_actual Then
                                         res = False
                                         Return res
                                     End If
@@ -672,10 +671,10 @@ Partial Module Module2_3
                                 If Hora_Hasta > Hora_Desde Then
                                     Dim Hora_181 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If fecha_actual < Hora_181 And Hora_Hasta < fecha_actual Then
+                                    If fecha_actual <= Hora_181 And Hora_Hasta < fecha_actual Then
                                         res = False
                                         Return res
-                                    ElseIf fecha_actual < Hora_181 And Hora_Desde > fecha_actual Then
+                                    ElseIf fecha_actual <= Hora_181 And Hora_Desde > fecha_actual Then
                                         res = False
                                         Return res
                                     End If

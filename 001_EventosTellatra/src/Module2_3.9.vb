@@ -123,7 +123,7 @@ Partial Module Module2_3
                                     ' Evening part of an overnight shift: with entrada 22:00:00
                                     ' and hoy 23:10:00, the shift is open, so closing has not been
                                     ' passed.
-                                    If hoy < horafin And entrada < hoy Then ' hoy surpasa a entrada y se cambio de dia
+                                    If hoy <= horafin And entrada < hoy Then ' hoy surpasa a entrada y se cambio de dia
                                         pasada_cierre = False
                                         ' Exit Try only leaves Monday's block. The remaining day
                                         ' blocks do nothing, the shift-2 check still runs, and
@@ -133,7 +133,7 @@ Partial Module Module2_3
                                         ' Morning part: with salida 06:00:00 and hoy 03:00:00,
                                         ' closing has not arrived yet. At hoy 07:00:00 neither
                                         ' test holds, and the test below returns True.
-                                        If hoy < horafin And salida > hoy Then
+                                        If hoy <= horafin And salida > hoy Then
                                             pasada_cierre = False
                                             Exit Try
                                         End If
@@ -205,13 +205,13 @@ Partial Module Module2_3
 
                                     ' hoy 21:30:00 is after entrada and before the end of the day,
                                     ' so the shift is still open.
-                                    If hoy < horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
+                                    If hoy <= horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
                                         pasada_cierre = False
                                         Exit Try
                                     Else
                                         ' hoy 04:00:00 is before salida 05:00:00, so the shift is
                                         ' still open.
-                                        If hoy < horafin And salida > hoy Then
+                                        If hoy <= horafin And salida > hoy Then
                                             pasada_cierre = False
                                             Exit Try
                                         End If
@@ -269,14 +269,14 @@ Partial Module Module2_3
                                     Dim horafin As Date
                                     horafin = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
-                                    ' The evening window runs from entrada up to, but not
+                                    ' The evening window runs from entrada up to, and
                                     ' including, 23:59:59.
-                                    If hoy < horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
+                                    If hoy <= horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
                                         pasada_cierre = False
                                         Exit Try
                                     Else
                                         ' The morning window runs from midnight until salida.
-                                        If hoy < horafin And salida > hoy Then
+                                        If hoy <= horafin And salida > hoy Then
                                             pasada_cierre = False
                                             Exit Try
                                         End If
@@ -337,13 +337,13 @@ Partial Module Module2_3
 
                                     ' With that schedule, hoy 19:45:00 is inside the evening
                                     ' window and returns False.
-                                    If hoy < horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
+                                    If hoy <= horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
                                         pasada_cierre = False
                                         Exit Try
                                     Else
                                         ' hoy 01:30:00 is before salida 02:00:00 and returns
                                         ' False.
-                                        If hoy < horafin And salida > hoy Then
+                                        If hoy <= horafin And salida > hoy Then
                                             pasada_cierre = False
                                             Exit Try
                                         End If
@@ -405,12 +405,12 @@ Partial Module Module2_3
                                     horafin = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
                                     ' Friday evening after entrada: still open.
-                                    If hoy < horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
+                                    If hoy <= horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
                                         pasada_cierre = False
                                         Exit Try
                                     Else
                                         ' Friday before salida: still open.
-                                        If hoy < horafin And salida > hoy Then
+                                        If hoy <= horafin And salida > hoy Then
                                             pasada_cierre = False
                                             Exit Try
                                         End If
@@ -467,22 +467,22 @@ Partial Module Module2_3
                                     horafin = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
                                     ' Evening window of an overnight Saturday shift.
-                                    If hoy < horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
+                                    If hoy <= horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
                                         pasada_cierre = False
                                         Exit Try
                                     Else
                                         ' Morning window, before the delayed or plain closing
                                         ' time.
-                                        If hoy < horafin And salida > hoy Then
+                                        If hoy <= horafin And salida > hoy Then
                                             pasada_cierre = False
                                             Exit Try
                                         End If
                                     End If
                                 End If
 
-                                ' At hoy 23:59:59 both overnight tests fail because hoy equals
-                                ' horafin, so this test decides. With an overnight salida such as
-                                ' 04:00:00, it returns True for that last second.
+                                ' At hoy 23:59:59 the evening test above still applies, since hoy
+                                ' equals horafin, so an overnight shift open since entrada gives
+                                ' False there and this test is not reached.
                                 If salida > hoy Then
                                     pasada_cierre = False
                                     Exit Try
@@ -529,13 +529,13 @@ Partial Module Module2_3
                                     horafin = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
                                     ' hoy 22:30:00 is inside the evening window and returns False.
-                                    If hoy < horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
+                                    If hoy <= horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
                                         pasada_cierre = False
                                         Exit Try
                                     Else
                                         ' hoy 05:00:00 is before salida 06:00:00 and returns
                                         ' False.
-                                        If hoy < horafin And salida > hoy Then
+                                        If hoy <= horafin And salida > hoy Then
                                             pasada_cierre = False
                                             Exit Try
                                         End If
@@ -605,14 +605,14 @@ Partial Module Module2_3
                                     horafin = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
                                     ' hoy 23:20:00 is inside the evening window.
-                                    If hoy < horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
+                                    If hoy <= horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
                                         pasada_cierre = False
                                         ' Returns False straight away, in contrast with the Exit
                                         ' Try used by shift 1.
                                         Exit Function
                                     Else
                                         ' hoy 06:00:00 is before salida 07:00:00.
-                                        If hoy < horafin And salida > hoy Then
+                                        If hoy <= horafin And salida > hoy Then
                                             pasada_cierre = False
                                             Exit Function
                                         End If
@@ -669,12 +669,12 @@ Partial Module Module2_3
                                     horafin = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
                                     ' Evening window of an overnight second shift.
-                                    If hoy < horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
+                                    If hoy <= horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
                                         pasada_cierre = False
                                         Exit Function
                                     Else
                                         ' Morning window before the second shift's closing time.
-                                        If hoy < horafin And salida > hoy Then
+                                        If hoy <= horafin And salida > hoy Then
                                             pasada_cierre = False
                                             Exit Function
                                         End If
@@ -727,12 +727,12 @@ Partial Module Module2_3
                                     horafin = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
                                     ' hoy 21:00:00 returns False here.
-                                    If hoy < horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
+                                    If hoy <= horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
                                         pasada_cierre = False
                                         Exit Function
                                     Else
                                         ' hoy 03:00:00 returns False here.
-                                        If hoy < horafin And salida > hoy Then
+                                        If hoy <= horafin And salida > hoy Then
                                             pasada_cierre = False
                                             Exit Function
                                         End If
@@ -783,12 +783,12 @@ Partial Module Module2_3
                                     horafin = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
                                     ' Evening window.
-                                    If hoy < horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
+                                    If hoy <= horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
                                         pasada_cierre = False
                                         Exit Function
                                     Else
                                         ' Morning window.
-                                        If hoy < horafin And salida > hoy Then
+                                        If hoy <= horafin And salida > hoy Then
                                             pasada_cierre = False
                                             Exit Function
                                         End If
@@ -840,12 +840,12 @@ Partial Module Module2_3
                                     horafin = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
                                     ' Evening window up to 23:59:59.
-                                    If hoy < horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
+                                    If hoy <= horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
                                         pasada_cierre = False
                                         Exit Function
                                     Else
                                         ' Morning window up to salida.
-                                        If hoy < horafin And salida > hoy Then
+                                        If hoy <= horafin And salida > hoy Then
                                             pasada_cierre = False
                                             Exit Function
                                         End If
@@ -897,12 +897,12 @@ Partial Module Module2_3
                                     horafin = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
                                     ' Evening window.
-                                    If hoy < horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
+                                    If hoy <= horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
                                         pasada_cierre = False
                                         Exit Function
                                     Else
                                         ' Morning window.
-                                        If hoy < horafin And salida > hoy Then
+                                        If hoy <= horafin And salida > hoy Then
                                             pasada_cierre = False
                                             Exit Function
                                         End If
@@ -954,12 +954,12 @@ Partial Module Module2_3
                                     horafin = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
 
                                     ' Evening window.
-                                    If hoy < horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
+                                    If hoy <= horafin And entrada < hoy Then 'hoy surpasa a entrada y se cambio de dia
                                         pasada_cierre = False
                                         Exit Function
                                     Else
                                         ' Morning window.
-                                        If hoy < horafin And salida > hoy Then
+                                        If hoy <= horafin And salida > hoy Then
                                             pasada_cierre = False
                                             Exit Function
                                         End If

@@ -74,14 +74,14 @@ Partial Module Module2_4
                                 If hora_salida > hora_entrada Then
                                     Dim hora_final As DateTime
                                     ' Upper bound for both branches. Both require the current time
-                                    ' to be strictly earlier than 23:59:59, so at that exact
-                                    ' second neither branch matches.
+                                    ' to be at or before 23:59:59, so they apply at every second,
+                                    ' that one included.
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < hora_final And hora_salida < hora_actual Then
+                                    If hora_actual <= hora_final And hora_salida < hora_actual Then
                                         ' A shift-1 False jumps to Salida, so shift 2 still gets
                                         ' to decide. It does not return.
                                         pasada_cierre = False : GoTo Salida
-                                    ElseIf hora_actual < hora_final And hora_entrada > hora_actual Then
+                                    ElseIf hora_actual <= hora_final And hora_entrada > hora_actual Then
                                         pasada_cierre = False : GoTo Salida
                                     End If
                                 End If
@@ -124,9 +124,9 @@ Partial Module Module2_4
                                 If hora_salida > hora_entrada Then
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < hora_final And hora_salida < hora_actual Then
+                                    If hora_actual <= hora_final And hora_salida < hora_actual Then
                                         pasada_cierre = False : GoTo Salida
-                                    ElseIf hora_actual < hora_final And hora_entrada > hora_actual Then
+                                    ElseIf hora_actual <= hora_final And hora_entrada > hora_actual Then
                                         pasada_cierre = False : GoTo Salida
                                     End If
                                 End If
@@ -157,9 +157,9 @@ Partial Module Module2_4
                                 If hora_salida > hora_entrada Then
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < hora_final And hora_salida < hora_actual Then
+                                    If hora_actual <= hora_final And hora_salida < hora_actual Then
                                         pasada_cierre = False : GoTo Salida
-                                    ElseIf hora_actual < hora_final And hora_entrada > hora_actual Then
+                                    ElseIf hora_actual <= hora_final And hora_entrada > hora_actual Then
                                         pasada_cierre = False : GoTo Salida
                                     End If
                                 End If
@@ -190,9 +190,9 @@ Partial Module Module2_4
                                 If hora_salida > hora_entrada Then
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < hora_final And hora_salida < hora_actual Then
+                                    If hora_actual <= hora_final And hora_salida < hora_actual Then
                                         pasada_cierre = False : GoTo Salida
-                                    ElseIf hora_actual < hora_final And hora_entrada > hora_actual Then
+                                    ElseIf hora_actual <= hora_final And hora_entrada > hora_actual Then
                                         pasada_cierre = False : GoTo Salida
                                     End If
                                 End If
@@ -223,9 +223,9 @@ Partial Module Module2_4
                                 If hora_salida > hora_entrada Then
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < hora_final And hora_salida < hora_actual Then
+                                    If hora_actual <= hora_final And hora_salida < hora_actual Then
                                         pasada_cierre = False : GoTo Salida
-                                    ElseIf hora_actual < hora_final And hora_entrada > hora_actual Then
+                                    ElseIf hora_actual <= hora_final And hora_entrada > hora_actual Then
                                         pasada_cierre = False : GoTo Salida
                                     End If
                                 End If
@@ -256,9 +256,9 @@ Partial Module Module2_4
                                 If hora_salida > hora_entrada Then
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < hora_final And hora_salida < hora_actual Then
+                                    If hora_actual <= hora_final And hora_salida < hora_actual Then
                                         pasada_cierre = False : GoTo Salida
-                                    ElseIf hora_actual < hora_final And hora_entrada > hora_actual Then
+                                    ElseIf hora_actual <= hora_final And hora_entrada > hora_actual Then
                                         pasada_cierre = False : GoTo Salida
                                     End If
                                 End If
@@ -289,9 +289,9 @@ Partial Module Module2_4
                                 If hora_salida > hora_entrada Then
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < hora_final And hora_salida < hora_actual Then
+                                    If hora_actual <= hora_final And hora_salida < hora_actual Then
                                         pasada_cierre = False : GoTo Salida
-                                    ElseIf hora_actual < hora_final And hora_entrada > hora_actual Then
+                                    ElseIf hora_actual <= hora_final And hora_entrada > hora_actual Then
                                         pasada_cierre = False : GoTo Salida
                                     End If
                                 End If
@@ -335,11 +335,11 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                                 If hora_salida > hora_entrada Then
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < hora_final And hora_salida < hora_actual Then
+                                    If hora_actual <= hora_final And hora_salida < hora_actual Then
                                         ' In shift 2 every outcome jumps to Salida2, so whatever
                                         ' shift 2 decides is the final answer.
                                         pasada_cierre = False : GoTo Salida2
-                                    ElseIf hora_actual < hora_final And hora_entrada > hora_actual Then
+                                    ElseIf hora_actual <= hora_final And hora_entrada > hora_actual Then
                                         pasada_cierre = False : GoTo Salida2
                                     End If
                                 End If
@@ -375,9 +375,9 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                                 If hora_salida > hora_entrada Then
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < hora_final And hora_salida < hora_actual Then
+                                    If hora_actual <= hora_final And hora_salida < hora_actual Then
                                         pasada_cierre = False : GoTo Salida2
-                                    ElseIf hora_actual < hora_final And hora_entrada > hora_actual Then
+                                    ElseIf hora_actual <= hora_final And hora_entrada > hora_actual Then
                                         pasada_cierre = False : GoTo Salida2
                                     End If
                                 End If
@@ -408,9 +408,9 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                                 If hora_salida > hora_entrada Then
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < hora_final And hora_salida < hora_actual Then
+                                    If hora_actual <= hora_final And hora_salida < hora_actual Then
                                         pasada_cierre = False : GoTo Salida2
-                                    ElseIf hora_actual < hora_final And hora_entrada > hora_actual Then
+                                    ElseIf hora_actual <= hora_final And hora_entrada > hora_actual Then
                                         pasada_cierre = False : GoTo Salida2
                                     End If
                                 End If
@@ -441,9 +441,9 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                                 If hora_salida > hora_entrada Then
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < hora_final And hora_salida < hora_actual Then
+                                    If hora_actual <= hora_final And hora_salida < hora_actual Then
                                         pasada_cierre = False : GoTo Salida2
-                                    ElseIf hora_actual < hora_final And hora_entrada > hora_actual Then
+                                    ElseIf hora_actual <= hora_final And hora_entrada > hora_actual Then
                                         pasada_cierre = False : GoTo Salida2
                                     End If
                                 End If
@@ -474,9 +474,9 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                                 If hora_salida > hora_entrada Then
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < hora_final And hora_salida < hora_actual Then
+                                    If hora_actual <= hora_final And hora_salida < hora_actual Then
                                         pasada_cierre = False : GoTo Salida2
-                                    ElseIf hora_actual < hora_final And hora_entrada > hora_actual Then
+                                    ElseIf hora_actual <= hora_final And hora_entrada > hora_actual Then
                                         pasada_cierre = False : GoTo Salida2
                                     End If
                                 End If
@@ -507,9 +507,9 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                                 If hora_salida > hora_entrada Then
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < hora_final And hora_salida < hora_actual Then
+                                    If hora_actual <= hora_final And hora_salida < hora_actual Then
                                         pasada_cierre = False : GoTo Salida2
-                                    ElseIf hora_actual < hora_final And hora_entrada > hora_actual Then
+                                    ElseIf hora_actual <= hora_final And hora_entrada > hora_actual Then
                                         pasada_cierre = False : GoTo Salida2
                                     End If
                                 End If
@@ -540,9 +540,9 @@ Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                                 If hora_salida > hora_entrada Then
                                     Dim hora_final As DateTime
                                     hora_final = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_actual < hora_final And hora_salida < hora_actual Then
+                                    If hora_actual <= hora_final And hora_salida < hora_actual Then
                                         pasada_cierre = False : GoTo Salida2
-                                    ElseIf hora_actual < hora_final And hora_entrada > hora_actual Then
+                                    ElseIf hora_actual <= hora_final And hora_entrada > hora_actual Then
                                         pasada_cierre = False : GoTo Salida2
                                     End If
                                 End If

@@ -104,13 +104,13 @@ Partial Module Module2_5
                                     ' Reached when the opening time is later than the closing
                                     ' time, meaning the shift runs over midnight. The 23:59:59
                                     ' bound goes through the same time-only conversion as
-                                    ' fecha_actual. Both tests below also need fecha_actual before
-                                    ' 23:59:59, so at exactly 23:59:59 neither of them matches.
+                                    ' fecha_actual. Both tests below also need fecha_actual at or
+                                    ' before 23:59:59, which holds at every second of the day.
                                     Dim fecha1_busqueda_fin As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
                                     ''inicio del evento es mayor que la hora actual espere.. 
                                     ''el fin del evento del dia anterior se sucede ya hoy
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
                                         ' Exit Try leaves only Monday's slot-1 block. Control then
                                         ' runs through the other day blocks, which do not match
                                         ' today, and on to the slot-2 check for Monday. Slot 2 can
@@ -123,7 +123,7 @@ Partial Module Module2_5
 
 
                                     ''fin del evento es mayor que la hora de inicio y el inicio es menor que la hora actual
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
                                         ' Last night's shift is still open. With the same 22:00 to
                                         ' 06:00 shift, at 05:00 the result is False. Between 06:00
                                         ' and 22:00 neither test matches, and the same-day test
@@ -193,14 +193,14 @@ Partial Module Module2_5
 
                                     'inicio del evento es mayor que la hora actual espere.. 
                                     'el fin del evento del dia anterior se sucede ya hoy
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
                                         pasada_cierre = False
                                         Exit Try
 
                                     End If
 
                                     ''fin del evento es mayor que la hora de inicio y el inicio es menor que la hora actual
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
                                         pasada_cierre = False
                                         Exit Try
 
@@ -254,14 +254,14 @@ Partial Module Module2_5
 
                                     'inicio del evento es mayor que la hora actual espere.. 
                                     'el fin del evento del dia anterior se sucede ya hoy
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
                                         pasada_cierre = False
                                         Exit Try
 
                                     End If
 
                                     ''fin del evento es mayor que la hora de inicio y el inicio es menor que la hora actual
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
                                         pasada_cierre = False
                                         Exit Try
 
@@ -315,14 +315,14 @@ Partial Module Module2_5
 
                                     'inicio del evento es mayor que la hora actual espere.. 
                                     'el fin del evento del dia anterior se sucede ya hoy
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
                                         pasada_cierre = False
                                         Exit Try
 
                                     End If
 
                                     ''fin del evento es mayor que la hora de inicio y el inicio es menor que la hora actual
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
                                         pasada_cierre = False
                                         Exit Try
 
@@ -372,14 +372,14 @@ Partial Module Module2_5
 
                                     ''inicio del evento es mayor que la hora actual espere.. 
                                     ''el fin del evento del dia anterior se sucede ya hoy
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
                                         pasada_cierre = False
                                         Exit Try
 
                                     End If
 
                                     ''fin del evento es mayor que la hora de inicio y el inicio es menor que la hora actual
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
                                         pasada_cierre = False
                                         Exit Try
 
@@ -432,14 +432,14 @@ Partial Module Module2_5
 
                                     'inicio del evento es mayor que la hora actual espere.. 
                                     'el fin del evento del dia anterior se sucede ya hoy
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
                                         pasada_cierre = False
                                         Exit Try
 
                                     End If
 
                                     ''fin del evento es mayor que la hora de inicio y el inicio es menor que la hora actual
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
                                         pasada_cierre = False
                                         Exit Try
 
@@ -491,14 +491,14 @@ Partial Module Module2_5
 
                                     'inicio del evento es mayor que la hora actual espere.. 
                                     'el fin del evento del dia anterior se sucede ya hoy
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
                                         pasada_cierre = False
                                         Exit Try
 
                                     End If
 
                                     ''fin del evento es mayor que la hora de inicio y el inicio es menor que la hora actual
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
                                         pasada_cierre = False
                                         Exit Try
 
@@ -566,7 +566,7 @@ Partial Module Module2_5
 
                                     'inicio del evento es mayor que la hora actual espere.. 
                                     'el fin del evento del dia anterior se sucede ya hoy
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
                                         pasada_cierre = False
                                         ' Unlike slot 1, every outcome in a slot-2 block ends the
                                         ' function. It returns False while the closing time is
@@ -577,7 +577,7 @@ Partial Module Module2_5
                                     End If
 
                                     ''fin del evento es mayor que la hora de inicio y el inicio es menor que la hora actual
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
@@ -633,14 +633,14 @@ Partial Module Module2_5
 
                                     ''inicio del evento es mayor que la hora actual espere.. 
                                     ''el fin del evento del dia anterior se sucede ya hoy
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
                                     End If
 
                                     ''fin del evento es mayor que la hora de inicio y el inicio es menor que la hora actual
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
@@ -694,14 +694,14 @@ Partial Module Module2_5
 
                                     ''inicio del evento es mayor que la hora actual espere.. 
                                     ''el fin del evento del dia anterior se sucede ya hoy
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
                                     End If
 
                                     ''fin del evento es mayor que la hora de inicio y el inicio es menor que la hora actual
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
@@ -754,14 +754,14 @@ Partial Module Module2_5
 
                                     'inicio del evento es mayor que la hora actual espere.. 
                                     'el fin del evento del dia anterior se sucede ya hoy
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
                                     End If
 
                                     ''fin del evento es mayor que la hora de inicio y el inicio es menor que la hora actual
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
@@ -816,14 +816,14 @@ Partial Module Module2_5
 
                                     'inicio del evento es mayor que la hora actual espere.. 
                                     'el fin del evento del dia anterior se sucede ya hoy
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
                                     End If
 
                                     ''fin del evento es mayor que la hora de inicio y el inicio es menor que la hora actual
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
@@ -875,14 +875,14 @@ Partial Module Module2_5
 
                                     ''inicio del evento es mayor que la hora actual espere.. 
                                     ''el fin del evento del dia anterior se sucede ya hoy
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
                                     End If
 
                                     ''fin del evento es mayor que la hora de inicio y el inicio es menor que la hora actual
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
@@ -936,14 +936,14 @@ Partial Module Module2_5
 
                                     'inicio del evento es mayor que la hora actual espere.. 
                                     'el fin del evento del dia anterior se sucede ya hoy
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_inicio < fecha_actual Then
                                         pasada_cierre = False
                                         Exit Function
 
                                     End If
 
                                     ''fin del evento es mayor que la hora de inicio y el inicio es menor que la hora actual
-                                    If fecha_actual < fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
+                                    If fecha_actual <= fecha1_busqueda_fin And fecha1_fin > fecha_actual Then
                                         pasada_cierre = False
                                         Exit Function
 

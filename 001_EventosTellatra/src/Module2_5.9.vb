@@ -98,8 +98,8 @@ Partial Module Module2_5
                                 ' opening 22:00 takes this branch, while closing 22:00 with
                                 ' opening 06:00 does not.
                                 If (hora > hora_inicial) Then
-                                    ' Upper bound of the day. The two checks below apply only
-                                    ' while the current time is strictly earlier than 23:59:59.
+                                    ' Upper bound of the day. The two checks below apply while
+                                    ' the current time is at or before 23:59:59.
                                     Dim hora_24 As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
                                     ' The opening time has already passed, so the partition counts
@@ -107,7 +107,7 @@ Partial Module Module2_5
                                     ' at 23:00 lands here. Exit Try skips to the end of this
                                     ' block, past the non-matching weekday blocks, and on to shift
                                     ' 2, so shift 2 can still return True.
-                                    If (hora_pasada < hora_24) And (hora < hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora < hora_pasada) Then
                                         bol_result_m5 = False
                                         Exit Try
                                     End If
@@ -115,7 +115,7 @@ Partial Module Module2_5
                                     ' The closing time is not reached yet. With closing 18:00 and
                                     ' opening 22:00, a check at 17:00 lands here and leaves the
                                     ' decision to shift 2.
-                                    If (hora_pasada < hora_24) And (hora_inicial > hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora_inicial > hora_pasada) Then
                                         bol_result_m5 = False
                                         Exit Try
                                     End If
@@ -134,8 +134,7 @@ Partial Module Module2_5
                                 ' Reaching this line means the closing time has passed and, for a
                                 ' same-day window, the opening has not. With closing 18:00,
                                 ' opening 22:00 and a check at 19:30, True is returned at once and
-                                ' shift 2 is never examined. At exactly 23:59:59 the inner checks
-                                ' are skipped, so any passed closing time returns True.
+                                ' shift 2 is never examined.
                                 bol_result_m5 = True
                                 Return bol_result_m5
                             End If
@@ -184,12 +183,12 @@ Partial Module Module2_5
                                 If (hora > hora_inicial) Then
                                     Dim hora_24 As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If (hora_pasada < hora_24) And (hora < hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora < hora_pasada) Then
                                         bol_result_m5 = False
                                         Exit Try
                                     End If
 
-                                    If (hora_pasada < hora_24) And (hora_inicial > hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora_inicial > hora_pasada) Then
                                         bol_result_m5 = False
                                         Exit Try
                                     End If
@@ -246,12 +245,12 @@ Partial Module Module2_5
 
                                     ' With that midday window, a check at 14:30 finds the opening
                                     ' 14:00 already passed and gives False.
-                                    If (hora_pasada < Hora_24) And (hora < hora_pasada) Then
+                                    If (hora_pasada <= Hora_24) And (hora < hora_pasada) Then
                                         bol_result_m5 = False
                                         Exit Try
                                     End If
 
-                                    If (hora_pasada < Hora_24) And (hora_inicial > hora_pasada) Then
+                                    If (hora_pasada <= Hora_24) And (hora_inicial > hora_pasada) Then
                                         bol_result_m5 = False
                                         Exit Try
                                     End If
@@ -303,12 +302,12 @@ Partial Module Module2_5
                                 If (hora > hora_inicial) Then
                                     Dim hora_24 As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If (hora_pasada < hora_24) And (hora < hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora < hora_pasada) Then
                                         bol_result_m5 = False
                                         Exit Try
                                     End If
 
-                                    If (hora_pasada < hora_24) And (hora_inicial > hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora_inicial > hora_pasada) Then
                                         bol_result_m5 = False
                                         Exit Try
                                     End If
@@ -362,12 +361,12 @@ Partial Module Module2_5
                                 If (hora > hora_inicial) Then
                                     Dim hora_24 As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If (hora_pasada < hora_24) And (hora < hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora < hora_pasada) Then
                                         bol_result_m5 = False
                                         Exit Try
                                     End If
 
-                                    If (hora_pasada < hora_24) And (hora_inicial > hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora_inicial > hora_pasada) Then
                                         bol_result_m5 = False
                                         Exit Try
                                     End If
@@ -420,12 +419,12 @@ Partial Module Module2_5
                                 If (hora > hora_inicial) Then
                                     Dim hora_24 As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If (hora_pasada < hora_24) And (hora < hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora < hora_pasada) Then
                                         bol_result_m5 = False
                                         Exit Try
                                     End If
 
-                                    If (hora_pasada < hora_24) And (hora_inicial > hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora_inicial > hora_pasada) Then
                                         bol_result_m5 = False
                                         Exit Try
                                     End If
@@ -475,12 +474,12 @@ Partial Module Module2_5
                                 If (hora > hora_inicial) Then
                                     Dim hora_24 As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If (hora_pasada < hora_24) And (hora < hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora < hora_pasada) Then
                                         bol_result_m5 = False
                                         Exit Try
                                     End If
 
-                                    If (hora_pasada < hora_24) And (hora_inicial > hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora_inicial > hora_pasada) Then
                                         bol_result_m5 = False
                                         Exit Try
                                     End If
@@ -546,12 +545,12 @@ Partial Module Module2_5
 
                                     ' Shift 2 returns False immediately, since no later check
                                     ' remains to change the answer.
-                                    If (hora_pasada < hora_24) And (hora < hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora < hora_pasada) Then
                                         bol_result_m5 = False
                                         Return bol_result_m5
                                     End If
 
-                                    If (hora_pasada < hora_24) And (hora_inicial > hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora_inicial > hora_pasada) Then
                                         bol_result_m5 = False
                                         Return bol_result_m5
                                     End If
@@ -599,12 +598,12 @@ Partial Module Module2_5
                                 If (hora > hora_inicial) Then
                                     Dim hora_24 As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If (hora_pasada < hora_24) And (hora < hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora < hora_pasada) Then
                                         bol_result_m5 = False
                                         Return bol_result_m5
                                     End If
 
-                                    If (hora_pasada < hora_24) And (hora_inicial > hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora_inicial > hora_pasada) Then
                                         bol_result_m5 = False
                                         Return bol_result_m5
                                     End If
@@ -649,12 +648,12 @@ Partial Module Module2_5
                                 If (hora > hora_inicial) Then
                                     Dim hora_24 As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If (hora_pasada < hora_24) And (hora < hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora < hora_pasada) Then
                                         bol_result_m5 = False
                                         Return bol_result_m5
                                     End If
 
-                                    If (hora_pasada < hora_24) And (hora_inicial > hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora_inicial > hora_pasada) Then
                                         bol_result_m5 = False
                                         Return bol_result_m5
                                     End If
@@ -700,12 +699,12 @@ Partial Module Module2_5
                                 If (hora > hora_inicial) Then
                                     Dim hora_24 As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If (hora_pasada < hora_24) And (hora < hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora < hora_pasada) Then
                                         bol_result_m5 = False
                                         Return bol_result_m5
                                     End If
 
-                                    If (hora_pasada < hora_24) And (hora_inicial > hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora_inicial > hora_pasada) Then
                                         bol_result_m5 = False
                                         Return bol_result_m5
                                     End If
@@ -750,12 +749,12 @@ Partial Module Module2_5
                                 If (hora > hora_inicial) Then
                                     Dim hora_24 As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If (hora_pasada < hora_24) And (hora < hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora < hora_pasada) Then
                                         bol_result_m5 = False
                                         Return bol_result_m5
                                     End If
 
-                                    If (hora_pasada < hora_24) And (hora_inicial > hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora_inicial > hora_pasada) Then
                                         bol_result_m5 = False
                                         Return bol_result_m5
                                     End If
@@ -798,12 +797,12 @@ Partial Module Module2_5
                                 If (hora > hora_inicial) Then
                                     Dim hora_24 As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If (hora_pasada < hora_24) And (hora < hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora < hora_pasada) Then
                                         bol_result_m5 = False
                                         Return bol_result_m5
                                     End If
 
-                                    If (hora_pasada < hora_24) And (hora_inicial > hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora_inicial > hora_pasada) Then
                                         bol_result_m5 = False
                                         Return bol_result_m5
                                     End If
@@ -846,12 +845,12 @@ Partial Module Module2_5
                                 If (hora > hora_inicial) Then
                                     Dim hora_24 As Date = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If (hora_pasada < hora_24) And (hora < hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora < hora_pasada) Then
                                         bol_result_m5 = False
                                         Return bol_result_m5
                                     End If
 
-                                    If (hora_pasada < hora_24) And (hora_inicial > hora_pasada) Then
+                                    If (hora_pasada <= hora_24) And (hora_inicial > hora_pasada) Then
                                         bol_result_m5 = False
                                         Return bol_result_m5
                                     End If

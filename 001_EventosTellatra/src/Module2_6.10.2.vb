@@ -87,14 +87,14 @@ Partial Module Module2_6
                                     ' 06:00: at 23:00 the opening is already behind the current
                                     ' time, so this is still the open part of the evening and the
                                     ' result is False.
-                                    If (Hora_Actual < Fin) And (inicio_dia < Hora_Actual) Then
+                                    If (Hora_Actual <= Fin) And (inicio_dia < Hora_Actual) Then
                                         pasada_cierre = False
                                         Exit Try
                                     Else
                                         ' For the same 22:00 to 06:00 window at 03:00, the closing
                                         ' is still ahead, so the result is False. At 10:00 neither
                                         ' test holds, and the closing check below reports overdue.
-                                        If (Hora_Actual < Fin) And (final_dia > Hora_Actual) Then
+                                        If (Hora_Actual <= Fin) And (final_dia > Hora_Actual) Then
                                             pasada_cierre = False
                                             Exit Try
                                         End If
@@ -153,11 +153,11 @@ Partial Module Module2_6
                                 If inicio_dia > final_dia Then
                                     'si hora actual esta menor a las 23:59
                                     Dim Fin As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (Hora_Actual < Fin) And (inicio_dia < Hora_Actual) Then
+                                    If (Hora_Actual <= Fin) And (inicio_dia < Hora_Actual) Then
                                         pasada_cierre = False
                                         Exit Try
                                     Else
-                                        If (Hora_Actual < Fin) And (final_dia > Hora_Actual) Then
+                                        If (Hora_Actual <= Fin) And (final_dia > Hora_Actual) Then
                                             pasada_cierre = False
                                             Exit Try
                                         End If
@@ -196,11 +196,11 @@ Partial Module Module2_6
                                 If inicio_dia > final_dia Then ' esto solo se cumple para cuando el horario inicia en un dia y termina en otro
                                     'si hora actual esta menor a las 23:59
                                     Dim Fin As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (Hora_Actual < Fin) And (inicio_dia < Hora_Actual) Then
+                                    If (Hora_Actual <= Fin) And (inicio_dia < Hora_Actual) Then
                                         pasada_cierre = False
                                         Exit Try
                                     Else
-                                        If (Hora_Actual < Fin) And (final_dia > Hora_Actual) Then
+                                        If (Hora_Actual <= Fin) And (final_dia > Hora_Actual) Then
                                             pasada_cierre = False
                                             Exit Try
                                         End If
@@ -239,11 +239,11 @@ Partial Module Module2_6
                                 If inicio_dia > final_dia Then
                                     'si hora actual esta menor a las 23:59
                                     Dim Fin As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (Hora_Actual < Fin) And (inicio_dia < Hora_Actual) Then
+                                    If (Hora_Actual <= Fin) And (inicio_dia < Hora_Actual) Then
                                         pasada_cierre = False
                                         Exit Try
                                     Else
-                                        If (Hora_Actual < Fin) And (final_dia > Hora_Actual) Then
+                                        If (Hora_Actual <= Fin) And (final_dia > Hora_Actual) Then
                                             pasada_cierre = False
                                             Exit Try
                                         End If
@@ -284,11 +284,11 @@ Partial Module Module2_6
                                 If inicio_dia > final_dia Then ' esto solo se cumple para cuando el horario inicia en un dia y termina en otro
                                     'si hora actual esta menor a las 23:59
                                     Dim Fin As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (Hora_Actual < Fin) And (inicio_dia < Hora_Actual) Then
+                                    If (Hora_Actual <= Fin) And (inicio_dia < Hora_Actual) Then
                                         pasada_cierre = False
                                         Exit Try
                                     Else
-                                        If (Hora_Actual < Fin) And (final_dia > Hora_Actual) Then
+                                        If (Hora_Actual <= Fin) And (final_dia > Hora_Actual) Then
                                             pasada_cierre = False
                                             Exit Try
                                         End If
@@ -329,11 +329,11 @@ Partial Module Module2_6
                                 If inicio_dia > final_dia Then ' esto solo se cumple para cuando el horario inicia en un dia y termina en otro
                                     'si hora actual esta menor a las 23:59
                                     Dim Fin As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (Hora_Actual < Fin) And (inicio_dia < Hora_Actual) Then
+                                    If (Hora_Actual <= Fin) And (inicio_dia < Hora_Actual) Then
                                         pasada_cierre = False
                                         Exit Try
                                     Else
-                                        If (Hora_Actual < Fin) And (final_dia > Hora_Actual) Then
+                                        If (Hora_Actual <= Fin) And (final_dia > Hora_Actual) Then
                                             pasada_cierre = False
                                             Exit Try
                                         End If
@@ -374,11 +374,11 @@ Partial Module Module2_6
                                 If inicio_dia > final_dia Then ' esto solo se cumple para cuando el horario inicia en un dia y termina en otro
                                     'si hora actual esta menor a las 23:59
                                     Dim Fin As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (Hora_Actual < Fin) And (inicio_dia < Hora_Actual) Then
+                                    If (Hora_Actual <= Fin) And (inicio_dia < Hora_Actual) Then
                                         pasada_cierre = False
                                         Exit Try
                                     Else
-                                        If (Hora_Actual < Fin) And (final_dia > Hora_Actual) Then
+                                        If (Hora_Actual <= Fin) And (final_dia > Hora_Actual) Then
                                             pasada_cierre = False
                                             Exit Try
                                         End If
@@ -432,11 +432,11 @@ Partial Module Module2_6
                                     Dim Fin As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
                                     ' This is the same overnight test as in shift 1, but a match
                                     ' ends the function here rather than just leaving the Try.
-                                    If (Hora_Actual < Fin) And (inicio_dia < Hora_Actual) Then
+                                    If (Hora_Actual <= Fin) And (inicio_dia < Hora_Actual) Then
                                         pasada_cierre = False
                                         Exit Function
                                     Else
-                                        If (Hora_Actual < Fin) And (final_dia > Hora_Actual) Then
+                                        If (Hora_Actual <= Fin) And (final_dia > Hora_Actual) Then
                                             pasada_cierre = False
                                             Exit Function
                                         End If
@@ -483,11 +483,11 @@ Partial Module Module2_6
                                 If inicio_dia > final_dia Then
                                     'Validamos si es 23:59
                                     Dim Fin As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (Hora_Actual < Fin) And (inicio_dia < Hora_Actual) Then
+                                    If (Hora_Actual <= Fin) And (inicio_dia < Hora_Actual) Then
                                         pasada_cierre = False
                                         Exit Function
                                     Else
-                                        If (Hora_Actual < Fin) And (final_dia > Hora_Actual) Then
+                                        If (Hora_Actual <= Fin) And (final_dia > Hora_Actual) Then
                                             pasada_cierre = False
                                             Exit Function
                                         End If
@@ -527,11 +527,11 @@ Partial Module Module2_6
                                 If inicio_dia > final_dia Then ' esto solo se cumple para cuando el horario inicia en un dia y termina en otro
                                     'si hora actual esta menor a las 23:59
                                     Dim Fin As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (Hora_Actual < Fin) And (inicio_dia < Hora_Actual) Then
+                                    If (Hora_Actual <= Fin) And (inicio_dia < Hora_Actual) Then
                                         pasada_cierre = False
                                         Exit Function
                                     Else
-                                        If (Hora_Actual < Fin) And (final_dia > Hora_Actual) Then
+                                        If (Hora_Actual <= Fin) And (final_dia > Hora_Actual) Then
                                             pasada_cierre = False
                                             Exit Function
                                         End If
@@ -570,11 +570,11 @@ Partial Module Module2_6
                                 If inicio_dia > final_dia Then ' esto solo se cumple para cuando el horario inicia en un dia y termina en otro
                                     'si hora actual esta menor a las 23:59
                                     Dim Fin As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (Hora_Actual < Fin) And (inicio_dia < Hora_Actual) Then
+                                    If (Hora_Actual <= Fin) And (inicio_dia < Hora_Actual) Then
                                         pasada_cierre = False
                                         Exit Function
                                     Else
-                                        If (Hora_Actual < Fin) And (final_dia > Hora_Actual) Then
+                                        If (Hora_Actual <= Fin) And (final_dia > Hora_Actual) Then
                                             pasada_cierre = False
                                             Exit Function
                                         End If
@@ -613,11 +613,11 @@ Partial Module Module2_6
                                 If inicio_dia > final_dia Then ' esto solo se cumple para cuando el horario inicia en un dia y termina en otro
                                     'si hora actual esta menor a las 23:59
                                     Dim Fin As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (Hora_Actual < Fin) And (inicio_dia < Hora_Actual) Then
+                                    If (Hora_Actual <= Fin) And (inicio_dia < Hora_Actual) Then
                                         pasada_cierre = False
                                         Exit Function
                                     Else
-                                        If (Hora_Actual < Fin) And (final_dia > Hora_Actual) Then
+                                        If (Hora_Actual <= Fin) And (final_dia > Hora_Actual) Then
                                             pasada_cierre = False
                                             Exit Function
                                         End If
@@ -657,11 +657,11 @@ Partial Module Module2_6
                                 If inicio_dia > final_dia Then ' esto solo se cumple para cuando el horario inicia en un dia y termina en otro
                                     'si hora actual esta menor a las 23:59
                                     Dim Fin As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (Hora_Actual < Fin) And (inicio_dia < Hora_Actual) Then
+                                    If (Hora_Actual <= Fin) And (inicio_dia < Hora_Actual) Then
                                         pasada_cierre = False
                                         Exit Function
                                     Else
-                                        If (Hora_Actual < Fin) And (final_dia > Hora_Actual) Then
+                                        If (Hora_Actual <= Fin) And (final_dia > Hora_Actual) Then
                                             pasada_cierre = False
                                             Exit Function
                                         End If
@@ -704,11 +704,11 @@ Partial Module Module2_6
                                 If inicio_dia > final_dia Then ' esto solo se cumple para cuando el horario inicia en un dia y termina en otro
                                     'si hora actual esta menor a las 23:59
                                     Dim Fin As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If (Hora_Actual < Fin) And (inicio_dia < Hora_Actual) Then
+                                    If (Hora_Actual <= Fin) And (inicio_dia < Hora_Actual) Then
                                         pasada_cierre = False
                                         Exit Function
                                     Else
-                                        If (Hora_Actual < Fin) And (final_dia > Hora_Actual) Then
+                                        If (Hora_Actual <= Fin) And (final_dia > Hora_Actual) Then
                                             pasada_cierre = False
                                             Exit Function
                                         End If

@@ -122,16 +122,15 @@ Partial Module Module2_6
                                 If sub_hini > sub_hfin Then
                                     ' Evening side: at 23:00:00 with opening 22:00:00, the opening
                                     ' is earlier than now, so the answer is False. The 23:59:59
-                                    ' bound is strict, so exactly 23:59:59 fails this test and the
-                                    ' next one and falls through to the final comparison.
-                                    If sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
+                                    ' bound includes that second, so 23:59:59 is still covered.
+                                    If sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
                                         pasada_cierre = False
                                         ' Exit Try leaves only this day's block. Control then
                                         ' passes through the other day blocks, which do not match
                                         ' today, and on to the shift-2 checks, so shift 2 can
                                         ' still change the answer.
                                         Exit Try
-                                    ElseIf sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
+                                    ElseIf sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -197,10 +196,10 @@ Partial Module Module2_6
                                 ' between the opening and 23:59:59, or after midnight but before
                                 ' the closing.
                                 If sub_hini > sub_hfin Then
-                                    If sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
+                                    If sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
                                         pasada_cierre = False
                                         Exit Try
-                                    ElseIf sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
+                                    ElseIf sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -245,10 +244,10 @@ Partial Module Module2_6
                                 End If
 
                                 If sub_hini > sub_hfin Then
-                                    If sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
+                                    If sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
                                         pasada_cierre = False
                                         Exit Try
-                                    ElseIf sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
+                                    ElseIf sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -291,10 +290,10 @@ Partial Module Module2_6
                                 ' Same overnight rule for Thursday: with 21:00:00 to 05:00:00, a
                                 ' time of 04:00:00 is before the closing and gives False.
                                 If sub_hini > sub_hfin Then
-                                    If sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
+                                    If sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
                                         pasada_cierre = False
                                         Exit Try
-                                    ElseIf sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
+                                    ElseIf sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -330,10 +329,10 @@ Partial Module Module2_6
                                 End If
 
                                 If sub_hini > sub_hfin Then
-                                    If sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
+                                    If sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
                                         pasada_cierre = False
                                         Exit Try
-                                    ElseIf sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
+                                    ElseIf sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -372,10 +371,10 @@ Partial Module Module2_6
                                 End If
 
                                 If sub_hini > sub_hfin Then
-                                    If sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
+                                    If sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
                                         pasada_cierre = False
                                         Exit Try
-                                    ElseIf sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
+                                    ElseIf sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -415,10 +414,10 @@ Partial Module Module2_6
                                 End If
 
                                 If sub_hini > sub_hfin Then
-                                    If sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
+                                    If sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
                                         pasada_cierre = False
                                         Exit Try
-                                    ElseIf sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
+                                    ElseIf sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -476,13 +475,13 @@ Partial Module Module2_6
                                 ' example opening 20:00:00 and closing 02:00:00 with now at
                                 ' 01:00:00 gives False.
                                 If sub_hini > sub_hfin Then
-                                    If sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
+                                    If sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
                                         ' Unlike shift 1, every outcome in shift 2 ends the
                                         ' function, so a True or False decided here is the final
                                         ' answer.
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
+                                    ElseIf sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -527,10 +526,10 @@ Partial Module Module2_6
                                 End If
 
                                 If sub_hini > sub_hfin Then
-                                    If sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
+                                    If sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
+                                    ElseIf sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -567,10 +566,10 @@ Partial Module Module2_6
                                 End If
 
                                 If sub_hini > sub_hfin Then
-                                    If sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
+                                    If sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
+                                    ElseIf sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -607,10 +606,10 @@ Partial Module Module2_6
                                 End If
 
                                 If sub_hini > sub_hfin Then
-                                    If sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
+                                    If sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
+                                    ElseIf sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -646,10 +645,10 @@ Partial Module Module2_6
                                 End If
 
                                 If sub_hini > sub_hfin Then
-                                    If sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
+                                    If sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
+                                    ElseIf sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -686,10 +685,10 @@ Partial Module Module2_6
                                 End If
 
                                 If sub_hini > sub_hfin Then
-                                    If sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
+                                    If sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
+                                    ElseIf sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -727,10 +726,10 @@ Partial Module Module2_6
                                 End If
 
                                 If sub_hini > sub_hfin Then
-                                    If sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
+                                    If sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hini < sub_hnow Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf sub_hnow < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
+                                    ElseIf sub_hnow <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And sub_hfin > sub_hnow Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If

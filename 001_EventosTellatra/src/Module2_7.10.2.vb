@@ -106,19 +106,18 @@ Partial Module Module2_7
                                 ' guard fires and the final test returns True. At 09:00 the first
                                 ' guard returns False, and at 01:00 the second does.
                                 If hora_m7_fin_ciclo_ap > hora_m7_inicio_ciclo Then
-                                    ' Now is below 23:59:59 at every second except the last of the
-                                    ' day. At 23:59:59 both guards fail, and the result falls to
-                                    ' the final comparison.
+                                    ' Now is at or below 23:59:59 at every second of the day, the
+                                    ' last one included, so both guards apply throughout.
                                     hora_m7_inicio_dia = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
                                     ' Already reopened today, so it is not past closing.
-                                    If hora_m7_inicio < hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
+                                    If hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
                                         pasada_cierre = False
                                         ' Exit Try leaves only this day's block. The later day
                                         ' blocks skip their bodies, so a False here still lets
                                         ' slot 2 decide.
                                         Exit Try
 
-                                    ElseIf hora_m7_inicio < hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
+                                    ElseIf hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Try
 
@@ -179,11 +178,11 @@ Partial Module Module2_7
                                 End If
                                 If hora_m7_fin_ciclo_ap > hora_m7_inicio_ciclo Then
                                     hora_m7_inicio_dia = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_m7_inicio < hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
+                                    If hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Try
 
-                                    ElseIf hora_m7_inicio < hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
+                                    ElseIf hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Try
 
@@ -228,11 +227,11 @@ Partial Module Module2_7
                                 End If
                                 If hora_m7_fin_ciclo_ap > hora_m7_inicio_ciclo Then
                                     hora_m7_inicio_dia = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_m7_inicio < hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
+                                    If hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Try
 
-                                    ElseIf hora_m7_inicio < hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
+                                    ElseIf hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Try
 
@@ -277,11 +276,11 @@ Partial Module Module2_7
                                 End If
                                 If hora_m7_fin_ciclo_ap > hora_m7_inicio_ciclo Then
                                     hora_m7_inicio_dia = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_m7_inicio < hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
+                                    If hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Try
 
-                                    ElseIf hora_m7_inicio < hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
+                                    ElseIf hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Try
 
@@ -326,11 +325,11 @@ Partial Module Module2_7
                                 End If
                                 If hora_m7_fin_ciclo_ap > hora_m7_inicio_ciclo Then
                                     hora_m7_inicio_dia = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_m7_inicio < hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
+                                    If hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Try
 
-                                    ElseIf hora_m7_inicio < hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
+                                    ElseIf hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Try
 
@@ -374,11 +373,11 @@ Partial Module Module2_7
                                 End If
                                 If hora_m7_fin_ciclo_ap > hora_m7_inicio_ciclo Then
                                     hora_m7_inicio_dia = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_m7_inicio < hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
+                                    If hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Try
 
-                                    ElseIf hora_m7_inicio < hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
+                                    ElseIf hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Try
 
@@ -422,11 +421,11 @@ Partial Module Module2_7
                                 End If
                                 If hora_m7_fin_ciclo_ap > hora_m7_inicio_ciclo Then
                                     hora_m7_inicio_dia = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_m7_inicio < hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
+                                    If hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Try
 
-                                    ElseIf hora_m7_inicio < hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
+                                    ElseIf hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Try
 
@@ -481,13 +480,13 @@ Partial Module Module2_7
                                 End If
                                 If hora_m7_fin_ciclo_ap > hora_m7_inicio_ciclo Then
                                     hora_m7_inicio_dia = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_m7_inicio < hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
+                                    If hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
                                         pasada_cierre = False
                                         ' Unlike slot 1, slot 2 returns on every outcome, so its
                                         ' answer is final.
                                         Exit Function
 
-                                    ElseIf hora_m7_inicio < hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
+                                    ElseIf hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Function
 
@@ -536,11 +535,11 @@ Partial Module Module2_7
                                 End If
                                 If hora_m7_fin_ciclo_ap > hora_m7_inicio_ciclo Then
                                     hora_m7_inicio_dia = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_m7_inicio < hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
+                                    If hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Function
 
-                                    ElseIf hora_m7_inicio < hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
+                                    ElseIf hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Function
 
@@ -584,11 +583,11 @@ Partial Module Module2_7
                                 End If
                                 If hora_m7_fin_ciclo_ap > hora_m7_inicio_ciclo Then
                                     hora_m7_inicio_dia = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_m7_inicio < hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
+                                    If hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Function
 
-                                    ElseIf hora_m7_inicio < hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
+                                    ElseIf hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Function
 
@@ -633,11 +632,11 @@ Partial Module Module2_7
                                 End If
                                 If hora_m7_fin_ciclo_ap > hora_m7_inicio_ciclo Then
                                     hora_m7_inicio_dia = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_m7_inicio < hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
+                                    If hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Function
 
-                                    ElseIf hora_m7_inicio < hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
+                                    ElseIf hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Function
 
@@ -682,11 +681,11 @@ Partial Module Module2_7
                                 End If
                                 If hora_m7_fin_ciclo_ap > hora_m7_inicio_ciclo Then
                                     hora_m7_inicio_dia = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_m7_inicio < hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
+                                    If hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Function
 
-                                    ElseIf hora_m7_inicio < hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
+                                    ElseIf hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Function
 
@@ -730,11 +729,11 @@ Partial Module Module2_7
                                 End If
                                 If hora_m7_fin_ciclo_ap > hora_m7_inicio_ciclo Then
                                     hora_m7_inicio_dia = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_m7_inicio < hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
+                                    If hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Function
 
-                                    ElseIf hora_m7_inicio < hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
+                                    ElseIf hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Function
 
@@ -778,11 +777,11 @@ Partial Module Module2_7
                                 End If
                                 If hora_m7_fin_ciclo_ap > hora_m7_inicio_ciclo Then
                                     hora_m7_inicio_dia = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_m7_inicio < hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
+                                    If hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_fin_ciclo_ap < hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Function
 
-                                    ElseIf hora_m7_inicio < hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
+                                    ElseIf hora_m7_inicio <= hora_m7_inicio_dia And hora_m7_inicio_ciclo > hora_m7_inicio Then
                                         pasada_cierre = False
                                         Exit Function
 

@@ -88,15 +88,14 @@ Partial Module Module2_7
                                     ' requires the current time to lie inside the range. When the
                                     ' end is at or before the start, as in a range that runs past
                                     ' midnight, only the start is tested below. The 23:59:59 bound
-                                    ' leaves out just the last second of the day: at that second
-                                    ' both checks are skipped and the final test returns True.
+                                    ' takes in every second of the day, the last one included.
                                     Dim h_l_d1 As Date = CDate(Format(Date.Parse("23:59:59"), "HH:mm:ss"))
 
                                     ' Past the end of the range. With start 08:00, end 20:00 and
                                     ' now 21:30, HoraF < horaAct holds and the result is False.
                                     ' Exit Try carries on through the other day blocks, which do
                                     ' not match, and then into slot 2.
-                                    If horaAct < h_l_d1 And HoraF < horaAct Then 'Alarma tramo activo 1 dia 1  -         nocturno 1 // matinal 2 // nocturno 1
+                                    If horaAct <= h_l_d1 And HoraF < horaAct Then 'Alarma tramo activo 1 dia 1  -         nocturno 1 // matinal 2 // nocturno 1
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -104,7 +103,7 @@ Partial Module Module2_7
                                     ' example at 07:00 stops here with False. A time that passes
                                     ' both checks lies between start and end, both ends included,
                                     ' so the test below returns True.
-                                    If horaAct < h_l_d1 And HoraI > horaAct Then 'Alarma tramo activo 1 dia 1  -         matinal 1 // nocturno 2 // matinal 1
+                                    If horaAct <= h_l_d1 And HoraI > horaAct Then 'Alarma tramo activo 1 dia 1  -         matinal 1 // nocturno 2 // matinal 1
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -171,11 +170,11 @@ Partial Module Module2_7
 
                                     ' Strictly less than: at exactly the end time this test fails,
                                     ' so the end minute still counts as inside the range.
-                                    If horaAct < h_l_d1 And HoraF < horaAct Then
+                                    If horaAct <= h_l_d1 And HoraF < horaAct Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
-                                    If horaAct < h_l_d1 And HoraI > horaAct Then
+                                    If horaAct <= h_l_d1 And HoraI > horaAct Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -228,12 +227,12 @@ Partial Module Module2_7
                                     ' The same bound of one second before midnight as in the other
                                     ' blocks.
                                     Dim h_l_d1 As Date = CDate(Format(Date.Parse("23:59:59"), "HH:mm:ss"))
-                                    If horaAct < h_l_d1 And HoraF < horaAct Then 'nocturno 1 tramo 2 matinal tramo 2 - nocturno 1
+                                    If horaAct <= h_l_d1 And HoraF < horaAct Then 'nocturno 1 tramo 2 matinal tramo 2 - nocturno 1
                                         pasada_cierre = False
                                         Exit Try
 
                                     End If
-                                    If horaAct < h_l_d1 And HoraI > horaAct Then 'nocturno 1 tramo 2 matinal tramo 1 - matinal 1
+                                    If horaAct <= h_l_d1 And HoraI > horaAct Then 'nocturno 1 tramo 2 matinal tramo 1 - matinal 1
                                         pasada_cierre = False
                                         Exit Try
 
@@ -291,11 +290,11 @@ Partial Module Module2_7
                                     ' is stopped by the first test below and a check at 07:00 by
                                     ' the second. Both give False and leave this Try.
                                     Dim h_l_d1 As Date = CDate(Format(Date.Parse("23:59:59"), "HH:mm:ss"))
-                                    If horaAct < h_l_d1 And HoraF < horaAct Then
+                                    If horaAct <= h_l_d1 And HoraF < horaAct Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
-                                    If horaAct < h_l_d1 And HoraI > horaAct Then
+                                    If horaAct <= h_l_d1 And HoraI > horaAct Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -349,11 +348,11 @@ Partial Module Module2_7
                                     ' not.
                                     Dim h_l_d1 As Date = CDate(Format(Date.Parse("23:59:59"), "HH:mm:ss"))
 
-                                    If horaAct < h_l_d1 And HoraF < horaAct Then
+                                    If horaAct <= h_l_d1 And HoraF < horaAct Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
-                                    If horaAct < h_l_d1 And HoraI > horaAct Then
+                                    If horaAct <= h_l_d1 And HoraI > horaAct Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -405,12 +404,12 @@ Partial Module Module2_7
                                     ' fails the second.
                                     Dim h_l_d1 As Date = CDate(Format(Date.Parse("23:59:59"), "HH:mm:ss"))
 
-                                    If horaAct < h_l_d1 And HoraF < horaAct Then
+                                    If horaAct <= h_l_d1 And HoraF < horaAct Then
                                         pasada_cierre = False
                                         Exit Try
 
                                     End If
-                                    If horaAct < h_l_d1 And HoraI > horaAct Then
+                                    If horaAct <= h_l_d1 And HoraI > horaAct Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -460,12 +459,12 @@ Partial Module Module2_7
                                     ' blocks.
                                     Dim h_l_d1 As Date = CDate(Format(Date.Parse("23:59:59"), "HH:mm:ss"))
 
-                                    If horaAct < h_l_d1 And HoraF < horaAct Then
+                                    If horaAct <= h_l_d1 And HoraF < horaAct Then
                                         pasada_cierre = False
                                         Exit Try
 
                                     End If
-                                    If horaAct < h_l_d1 And HoraI > horaAct Then
+                                    If horaAct <= h_l_d1 And HoraI > horaAct Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -535,12 +534,12 @@ Partial Module Module2_7
 
                                     ' Past the end of the slot 2 range: False, and the call ends
                                     ' here.
-                                    If horaAct < h_l_d1 And HoraF < horaAct Then
+                                    If horaAct <= h_l_d1 And HoraF < horaAct Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
                                     ' Before the slot 2 start: False, ending the call.
-                                    If horaAct < h_l_d1 And HoraI > horaAct Then
+                                    If horaAct <= h_l_d1 And HoraI > horaAct Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -587,11 +586,11 @@ Partial Module Module2_7
                                     ' returns False below and one at 20:00 returns True.
                                     Dim h_l_d1 As Date = CDate(Format(Date.Parse("23:59:59"), "HH:mm:ss"))
 
-                                    If horaAct < h_l_d1 And HoraF < horaAct Then
+                                    If horaAct <= h_l_d1 And HoraF < horaAct Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
-                                    If horaAct < h_l_d1 And HoraI > horaAct Then
+                                    If horaAct <= h_l_d1 And HoraI > horaAct Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -637,11 +636,11 @@ Partial Module Module2_7
                                     ' below, so 22:00 gives True and 02:00 gives False.
                                     Dim h_l_d1 As Date = CDate(Format(Date.Parse("23:59:59"), "HH:mm:ss"))
 
-                                    If horaAct < h_l_d1 And HoraF < horaAct Then
+                                    If horaAct <= h_l_d1 And HoraF < horaAct Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
-                                    If horaAct < h_l_d1 And HoraI > horaAct Then
+                                    If horaAct <= h_l_d1 And HoraI > horaAct Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -684,11 +683,11 @@ Partial Module Module2_7
                                     ' True, because the end test below is strictly less than.
                                     Dim h_l_d1 As Date = CDate(Format(Date.Parse("23:59:59"), "HH:mm:ss"))
 
-                                    If horaAct < h_l_d1 And HoraF < horaAct Then
+                                    If horaAct <= h_l_d1 And HoraF < horaAct Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
-                                    If horaAct < h_l_d1 And HoraI > horaAct Then
+                                    If horaAct <= h_l_d1 And HoraI > horaAct Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -732,11 +731,11 @@ Partial Module Module2_7
                                     ' 15:00 reaches the final test.
                                     Dim h_l_d1 As Date = CDate(Format(Date.Parse("23:59:59"), "HH:mm:ss"))
 
-                                    If horaAct < h_l_d1 And HoraF < horaAct Then
+                                    If horaAct <= h_l_d1 And HoraF < horaAct Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
-                                    If horaAct < h_l_d1 And HoraI > horaAct Then
+                                    If horaAct <= h_l_d1 And HoraI > horaAct Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -780,11 +779,11 @@ Partial Module Module2_7
                                     ' With a 10:00 to 13:00 range, 13:01 returns False below.
                                     Dim h_l_d1 As Date = CDate(Format(Date.Parse("23:59:59"), "HH:mm:ss"))
 
-                                    If horaAct < h_l_d1 And HoraF < horaAct Then
+                                    If horaAct <= h_l_d1 And HoraF < horaAct Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
-                                    If horaAct < h_l_d1 And HoraI > horaAct Then
+                                    If horaAct <= h_l_d1 And HoraI > horaAct Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -828,11 +827,11 @@ Partial Module Module2_7
                                     ' while 18:30 returns True.
                                     Dim h_l_d1 As Date = CDate(Format(Date.Parse("23:59:59"), "HH:mm:ss"))
 
-                                    If horaAct < h_l_d1 And HoraF < horaAct Then
+                                    If horaAct <= h_l_d1 And HoraF < horaAct Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
-                                    If horaAct < h_l_d1 And HoraI > horaAct Then
+                                    If horaAct <= h_l_d1 And HoraI > horaAct Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If

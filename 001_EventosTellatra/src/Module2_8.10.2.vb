@@ -84,12 +84,12 @@ Partial Module Module2_8
                                 ' has not come yet. Both give False. At 10:00:00 neither test
                                 ' holds, so the check below returns True.
                                 If hora_inicio > hora_fin Then
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
                                         pasada_cierre = False
                                         ' A False from schedule 1 is not final. Schedule 2 may
                                         ' still report that its close time has passed.
                                         GoTo revisar_activo2
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
                                     End If
@@ -136,10 +136,10 @@ Partial Module Module2_8
                                 End If
 
                                 If hora_inicio > hora_fin Then
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
                                     End If
@@ -176,10 +176,10 @@ Partial Module Module2_8
                                 End If
 
                                 If hora_inicio > hora_fin Then
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
                                     End If
@@ -216,10 +216,10 @@ Partial Module Module2_8
                                 End If
 
                                 If hora_inicio > hora_fin Then
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
                                     End If
@@ -256,10 +256,10 @@ Partial Module Module2_8
                                 End If
 
                                 If hora_inicio > hora_fin Then
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
                                     End If
@@ -296,10 +296,10 @@ Partial Module Module2_8
                                 End If
 
                                 If hora_inicio > hora_fin Then
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
                                     End If
@@ -336,10 +336,10 @@ Partial Module Module2_8
                                 End If
 
                                 If hora_inicio > hora_fin Then
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
                                         pasada_cierre = False
                                         GoTo revisar_activo2
                                     End If
@@ -392,10 +392,10 @@ revisar_activo2:
                                 ' Same overnight rule as schedule 1. Here every outcome leaves the
                                 ' function, because schedule 2 gives the final answer.
                                 If hora_inicio > hora_fin Then
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -436,10 +436,10 @@ revisar_activo2:
                                 End If
 
                                 If hora_inicio > hora_fin Then
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -476,10 +476,10 @@ revisar_activo2:
                                 End If
 
                                 If hora_inicio > hora_fin Then
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -516,10 +516,10 @@ revisar_activo2:
                                 End If
 
                                 If hora_inicio > hora_fin Then
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -556,10 +556,10 @@ revisar_activo2:
                                 End If
 
                                 If hora_inicio > hora_fin Then
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -596,10 +596,10 @@ revisar_activo2:
                                 End If
 
                                 If hora_inicio > hora_fin Then
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -636,10 +636,10 @@ revisar_activo2:
                                 End If
 
                                 If hora_inicio > hora_fin Then
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_inicio < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
+                                    ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If

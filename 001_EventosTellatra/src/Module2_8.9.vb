@@ -100,16 +100,15 @@ Partial Module Module2_8
 
                                     ' A current time past the end gives False, for example 19:00
                                     ' against an 18:00 end. The 23:59:59 guard holds for every
-                                    ' time up to 23:59:58, so at 23:59:59 itself both checks here
-                                    ' are skipped and only the start check below applies.
-                                    If fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
+                                    ' time up to and including 23:59:59.
+                                    If fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
                                         pasada_cierre = False
                                         ' Exit Try leaves only this Monday block. The later day
                                         ' blocks don't match today, so control reaches the second
                                         ' window, which can still return True.
                                         Exit Try
 
-                                    ElseIf fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
+                                    ElseIf fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
                                         ' Before the start of a same-day window, such as 07:30
                                         ' against an 08:00 start, the result is False.
                                         pasada_cierre = False
@@ -181,10 +180,10 @@ Partial Module Module2_8
 
                                     ' Past the end of today's first window: False here, and the
                                     ' second window is tried next.
-                                    If fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
+                                    If fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Try
-                                    ElseIf fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
+                                    ElseIf fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
                                         ' Before the start: False, and the second window still
                                         ' gets its turn.
                                         pasada_cierre = False
@@ -232,11 +231,11 @@ Partial Module Module2_8
 
                                     ' With 09:00 to 17:00, a time of 17:01 ends this block with
                                     ' False and passes control on to window 2.
-                                    If fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
+                                    If fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Try
 
-                                    ElseIf fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
+                                    ElseIf fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -284,11 +283,11 @@ Partial Module Module2_8
                                 End If
                                 If fin_ventana > inicio_ventana Then
 
-                                    If fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
+                                    If fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Try
 
-                                    ElseIf fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
+                                    ElseIf fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -329,11 +328,11 @@ Partial Module Module2_8
                                 End If
                                 If fin_ventana > inicio_ventana Then
 
-                                    If fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
+                                    If fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Try
 
-                                    ElseIf fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
+                                    ElseIf fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -371,11 +370,11 @@ Partial Module Module2_8
                                 ' both checks and returns True below.
                                 If fin_ventana > inicio_ventana Then
 
-                                    If fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
+                                    If fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Try
 
-                                    ElseIf fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
+                                    ElseIf fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -414,11 +413,11 @@ Partial Module Module2_8
                                 End If
                                 If fin_ventana > inicio_ventana Then
 
-                                    If fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
+                                    If fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Try
 
-                                    ElseIf fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
+                                    ElseIf fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -474,13 +473,13 @@ Partial Module Module2_8
                                 ' Same-day test for the second window, with the same inclusive
                                 ' bounds as the first.
                                 If fin_ventana > inicio_ventana Then
-                                    If fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
+                                    If fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
                                         pasada_cierre = False
                                         ' Past the end of window 2: this False is returned
                                         ' straight away, with no further block consulted.
                                         Exit Function
 
-                                    ElseIf fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
+                                    ElseIf fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
                                         ' Before the start of window 2: returned as False
                                         ' immediately.
                                         pasada_cierre = False
@@ -522,12 +521,12 @@ Partial Module Module2_8
                                 End If
 
                                 If fin_ventana > inicio_ventana Then
-                                    If fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
+                                    If fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
                                         ' With mar_ap2 at 17:00, a time of 17:30 returns False
                                         ' here.
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
+                                    ElseIf fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -565,11 +564,11 @@ Partial Module Module2_8
                                     fin_ventana = Format(Date.Parse(rs8a.Fields("mie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 If fin_ventana > inicio_ventana Then
-                                    If fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
+                                    If fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Function
 
-                                    ElseIf fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
+                                    ElseIf fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -605,10 +604,10 @@ Partial Module Module2_8
                                 ' With 13:00 to 17:00, a time of 12:00 returns False at the
                                 ' before-start test and 15:00 returns True.
                                 If fin_ventana > inicio_ventana Then
-                                    If fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
+                                    If fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
+                                    ElseIf fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -643,11 +642,11 @@ Partial Module Module2_8
                                     fin_ventana = Format(Date.Parse(rs8a.Fields("vie_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 If fin_ventana > inicio_ventana Then
-                                    If fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
+                                    If fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Function
 
-                                    ElseIf fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
+                                    ElseIf fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -685,11 +684,11 @@ Partial Module Module2_8
                                 ' As in the first window, an end not after the start skips the end
                                 ' check entirely.
                                 If fin_ventana > inicio_ventana Then
-                                    If fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
+                                    If fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Function
 
-                                    ElseIf fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
+                                    ElseIf fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -726,11 +725,11 @@ Partial Module Module2_8
                                     fin_ventana = Format(Date.Parse(rs8a.Fields("dom_ap2").Value.ToString), "HH:mm:ss")
                                 End If
                                 If fin_ventana > inicio_ventana Then
-                                    If fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
+                                    If fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And fin_ventana < fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Function
 
-                                    ElseIf fecha_sistema < Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
+                                    ElseIf fecha_sistema <= Format(Date.Parse("23:59:59"), "HH:mm:ss") And inicio_ventana > fecha_sistema Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If

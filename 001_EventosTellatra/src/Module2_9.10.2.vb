@@ -86,10 +86,9 @@ Partial Module Module2_9
                                 ' 20:00:00 give True.
                                 If hora_fin > hora_ini Then
 
-                                    ' Now is formatted to whole seconds, so this test fails only
-                                    ' during 23:59:59 itself. In that second both range checks are
-                                    ' skipped and only the hora_ini test below decides.
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
+                                    ' Now is formatted to whole seconds, so this bound holds at
+                                    ' every second, 23:59:59 itself included.
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
                                         pasada_cierre = False
                                         ' Exit Try leaves only this day's block, so a False from
                                         ' shift 1 is not final. The remaining day blocks fail
@@ -98,7 +97,7 @@ Partial Module Module2_9
                                         Exit Try
                                     End If
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -154,12 +153,12 @@ Partial Module Module2_9
 
                                 If hora_fin > hora_ini Then
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -198,12 +197,12 @@ Partial Module Module2_9
 
                                 If hora_fin > hora_ini Then
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -243,12 +242,12 @@ Partial Module Module2_9
 
                                 If hora_fin > hora_ini Then
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -288,12 +287,12 @@ Partial Module Module2_9
 
                                 If hora_fin > hora_ini Then
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -332,12 +331,12 @@ Partial Module Module2_9
 
                                 If hora_fin > hora_ini Then
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -375,12 +374,12 @@ Partial Module Module2_9
 
                                 If hora_fin > hora_ini Then
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -430,7 +429,7 @@ Partial Module Module2_9
 
                                 If hora_fin > hora_ini Then
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
                                         pasada_cierre = False
                                         ' Shift 2 leaves with Exit Function, so its False is final
                                         ' and nothing after this block runs. Shift 1, by contrast,
@@ -438,7 +437,7 @@ Partial Module Module2_9
                                         Exit Function
                                     End If
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -480,12 +479,12 @@ Partial Module Module2_9
 
                                 If hora_fin > hora_ini Then
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -526,12 +525,12 @@ Partial Module Module2_9
 
                                 If hora_fin > hora_ini Then
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -570,12 +569,12 @@ Partial Module Module2_9
 
                                 If hora_fin > hora_ini Then
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -617,12 +616,12 @@ Partial Module Module2_9
 
                                 If hora_fin > hora_ini Then
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -663,12 +662,12 @@ Partial Module Module2_9
 
                                 If hora_fin > hora_ini Then
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
@@ -708,12 +707,12 @@ Partial Module Module2_9
 
                                 If hora_fin > hora_ini Then
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_fin < hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If
 
-                                    If hora_actual < Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
+                                    If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora_ini > hora_actual Then
                                         pasada_cierre = False
                                         Exit Function
                                     End If

@@ -103,14 +103,14 @@ Module Module2_9
                                     ' After opening and before midnight: with 22:00/06:00 and the
                                     ' clock at 23:10, 22:00 < 23:10 holds, so the answer for this
                                     ' schedule is False.
-                                    If hora_99 < time_3 And time_1 < hora_99 Then
+                                    If hora_99 <= time_3 And time_1 < hora_99 Then
                                         pasada_cierre = False
                                         ' Exit Try, not Exit Function. A False here only ends the
                                         ' Monday block; execution passes through the later day
                                         ' blocks, which do not match, and then to schedule 2,
                                         ' which may still return True.
                                         Exit Try
-                                    ElseIf hora_99 < time_3 And time_2 > hora_99 Then
+                                    ElseIf hora_99 <= time_3 And time_2 > hora_99 Then
                                         ' Early hours before closing: with 22:00/06:00 at 03:00,
                                         ' the first test fails because 22:00 is not before 03:00,
                                         ' but 06:00 > 03:00, so the result is False.
@@ -173,12 +173,12 @@ Module Module2_9
                                 ' gives False. At 14:00 the same branch gives True.
                                 If time_1 > time_2 Then
                                     Dim time_3 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_99 < time_3 And time_1 < hora_99 Then
+                                    If hora_99 <= time_3 And time_1 < hora_99 Then
                                         pasada_cierre = False
                                         ' This False ends only the Tuesday block. The Wednesday to
                                         ' Sunday blocks are then skipped by their day tests.
                                         Exit Try
-                                    ElseIf hora_99 < time_3 And time_2 > hora_99 Then
+                                    ElseIf hora_99 <= time_3 And time_2 > hora_99 Then
                                         pasada_cierre = False
                                         Exit Try
                                     ElseIf time_2 > hora_99 Then
@@ -226,10 +226,10 @@ Module Module2_9
                                 ' gives False. At 12:00 neither test matches, so True is returned.
                                 If time_1 > time_2 Then
                                     Dim time_3 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_99 < time_3 And time_1 < hora_99 Then
+                                    If hora_99 <= time_3 And time_1 < hora_99 Then
                                         pasada_cierre = False
                                         Exit Try
-                                    ElseIf hora_99 < time_3 And time_2 > hora_99 Then
+                                    ElseIf hora_99 <= time_3 And time_2 > hora_99 Then
                                         pasada_cierre = False
                                         Exit Try
                                     ElseIf time_2 > hora_99 Then
@@ -277,10 +277,10 @@ Module Module2_9
                                 ' result is True. At 14:59 the same test gives False.
                                 If time_1 > time_2 Then
                                     Dim time_3 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_99 < time_3 And time_1 < hora_99 Then
+                                    If hora_99 <= time_3 And time_1 < hora_99 Then
                                         pasada_cierre = False
                                         Exit Try
-                                    ElseIf hora_99 < time_3 And time_2 > hora_99 Then
+                                    ElseIf hora_99 <= time_3 And time_2 > hora_99 Then
                                         pasada_cierre = False
                                         Exit Try
                                     ElseIf time_2 > hora_99 Then
@@ -327,10 +327,10 @@ Module Module2_9
                                 ' midnight is never later than the clock, so True is returned.
                                 If time_1 > time_2 Then
                                     Dim time_3 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_99 < time_3 And time_1 < hora_99 Then
+                                    If hora_99 <= time_3 And time_1 < hora_99 Then
                                         pasada_cierre = False
                                         Exit Try
-                                    ElseIf hora_99 < time_3 And time_2 > hora_99 Then
+                                    ElseIf hora_99 <= time_3 And time_2 > hora_99 Then
                                         pasada_cierre = False
                                         Exit Try
                                     ElseIf time_2 > hora_99 Then
@@ -374,10 +374,10 @@ Module Module2_9
                                 ' branch here and, in the overnight branch, feeds the first test.
                                 If time_1 > time_2 Then
                                     Dim time_3 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_99 < time_3 And time_1 < hora_99 Then
+                                    If hora_99 <= time_3 And time_1 < hora_99 Then
                                         pasada_cierre = False
                                         Exit Try
-                                    ElseIf hora_99 < time_3 And time_2 > hora_99 Then
+                                    ElseIf hora_99 <= time_3 And time_2 > hora_99 Then
                                         pasada_cierre = False
                                         Exit Try
                                     ElseIf time_2 > hora_99 Then
@@ -420,10 +420,10 @@ Module Module2_9
                                 ' result is False, and at 05:00 it is True.
                                 If time_1 > time_2 Then
                                     Dim time_3 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_99 < time_3 And time_1 < hora_99 Then
+                                    If hora_99 <= time_3 And time_1 < hora_99 Then
                                         pasada_cierre = False
                                         Exit Try
-                                    ElseIf hora_99 < time_3 And time_2 > hora_99 Then
+                                    ElseIf hora_99 <= time_3 And time_2 > hora_99 Then
                                         pasada_cierre = False
                                         Exit Try
                                     ElseIf time_2 > hora_99 Then
@@ -484,12 +484,12 @@ Module Module2_9
                                 ' returns False.
                                 If time_1 > time_2 Then
                                     Dim time_3 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_99 < time_3 And time_1 < hora_99 Then
+                                    If hora_99 <= time_3 And time_1 < hora_99 Then
                                         pasada_cierre = False
                                         ' A False here is final. The function returns straight
                                         ' away instead of continuing to the remaining day blocks.
                                         Exit Function
-                                    ElseIf hora_99 < time_3 And time_2 > hora_99 Then
+                                    ElseIf hora_99 <= time_3 And time_2 > hora_99 Then
                                         pasada_cierre = False
                                         Exit Function
                                     ElseIf time_2 > hora_99 Then
@@ -536,10 +536,10 @@ Module Module2_9
                                 ' False. At 05:30 no test matches and True is returned.
                                 If time_1 > time_2 Then
                                     Dim time_3 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_99 < time_3 And time_1 < hora_99 Then
+                                    If hora_99 <= time_3 And time_1 < hora_99 Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf hora_99 < time_3 And time_2 > hora_99 Then
+                                    ElseIf hora_99 <= time_3 And time_2 > hora_99 Then
                                         pasada_cierre = False
                                         Exit Function
                                     ElseIf time_2 > hora_99 Then
@@ -584,10 +584,10 @@ Module Module2_9
                                 ' the result is True.
                                 If time_1 > time_2 Then
                                     Dim time_3 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_99 < time_3 And time_1 < hora_99 Then
+                                    If hora_99 <= time_3 And time_1 < hora_99 Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf hora_99 < time_3 And time_2 > hora_99 Then
+                                    ElseIf hora_99 <= time_3 And time_2 > hora_99 Then
                                         pasada_cierre = False
                                         Exit Function
                                     ElseIf time_2 > hora_99 Then
@@ -630,10 +630,10 @@ Module Module2_9
                                 ' is False, because 23:30 is later.
                                 If time_1 > time_2 Then
                                     Dim time_3 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_99 < time_3 And time_1 < hora_99 Then
+                                    If hora_99 <= time_3 And time_1 < hora_99 Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf hora_99 < time_3 And time_2 > hora_99 Then
+                                    ElseIf hora_99 <= time_3 And time_2 > hora_99 Then
                                         pasada_cierre = False
                                         Exit Function
                                     ElseIf time_2 > hora_99 Then
@@ -676,10 +676,10 @@ Module Module2_9
                                 ' False, and at 10:00 the result is True.
                                 If time_1 > time_2 Then
                                     Dim time_3 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_99 < time_3 And time_1 < hora_99 Then
+                                    If hora_99 <= time_3 And time_1 < hora_99 Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf hora_99 < time_3 And time_2 > hora_99 Then
+                                    ElseIf hora_99 <= time_3 And time_2 > hora_99 Then
                                         pasada_cierre = False
                                         Exit Function
                                     ElseIf time_2 > hora_99 Then
@@ -722,10 +722,10 @@ Module Module2_9
                                 ' 19:00:01 it is True.
                                 If time_1 > time_2 Then
                                     Dim time_3 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_99 < time_3 And time_1 < hora_99 Then
+                                    If hora_99 <= time_3 And time_1 < hora_99 Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf hora_99 < time_3 And time_2 > hora_99 Then
+                                    ElseIf hora_99 <= time_3 And time_2 > hora_99 Then
                                         pasada_cierre = False
                                         Exit Function
                                     ElseIf time_2 > hora_99 Then
@@ -769,10 +769,10 @@ Module Module2_9
                                 ' returned.
                                 If time_1 > time_2 Then
                                     Dim time_3 As Date = Format(DateTime.Parse("23:59:59"), "HH:mm:ss")
-                                    If hora_99 < time_3 And time_1 < hora_99 Then
+                                    If hora_99 <= time_3 And time_1 < hora_99 Then
                                         pasada_cierre = False
                                         Exit Function
-                                    ElseIf hora_99 < time_3 And time_2 > hora_99 Then
+                                    ElseIf hora_99 <= time_3 And time_2 > hora_99 Then
                                         pasada_cierre = False
                                         Exit Function
                                     ElseIf time_2 > hora_99 Then

@@ -101,10 +101,10 @@ Partial Public Class modulo_eventos
                                 If (sal > ent) Then
                                     Dim franja_o As Date
                                     ' franja_o is the last second of the day. The two tests below
-                                    ' are skipped during that second, leaving only the ent test.
+                                    ' still apply during that second.
                                     franja_o = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If horario_cierre < franja_o And sal < horario_cierre Then
+                                    If horario_cierre <= franja_o And sal < horario_cierre Then
                                         pasada_cierre = False
                                         ' Exit Try only leaves this day's Try block. Execution
                                         ' goes on through the other day blocks, whose inia test
@@ -115,7 +115,7 @@ Partial Public Class modulo_eventos
 
                                     End If
 
-                                    If horario_cierre < franja_o And ent > horario_cierre Then
+                                    If horario_cierre <= franja_o And ent > horario_cierre Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -175,13 +175,13 @@ Partial Public Class modulo_eventos
                                     Dim franja_o As Date
                                     franja_o = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If horario_cierre < franja_o And sal < horario_cierre Then
+                                    If horario_cierre <= franja_o And sal < horario_cierre Then
                                         pasada_cierre = False
                                         Exit Try
 
                                     End If
 
-                                    If horario_cierre < franja_o And ent > horario_cierre Then
+                                    If horario_cierre <= franja_o And ent > horario_cierre Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -227,13 +227,13 @@ Partial Public Class modulo_eventos
                                     Dim franja_o As Date
                                     franja_o = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If horario_cierre < franja_o And sal < horario_cierre Then
+                                    If horario_cierre <= franja_o And sal < horario_cierre Then
                                         pasada_cierre = False
                                         Exit Try
 
                                     End If
 
-                                    If horario_cierre < franja_o And ent > horario_cierre Then
+                                    If horario_cierre <= franja_o And ent > horario_cierre Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -283,13 +283,13 @@ Partial Public Class modulo_eventos
                                     Dim franja_o As Date
                                     franja_o = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If horario_cierre < franja_o And sal < horario_cierre Then
+                                    If horario_cierre <= franja_o And sal < horario_cierre Then
                                         pasada_cierre = False
                                         Exit Try
 
                                     End If
 
-                                    If horario_cierre < franja_o And ent > horario_cierre Then
+                                    If horario_cierre <= franja_o And ent > horario_cierre Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -334,13 +334,13 @@ Partial Public Class modulo_eventos
                                     Dim franja_o As Date
                                     franja_o = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If horario_cierre < franja_o And sal < horario_cierre Then
+                                    If horario_cierre <= franja_o And sal < horario_cierre Then
                                         pasada_cierre = False
                                         Exit Try
 
                                     End If
 
-                                    If horario_cierre < franja_o And ent > horario_cierre Then
+                                    If horario_cierre <= franja_o And ent > horario_cierre Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -386,13 +386,13 @@ Partial Public Class modulo_eventos
                                     Dim franja_o As Date
                                     franja_o = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If horario_cierre < franja_o And sal < horario_cierre Then
+                                    If horario_cierre <= franja_o And sal < horario_cierre Then
                                         pasada_cierre = False
                                         Exit Try
 
                                     End If
 
-                                    If horario_cierre < franja_o And ent > horario_cierre Then
+                                    If horario_cierre <= franja_o And ent > horario_cierre Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -436,13 +436,13 @@ Partial Public Class modulo_eventos
                                     Dim franja_o As Date
                                     franja_o = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If horario_cierre < franja_o And sal < horario_cierre Then
+                                    If horario_cierre <= franja_o And sal < horario_cierre Then
                                         pasada_cierre = False
                                         Exit Try
 
                                     End If
 
-                                    If horario_cierre < franja_o And ent > horario_cierre Then
+                                    If horario_cierre <= franja_o And ent > horario_cierre Then
                                         pasada_cierre = False
                                         Exit Try
                                     End If
@@ -499,7 +499,7 @@ Partial Public Class modulo_eventos
 
                                     ' Unlike schedule 1, a False here ends the method, so each
                                     ' False branch closes the recordset before Exit Function.
-                                    If horario_cierre < franja_o And sal < horario_cierre Then
+                                    If horario_cierre <= franja_o And sal < horario_cierre Then
 
                                         If Not rs1 Is Nothing Then
                                             If rs1.State > 0 Then rs1.Close()
@@ -510,7 +510,7 @@ Partial Public Class modulo_eventos
 
                                     End If
 
-                                    If horario_cierre < franja_o And ent > horario_cierre Then
+                                    If horario_cierre <= franja_o And ent > horario_cierre Then
 
                                         If Not rs1 Is Nothing Then
                                             If rs1.State > 0 Then rs1.Close()
@@ -572,7 +572,7 @@ Partial Public Class modulo_eventos
                                     Dim franja_o As Date
                                     franja_o = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If horario_cierre < franja_o And sal < horario_cierre Then
+                                    If horario_cierre <= franja_o And sal < horario_cierre Then
 
                                         If Not rs1 Is Nothing Then
                                             If rs1.State > 0 Then rs1.Close()
@@ -583,7 +583,7 @@ Partial Public Class modulo_eventos
 
                                     End If
 
-                                    If horario_cierre < franja_o And ent > horario_cierre Then
+                                    If horario_cierre <= franja_o And ent > horario_cierre Then
 
                                         If Not rs1 Is Nothing Then
                                             If rs1.State > 0 Then rs1.Close()
@@ -640,7 +640,7 @@ Partial Public Class modulo_eventos
                                     Dim franja_o As Date
                                     franja_o = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If horario_cierre < franja_o And sal < horario_cierre Then
+                                    If horario_cierre <= franja_o And sal < horario_cierre Then
 
                                         If Not rs1 Is Nothing Then
                                             If rs1.State > 0 Then rs1.Close()
@@ -651,7 +651,7 @@ Partial Public Class modulo_eventos
 
                                     End If
 
-                                    If horario_cierre < franja_o And ent > horario_cierre Then
+                                    If horario_cierre <= franja_o And ent > horario_cierre Then
 
                                         If Not rs1 Is Nothing Then
                                             If rs1.State > 0 Then rs1.Close()
@@ -707,7 +707,7 @@ Partial Public Class modulo_eventos
                                     Dim franja_o As Date
                                     franja_o = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If horario_cierre < franja_o And sal < horario_cierre Then
+                                    If horario_cierre <= franja_o And sal < horario_cierre Then
 
                                         If Not rs1 Is Nothing Then
                                             If rs1.State > 0 Then rs1.Close()
@@ -718,7 +718,7 @@ Partial Public Class modulo_eventos
 
                                     End If
 
-                                    If horario_cierre < franja_o And ent > horario_cierre Then
+                                    If horario_cierre <= franja_o And ent > horario_cierre Then
 
                                         If Not rs1 Is Nothing Then
                                             If rs1.State > 0 Then rs1.Close()
@@ -774,7 +774,7 @@ Partial Public Class modulo_eventos
                                     Dim franja_o As Date
                                     franja_o = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If horario_cierre < franja_o And sal < horario_cierre Then
+                                    If horario_cierre <= franja_o And sal < horario_cierre Then
 
                                         If Not rs1 Is Nothing Then
                                             If rs1.State > 0 Then rs1.Close()
@@ -785,7 +785,7 @@ Partial Public Class modulo_eventos
 
                                     End If
 
-                                    If horario_cierre < franja_o And ent > horario_cierre Then
+                                    If horario_cierre <= franja_o And ent > horario_cierre Then
 
                                         If Not rs1 Is Nothing Then
                                             If rs1.State > 0 Then rs1.Close()
@@ -842,7 +842,7 @@ Partial Public Class modulo_eventos
                                     Dim franja_o As Date
                                     franja_o = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If horario_cierre < franja_o And sal < horario_cierre Then
+                                    If horario_cierre <= franja_o And sal < horario_cierre Then
 
                                         If Not rs1 Is Nothing Then
                                             If rs1.State > 0 Then rs1.Close()
@@ -853,7 +853,7 @@ Partial Public Class modulo_eventos
 
                                     End If
 
-                                    If horario_cierre < franja_o And ent > horario_cierre Then
+                                    If horario_cierre <= franja_o And ent > horario_cierre Then
 
                                         If Not rs1 Is Nothing Then
                                             If rs1.State > 0 Then rs1.Close()
@@ -911,7 +911,7 @@ Partial Public Class modulo_eventos
                                     Dim franja_o As Date
                                     franja_o = Format(Date.Parse("23:59:59"), "HH:mm:ss")
 
-                                    If horario_cierre < franja_o And sal < horario_cierre Then
+                                    If horario_cierre <= franja_o And sal < horario_cierre Then
 
                                         If Not rs1 Is Nothing Then
                                             If rs1.State > 0 Then rs1.Close()
@@ -922,7 +922,7 @@ Partial Public Class modulo_eventos
 
                                     End If
 
-                                    If horario_cierre < franja_o And ent > horario_cierre Then
+                                    If horario_cierre <= franja_o And ent > horario_cierre Then
 
                                         If Not rs1 Is Nothing Then
                                             If rs1.State > 0 Then rs1.Close()
