@@ -51,7 +51,7 @@ Partial Module Module2
                         If idioma = "English" Then
                             Call hist_dat_id_m0(cuenta_bt_gprs_m0, num_part_bt_gprs_m0, codigo_bt_gprs_m0, tipo_bt_gprs_m0, prioridad_bt_gprs_m0, descripcion_bt_gprs_m0 & " - " & rst_tag_gprs_vald_s!nombre.Value.ToString & " - (" & us_zn_bt_gprs_m0 & ")", nom_cuenta_bt_gprs_m0, particion_bt_gprs_m0, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & " Automatic Dispatch System - No Procedure Selected Event", receptor_bt_gprs_m0, linea_bt_gprs_m0,)
                         Else
-                            Call hist_dat_id_m0(cuenta_bt_gprs_m0, num_part_bt_gprs_m0, codigo_bt_gprs_m0, tipo_bt_gprs_m0, prioridad_bt_gprs_m0, descripcion_bt_gprs_m0 & " - " & rst_tag_gprs_vald_s!nombre.Value.ToString & " - (" & us_zn_bt_gprs_m0 & ")", nom_cuenta_bt_gprs_m0, particion_bt_gprs_m0, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m0, linea_bt_gprs_m0, )
+                            Call hist_dat_id_m0(cuenta_bt_gprs_m0, num_part_bt_gprs_m0, codigo_bt_gprs_m0, tipo_bt_gprs_m0, prioridad_bt_gprs_m0, descripcion_bt_gprs_m0 & " - " & rst_tag_gprs_vald_s!nombre.Value.ToString & " - (" & us_zn_bt_gprs_m0 & ")", nom_cuenta_bt_gprs_m0, particion_bt_gprs_m0, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & " Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m0, linea_bt_gprs_m0, )
                         End If
 
                     End If

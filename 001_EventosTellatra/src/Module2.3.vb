@@ -84,7 +84,7 @@ Partial Module Module2
                                            prioridad_bt_gprs_m0, descripcion_bt_gprs_m0 + " - " + tag_rs_gprs.Fields("nombre").Value.ToString + " - (" + us_zn_bt_gprs_m0 + ")", nom_cuenta_bt_gprs_m0,
                                            particion_bt_gprs_m0, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                                            Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
-                                           hora_mon + "Despacho Automático del Sistema - " + "Sin Trámite de Evento Seleccionado",
+                                           hora_mon + " Despacho Automático del Sistema - " + "Sin Trámite de Evento Seleccionado",
                                            receptor_bt_gprs_m0, linea_bt_gprs_m0, Nothing})
                         End If
 

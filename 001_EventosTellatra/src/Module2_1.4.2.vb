@@ -59,7 +59,7 @@ Partial Module Module2_1
                         If idioma = "English" Then
                             hist_dat_id(New String() {cuenta_bt_gprs_m1, num_part_bt_gprs_m1, codigo_bt_gprs_m1, tipo_bt_gprs_m1, prioridad_bt_gprs_m1, descripcion_bt_gprs_m1 & " - " & rs_user("nombre").Value.ToString & " - (" & us_zn_bt_gprs_m1 & ")", nom_cuenta_bt_gprs_m1, particion_bt_gprs_m1, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & " Automatic Dispatch System - No Procedure Selected Event", receptor_bt_gprs_m1, linea_bt_gprs_m1, Nothing})
                         Else
-                            hist_dat_id(New String() {cuenta_bt_gprs_m1, num_part_bt_gprs_m1, codigo_bt_gprs_m1, tipo_bt_gprs_m1, prioridad_bt_gprs_m1, descripcion_bt_gprs_m1 & " - " & rs_user("nombre").Value.ToString & " - (" & us_zn_bt_gprs_m1 & ")", nom_cuenta_bt_gprs_m1, particion_bt_gprs_m1, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m1, linea_bt_gprs_m1, Nothing})
+                            hist_dat_id(New String() {cuenta_bt_gprs_m1, num_part_bt_gprs_m1, codigo_bt_gprs_m1, tipo_bt_gprs_m1, prioridad_bt_gprs_m1, descripcion_bt_gprs_m1 & " - " & rs_user("nombre").Value.ToString & " - (" & us_zn_bt_gprs_m1 & ")", nom_cuenta_bt_gprs_m1, particion_bt_gprs_m1, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & " Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m1, linea_bt_gprs_m1, Nothing})
                         End If
 
                     End If

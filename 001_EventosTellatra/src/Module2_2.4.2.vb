@@ -40,7 +40,7 @@ Partial Module Module2_2
                         Else
                             Call hist_dat_id(New String() _
                                 {cuenta_bt_gprs_m2, num_part_bt_gprs_m2, codigo_bt_gprs_m2, tipo_bt_gprs_m2, prioridad_bt_gprs_m2, descripcion_bt_gprs_m2 & " - " & rs.Fields("nombre").Value.ToString & " - (" & us_zn_bt_gprs_m2 & ")", _
-                                 nom_cuenta_bt_gprs_m2, particion_bt_gprs_m2, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m2, linea_bt_gprs_m2, Nothing}) 'Sistema de Despacho Automatico - No se selecciono ningun Procedimiento de Evento
+                                 nom_cuenta_bt_gprs_m2, particion_bt_gprs_m2, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & " Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m2, linea_bt_gprs_m2, Nothing}) 'Sistema de Despacho Automatico - No se selecciono ningun Procedimiento de Evento
                         End If
                     End If
                     If (rs3 Is Nothing) = False Then

@@ -35,7 +35,7 @@ Partial Module Module2_3
                         If idioma = "English" Then
                             hist_dat_id({cuenta_bt_gprs_m3, num_part_bt_gprs_m3, codigo_bt_gprs_m3, tipo_bt_gprs_m3, prioridad_bt_gprs_m3, descripcion_bt_gprs_m3 & " - " & rec5_bt_gprs_m3("nombre").Value.ToString & " - (" & us_zn_bt_gprs_m3 & ")", nom_cuenta_bt_gprs_m3, particion_bt_gprs_m3, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & " Automatic Dispatch System - No Procedure Selected Event", receptor_bt_gprs_m3, linea_bt_gprs_m3, Nothing})
                         Else
-                            hist_dat_id({cuenta_bt_gprs_m3, num_part_bt_gprs_m3, codigo_bt_gprs_m3, tipo_bt_gprs_m3, prioridad_bt_gprs_m3, descripcion_bt_gprs_m3 & " - " & rec5_bt_gprs_m3("nombre").Value.ToString & " - (" & us_zn_bt_gprs_m3 & ")", nom_cuenta_bt_gprs_m3, particion_bt_gprs_m3, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m3, linea_bt_gprs_m3, Nothing})
+                            hist_dat_id({cuenta_bt_gprs_m3, num_part_bt_gprs_m3, codigo_bt_gprs_m3, tipo_bt_gprs_m3, prioridad_bt_gprs_m3, descripcion_bt_gprs_m3 & " - " & rec5_bt_gprs_m3("nombre").Value.ToString & " - (" & us_zn_bt_gprs_m3 & ")", nom_cuenta_bt_gprs_m3, particion_bt_gprs_m3, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & " Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m3, linea_bt_gprs_m3, Nothing})
                         End If
                     End If
 

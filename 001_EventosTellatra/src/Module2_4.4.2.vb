@@ -39,7 +39,7 @@ Partial Module Module2_4
 
                             hist_dat_id(New String() {cuenta_bt_gprs_m4, num_part_bt_gprs_m4, codigo_bt_gprs_m4, tipo_bt_gprs_m4, prioridad_bt_gprs_m4, descripcion_bt_gprs_m4 & " - " & rss_tags_gprs.Fields("nombre").Value.ToString & " - (" & us_zn_bt_gprs_m4 & ")", nom_cuenta_bt_gprs_m4, particion_bt_gprs_m4, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & " Automatic Dispatch System - No Procedure Selected Event", receptor_bt_gprs_m4, linea_bt_gprs_m4, Nothing})
                         Else
-                            hist_dat_id(New String() {cuenta_bt_gprs_m4, num_part_bt_gprs_m4, codigo_bt_gprs_m4, tipo_bt_gprs_m4, prioridad_bt_gprs_m4, descripcion_bt_gprs_m4 & " - " & rss_tags_gprs.Fields("nombre").Value.ToString & " - (" & us_zn_bt_gprs_m4 & ")", nom_cuenta_bt_gprs_m4, particion_bt_gprs_m4, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m4, linea_bt_gprs_m4, Nothing})
+                            hist_dat_id(New String() {cuenta_bt_gprs_m4, num_part_bt_gprs_m4, codigo_bt_gprs_m4, tipo_bt_gprs_m4, prioridad_bt_gprs_m4, descripcion_bt_gprs_m4 & " - " & rss_tags_gprs.Fields("nombre").Value.ToString & " - (" & us_zn_bt_gprs_m4 & ")", nom_cuenta_bt_gprs_m4, particion_bt_gprs_m4, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & " Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m4, linea_bt_gprs_m4, Nothing})
                         End If
 
                     End If

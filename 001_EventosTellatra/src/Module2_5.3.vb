@@ -48,10 +48,10 @@ Partial Module Module2_5
                         ' straight to history with a note in the configured language.
                         If idioma = "English" Then
                             ' Time and date are formatted as HH:mm:ss and dd/MM/yyyy. The note
-                            ' starts with hora_mon; only the English text has a space after it.
+                            ' starts with hora_mon and a space.
                             hist_dat_id(New String() {cuenta_bt_gprs_m5, num_part_bt_gprs_m5, codigo_bt_gprs_m5, tipo_bt_gprs_m5, prioridad_bt_gprs_m5, descripcion_bt_gprs_m5 + " - " + rs_tag_gprs_baston_gprs_m5.Fields("nombre").Value.ToString + " - (" + us_zn_bt_gprs_m5 + ")", nom_cuenta_bt_gprs_m5, particion_bt_gprs_m5, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon + " Automatic Dispatch System - No Procedure Selected Event", receptor_bt_gprs_m5, linea_bt_gprs_m5, Nothing})
                         Else
-                            hist_dat_id(New String() {cuenta_bt_gprs_m5, num_part_bt_gprs_m5, codigo_bt_gprs_m5, tipo_bt_gprs_m5, prioridad_bt_gprs_m5, descripcion_bt_gprs_m5 + " - " + rs_tag_gprs_baston_gprs_m5.Fields("nombre").Value.ToString + " - (" + us_zn_bt_gprs_m5 + ")", nom_cuenta_bt_gprs_m5, particion_bt_gprs_m5, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon + "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m5, linea_bt_gprs_m5, Nothing})
+                            hist_dat_id(New String() {cuenta_bt_gprs_m5, num_part_bt_gprs_m5, codigo_bt_gprs_m5, tipo_bt_gprs_m5, prioridad_bt_gprs_m5, descripcion_bt_gprs_m5 + " - " + rs_tag_gprs_baston_gprs_m5.Fields("nombre").Value.ToString + " - (" + us_zn_bt_gprs_m5 + ")", nom_cuenta_bt_gprs_m5, particion_bt_gprs_m5, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon + " Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m5, linea_bt_gprs_m5, Nothing})
                         End If
 
 

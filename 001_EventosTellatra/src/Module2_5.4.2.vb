@@ -65,7 +65,7 @@ Partial Module Module2_5
                                         rs_tag_gprs_baston_m5("nombre").Value.ToString & " - (" & us_zn_bt_gprs_m5 & ")", nom_cuenta_bt_gprs_m5, particion_bt_gprs_m5, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & " Automatic Dispatch System - No Procedure Selected Event", receptor_bt_gprs_m5, linea_bt_gprs_m5, Nothing)
                         Else
                             hist_dat_id(cuenta_bt_gprs_m5, num_part_bt_gprs_m5, codigo_bt_gprs_m5, tipo_bt_gprs_m5, prioridad_bt_gprs_m5, descripcion_bt_gprs_m5 & " - " & _
-                                       rs_tag_gprs_baston_m5("nombre").Value.ToString & " - (" & us_zn_bt_gprs_m5 & ")", nom_cuenta_bt_gprs_m5, particion_bt_gprs_m5, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m5, linea_bt_gprs_m5, Nothing)
+                                       rs_tag_gprs_baston_m5("nombre").Value.ToString & " - (" & us_zn_bt_gprs_m5 & ")", nom_cuenta_bt_gprs_m5, particion_bt_gprs_m5, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & " Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m5, linea_bt_gprs_m5, Nothing)
                         End If
                     End If
 

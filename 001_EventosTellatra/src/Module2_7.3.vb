@@ -66,7 +66,7 @@ Partial Module Module2_7
                               descripcion_bt_gprs_m7 & " - " & rec_tag.Fields("nombre").Value.ToString & " - (" & us_zn_bt_gprs_m7 & ")",
                               nom_cuenta_bt_gprs_m7, particion_bt_gprs_m7, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
                               Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"),
-                              hora_mon & "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m7, linea_bt_gprs_m7, Nothing})
+                              hora_mon & " Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m7, linea_bt_gprs_m7, Nothing})
                         End If
                     End If
                     ' Only an open recordset (State > 0) is closed, which avoids an error when

@@ -55,7 +55,7 @@ Partial Module Module2_8
                             ' "dd/MM/yyyy".
                             hist_dat_id_m8(cuenta_bt_gprs_m8, num_part_bt_gprs_m8, codigo_bt_gprs_m8, tipo_bt_gprs_m8, prioridad_bt_gprs_m8, descripcion_bt_gprs_m8 & " - " & (rs_bt_gprs.Fields("nombre").Value).ToString & " - (" & us_zn_bt_gprs_m8 & ")", nom_cuenta_bt_gprs_m8, particion_bt_gprs_m8, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & " Automatic Dispatch System - No Procedure Selected Event", receptor_bt_gprs_m8, linea_bt_gprs_m8, Nothing)
                         Else
-                            hist_dat_id_m8(cuenta_bt_gprs_m8, num_part_bt_gprs_m8, codigo_bt_gprs_m8, tipo_bt_gprs_m8, prioridad_bt_gprs_m8, descripcion_bt_gprs_m8 & " - " & (rs_bt_gprs.Fields("nombre").Value).ToString & " - (" & us_zn_bt_gprs_m8 & ")", nom_cuenta_bt_gprs_m8, particion_bt_gprs_m8, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m8, linea_bt_gprs_m8, Nothing)
+                            hist_dat_id_m8(cuenta_bt_gprs_m8, num_part_bt_gprs_m8, codigo_bt_gprs_m8, tipo_bt_gprs_m8, prioridad_bt_gprs_m8, descripcion_bt_gprs_m8 & " - " & (rs_bt_gprs.Fields("nombre").Value).ToString & " - (" & us_zn_bt_gprs_m8 & ")", nom_cuenta_bt_gprs_m8, particion_bt_gprs_m8, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & " Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m8, linea_bt_gprs_m8, Nothing)
                         End If
 
                     End If

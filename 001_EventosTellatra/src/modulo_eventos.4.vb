@@ -44,7 +44,7 @@ Partial Public Class modulo_eventos
               If idioma = "English" Then
                 hist_dat_id({cuenta_bt_gprs_m2, num_part_bt_gprs_m2, codigo_bt_gprs_m2, tipo_bt_gprs_m2, prioridad_bt_gprs_m2, descripcion_bt_gprs_m2 & " - " & conexion_gps.Fields("nombre").Value.ToString & " - (" & us_zn_bt_gprs_m2 & ")", nom_cuenta_bt_gprs_m2, particion_bt_gprs_m2, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & " Automatic Dispatch System - No Procedure Selected Event", receptor_bt_gprs_m2, linea_bt_gprs_m2, Nothing})
               Else
-                hist_dat_id({cuenta_bt_gprs_m2, num_part_bt_gprs_m2, codigo_bt_gprs_m2, tipo_bt_gprs_m2, prioridad_bt_gprs_m2, descripcion_bt_gprs_m2 & " - " & conexion_gps.Fields("nombre").Value.ToString & " - (" & us_zn_bt_gprs_m2 & ")", nom_cuenta_bt_gprs_m2, particion_bt_gprs_m2, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m2, linea_bt_gprs_m2, Nothing})
+                hist_dat_id({cuenta_bt_gprs_m2, num_part_bt_gprs_m2, codigo_bt_gprs_m2, tipo_bt_gprs_m2, prioridad_bt_gprs_m2, descripcion_bt_gprs_m2 & " - " & conexion_gps.Fields("nombre").Value.ToString & " - (" & us_zn_bt_gprs_m2 & ")", nom_cuenta_bt_gprs_m2, particion_bt_gprs_m2, Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), hora_mon & " Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor_bt_gprs_m2, linea_bt_gprs_m2, Nothing})
               End If
 
             End If
