@@ -142,6 +142,7 @@ Partial Module Module2
                 End If
                 errors_log(exc_1.Message, "Servicio Eventos - Module2.0 -  varios_cierre - autotest - " & cuenta_m0 & " - " & nom_cuenta_m0 & " num_part: " & num_part_m0 & " particion:" & particion_m0)
             End Try
+            Return True
 
 
         Catch exc As Exception

@@ -144,6 +144,7 @@ Partial Module Module2
                 adoRecordset_auto = Nothing
                 errors_log(ex.Message, "Servicio Eventos - Module2.0 -  varios_cierre - autotest - " & cuenta_m0 & " - " & nom_cuenta_m0 & " num_part: " & num_part_m0 & " particion:" & particion_m0)
             End Try
+            Return True
 
         Catch ex As Exception
             ' The outer Catch closes whichever recordsets are still open; each is checked

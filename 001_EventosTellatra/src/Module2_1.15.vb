@@ -144,6 +144,7 @@ Partial Module Module2_1
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.1 -  varios_cierre - autotest - " & cuenta_m1 & " - " & nom_cuenta_m1 & " num_part: " & num_part_m1 & " particion:" & particion_m1)
             End Try
+            Return True
         Catch ex As Exception
             Err.Clear()
             ' This outer handler is reached only when something outside the inner Try blocks

@@ -135,6 +135,7 @@ Partial Module Module2_2
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.2 -  varios_cierre - autotest - " & cuenta_m2 & " - " & nom_cuenta_m2 & " num_part: " & num_part_m2 & " particion:" & particion_m2)
             End Try
+            Return True
         Catch ex As Exception
             ' This only catches errors raised outside the inner blocks; it closes whichever
             ' recordsets are still open.

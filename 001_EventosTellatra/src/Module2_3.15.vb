@@ -141,6 +141,7 @@ Partial Module Module2_3
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.3 -  varios_cierre - autotest - " & cuenta_m3 & " - " & nom_cuenta_m3 & " num_part: " & num_part_m3 & " particion:" & particion_m3)
             End Try
+            Return True
         Catch ex As Exception
             ' Every recordset that is still not Nothing is closed here, checking State first as in
             ' the inner blocks.

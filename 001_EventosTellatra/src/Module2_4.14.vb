@@ -135,6 +135,7 @@ Partial Module Module2_4
                 ' three blocks.
                 errors_log(ex.Message, "Servicio Eventos - Module2.4 -  varios_cierre - autotest - " & cuenta_m4 & " - " & nom_cuenta_m4 & " num_part: " & num_part_m4 & " particion:" & particion_m4)
             End Try
+            Return True
 
         Catch ex As Exception
             ' This catch runs only for errors that escape the inner handlers. Examples are a

@@ -137,6 +137,7 @@ Partial Module Module2_4
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.4 -  varios_cierre - autotest - " & cuenta_m4 & " - " & nom_cuenta_m4 & " num_part: " & num_part_m4 & " particion:" & particion_m4)
             End Try
+            Return True
         Catch ex As Exception
             ' This handler is reached only by exceptions the inner handlers do not catch, such as
             ' one from elim_tmp. It closes whichever recordsets are still open.

@@ -120,6 +120,7 @@ Partial Module Module2_5
                 End If
                 Call errors_log(ex.Message, "Servicio Eventos - Module2.5 -  varios_cierre - autotest - " & cuenta_m5 & " - " & nom_cuenta_m5 & " num_part: " & num_part_m5 & " particion:" & particion_m5)
             End Try
+            Return True
 
         Catch ex As Exception
             Err.Clear()

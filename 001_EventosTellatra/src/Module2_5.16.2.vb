@@ -150,6 +150,7 @@ Partial Module Module2_5
                 End If
                 errors_log(ex5.Message, "Servicio Eventos - Module2.5 -  varios_cierre - autotest - " & cuenta_m5 & " - " & nom_cuenta_m5 & " num_part: " & num_part_m5 & " particion:" & particion_m5)
             End Try
+            Return True
         Catch ex5 As Exception
             ' The outer Catch is reached only when something fails outside the inner blocks. It
             ' closes whichever recordsets are still open before logging.

@@ -134,6 +134,7 @@ Module Module2_6
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.6 -  varios_cierre - autotest" & " - " & cuenta_m6 & " - " & nom_cuenta_m6 & " num_part: " & num_part_m6 & " particion:" & particion_m6)
             End Try
+            Return True
         Catch ex As Exception
             ' Any recordset still open is closed here, whichever step was running.
             Err.Clear()

@@ -145,6 +145,7 @@ Partial Module Module2_6
                 End If
                 errors_log(ex.Message(), "Servicio Eventos - Module2.6 -  varios_cierre - autotest - " & cuenta_m6 & " - " & nom_cuenta_m6 & " num_part: " & num_part_m6 & " particion:" & particion_m6)
             End Try
+            Return True
         Catch ex As Exception
             ' Closes whichever recordsets are still open. Each one may be Nothing or already
             ' closed by its own step.
@@ -175,8 +176,7 @@ Partial Module Module2_6
             End If
             errors_log(ex.Message(), "Servicio Eventos - Module2.6 -  varios_cierre -  " & cuenta_m6 & " - " & nom_cuenta_m6 & " num_part: " & num_part_m6 & " particion:" & particion_m6)
         End Try
-        ' Returns False on every path, including success, so the result does not signal the
-        ' outcome.
+        ' Reached only through the outer Catch, so a failure outside the steps returns False.
         Return False
 
     End Function

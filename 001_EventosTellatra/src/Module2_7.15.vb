@@ -143,6 +143,7 @@ Module Module2_7
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.7 -  varios_cierre - autotest - " & cuenta_m7 & " - " & nom_cuenta_m7 & " num_part: " & num_part_m7 & " particion:" & particion_m7)
             End Try
+            Return True
         Catch ex As Exception
             ' Reached only by exceptions raised outside the inner Try blocks, such as one from
             ' elim_tmp. It releases any recordset still held before logging, so none stays open

@@ -126,6 +126,7 @@ Partial Module Module2_7
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.7 -  varios_cierre - autotest - " & cuenta_m7 & " - " & nom_cuenta_m7 & " num_part: " & num_part_m7 & " particion:" & particion_m7)
             End Try
+            Return True
 
         Catch ex As Exception
             ' Closes any recordset left open before logging.

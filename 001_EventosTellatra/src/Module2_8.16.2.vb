@@ -124,6 +124,7 @@ Partial Module Module2_8
                 End If
                 errors_log(ex.Message, "Servicio Eventos - Module2.8 -  varios_cierre - autotest - " & cuenta_m8 & " - " & nom_cuenta_m8 & " num_part: " & num_part_m8 & " particion:" & particion_m8)
             End Try
+            Return True
         Catch ex As Exception
             ' This only runs for failures outside the inner blocks. Any recordset still open is
             ' closed here.

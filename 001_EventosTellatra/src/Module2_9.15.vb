@@ -196,6 +196,7 @@ Partial Module Module2_9
                 errors_log(ex.Message, "Servicio Eventos - Module2.9 -  varios_cierre - autotest - " & cuenta_m9 & " - " & nom_cuenta_m9 & " num_part: " & num_part_m9 & " particion:" & particion_m9)
 
             End Try
+            Return True
 
         Catch ex As Exception
 

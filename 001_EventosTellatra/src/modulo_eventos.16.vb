@@ -134,6 +134,7 @@ Partial Public Class modulo_eventos
             Finally
                 rs_auto = Nothing
             End Try
+            Return True
 
         Catch ex As Exception
             ' This is reached only by failures outside the inner Try blocks. It closes any
