@@ -149,7 +149,7 @@ Partial Module Module2
                 particion_num_auto_call0 = 1
             End If
 
-            num_part_evt_call0 = "00" & particion_num_auto_call0
+            num_part_evt_call0 = Format(particion_num_auto_call0, "000")
 
             recordset_call_id0.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If recordset_call_id0.EOF = False Then

@@ -176,7 +176,7 @@ Partial Module Module2
             If num_part_evt_call0_int = 0 Then
                 num_part_evt_call0_int = 1
             End If
-            num_part_evt_call0 = "00" & CStr(num_part_evt_call0_int)
+            num_part_evt_call0 = Format(num_part_evt_call0_int, "000")
 
             ADOR_desh_estab_call_m0.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             If ADOR_desh_estab_call_m0.EOF = False Then

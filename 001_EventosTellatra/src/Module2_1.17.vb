@@ -177,13 +177,13 @@ Partial Module Module2_1
             End If
             testr_call1.Close()
 
-            ' Partition 0 is treated as 1 before "00" is prefixed, so "0" becomes "001" and "3"
+            ' Partition 0 is treated as 1 before it is zero-padded to three digits, so "0" becomes "001" and "3"
             ' becomes "003". The reformatted value is what every later query and record uses.
             part_evt_call = CInt(num_part_evt_call0)
             If part_evt_call = 0 Then
                 part_evt_call = 1
             End If
-            num_part_evt_call0 = "00" & part_evt_call
+            num_part_evt_call0 = Format(part_evt_call, "000")
             ' Checked before the partition lookup so that disabled accounts never reach the
             ' pending or history paths below; the account alone decides, whatever the partition.
             deshabilitada_call1.Open(comando_m2_1("select cuenta_mst from deshabilitada where cuenta_mst = ?", cuenta_evt_call0), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)

@@ -134,13 +134,13 @@ Partial Module Module2_1
             rec_m1.Close()
 
             ' CInt throws on non-numeric input, which jumps to the Catch and queues nothing.
-            ' Partition 0 is treated as 1. The prefix is always "00", not padding: "0" becomes
-            ' "001", "3" becomes "003", "12" becomes "0012".
+            ' Partition 0 is treated as 1. It is zero-padded to three digits: "0" becomes
+            ' "001", "3" becomes "003", "12" becomes "012".
             con = CInt(num_part_evt_call0)
             If con = 0 Then
                 con = 1
             End If
-            num_part_evt_call0 = "00" & con
+            num_part_evt_call0 = Format(con, "000")
 
             ' This check comes before the partition lookup, so a disabled account never reaches
             ' the operator queue.

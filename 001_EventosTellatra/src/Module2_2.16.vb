@@ -152,7 +152,7 @@ Partial Module Module2_2
             If int_part_call_m2 = 0 Then
                 int_part_call_m2 = 1
             End If
-            num_part_evt_call0 = "00" & int_part_call_m2
+            num_part_evt_call0 = Format(int_part_call_m2, "000")
             ' Any row in deshabilitada for the account diverts the event, whatever the partition.
             ' The event goes to cuenta_desh, and none of the queue or history paths below run.
             rs_evt_cuenta_call_m2.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & txt_sql_m2_2(cuenta_evt_call0) & "'", dbs, CursorTypeEnum.adOpenDynamic, 1)

@@ -154,7 +154,7 @@ Partial Module Module2_3
             If n_part_evt_call0 = 0 Then
                 n_part_evt_call0 = 1
             End If
-            num_part_evt_call0 = "00" & n_part_evt_call0
+            num_part_evt_call0 = Format(n_part_evt_call0, "000")
 
             rs2_evt_call0.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, _
                                ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)

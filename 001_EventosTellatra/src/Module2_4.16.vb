@@ -23,7 +23,7 @@ Partial Module Module2_4
         Try
             Try
                 ' The account code has single quotes doubled, but the partition is concatenated as
-                ' is, so it must already be the "00"-prefixed string from event_call. Cursor type
+                ' is, so it must already be the three-digit string from event_call. Cursor type
                 ' 2 and lock type 1 are ADO's dynamic cursor and read-only lock.
                 rs_particiones_desh_m4.Open("select * from particiones where cuenta_mst = '" & Replace(CStr(codigo_desh_m4), "'", "''") & "' and num_part = '" & num_part_desh_m4 & "'", dbs, 2, 1)
 
@@ -157,9 +157,9 @@ Partial Module Module2_4
             If num_part_temp = Nothing = True Then
                 num_part_temp = 1
             End If
-            ' The prefix is a fixed "00", not width padding: 1 becomes "001", but 12 becomes
-            ' "0012". Partition rows only match when stored in this same form.
-            num_part_evt_call0 = "00" & num_part_temp
+            ' Zero-padded to three digits: 1 becomes "001" and 12 becomes
+            ' "012", the form Receiber.2.vb passes and particiones stores.
+            num_part_evt_call0 = Format(num_part_temp, "000")
             'Fin módulo de particiones
 
             rs_desh_evt_call0.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, 2, 1)

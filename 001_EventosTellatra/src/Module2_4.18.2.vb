@@ -138,10 +138,10 @@ Partial Module Module2_4
             ' Partition 0 is treated as 1.
             contador_part_recep = CInt(num_part_evt_call0)
             If contador_part_recep = 0 Then contador_part_recep = 1
-            ' The digits are prefixed with "00", not padded to a fixed width. For example, "3"
-            ' becomes "003" and "12" becomes "0012". Because the parameter is ByVal, the caller's
+            ' The digits are zero-padded to three digits. For example, "3"
+            ' becomes "003" and "12" becomes "012". Because the parameter is ByVal, the caller's
             ' value is unchanged.
-            num_part_evt_call0 = "00" & CStr(contador_part_recep)
+            num_part_evt_call0 = Format(contador_part_recep, "000")
 
             ' Any row in deshabilitada for this account sends the event to the disabled-account
             ' path, for every partition.

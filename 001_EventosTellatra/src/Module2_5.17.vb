@@ -155,14 +155,14 @@ Partial Module Module2_5
             End If
             rec_cta_evt_call0.Close()
 
-            ' The partition text is converted to an integer and written back with the prefix "00".
-            ' For example, "2" gives "002", "0" becomes 1 and gives "001", and "12" gives "0012".
+            ' The partition text is converted to an integer and written back zero-padded to three digits.
+            ' For example, "2" gives "002", "0" becomes 1 and gives "001", and "12" gives "012".
             ' Text that is not a number throws here and ends in the catch block.
             num_part_int_0 = num_part_evt_call0
             If num_part_int_0 = 0 Then
                 num_part_int_0 = 1
             End If
-            num_part_evt_call0 = "00" & num_part_int_0
+            num_part_evt_call0 = Format(num_part_int_0, "000")
             ' Any row in deshabilitada for this account sends the call down the disabled path,
             ' whatever the partition.
             rec_dhb_call.Open(comando_sql("select cuenta_mst from deshabilitada where cuenta_mst = ?", cuenta_evt_call0), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
@@ -190,7 +190,7 @@ Partial Module Module2_5
             rec_dhb_call.Close()
 
             ' The lookup uses the padded partition, so it only matches rows stored in that same
-            ' "00"-prefixed form.
+            ' three-digit form.
             rec_ptc_call.Open(comando_sql("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst = ? and num_part = ?", cuenta_evt_call0, num_part_evt_call0), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             If rec_ptc_call.EOF Then
                 rec_desp_auto_call = New RecordsetClass

@@ -169,14 +169,14 @@ Partial Module Module2_5
             cuenta_evt_call.Close()
 
 
-            ' The string converts to an Integer and back with a "00" prefix: "07" becomes "007",
-            ' "0" becomes "001" and "12" becomes "0012". Non-numeric text throws, and the outer
+            ' The string converts to an Integer and back zero-padded to three digits: "07" becomes "007",
+            ' "0" becomes "001" and "12" becomes "012". Non-numeric text throws, and the outer
             ' Catch logs it.
             val_est_evt_call0 = num_part_evt_call0
             If val_est_evt_call0 = 0 Then
                 val_est_evt_call0 = 1
             End If
-            num_part_evt_call0 = "00" & val_est_evt_call0
+            num_part_evt_call0 = Format(val_est_evt_call0, "000")
 
             ' The disabled-account check comes before the partition lookup, so a disabled account
             ' is never queued as a pending event.

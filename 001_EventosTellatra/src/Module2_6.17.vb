@@ -153,12 +153,12 @@ Partial Module Module2_6
             rs_est_cl_call0.Close()
             Dim num_part_int_call0 As Integer
             ' This is an implicit String-to-Integer conversion, and non-numeric input throws into
-            ' the Catch. Trace: "0" becomes 1, then "001"; "3" becomes "003"; "12" becomes "0012".
+            ' the Catch. Trace: "0" becomes 1, then "001"; "3" becomes "003"; "12" becomes "012".
             num_part_int_call0 = num_part_evt_call0
             If num_part_int_call0 = 0 Then
                 num_part_int_call0 = 1
             End If
-            num_part_evt_call0 = "00" + num_part_int_call0.ToString
+            num_part_evt_call0 = Format(num_part_int_call0, "000")
             ' The disabled-account check runs before the partition lookup, so a disabled account
             ' never reaches the pending or history paths below.
             rs_desh_call0.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)

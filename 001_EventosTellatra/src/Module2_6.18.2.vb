@@ -144,10 +144,10 @@ Partial Module Module2_6
                 num_part_call = 1
             End If
 
-            ' Pads by prefixing "00" whatever the length: partition 3 gives "003", but 12 gives
-            ' "0012". This padded string is what gets matched against particiones and passed on to
+            ' Zero-pads to three digits: partition 3 gives "003" and 12 gives
+            ' "012". This padded string is what gets matched against particiones and passed on to
             ' every later call.
-            num_part_evt_call0 = "00" + CStr(num_part_call)
+            num_part_evt_call0 = Format(num_part_call, "000")
             ' The disabled check is per account only, so every partition of a listed account takes
             ' this path.
             rs_desh_call.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" + Replace(cuenta_evt_call0, "'", "''") + "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)

@@ -245,10 +245,10 @@ Partial Module Module2_7
 
             End If
 
-            ' Prefixes "00" to the integer without a fixed width: "3" gives "003" and "0" gives
-            ' "001", but "12" gives "0012". Leading zeros are dropped by the conversion first, so
+            ' Zero-pads the integer to three digits: "3" gives "003", "0" gives
+            ' "001" and "12" gives "012". Leading zeros are dropped by the conversion first, so
             ' "07" also gives "007".
-            num_part_evt_call0 = "00" & num_part_int_evt_call0
+            num_part_evt_call0 = Format(num_part_int_evt_call0, "000")
 
             ' The disabled check is by account only, so every partition of a listed account takes
             ' the cuenta_desh path.

@@ -219,9 +219,9 @@ Partial Module Module2_7
             End If
 
             ' Pads the partition for the particiones lookup and for everything written later. For
-            ' example "5" becomes "005", but "12" becomes "0012", because only the "00" prefix is
-            ' added.
-            num_part_evt_call0 = "00" & part_act_evt_call_m7
+            ' example "5" becomes "005" and "12" becomes "012" (zero-padded to three
+            ' digits).
+            num_part_evt_call0 = Format(part_act_evt_call_m7, "000")
 
             '******************************************************************************************
             ' CONSULTAMOS SI LA CUENTA ESTA DESHABILITADA

@@ -155,9 +155,9 @@ Partial Module Module2_8
             If num_part_int_evt_call = 0 Then
                 num_part_int_evt_call = 1
             End If
-            ' Always prefixes two zeros to the integer. "2" gives "002", but "12" gives "0012",
-            ' which only matches rows stored in that same form.
-            num_part_evt_call0 = "00" & num_part_int_evt_call
+            ' Zero-pads the integer to three digits. "2" gives "002" and "12" gives "012",
+            ' the form particiones stores.
+            num_part_evt_call0 = Format(num_part_int_evt_call, "000")
 
             rs_dis_call.Open(comando_param_m8("select cuenta_mst from deshabilitada where cuenta_mst = ?", cuenta_evt_call0), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             If rs_dis_call.EOF = False Then

@@ -212,9 +212,9 @@ Partial Module Module2_8
 
             End If
 
-            ' Two zeros are prefixed whatever the width, so "3" becomes "003". This is the
+            ' Zero-padded to three digits, so "3" becomes "003" and "12" "012". This is the
             ' num_part value matched in particiones, here and in cuenta_desh.
-            num_part_evt_call0 = "00" & num_part_m8
+            num_part_evt_call0 = Format(num_part_m8, "000")
 
             rs_des_m8.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, 2, 1)
 

@@ -160,10 +160,10 @@ Partial Module Module2_9
             If num_part_i = 0 Then
                 num_part_i = 1
             End If
-            ' Pads by prefixing, not to a fixed width. "3" becomes "003", "0" becomes "001" and
-            ' "12" becomes "0012". This text is what gets matched against particiones.num_part and
+            ' Zero-pads to three digits. "3" becomes "003", "0" becomes "001" and
+            ' "12" becomes "012". This text is what gets matched against particiones.num_part and
             ' passed on.
-            num_part_evt_call0 = "00" & num_part_i
+            num_part_evt_call0 = Format(num_part_i, "000")
             ' Disabled status is checked per account only, whatever the partition.
             rs_call_deshab.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, 2, 1)
             If rs_call_deshab.EOF = False Then

@@ -128,9 +128,9 @@ Partial Module Module2_9
             If num_part_full = 0 Then
                 num_part_full = 1
             End If
-            ' Prefixes "00" without padding to a width: 0 or 1 gives "001", 3 gives "003", 12
-            ' gives "0012". Partition lookups below must match this text.
-            num_part_evt_call0 = "00" & num_part_full
+            ' Zero-pads to three digits: 0 or 1 gives "001", 3 gives "003", 12
+            ' gives "012". Partition lookups below must match this text.
+            num_part_evt_call0 = Format(num_part_full, "000")
 
             ' The disabled check is by account only, so every partition of a listed account takes
             ' this path.

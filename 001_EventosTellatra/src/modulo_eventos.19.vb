@@ -89,9 +89,9 @@ Partial Public Class modulo_eventos
                 num_part_int = 1
             End If
 
-            ' The prefix is always two zeros, not a fixed width. 3 gives "003" and 12 gives
-            ' "0012", and that string is what the particiones lookup must match.
-            num_part_evt_call0 = "00" + CStr(num_part_int)
+            ' The partition is zero-padded to three digits. 3 gives "003" and 12 gives
+            ' "012", and that string is what the particiones lookup must match.
+            num_part_evt_call0 = Format(num_part_int, "000")
 
 
             Try
