@@ -407,7 +407,7 @@ Partial Module Module2
                 cnx = Nothing
             End If
 
-            ' Failures here are not logged, so a lost notification leaves no trace.
+            errors_log(ex.Message, "Servicio Eventos - Module2.0 - registro_notify_m0")
             Err.Clear()
 
         End Try

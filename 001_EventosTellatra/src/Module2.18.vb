@@ -315,8 +315,6 @@ Partial Module Module2
         cnt_hstprd = Nothing
       End If
     Catch ex As Exception
-      ' On any failure the recordset and connection are closed if open, and the error is cleared
-      ' without logging, so the notification insert fails silently.
       If Not rs_bd Is Nothing Then
         If rs_bd.State > 0 Then
           rs_bd.Close()
@@ -329,6 +327,7 @@ Partial Module Module2
         End If
         cnt_hstprd = Nothing
       End If
+      errors_log(ex.Message, "Servicio Eventos - Module2.0 - registro_notify_m0")
       Err.Clear()
     End Try
   End Sub

@@ -279,7 +279,7 @@ Partial Module Module2_1
 
     ''' <summary>
     ''' Appends one row to hst_noty in the noty_tellatra database. If that schema is not listed, it
-    ''' creates the database and the table first. Errors are swallowed without logging after both
+    ''' creates the database and the table first. Errors are logged and cleared after both
     ''' objects are closed.
     ''' </summary>
     Public Sub registro_notify_m1(ByVal mensaje_m1 As Object)
@@ -345,8 +345,7 @@ Partial Module Module2_1
                 dbs_noty = Nothing
             End If
 
-            ' The exception is cleared without any log entry, so a failed notification leaves no
-            ' trace in the service logs.
+            errors_log(ex.Message, "Servicio Eventos - Module2.1 - registro_notify_m1")
             Err.Clear()
         End Try
     End Sub

@@ -260,6 +260,7 @@ Partial Module Module2_1
                 If connect_notify.State > 0 Then connect_notify.Close()
                 connect_notify = Nothing
             End If
+            errors_log(ex.Message, "Servicio Eventos - Module2.1 - registro_notify_m1")
             Err.Clear()
         End Try
     End Sub

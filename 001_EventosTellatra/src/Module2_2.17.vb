@@ -390,8 +390,8 @@ Partial Module Module2_2
 
                 base_noty = Nothing
             End If
-            ' Errors here are dropped without logging. A failed notification write never stops the
-            ' HTTP post that follows in send_url_app_ext_m2.
+            ' The error is logged and cleared, so the web post that follows still goes ahead.
+            errors_log(ex.Message, "Servicio Eventos - Module2.2 - registro_notify_m2")
             Err.Clear()
         End Try
     End Sub

@@ -446,8 +446,7 @@ Partial Module Module2_3
                 db_noty = Nothing
 
             End If
-            ' Failures are cleared without logging, so the caller never learns that the
-            ' notification was not stored.
+            errors_log(ex.Message, "Servicio Eventos - Module2.3 - registro_notify_m3")
             Microsoft.VisualBasic.Err.Clear()
 
         End Try

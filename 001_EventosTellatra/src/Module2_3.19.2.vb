@@ -243,8 +243,8 @@ Partial Module Module2_3
     End Sub
 
     ''' <summary>
-    ''' Each call opens and closes its own connection to noty_tellatra. Every error is swallowed
-    ''' without logging, so notification logging can never break forwarding.
+    ''' Each call opens and closes its own connection to noty_tellatra. Every error is logged
+    ''' and cleared, so notification logging can never break forwarding.
     ''' </summary>
     Public Sub registro_notify_m3(mensaje_m3 As Object)
         Dim cuenta_mst_not_m3 As String = mensaje_m3(0)
@@ -303,6 +303,7 @@ Partial Module Module2_3
                 End If
                 db_notify = Nothing
             End If
+            errors_log(ex.Message, "Servicio Eventos - Module2.3 - registro_notify_m3")
             Err.Clear()
         End Try
     End Sub

@@ -367,8 +367,8 @@ Partial Module Module2_4
                 End If
                 dbmshistnoti_m4 = Nothing
             End If
-            ' Errors here are swallowed without any log entry, so a failed notification leaves no
-            ' trace, and the caller in send_url_app_ext_m4 still goes on to the web post.
+            ' The error is logged and cleared, so the web post that follows still goes ahead.
+            errors_log(ex.Message, "Servicio Eventos - Module2.4 - registro_notify_m4")
             Err.Clear()
         End Try
     End Sub

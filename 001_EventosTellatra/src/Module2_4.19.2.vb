@@ -279,8 +279,7 @@ Partial Module Module2_4
                 End If
                 dbs_noty = Nothing
             End If
-            ' Errors are discarded without being logged, so a failed notification insert leaves no
-            ' trace.
+            errors_log(ex.Message, "Servicio Eventos - Module2.4 - registro_notify_m4")
             Err.Clear()
 
         End Try

@@ -327,8 +327,7 @@ Partial Module Module2_5
                 End If
                 dbs_noty = Nothing
             End If
-            ' Errors here are cleared without any log entry, so a failed notification leaves no
-            ' trace.
+            errors_log(ex.Message, "Servicio Eventos - Module2.5 - registro_notify_m5")
             Err.Clear()
         End Try
     End Sub

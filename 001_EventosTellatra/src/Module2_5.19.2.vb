@@ -324,8 +324,7 @@ Module Module2_5
                 End If
                 dbs_noty02 = Nothing
             End If
-            ' Failures here are swallowed without logging, so a missing notification row leaves no
-            ' trace.
+            errors_log(ex.Message, "Servicio Eventos - Module2.5 - registro_notify_m5")
             Err.Clear()
         End Try
     End Sub

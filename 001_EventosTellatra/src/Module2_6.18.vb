@@ -388,8 +388,7 @@ Partial Module Module2_6
                 End If
                 dbs_notify = Nothing
             End If
-            ' All failures in this method are silenced without any log entry. The only sign of a
-            ' failure is a missing row in hst_noty.
+            errors_log(ex.Message, "Servicio Eventos - Module2.6 - registro_notify_m6")
             Err.Clear()
 
         End Try

@@ -302,6 +302,7 @@ Partial Module Module2_6
                 End If
                 rs2 = Nothing
             End If
+            errors_log(ex.Message, "Servicio Eventos - Module2.6 - registro_notify_m6")
             Err.Clear()
         End Try
 

@@ -313,8 +313,7 @@ Partial Module Module2_7
                 End If
                 dbs_hst_noty_m7 = Nothing
             End If
-            ' Errors are cleared without logging, so a failed notification leaves no trace in
-            ' errors_log.
+            errors_log(ex.Message, "Servicio Eventos - Module2.7 - registro_notify_m7")
             Err.Clear()
         End Try
     End Sub

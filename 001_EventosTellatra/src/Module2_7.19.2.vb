@@ -358,7 +358,7 @@ Partial Module Module2_7
                 conn_insert_m7 = Nothing
             End If
 
-            ' Failures here are not logged, so a missing notification leaves no trace.
+            errors_log(ex.Message, "Servicio Eventos - Module2.7 - registro_notify_m7")
             Err.Clear()
 
         End Try

@@ -399,7 +399,6 @@ Partial Module Module2_8
             End If
 
         Catch ex As Exception
-            ' The same cleanup runs on failure; the error is then discarded without any logging.
             If Not rst_base_aplicacion Is Nothing Then
                 If rst_base_aplicacion.State > 0 Then
                     rst_base_aplicacion.Close()
@@ -413,6 +412,7 @@ Partial Module Module2_8
                 End If
                 dbs_noty = Nothing
             End If
+            errors_log(ex.Message, "Servicio Eventos - Module2.8 - registro_notify_m8")
             Err.Clear()
         End Try
 

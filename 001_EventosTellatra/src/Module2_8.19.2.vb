@@ -328,8 +328,7 @@ Partial Module Module2_8
                 End If
                 dbsNotify = Nothing
             End If
-            ' Errors are cleared without logging, so a notification that was not stored leaves no
-            ' trace.
+            errors_log(exc.Message, "Servicio Eventos - Module2.8 - registro_notify_m8")
             Err.Clear()
         End Try
     End Sub

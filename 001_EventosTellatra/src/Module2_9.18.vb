@@ -398,8 +398,8 @@ Partial Module Module2_9
                 base_dat_noty_m9 = Nothing
             End If
 
-            ' Errors here are cleared without logging, so a failed notification write leaves
-            ' no trace. It also does not stop the web post that follows.
+            ' The error is logged and cleared, so the web post that follows still goes ahead.
+            errors_log(ex.Message, "Servicio Eventos - Module2.9 - registro_notify_m9")
             Err.Clear()
 
         End Try

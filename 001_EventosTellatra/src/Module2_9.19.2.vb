@@ -255,7 +255,8 @@ Module Module2_9
                 db_noty = Nothing
             End If
 
-            ' All errors here are swallowed, so the caller's POST still goes ahead.
+            ' The error is logged and cleared, so the web post that follows still goes ahead.
+            errors_log(ex.Message, "Servicio Eventos - Module2.9 - registro_notify_m9")
             Err.Clear()
         End Try
     End Sub

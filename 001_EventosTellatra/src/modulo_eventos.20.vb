@@ -323,6 +323,7 @@ Partial Public Class modulo_eventos
 
                 db_noty_ = Nothing
             End If
+            errors_log(ex.Message, "Servicio Eventos - modulo_eventos - registro_notify_m2")
             Err.Clear()
         End Try
     End Sub
