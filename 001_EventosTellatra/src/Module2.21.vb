@@ -50,12 +50,12 @@ Partial Module Module2
         Dim receptor_m0 = array_hist_dat_gps_m0(12)
         Dim linea_m0 = array_hist_dat_gps_m0(13)
         Dim id_disp_m0 = array_hist_dat_gps_m0(14)
-        ' Both conversions run outside the Try, so a bad date or time throws to the caller and
-        ' nothing is logged.
-        Dim fecha_d_m0 As String = fecha_format(fecha_m0)
-        Dim hora_d_m0 As String = Format(DateTime.Parse(hora_m0), "HH:mm:ss")
+        Dim fecha_d_m0 As String
+        Dim hora_d_m0 As String
         Dim conn_hist_dat_gps As Connection = New Connection
         Try
+            fecha_d_m0 = fecha_format(fecha_m0)
+            hora_d_m0 = Format(DateTime.Parse(hora_m0), "HH:mm:ss")
             ' This runs with the account as received. The account is converted by val_cuenta_id
             ' only afterwards, for the GPS history row.
             hist_cuenta(fecha_d_m0, hora_d_m0, cuenta_mst_m0, nombre_m0, particion_m0, num_part_m0, codigo_m0, tipo_evento_m0, descripcion_m0)

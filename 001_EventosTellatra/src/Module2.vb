@@ -38,12 +38,14 @@ Partial Module Module2
         Dim receptor = array_hist_dat_gps_m0(12)
         Dim linea = array_hist_dat_gps_m0(13)
         Dim id_disp_mysql = array_hist_dat_gps_m0(14)
-        Dim nm_fecha As String = fecha_format(fecha_d)
-        ' The time of day is parsed with the current culture and rewritten in 24-hour form, to
-        ' match the TIME column hora_d.
-        Dim nm_hora As String = Format(DateTime.Parse(hora_d), "HH:mm:ss")
+        Dim nm_fecha As String
+        Dim nm_hora As String
         Dim dbs As New ADODB.Connection
         Try
+            nm_fecha = fecha_format(fecha_d)
+            ' The time of day is parsed with the current culture and rewritten in 24-hour form, to
+            ' match the TIME column hora_d.
+            nm_hora = Format(DateTime.Parse(hora_d), "HH:mm:ss")
             ' hist_cuenta gets the account as it arrived. Only after this call is cta_event
             ' replaced by the result of val_cuenta_id, and that result is what the insert and the
             ' error logs below use.

@@ -27,13 +27,13 @@ Partial Module Module2_1
         Dim prioridad_ml As Object = array_hist_dat_gps_m1(12)
         Dim latitud_m1 As Object = array_hist_dat_gps_m1(13)
         Dim longitud_m1 As Object = array_hist_dat_gps_m1(14)
-        ' These two conversions run outside the Try, so a malformed date or time throws to the
-        ' caller before anything is written.
-        Dim fecha_d_m1 As String = fecha_format(fecha_mon_m1)
-        Dim hora_d_m1 As String = Format(DateTime.Parse(hora_mon_m1), "HH:mm:ss")
+        Dim fecha_d_m1 As String
+        Dim hora_d_m1 As String
         Dim cn_local_m1 As New ADODB.Connection
 
         Try
+            fecha_d_m1 = fecha_format(fecha_mon_m1)
+            hora_d_m1 = Format(DateTime.Parse(hora_mon_m1), "HH:mm:ss")
 
             ' This runs before val_cuenta_id, so hist_cuenta gets the account value as it arrived,
             ' not the one returned by val_cuenta_id.

@@ -42,10 +42,12 @@ Partial Module Module2_1
         receptor_ = array_hist_dat_gps_m1(12)
         cant_lin = array_hist_dat_gps_m1(13)
         id_disp_ = array_hist_dat_gps_m1(14)
-        Dim fecha_d_mng As String = fecha_format(fecha_d_m1)
-        Dim hora_d_mng As String = Format(DateTime.Parse(hora_d_m1), "HH:mm:ss")
+        Dim fecha_d_mng As String
+        Dim hora_d_mng As String
         Dim dbs_2 As New ADODB.Connection
         Try
+            fecha_d_mng = fecha_format(fecha_d_m1)
+            hora_d_mng = Format(DateTime.Parse(hora_d_m1), "HH:mm:ss")
             hist_cuenta(fecha_d_mng, hora_d_mng, cuenta_mst, nombre, particion, num_part, codigo, tipo_, descrip)
             cuenta_mst = val_cuenta_id(cuenta_mst)
             Dim Tmp_RS As String

@@ -34,11 +34,9 @@ Partial Module Module2_2
         Dim fechadb, horadb, mtn_hist_dat_gps As String
         Dim rs_m2 As ADODB.Recordset
         Dim cnn_h_m2 As New ADODB.Connection
-        ' Both conversions run before the Try, so a badly formed date or time is not caught or
-        ' logged here and goes to the caller. DateTime.Parse uses the current culture.
-        fechadb = fecha_format(fecha_m2)
-        horadb = Format(DateTime.Parse(hora_m2), "HH:mm:ss")
         Try
+            fechadb = fecha_format(fecha_m2)
+            horadb = Format(DateTime.Parse(hora_m2), "HH:mm:ss")
             ' This runs before cuenta_mst_m2 is replaced below, so hist_cuenta gets the account as
             ' it came in, while historia stores the val_cuenta_id result.
             Call hist_cuenta(fechadb, horadb, cuenta_mst_m2, nombre_m2, particion_m2, num_part_m2, codigo_m2, tipo_m2, descripcion_m2)

@@ -38,13 +38,13 @@ Partial Module Module2_3
         Dim linea_gps As Object = array_hist_dat_gps_m3(13)
         Dim id_disp_gps As Object = array_hist_dat_gps_m3(14)
 
-        ' The date and time are parsed outside the Try. A bad date or time from the report
-        ' therefore throws out of this function instead of being logged.
-        Dim registra_datex As String = fecha_format(fecha_gps)
-        Dim registra_timex As String = Format(Date.Parse(hora_gps), "HH:mm:ss")
+        Dim registra_datex As String
+        Dim registra_timex As String
 
         Dim dbs_nom As New ADODB.Connection
         Try
+            registra_datex = fecha_format(fecha_gps)
+            registra_timex = Format(Date.Parse(hora_gps), "HH:mm:ss")
             ' hist_cuenta gets the account as it was received. The value is only replaced by
             ' val_cuenta_id afterwards, so the history row below stores the converted account.
             Call hist_cuenta(registra_datex, registra_timex, cont_vehi, nombre_gps, particion_gps, num_part_gps, codigo_gps, tipo_gps, descripcion_gps)

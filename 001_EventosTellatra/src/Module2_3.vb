@@ -33,15 +33,15 @@ Partial Module Module2_3
         Dim opr_hist_gps As Object = array_hist_dat_gps_m3(13)
         Dim hist_id_master_gps As Object = array_hist_dat_gps_m3(14)
 
-        ' Date and time are converted before the Try, so a malformed date or time throws here and
-        ' the exception goes to the caller, not to errors_log.
-        Dim fecha_hist_dat_gps As String = fecha_format(fecha_d_hist_gps)
-        ' Date.Parse reads with the current culture; the output is always 24-hour HH:mm:ss.
-        Dim hora_hist_dat_gps As String = Format(Date.Parse(hora_d_hist_gps), "HH:mm:ss")
+        Dim fecha_hist_dat_gps As String
+        Dim hora_hist_dat_gps As String
 
         Dim db_hist_dat_gps As New ADODB.Connection
 
         Try
+            fecha_hist_dat_gps = fecha_format(fecha_d_hist_gps)
+            ' Date.Parse reads with the current culture; the output is always 24-hour HH:mm:ss.
+            hora_hist_dat_gps = Format(Date.Parse(hora_d_hist_gps), "HH:mm:ss")
 
             ' hist_cuenta gets the account as it arrived; only after that is the account replaced
             ' by val_cuenta_id's result, which every later step and the insert use.

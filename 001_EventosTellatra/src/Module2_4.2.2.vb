@@ -59,15 +59,14 @@ Partial Module Module2_4
         Dim id_disp As Object = array_hist_dat_gps_m4(14)
 
 
-        ' These two conversions run outside the Try, so a malformed date or time propagates to the
-        ' caller and nothing is written. The time is parsed with the current culture and then
-        ' rewritten as 24-hour HH:mm:ss.
-        Dim fechpr As String = fecha_format(fecha_d)
-        Dim horapr As String = Format(DateTime.Parse(hora_d), "HH:mm:ss")
+        Dim fechpr As String
+        Dim horapr As String
 
         Dim dbc_log_m4 As New ADODB.Connection
 
         Try
+            fechpr = fecha_format(fecha_d)
+            horapr = Format(DateTime.Parse(hora_d), "HH:mm:ss")
 
 
             ' hist_cuenta receives the account exactly as passed in. val_cuenta_id replaces it

@@ -53,16 +53,16 @@ Partial Module Module2_4
         Dim tmlinea As Object = array_hist_dat_gps_m4(13)
         Dim tmid_disp As Object = array_hist_dat_gps_m4(14)
 
-        ' The event's own date and time are normalised here, before any database work. A malformed
-        ' tmfecha or tmhora throws before the Try below, so the exception reaches the caller.
-        Dim tmsdfecha As String = fecha_format(tmfecha)
-        ' DateTime.Parse uses the current culture, and the result is forced to 24-hour time with
-        ' leading zeros, so 9:5:3 becomes 09:05:03.
-        Dim tmshora As String = Format(DateTime.Parse(tmhora), "HH:mm:ss")
+        Dim tmsdfecha As String
+        Dim tmshora As String
 
 
         Dim base_hst As ADODB.Connection = New ADODB.Connection
         Try
+            tmsdfecha = fecha_format(tmfecha)
+            ' DateTime.Parse uses the current culture, and the result is forced to 24-hour time with
+            ' leading zeros, so 9:5:3 becomes 09:05:03.
+            tmshora = Format(DateTime.Parse(tmhora), "HH:mm:ss")
 
             ' hist_cuenta receives the account value as it arrived, before val_cuenta_id replaces
             ' it. The insert and the later log messages use the replaced value.

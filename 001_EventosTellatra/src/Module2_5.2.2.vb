@@ -41,14 +41,14 @@ Partial Module Module2_5
         Dim receptor_m5 As Object = array_hist_dat_gps_m5(13)
         Dim linea_m5 As Object = array_hist_dat_gps_m5(14)
 
-        ' These two conversions run before the Try, so a malformed date or time propagates to the
-        ' caller instead of being logged here.
-        Dim fecha_transc_m5 As String = fecha_format(fecha_d_m5)
-        Dim hora_transc_m5 As String = Format(DateTime.Parse(hora_d_m5), "HH:mm:ss")
+        Dim fecha_transc_m5 As String
+        Dim hora_transc_m5 As String
 
 
         Dim cn As New ADODB.Connection
         Try
+            fecha_transc_m5 = fecha_format(fecha_d_m5)
+            hora_transc_m5 = Format(DateTime.Parse(hora_d_m5), "HH:mm:ss")
             ' hist_cuenta receives the account as passed in; only after it runs is the account
             ' rewritten by val_cuenta_id for the insert below.
             hist_cuenta(fecha_transc_m5, hora_transc_m5, cuenta_mst_m5, particion_m5, tipo_m5, num_part_m5, consola_m5, latitud_m5, longitud_m5)

@@ -42,15 +42,14 @@ Partial Module Module2_5
         Dim linea_m5 = array_hist_dat_gps_m5(13)
         Dim id_disp_m5 = array_hist_dat_gps_m5(14)
 
-        Dim fecha_format_m5 = fecha_format(fecha_d_m5)
-        ' DateTime.Parse reads the time in the current culture and Format rewrites it on a 24-hour
-        ' clock, e.g. "2:05:09 PM" becomes "14:05:09". Like the date conversion above, a failure
-        ' here is not caught in this function.
-        Dim hora_format_m5 = Format(DateTime.Parse(hora_d_m5), "HH:mm:ss")
+        Dim fecha_format_m5 As String
+        Dim hora_format_m5 As String
 
         Dim conem As New ADODB.Connection
 
         Try
+            fecha_format_m5 = fecha_format(fecha_d_m5)
+            hora_format_m5 = Format(DateTime.Parse(hora_d_m5), "HH:mm:ss")
             ' The account log entry gets the account exactly as passed in. The history row written
             ' later uses the value that val_cuenta_id returns, because the variable is replaced on
             ' the next line.

@@ -32,12 +32,14 @@ Partial Module Module2_6
         Dim rcp_m6 = array_hist_dat_gps_m6(12)
         Dim num_linea_m6 = array_hist_dat_gps_m6(13)
         Dim id_disp_m6 = array_hist_dat_gps_m6(14)
-        Dim fecha_format_m6 = fecha_format(fecha_m6)
-        ' Date.Parse follows the current culture. The result is rewritten in 24-hour form, so
-        ' "3:05:09 PM" becomes "15:05:09".
-        Dim hora_format_m6 = Format(Date.Parse(hora_m6), "HH:mm:ss")
+        Dim fecha_format_m6 As String
+        Dim hora_format_m6 As String
         Dim db_base As New Connection
         Try
+            fecha_format_m6 = fecha_format(fecha_m6)
+            ' Date.Parse follows the current culture. The result is rewritten in 24-hour form, so
+            ' "3:05:09 PM" becomes "15:05:09".
+            hora_format_m6 = Format(Date.Parse(hora_m6), "HH:mm:ss")
             ' The account history gets the raw account value. The account is only replaced by
             ' val_cuenta_id afterwards, so the insert and the later log text use the converted
             ' value.

@@ -68,14 +68,14 @@ Partial Module Module2_6
         Dim linea = array_hist_dat_gps_m6(13)
         Dim id_disp = array_hist_dat_gps_m6(14)
 
-        ' Both conversions run before the Try, so a badly formed date or time throws straight to
-        ' the caller and nothing is written.
-        Dim fechas = fecha_format(fecha_d_m6)
-        ' Date.Parse uses the current culture, then the time is rewritten in 24-hour form, so
-        ' "2:05 PM" becomes "14:05:00".
-        Dim hora = Format(Date.Parse(hora_d_m6), "HH:mm:ss")
+        Dim fechas As String
+        Dim hora As String
         Dim base_consulta As New ADODB.Connection
         Try
+            fechas = fecha_format(fecha_d_m6)
+            ' Date.Parse uses the current culture, then the time is rewritten in 24-hour form, so
+            ' "2:05 PM" becomes "14:05:00".
+            hora = Format(Date.Parse(hora_d_m6), "HH:mm:ss")
 
             ' hist_cuenta receives the id exactly as it arrived; only afterwards is id replaced by
             ' the value from val_cuenta_id, and that replaced value is what goes into cuenta_mst.

@@ -34,14 +34,12 @@ Partial Module Module2_7
         Dim linea_m7 As Object = array_hist_dat_gps_m7(13)
         Dim id_disp_m7 As Object = array_hist_dat_gps_m7(14)
         Dim fecha_d_m7 As String
-        ' Runs before the Try, so a date not exactly dd/MM/yyyy throws to the caller. It turns
-        ' dd/MM/yyyy into yyyy-MM-dd.
-        fecha_d_m7 = fecha_format(fecha_m7)
         Dim hora_ms_m7 As String
-        ' Parses with the current culture and stores 24-hour text, so 2:05:09 PM becomes 14:05:09.
-        hora_ms_m7 = Format(DateTime.Parse(hora_m7), "HH:mm:ss")
         Dim dbs_hist As New ADODB.Connection
         Try
+            fecha_d_m7 = fecha_format(fecha_m7)
+            ' Parses with the current culture and stores 24-hour text, so 2:05:09 PM becomes 14:05:09.
+            hora_ms_m7 = Format(DateTime.Parse(hora_m7), "HH:mm:ss")
 
             ' hist_cuenta gets the raw account value. From the next line on, the value in logs and
             ' in the insert is the one returned by val_cuenta_id.

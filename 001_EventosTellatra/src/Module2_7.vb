@@ -23,9 +23,9 @@ Partial Module Module2_7
 
     ''' <summary>
     ''' Writes one GPS alarm event into the historia table of the hst_gps schema. The array must
-    ''' hold at least fifteen positional fields. The unpacking and the date and time conversions
-    ''' below run before the Try, so a short array or an unparsable date or time throws to the
-    ''' caller. Every later failure is logged and swallowed.
+    ''' hold at least fifteen positional fields. The unpacking below runs before the Try, so a
+    ''' short array throws to the caller. Every later failure, an unparsable date or time
+    ''' included, is logged and swallowed.
     ''' </summary>
     Private Function hist_dat_gps(ByVal ParamArray array_hist_dat_gps_m7() As Object) As Boolean
         Dim cuenta_mst_1 = array_hist_dat_gps_m7(0)
@@ -44,18 +44,22 @@ Partial Module Module2_7
         Dim c_r = array_hist_dat_gps_m7(13)
         Dim lat = array_hist_dat_gps_m7(14)
 
-        ' fecha_tmp and hora_tmp fill the fecha_d and hora_d columns, which hold the event's own
-        ' date and time; fecha_mon and hora_mon fill fecha and hora.
-        Dim fecha_tmp = fecha_format(fecha_d)
-        ' DateTime.Parse uses the current culture, so a value such as 3:07 PM becomes 15:07:00
-        ' once it is formatted below as a 24-hour time.
-        Dim time1 As DateTime = DateTime.Parse(hora_d)
-        Dim time2 = time1
+        Dim fecha_tmp As String
+        Dim time1 As DateTime
+        Dim time2 As DateTime
 
-        Dim hora_tmp = Format(time2, "HH:mm:ss")
+        Dim hora_tmp As String
 
         Dim new_connection_bd As New ADODB.Connection
         Try
+            ' fecha_tmp and hora_tmp fill the fecha_d and hora_d columns, which hold the event's own
+            ' date and time; fecha_mon and hora_mon fill fecha and hora.
+            fecha_tmp = fecha_format(fecha_d)
+            ' DateTime.Parse uses the current culture, so a value such as 3:07 PM becomes 15:07:00
+            ' once it is formatted below as a 24-hour time.
+            time1 = DateTime.Parse(hora_d)
+            time2 = time1
+            hora_tmp = Format(time2, "HH:mm:ss")
             ' hist_cuenta receives the account as it arrived. Only after this call is cuenta_mst_1
             ' replaced by val_cuenta_id's result, which the insert and the error logs then use.
             hist_cuenta(fecha_tmp,

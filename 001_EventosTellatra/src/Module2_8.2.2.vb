@@ -29,15 +29,15 @@ Partial Module Module2_8
         Dim latitud_m8 = array_hist_dat_gps_m8.GetValue(13)
         Dim longitud_m8 = array_hist_dat_gps_m8.GetValue(14)
 
-        ' Both conversions run outside the Try, so a malformed date or time reaches the caller
-        ' instead of the error log.
-        Dim fecha_d_m8_f = fecha_format(fecha_d_m8)
-        ' Parses with the current culture and rewrites to 24-hour time, so "7:05 PM" becomes
-        ' "19:05:00".
-        Dim hora_d_m8_f As String = Format(DateTime.Parse(hora_d_m8), "HH:mm:ss")
+        Dim fecha_d_m8_f As String
+        Dim hora_d_m8_f As String
 
         Dim conn_f5 As New ADODB.Connection
         Try
+            fecha_d_m8_f = fecha_format(fecha_d_m8)
+            ' Parses with the current culture and rewrites to 24-hour time, so "7:05 PM" becomes
+            ' "19:05:00".
+            hora_d_m8_f = Format(DateTime.Parse(hora_d_m8), "HH:mm:ss")
             ' This call must come before val_cuenta_id replaces the account, because it receives
             ' the account value exactly as received.
             Call hist_cuenta(fecha_d_m8_f, hora_d_m8_f, cuenta_mst_m8, descrip_m8, tipo_m8, num_part_m8, codigo_m8, comentario_m8, priority_m8)

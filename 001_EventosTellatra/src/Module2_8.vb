@@ -62,15 +62,12 @@ Partial Module Module2_8
         speed_x = array_hist_dat_gps_m8(12)
         head_x = array_hist_dat_gps_m8(13)
         alti_x = array_hist_dat_gps_m8(14)
-        ' Both conversions run outside the Try block, so an unparsable date or time throws to the
-        ' caller before any database work. The time is parsed with the current culture and written
-        ' in 24-hour form, so "3:05:09 PM" becomes "15:05:09".
-        infor_x = fecha_format(fc_x)
-        type_x = Format(Date.Parse(hr_x), "HH:mm:ss")
 
         Dim cn_historia As New ADODB.Connection
 
         Try
+            infor_x = fecha_format(fc_x)
+            type_x = Format(Date.Parse(hr_x), "HH:mm:ss")
 
             ' hist_cuenta receives the account value exactly as it came in. The next line then
             ' replaces it with the result of val_cuenta_id, and every later step, including the

@@ -31,11 +31,13 @@ Partial Module Module2_9
         Dim long_m9 As Object = array_hist_dat_gps_m9(13)
         Dim receptor_m9 As Object = array_hist_dat_gps_m9(14)
 
-        Dim fecha_dat_gps As String = fecha_format(fecha_m9)
-        ' DateTime.Parse uses the current culture, unlike the invariant parse of the date above.
-        Dim hora_dat_gps As String = Format(DateTime.Parse(hora_m9), "HH:mm:ss")
+        Dim fecha_dat_gps As String
+        Dim hora_dat_gps As String
         Dim dbs_ext_m9 As New ADODB.Connection
         Try
+            fecha_dat_gps = fecha_format(fecha_m9)
+            ' DateTime.Parse uses the current culture, unlike the invariant parse of the date above.
+            hora_dat_gps = Format(DateTime.Parse(hora_m9), "HH:mm:ss")
             ' This runs before cuenta_mst_m9 is replaced by the result of val_cuenta_id, so
             ' hist_cuenta gets the account exactly as it came in the array.
             hist_cuenta(fecha_dat_gps, hora_dat_gps, cuenta_mst_m9, codigo_m9, particion_m9, num_part_m9, linea_m9, opr_m9, descrip_m9)

@@ -52,15 +52,11 @@ Partial Module Module2_9
         Dim id_disp_m9 As Object = array_hist_dat_gps_m9(14)
         Dim fecha_disp_m9 As String
         Dim hora_disp_m9 As String
-        ' The date must be exactly dd/MM/yyyy, so a day or month written with one digit fails.
-        ' This call sits outside the Try, so a FormatException here reaches hist_dat_gps's caller.
-        fecha_disp_m9 = fecha_format(fecha_m9h)
-        ' The time is parsed with the current culture and written back in 24-hour form, for
-        ' example "2:05:09 PM" becomes "14:05:09". This also runs outside the Try.
-        hora_disp_m9 = Format(DateTime.Parse(hora_m9), "HH:mm:ss")
         Dim conn As New ADODB.Connection
         Dim rset As ADODB.Recordset, tablename As String
         Try
+            fecha_disp_m9 = fecha_format(fecha_m9h)
+            hora_disp_m9 = Format(DateTime.Parse(hora_m9), "HH:mm:ss")
             ' hist_cuenta gets the account value as it came in. After the next line, the insert
             ' and every log message use the value returned by val_cuenta_id instead.
             hist_cuenta(fecha_disp_m9, hora_disp_m9, cuenta_mst_m9, nombre_m9, particion_m9, num_part_m9, codigo_m9, tipo_m9, descrip_m9)

@@ -35,12 +35,14 @@ Partial Public Class modulo_eventos
         Dim linea_m2 As Object = array_hist_dat_gps_m2(13)
         Dim id_disp_m2 As Object = array_hist_dat_gps_m2(14)
 
-        Dim fecha_hist_dat_gps_m2 As String = fecha_format(fecha_m2)
-        Dim hora_hist_dat_gps_m2 As String = Format(Date.Parse(hora_m2), "HH:mm:ss")
+        Dim fecha_hist_dat_gps_m2 As String
+        Dim hora_hist_dat_gps_m2 As String
 
         Dim dbs_hist_dat_gps_m2 As New Connection
         Dim hist_dat_gps_m2 As Recordset
         Try
+            fecha_hist_dat_gps_m2 = fecha_format(fecha_m2)
+            hora_hist_dat_gps_m2 = Format(Date.Parse(hora_m2), "HH:mm:ss")
             hist_cuenta(fecha_hist_dat_gps_m2, hora_hist_dat_gps_m2, cuenta_mst_m2, nombre_m2, particion_m2, num_part_m2, codigo_m2, tipo_m2, descrip_m2)
             cuenta_mst_m2 = val_cuenta_id(cuenta_mst_m2)
 
