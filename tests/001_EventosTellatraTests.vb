@@ -169,6 +169,19 @@ Public Class EventosTellatraTests
         Assert.Equal("CLIENTE PRUEBA|DETECCION TELEFONICA|8|E999 - (S1)|CALL ID - E999", Fila("select concat_ws('|',nom_cuenta,tipo,prioridad,codigo,descripcion) from temporales where cuenta_mst = '9E01'"))
     End Sub
 
+    ' A partition of two digits is looked up as its three-digit number (012), as particiones holds it.
+    <Fact>
+    Public Sub Deteccion_telefonica_en_particion_de_dos_cifras()
+        Db.Exec("insert into particiones (cuenta_mst,num_part,nom_cuenta,particion,tabla) values ('9E01','012','CLIENTE PRUEBA','ALMACEN','9E0')")
+        Try
+            Trama("5011 189E01E99912000")
+            Assert.True(Llega("select count(*) from temporales where cuenta_mst = '9E01'"))
+            Assert.Equal("012|CLIENTE PRUEBA|ALMACEN", Fila("select concat_ws('|',num_part,nom_cuenta,particion) from temporales where cuenta_mst = '9E01'"))
+        Finally
+            Db.Exec("delete from particiones where cuenta_mst = '9E01' and num_part = '012'")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub Codigo_SIA_por_prefijo_de_la_tabla()
         Trama("S011[#9E01|NBA03]", "15", "PM")
