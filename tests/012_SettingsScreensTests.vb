@@ -21,7 +21,7 @@ Public Class SettingsScreensTests
     ' finalizer, which can no longer lay a form out when the test domain unloads, has none of them left to close.
     Public Sub Dispose() Implements IDisposable.Dispose
         En(Sub()
-               For Each f As Form In {Tellatra.My.MyProject.Forms.frm_tabla, Tellatra.My.MyProject.Forms.frm_desh, Tellatra.My.MyProject.Forms.Frm_img_logo}
+               For Each f As Form In {Tellatra.My.MyProject.Forms.frm_tabla, Tellatra.My.MyProject.Forms.frm_opr, Tellatra.My.MyProject.Forms.Frm_smtp, Tellatra.My.MyProject.Forms.Frm_img_logo, Tellatra.My.MyProject.Forms.frm_desh, Tellatra.My.MyProject.Forms.frm_misc, Tellatra.My.MyProject.Forms.frm_reg, Tellatra.My.MyProject.Forms.Frm_pruebas}
                    f.Dispose()
                Next
            End Sub)
