@@ -185,7 +185,12 @@ Partial Module Module2_3
             eventlog_control.WriteEntry("HIST_DAT - " & ex.Message)
             ' Any failure not caught by an inner handler passes the raw values, converted to typed
             ' arguments, to re_hist_dat_id.
-            re_hist_dat_id(CStr(id), CStr(num_par), CStr(codigo), CStr(particion), CInt(cod_evt), CStr(descripcion), CStr(nombre), CStr(usuario), CDate(tiempo), CDate(tiempo3), CStr(comentario), CStr(tiempo_h), CStr(tiempo_f))
+            Try
+                re_hist_dat_id(CStr(id), CStr(num_par), CStr(codigo), CStr(particion), CInt(cod_evt), CStr(descripcion), CStr(nombre), CStr(usuario), CDate(tiempo), CDate(tiempo3), CStr(comentario), CStr(tiempo_h), CStr(tiempo_f))
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.3 - hist_dat_id - re_hist_dat_id - " & " " & id & " - " & tiempo3 & " - " & tiempo)
+            End Try
         End Try
     End Sub
 End Module
