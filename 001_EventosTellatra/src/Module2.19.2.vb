@@ -251,8 +251,13 @@ Partial Module Module2
                            " particion:" & part & " descrip: " & desc)
             eventlog_control.WriteEntry("HIST_DAT - " & ex.Message)
             ' The retry is queued with the original fields, so the whole write is attempted again.
-            re_hist_dat_id(cuenta_id, num_part, cod, tipo_mensaje_evento, num_evento, desc, tipo_mensaje,
-                                 part, fecha, fecha_ms, coment, receptor, linea)
+            Try
+                re_hist_dat_id(cuenta_id, num_part, cod, tipo_mensaje_evento, num_evento, desc, tipo_mensaje,
+                                     part, fecha, fecha_ms, coment, receptor, linea)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.0 - hist_dat_id_m0 - re_hist_dat_id - " & cuenta_id & " - " & fecha_ms & " - " & fecha)
+            End Try
         End Try
 
     End Sub

@@ -298,7 +298,12 @@ Partial Module Module2
 
             ' The retry receives the raw date and time and the current account value, which is the
             ' val_cuenta_id result whenever the failure came after that call.
-            re_hist_dat_id(cuenta_nombre, num_part, codigo, array, Prioridad, Descripcion, Particion_ev, tipo, Fecha, Hora, Comentario, Receptor, linea)
+            Try
+                re_hist_dat_id(cuenta_nombre, num_part, codigo, array, Prioridad, Descripcion, Particion_ev, tipo, Fecha, Hora, Comentario, Receptor, linea)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.0 - hist_dat_id_m0 - re_hist_dat_id - " & cuenta_nombre & " - " & Hora & " - " & Fecha)
+            End Try
 
             Exit Sub
 

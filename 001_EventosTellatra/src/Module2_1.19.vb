@@ -269,7 +269,12 @@ Partial Module Module2_1
             eventlog_control.WriteEntry("HIST_DAT - " & ex.Message())
             ' If the failure came after the account id was replaced, the retry receives the value
             ' returned by val_cuenta_id rather than the original one.
-            re_hist_dat_id(id_cuenta, num_part, cod, des, id, pa, nom, prioridad, fecha_d, hora_d, coment, cuenta_mst, id_hst)
+            Try
+                re_hist_dat_id(id_cuenta, num_part, cod, des, id, pa, nom, prioridad, fecha_d, hora_d, coment, cuenta_mst, id_hst)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.1 - hist_dat_id - re_hist_dat_id - " & id_cuenta & " - " & hora_d & " - " & fecha_d)
+            End Try
         End Try
     End Sub
 

@@ -256,8 +256,13 @@ Partial Module Module2_1
             eventlog_control.WriteEntry("HIST_DAT - " & ex.Message)
 
             ' cuenta_ may already hold the value from val_cuenta_id here. CInt and CDate can throw
-            ' for input that cannot be converted, and that exception is not caught in this Sub.
-            re_hist_dat_id(cuenta_, num_part_, codigo_, id_, CInt(particion_num_), descip_, par_, tipo_, CDate(hora_d_), CDate(fecha_d_), comentario_, receptor_, linea_)
+            ' for input that cannot be converted; that failure is logged here.
+            Try
+                re_hist_dat_id(cuenta_, num_part_, codigo_, id_, CInt(particion_num_), descip_, par_, tipo_, CDate(hora_d_), CDate(fecha_d_), comentario_, receptor_, linea_)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.1 - hist_dat_id - re_hist_dat_id - " & cuenta_ & " - " & fecha_d_ & " - " & hora_d_)
+            End Try
 
         End Try
     End Sub

@@ -258,7 +258,12 @@ Partial Module Module2_2
             eventlog_control.WriteEntry("HIST_DAT - " & ex.Message)
             ' Queues the event for another attempt with the same fields as separate arguments,
             ' without num_rec's position in the array, but in the array's order.
-            re_hist_dat_id(id, num_part, codigo, particion, num_rec, descrip, nombre, tipo, fecha_orig, fecha_reg, Opr, linea, comentario)
+            Try
+                re_hist_dat_id(id, num_part, codigo, particion, num_rec, descrip, nombre, tipo, fecha_orig, fecha_reg, Opr, linea, comentario)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.2 - hist_dat_id - re_hist_dat_id - " & id & " - " & fecha_reg & " - " & fecha_orig)
+            End Try
         End Try
     End Sub
 

@@ -219,7 +219,12 @@ Partial Module Module2_2
             eventlog_control.WriteEntry("HIST_DAT - " & ex.Message)
             ' The retry takes the thirteen values as separate arguments, in the same order as
             ' array_id.
-            Call re_hist_dat_id(ID, num_part, codigo, tipo, prioridad, descrip, nombre, particion, hora, fecha, comentario, receptor, linea)
+            Try
+                Call re_hist_dat_id(ID, num_part, codigo, tipo, prioridad, descrip, nombre, particion, hora, fecha, comentario, receptor, linea)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.2 - hist_dat_id - re_hist_dat_id - " & ID & " - " & fecha & " - " & hora)
+            End Try
         End Try
     End Sub
 

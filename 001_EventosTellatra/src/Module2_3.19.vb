@@ -236,7 +236,12 @@ Partial Module Module2_3
             End If
             errors_log(ex.Message, "Servicio Eventos - Module2.3 - hist_dat_id -  " & cuenta_mst & " - " & nombre & " num_part: " & num_part & " codigo: " & codigo & " particion:" & prioridad & " descrip: " & descrip)
             eventlog_control.WriteEntry("HIST_DAT - " & ex.Message)
-            re_hist_dat_id(cuenta_mst, num_part, codigo, particion, tipo, descrip, nombre, prioridad, hora_d, fecha_d, receptor, linea, comentario)
+            Try
+                re_hist_dat_id(cuenta_mst, num_part, codigo, particion, tipo, descrip, nombre, prioridad, hora_d, fecha_d, receptor, linea, comentario)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.3 - hist_dat_id - re_hist_dat_id - " & cuenta_mst & " - " & fecha_d & " - " & hora_d)
+            End Try
         End Try
     End Sub
 End Module

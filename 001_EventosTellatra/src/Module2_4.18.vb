@@ -248,8 +248,13 @@ Partial Module Module2_4
             eventlog_control.WriteEntry("HIST_DAT - " & ex.Message)
             ' If the failure came after val_cuenta_id, the normalised account is passed on; every
             ' other value is the raw event data. CInt and CDate throw if the zone, time or date
-            ' cannot be converted, and that exception leaves this handler and goes to the caller.
-            re_hist_dat_id(cuenta_id, tmp_num_particion, tmp_codigo_stand, tmp_codigo, CInt(tmp_num_zon), tmp_descrip, tmp_nombre_alarm, tmp_particion_alarm, CDate(tmp_hora_d), CDate(tmp_fecha_d), tmp_opr, tmp_comentario, tmp_receptor)
+            ' cannot be converted; that failure is logged here and not passed to the caller.
+            Try
+                re_hist_dat_id(cuenta_id, tmp_num_particion, tmp_codigo_stand, tmp_codigo, CInt(tmp_num_zon), tmp_descrip, tmp_nombre_alarm, tmp_particion_alarm, CDate(tmp_hora_d), CDate(tmp_fecha_d), tmp_opr, tmp_comentario, tmp_receptor)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.4 - hist_dat_id - re_hist_dat_id - " & cuenta_id & " - " & tmp_fecha_d & " - " & tmp_hora_d)
+            End Try
         End Try
     End Sub
 End Module

@@ -323,7 +323,12 @@ Partial Module Module2_4
 
             ' Only errors outside the inner Try blocks get here. cuenta may already hold the
             ' val_cuenta_id result.
-            re_hist_dat_id(cuenta, num_part, codigo, particion, id_evento, descrip, TipoEvento, fecha_str_sql, fecha_d, hora_d, fecha_d2, clacificar, fecha_organizacion)
+            Try
+                re_hist_dat_id(cuenta, num_part, codigo, particion, id_evento, descrip, TipoEvento, fecha_str_sql, fecha_d, hora_d, fecha_d2, clacificar, fecha_organizacion)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.4 - hist_dat_id - re_hist_dat_id - " & cuenta & " - " & hora_d & " - " & fecha_d)
+            End Try
 
 
         End Try

@@ -230,7 +230,12 @@ Partial Module Module2_5
 
             ' The retry receives the same fields. If the failure came after val_cuenta_id,
             ' cuenta_mst is already that function's result rather than the original array value.
-            re_hist_dat_id(cuenta_mst, num_part, codigo, particion, linea, descripcion, nombre, prioridad, hora_d, fecha_d, opr, receptor, tipo)
+            Try
+                re_hist_dat_id(cuenta_mst, num_part, codigo, particion, linea, descripcion, nombre, prioridad, hora_d, fecha_d, opr, receptor, tipo)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.5 - hist_dat_id - re_hist_dat_id - " & cuenta_mst & " - " & fecha_d & " - " & hora_d)
+            End Try
         End Try
     End Sub
 End Module

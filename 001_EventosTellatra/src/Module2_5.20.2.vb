@@ -193,7 +193,12 @@ Partial Module Module2_5
             End If
             errors_log(ex.Message, "Servicio Eventos - Module2.5 - hist_dat_id -  " & cte_clave & " - " & nombre & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
             eventlog_control.WriteEntry("HIST_DAT - " & ex.Message)
-            re_hist_dat_id(cte_clave, num_part, codigo, tipo, prioridad, descrip, nombre, particion, hora, fecha_d, comentario, receptor, linea)
+            Try
+                re_hist_dat_id(cte_clave, num_part, codigo, tipo, prioridad, descrip, nombre, particion, hora, fecha_d, comentario, receptor, linea)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.5 - hist_dat_id - re_hist_dat_id - " & cte_clave & " - " & fecha_d & " - " & hora)
+            End Try
         End Try
     End Sub
 

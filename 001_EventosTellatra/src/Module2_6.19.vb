@@ -261,7 +261,12 @@ Partial Module Module2_6
 
             ' The event is requeued with the same 13 fields in array order; if the failure came
             ' after val_cuenta_id, id is already the replaced value.
-            re_hist_dat_id(id, num_part, codigo, particion, prioridad, descrip, tipo, nombre, fecha, fecha_d, comentario, opr, receptor)
+            Try
+                re_hist_dat_id(id, num_part, codigo, particion, prioridad, descrip, tipo, nombre, fecha, fecha_d, comentario, opr, receptor)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.6 - hist_dat_id - re_hist_dat_id - " & id & " - " & fecha_d & " - " & fecha)
+            End Try
 
         End Try
     End Sub

@@ -256,7 +256,12 @@ Partial Module Module2_6
             errors_log(ex.Message, "Servicio Eventos - Module2.6 - hist_dat_id -  " & cuenta_mst & " - " & nombre & " num_part: " & num_part & " codigo: " & codigo & " particion:" & cod_cliente & " descrip: " & descripcion)
             eventlog_control.WriteEntry("HIST_DAT - " & ex.Message)
             ' cuenta_mst may already hold the val_cuenta_id result when this runs.
-            re_hist_dat_id(cuenta_mst, num_part, codigo, particion, tipo, descripcion, nombre, cod_cliente, cod_evento, fecha_hora, fecha_hora_d, comentario, prioridad)
+            Try
+                re_hist_dat_id(cuenta_mst, num_part, codigo, particion, tipo, descripcion, nombre, cod_cliente, cod_evento, fecha_hora, fecha_hora_d, comentario, prioridad)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.6 - hist_dat_id - re_hist_dat_id - " & cuenta_mst & " - " & fecha_hora & " - " & cod_evento)
+            End Try
         End Try
     End Sub
 #End Region

@@ -304,7 +304,12 @@ Partial Module Module2_7
 
             ' The retry receives the same fields. If the failure came after val_cuenta_id,
             ' cuenta_mst already holds its converted value rather than the one received.
-            re_hist_dat_id(cuenta_mst, num_part, codigo, tipo, recepto, descripcion, nombre, particion, hora_dat, fecha_dat, comentario, fecha_org, hora_org)
+            Try
+                re_hist_dat_id(cuenta_mst, num_part, codigo, tipo, recepto, descripcion, nombre, particion, hora_dat, fecha_dat, comentario, fecha_org, hora_org)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.7 - hist_dat_id - re_hist_dat_id - " & cuenta_mst & " - " & fecha_dat & " - " & hora_dat)
+            End Try
         End Try
 
     End Sub

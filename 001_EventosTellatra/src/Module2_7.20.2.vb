@@ -221,7 +221,12 @@ Partial Module Module2_7
             ' Only errors outside the inner Try blocks reach this retry. Failures in table
             ' creation, cost-centre lookup or the insert are logged there and not retried.
             ' cuenta_hst may already hold the val_cuenta_id result here.
-            re_hist_dat_id(cuenta_hst, num_part_hst, codigo_hst, tipo_hst, particion_hst, descripcion_hst, cuenta_mst_hst, prioridad_hst, fecha_hst, fecha_d_hst, opr_hst, receptor_hst, linea_hst)
+            Try
+                re_hist_dat_id(cuenta_hst, num_part_hst, codigo_hst, tipo_hst, particion_hst, descripcion_hst, cuenta_mst_hst, prioridad_hst, fecha_hst, fecha_d_hst, opr_hst, receptor_hst, linea_hst)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.7 - hist_dat_id - re_hist_dat_id - " & cuenta_hst & " - " & fecha_d_hst & " - " & fecha_hst)
+            End Try
         End Try
     End Sub
 

@@ -250,7 +250,12 @@ Partial Module Module2_8
             eventlog_control.WriteEntry("HIST_DAT - " & ex.Message)
             ' Gets the raw fecha and hora, not the formatted copies. cuenta is the value from
             ' val_cuenta_id if the failure came after it was replaced.
-            re_hist_dat_id(cuenta, num_part, codigo, tipo, prioridad, descripcion, nombre, particion, hora, fecha, comentario, receptor, linea)
+            Try
+                re_hist_dat_id(cuenta, num_part, codigo, tipo, prioridad, descripcion, nombre, particion, hora, fecha, comentario, receptor, linea)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.8 - hist_dat_id_m8 - re_hist_dat_id - " & cuenta & " - " & fecha & " - " & hora)
+            End Try
         End Try
     End Sub
 

@@ -199,7 +199,12 @@ Partial Module Module2_8
             errors_log(ex.Message, "Servicio Eventos - Module2.8 - hist_dat_id_m8 -  " & cuenta & " - " & Nombre & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & Descripcion)
             eventlog_control.WriteEntry("HIST_DAT - " & ex.Message)
             'Reponemos el evento
-            re_hist_dat_id(cuenta, num_part, codigo, Tipo, prioridad, Descripcion, Nombre, particion, hora, fecha, opr, receptor, linea)
+            Try
+                re_hist_dat_id(cuenta, num_part, codigo, Tipo, prioridad, Descripcion, Nombre, particion, hora, fecha, opr, receptor, linea)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.8 - hist_dat_id_m8 - re_hist_dat_id - " & cuenta & " - " & fecha & " - " & hora)
+            End Try
         End Try
     End Sub
 

@@ -238,7 +238,12 @@ Partial Module Module2_9
 
             errors_log(ex.Message, "Servicio Eventos - Module2.9 - hist_dat_id -  " & cuenta & " - " & point & " num_part: " & num_part & " codigo: " & codigo & " particion:" & zonas & " descrip: " & descrip)
             eventlog_control.WriteEntry("HIST_DAT - " & ex.Message)
-            re_hist_dat_id(cuenta, num_part, codigo, particion, tipo, descrip, point, zonas, fecha, hora, operador, centro_costos, classificar)
+            Try
+                re_hist_dat_id(cuenta, num_part, codigo, particion, tipo, descrip, point, zonas, fecha, hora, operador, centro_costos, classificar)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.9 - hist_dat_id - re_hist_dat_id - " & cuenta & " - " & hora & " - " & fecha)
+            End Try
 
         End Try
 

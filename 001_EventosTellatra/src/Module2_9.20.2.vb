@@ -258,7 +258,12 @@ Partial Module Module2_9
             eventlog_control.WriteEntry("HIST_DAT - " + ex.Message)
             ' The retry receives the raw fecha and hora, not the formatted strings. If the failure
             ' came after the val_cuenta_id call, used_account is already converted.
-            re_hist_dat_id(used_account, num_part, codigo, tipo, prioridad, descripcion, nombre, particion, hora, fecha, comentario, receptor, linea)
+            Try
+                re_hist_dat_id(used_account, num_part, codigo, tipo, prioridad, descripcion, nombre, particion, hora, fecha, comentario, receptor, linea)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.9 - hist_dat_id - re_hist_dat_id - " & used_account & " - " & fecha & " - " & hora)
+            End Try
         End Try
     End Sub
 End Module

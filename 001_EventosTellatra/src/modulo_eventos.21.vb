@@ -198,7 +198,12 @@ Partial Public Class modulo_eventos
             End If
             errors_log(ex.Message, "Servicio Eventos - Module2.2 - hist_dat_id -  " & cuenta & " - " & nombre & " num_part: " & num_part & " codigo: " & codigo & " particion:" & comentario & " descrip: " & descriopcion)
             eventlog_control.WriteEntry("HIST_DAT - " & ex.Message)
-            re_hist_dat_id(cuenta, num_part, codigo, particion, tipo, descriopcion, nombre, comentario, hora_str, fecha_date, priopridad, receptor, linea)
+            Try
+                re_hist_dat_id(cuenta, num_part, codigo, particion, tipo, descriopcion, nombre, comentario, hora_str, fecha_date, priopridad, receptor, linea)
+            Catch ex_re As Exception
+                Err.Clear()
+                errors_log(ex_re.Message, "Servicio Eventos - Module2.2 - hist_dat_id - re_hist_dat_id - " & cuenta & " - " & fecha_date & " - " & hora_str)
+            End Try
         End Try
     End Sub
 
