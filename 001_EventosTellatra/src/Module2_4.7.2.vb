@@ -40,8 +40,9 @@ Module Module2_4
                 If carga_db(baseapp, "db_app") = True Then
                     ' The date and time are stored three ways: fecha_reporte as yyyy-MM-dd,
                     ' hora_reporte as HH:mm:ss, and fecha_creacion as day-first "dd-MM-yyyy
-                    ' HH:mm:ss". Each Format call reads Now on its own.
-                    ejecuta_sql_param(baseapp, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m4, descripcion_CDB_m4, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), cuenta_CDB_m4, Format(Now.ToUniversalTime.ToLocalTime, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m4, num_part_CDB_m4, particion_CDB_m4, tipo_CDB_m4)
+                    ' HH:mm:ss". All three Format calls use one read of Now.
+                    Dim ahora_CDB_m4 As Date = Now.ToUniversalTime.ToLocalTime
+                    ejecuta_sql_param(baseapp, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m4, descripcion_CDB_m4, Format(ahora_CDB_m4, "yyyy-MM-dd"), Format(ahora_CDB_m4, "HH:mm:ss"), cuenta_CDB_m4, Format(ahora_CDB_m4, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m4, num_part_CDB_m4, particion_CDB_m4, tipo_CDB_m4)
                 End If
             End If
             ' A State above 0 means the object is still open, so only open objects are closed. The
