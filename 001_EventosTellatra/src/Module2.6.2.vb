@@ -33,7 +33,8 @@ Partial Module Module2
                     ' The date and time columns use yyyy-MM-dd and HH:mm:ss, while fecha_creacion
                     ' uses day-first order. Readers of this table must parse each column with its
                     ' own format.
-                    Cn2.Execute("insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values ('" & sql_txt_m2(codigo_CDB_m0) & "','" & sql_txt_m2(descripcion_CDB_m0) & "','" & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','" & sql_txt_m2(cuenta_CDB_m0) & "','" & Format(Now.ToUniversalTime.ToLocalTime, "dd-MM-yyyy HH:mm:ss") & "','" & sql_txt_m2(nom_cuenta_CDB_m0) & "','" & sql_txt_m2(num_part_CDB_m0) & "','" & sql_txt_m2(particion_CDB_m0) & "','" & sql_txt_m2(tipo_CDB_m0) & "')")
+                    Dim ahora_CDB_m0 As Date = Now.ToUniversalTime.ToLocalTime
+                    Cn2.Execute("insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values ('" & sql_txt_m2(codigo_CDB_m0) & "','" & sql_txt_m2(descripcion_CDB_m0) & "','" & Format(ahora_CDB_m0, "yyyy-MM-dd") & "','" & Format(ahora_CDB_m0, "HH:mm:ss") & "','" & sql_txt_m2(cuenta_CDB_m0) & "','" & Format(ahora_CDB_m0, "dd-MM-yyyy HH:mm:ss") & "','" & sql_txt_m2(nom_cuenta_CDB_m0) & "','" & sql_txt_m2(num_part_CDB_m0) & "','" & sql_txt_m2(particion_CDB_m0) & "','" & sql_txt_m2(tipo_CDB_m0) & "')")
 
                 End If
             End If

@@ -22,7 +22,8 @@ Partial Module Module2
                 If carga_db(scnn, "db_app") = True Then
                     'carga todos los eventos en tabla eventos reportados, 
                     'la tabla eventos reportados para la db_app se vacia constantemente en la consulta de estados de alarma db_universal,
-                    ejecuta_insert(scnn, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m0, descripcion_CDB_m0, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), cuenta_CDB_m0, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd HH:mm:ss"), nom_cuenta_CDB_m0, num_part_CDB_m0, particion_CDB_m0, tipo_CDB_m0)
+                    Dim ahora_CDB_m0 As Date = Now.ToUniversalTime.ToLocalTime
+                    ejecuta_insert(scnn, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m0, descripcion_CDB_m0, Format(ahora_CDB_m0, "yyyy-MM-dd"), Format(ahora_CDB_m0, "HH:mm:ss"), cuenta_CDB_m0, Format(ahora_CDB_m0, "yyyy-MM-dd HH:mm:ss"), nom_cuenta_CDB_m0, num_part_CDB_m0, particion_CDB_m0, tipo_CDB_m0)
                 End If
             End If
             ' A State above zero means the object is still open. In a single-line If, the

@@ -25,7 +25,8 @@ Partial Module Module2_1
                     ' the column list and the argument list must stay aligned. fecha_reporte is
                     ' year-month-day and fecha_creacion is year-month-day with the time appended,
                     ' the form a datetime column takes.
-                    ejecuta_con_parametros(dbs_app, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m1, descripcion_CDB_m1, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), cuenta_CDB_m1, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd HH:mm:ss"), nom_cuenta_CDB_m1, num_part_CDB_m1, particion_CDB_m1, tipo_CDB_m1)
+                    Dim ahora_CDB_m1 As Date = Now.ToUniversalTime.ToLocalTime
+                    ejecuta_con_parametros(dbs_app, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m1, descripcion_CDB_m1, Format(ahora_CDB_m1, "yyyy-MM-dd"), Format(ahora_CDB_m1, "HH:mm:ss"), cuenta_CDB_m1, Format(ahora_CDB_m1, "yyyy-MM-dd HH:mm:ss"), nom_cuenta_CDB_m1, num_part_CDB_m1, particion_CDB_m1, tipo_CDB_m1)
                 End If
 
             End If

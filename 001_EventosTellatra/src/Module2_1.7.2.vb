@@ -17,10 +17,11 @@ Partial Module Module2_1
             rsTemp_CDB.Open("select schema_name from schemata WHERE schema_name = 'db_app'", base_ver)
             If rsTemp_CDB.EOF = False Then
                 ' The insert runs only if carga_db opens conexion on db_app.
-                ' ToUniversalTime().ToLocalTime gives local time again, and Now is read once per
-                ' field: fecha_reporte as yyyy-MM-dd, hora_reporte as HH:mm:ss, fecha_creacion as
+                ' ToUniversalTime().ToLocalTime gives local time again, and Now is read once for
+                ' every field: fecha_reporte as yyyy-MM-dd, hora_reporte as HH:mm:ss, fecha_creacion as
                 ' dd-MM-yyyy HH:mm:ss.
-                If carga_db(conexion, "db_app") Then ejecuta_sql(conexion, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m1, descripcion_CDB_m1, Format(Now.ToUniversalTime().ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime().ToLocalTime, "HH:mm:ss"), cuenta_CDB_m1, Format(Now.ToUniversalTime().ToLocalTime, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m1, num_part_CDB_m1, particion_CDB_m1, tipo_CDB_m1)
+                Dim ahora_CDB_m1 As Date = Now.ToUniversalTime.ToLocalTime
+                If carga_db(conexion, "db_app") Then ejecuta_sql(conexion, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m1, descripcion_CDB_m1, Format(ahora_CDB_m1, "yyyy-MM-dd"), Format(ahora_CDB_m1, "HH:mm:ss"), cuenta_CDB_m1, Format(ahora_CDB_m1, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m1, num_part_CDB_m1, particion_CDB_m1, tipo_CDB_m1)
             End If
             ' A State above zero means open; closing an ADO object that is not open raises an
             ' error, hence the check on this path and in the Catch.

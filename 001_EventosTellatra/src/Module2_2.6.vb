@@ -22,7 +22,8 @@ Module Module2_2
                     ' formatted yyyy-MM-dd and the time HH:mm:ss. The fecha_creacion value holds
                     ' both in yyyy-MM-dd HH:mm:ss order. All of them come from the local clock at
                     ' the moment of the call.
-                    ejecuta_sql_param(dbs_MVIA_E_CDB_m2, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m2, descripcion_CDB_m2, Format(Now.ToUniversalTime.ToLocalTime(), "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), cuenta_CDB_m2, Format(Now.ToUniversalTime.ToLocalTime(), "yyyy-MM-dd HH:mm:ss"), nom_cuenta_CDB_m2, num_part_CDB_m2, particion_CDB_m2, tipo_CDB_m2)
+                    Dim ahora_CDB_m2 As Date = Now.ToUniversalTime.ToLocalTime
+                    ejecuta_sql_param(dbs_MVIA_E_CDB_m2, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m2, descripcion_CDB_m2, Format(ahora_CDB_m2, "yyyy-MM-dd"), Format(ahora_CDB_m2, "HH:mm:ss"), cuenta_CDB_m2, Format(ahora_CDB_m2, "yyyy-MM-dd HH:mm:ss"), nom_cuenta_CDB_m2, num_part_CDB_m2, particion_CDB_m2, tipo_CDB_m2)
                 End If
             End If
 

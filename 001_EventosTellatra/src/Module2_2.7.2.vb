@@ -24,7 +24,8 @@ Partial Module Module2_2
                     ' The ten values bind to the ten placeholders in column order. Converting to
                     ' UTC and back still yields local time. Example: fecha_reporte 2024-03-05,
                     ' hora_reporte 14:07:09, fecha_creacion 05-03-2024 14:07:09.
-                    ejecuta_insert_param_m2(dbs_db_app, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m2, descripcion_CDB_m2, Format(Now.ToUniversalTime().ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime().ToLocalTime, "HH:mm:ss"), cuenta_CDB_m2, Format(Now.ToUniversalTime().ToLocalTime, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m2, num_part_CDB_m2, particion_CDB_m2, tipo_CDB_m2)
+                    Dim ahora_CDB_m2 As Date = Now.ToUniversalTime.ToLocalTime
+                    ejecuta_insert_param_m2(dbs_db_app, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m2, descripcion_CDB_m2, Format(ahora_CDB_m2, "yyyy-MM-dd"), Format(ahora_CDB_m2, "HH:mm:ss"), cuenta_CDB_m2, Format(ahora_CDB_m2, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m2, num_part_CDB_m2, particion_CDB_m2, tipo_CDB_m2)
                 End If
             End If
             If rs_db_app IsNot Nothing Then

@@ -31,13 +31,14 @@ Module Module2_3
                     ' fecha_reporte is year-month-day with dashes, hora_reporte is 24-hour
                     ' HH:mm:ss, and fecha_creacion puts year first and then the time, in one
                     ' string.
+                    Dim ahora_CDB_m3 As Date = Now.ToUniversalTime.ToLocalTime
                     ejecuta_insert_param(conn, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)",
                                  codigo_CDB_m3,
                                  descripcion_CDB_m3,
-                                 Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"),
-                                 Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
+                                 Format(ahora_CDB_m3, "yyyy-MM-dd"),
+                                 Format(ahora_CDB_m3, "HH:mm:ss"),
                                  cuenta_CDB_m3,
-                                 Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd HH:mm:ss"),
+                                 Format(ahora_CDB_m3, "yyyy-MM-dd HH:mm:ss"),
                                  nom_cuenta_CDB_m3,
                                  num_part_CDB_m3,
                                  particion_CDB_m3,

@@ -14,7 +14,8 @@ Partial Module Module2_3
                     ' fecha_reporte is year-first, hora_reporte holds only the time, and
                     ' fecha_creacion is day-first with the time. Readers of eventos_reportados
                     ' must expect these different layouts.
-                    inserta_param_m3(conn, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m3, descripcion_CDB_m3, Format(Now.ToUniversalTime.ToLocalTime(), "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss"), cuenta_CDB_m3, Format(Now.ToUniversalTime.ToLocalTime(), "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m3, num_part_CDB_m3, particion_CDB_m3, tipo_CDB_m3)
+                    Dim ahora_CDB_m3 As Date = Now.ToUniversalTime.ToLocalTime
+                    inserta_param_m3(conn, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m3, descripcion_CDB_m3, Format(ahora_CDB_m3, "yyyy-MM-dd"), Format(ahora_CDB_m3, "HH:mm:ss"), cuenta_CDB_m3, Format(ahora_CDB_m3, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m3, num_part_CDB_m3, particion_CDB_m3, tipo_CDB_m3)
                 End If
             End If
             ' Both the normal path and the Catch release the recordset and connection, so a failed

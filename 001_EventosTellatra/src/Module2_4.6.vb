@@ -28,7 +28,8 @@ Private Function carga_db_app(ByVal codigo_CDB_m4 As String, ByVal descripcion_C
                     ' written as yyyy-MM-dd and the time as HH:mm:ss, while fecha_creacion takes
                     ' both in yyyy-MM-dd HH:mm:ss. Converting Now to UTC and back gives local time
                     ' again.
-                    ejecuta_insert(dbs1, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m4, descripcion_CDB_m4, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), cuenta_CDB_m4, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd HH:mm:ss"), nom_cuenta_CDB_m4, num_part_CDB_m4, particion_CDB_m4, tipo_CDB_m4)
+                    Dim ahora_CDB_m4 As Date = Now.ToUniversalTime.ToLocalTime
+                    ejecuta_insert(dbs1, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m4, descripcion_CDB_m4, Format(ahora_CDB_m4, "yyyy-MM-dd"), Format(ahora_CDB_m4, "HH:mm:ss"), cuenta_CDB_m4, Format(ahora_CDB_m4, "yyyy-MM-dd HH:mm:ss"), nom_cuenta_CDB_m4, num_part_CDB_m4, particion_CDB_m4, tipo_CDB_m4)
                 End If
 
             End If

@@ -6,7 +6,8 @@ Module Module2_5
             objRecordSet.Open("select schema_name from schemata WHERE schema_name = 'db_app'", base_ver)
             If objRecordSet.EOF = False Then
                 If carga_db(objConnection, "db_app") Then
-                    objConnection.Execute("insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values ('" & texto_sql(codigo_CDB_m5) & "','" & texto_sql(descripcion_CDB_m5) & "','" & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','" & texto_sql(cuenta_CDB_m5) & "','" & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd HH:mm:ss") & "','" & texto_sql(nom_cuenta_CDB_m5) & "','" & texto_sql(num_part_CDB_m5) & "','" & texto_sql(particion_CDB_m5) & "','" & texto_sql(tipo_CDB_m5) & "')")
+                    Dim ahora_CDB_m5 As Date = Now.ToUniversalTime.ToLocalTime
+                    objConnection.Execute("insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values ('" & texto_sql(codigo_CDB_m5) & "','" & texto_sql(descripcion_CDB_m5) & "','" & Format(ahora_CDB_m5, "yyyy-MM-dd") & "','" & Format(ahora_CDB_m5, "HH:mm:ss") & "','" & texto_sql(cuenta_CDB_m5) & "','" & Format(ahora_CDB_m5, "yyyy-MM-dd HH:mm:ss") & "','" & texto_sql(nom_cuenta_CDB_m5) & "','" & texto_sql(num_part_CDB_m5) & "','" & texto_sql(particion_CDB_m5) & "','" & texto_sql(tipo_CDB_m5) & "')")
                 End If
 
             End If

@@ -27,7 +27,8 @@ Partial Module Module2_5
                     ' fecha_reporte and hora_reporte are stored as separate "yyyy-MM-dd" and
                     ' "HH:mm:ss" strings. fecha_creacion uses "dd-MM-yyyy HH:mm:ss", so the two
                     ' date columns cannot be compared as text.
-                    ejecuta_insert_param(dbs_db_app_c, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m5, descripcion_CDB_m5, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), cuenta_CDB_m5, Format(Now.ToUniversalTime.ToLocalTime, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m5, num_part_CDB_m5, particion_CDB_m5, tipo_CDB_m5)
+                    Dim ahora_CDB_m5 As Date = Now.ToUniversalTime.ToLocalTime
+                    ejecuta_insert_param(dbs_db_app_c, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m5, descripcion_CDB_m5, Format(ahora_CDB_m5, "yyyy-MM-dd"), Format(ahora_CDB_m5, "HH:mm:ss"), cuenta_CDB_m5, Format(ahora_CDB_m5, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m5, num_part_CDB_m5, particion_CDB_m5, tipo_CDB_m5)
 
                 End If
 

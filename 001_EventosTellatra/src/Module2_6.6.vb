@@ -21,8 +21,9 @@ Partial Module Module2_6
                     ' The ten placeholders bind in column order. The order is codigo, descripcion,
                     ' the report date as yyyy-MM-dd, the report time as HH:mm:ss, cuenta, a
                     ' creation stamp as yyyy-MM-dd HH:mm:ss, then nom_cuenta, num_part, particion
-                    ' and tipo. Now is read separately for each of the three stamps.
-                    ejecuta_sql_param(base_central, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m6, descripcion_CDB_m6, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), cuenta_CDB_m6, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd HH:mm:ss"), nom_cuenta_CDB_m6, num_part_CDB_m6, particion_CDB_m6, tipo_CDB_m6)
+                    ' and tipo. Now is read once for all three stamps.
+                    Dim ahora_CDB_m6 As Date = Now.ToUniversalTime.ToLocalTime
+                    ejecuta_sql_param(base_central, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m6, descripcion_CDB_m6, Format(ahora_CDB_m6, "yyyy-MM-dd"), Format(ahora_CDB_m6, "HH:mm:ss"), cuenta_CDB_m6, Format(ahora_CDB_m6, "yyyy-MM-dd HH:mm:ss"), nom_cuenta_CDB_m6, num_part_CDB_m6, particion_CDB_m6, tipo_CDB_m6)
                 End If
             End If
             ' A State greater than zero means the ADO object is open (adStateClosed is 0), so

@@ -15,7 +15,8 @@ Partial Module Module2_6
                     ' Now.ToUniversalTime.ToLocalTime gives back local time. The report date and
                     ' time are stored as separate texts, for example "2024-03-05" and "14:07:09",
                     ' while fecha_creacion combines them day-first as "05-03-2024 14:07:09".
-                    ejecuta_insert(cmd, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m6, descripcion_CDB_m6, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), cuenta_CDB_m6, Format(Now.ToUniversalTime.ToLocalTime, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m6, num_part_CDB_m6, particion_CDB_m6, tipo_CDB_m6)
+                    Dim ahora_CDB_m6 As Date = Now.ToUniversalTime.ToLocalTime
+                    ejecuta_insert(cmd, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m6, descripcion_CDB_m6, Format(ahora_CDB_m6, "yyyy-MM-dd"), Format(ahora_CDB_m6, "HH:mm:ss"), cuenta_CDB_m6, Format(ahora_CDB_m6, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m6, num_part_CDB_m6, particion_CDB_m6, tipo_CDB_m6)
                 End If
             End If
             If rs IsNot Nothing Then

@@ -28,7 +28,8 @@ Partial Module Module2_7
                     ' current time to UTC and back, so all three are local time: the same moment
                     ' yields yyyy-MM-dd for fecha_reporte, HH:mm:ss for hora_reporte and
                     ' yyyy-MM-dd HH:mm:ss for fecha_creacion.
-                    ejecuta_sql_param(dbs_2, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m7, descripcion_CDB_m7, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), cuenta_CDB_m7, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd HH:mm:ss"), nom_cuenta_CDB_m7, num_part_CDB_m7, particion_CDB_m7, tipo_CDB_m7)
+                    Dim ahora_CDB_m7 As Date = Now.ToUniversalTime.ToLocalTime
+                    ejecuta_sql_param(dbs_2, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m7, descripcion_CDB_m7, Format(ahora_CDB_m7, "yyyy-MM-dd"), Format(ahora_CDB_m7, "HH:mm:ss"), cuenta_CDB_m7, Format(ahora_CDB_m7, "yyyy-MM-dd HH:mm:ss"), nom_cuenta_CDB_m7, num_part_CDB_m7, particion_CDB_m7, tipo_CDB_m7)
                 End If
             End If
             ' adStateClosed is zero, so any higher state means the object is open and needs Close.

@@ -46,9 +46,10 @@ Module Module2_7
                     ' The three time columns use different formats: fecha_reporte is yyyy-MM-dd,
                     ' hora_reporte is HH:mm:ss, and fecha_creacion is dd-MM-yyyy HH:mm:ss. Readers
                     ' of eventos_reportados must parse each one with its own format.
+                    Dim ahora_CDB_m7 As Date = Now.ToUniversalTime.ToLocalTime
                     ejecuta_insert(db_conx, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)",
-                                    codigo_CDB_m7, descripcion_CDB_m7, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"),
-                                    cuenta_CDB_m7, Format(Now.ToUniversalTime.ToLocalTime, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m7, num_part_CDB_m7, particion_CDB_m7,
+                                    codigo_CDB_m7, descripcion_CDB_m7, Format(ahora_CDB_m7, "yyyy-MM-dd"), Format(ahora_CDB_m7, "HH:mm:ss"),
+                                    cuenta_CDB_m7, Format(ahora_CDB_m7, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m7, num_part_CDB_m7, particion_CDB_m7,
                                     tipo_CDB_m7)
                 End If
             End If

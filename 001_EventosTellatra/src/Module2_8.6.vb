@@ -51,7 +51,8 @@ Partial Module Module2_8
                     ' year-month-day, hora_reporte is 24-hour time, and fecha_creacion is
                     ' year-month-day followed by the time. With the other seven arguments, that
                     ' fills the ten placeholders in column order.
-                    ejecuta_insert(dbs_CDB_m8, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m8, descripcion_CDB_m8, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), cuenta_CDB_m8, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd HH:mm:ss"), nom_cuenta_CDB_m8, num_part_CDB_m8, particion_CDB_m8, tipo_CDB_m8)
+                    Dim ahora_CDB_m8 As Date = Now.ToUniversalTime.ToLocalTime
+                    ejecuta_insert(dbs_CDB_m8, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m8, descripcion_CDB_m8, Format(ahora_CDB_m8, "yyyy-MM-dd"), Format(ahora_CDB_m8, "HH:mm:ss"), cuenta_CDB_m8, Format(ahora_CDB_m8, "yyyy-MM-dd HH:mm:ss"), nom_cuenta_CDB_m8, num_part_CDB_m8, particion_CDB_m8, tipo_CDB_m8)
                 End If
             End If
             ' State greater than zero means the object is still open. Closing only then avoids

@@ -41,9 +41,10 @@ Module Module2_8
                     ' fecha_reporte and hora_reporte use yyyy-MM-dd and HH:mm:ss, while
                     ' fecha_creacion uses dd-MM-yyyy HH:mm:ss. For 5 March 2024 14:07:09 that
                     ' gives "2024-03-05", "14:07:09" and "05-03-2024 14:07:09".
+                    Dim ahora_CDB_m8 As Date = Now.ToUniversalTime.ToLocalTime
                     ejecuta_sql(db_app, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) " & _
                             "values (?,?,?,?,?,?,?,?,?,?)", _
-                            codigo_CDB_m8, descripcion_CDB_m8, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), cuenta_CDB_m8, Format(Now.ToUniversalTime.ToLocalTime, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m8, num_part_CDB_m8, particion_CDB_m8, tipo_CDB_m8)
+                            codigo_CDB_m8, descripcion_CDB_m8, Format(ahora_CDB_m8, "yyyy-MM-dd"), Format(ahora_CDB_m8, "HH:mm:ss"), cuenta_CDB_m8, Format(ahora_CDB_m8, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m8, num_part_CDB_m8, particion_CDB_m8, tipo_CDB_m8)
                 End If
             End If
 

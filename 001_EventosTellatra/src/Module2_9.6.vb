@@ -25,9 +25,10 @@ Partial Module Module2_9
                 If carga_db(db_db_app_CDB_m9, "db_app") = True Then
                     ' The date and time are formatted from the local clock in three calls: one
                     ' date column, one time column and one combined creation stamp.
+                    Dim ahora_CDB_m9 As Date = Now.ToUniversalTime.ToLocalTime
                     ejecuta_insert_m9(db_db_app_CDB_m9, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", _
-                                      codigo_CDB_m9, descripcion_CDB_m9, Format(Now.ToUniversalTime().ToLocalTime(), "yyyy-MM-dd"), Format(Now.ToUniversalTime().ToLocalTime(), "HH:mm:ss"), _
-                                      cuenta_CDB_m9, Format(Now.ToUniversalTime().ToLocalTime(), "yyyy-MM-dd HH:mm:ss"), nom_cuenta_CDB_m9, num_part_CDB_m9, particion_CDB_m9, tipo_CDB_m9)
+                                      codigo_CDB_m9, descripcion_CDB_m9, Format(ahora_CDB_m9, "yyyy-MM-dd"), Format(ahora_CDB_m9, "HH:mm:ss"), _
+                                      cuenta_CDB_m9, Format(ahora_CDB_m9, "yyyy-MM-dd HH:mm:ss"), nom_cuenta_CDB_m9, num_part_CDB_m9, particion_CDB_m9, tipo_CDB_m9)
                 End If
             End If
             ' There is no Finally, so the success path closes the recordset and the connection

@@ -36,11 +36,11 @@ Module Module2_9
             Rs.Open("select schema_name from schemata WHERE schema_name = 'db_app'", Module1.base_ver)
             If Not Rs.EOF Then
                 If carga_db(cn1, "db_app") Then
-                    ' Now is read three times, so the date, the time and fecha_creacion can fall
-                    ' on different seconds if a second boundary passes between the reads.
+                    ' Now is read once, so the date, the time and fecha_creacion are the same moment.
                     ' fecha_reporte uses yyyy-MM-dd, while fecha_creacion uses dd-MM-yyyy
                     ' HH:mm:ss, so the two date fields are in different orders.
-                    ejecuta_sql_m9(cn1, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m9, descripcion_CDB_m9, Format(DateAndTime.Now.ToUniversalTime().ToLocalTime(), "yyyy-MM-dd"), Format(DateAndTime.Now.ToUniversalTime().ToLocalTime(), "HH:mm:ss"), cuenta_CDB_m9, Format(DateAndTime.Now.ToUniversalTime().ToLocalTime(), "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m9, num_part_CDB_m9, particion_CDB_m9, tipo_CDB_m9)
+                    Dim ahora_CDB_m9 As Date = Now.ToUniversalTime.ToLocalTime
+                    ejecuta_sql_m9(cn1, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m9, descripcion_CDB_m9, Format(ahora_CDB_m9, "yyyy-MM-dd"), Format(ahora_CDB_m9, "HH:mm:ss"), cuenta_CDB_m9, Format(ahora_CDB_m9, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m9, num_part_CDB_m9, particion_CDB_m9, tipo_CDB_m9)
                 End If
             End If
             ' The same cleanup runs on the success path and in the Catch. Each object is closed

@@ -18,7 +18,8 @@ Partial Public Class modulo_eventos
                     ' column means adding the value at the same position. fecha_reporte is
                     ' year-first and fecha_creacion is day-first, so the two columns are not in
                     ' the same text format. Now.ToUniversalTime.ToLocalTime yields local time.
-                    ejecuta_sql_param(db_app_CDB_m, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m2, descripcion_CDB_m2, Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), cuenta_CDB_m2, Format(Now.ToUniversalTime.ToLocalTime, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m2, num_part_CDB_m2, particion_CDB_m2, tipo_CDB_m2)
+                    Dim ahora_CDB_m2 As Date = Now.ToUniversalTime.ToLocalTime
+                    ejecuta_sql_param(db_app_CDB_m, "insert into eventos_reportados (codigo,descripcion,fecha_reporte,hora_reporte,cuenta,fecha_creacion,nom_cuenta,num_part,particion,tipo) values (?,?,?,?,?,?,?,?,?,?)", codigo_CDB_m2, descripcion_CDB_m2, Format(ahora_CDB_m2, "yyyy-MM-dd"), Format(ahora_CDB_m2, "HH:mm:ss"), cuenta_CDB_m2, Format(ahora_CDB_m2, "dd-MM-yyyy HH:mm:ss"), nom_cuenta_CDB_m2, num_part_CDB_m2, particion_CDB_m2, tipo_CDB_m2)
                 End If
             End If
             ' The recordset and connection are closed on both the normal path and the Catch path,
