@@ -220,6 +220,8 @@ Partial Module Module2_3
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - verifica_group_sms_mail_notify - grupo correo" & cid & " - " & nom_cuenta & " num_part: " & npartition & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rst2 IsNot Nothing AndAlso rst2.State > 0 Then rst2.Close()
+                    If rst1 IsNot Nothing AndAlso rst1.State > 0 Then rst1.Close()
                 End Try
                 ' The three group channels each have their own Try. A failing e-mail lookup for a
                 ' group does not stop its SMS or messaging contacts.
@@ -243,6 +245,8 @@ Partial Module Module2_3
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - verifica_group_sms_mail_notify - grupo sms" & cid & " - " & nom_cuenta & " num_part: " & npartition & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rst4 IsNot Nothing AndAlso rst4.State > 0 Then rst4.Close()
+                    If rst3 IsNot Nothing AndAlso rst3.State > 0 Then rst3.Close()
                 End Try
 
                 Try
