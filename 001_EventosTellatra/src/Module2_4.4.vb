@@ -229,6 +229,8 @@ Partial Module Module2_4
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.4 - verifica_group_sms_mail_notify - grupo correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rs_mail_tipo IsNot Nothing AndAlso rs_mail_tipo.State > 0 Then rs_mail_tipo.Close()
+                    If rs_mail_conf IsNot Nothing AndAlso rs_mail_conf.State > 0 Then rs_mail_conf.Close()
                 End Try
 
                 Try
@@ -249,6 +251,8 @@ Partial Module Module2_4
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.4 - verifica_group_sms_mail_notify - grupo sms" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rs_sms_tipo IsNot Nothing AndAlso rs_sms_tipo.State > 0 Then rs_sms_tipo.Close()
+                    If rs_sms_conf IsNot Nothing AndAlso rs_sms_conf.State > 0 Then rs_sms_conf.Close()
                 End Try
 
                 Try
