@@ -230,11 +230,12 @@ Partial Module Module2_4
 
                 ' Each channel of each group has its own Try, so an error ends only that channel
                 ' for that group. The other channels and the next group still run.
+                Dim rec_correos_conf1 As New ADODB.Recordset
+                Dim rec_correos_tipo1 As ADODB.Recordset = Nothing
                 Try
-                    Dim rec_correos_conf1 As New ADODB.Recordset
                     rec_correos_conf1.Open(crea_comando("select * from correos_group_conf where grupo = ?", rec_grupo.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While rec_correos_conf1.EOF = False
-                        Dim rec_correos_tipo1 As New ADODB.Recordset
+                        rec_correos_tipo1 = New ADODB.Recordset
                         rec_correos_tipo1.Open(crea_comando("select * from correos_group_tipo where grupo = ? and id_mail = ? and tipo = ?", rec_grupo.Fields("nombre").Value.ToString, rec_correos_conf1.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rec_correos_tipo1.EOF = False Then
                             crea_comando("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora,url_cam) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?)", cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descripcion, num_part, urlmap, rec_correos_conf1.Fields("mail").Value.ToString, fecha_mon, hora_mon, "/images/" & name_image).Execute()
@@ -246,13 +247,16 @@ Partial Module Module2_4
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.4 - verifica_group_sms_mail_notify - grupo correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rec_correos_tipo1 IsNot Nothing AndAlso rec_correos_tipo1.State > 0 Then rec_correos_tipo1.Close()
+                    If rec_correos_conf1 IsNot Nothing AndAlso rec_correos_conf1.State > 0 Then rec_correos_conf1.Close()
                 End Try
 
+                Dim rec_msj_conf1 As New ADODB.Recordset
+                Dim rec_msj_tipo1 As ADODB.Recordset = Nothing
                 Try
-                    Dim rec_msj_conf1 As New ADODB.Recordset
                     rec_msj_conf1.Open(crea_comando("select * from sms_msj_group_conf where grupo = ?", rec_grupo.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While rec_msj_conf1.EOF = False
-                        Dim rec_msj_tipo1 As New ADODB.Recordset
+                        rec_msj_tipo1 = New ADODB.Recordset
                         rec_msj_tipo1.Open(crea_comando("select * from sms_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", rec_grupo.Fields("nombre").Value.ToString, rec_msj_conf1.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rec_msj_tipo1.EOF = False Then
                             sms_msj(cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descripcion, num_part, rec_msj_conf1.Fields("num_sms").Value.ToString, rec_msj_conf1.Fields("puerto").Value.ToString, urlmap)
@@ -264,6 +268,8 @@ Partial Module Module2_4
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.4 - verifica_group_sms_mail_notify - grupo sms" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rec_msj_tipo1 IsNot Nothing AndAlso rec_msj_tipo1.State > 0 Then rec_msj_tipo1.Close()
+                    If rec_msj_conf1 IsNot Nothing AndAlso rec_msj_conf1.State > 0 Then rec_msj_conf1.Close()
                 End Try
 
                 Dim rec_whats_conf1 As New ADODB.Recordset
