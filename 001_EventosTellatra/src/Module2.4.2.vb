@@ -237,6 +237,8 @@ phone_list:
                 Catch e2 As Exception
                     Err.Clear()
                     errors_log(e2.Message, "Servicio Eventos - Module2.0 - verifica_group_sms_mail_notify - grupo correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If dbt1 IsNot Nothing AndAlso dbt1.State <> ObjectStateEnum.adStateClosed Then dbt1.Close()
+                    If dbt IsNot Nothing AndAlso dbt.State <> ObjectStateEnum.adStateClosed Then dbt.Close()
                 End Try
 
                 Try
@@ -255,6 +257,8 @@ phone_list:
                 Catch e2 As Exception
                     Err.Clear()
                     errors_log(e2.Message, "Servicio Eventos - Module2.0 - verifica_group_sms_mail_notify - grupo sms" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If dbt3 IsNot Nothing AndAlso dbt3.State <> ObjectStateEnum.adStateClosed Then dbt3.Close()
+                    If dbt2 IsNot Nothing AndAlso dbt2.State <> ObjectStateEnum.adStateClosed Then dbt2.Close()
                 End Try
 
                 Try

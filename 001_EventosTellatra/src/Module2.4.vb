@@ -257,12 +257,13 @@ Partial Module Module2
             Do While Not Recordset_grupos.EOF
 
                 ''Correos de los Grupos''
+                Dim mrs1 As Recordset = Nothing
                 Try
                     mrs_mst = New Recordset
                     mrs_mst.Open("select * from correos_group_conf where grupo = '" & texto_sql(Recordset_grupos.Fields("nombre").Value.ToString) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                     Do While Not mrs_mst.EOF
 
-                        Dim mrs1 As New Recordset
+                        mrs1 = New Recordset
                         mrs1.Open("select * from correos_group_tipo where grupo = '" & texto_sql(Recordset_grupos.Fields("nombre").Value.ToString) & "' and id_mail = '" & texto_sql(mrs_mst.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql(tipo_alarma) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
 
                         If Not mrs1.EOF Then
@@ -280,6 +281,8 @@ Partial Module Module2
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.0 - verifica_group_sms_mail_notify - grupo correo" & cuenta_padre & " - " & nombre_cliente & " num_part: " & num_part_zon & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If mrs1 IsNot Nothing AndAlso (mrs1.State And ObjectStateEnum.adStateOpen) <> 0 Then mrs1.Close()
+                    If mrs_mst IsNot Nothing AndAlso (mrs_mst.State And ObjectStateEnum.adStateOpen) <> 0 Then mrs_mst.Close()
                 End Try
 
                 ''SMS de los Grupos''
@@ -304,6 +307,8 @@ Partial Module Module2
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.0 - verifica_group_sms_mail_notify - grupo sms" & cuenta_padre & " - " & nombre_cliente & " num_part: " & num_part_zon & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If mrs_img_maps IsNot Nothing AndAlso (mrs_img_maps.State And ObjectStateEnum.adStateOpen) <> 0 Then mrs_img_maps.Close()
+                    If mrs_maps IsNot Nothing AndAlso (mrs_maps.State And ObjectStateEnum.adStateOpen) <> 0 Then mrs_maps.Close()
                 End Try
 
                 ''Grabar DB_App''

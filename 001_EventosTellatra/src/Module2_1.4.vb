@@ -228,11 +228,12 @@ Partial Module Module2_1
             While Not rec10.EOF
                 ' Each channel of a group has its own Try, so a failure in one channel is logged
                 ' and the other channels and groups continue.
+                Dim rec00 As New Recordset
+                Dim recg02 As Recordset = Nothing
                 Try
-                    Dim rec00 As New Recordset
                     rec00.Open(crea_comando_param("select * from correos_group_conf where grupo = ?", rec10.Fields("nombre").Value.ToString), , 2, 1)
                     While Not rec00.EOF
-                        Dim recg02 As New Recordset
+                        recg02 = New Recordset
                         recg02.Open(crea_comando_param("select * from correos_group_tipo where grupo = ? and id_mail = ? and tipo = ?", rec10.Fields("nombre").Value.ToString, rec00.Fields("id").Value.ToString, tipo_tsk), , 2, 1)
                         If Not recg02.EOF Then
                             ' This uses the same row layout as the account-level e-mail insert, so
@@ -247,13 +248,15 @@ Partial Module Module2_1
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.1 - verifica_group_sms_mail_notify - grupo correo" & cuenta_tsk & " - " & nom_ct_tsk & " num_part: " & part_tsk & " codigo: " & cod_cod_tsk & " particion:" & part_final_tsk & " descrip: " & descrip_tsk)
+                    If recg02 IsNot Nothing AndAlso recg02.State = ObjectStateEnum.adStateOpen Then recg02.Close()
+                    If rec00 IsNot Nothing AndAlso rec00.State = ObjectStateEnum.adStateOpen Then rec00.Close()
                 End Try
 
+                Dim recg01 As New Recordset
                 Try
-                    Dim recg01 As New Recordset
                     recg01.Open(crea_comando_param("select * from sms_msj_group_conf where grupo = ?", rec10.Fields("nombre").Value.ToString), , 2, 1)
                     While Not recg01.EOF
-                        Dim recg02 As New Recordset
+                        recg02 = New Recordset
                         recg02.Open(crea_comando_param("select * from sms_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", rec10.Fields("nombre").Value.ToString, recg01.Fields("id").Value.ToString, tipo_tsk), , 2, 1)
                         If Not recg02.EOF Then
                             sms_msj(cuenta_tsk, nom_ct_tsk, part_final_tsk, tipo_tsk, num_evt_tsk, cod_cod_tsk, descrip_tsk, part_tsk, recg01.Fields("num_sms").Value.ToString, recg01.Fields("puerto").Value.ToString, link_maps)
@@ -265,6 +268,8 @@ Partial Module Module2_1
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.1 - verifica_group_sms_mail_notify - grupo sms" & cuenta_tsk & " - " & nom_ct_tsk & " num_part: " & part_tsk & " codigo: " & cod_cod_tsk & " particion:" & part_final_tsk & " descrip: " & descrip_tsk)
+                    If recg02 IsNot Nothing AndAlso recg02.State = ObjectStateEnum.adStateOpen Then recg02.Close()
+                    If recg01 IsNot Nothing AndAlso recg01.State = ObjectStateEnum.adStateOpen Then recg01.Close()
                 End Try
 
                 Dim rec05 As New Recordset

@@ -202,6 +202,8 @@ Partial Module Module2_1
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.1 - verifica_group_sms_mail_notify - grupo correo" & cta_sms1 & " - " & descripcion & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descript_ev_sms)
+                    If rs3 IsNot Nothing AndAlso rs3.State <> ADODB.ObjectStateEnum.adStateClosed Then rs3.Close()
+                    If rs1 IsNot Nothing AndAlso rs1.State <> ADODB.ObjectStateEnum.adStateClosed Then rs1.Close()
                 End Try
                 Try
                     rs2 = New ADODB.Recordset
@@ -219,6 +221,8 @@ Partial Module Module2_1
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.1 - verifica_group_sms_mail_notify - grupo sms" & cta_sms1 & " - " & descripcion & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descript_ev_sms)
+                    If rs6 IsNot Nothing AndAlso rs6.State <> ADODB.ObjectStateEnum.adStateClosed Then rs6.Close()
+                    If rs2 IsNot Nothing AndAlso rs2.State <> ADODB.ObjectStateEnum.adStateClosed Then rs2.Close()
                 End Try
                 Try
                     rs3 = New ADODB.Recordset

@@ -227,14 +227,15 @@ Partial Module Module2_2
 
                 ' Each group channel has its own handler. A failure in one channel is logged and
                 ' the next channel and the next group still run.
+                Dim correos_g_conf_val As New Recordset
+                Dim correos_g_tipo_val As Recordset = Nothing
                 Try
-                    Dim correos_g_conf_val As New Recordset
                     ' Same matching as the account-level mail: the group's address must have a
                     ' correos_group_tipo row for this tipo. The inserted row still carries the
                     ' account's identity and event data, not the group's.
                     correos_g_conf_val.Open("select * from correos_group_conf where grupo = '" & sql_valor_notif(rec_grupos3.Fields("nombre").Value.ToString) & "'", dbs)
                     Do Until correos_g_conf_val.EOF
-                        Dim correos_g_tipo_val As New Recordset
+                        correos_g_tipo_val = New Recordset
                         correos_g_tipo_val.Open("select * from correos_group_tipo where grupo = '" & sql_valor_notif(rec_grupos3.Fields("nombre").Value.ToString) & "' and id_mail = '" & sql_valor_notif(correos_g_conf_val.Fields("id").Value.ToString) & "' and tipo = '" & sql_valor_notif(tipo) & "'", dbs)
                         If correos_g_tipo_val.EOF = False Then
                             dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora,url_cam) VALUES ('" & sql_valor_notif(cuenta_) & "','" & sql_valor_notif(nombre_cuenta) & "','" & sql_valor_notif(part) & "','" & sql_valor_notif(tipo) & "','" & sql_valor_notif(tipo_evento) & "','" & sql_valor_notif(codigo) & "','" & sql_valor_notif(descripcion) & "','" & sql_valor_notif(num_particion) & "','" & sql_valor_notif(maps_google_url) & "','" & sql_valor_notif(correos_g_conf_val.Fields("mail").Value.ToString) & "','" & sql_valor_notif(fecha_mon) & "','" & sql_valor_notif(hora_mon) & "','" & "/images/" & sql_valor_notif(img_ubq) & "')")
@@ -247,13 +248,16 @@ Partial Module Module2_2
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - verifica_group_sms_mail_notify - grupo correo" & cuenta_ & " - " & nombre_cuenta & " num_part: " & num_particion & " codigo: " & codigo & " particion:" & part & " descrip: " & descripcion)
+                    If correos_g_tipo_val IsNot Nothing AndAlso correos_g_tipo_val.State > 0 Then correos_g_tipo_val.Close()
+                    If correos_g_conf_val IsNot Nothing AndAlso correos_g_conf_val.State > 0 Then correos_g_conf_val.Close()
                 End Try
 
+                Dim sms_msj_g_conf_val As New Recordset
+                Dim sms_msj_g_tipo_val As Recordset = Nothing
                 Try
-                    Dim sms_msj_g_conf_val As New Recordset
                     sms_msj_g_conf_val.Open("select * from sms_msj_group_conf where grupo = '" & sql_valor_notif(rec_grupos3.Fields("nombre").Value.ToString) & "'", dbs)
                     Do Until sms_msj_g_conf_val.EOF
-                        Dim sms_msj_g_tipo_val As New Recordset
+                        sms_msj_g_tipo_val = New Recordset
                         ' Group SMS contacts are matched on id_sms and the event tipo, then sent
                         ' straight through sms_msj with their own number and port.
                         sms_msj_g_tipo_val.Open("select * from sms_msj_group_tipo where grupo = '" & sql_valor_notif(rec_grupos3.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_valor_notif(sms_msj_g_conf_val.Fields("id").Value.ToString) & "' and tipo = '" & sql_valor_notif(tipo) & "'", dbs)
@@ -267,6 +271,8 @@ Partial Module Module2_2
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - verifica_group_sms_mail_notify - grupo sms" & cuenta_ & " - " & nombre_cuenta & " num_part: " & num_particion & " codigo: " & codigo & " particion:" & part & " descrip: " & descripcion)
+                    If sms_msj_g_tipo_val IsNot Nothing AndAlso sms_msj_g_tipo_val.State > 0 Then sms_msj_g_tipo_val.Close()
+                    If sms_msj_g_conf_val IsNot Nothing AndAlso sms_msj_g_conf_val.State > 0 Then sms_msj_g_conf_val.Close()
                 End Try
 
 

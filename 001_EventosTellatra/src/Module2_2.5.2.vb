@@ -235,6 +235,8 @@ Partial Module Module2_2
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - verifica_group_sms_mail_notify - grupo correo" & cue & " - " & cue_nom & " num_part: " & num_part & " codigo: " & cod & " particion:" & part & " descrip: " & descrip)
+                    If rs_mail_tipo IsNot Nothing AndAlso rs_mail_tipo.State > 0 Then rs_mail_tipo.Close()
+                    If rs_mail IsNot Nothing AndAlso rs_mail.State > 0 Then rs_mail.Close()
                 End Try
 
                 Try
@@ -253,6 +255,8 @@ Partial Module Module2_2
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.2 - verifica_group_sms_mail_notify - grupo sms" & cue & " - " & cue_nom & " num_part: " & num_part & " codigo: " & cod & " particion:" & part & " descrip: " & descrip)
+                    If rs_sms_msj_tipo IsNot Nothing AndAlso rs_sms_msj_tipo.State > 0 Then rs_sms_msj_tipo.Close()
+                    If rs_sms_msj IsNot Nothing AndAlso rs_sms_msj.State > 0 Then rs_sms_msj.Close()
                 End Try
 
                 Try

@@ -234,6 +234,8 @@ Partial Module Module2_3
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - verifica_group_sms_mail_notify - grupo correo" & cuenta & " - " & nombre_cuenta & " num_part: " & num_partic & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rs4b IsNot Nothing AndAlso rs4b.State > 0 Then rs4b.Close()
+                    If rs6 IsNot Nothing AndAlso rs6.State > 0 Then rs6.Close()
                 End Try
 
 
@@ -253,6 +255,8 @@ Partial Module Module2_3
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.3 - verifica_group_sms_mail_notify - grupo sms" & cuenta & " - " & nombre_cuenta & " num_part: " & num_partic & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rs5b IsNot Nothing AndAlso rs5b.State > 0 Then rs5b.Close()
+                    If rs5 IsNot Nothing AndAlso rs5.State > 0 Then rs5.Close()
                 End Try
 
                 Dim rs33a As New ADODB.Recordset

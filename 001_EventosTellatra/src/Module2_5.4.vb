@@ -267,6 +267,8 @@ Partial Module Module2_5
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.5 - verifica_group_sms_mail_notify - grupo correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rs_correos_tipo IsNot Nothing AndAlso rs_correos_tipo.State > 0 Then rs_correos_tipo.Close()
+                    If rs_correos_conf IsNot Nothing AndAlso rs_correos_conf.State > 0 Then rs_correos_conf.Close()
                 End Try
 
                 Try
@@ -290,6 +292,8 @@ Partial Module Module2_5
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.5 - verifica_group_sms_mail_notify - grupo sms" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rs_sms_msj_tipo IsNot Nothing AndAlso rs_sms_msj_tipo.State > 0 Then rs_sms_msj_tipo.Close()
+                    If rs_sms_msj_conf IsNot Nothing AndAlso rs_sms_msj_conf.State > 0 Then rs_sms_msj_conf.Close()
                 End Try
 
                 Try

@@ -212,6 +212,8 @@ Partial Module Module2_5
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.5 - verifica_group_sms_mail_notify - grupo correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rs1 IsNot Nothing AndAlso rs1.State > 0 Then rs1.Close()
+                    If rs IsNot Nothing AndAlso rs.State > 0 Then rs.Close()
                 End Try
 
                 Try
@@ -230,6 +232,8 @@ Partial Module Module2_5
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.5 - verifica_group_sms_mail_notify - grupo sms" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rs3 IsNot Nothing AndAlso rs3.State > 0 Then rs3.Close()
+                    If rs2 IsNot Nothing AndAlso rs2.State > 0 Then rs2.Close()
                 End Try
 
                 Try

@@ -297,6 +297,8 @@ Partial Module Module2_6
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.6 - verifica_group_sms_mail_notify - grupo correo" & cta & " - " & nom_cta & " num_part: " & num_particion & " codigo: " & codigo & " particion:" & linea & " descrip: " & descripcion)
+                    If rs_correos_tipo IsNot Nothing AndAlso rs_correos_tipo.State > 0 Then rs_correos_tipo.Close()
+                    If rs_correos IsNot Nothing AndAlso rs_correos.State > 0 Then rs_correos.Close()
                 End Try
 
 
@@ -322,6 +324,8 @@ Partial Module Module2_6
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.6 - verifica_group_sms_mail_notify - grupo sms" & cta & " - " & nom_cta & " num_part: " & num_particion & " codigo: " & codigo & " particion:" & linea & " descrip: " & descripcion)
+                    If rs_sms_tipo IsNot Nothing AndAlso rs_sms_tipo.State > 0 Then rs_sms_tipo.Close()
+                    If rs_sms_msj IsNot Nothing AndAlso rs_sms_msj.State > 0 Then rs_sms_msj.Close()
                 End Try
 
                 'whats

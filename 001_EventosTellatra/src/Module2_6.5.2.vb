@@ -207,6 +207,8 @@ Partial Module Module2_6
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.6 - verifica_group_sms_mail_notify - grupo correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rs_alarm_group_tipo IsNot Nothing AndAlso rs_alarm_group_tipo.State > 0 Then rs_alarm_group_tipo.Close()
+                    If docmId IsNot Nothing AndAlso docmId.State > 0 Then docmId.Close()
                 End Try
                 'sms grupos
                 Try
@@ -225,6 +227,8 @@ Partial Module Module2_6
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.6 - verifica_group_sms_mail_notify - grupo sms" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                    If rs_alarm_group_tipo IsNot Nothing AndAlso rs_alarm_group_tipo.State > 0 Then rs_alarm_group_tipo.Close()
+                    If rs IsNot Nothing AndAlso rs.State > 0 Then rs.Close()
                 End Try
                 'whats grupos
                 Try

@@ -262,6 +262,8 @@ Partial Module Module2_7
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.7 - verifica_group_sms_mail_notify - grupo correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rs1_ IsNot Nothing AndAlso rs1_.State > 0 Then rs1_.Close()
+                    If rs_ IsNot Nothing AndAlso rs_.State > 0 Then rs_.Close()
                 End Try
 
                 Try
@@ -282,6 +284,8 @@ Partial Module Module2_7
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.7 - verifica_group_sms_mail_notify - grupo sms" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rs3_ IsNot Nothing AndAlso rs3_.State > 0 Then rs3_.Close()
+                    If rs2_ IsNot Nothing AndAlso rs2_.State > 0 Then rs2_.Close()
                 End Try
 
                 Try

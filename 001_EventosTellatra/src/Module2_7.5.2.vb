@@ -196,6 +196,8 @@ Partial Module Module2_7
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.7 - verifica_group_sms_mail_notify - grupo correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rs2 IsNot Nothing AndAlso rs2.State > 0 Then rs2.Close()
+                    If rs1 IsNot Nothing AndAlso rs1.State > 0 Then rs1.Close()
                 End Try
                 Try
                     rs3 = New ADODB.Recordset
@@ -213,6 +215,8 @@ Partial Module Module2_7
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.7 - verifica_group_sms_mail_notify - grupo sms" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rs4 IsNot Nothing AndAlso rs4.State > 0 Then rs4.Close()
+                    If rs3 IsNot Nothing AndAlso rs3.State > 0 Then rs3.Close()
                 End Try
                 Try
                     rs5 = New ADODB.Recordset

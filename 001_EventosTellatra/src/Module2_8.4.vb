@@ -241,13 +241,14 @@ Partial Module Module2_8
 
                 ' Each channel for a group has its own handler, so a failure in group mail still
                 ' lets that group's SMS and WhatsApp passes run.
+                Dim rec_via_G As New ADODB.Recordset
+                Dim rec_via_tipo_G As ADODB.Recordset = Nothing
                 Try
 
-                    Dim rec_via_G As New ADODB.Recordset
                     rec_via_G.Open("select * from correos_group_conf where grupo = '" & txt_sql(rec_grupos.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While rec_via_G.EOF = False
 
-                        Dim rec_via_tipo_G As New ADODB.Recordset
+                        rec_via_tipo_G = New ADODB.Recordset
                         rec_via_tipo_G.Open("select * from correos_group_tipo where grupo = '" & txt_sql(rec_grupos.Fields("nombre").Value.ToString) & "' and id_mail = '" & txt_sql(rec_via_G.Fields("id").Value.ToString) & "' and tipo = '" & txt_sql(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rec_via_tipo_G.EOF = False Then
                             ' There is no check against rows already queued for the account's own
@@ -263,14 +264,17 @@ Partial Module Module2_8
                     Err.Clear()
 
                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - verifica_group_sms_mail_notify - grupo correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rec_via_tipo_G IsNot Nothing AndAlso rec_via_tipo_G.State > 0 Then rec_via_tipo_G.Close()
+                    If rec_via_G IsNot Nothing AndAlso rec_via_G.State > 0 Then rec_via_G.Close()
 
                 End Try
+                Dim rec_sms_G As New ADODB.Recordset
+                Dim rec_sms_tipo_G As ADODB.Recordset = Nothing
                 Try
-                    Dim rec_sms_G As New ADODB.Recordset
                     rec_sms_G.Open("select * from sms_msj_group_conf where grupo = '" & txt_sql(rec_grupos.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While rec_sms_G.EOF = False
 
-                        Dim rec_sms_tipo_G As New ADODB.Recordset
+                        rec_sms_tipo_G = New ADODB.Recordset
                         rec_sms_tipo_G.Open("select * from sms_msj_group_tipo where grupo = '" & txt_sql(rec_grupos.Fields("nombre").Value.ToString) & "' and id_sms = '" & txt_sql(rec_sms_G.Fields("id").Value.ToString) & "' and tipo = '" & txt_sql(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rec_sms_tipo_G.EOF = False Then
                             ' Group SMS calls sms_msj with the same event fields as the account
@@ -286,6 +290,8 @@ Partial Module Module2_8
                     Err.Clear()
 
                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - verifica_group_sms_mail_notify - grupo sms" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rec_sms_tipo_G IsNot Nothing AndAlso rec_sms_tipo_G.State > 0 Then rec_sms_tipo_G.Close()
+                    If rec_sms_G IsNot Nothing AndAlso rec_sms_G.State > 0 Then rec_sms_G.Close()
 
                 End Try
 

@@ -261,6 +261,8 @@ Partial Module Module2_8
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - verifica_group_sms_mail_notify - grupo correo" & cuenta_mst & " - " & cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rsb1 IsNot Nothing AndAlso rsb1.State > 0 Then rsb1.Close()
+                    If rsb IsNot Nothing AndAlso rsb.State > 0 Then rsb.Close()
                 End Try
                 'SMS
                 Try
@@ -282,6 +284,8 @@ Partial Module Module2_8
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.8 - verifica_group_sms_mail_notify - grupo sms" & cuenta_mst & " - " & cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If rsb3 IsNot Nothing AndAlso rsb3.State > 0 Then rsb3.Close()
+                    If rsb2 IsNot Nothing AndAlso rsb2.State > 0 Then rsb2.Close()
                 End Try
                 'WHATSAPP
                 Try

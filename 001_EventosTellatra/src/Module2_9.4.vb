@@ -272,6 +272,8 @@ Partial Module Module2_9
                 Catch ex10 As Exception
                     Err.Clear()
                     errors_log(ex10.Message, "Servicio Eventos - Module2.9 - verifica_group_sms_mail_notify - grupo correo" & cuenta_sms_msj_whats_mail & " - " & nom_cuenta_sms_msj_whats_mail & " num_part: " & numero_sms_msj_whats_mail & " codigo: " & codigo_sms_msj_whats_mail & " particion:" & particion_sms_msj_whats_mail & " descrip: " & descripcion_sms_msj_whats_mail)
+                    If recordset_correo_group_tipo IsNot Nothing AndAlso recordset_correo_group_tipo.State > 0 Then recordset_correo_group_tipo.Close()
+                    If recordset_correo_group_list IsNot Nothing AndAlso recordset_correo_group_list.State > 0 Then recordset_correo_group_list.Close()
                 End Try
 
                 Try
@@ -297,6 +299,8 @@ Partial Module Module2_9
                 Catch ex10 As Exception
                     Err.Clear()
                     errors_log(ex10.Message, "Servicio Eventos - Module2.9 - verifica_group_sms_mail_notify - grupo sms" & cuenta_sms_msj_whats_mail & " - " & nom_cuenta_sms_msj_whats_mail & " num_part: " & numero_sms_msj_whats_mail & " codigo: " & codigo_sms_msj_whats_mail & " particion:" & particion_sms_msj_whats_mail & " descrip: " & descripcion_sms_msj_whats_mail)
+                    If recordset_mail_notify_tipo IsNot Nothing AndAlso recordset_mail_notify_tipo.State > 0 Then recordset_mail_notify_tipo.Close()
+                    If recordset_mail_notify IsNot Nothing AndAlso recordset_mail_notify.State > 0 Then recordset_mail_notify.Close()
                 End Try
 
                 Try

@@ -247,6 +247,8 @@ Partial Module Module2_9
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.9 - verifica_group_sms_mail_notify - grupo correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If _Comando2 IsNot Nothing AndAlso _Comando2.State > 0 Then _Comando2.Close()
+                    If _Comando IsNot Nothing AndAlso _Comando.State > 0 Then _Comando.Close()
                 End Try
                 Try
                     _Comando4 = New ADODB.Recordset
@@ -266,6 +268,8 @@ Partial Module Module2_9
                 Catch ex As Exception
                     Err.Clear()
                     errors_log(ex.Message, "Servicio Eventos - Module2.9 - verifica_group_sms_mail_notify - grupo sms" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                    If _Comando5 IsNot Nothing AndAlso _Comando5.State > 0 Then _Comando5.Close()
+                    If _Comando4 IsNot Nothing AndAlso _Comando4.State > 0 Then _Comando4.Close()
                 End Try
 
                 Dim _ComandoWhats As New ADODB.Recordset
