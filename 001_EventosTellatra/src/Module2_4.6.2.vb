@@ -47,8 +47,8 @@ Partial Module Module2_4
         End If
 
         ' Each channel has its own Try, so a failed e-mail step does not stop SMS or WhatsApp. An
-        ' error inside a loop skips the remaining recipients of that channel and leaves its
-        ' recordsets open.
+        ' error inside a loop skips the remaining recipients of that channel, and its Catch
+        ' closes the channel's recordsets.
         Try
             rs_evento = New ADODB.Recordset
             ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly. The connection
