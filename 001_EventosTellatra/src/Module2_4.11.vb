@@ -190,15 +190,17 @@ Partial Module Module2_4
                 End If
 
             Catch exc As Exception
-                ' The exception is logged, and execution then falls through to the second block,
-                ' so the event is still recorded with desc_ev as its label.
+                ' The exception is logged, and unless the history row was already written,
+                ' execution then falls through to the second block, so the event is still recorded
+                ' with desc_ev as its label.
                 Err.Clear()
                 errors_log(exc.Message, "Servicio Eventos - Module2.4 - AperturaNT - codigo_SIA_ap_nt_m4 - " & cuenta_SIA_ap_nt_m4 & " - " & hora_ap_nt_m4 & " num_part: " & num_part_ap_nt_m4 & " codigo: " & codigo_SIA_ap_nt_m4 & " particion:" & fecha_ap_nt_m4 & " descrip: " & desc_ev)
                 If registrado_ap_nt_m4 Then GoTo cierre_ap_nt
             End Try
             ' This block runs when no user matched, the reference had three or more characters,
-            ' verifica_evento refused the event, or the block above threw. It repeats the same
-            ' three-way choice but labels the event with desc_ev.
+            ' verifica_evento refused the event, or the block above threw before writing the
+            ' history row. It repeats the same three-way choice but labels the event with
+            ' desc_ev.
             Try
                 If fuera_apert(cuenta_SIA_ap_nt_m4, num_part_ap_nt_m4) Then
                     If idioma = "English" Then

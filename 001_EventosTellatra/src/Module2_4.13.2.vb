@@ -175,16 +175,18 @@ Partial Module Module2_4
                     End If
                 End If
             Catch ex As Exception
-                ' A failure during the user lookup is logged, and execution continues into the
-                ' block below, so the event is still recorded under the partition description.
+                ' A failure during the user lookup is logged, and unless the history row was
+                ' already written, execution continues into the block below, so the event is still
+                ' recorded under the partition description.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.4 - AperturaNT - codigo_SIA_ap_nt_m4 - " & codigo_SIA_ap_nt_m4 & " - " & zona_ap_nt_m4 & " num_part: " & numero_particion_ap_nt_m4 & " codigo: " & codigo_ap_nt_m4 & " particion:" & descrip_zona_ap_nt_m4 & " descrip: " & descri_particion_ap_nt_m4)
                 If registrado_ap_nt_m4 Then GoTo fin_apertura_nt
             End Try
 
-            ' Reached when no user matched, the lookup was skipped, or the lookup failed. It
-            ' follows the same after-hours, late and normal order as above, but labels the entry
-            ' with the partition description instead of a user name.
+            ' Reached when no user matched, the lookup was skipped, or the lookup failed before
+            ' the history row was written. It follows the same after-hours, late and normal order
+            ' as above, but labels the entry with the partition description instead of a user
+            ' name.
             Try
                 If fuera_apert(codigo_SIA_ap_nt_m4, numero_particion_ap_nt_m4) = True Then
                     If idioma = "English" Then

@@ -141,16 +141,18 @@ Partial Module Module2_5
                     End If
                 End If
             Catch ex As Exception
-                ' Err is reset for VB-style error handling, then context is logged; execution
-                ' continues into the block below, which labels the event with the description.
+                ' Err is reset for VB-style error handling, then context is logged; unless the
+                ' history entry was already written, execution continues into the block below,
+                ' which labels the event with the description.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.5 - AperturaNT - codigo_SIA_ap_nt_m5 - " & codigo_SIA_ap_nt_m5 & " - " & nom_cli_ap_nt_m5 & " num_part: " & numero_particion_ap_nt_m5 & " codigo: " & codigo_ap_nt_m5 & " particion:" & nom_user_ap_nt_m5 & " descrip: " & descrip_ap_nt_m5)
                 If registrado_ap_nt_m5 Then GoTo l_nt_m5_ap
             End Try
             Try
                 ' Reached when no user matched, the raw zone has three or more characters,
-                ' verifica_evento returned False, or the block above threw; the same three-way
-                ' choice is made with descrip in place of the user name.
+                ' verifica_evento returned False, or the block above threw before the history
+                ' entry was written; the same three-way choice is made with descrip in place of
+                ' the user name.
                 If fuera_apert(codigo_SIA_ap_nt_m5, numero_particion_ap_nt_m5) = True Then
                     If idioma = "English" Then
                         ' The sixth slot uses the event description instead of a user's nombre,

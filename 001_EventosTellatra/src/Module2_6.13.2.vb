@@ -174,7 +174,8 @@ Partial Module Module2_6
 
                 End If
             Catch ex As Exception
-                ' The exception is only logged, so processing goes on to the second block.
+                ' The exception is only logged, so processing goes on to the second block unless
+                ' the history entry was already written.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.6 - AperturaNT - codigo_SIA_ap_nt_m6 - " & cuenta_m6_nt_m6 & " - " & nombre_apert_m6_nt_m6 & " num_part: " & num_particion_m6_nt_m6 & " codigo: " & codigo_SIA_ap_nt_m6 & " particion:" & hora_res_apert_nt_m6 & " descrip: " & descripcion_apert_m6_nt_m6)
                 If registrado_ap_nt_m6 Then GoTo cierre_rs

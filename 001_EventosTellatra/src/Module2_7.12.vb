@@ -138,16 +138,16 @@ Partial Module Module2_7
                 End If
             Catch ex As Exception
                 ' The error is logged and swallowed, so the fallback pass still runs for this
-                ' event.
+                ' event unless the history entry was already written.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.7 - AperturaNT - codigo_SIA_ap_nt_m7 - " & str_cta_central & " - " & str_zona & " num_part: " & str_num_part & " codigo: " & str_codigo & " particion:" & str_part & " descrip: " & str_nom_usu)
                 If registrado_ap_nt_m7 Then GoTo salida_ap_nt_m7
             End Try
 
             ' The fallback pass is reached when no user matched, the preconditions at the lookup
-            ' were not met, or the first pass threw. It repeats the same three-way schedule
-            ' decision, with the same ordering and priorities, but labels the event with
-            ' str_nom_usu.
+            ' were not met, or the first pass threw before the history entry was written. It
+            ' repeats the same three-way schedule decision, with the same ordering and
+            ' priorities, but labels the event with str_nom_usu.
             Try
                 ' fuera_apert and pasada_apert are called again here rather than reused from the
                 ' first pass, so they are evaluated afresh for the same account and partition.

@@ -156,16 +156,16 @@ Partial Module Module2_9
                 End If
             Catch ex As Exception
                 ' Err.Clear resets the VB Err object. The log line carries the account, protocol,
-                ' partition and description. After this, control continues into the
-                ' description-based block below.
+                ' partition and description. After this, unless the history entry was already
+                ' written, control continues into the description-based block below.
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.9 - AperturaNT - codigo_SIA_ap_nt_m9 - " & codigo_SIA_ap_nt_m9 & " - " & cod_protoc_p_m9 & " num_part: " & num_part_ap_nt_m9 & " codigo: " & id_SIA_ap_nt_m9 & " particion:" & part_prob_m9 & " descrip: " & descrip_m9)
                 If registrado_ap_nt_m9 Then GoTo fin_apertura
 
             End Try
             ' Reached in four cases: the lookup was skipped, verifica_evento refused the event, no
-            ' user matched, or the lookup threw. It repeats the same three-way choice with
-            ' descrip_m9 in place of the user's nombre.
+            ' user matched, or the lookup threw before the history entry was written. It repeats
+            ' the same three-way choice with descrip_m9 in place of the user's nombre.
             Try
                 ' Same precedence as the per-user path: after-hours first, then late, then plain.
                 If fuera_apert(codigo_SIA_ap_nt_m9, num_part_ap_nt_m9) = True Then
