@@ -170,8 +170,8 @@ Partial Module Module2_1
     End Function
     ''' <summary>
     ''' Passes every temporales row for the account and partition whose code matches one of up to
-    ''' three codes to hist_dat_id. Returns True if at least one row was passed, which is what lets
-    ''' elim_tmp delete.
+    ''' three codes to hist_dat_id. Returns True if at least one row was passed and no code's
+    ''' query or copy failed, which is what lets elim_tmp delete.
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m1 As String, ByVal num_part_m1 As String, ByVal particion_m1 As String, ByVal nom_cuenta_m1 As String, ByVal codigo1_m1 As String, ByVal codigo2_m1 As String, ByVal codigo3_m1 As String) As Boolean
         Dim reg As Boolean = False

@@ -218,8 +218,8 @@ Partial Module Module2_2
     ''' <summary>
     ''' Copies every temporales row matching the account, partition and each given code into history
     ''' through hist_dat_id, one call per row. It returns True if at least one row was copied for
-    ''' any of the three codes. The caller relies on that result to decide whether to delete. Codes
-    ''' two and three are optional and skipped when empty.
+    ''' any of the three codes and no lookup or copy failed. The caller relies on that result to
+    ''' decide whether to delete. Codes two and three are optional and skipped when empty.
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m2 As String, ByVal num_part_m2 As String, ByVal particion_m2 As String, ByVal nom_cuenta_m2 As String, ByVal codigo1_m2 As String, ByVal codigo2_m2 As String, ByVal codigo3_m2 As String) As Boolean
         ' False is the result when no code matches any row or any lookup or copy fails.

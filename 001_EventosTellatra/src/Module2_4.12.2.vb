@@ -216,7 +216,8 @@ Partial Module Module2_4
 
     ''' <summary>
     ''' Copies every temporales row for the account and partition whose codigo equals one of up to
-    ''' three codes into history. Returns True if at least one row was copied in any pass.
+    ''' three codes into history. Returns True if at least one row was copied in any pass and no
+    ''' pass failed.
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m4 As String, ByVal num_part_m4 As String, ByVal particion_m4 As String, ByVal nom_cuenta_m4 As String, ByVal codigo1_m4 As String, ByVal codigo2_m4 As String, ByVal codigo3_m4 As String) As Boolean
 
@@ -378,7 +379,7 @@ Partial Module Module2_4
 
     ''' <summary>
     ''' Moves the given codes from temporales into history, then deletes them. Nothing is deleted
-    ''' when reg_lv1_tmp_id found no rows.
+    ''' when reg_lv1_tmp_id found no rows or a pass failed.
     ''' </summary>
     Private Function elim_tmp(ByVal cuenta_mst_elim_tmp_m4 As String, ByVal num_part_elim_tmp_m4 As String, ByVal nom_cuenta_elim_tmp_m4 As String, ByVal particion_elim_tmp_m4 As String, ByVal codigo1_elim_tmp_m4 As String, ByVal codigo2_elim_tmp_m4 As String, ByVal codigo3_elim_tmp_m4 As String) As Boolean
 

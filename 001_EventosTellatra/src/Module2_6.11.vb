@@ -173,8 +173,8 @@ Partial Module Module2_6
 
     ''' <summary>
     ''' Copies every temporales row for this account, partition and up to three codes into history
-    ''' through hist_dat_id. It returns True as soon as any row was copied for any code and False
-    ''' when none was. It takes particion before nom_cuenta, the reverse of elim_tmp.
+    ''' through hist_dat_id. It returns True when any row was copied for any code and no code
+    ''' failed, and False otherwise. It takes particion before nom_cuenta, the reverse of elim_tmp.
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m6 As String, ByVal num_part_m6 As String, ByVal particion_m6 As String, ByVal nom_cuenta_m6 As String, ByVal codigo1_m6 As String, ByVal codigo2_m6 As String, ByVal codigo3_m6 As String) As Boolean
         Dim temp_mon As ADODB.Recordset

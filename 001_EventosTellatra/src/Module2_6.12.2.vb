@@ -178,8 +178,8 @@ Partial Module Module2_6
     End Function
     ''' <summary>
     ''' Copies every temporales row matching the account, partition and each given code into history
-    ''' through hist_dat_id. It returns True if at least one row was copied. codigo1 is always
-    ''' queried; codigo2 and codigo3 are skipped when empty.
+    ''' through hist_dat_id. It returns True if at least one row was copied and no code's copy
+    ''' failed. codigo1 is always queried; codigo2 and codigo3 are skipped when empty.
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m6 As String, ByVal num_part_m6 As String, ByVal particion_m6 As String, ByVal nom_cuenta_m6 As String, ByVal codigo1_m6 As String, ByVal codigo2_m6 As String, ByVal codigo3_m6 As String) As Boolean
         Dim resp_hist As Boolean = False
