@@ -11,7 +11,7 @@ Partial Module Module2_3
     ''' </summary>
     Private Function pasada_apert(cuenta_m3 As String, num_part_m3 As String) As Boolean
         ' Opened once by the query below and read only at its first row. It is closed on the path
-        ' that returns False at the end, and in the outer Catch.
+        ' that returns False at the end, in the outer Catch, and in the Finally after a True return.
         Dim rs_mst3 As New ADODB.Recordset
         ' Weekday number from 1 to 7 with Monday as 1, so 1 selects the lun_ columns and 7 the
         ' dom_ columns in both shift sections.

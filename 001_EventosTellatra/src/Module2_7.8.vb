@@ -22,8 +22,8 @@ Partial Module Module2_7
         ' comparison below is a comparison of clock times within one day.
         Dim hora_actual As Date
 
-        ' Opened on the shared dbs connection. It is closed at the end of the False path and in
-        ' the outer Catch.
+        ' Opened on the shared dbs connection. It is closed at the end of the False path, in the
+        ' outer Catch, and in the Finally after a True return.
         Dim rs_e7 As ADODB.Recordset = New ADODB.Recordset
         ' 1 = Monday through 7 = Sunday, matching the lun, mar, mie, jue, vie, sab and dom field
         ' prefixes used by the day blocks.
