@@ -11,7 +11,8 @@ Partial Module Module2_2
     ''' </summary>
     Private Function pasada_cierre(cuenta_m2 As String, num_part_m2 As String) As Boolean
         ' Holds the single horario row that is read. It is closed after the normal walk through
-        ' the blocks and in the outer Catch if it is still open there.
+        ' the blocks, in the outer Catch if it is still open there, and in the Finally after an
+        ' early return.
         Dim recActM As Recordset = New ADODB.Recordset
         ' hora_actual, hora_apertura and hora_cierre are declared once for the whole function and
         ' are never reset. A closing or opening column that is null or midnight leaves the value

@@ -11,7 +11,8 @@ Partial Module Module2_5
     ''' </summary>
     Private Function pasada_cierre(ByVal cuenta_m5 As String, ByVal num_part_m5 As String) As Boolean
         ' Read-only recordset over the schedule row. The fall-through path at the end closes it,
-        ' and the outer Catch closes it when its State shows it open.
+        ' the outer Catch closes it when its State shows it open, and the Finally after an early
+        ' return.
         Dim Sql As New ADODB.Recordset
         ' Result flag. It is set True only immediately before a Return, so every path that reaches
         ' the end of the method or the outer Catch yields False.

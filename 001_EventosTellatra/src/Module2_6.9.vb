@@ -24,7 +24,8 @@ Partial Module Module2_6
         Dim sub_hnow As DateTime
 
         ' Holds the schedule row. It is closed after the checks when they fall through to the end,
-        ' or in the outer Catch after a failure outside the per-day blocks.
+        ' in the outer Catch after a failure outside the per-day blocks, or in the Finally after an
+        ' early return.
         Dim result_filtro_m6 As New ADODB.Recordset
         ' Default answer, kept on every path that never assigns True, including a failed query and
         ' a missing schedule row.

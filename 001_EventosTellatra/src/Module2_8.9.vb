@@ -14,7 +14,7 @@ Partial Module Module2_8
     ''' </summary>
     Private Function pasada_cierre(ByVal cuenta_m8 As String, ByVal num_part_m8 As String) As Boolean
         ' Opened once for the schedule lookup and read by every day block of both windows; it's
-        ' closed after all blocks or in the outer Catch.
+        ' closed after all blocks, in the outer Catch, or in the Finally after an early return.
         Dim rs8a As New ADODB.Recordset
         ' Current time of day, set once so that every block of both windows compares against the
         ' same instant.
