@@ -4,7 +4,7 @@ Imports System.ServiceProcess
 Imports System.Text
 
 ' 009 TalsaRio runs once for the class (Servicio): the first puerto_ip row it reads puts each TCP/UDP receiver on a
-' port of this machine and the puerto row its serial ports on COM51-COM58 (SerialPort stand-in: TCP 40051-40058);
+' port of this machine and the puerto row its serial ports on COM51-COM58 (SerialPort stand-in: TCP 61051-61058);
 ' the tests play the panels, the serial devices and the relays (TalsaRio.exe.config points those at 127.0.0.1).
 Public Class TalsaRioTests
     Implements IClassFixture(Of TalsaRioTests.Servicio)
@@ -31,7 +31,7 @@ Public Class TalsaRioTests
             Db.Exec("insert into puerto (" & columnas & ") values (" & valores & ")")
             Dim lineas(8) As TcpListener
             For n As Integer = 1 To 8
-                lineas(n) = New TcpListener(IPAddress.Loopback, 40050 + n)
+                lineas(n) = New TcpListener(IPAddress.Loopback, 61050 + n)
                 lineas(n).Start()
             Next
             Call New ServiceController("TalsaRio").Start()

@@ -75,7 +75,7 @@ Public Class MensajesSMSTests
         Dim stand_in As Process = Nothing
         If device IsNot Nothing Then
             stand_in = Process.Start(New ProcessStartInfo("mono", Path.Combine(bin, device)) With {.UseShellExecute = False})
-            Dim port As Integer = If(device.StartsWith("GsmModem"), 40000 + CInt(device.Split(" "c)(1).Substring(3)), CInt(device.Split(" "c)(1)))
+            Dim port As Integer = If(device.StartsWith("GsmModem"), 61000 + CInt(device.Split(" "c)(1).Substring(3)), CInt(device.Split(" "c)(1)))
             Db.WaitFor(Function()
                            Using probe As New Net.Sockets.TcpClient()
                                probe.Connect("127.0.0.1", port)

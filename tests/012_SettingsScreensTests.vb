@@ -238,7 +238,7 @@ Public Class SettingsScreensTests
         Assert.Equal("0", Db.Scalar("select count(*) from registro where serie = 'T19S-SERIE' or empresa = 'T19S EMPRESA'"))
     End Sub
 
-    ' The modem test opens the modem of table puerto (COM59: the serial stand-in's 127.0.0.1:40059, where this test
+    ' The modem test opens the modem of table puerto (COM59: the serial stand-in's 127.0.0.1:61059, where this test
     ' listens as the modem); its sample call is answered and its Contact ID frames reach receiber_serial.
     <Fact>
     Public Sub T19SModemTestAnswersTheSampleCallAndStoresItsFrames()
@@ -247,7 +247,7 @@ Public Class SettingsScreensTests
         Db.Exec("delete from puerto")
         Db.Exec("insert into puerto (modem_port) values ('COM59')")
         Dim ultimo As String = Db.Scalar("select coalesce(max(id), 0) from receiber_serial")
-        Dim modem As New TcpListener(IPAddress.Loopback, 40059)
+        Dim modem As New TcpListener(IPAddress.Loopback, 61059)
         modem.Start()
         Dim recibido As New Text.StringBuilder
         Dim lector As New Thread(Sub()

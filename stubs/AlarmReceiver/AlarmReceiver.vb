@@ -1,5 +1,5 @@
 ' Stand-in for an alarm receiver (SurGard, FBI, D6500, SIA, Ademco or Silent output) or a voice modem on a serial
-' port, the device the SerialPort stand-in talks to: it listens on 127.0.0.1, TCP port SERIALPORT_TCP_BASE (40000
+' port, the device the SerialPort stand-in talks to: it listens on 127.0.0.1, TCP port SERIALPORT_TCP_BASE (61000
 ' when unset) + n for "COMn", and sends each line read from standard input as it is written, with \xHH, \r, \n and
 ' \\ as escapes, e.g. 5011 181234E13001003\x14 or 01010 0001[#1234|NBA01]\x13 or \x10R (a modem's ring).
 ' Whatever the service writes back is printed the same way after "<< ". At the end of the input it waits 3 s for
@@ -17,7 +17,7 @@ Module AlarmReceiver
             Environment.Exit(2)
         End If
         Dim base As Integer
-        If Not Integer.TryParse(Environment.GetEnvironmentVariable("SERIALPORT_TCP_BASE"), base) Then base = 40000
+        If Not Integer.TryParse(Environment.GetEnvironmentVariable("SERIALPORT_TCP_BASE"), base) Then base = 61000
         Dim listener As New TcpListener(IPAddress.Loopback, base + CInt(args(0).Substring(3)))
         listener.Start()
         Console.WriteLine("Alarm receiver on " & args(0) & " (127.0.0.1:" & CType(listener.LocalEndpoint, IPEndPoint).Port & "), waiting for the port to open")

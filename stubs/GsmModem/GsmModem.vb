@@ -1,5 +1,5 @@
 ' Stand-in for a GSM modem on a serial port, the device the SerialPort stand-in talks to: it listens on
-' 127.0.0.1, TCP port SERIALPORT_TCP_BASE (40000 when unset) + n for "COMn", and answers the AT dialogue in text
+' 127.0.0.1, TCP port SERIALPORT_TCP_BASE (61000 when unset) + n for "COMn", and answers the AT dialogue in text
 ' mode: AT..., AT+CREG? (registered, 0,1), AT+CSQ, AT+CMGS="number" then the text ended by Ctrl+Z
 ' (+CMGS: n / OK, or the reply given with --cmgs-reply, e.g. "+CMS ERROR: 500"); ESC drops the text.
 ' Every command line and every SMS is recorded, one line each, in the log file (default
@@ -27,7 +27,7 @@ Module GsmModem
             If args(i) = "--log" Then logFile = args(i + 1)
         Next
         Dim base As Integer
-        If Not Integer.TryParse(Environment.GetEnvironmentVariable("SERIALPORT_TCP_BASE"), base) Then base = 40000
+        If Not Integer.TryParse(Environment.GetEnvironmentVariable("SERIALPORT_TCP_BASE"), base) Then base = 61000
         Dim listener As New TcpListener(IPAddress.Loopback, base + CInt(args(0).Substring(3)))
         listener.Start()
         Console.WriteLine("GSM modem on " & args(0) & " (127.0.0.1:" & CType(listener.LocalEndpoint, IPEndPoint).Port & "), log " & logFile)

@@ -2,7 +2,8 @@
 ' ReceivedBytesThreshold and can't open a pty. It sits in the global namespace, so the programs' unqualified
 ' "SerialPort" finds it before Imports System.IO.Ports. The line to the device is a local TCP connection:
 ' port "COMn" is 127.0.0.1, TCP port base + n, base from the environment variable SERIALPORT_TCP_BASE
-' (40000 when unset), where the device stand-in (GSM modem, alarm receiver) listens. Bytes that arrive are
+' (61000 when unset: above Linux's ephemeral ports, which a closed client connection can hold in TIME_WAIT),
+' where the device stand-in (GSM modem, alarm receiver) listens. Bytes that arrive are
 ' buffered and raise DataReceived on the port's reading thread, as the real port raises it on a thread of its own.
 Imports System.IO
 Imports System.IO.Ports
@@ -87,7 +88,7 @@ Public Class SerialPort
             Throw New ArgumentException("The given port name does not start with COM/com or does not resolve to a valid serial port.", "PortName")
         End If
         Dim base As Integer
-        If Not Integer.TryParse(Environment.GetEnvironmentVariable("SERIALPORT_TCP_BASE"), base) Then base = 40000
+        If Not Integer.TryParse(Environment.GetEnvironmentVariable("SERIALPORT_TCP_BASE"), base) Then base = 61000
         SyncLock held
             If Not held.Add(PortName) Then Throw New UnauthorizedAccessException("Access to the port '" & PortName & "' is denied.")
         End SyncLock
