@@ -304,8 +304,8 @@ Partial Module Module2_5
                 If registrado_ap_nt_m5 Then GoTo cerrar_rs
             End Try
             ' Reached when the code has 3 or more characters, verifica_evento returns False, no
-            ' user matched, or the block above threw. It applies the same three-way split as the
-            ' per-user path.
+            ' user matched, or the block above threw before the history entry was written. It
+            ' applies the same three-way split as the per-user path.
             Try
                 If fuera_apert(nombre, num_part) = True Then
                     If idioma = "English" Then
