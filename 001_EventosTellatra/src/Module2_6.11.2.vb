@@ -96,8 +96,8 @@ Partial Module Module2_6
                                         varios_apertura(cuenta_mst, num_part, ademco_id, fecha_sistema)
                                     End If
                                     ' Closed before the notification starts. If an exception is
-                                    ' raised between Open and this line, the handler below does
-                                    ' not close it.
+                                    ' raised between Open and this line, the handler below closes
+                                    ' it.
                                     rsdeshabilita.Close()
 
                                     If idioma = "English" Then
