@@ -251,7 +251,7 @@ Partial Module Module2_5
                 rs_con = Nothing
             End If
         Catch ex As Exception
-            ' Closes only the two outer recordsets. It then records the exception text with the
+            ' Closes all three recordsets, GPS included. It then records the exception text with the
             ' account, partition, code and description, so that a failed alarm can be traced.
             Err.Clear()
             If sp_r IsNot Nothing AndAlso sp_r.State > 0 Then sp_r.Close()
