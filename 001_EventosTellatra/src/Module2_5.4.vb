@@ -325,10 +325,15 @@ Partial Module Module2_5
                         rs_whats_tipo.Open("select * from whats_msj_group_tipo where grupo = '" & texto_sql((grupos.Fields("nombre").Value).ToString) & "' and id_sms = '" & texto_sql((rs_whats_conf.Fields("id").Value).ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, 2, 1)
                         If rs_whats_tipo.EOF = False Then
 
-                            ' Unlike the account loop, this insert is not separately guarded. If
-                            ' it fails, carga_db_app is skipped along with the rest of this
-                            ' group's WhatsApp recipients.
-                            dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & texto_sql(cuenta) & "','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descripcion) & "','" & texto_sql(num_part) & "','" & texto_sql(link_pos_gps) & "','" & texto_sql(fecha_mon) & "','" & texto_sql(hora_mon) & "','" & texto_sql((rs_whats_conf.Fields("num_sms").Value).ToString) & "','" & texto_sql(send_service) & "','" & "/images/" & texto_sql(name_img) & "')")
+                            ' As in the account loop, this insert has its own Try, so carga_db_app
+                            ' and the rest of this group's WhatsApp recipients still run when
+                            ' queuing the message fails.
+                            Try
+                                dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & texto_sql(cuenta) & "','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descripcion) & "','" & texto_sql(num_part) & "','" & texto_sql(link_pos_gps) & "','" & texto_sql(fecha_mon) & "','" & texto_sql(hora_mon) & "','" & texto_sql((rs_whats_conf.Fields("num_sms").Value).ToString) & "','" & texto_sql(send_service) & "','" & "/images/" & texto_sql(name_img) & "')")
+                            Catch ex As Exception
+                                Err.Clear()
+                                errors_log(ex.Message, "Servicio Eventos - Module2.5 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                            End Try
 
                             carga_db_app(codigo, descripcion, cuenta, nom_cuenta, num_part, particion, tipo)
 
