@@ -259,10 +259,15 @@ Partial Module Module2_5
                         rs5 = New Recordset
                         rs5.Open("select * from whats_msj_group_tipo where grupo = '" & comillas_sql(rs8.Fields("nombre").Value.ToString) & "' and id_sms = '" & comillas_sql(rs4.Fields("id").Value.ToString) & "' and tipo = '" & comillas_sql(tipo) & "'", dbs)
                         If rs5.EOF = False Then
-                            ' Unlike the account-level branch, this insert has no Try of its own.
-                            ' A failure skips carga_db_app and the remaining entries for this
-                            ' group, but not the other groups.
-                            dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & comillas_sql(cuenta) & "','" & comillas_sql(nom_cuenta) & "','" & comillas_sql(particion) & "','" & comillas_sql(tipo) & "','" & comillas_sql(prioridad) & "','" & comillas_sql(codigo) & "','" & comillas_sql(descripcion) & "','" & comillas_sql(num_part) & "','" & comillas_sql(google_maps_url) & "','" & comillas_sql(fecha_mon) & "','" & comillas_sql(hora_mon) & "','" & comillas_sql(rs4.Fields("num_sms").Value.ToString) & "','" & comillas_sql(service) & "','" & "/images/" & comillas_sql(nom_img) & "')")
+                            ' As in the account-level branch, this insert has its own Try. A
+                            ' failure is logged, and carga_db_app and the remaining entries for
+                            ' this group still run.
+                            Try
+                                dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & comillas_sql(cuenta) & "','" & comillas_sql(nom_cuenta) & "','" & comillas_sql(particion) & "','" & comillas_sql(tipo) & "','" & comillas_sql(prioridad) & "','" & comillas_sql(codigo) & "','" & comillas_sql(descripcion) & "','" & comillas_sql(num_part) & "','" & comillas_sql(google_maps_url) & "','" & comillas_sql(fecha_mon) & "','" & comillas_sql(hora_mon) & "','" & comillas_sql(rs4.Fields("num_sms").Value.ToString) & "','" & comillas_sql(service) & "','" & "/images/" & comillas_sql(nom_img) & "')")
+                            Catch ex As Exception
+                                Err.Clear()
+                                errors_log(ex.Message, "Servicio Eventos - Module2.5 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                            End Try
                             carga_db_app(codigo, descripcion, cuenta, nom_cuenta, num_part, particion, tipo)
                         End If
                         rs5.Close()
