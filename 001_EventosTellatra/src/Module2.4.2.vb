@@ -288,10 +288,15 @@ phone_list:
                         dbt5 = New Recordset
                         dbt5.Open("select * from whats_msj_group_tipo where grupo = '" & texto_sql(dbt6.Fields("nombre").Value.ToString()) & "' and id_sms = '" & texto_sql(dbt4.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs)
                         If Not dbt5.EOF Then
-                            ' Unlike the account-level block, this insert has no inner Try. A
-                            ' failure skips carga_db_app and the group's remaining WhatsApp
-                            ' contacts.
-                            dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & texto_sql(cuenta) & "','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descrip) & "','" & texto_sql(num_part) & "','" & texto_sql(RutaWazeEnlace) & "','" & texto_sql(fecha_mon) & "','" & texto_sql(hora_mon) & "','" & texto_sql(dbt4.Fields("num_sms").Value.ToString) & "','" & texto_sql(typeteleg) & "','" & "/images/" & texto_sql(url_camara) & "')")
+                            ' As in the account-level block, this insert has its own Try. A failure
+                            ' is logged, and carga_db_app and the group's remaining WhatsApp
+                            ' contacts still run.
+                            Try
+                                dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & texto_sql(cuenta) & "','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descrip) & "','" & texto_sql(num_part) & "','" & texto_sql(RutaWazeEnlace) & "','" & texto_sql(fecha_mon) & "','" & texto_sql(hora_mon) & "','" & texto_sql(dbt4.Fields("num_sms").Value.ToString) & "','" & texto_sql(typeteleg) & "','" & "/images/" & texto_sql(url_camara) & "')")
+                            Catch e2 As Exception
+                                Err.Clear()
+                                errors_log(e2.Message, "Servicio Eventos - Module2.0 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                            End Try
 
                             carga_db_app(codigo, descrip, cuenta, nom_cuenta, num_part, particion, tipo)
                         End If

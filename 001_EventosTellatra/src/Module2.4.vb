@@ -338,10 +338,15 @@ Partial Module Module2
                         Recordset_whats_grupos = New Recordset
                         Recordset_whats_grupos.Open("select * from whats_msj_group_tipo where grupo = '" & texto_sql(Recordset_grupos.Fields("nombre").Value.ToString) & "' and id_sms = '" & texto_sql(mrs_whats_usr.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql(tipo_alarma) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                         If Not Recordset_whats_grupos.EOF Then
-                            ' Here the insert and carga_db_app share one Try with the whole loop.
-                            ' A failed insert skips carga_db_app and the group's remaining
-                            ' contacts, unlike the account-level section.
-                            dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & texto_sql(cuenta_padre) & "','" & texto_sql(nombre_cliente) & "','" & texto_sql(particion) & "','" & texto_sql(tipo_alarma) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descripcion) & "','" & texto_sql(num_part_zon) & "','" & texto_sql(maps_url) & "','" & texto_sql(fecha_mon) & "','" & texto_sql(hora_mon) & "','" & texto_sql(mrs_whats_usr.Fields("num_sms").Value.ToString) & "','" & service & "','" & "/images/" & texto_sql(Image_path) & "')")
+                            ' As in the account-level section, the insert has its own Try, so a
+                            ' failed insert is logged and carga_db_app and the group's remaining
+                            ' contacts still run.
+                            Try
+                                dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & texto_sql(cuenta_padre) & "','" & texto_sql(nombre_cliente) & "','" & texto_sql(particion) & "','" & texto_sql(tipo_alarma) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descripcion) & "','" & texto_sql(num_part_zon) & "','" & texto_sql(maps_url) & "','" & texto_sql(fecha_mon) & "','" & texto_sql(hora_mon) & "','" & texto_sql(mrs_whats_usr.Fields("num_sms").Value.ToString) & "','" & service & "','" & "/images/" & texto_sql(Image_path) & "')")
+                            Catch ex As Exception
+                                Err.Clear()
+                                errors_log(ex.Message, "Servicio Eventos - Module2.0 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cuenta_padre & " - " & nombre_cliente & " num_part: " & num_part_zon & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                            End Try
                             carga_db_app(codigo, descripcion, cuenta_padre, nombre_cliente, num_part_zon, particion, tipo_alarma)
                         End If
                         Recordset_whats_grupos.Close()

@@ -300,10 +300,15 @@ Partial Module Module2_1
                         rec06 = New Recordset
                         rec06.Open(crea_comando_param("select * from whats_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", rec10.Fields("nombre").Value.ToString, rec05.Fields("id").Value.ToString, tipo_tsk), , 2, 1)
                         If Not rec06.EOF Then
-                            ' Unlike the account-level step, this insert has no Try of its own. A
-                            ' failure skips carga_db_app and the remaining configurations of this
-                            ' group, but other groups still run.
-                            crea_comando_param("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?)", cuenta_tsk, nom_ct_tsk, part_final_tsk, tipo_tsk, num_evt_tsk, cod_cod_tsk, descrip_tsk, part_tsk, link_maps, fecha_mon, hora_mon, rec05.Fields("num_sms").Value.ToString, servicesend, "/images/" + filename_img_url).Execute()
+                            ' As in the account-level step, this insert has its own Try. A failure
+                            ' is logged, and carga_db_app and the remaining configurations of this
+                            ' group still run.
+                            Try
+                                crea_comando_param("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?)", cuenta_tsk, nom_ct_tsk, part_final_tsk, tipo_tsk, num_evt_tsk, cod_cod_tsk, descrip_tsk, part_tsk, link_maps, fecha_mon, hora_mon, rec05.Fields("num_sms").Value.ToString, servicesend, "/images/" + filename_img_url).Execute()
+                            Catch ex As Exception
+                                Err.Clear()
+                                errors_log(ex.Message, "Servicio Eventos - Module2.1 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cuenta_tsk & " - " & nom_ct_tsk & " num_part: " & part_tsk & " codigo: " & cod_cod_tsk & " particion:" & part_final_tsk & " descrip: " & descrip_tsk)
+                            End Try
                             carga_db_app(cod_cod_tsk, descrip_tsk, cuenta_tsk, nom_ct_tsk, part_tsk, part_final_tsk, tipo_tsk)
                         End If
                         rec06.Close()

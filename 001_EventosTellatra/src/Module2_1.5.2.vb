@@ -246,10 +246,15 @@ Partial Module Module2_1
                         rs7 = New ADODB.Recordset
                         rs7.Open("select * from whats_msj_group_tipo where grupo = '" & sql_texto(rs8.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_texto(rs3.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, 2, 1)
                         If Not rs7.EOF Then
-                            ' Unlike the account block, this insert has no inner Try. A failure
-                            ' skips carga_db_app and the remaining WhatsApp recipients of this
-                            ' group.
-                            dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & sql_texto(cta_sms1) & "','" & sql_texto(descripcion) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(prioridad) & "','" & sql_texto(codigo) & "','" & sql_texto(descript_ev_sms) & "','" & sql_texto(num_part) & "','" & sql_texto(maps_google) & "','" & fecha_mon & "','" & hora_mon & "','" & sql_texto(rs3.Fields("num_sms").Value.ToString) & "','" & service & "','" & "/images/" & sql_texto(file_path) & "')", ADODB.RecordTypeEnum.adSimpleRecord, ADODB.CommandTypeEnum.adCmdText)
+                            ' As in the account block, this insert has its own Try. A failure is
+                            ' logged, and carga_db_app and the remaining WhatsApp recipients of this
+                            ' group still run.
+                            Try
+                                dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & sql_texto(cta_sms1) & "','" & sql_texto(descripcion) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(prioridad) & "','" & sql_texto(codigo) & "','" & sql_texto(descript_ev_sms) & "','" & sql_texto(num_part) & "','" & sql_texto(maps_google) & "','" & fecha_mon & "','" & hora_mon & "','" & sql_texto(rs3.Fields("num_sms").Value.ToString) & "','" & service & "','" & "/images/" & sql_texto(file_path) & "')", ADODB.RecordTypeEnum.adSimpleRecord, ADODB.CommandTypeEnum.adCmdText)
+                            Catch ex As Exception
+                                Err.Clear()
+                                errors_log(ex.Message, "Servicio Eventos - Module2.1 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cta_sms1 & " - " & descripcion & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descript_ev_sms)
+                            End Try
                             carga_db_app(codigo, descript_ev_sms, cta_sms1, descripcion, num_part, particion, tipo)
                         End If
                         rs7.Close()

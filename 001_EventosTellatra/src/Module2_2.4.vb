@@ -303,11 +303,15 @@ Partial Module Module2_2
                         whats_msj_g_tipo_val = New Recordset
                         whats_msj_g_tipo_val.Open("select * from whats_msj_group_tipo where grupo = '" & sql_valor_notif(rec_grupos3.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_valor_notif(whats_msj_g_conf_val.Fields("id").Value.ToString) & "' and tipo = '" & sql_valor_notif(tipo) & "'", dbs)
                         If whats_msj_g_tipo_val.EOF = False Then
-                            ' Unlike the account-level path, this insert has no handler of its
-                            ' own. If it fails, carga_db_app is skipped and the rest of this
-                            ' group's WhatsApp contacts are abandoned, though the next group is
-                            ' still processed.
-                            dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & sql_valor_notif(cuenta_) & "','" & sql_valor_notif(nombre_cuenta) & "','" & sql_valor_notif(part) & "','" & sql_valor_notif(tipo) & "','" & sql_valor_notif(tipo_evento) & "','" & sql_valor_notif(codigo) & "','" & sql_valor_notif(descripcion) & "','" & sql_valor_notif(num_particion) & "','" & sql_valor_notif(maps_google_url) & "','" & sql_valor_notif(fecha_mon) & "','" & sql_valor_notif(hora_mon) & "','" & sql_valor_notif(whats_msj_g_conf_val.Fields("num_sms").Value.ToString) & "','" & sql_valor_notif(num_type) & "','" & "/images/" & sql_valor_notif(img_ubq) & "')")
+                            ' As in the account-level path, this insert has its own handler. If it
+                            ' fails, the error is logged, and carga_db_app and the rest of this
+                            ' group's WhatsApp contacts still run.
+                            Try
+                                dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & sql_valor_notif(cuenta_) & "','" & sql_valor_notif(nombre_cuenta) & "','" & sql_valor_notif(part) & "','" & sql_valor_notif(tipo) & "','" & sql_valor_notif(tipo_evento) & "','" & sql_valor_notif(codigo) & "','" & sql_valor_notif(descripcion) & "','" & sql_valor_notif(num_particion) & "','" & sql_valor_notif(maps_google_url) & "','" & sql_valor_notif(fecha_mon) & "','" & sql_valor_notif(hora_mon) & "','" & sql_valor_notif(whats_msj_g_conf_val.Fields("num_sms").Value.ToString) & "','" & sql_valor_notif(num_type) & "','" & "/images/" & sql_valor_notif(img_ubq) & "')")
+                            Catch ex As Exception
+                                Err.Clear()
+                                errors_log(ex.Message, "Servicio Eventos - Module2.2 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cuenta_ & " - " & nombre_cuenta & " num_part: " & num_particion & " codigo: " & codigo & " particion:" & part & " descrip: " & descripcion)
+                            End Try
                             Call carga_db_app(codigo, descripcion, cuenta_, nombre_cuenta, num_particion, part, tipo)
                         End If
                         whats_msj_g_tipo_val.Close()

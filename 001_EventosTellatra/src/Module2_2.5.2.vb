@@ -281,12 +281,17 @@ Partial Module Module2_2
                         End If
                         rs_whats_msj_tipo = New Recordset
                         rs_whats_msj_tipo.Open("select * from whats_msj_group_tipo where grupo = '" & sql_txt(rs_grupo1.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_txt(rs_whats_msj.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'", dbs, 2, 1)
-                        ' Unlike the account step, a failed insert here leaves the Loop. The
-                        ' remaining WhatsApp contacts of this group are skipped, and carga_db_app
-                        ' is not called.
+                        ' As in the account step, a failed insert here is logged by its own Try. The
+                        ' remaining WhatsApp contacts of this group are still processed, and
+                        ' carga_db_app is still called.
                         If Not rs_whats_msj_tipo.EOF Then
-                            dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) " &
-                                    "VALUES ('" & sql_txt(cue) & "','" & sql_txt(cue_nom) & "','" & sql_txt(part) & "','" & sql_txt(tipo) & "','" & sql_txt(prior) & "','" & sql_txt(cod) & "','" & sql_txt(descrip) & "','" & sql_txt(num_part) & "','" & sql_txt(coor_link) & "','" & sql_txt(fecha_mon) & "','" & sql_txt(hora_mon) & "','" & sql_txt(rs_whats_msj.Fields("num_sms").Value.ToString) & "','" & sql_txt(service) & "','" & "/images/" & sql_txt(name_cam) & "')")
+                            Try
+                                dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) " &
+                                        "VALUES ('" & sql_txt(cue) & "','" & sql_txt(cue_nom) & "','" & sql_txt(part) & "','" & sql_txt(tipo) & "','" & sql_txt(prior) & "','" & sql_txt(cod) & "','" & sql_txt(descrip) & "','" & sql_txt(num_part) & "','" & sql_txt(coor_link) & "','" & sql_txt(fecha_mon) & "','" & sql_txt(hora_mon) & "','" & sql_txt(rs_whats_msj.Fields("num_sms").Value.ToString) & "','" & sql_txt(service) & "','" & "/images/" & sql_txt(name_cam) & "')")
+                            Catch ex As Exception
+                                Err.Clear()
+                                errors_log(ex.Message, "Servicio Eventos - Module2.2 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cue & " - " & cue_nom & " num_part: " & num_part & " codigo: " & cod & " particion:" & part & " descrip: " & descrip)
+                            End Try
                             carga_db_app(cod, descrip, cue, cue_nom, num_part, part, tipo)
                         End If
 

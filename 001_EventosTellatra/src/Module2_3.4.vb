@@ -275,10 +275,15 @@ Partial Module Module2_3
                         rst6.Open("select * from whats_msj_group_tipo where grupo = '" & texto_sql(rst.Fields("nombre").Value.ToString) & "' and id_sms = '" & texto_sql(rst5.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If rst6.EOF = False Then
-                            ' Unlike the account path, this insert has no inner Try. If it fails,
-                            ' carga_db_app is skipped and the remaining contacts of this group are
-                            ' abandoned.
-                            dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & texto_sql(cid) & "','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(p_codigo) & "','" & texto_sql(codigo) & "','" & texto_sql(descrip) & "','" & texto_sql(npartition) & "','" & texto_sql(LinkmapGoogle) & "','" & texto_sql(fecha_mon) & "','" & texto_sql(hora_mon) & "','" & texto_sql(rst5.Fields("num_sms").Value.ToString) & "','" & texto_sql(servicename1) & "','" & "/images/" & texto_sql(nom_archivo_camera) & "')", ADODB.RecordTypeEnum.adSimpleRecord, ADODB.CommandTypeEnum.adCmdText)
+                            ' As in the account path, this insert has its own Try. If it fails, the
+                            ' error is logged, and carga_db_app and the remaining contacts of this
+                            ' group still run.
+                            Try
+                                dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & texto_sql(cid) & "','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(p_codigo) & "','" & texto_sql(codigo) & "','" & texto_sql(descrip) & "','" & texto_sql(npartition) & "','" & texto_sql(LinkmapGoogle) & "','" & texto_sql(fecha_mon) & "','" & texto_sql(hora_mon) & "','" & texto_sql(rst5.Fields("num_sms").Value.ToString) & "','" & texto_sql(servicename1) & "','" & "/images/" & texto_sql(nom_archivo_camera) & "')", ADODB.RecordTypeEnum.adSimpleRecord, ADODB.CommandTypeEnum.adCmdText)
+                            Catch ex As Exception
+                                Err.Clear()
+                                errors_log(ex.Message, "Servicio Eventos - Module2.3 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cid & " - " & nom_cuenta & " num_part: " & npartition & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                            End Try
                             carga_db_app(codigo, descrip, cid, nom_cuenta, npartition, particion, tipo)
                         End If
                         rst6.Close()

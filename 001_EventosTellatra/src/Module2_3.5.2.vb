@@ -286,9 +286,15 @@ Partial Module Module2_3
                         rs33am = New ADODB.Recordset
                         rs33am.Open("select * from whats_msj_group_tipo where grupo = '" & texto_sql(rs2b.Fields("nombre").Value.ToString) & "' and id_sms = '" & texto_sql(rs33a.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                         If rs33am.EOF = False Then
-                            ' Here an insert failure goes to the group's Catch. That skips
-                            ' carga_db_app and the remaining WhatsApp rows for this group.
-                            dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & texto_sql(cuenta) & "','" & texto_sql(nombre_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descrip) & "','" & texto_sql(num_partic) & "','" & texto_sql(maps_google) & "','" & texto_sql(fecha_mon) & "','" & texto_sql(hora_mon) & "','" & texto_sql(rs33a.Fields("num_sms").Value.ToString) & "','" & texto_sql(tmp_send2) & "','" & "/images/" & texto_sql(nombre_file) & "')")
+                            ' Here an insert failure is logged by its own Try, as at the account
+                            ' level. carga_db_app and the remaining WhatsApp rows for this group
+                            ' still run.
+                            Try
+                                dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & texto_sql(cuenta) & "','" & texto_sql(nombre_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descrip) & "','" & texto_sql(num_partic) & "','" & texto_sql(maps_google) & "','" & texto_sql(fecha_mon) & "','" & texto_sql(hora_mon) & "','" & texto_sql(rs33a.Fields("num_sms").Value.ToString) & "','" & texto_sql(tmp_send2) & "','" & "/images/" & texto_sql(nombre_file) & "')")
+                            Catch ex As Exception
+                                Err.Clear()
+                                errors_log(ex.Message, "Servicio Eventos - Module2.3 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cuenta & " - " & nombre_cuenta & " num_part: " & num_partic & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                            End Try
                             carga_db_app(codigo, descrip, cuenta, nombre_cuenta, num_partic, particion, tipo)
                         End If
                         rs33am.Close()

@@ -274,12 +274,17 @@ Partial Module Module2_4
                         rs_whats_tipo = New Recordset
                         rs_whats_tipo.Open(comando_sql_m24("select * from whats_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", New Object() {rs_cuenta_grupos.Fields("nombre").Value.ToString(), rs_whats_conf.Fields("id").Value.ToString(), tipo}), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                         If rs_whats_tipo.EOF = False Then
-                            ' Here the insert and carga_db_app share one Try. A failed insert
-                            ' therefore skips carga_db_app and the rest of this group's WhatsApp
-                            ' contacts, and jumps to the group whats log entry.
-                            comando_sql_m24("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) " & _
-                            "VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?)", New Object() {cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descripcion, num_part, _
-                            url_mapa_prin, fecha_mon, hora_mon, rs_whats_conf.Fields("num_sms").Value.ToString(), service, "/images/" & nombre_cam}).Execute()
+                            ' The insert has its own Try, as in the account block. A failed insert
+                            ' is logged, and carga_db_app and the rest of this group's WhatsApp
+                            ' contacts still run.
+                            Try
+                                comando_sql_m24("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) " & _
+                                "VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?)", New Object() {cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descripcion, num_part, _
+                                url_mapa_prin, fecha_mon, hora_mon, rs_whats_conf.Fields("num_sms").Value.ToString(), service, "/images/" & nombre_cam}).Execute()
+                            Catch ex As Exception
+                                Err.Clear()
+                                errors_log(ex.Message, "Servicio Eventos - Module2.4 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                            End Try
 
                             carga_db_app(codigo, descripcion, cuenta, nom_cuenta, prioridad, particion, tipo)
                         End If

@@ -298,9 +298,15 @@ Partial Module Module2_4
                         rec_whats_tipo = New ADODB.Recordset
                         rec_whats_tipo.Open(crea_comando("select * from whats_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", rec_grupo.Fields("nombre").Value.ToString, rec_whats_conf1.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rec_whats_tipo.EOF = False Then
-                            ' Unlike the account block, an insert failure here skips carga_db_app
-                            ' and the rest of this group's WhatsApp contacts.
-                            crea_comando("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?)", cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descripcion, num_part, urlmap, fecha_mon, hora_mon, rec_whats_conf1.Fields("num_sms").Value.ToString, service, "/images/" & name_image).Execute()
+                            ' As in the account block, an insert failure here is logged by its own
+                            ' Try; carga_db_app and the rest of this group's WhatsApp contacts still
+                            ' run.
+                            Try
+                                crea_comando("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?)", cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descripcion, num_part, urlmap, fecha_mon, hora_mon, rec_whats_conf1.Fields("num_sms").Value.ToString, service, "/images/" & name_image).Execute()
+                            Catch exs As Exception
+                                Err.Clear()
+                                errors_log(exs.Message, "Servicio Eventos - Module2.4 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                            End Try
                             carga_db_app(codigo, descripcion, cuenta, nom_cuenta, num_part, particion, tipo)
                         End If
                         rec_whats_tipo.Close()

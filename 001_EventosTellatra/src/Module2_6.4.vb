@@ -356,14 +356,19 @@ Partial Module Module2_6
                         rs_whats_tipo = New Recordset
                         rs_whats_tipo.Open("select * from whats_msj_group_tipo where grupo = '" & texto_sql_m6(rs_group.Fields("nombre").Value.ToString()) & "' and id_sms = '" & texto_sql_m6(rs_whats_msj.Fields("id").Value.ToString()) & "' and tipo = '" & texto_sql_m6(tipo) & "'",
                                             dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
-                        ' Unlike the account loop, this insert has no Try of its own. A failed
-                        ' insert skips carga_db_app and the group's remaining messaging
-                        ' recipients, then goes to the group whats catch.
+                        ' As in the account loop, this insert has its own Try. A failed insert is
+                        ' logged, and carga_db_app and the group's remaining messaging recipients
+                        ' still run.
                         If rs_whats_tipo.EOF = False Then
-                            dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) " &
-                                        "VALUES ('" & texto_sql_m6(cta) & "','" & texto_sql_m6(nom_cta) & "','" & texto_sql_m6(linea) & "','" & texto_sql_m6(tipo) & "','" & texto_sql_m6(prioridad) & "','" & texto_sql_m6(codigo) & "','" &
-                                        texto_sql_m6(descripcion) & "','" & texto_sql_m6(num_particion) & "','" & texto_sql_m6(url_google1) & "','" & texto_sql_m6(fecha_mon) & "','" & texto_sql_m6(hora_mon) & "','" &
-                                        texto_sql_m6(rs_whats_msj.Fields("num_sms").Value.ToString()) & "','" & texto_sql_m6(tp_msj) & "','" & "/images/" & texto_sql_m6(url_rev) & "')")
+                            Try
+                                dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) " &
+                                            "VALUES ('" & texto_sql_m6(cta) & "','" & texto_sql_m6(nom_cta) & "','" & texto_sql_m6(linea) & "','" & texto_sql_m6(tipo) & "','" & texto_sql_m6(prioridad) & "','" & texto_sql_m6(codigo) & "','" &
+                                            texto_sql_m6(descripcion) & "','" & texto_sql_m6(num_particion) & "','" & texto_sql_m6(url_google1) & "','" & texto_sql_m6(fecha_mon) & "','" & texto_sql_m6(hora_mon) & "','" &
+                                            texto_sql_m6(rs_whats_msj.Fields("num_sms").Value.ToString()) & "','" & texto_sql_m6(tp_msj) & "','" & "/images/" & texto_sql_m6(url_rev) & "')")
+                            Catch ex As Exception
+                                Err.Clear()
+                                errors_log(ex.Message, "Servicio Eventos - Module2.6 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cta & " - " & nom_cta & " num_part: " & num_particion & " codigo: " & codigo & " particion:" & linea & " descrip: " & descripcion)
+                            End Try
 
                             carga_db_app(codigo, descripcion, cta, nom_cta, num_particion, linea, tipo)
 

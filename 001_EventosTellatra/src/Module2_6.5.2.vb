@@ -250,10 +250,15 @@ Partial Module Module2_6
                         rs_group_tipo = New ADODB.Recordset
                         rs_group_tipo.Open("select * from whats_msj_group_tipo where grupo = '" & texto_sql_m26(rs_group.Fields("nombre").Value.ToString) & "' and id_sms = '" & texto_sql_m26(rs_alarm_group_tipo.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql_m26(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                         If Not rs_group_tipo.EOF Then
-                            ' There is no inner handler here as at the account level. A failed
-                            ' insert ends this group's WhatsApp loop and skips carga_db_app for
-                            ' it.
-                            dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & texto_sql_m26(cuenta) & "','" & texto_sql_m26(nom_cuenta) & "','" & texto_sql_m26(particion) & "','" & texto_sql_m26(tipo) & "','" & texto_sql_m26(prioridad) & "','" & texto_sql_m26(codigo) & "','" & texto_sql_m26(descripcion) & "','" & texto_sql_m26(num_part) & "','" & texto_sql_m26(mapa_url_google) & "','" & texto_sql_m26(fecha_mon) & "','" & texto_sql_m26(hora_mon) & "','" & texto_sql_m26(rs_alarm_group_tipo.Fields("num_sms").Value.ToString) & "','" & texto_sql_m26(send_app_tipo) & "','" & "/images/" & texto_sql_m26(url_cam) & "')", , ADODB.CommandTypeEnum.adCmdText)
+                            ' As at the account level, the insert has its own handler. A failed
+                            ' insert is logged, and this group's WhatsApp loop and carga_db_app
+                            ' still run.
+                            Try
+                                dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & texto_sql_m26(cuenta) & "','" & texto_sql_m26(nom_cuenta) & "','" & texto_sql_m26(particion) & "','" & texto_sql_m26(tipo) & "','" & texto_sql_m26(prioridad) & "','" & texto_sql_m26(codigo) & "','" & texto_sql_m26(descripcion) & "','" & texto_sql_m26(num_part) & "','" & texto_sql_m26(mapa_url_google) & "','" & texto_sql_m26(fecha_mon) & "','" & texto_sql_m26(hora_mon) & "','" & texto_sql_m26(rs_alarm_group_tipo.Fields("num_sms").Value.ToString) & "','" & texto_sql_m26(send_app_tipo) & "','" & "/images/" & texto_sql_m26(url_cam) & "')", , ADODB.CommandTypeEnum.adCmdText)
+                            Catch ex As Exception
+                                Err.Clear()
+                                errors_log(ex.Message, "Servicio Eventos - Module2.6 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
+                            End Try
                             carga_db_app(codigo, descripcion, cuenta, nom_cuenta, num_part, particion, tipo)
                         End If
                         rs_group_tipo.Close()

@@ -313,16 +313,23 @@ Partial Module Module2_7
                         End If
 
 
-                        ' There is no Try around each contact here. An error ends the remaining
-                        ' chat contacts of this group and is logged by the Catch below, after
-                        ' which the next group is still processed.
+                        ' There is no Try around each contact's type query here. An error there ends
+                        ' the remaining chat contacts of this group and is logged by the Catch
+                        ' below, after which the next group is still processed. The insert has its
+                        ' own Try, as in the account path, so a failed insert is logged and
+                        ' carga_db_app still runs.
                         rs4_ = New Recordset
                         rs4_.Open("select * from whats_msj_group_tipo where grupo = '" & texto_sql(rs6_.Fields("nombre").Value.ToString) & "' and id_sms = '" & texto_sql(rs3_.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                         If rs4_.EOF = False Then
 
-                            Dim sql_ins As String
-                            sql_ins = "insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & texto_sql(cuenta) & "','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descrip) & "','" & texto_sql(num_part) & "','" & texto_sql(maps_google_) & "','" & texto_sql(fecha_mon) & "','" & texto_sql(hora_mon) & "','" & texto_sql(rs3_.Fields("num_sms").Value.ToString) & "','" & texto_sql(type_send_msg) & "','" & texto_sql("/images/" & nom_archivo_cam) & "')"
-                            dbs.Execute(sql_ins, 0, 1)
+                            Try
+                                Dim sql_ins As String
+                                sql_ins = "insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & texto_sql(cuenta) & "','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descrip) & "','" & texto_sql(num_part) & "','" & texto_sql(maps_google_) & "','" & texto_sql(fecha_mon) & "','" & texto_sql(hora_mon) & "','" & texto_sql(rs3_.Fields("num_sms").Value.ToString) & "','" & texto_sql(type_send_msg) & "','" & texto_sql("/images/" & nom_archivo_cam) & "')"
+                                dbs.Execute(sql_ins, 0, 1)
+                            Catch ex As Exception
+                                Err.Clear()
+                                errors_log(ex.Message, "Servicio Eventos - Module2.7 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                            End Try
 
                             ' Called once per matching group chat contact, on top of any calls
                             ' made for the account's own chat contacts.

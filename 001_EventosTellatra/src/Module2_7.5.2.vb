@@ -240,10 +240,16 @@ Partial Module Module2_7
                         rs6 = New ADODB.Recordset
                         rs6.Open("select * from whats_msj_group_tipo where grupo = '" & sql_txt_m7(rs.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_txt_m7(rs5.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_m7(tipo) & "'", dbs, 2, 1)
                         If rs6.EOF = False Then
-                            ' Unlike the account block, this insert and the tipo query have no
-                            ' inner Try. One failure skips carga_db_app and ends the remaining
-                            ' WhatsApp rows for this group.
-                            dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & sql_txt_m7(cuenta) & "','" & sql_txt_m7(nom_cuenta) & "','" & sql_txt_m7(particion) & "','" & sql_txt_m7(tipo) & "','" & sql_txt_m7(prioridad) & "','" & sql_txt_m7(codigo) & "','" & sql_txt_m7(descrip) & "','" & sql_txt_m7(num_part) & "','" & sql_txt_m7(maps_mon) & "','" & sql_txt_m7(fecha_mon) & "','" & sql_txt_m7(hora_mon) & "','" & sql_txt_m7(rs5.Fields("num_sms").Value.ToString) & "','" & send_tp_ws & "','" & "/images/" & sql_txt_m7(file_cam) & "')")
+                            ' Unlike the account block, the tipo query has no inner Try; a failure
+                            ' there ends the remaining WhatsApp rows for this group. The insert has
+                            ' its own Try, so a failed insert is logged and carga_db_app and the
+                            ' next rows still run.
+                            Try
+                                dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & sql_txt_m7(cuenta) & "','" & sql_txt_m7(nom_cuenta) & "','" & sql_txt_m7(particion) & "','" & sql_txt_m7(tipo) & "','" & sql_txt_m7(prioridad) & "','" & sql_txt_m7(codigo) & "','" & sql_txt_m7(descrip) & "','" & sql_txt_m7(num_part) & "','" & sql_txt_m7(maps_mon) & "','" & sql_txt_m7(fecha_mon) & "','" & sql_txt_m7(hora_mon) & "','" & sql_txt_m7(rs5.Fields("num_sms").Value.ToString) & "','" & send_tp_ws & "','" & "/images/" & sql_txt_m7(file_cam) & "')")
+                            Catch ex As Exception
+                                Err.Clear()
+                                errors_log(ex.Message, "Servicio Eventos - Module2.7 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                            End Try
                             carga_db_app(codigo, descrip, cuenta, nom_cuenta, num_part, particion, tipo)
                         End If
                         rs6.Close()

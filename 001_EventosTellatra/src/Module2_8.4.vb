@@ -323,9 +323,13 @@ Partial Module Module2_8
                         rec_whats_tipo = New ADODB.Recordset
                         rec_whats_tipo.Open("select * from whats_msj_group_tipo where grupo = '" & txt_sql(rec_grupos.Fields("nombre").Value.ToString) & "' and id_sms = '" & txt_sql(rec_whats.Fields("id").Value.ToString) & "' and tipo = '" & txt_sql(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rec_whats_tipo.EOF = False Then
-                            dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & txt_sql(cuenta) & "','" & txt_sql(nom_cuenta) & "','" & txt_sql(particion) & "','" & txt_sql(tipo) & "','" & txt_sql(prioridad) & "','" & txt_sql(codigo) & "','" & txt_sql(descrip) & "','" & txt_sql(num_part) & "','" & txt_sql(url_google) & "','" & txt_sql(fecha_mon) & "','" & txt_sql(hora_mon) & "','" & txt_sql(rec_whats.Fields("num_sms").Value.ToString) & "','" & serv & "','" & "/images/" & txt_sql(path_url_foto) & "')", , ADODB.CommandTypeEnum.adCmdText)
-                            ' Here the insert and carga_db_app share one handler, so a failed
-                            ' insert skips carga_db_app for that contact. In the account path,
+                            Try
+                                dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & txt_sql(cuenta) & "','" & txt_sql(nom_cuenta) & "','" & txt_sql(particion) & "','" & txt_sql(tipo) & "','" & txt_sql(prioridad) & "','" & txt_sql(codigo) & "','" & txt_sql(descrip) & "','" & txt_sql(num_part) & "','" & txt_sql(url_google) & "','" & txt_sql(fecha_mon) & "','" & txt_sql(hora_mon) & "','" & txt_sql(rec_whats.Fields("num_sms").Value.ToString) & "','" & serv & "','" & "/images/" & txt_sql(path_url_foto) & "')", , ADODB.CommandTypeEnum.adCmdText)
+                            Catch ex As Exception
+                                Err.Clear()
+                                errors_log(ex.Message, "Servicio Eventos - Module2.8 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                            End Try
+                            ' As in the account path, the insert has its own handler, so
                             ' carga_db_app still runs after a failed insert.
                             carga_db_app(codigo, descrip, cuenta, nom_cuenta, num_part, particion, tipo)
                         End If

@@ -313,9 +313,15 @@ Partial Module Module2_8
                         rsb5 = New ADODB.Recordset
                         rsb5.Open(comando_sql("select * from whats_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", New Object() {rsb7.Fields("nombre").Value.ToString, rsb4.Fields("id").Value.ToString, tipo}), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                         If Not rsb5.EOF Then
-                            ' Unlike the account branch, an insert failure here also skips
-                            ' carga_db_app and the rest of this group's WhatsApp contacts.
-                            comando_sql("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?)", New Object() {cuenta_mst, cuenta, particion, tipo, prioridad, codigo, descrip, num_part, google_maps_url, fecha_mon, hora_mon, rsb4.Fields("num_sms").Value.ToString, service, "/images/" & url_img}).Execute()
+                            ' As in the account branch, an insert failure here is logged by its own
+                            ' Try; carga_db_app and the rest of this group's WhatsApp contacts still
+                            ' run.
+                            Try
+                                comando_sql("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?)", New Object() {cuenta_mst, cuenta, particion, tipo, prioridad, codigo, descrip, num_part, google_maps_url, fecha_mon, hora_mon, rsb4.Fields("num_sms").Value.ToString, service, "/images/" & url_img}).Execute()
+                            Catch ex As Exception
+                                Err.Clear()
+                                errors_log(ex.Message, "Servicio Eventos - Module2.8 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cuenta_mst & " - " & cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                            End Try
                             'envia mensaje directo a la aplicacion
                             carga_db_app(codigo, descrip, cuenta_mst, cuenta, num_part, particion, tipo)
                         End If

@@ -325,15 +325,20 @@ Partial Module Module2_9
                                 End If
                             End If
                         End If
-                        ' Unlike the account stage, there is no per-recipient Try here. An error
-                        ' in the type query or the insert ends this group's Telegram/WhatsApp
-                        ' loop, and the remaining recipients of the group are skipped.
+                        ' Unlike the account stage, there is no per-recipient Try here. An error in
+                        ' the type query ends this group's Telegram/WhatsApp loop, and the remaining
+                        ' recipients of the group are skipped. The insert has its own Try.
                         recordset_whats_notify_tipo = New Recordset
                         recordset_whats_notify_tipo.Open("select * from whats_msj_group_tipo where grupo = '" & sql_texto_m9(rs_gr_list_group.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_texto_m9(recordset_whats_notify.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m9(tipo_sms_msj_whats_mail) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                         If Not recordset_whats_notify_tipo.EOF = True Then
-                            dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & sql_texto_m9(cuenta_sms_msj_whats_mail) & "','" & sql_texto_m9(nom_cuenta_sms_msj_whats_mail) & "','" & sql_texto_m9(particion_sms_msj_whats_mail) & "','" & sql_texto_m9(tipo_sms_msj_whats_mail) & "','" & sql_texto_m9(prioridad_sms_msj_whats_mail) & "','" & sql_texto_m9(codigo_sms_msj_whats_mail) & "','" & sql_texto_m9(descripcion_sms_msj_whats_mail) & "','" & sql_texto_m9(numero_sms_msj_whats_mail) & "','" & sql_texto_m9(url_live_cam1) & "','" & sql_texto_m9(fecha_mon) & "','" & sql_texto_m9(hora_mon) & "','" & sql_texto_m9(recordset_whats_notify.Fields("num_sms").Value.ToString) & "','" & temp_send_chaneel & "','" & "/images/" & sql_texto_m9(temp_nombre_imagen) & "')")
-                            ' Runs only after the insert succeeds, because an insert error jumps
-                            ' straight to the catch below.
+                            Try
+                                dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & sql_texto_m9(cuenta_sms_msj_whats_mail) & "','" & sql_texto_m9(nom_cuenta_sms_msj_whats_mail) & "','" & sql_texto_m9(particion_sms_msj_whats_mail) & "','" & sql_texto_m9(tipo_sms_msj_whats_mail) & "','" & sql_texto_m9(prioridad_sms_msj_whats_mail) & "','" & sql_texto_m9(codigo_sms_msj_whats_mail) & "','" & sql_texto_m9(descripcion_sms_msj_whats_mail) & "','" & sql_texto_m9(numero_sms_msj_whats_mail) & "','" & sql_texto_m9(url_live_cam1) & "','" & sql_texto_m9(fecha_mon) & "','" & sql_texto_m9(hora_mon) & "','" & sql_texto_m9(recordset_whats_notify.Fields("num_sms").Value.ToString) & "','" & temp_send_chaneel & "','" & "/images/" & sql_texto_m9(temp_nombre_imagen) & "')")
+                            Catch ex18 As Exception
+                                Err.Clear()
+                                errors_log(ex18.Message, "Servicio Eventos - Module2.9 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cuenta_sms_msj_whats_mail & " - " & nom_cuenta_sms_msj_whats_mail & " num_part: " & numero_sms_msj_whats_mail & " codigo: " & codigo_sms_msj_whats_mail & " particion:" & particion_sms_msj_whats_mail & " descrip: " & descripcion_sms_msj_whats_mail)
+                            End Try
+                            ' Runs even when the insert fails, because the insert's own Try logs the
+                            ' error.
                             carga_db_app(codigo_sms_msj_whats_mail, descripcion_sms_msj_whats_mail, cuenta_sms_msj_whats_mail, nom_cuenta_sms_msj_whats_mail, numero_sms_msj_whats_mail, particion_sms_msj_whats_mail, tipo_sms_msj_whats_mail)
                         End If
                         recordset_whats_notify_tipo.Close()

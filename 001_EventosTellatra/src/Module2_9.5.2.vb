@@ -298,10 +298,15 @@ Partial Module Module2_9
                         _Consult = "select * from whats_msj_group_tipo where grupo = '" & sql_txt(_ComandoGruposMst.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_txt(_ComandoWhats.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'"
                         _Comandowhats2.Open(_Consult, dbs, 2, 1)
                         If Not _Comandowhats2.EOF Then
-                            ' Unlike the account-level path, an insert failure here ends the
-                            ' WhatsApp loop for this group, and carga_db_app is not called for
-                            ' that recipient.
-                            dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & sql_txt(cuenta) & "','" & sql_txt(nom_cuenta) & "','" & sql_txt(particion) & "','" & sql_txt(tipo) & "','" & sql_txt(prioridad) & "','" & sql_txt(codigo) & "','" & sql_txt(descrip) & "','" & sql_txt(num_part) & "','" & sql_txt(maps_google_web) & "','" & fecha_mon & "','" & hora_mon & "','" & sql_txt(_ComandoWhats.Fields("num_sms").Value.ToString) & "','" & whats_service & "','" & "/images/" & sql_txt(nom_file) & "')", ADODB.RecordTypeEnum.adSimpleRecord, 1)
+                            ' As in the account-level path, an insert failure here is logged by its
+                            ' own Try; the WhatsApp loop for this group goes on and carga_db_app is
+                            ' still called for that recipient.
+                            Try
+                                dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & sql_txt(cuenta) & "','" & sql_txt(nom_cuenta) & "','" & sql_txt(particion) & "','" & sql_txt(tipo) & "','" & sql_txt(prioridad) & "','" & sql_txt(codigo) & "','" & sql_txt(descrip) & "','" & sql_txt(num_part) & "','" & sql_txt(maps_google_web) & "','" & fecha_mon & "','" & hora_mon & "','" & sql_txt(_ComandoWhats.Fields("num_sms").Value.ToString) & "','" & whats_service & "','" & "/images/" & sql_txt(nom_file) & "')", ADODB.RecordTypeEnum.adSimpleRecord, 1)
+                            Catch ex As Exception
+                                Err.Clear()
+                                errors_log(ex.Message, "Servicio Eventos - Module2.9 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
+                            End Try
                             carga_db_app(codigo, descrip, cuenta, nom_cuenta, num_part, particion, tipo)
                         End If
                         _Comandowhats2.Close()

@@ -345,15 +345,20 @@ Partial Public Class modulo_eventos
 
                         'Verificacamos TIPO de envio de WHATS ---------------------------
                         Dim rs_whats_msj_tipo2 As ADODB.Recordset
-                        ' Here the insert and carga_db_app share one Try. This differs from the
-                        ' account path: if the insert fails, carga_db_app is skipped.
+                        ' The insert has its own Try, as in the account path: if the insert fails,
+                        ' it is logged and carga_db_app still runs.
                         Try
                             rs_whats_msj_tipo2 = New ADODB.Recordset
                             rs_whats_msj_tipo2.Open(comando_sql("select * from whats_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", rs_grupo.Fields("nombre").Value.ToString, rs_whats_msj_conf2.Fields("id").Value.ToString, tipo), , 2, 1)
                             If rs_whats_msj_tipo2.EOF = False Then
 
                                 'Inserta el mensaje a enviar
-                                comando_sql("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?)", cta_padre, proces, particion, tipo, prioridad, mens_codigo, zona, zona_nombre, url_global_mensa, fecha_mon, hora_mon, rs_whats_msj_conf2.Fields("num_sms").Value.ToString, tipo_envio2, "/images/" & url_images).Execute()
+                                Try
+                                    comando_sql("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?)", cta_padre, proces, particion, tipo, prioridad, mens_codigo, zona, zona_nombre, url_global_mensa, fecha_mon, hora_mon, rs_whats_msj_conf2.Fields("num_sms").Value.ToString, tipo_envio2, "/images/" & url_images).Execute()
+                                Catch ex As Exception
+                                    Err.Clear()
+                                    errors_log(ex.Message, "Servicio Eventos - Module2.2 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cta_padre & " - " & proces & " num_part: " & zona_nombre & " codigo: " & mens_codigo & " particion:" & particion & " descrip: " & zona)
+                                End Try
                                 carga_db_app(mens_codigo, zona, cta_padre, proces, zona_nombre, particion, tipo)
                             End If
                             If Not rs_whats_msj_tipo2 Is Nothing Then
