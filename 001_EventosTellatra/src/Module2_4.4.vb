@@ -184,7 +184,7 @@ Partial Module Module2_4
                             End Try
                             ' carga_db_app runs once for every matching WhatsApp/Telegram contact,
                             ' not once per event.
-                            carga_db_app(codigo, descripcion, cuenta, nom_cuenta, prioridad, particion, tipo)
+                            carga_db_app(codigo, descripcion, cuenta, nom_cuenta, num_part, particion, tipo)
                         End If
                         rs_whats_tipo.Close()
                     Catch ex As Exception
@@ -286,7 +286,7 @@ Partial Module Module2_4
                                 errors_log(ex.Message, "Servicio Eventos - Module2.4 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
                             End Try
 
-                            carga_db_app(codigo, descripcion, cuenta, nom_cuenta, prioridad, particion, tipo)
+                            carga_db_app(codigo, descripcion, cuenta, nom_cuenta, num_part, particion, tipo)
                         End If
                         rs_whats_tipo.Close()
                         rs_whats_conf.MoveNext()
