@@ -248,7 +248,7 @@ Partial Module Module2_6
                 sql_param = Nothing
             End If
         Catch ex As Exception
-            ' Any failure ends handling for this event. The two outer recordsets are closed, and
+            ' Any failure ends handling for this event. The open recordsets are closed, and
             ' the error goes to the event log and the error log.
             Err.Clear()
             If sql_param_gps IsNot Nothing AndAlso sql_param_gps.State > 0 Then sql_param_gps.Close()
