@@ -39,13 +39,11 @@ Partial Module Module2_6
         Dim url_gps1 As String = ""
         Dim rsx1, rsx2, rsx3, rsx4 As ADODB.Recordset
         Dim fecha1, hora1 As Date
-        ' Converting to UTC and back yields local time again. Date and time come from two separate
-        ' reads of Now and are stored as text in the dd/MM/yyyy and HH:mm:ss forms.
+        ' Converting to UTC and back yields local time again. Date and time come from one read of
+        ' Now and are stored as text in the dd/MM/yyyy and HH:mm:ss forms.
         Dim ahora As Date = Now
         ahora = ahora.ToUniversalTime
         fecha1 = ahora.ToLocalTime
-        ahora = Now
-        ahora = ahora.ToUniversalTime
         hora1 = ahora.ToLocalTime
         If latitud <> "" And longitud <> "" Then
             url_gps1 = borra_space(latitud & "," & longitud)
