@@ -53,7 +53,7 @@ Partial Module Module2
         ' The date and time are taken once, so every row this call queues on every channel carries
         ' the same fecha and hora.
         miStringFecha = Now.ToUniversalTime.ToLocalTime
-        miStringHora = Now.ToUniversalTime.ToLocalTime
+        miStringHora = miStringFecha
 
         ' Without both coordinates url_map stays "", and rows are still queued with an empty url.
         If gps_lat <> "" And gps_long <> "" Then

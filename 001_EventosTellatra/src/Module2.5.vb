@@ -58,7 +58,7 @@ Partial Module Module2
         ' Date and time are taken once per call, so every row queued by the stages below carries
         ' the same stamp; both are formatted when written into the insert strings.
         fecha_env_act = Now.ToUniversalTime.ToLocalTime
-        hora_env_act = Now.ToUniversalTime.ToLocalTime
+        hora_env_act = fecha_env_act
 
         ' Both coordinates must be non-empty; with only one of them no link is built.
         If lat_m <> "" And lon_m <> "" Then

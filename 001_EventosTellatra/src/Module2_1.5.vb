@@ -46,9 +46,6 @@ Partial Module Module2_1
             ' Only the day is used: the inserts format this local time as dd/MM/yyyy.
             fecha_hora_fin_servicio = fecha_hora_ultima_salida.ToLocalTime
 
-            fecha_hora_ultima_salida = Now
-            fecha_hora_ultima_salida = fecha_hora_ultima_salida.ToUniversalTime
-
             ' Only the time of day is used: it is read back later only through
             ' Format(..., "HH:mm:ss").
             hora_fin_servicio = fecha_hora_ultima_salida.ToLocalTime

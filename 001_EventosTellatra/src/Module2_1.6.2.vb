@@ -54,10 +54,7 @@ Partial Module Module2_1
         ' Converting to UTC and back again gives local time once more.
         date_sql = timeUtc.ToLocalTime
 
-        timeUtc = Now
-        ' Convierte toda la fecha actual a UTC
-        timeUtc = timeUtc.ToUniversalTime
-        ' Now is read a second time for the hour, separately from the date.
+        ' The hour comes from the same read of Now as the date.
         hour_sql = timeUtc.ToLocalTime
 
 

@@ -44,7 +44,7 @@ Partial Module Module2_2
         ' rows queued by one call carry the same stamp; an event at 14:05:09 is stored with hora
         ' '14:05:09' even if queuing takes longer.
         fecha = Now().ToUniversalTime.ToLocalTime
-        hora = Now().ToUniversalTime.ToLocalTime
+        hora = fecha
 
 
         ' Both values must be non-empty, or url_gps stays "" and every row is still queued with a

@@ -55,7 +55,7 @@ Partial Module Module2_2
         ' The date and time are taken once, before any loop, so every row queued for this event
         ' carries the same timestamp.
         fecha = DateAndTime.Now.ToUniversalTime.ToLocalTime
-        hora = DateAndTime.Now.ToUniversalTime.ToLocalTime
+        hora = fecha
 
         ' If either coordinate is empty, url stays empty and every message is still queued or
         ' sent, just with no map link.

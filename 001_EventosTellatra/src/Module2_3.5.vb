@@ -65,11 +65,9 @@ Partial Module Module2_3
         REM # Formato para envio de fecha y hora
         Dim now_fmt_time_gps As Date = Now
         ' The local clock is converted to UTC and back to local time. The date and the time are
-        ' then taken from two separate reads of Now; the inserts format only the part each needs.
+        ' then taken from that one read of Now; the inserts format only the part each needs.
         now_fmt_time_gps = now_fmt_time_gps.ToUniversalTime()
         fecha_d = now_fmt_time_gps.ToLocalTime
-        now_fmt_time_gps = Now
-        now_fmt_time_gps = now_fmt_time_gps.ToUniversalTime()
         ' Only the time part of hora_c is used later, through the "HH:mm:ss" format; for example,
         ' 9:05:03 pm is written as '21:05:03'.
         hora_c = now_fmt_time_gps.ToLocalTime

@@ -41,7 +41,7 @@ Partial Module Module2_3
         ' The time is taken once, so every row queued for this event, across all channels and
         ' groups, carries the same fecha and hora.
         cTime = Now.ToUniversalTime.ToLocalTime
-        cTime2 = Now.ToUniversalTime.ToLocalTime
+        cTime2 = cTime
 
         ' If either coordinate is empty or Nothing, url_gps stays "" and every queued notice
         ' stores an empty url. Both sides of And are always evaluated.

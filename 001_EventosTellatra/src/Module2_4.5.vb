@@ -40,7 +40,7 @@ Partial Module Module2_4
         ' Date and time are read once, so every notice queued by this call carries the same stamp.
         ' The inserts later format them as dd/MM/yyyy and HH:mm:ss.
         mydate = Now.ToUniversalTime.ToLocalTime
-        mytime = Now.ToUniversalTime.ToLocalTime
+        mytime = mydate
 
         ' The map link is built only when both coordinates are present. Otherwise dir_url stays ""
         ' and every notice is queued with an empty url.

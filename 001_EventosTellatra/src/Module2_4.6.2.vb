@@ -36,8 +36,7 @@ Partial Module Module2_4
         ' dd/MM/yyyy for fecha and the time variable as HH:mm:ss for hora.
         date_log_gps_send_sms_msj_whats = Now.ToUniversalTime
         date_log_gps_send_sms_msj_whats = date_log_gps_send_sms_msj_whats.ToLocalTime
-        time_log_gps_send_sms_msj_whats = Now.ToUniversalTime
-        time_log_gps_send_sms_msj_whats = time_log_gps_send_sms_msj_whats.ToLocalTime
+        time_log_gps_send_sms_msj_whats = date_log_gps_send_sms_msj_whats
 
         ' The map link is built only when both coordinates are present; otherwise url is queued as
         ' "". EscapeDataString turns the comma into %2C, so "19.4,-99.1" becomes "19.4%2C-99.1".

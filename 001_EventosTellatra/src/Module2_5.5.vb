@@ -46,14 +46,12 @@ Partial Module Module2_5
         Dim str_date As DateTime
         Dim str_time As DateTime
         Dim cmd_fechahora As DateTime
-        ' Each timestamp comes from its own read of Now, converted to UTC and back to local time.
+        ' Both timestamps come from one read of Now, converted to UTC and back to local time.
         ' The date and time are then formatted as dd/MM/yyyy and HH:mm:ss text when written
         ' to the insert statements.
         cmd_fechahora = Now
         cmd_fechahora = cmd_fechahora.ToUniversalTime
         str_date = cmd_fechahora.ToLocalTime()
-        cmd_fechahora = Now
-        cmd_fechahora = cmd_fechahora.ToUniversalTime
         str_time = cmd_fechahora.ToLocalTime()
         ' A map link is built only when both lat_m and lon_m are non-empty. Otherwise url_act
         ' stays "" and every row queued below stores an empty url.

@@ -36,8 +36,6 @@ Partial Module Module2_5
         Dim dtUTC = Now
         dtUTC = dtUTC.ToUniversalTime()
         fecha = dtUTC.ToLocalTime
-        dtUTC = Now
-        dtUTC = dtUTC.ToUniversalTime()
         hora = dtUTC.ToLocalTime
 
 

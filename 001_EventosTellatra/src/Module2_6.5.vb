@@ -46,10 +46,8 @@ Partial Module Module2_6
         zdate = zdate.ToUniversalTime()
         fecha_system = zdate.ToLocalTime()
 
-        ' Now is read a second time for the time, so the date and time come from two separate
-        ' clock reads. The inserts format only the time of day of hora_system.
-        zdate = Now
-        zdate = zdate.ToUniversalTime()
+        ' The time comes from the same clock read as the date. The inserts format only the time
+        ' of day of hora_system.
         hora_system = zdate.ToLocalTime()
 
 

@@ -32,15 +32,13 @@ Partial Module Module2_7
         Dim ulocation As String = ""
         Dim rate, rate1, rate2, rate3 As ADODB.Recordset
         Dim mail_message As String
-        ' fecha and hora come from two separate reads of Now, each converted to UTC and back with
+        ' fecha and hora come from one read of Now, converted to UTC and back with
         ' ToLocalTime. When written they are formatted as dd/MM/yyyy and HH:mm:ss, so only
         ' the day and the clock time reach the queued rows, and every row of one event shares
         ' them.
         Dim date_fecha As Date = Now
         date_fecha = date_fecha.ToUniversalTime
         Dim fecha As Date = date_fecha.ToLocalTime
-        date_fecha = Now
-        date_fecha = date_fecha.ToUniversalTime
         Dim mi_hora = date_fecha.ToLocalTime
         Dim hora As Date = mi_hora
         ' A map link is built only when both coordinates are non-empty; otherwise url_gps stays

@@ -47,7 +47,7 @@ Partial Module Module2_7
         ' Date and time are taken once, so every row queued by this call carries the same stamp
         ' even if the loops run past a second boundary.
         fecha_actual_m7 = Now.ToUniversalTime.ToLocalTime
-        hora_actual_m7 = Now.ToUniversalTime.ToLocalTime
+        hora_actual_m7 = fecha_actual_m7
 
         ' When either coordinate is empty the link stays "" and alerts are still queued, just
         ' without a map.

@@ -41,7 +41,6 @@ Partial Module Module2_8
         ' Date and time are taken once, so every row queued for this event carries the same stamp,
         ' written as dd/MM/yyyy and HH:mm:ss text.
         Dim fecha As Date = dt_now.ToUniversalTime.ToLocalTime
-        dt_now = Now
         Dim hora_n As Date = dt_now.ToUniversalTime.ToLocalTime
 
         ' The map link is built only when both coordinates are present; otherwise every message is

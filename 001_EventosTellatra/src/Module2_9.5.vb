@@ -52,10 +52,8 @@ Partial Module Module2_9
         fecha_actual = fecha_actual.ToUniversalTime()
         Dim fecha_envio As Date = fecha_actual.ToLocalTime()
 
-        ' Now is read a second time for the clock value. The inserts format hora_envio as
+        ' The clock value comes from the same read of Now. The inserts format hora_envio as
         ' HH:mm:ss, so only its time part is stored: 14:05:09 becomes the text 14:05:09.
-        fecha_actual = Now
-        fecha_actual = fecha_actual.ToUniversalTime()
         Dim hora_envio As Date = fecha_actual.ToLocalTime()
 
         'ENVIO DE CORREO   

@@ -55,7 +55,7 @@ Partial Module Module2_9
         ' groups, carries the same fecha and hora. They are stored as text in dd/MM/yyyy and
         ' HH:mm:ss.
         dia_msj = Now.ToUniversalTime.ToLocalTime
-        hora_msj = Now.ToUniversalTime.ToLocalTime
+        hora_msj = dia_msj
 
 
         ' The link is built only when both coordinates are non-empty; otherwise url is stored

@@ -40,7 +40,7 @@ Partial Module Module2_8
         ' fecha and hora are formatted as dd/MM/yyyy and HH:mm:ss when each row is inserted. Both
         ' are taken once, so every row queued for this event carries the same date and time.
         fecha = Now.ToUniversalTime.ToLocalTime
-        hora = Now.ToUniversalTime.ToLocalTime
+        hora = fecha
 
         ' A location link is built only when both coordinates are non-empty; otherwise url stays
         ' "" and every queued row gets an empty url. For example, latitude "-34.6" and longitude

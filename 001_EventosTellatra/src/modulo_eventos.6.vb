@@ -45,12 +45,10 @@ Partial Public Class modulo_eventos
     Dim fecha_g As Date
     Dim hora_g As Date
     ' The UTC round trip returns local time again. Queued rows carry this server time of queueing,
-    ' not the event's own fecha and hora. Date and time come from two separate reads of Now.
+    ' not the event's own fecha and hora. Date and time come from one read of Now.
     Dim customUtcfgt As DateTime = Now
     customUtcfgt = customUtcfgt.ToUniversalTime()
     fecha_g = customUtcfgt.ToLocalTime()
-    customUtcfgt = Now
-    customUtcfgt = customUtcfgt.ToUniversalTime()
     ' Only the time part of hora_g and the day part of fecha_g are used; both are formatted at
     ' every insert.
     hora_g = customUtcfgt.ToLocalTime()
