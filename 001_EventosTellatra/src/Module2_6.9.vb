@@ -4,8 +4,8 @@ Partial Module Module2_6
     ''' partition's schedule today. It reads the first matching row of the horario table and picks
     ''' today's Monday-based weekday number. For each active shift it takes that day's opening and
     ''' closing time, extends the closing time by the day's exit delay through SumarHoras, and
-    ''' compares both against the current time. Shift 1 is checked first, and only a True from it
-    ''' returns at once. A False from shift 1 lets control reach shift 2, whose answer is final when
+    ''' compares both against the current time. Shift 1 is checked first, and a True from it
+    ''' returns at once unless shift 2 is active. Otherwise control reaches shift 2, whose answer is final when
     ''' that shift is active and today's block completes. Each per-day block has its own Try, so a
     ''' parse error there is logged and the remaining blocks still run.
     ''' </summary>
@@ -147,9 +147,10 @@ Partial Module Module2_6
                                 ' Reached only when today's effective closing time is not after
                                 ' the current time, and for overnight shifts only when now also
                                 ' lies outside both open spans.
+                                If Not IsDBNull(result_filtro_m6.Fields("activo2").Value) AndAlso result_filtro_m6.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
-                                ' A True from shift 1 returns immediately, so shift 2 is never
-                                ' consulted once shift 1 reports that closing has passed.
+                                ' A True from shift 1 returns immediately when shift 2 is not
+                                ' active; with shift 2 active, shift 2 gives the answer.
                                 Exit Function
                             End If
 
@@ -211,7 +212,8 @@ Partial Module Module2_6
                                     Exit Try
                                 End If
                                 ' Reached only when Tuesday's effective closing time is at or
-                                ' before now. The immediate return skips shift 2.
+                                ' before now. With shift 2 active, shift 2 gives the answer.
+                                If Not IsDBNull(result_filtro_m6.Fields("activo2").Value) AndAlso result_filtro_m6.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -258,6 +260,7 @@ Partial Module Module2_6
                                     pasada_cierre = False
                                     Exit Try
                                 End If
+                                If Not IsDBNull(result_filtro_m6.Fields("activo2").Value) AndAlso result_filtro_m6.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -304,6 +307,7 @@ Partial Module Module2_6
                                     pasada_cierre = False
                                     Exit Try
                                 End If
+                                If Not IsDBNull(result_filtro_m6.Fields("activo2").Value) AndAlso result_filtro_m6.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -345,6 +349,7 @@ Partial Module Module2_6
                                     pasada_cierre = False
                                     Exit Try
                                 End If
+                                If Not IsDBNull(result_filtro_m6.Fields("activo2").Value) AndAlso result_filtro_m6.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -385,6 +390,7 @@ Partial Module Module2_6
                                     pasada_cierre = False
                                     Exit Try
                                 End If
+                                If Not IsDBNull(result_filtro_m6.Fields("activo2").Value) AndAlso result_filtro_m6.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -429,8 +435,9 @@ Partial Module Module2_6
                                     Exit Try
                                 End If
                                 ' As on the other days, True means Sunday's effective closing time
-                                ' is at or before now, and the function returns without looking at
-                                ' shift 2.
+                                ' is at or before now, and the function returns True unless shift
+                                ' 2 is active.
+                                If Not IsDBNull(result_filtro_m6.Fields("activo2").Value) AndAlso result_filtro_m6.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -443,7 +450,7 @@ Partial Module Module2_6
                 End If
 
                 ' Shift 2 is reached when shift 1 is inactive or null, when its block failed, or
-                ' when it set False through Exit Try. The activo2 flag follows the same
+                ' when it left through Exit Try (False, or closing passed with shift 2 active). The activo2 flag follows the same
                 ' exact-"True" text rule as activo1.
                 If Not IsDBNull(result_filtro_m6.Fields("activo2").Value) Then
                     If result_filtro_m6.Fields("activo2").Value.ToString = "True" Then
