@@ -122,6 +122,7 @@ Partial Module Module2
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_horario.Fields("activo2").Value) AndAlso rs_horario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     ' A True from schedule 1 ends the function at once, so
                                     ' schedule 2 is not consulted.
@@ -174,6 +175,7 @@ Partial Module Module2
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_horario.Fields("activo2").Value) AndAlso rs_horario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -218,6 +220,7 @@ Partial Module Module2
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_horario.Fields("activo2").Value) AndAlso rs_horario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -261,6 +264,7 @@ Partial Module Module2
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_horario.Fields("activo2").Value) AndAlso rs_horario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -304,6 +308,7 @@ Partial Module Module2
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_horario.Fields("activo2").Value) AndAlso rs_horario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -347,6 +352,7 @@ Partial Module Module2
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_horario.Fields("activo2").Value) AndAlso rs_horario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -391,6 +397,7 @@ Partial Module Module2
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_horario.Fields("activo2").Value) AndAlso rs_horario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If

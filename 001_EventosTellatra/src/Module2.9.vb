@@ -117,6 +117,7 @@ Partial Module Module2
                                 ' 18:30 and now 19:05 gives True. Open 22:00, close 06:00, now
                                 ' 10:00 also gives True. This return ends the function without
                                 ' consulting schedule 2.
+                                If Not IsDBNull(rspassdm0.Fields("activo2").Value) AndAlso rspassdm0.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 Return True
                             End If
                         Catch ex As Exception
@@ -172,6 +173,7 @@ Partial Module Module2
                                 End If
                                 ' Reached only when none of the False conditions held for Tuesday,
                                 ' so the closing has passed.
+                                If Not IsDBNull(rspassdm0.Fields("activo2").Value) AndAlso rspassdm0.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 Return True
                             End If
                         Catch ex As Exception
@@ -223,6 +225,7 @@ Partial Module Module2
                                 ' For example, Wednesday open 20:00, close 04:00, now 12:00:
                                 ' neither crossing check holds and 04:00 is behind, so the result
                                 ' is True.
+                                If Not IsDBNull(rspassdm0.Fields("activo2").Value) AndAlso rspassdm0.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 Return True
                             End If
                         Catch ex As Exception
@@ -270,6 +273,7 @@ Partial Module Module2
                                 End If
                                 ' Schedule 1's Thursday answer is final when True. No later block
                                 ' is reached.
+                                If Not IsDBNull(rspassdm0.Fields("activo2").Value) AndAlso rspassdm0.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 Return True
                             End If
                         Catch ex As Exception
@@ -315,6 +319,7 @@ Partial Module Module2
                                 End If
                                 ' Friday's closing has passed. Returning here skips schedule 2
                                 ' entirely.
+                                If Not IsDBNull(rspassdm0.Fields("activo2").Value) AndAlso rspassdm0.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 Return True
                             End If
                         Catch ex As Exception
@@ -358,6 +363,7 @@ Partial Module Module2
                                 End If
                                 ' Reached once Saturday's closing and any crossing window are
                                 ' behind the current time.
+                                If Not IsDBNull(rspassdm0.Fields("activo2").Value) AndAlso rspassdm0.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 Return True
                             End If
                         Catch ex As Exception
@@ -400,6 +406,7 @@ Partial Module Module2
                                     GoTo siguiente_pc
                                 End If
                                 ' Sunday's effective closing has passed for schedule 1.
+                                If Not IsDBNull(rspassdm0.Fields("activo2").Value) AndAlso rspassdm0.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 Return True
                             End If
                         Catch ex As Exception

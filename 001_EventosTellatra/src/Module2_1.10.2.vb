@@ -104,6 +104,7 @@ Module Module2_1
                                 ' True means hora is at or after HIni and, for a same-day window,
                                 ' not after HFin. This return ends the method, so shift 2 is not
                                 ' consulted.
+                                If Not IsDBNull(arec_h1.Fields("activo2").Value) AndAlso arec_h1.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -147,6 +148,7 @@ Module Module2_1
                                     pasada_cierre = False
                                     Exit Try
                                 End If
+                                If Not IsDBNull(arec_h1.Fields("activo2").Value) AndAlso arec_h1.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -183,6 +185,7 @@ Module Module2_1
                                     pasada_cierre = False
                                     Exit Try
                                 End If
+                                If Not IsDBNull(arec_h1.Fields("activo2").Value) AndAlso arec_h1.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -219,6 +222,7 @@ Module Module2_1
                                     pasada_cierre = False
                                     Exit Try
                                 End If
+                                If Not IsDBNull(arec_h1.Fields("activo2").Value) AndAlso arec_h1.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -255,6 +259,7 @@ Module Module2_1
                                     pasada_cierre = False
                                     Exit Try
                                 End If
+                                If Not IsDBNull(arec_h1.Fields("activo2").Value) AndAlso arec_h1.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -291,6 +296,7 @@ Module Module2_1
                                     pasada_cierre = False
                                     Exit Try
                                 End If
+                                If Not IsDBNull(arec_h1.Fields("activo2").Value) AndAlso arec_h1.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -328,6 +334,7 @@ Module Module2_1
                                     pasada_cierre = False
                                     Exit Try
                                 End If
+                                If Not IsDBNull(arec_h1.Fields("activo2").Value) AndAlso arec_h1.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If

@@ -140,6 +140,7 @@ Partial Module Module2_1
                                 ' Reached only when hora_jor_fin is not after the current time.
                                 ' Equality counts as passed: at 18:00:00 with closing 18:00:00 the
                                 ' result is True. Shift 2 is not looked at.
+                                If Not IsDBNull(rs.Fields("activo2").Value) AndAlso rs.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 
@@ -200,6 +201,7 @@ Partial Module Module2_1
                                 End If
                                 ' At this point the current time is at or after the closing time,
                                 ' either directly or after both overnight tests failed.
+                                If Not IsDBNull(rs.Fields("activo2").Value) AndAlso rs.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -253,6 +255,7 @@ Partial Module Module2_1
                                     pasada_cierre = bar_eve
                                     Exit Try
                                 End If
+                                If Not IsDBNull(rs.Fields("activo2").Value) AndAlso rs.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -305,6 +308,7 @@ Partial Module Module2_1
                                 End If
                                 ' True ends the function immediately, so shift 2 is not consulted
                                 ' on Thursday once shift 1 has passed its closing point.
+                                If Not IsDBNull(rs.Fields("activo2").Value) AndAlso rs.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -355,6 +359,7 @@ Partial Module Module2_1
                                     pasada_cierre = bar_eve
                                     Exit Try
                                 End If
+                                If Not IsDBNull(rs.Fields("activo2").Value) AndAlso rs.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -404,6 +409,7 @@ Partial Module Module2_1
                                     pasada_cierre = bar_eve
                                     Exit Try
                                 End If
+                                If Not IsDBNull(rs.Fields("activo2").Value) AndAlso rs.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -451,6 +457,7 @@ Partial Module Module2_1
                                     Exit Try
                                 End If
                                 ' True for Sunday's shift 1 returns at once.
+                                If Not IsDBNull(rs.Fields("activo2").Value) AndAlso rs.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If

@@ -105,6 +105,7 @@ Partial Module Module2_2
                                 End If
                                 ' Closing has passed under schedule 1, and schedule 2 is not
                                 ' consulted.
+                                If Not IsDBNull(rst16.Fields("activo2").Value) AndAlso rst16.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 
@@ -157,6 +158,7 @@ Partial Module Module2_2
                                     pasada_cierre = False
                                     GoTo revisar_activo2
                                 End If
+                                If Not IsDBNull(rst16.Fields("activo2").Value) AndAlso rst16.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 
@@ -203,6 +205,7 @@ Partial Module Module2_2
                                     pasada_cierre = False
                                     GoTo revisar_activo2
                                 End If
+                                If Not IsDBNull(rst16.Fields("activo2").Value) AndAlso rst16.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 
@@ -251,6 +254,7 @@ Partial Module Module2_2
                                     pasada_cierre = False
                                     GoTo revisar_activo2
                                 End If
+                                If Not IsDBNull(rst16.Fields("activo2").Value) AndAlso rst16.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 
@@ -300,6 +304,7 @@ Partial Module Module2_2
                                     pasada_cierre = False
                                     GoTo revisar_activo2
                                 End If
+                                If Not IsDBNull(rst16.Fields("activo2").Value) AndAlso rst16.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 
@@ -349,6 +354,7 @@ Partial Module Module2_2
                                     pasada_cierre = False
                                     GoTo revisar_activo2
                                 End If
+                                If Not IsDBNull(rst16.Fields("activo2").Value) AndAlso rst16.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 
@@ -399,6 +405,7 @@ Partial Module Module2_2
                                     pasada_cierre = False
                                     GoTo revisar_activo2
                                 End If
+                                If Not IsDBNull(rst16.Fields("activo2").Value) AndAlso rst16.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 

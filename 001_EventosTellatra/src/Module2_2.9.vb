@@ -119,6 +119,7 @@ Partial Module Module2_2
                                 End If
                                 ' A sensor 1 closing that has passed ends the function at once
                                 ' with True, and sensor 2 is never examined.
+                                If Not IsDBNull(recActM("activo2").Value) AndAlso recActM("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -186,6 +187,7 @@ Partial Module Module2_2
                                 End If
                                 ' Tuesday's closing has passed for sensor 1, so the function ends
                                 ' with True.
+                                If Not IsDBNull(recActM("activo2").Value) AndAlso recActM("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -243,6 +245,7 @@ Partial Module Module2_2
                                 End If
                                 ' Past closing on Wednesday for sensor 1, so the function returns
                                 ' True immediately.
+                                If Not IsDBNull(recActM("activo2").Value) AndAlso recActM("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -297,6 +300,7 @@ Partial Module Module2_2
                                 End If
                                 ' The Thursday sensor 1 closing has passed, so the function
                                 ' returns True.
+                                If Not IsDBNull(recActM("activo2").Value) AndAlso recActM("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -351,6 +355,7 @@ Partial Module Module2_2
                                 End If
                                 ' Friday's sensor 1 closing has passed, so the function returns
                                 ' True.
+                                If Not IsDBNull(recActM("activo2").Value) AndAlso recActM("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -402,6 +407,7 @@ Partial Module Module2_2
                                 End If
                                 ' Saturday's sensor 1 closing has passed, so the function returns
                                 ' True.
+                                If Not IsDBNull(recActM("activo2").Value) AndAlso recActM("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -454,6 +460,7 @@ Partial Module Module2_2
                                 End If
                                 ' Sunday's sensor 1 closing has passed, so the function returns
                                 ' True.
+                                If Not IsDBNull(recActM("activo2").Value) AndAlso recActM("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If

@@ -108,6 +108,7 @@ Partial Module Module2_3
                                     res = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rshorario.Fields("activo2").Value) AndAlso rshorario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     res = True
                                     ' This returns immediately with True. The second shift is then
                                     ' never looked at, and the Finally closes the record set.
@@ -160,6 +161,7 @@ Partial Module Module2_3
                                     res = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rshorario.Fields("activo2").Value) AndAlso rshorario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     res = True
                                     Return res
                                 End If
@@ -204,6 +206,7 @@ Partial Module Module2_3
                                     res = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rshorario.Fields("activo2").Value) AndAlso rshorario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     res = True
                                     Return res
                                 End If
@@ -247,6 +250,7 @@ Partial Module Module2_3
                                     res = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rshorario.Fields("activo2").Value) AndAlso rshorario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     res = True
                                     Return res
                                 End If
@@ -290,6 +294,7 @@ Partial Module Module2_3
                                     res = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rshorario.Fields("activo2").Value) AndAlso rshorario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     res = True
                                     Return res
                                 End If
@@ -332,6 +337,7 @@ Partial Module Module2_3
                                     res = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rshorario.Fields("activo2").Value) AndAlso rshorario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     res = True
                                     Return res
                                 End If
@@ -374,6 +380,7 @@ Partial Module Module2_3
                                     res = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rshorario.Fields("activo2").Value) AndAlso rshorario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     res = True
                                     Return res
                                 End If

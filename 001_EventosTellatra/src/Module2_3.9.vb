@@ -151,6 +151,7 @@ Partial Module Module2_3
                                     ' Returning here skips shift 2, so a first shift past its
                                     ' closing time decides the result for the whole day even when
                                     ' shift 2 closes later.
+                                    If Not IsDBNull(rs_3.Fields("activo2").Value) AndAlso rs_3.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -225,6 +226,7 @@ Partial Module Module2_3
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_3.Fields("activo2").Value) AndAlso rs_3.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     ' Returns True without evaluating shift 2.
                                     Exit Function
@@ -290,6 +292,7 @@ Partial Module Module2_3
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_3.Fields("activo2").Value) AndAlso rs_3.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     ' Ends the method with True, closing the decision for
                                     ' Wednesday.
@@ -356,6 +359,7 @@ Partial Module Module2_3
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_3.Fields("activo2").Value) AndAlso rs_3.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     ' True ends the method before any shift-2 block runs.
                                     Exit Function
@@ -423,6 +427,7 @@ Partial Module Module2_3
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_3.Fields("activo2").Value) AndAlso rs_3.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     ' Returns True immediately.
                                     Exit Function
@@ -487,6 +492,7 @@ Partial Module Module2_3
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_3.Fields("activo2").Value) AndAlso rs_3.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     ' True for Saturday ends the method.
                                     Exit Function
@@ -548,6 +554,7 @@ Partial Module Module2_3
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_3.Fields("activo2").Value) AndAlso rs_3.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     ' True ends the method before shift 2.
                                     Exit Function

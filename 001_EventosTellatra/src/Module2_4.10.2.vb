@@ -95,6 +95,7 @@ Partial Module Module2_4
                                 Else
                                     ' A shift-1 True jumps to Salida2 and ends the function at
                                     ' once, so shift 2 is never looked at.
+                                    If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) AndAlso rs_pas_cierre.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True : GoTo Salida2
                                 End If
                             End If
@@ -133,6 +134,7 @@ Partial Module Module2_4
                                 If hora_entrada > hora_actual Then
                                     pasada_cierre = False : GoTo Salida
                                 Else
+                                    If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) AndAlso rs_pas_cierre.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True : GoTo Salida2
                                 End If
                             End If
@@ -166,6 +168,7 @@ Partial Module Module2_4
                                 If hora_entrada > hora_actual Then
                                     pasada_cierre = False : GoTo Salida
                                 Else
+                                    If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) AndAlso rs_pas_cierre.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True : GoTo Salida2
                                 End If
                             End If
@@ -199,6 +202,7 @@ Partial Module Module2_4
                                 If hora_entrada > hora_actual Then
                                     pasada_cierre = False : GoTo Salida
                                 Else
+                                    If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) AndAlso rs_pas_cierre.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True : GoTo Salida2
                                 End If
                             End If
@@ -232,6 +236,7 @@ Partial Module Module2_4
                                 If hora_entrada > hora_actual Then
                                     pasada_cierre = False : GoTo Salida
                                 Else
+                                    If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) AndAlso rs_pas_cierre.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True : GoTo Salida2
                                 End If
                             End If
@@ -265,6 +270,7 @@ Partial Module Module2_4
                                 If hora_entrada > hora_actual Then
                                     pasada_cierre = False : GoTo Salida
                                 Else
+                                    If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) AndAlso rs_pas_cierre.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True : GoTo Salida2
                                 End If
                             End If
@@ -298,6 +304,7 @@ Partial Module Module2_4
                                 If hora_entrada > hora_actual Then
                                     pasada_cierre = False : GoTo Salida
                                 Else
+                                    If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) AndAlso rs_pas_cierre.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True : GoTo Salida2
                                 End If
                             End If

@@ -148,6 +148,7 @@ Partial Module Module2_5
 
                                 ' Slot 1's closing time has passed. The function returns at once,
                                 ' and slot 2 is not consulted.
+                                If Not IsDBNull(rs2.Fields("activo2").Value) AndAlso rs2.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 
@@ -217,6 +218,7 @@ Partial Module Module2_5
                                 End If
 
 
+                                If Not IsDBNull(rs2.Fields("activo2").Value) AndAlso rs2.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 
@@ -278,6 +280,7 @@ Partial Module Module2_5
 
                                 End If
 
+                                If Not IsDBNull(rs2.Fields("activo2").Value) AndAlso rs2.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 
@@ -338,6 +341,7 @@ Partial Module Module2_5
 
                                 End If
 
+                                If Not IsDBNull(rs2.Fields("activo2").Value) AndAlso rs2.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 
@@ -396,6 +400,7 @@ Partial Module Module2_5
 
                                 End If
 
+                                If Not IsDBNull(rs2.Fields("activo2").Value) AndAlso rs2.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 
@@ -455,6 +460,7 @@ Partial Module Module2_5
 
                                 End If
 
+                                If Not IsDBNull(rs2.Fields("activo2").Value) AndAlso rs2.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 
@@ -514,6 +520,7 @@ Partial Module Module2_5
 
                                 End If
 
+                                If Not IsDBNull(rs2.Fields("activo2").Value) AndAlso rs2.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 

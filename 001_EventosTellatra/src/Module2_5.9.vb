@@ -136,6 +136,7 @@ Partial Module Module2_5
                                 ' same-day window, the opening has not. With closing 18:00,
                                 ' opening 22:00 and a check at 19:30, True is returned at once and
                                 ' shift 2 is never examined.
+                                If Not IsDBNull(Sql.Fields("activo2").Value) AndAlso Sql.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 bol_result_m5 = True
                                 Return bol_result_m5
                             End If
@@ -203,6 +204,7 @@ Partial Module Module2_5
                                     Exit Try
                                 End If
 
+                                If Not IsDBNull(Sql.Fields("activo2").Value) AndAlso Sql.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 bol_result_m5 = True
                                 Return bol_result_m5
                             End If
@@ -264,6 +266,7 @@ Partial Module Module2_5
                                     Exit Try
                                 End If
 
+                                If Not IsDBNull(Sql.Fields("activo2").Value) AndAlso Sql.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 bol_result_m5 = True
                                 Return bol_result_m5
                             End If
@@ -322,6 +325,7 @@ Partial Module Module2_5
                                     Exit Try
                                 End If
 
+                                If Not IsDBNull(Sql.Fields("activo2").Value) AndAlso Sql.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 bol_result_m5 = True
                                 Return bol_result_m5
                             End If
@@ -381,6 +385,7 @@ Partial Module Module2_5
                                     Exit Try
                                 End If
 
+                                If Not IsDBNull(Sql.Fields("activo2").Value) AndAlso Sql.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 bol_result_m5 = True
                                 Return bol_result_m5
                             End If
@@ -439,6 +444,7 @@ Partial Module Module2_5
                                     Exit Try
                                 End If
 
+                                If Not IsDBNull(Sql.Fields("activo2").Value) AndAlso Sql.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 bol_result_m5 = True
                                 Return bol_result_m5
                             End If
@@ -494,6 +500,7 @@ Partial Module Module2_5
                                     Exit Try
                                 End If
 
+                                If Not IsDBNull(Sql.Fields("activo2").Value) AndAlso Sql.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 bol_result_m5 = True
                                 Return bol_result_m5
                             End If

@@ -112,6 +112,7 @@ Partial Module Module2_6
                                     Exit Try
                                 Else
                                     'debe ir en la funcion de evento sin senal
+                                    If Not IsDBNull(rsHorario.Fields("activo2").Value) AndAlso rsHorario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     ' Returning here skips the shift 2 checks, so an overdue shift
                                     ' 1 decides the result on its own.
@@ -169,6 +170,7 @@ Partial Module Module2_6
                                     Exit Try
                                 Else
                                     'Esta cuenta debe estar en alarma vencida.
+                                    If Not IsDBNull(rsHorario.Fields("activo2").Value) AndAlso rsHorario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -211,6 +213,7 @@ Partial Module Module2_6
                                     Exit Try
                                 Else
                                     'debe ir en la funcion de evento sin senal
+                                    If Not IsDBNull(rsHorario.Fields("activo2").Value) AndAlso rsHorario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -254,6 +257,7 @@ Partial Module Module2_6
                                     Exit Try
                                 Else
                                     'En alarma vencida
+                                    If Not IsDBNull(rsHorario.Fields("activo2").Value) AndAlso rsHorario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -299,6 +303,7 @@ Partial Module Module2_6
                                     Exit Try
                                 Else
                                     'en alarma vencida
+                                    If Not IsDBNull(rsHorario.Fields("activo2").Value) AndAlso rsHorario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -344,6 +349,7 @@ Partial Module Module2_6
                                     Exit Try
                                 Else
                                     'en alarma vencida
+                                    If Not IsDBNull(rsHorario.Fields("activo2").Value) AndAlso rsHorario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -389,6 +395,7 @@ Partial Module Module2_6
                                     Exit Try
                                 Else
                                     'alarma vencida.
+                                    If Not IsDBNull(rsHorario.Fields("activo2").Value) AndAlso rsHorario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If

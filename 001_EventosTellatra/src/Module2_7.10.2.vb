@@ -136,6 +136,7 @@ Partial Module Module2_7
                                 Else
                                     ' A True from slot 1 returns at once, and slot 2 is never
                                     ' consulted.
+                                    If Not IsDBNull(rs_m7.Fields("activo2").Value) AndAlso rs_m7.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -192,6 +193,7 @@ Partial Module Module2_7
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_m7.Fields("activo2").Value) AndAlso rs_m7.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -241,6 +243,7 @@ Partial Module Module2_7
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_m7.Fields("activo2").Value) AndAlso rs_m7.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -290,6 +293,7 @@ Partial Module Module2_7
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_m7.Fields("activo2").Value) AndAlso rs_m7.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -339,6 +343,7 @@ Partial Module Module2_7
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_m7.Fields("activo2").Value) AndAlso rs_m7.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -387,6 +392,7 @@ Partial Module Module2_7
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_m7.Fields("activo2").Value) AndAlso rs_m7.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -435,6 +441,7 @@ Partial Module Module2_7
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_m7.Fields("activo2").Value) AndAlso rs_m7.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If

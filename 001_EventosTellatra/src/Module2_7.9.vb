@@ -118,6 +118,7 @@ Partial Module Module2_7
                                 Else
                                     ' True is final. Exit Function skips the remaining blocks and
                                     ' slot 2 entirely.
+                                    If Not IsDBNull(rsh_m7.Fields("activo2").Value) AndAlso rsh_m7.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -185,6 +186,7 @@ Partial Module Module2_7
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rsh_m7.Fields("activo2").Value) AndAlso rsh_m7.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     ' Leaves with True. The recordset is not visited again after
                                     ' this point.
@@ -245,6 +247,7 @@ Partial Module Module2_7
                                     Exit Try
 
                                 Else
+                                    If Not IsDBNull(rsh_m7.Fields("activo2").Value) AndAlso rsh_m7.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     ' Exit Function returns True directly from inside this Try.
                                     Exit Function
@@ -306,6 +309,7 @@ Partial Module Module2_7
                                     Exit Try
 
                                 Else
+                                    If Not IsDBNull(rsh_m7.Fields("activo2").Value) AndAlso rsh_m7.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     ' A True here ends the call before slot 2 is looked at.
                                     Exit Function
@@ -364,6 +368,7 @@ Partial Module Module2_7
                                     Exit Try
 
                                 Else
+                                    If Not IsDBNull(rsh_m7.Fields("activo2").Value) AndAlso rsh_m7.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     ' Returns True at once.
                                     Exit Function
@@ -421,6 +426,7 @@ Partial Module Module2_7
                                     Exit Try
 
                                 Else
+                                    If Not IsDBNull(rsh_m7.Fields("activo2").Value) AndAlso rsh_m7.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     ' Returns True; the Finally closes the recordset.
                                     Exit Function
@@ -476,6 +482,7 @@ Partial Module Module2_7
                                     Exit Try
 
                                 Else
+                                    If Not IsDBNull(rsh_m7.Fields("activo2").Value) AndAlso rsh_m7.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     ' Returns True from slot 1.
                                     Exit Function

@@ -106,6 +106,7 @@ Partial Module Module2_8
                                 Else
                                     ' A passed close time in schedule 1 is final, and schedule 2
                                     ' is not consulted.
+                                    If Not IsDBNull(rs_m8.Fields("activo2").Value) AndAlso rs_m8.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -149,6 +150,7 @@ Partial Module Module2_8
                                     pasada_cierre = False
                                     GoTo revisar_activo2
                                 Else
+                                    If Not IsDBNull(rs_m8.Fields("activo2").Value) AndAlso rs_m8.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -189,6 +191,7 @@ Partial Module Module2_8
                                     pasada_cierre = False
                                     GoTo revisar_activo2
                                 Else
+                                    If Not IsDBNull(rs_m8.Fields("activo2").Value) AndAlso rs_m8.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -229,6 +232,7 @@ Partial Module Module2_8
                                     pasada_cierre = False
                                     GoTo revisar_activo2
                                 Else
+                                    If Not IsDBNull(rs_m8.Fields("activo2").Value) AndAlso rs_m8.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -269,6 +273,7 @@ Partial Module Module2_8
                                     pasada_cierre = False
                                     GoTo revisar_activo2
                                 Else
+                                    If Not IsDBNull(rs_m8.Fields("activo2").Value) AndAlso rs_m8.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -309,6 +314,7 @@ Partial Module Module2_8
                                     pasada_cierre = False
                                     GoTo revisar_activo2
                                 Else
+                                    If Not IsDBNull(rs_m8.Fields("activo2").Value) AndAlso rs_m8.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -349,6 +355,7 @@ Partial Module Module2_8
                                     pasada_cierre = False
                                     GoTo revisar_activo2
                                 Else
+                                    If Not IsDBNull(rs_m8.Fields("activo2").Value) AndAlso rs_m8.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If

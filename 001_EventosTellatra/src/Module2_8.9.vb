@@ -126,6 +126,7 @@ Partial Module Module2_8
                                 ' Start reached and end not passed, for example 10:00 within 08:00
                                 ' to 18:00. This is also reached for any time from the start
                                 ' onward when the end is not after the start.
+                                If Not IsDBNull(rs8a.Fields("activo2").Value) AndAlso rs8a.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 ' Returns at once, so the second window isn't consulted once the
                                 ' first one matches.
@@ -196,6 +197,7 @@ Partial Module Module2_8
                                 End If
                                 ' Both bounds are inclusive: 18:00:00 against an 18:00 end is not
                                 ' past it, so the result is True.
+                                If Not IsDBNull(rs8a.Fields("activo2").Value) AndAlso rs8a.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -248,6 +250,7 @@ Partial Module Module2_8
                                     pasada_cierre = False
                                     Exit Try
                                 End If
+                                If Not IsDBNull(rs8a.Fields("activo2").Value) AndAlso rs8a.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -296,6 +299,7 @@ Partial Module Module2_8
                                     pasada_cierre = False
                                     Exit Try
                                 End If
+                                If Not IsDBNull(rs8a.Fields("activo2").Value) AndAlso rs8a.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 
@@ -341,6 +345,7 @@ Partial Module Module2_8
                                     pasada_cierre = False
                                     Exit Try
                                 End If
+                                If Not IsDBNull(rs8a.Fields("activo2").Value) AndAlso rs8a.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -383,6 +388,7 @@ Partial Module Module2_8
                                     pasada_cierre = False
                                     Exit Try
                                 End If
+                                If Not IsDBNull(rs8a.Fields("activo2").Value) AndAlso rs8a.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -426,6 +432,7 @@ Partial Module Module2_8
                                     pasada_cierre = False
                                     Exit Try
                                 End If
+                                If Not IsDBNull(rs8a.Fields("activo2").Value) AndAlso rs8a.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If

@@ -116,6 +116,7 @@ Partial Module Module2_9
 
                                 ' A True from shift 1 ends the function at once, so shift 2 is not
                                 ' consulted.
+                                If Not IsDBNull(rs9.Fields("activo2").Value) AndAlso rs9.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 
@@ -170,6 +171,7 @@ Partial Module Module2_9
                                     Exit Try
                                 End If
 
+                                If Not IsDBNull(rs9.Fields("activo2").Value) AndAlso rs9.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 
@@ -214,6 +216,7 @@ Partial Module Module2_9
                                     Exit Try
                                 End If
 
+                                If Not IsDBNull(rs9.Fields("activo2").Value) AndAlso rs9.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 
@@ -259,6 +262,7 @@ Partial Module Module2_9
                                     Exit Try
                                 End If
 
+                                If Not IsDBNull(rs9.Fields("activo2").Value) AndAlso rs9.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
 
@@ -304,6 +308,7 @@ Partial Module Module2_9
                                     Exit Try
                                 End If
 
+                                If Not IsDBNull(rs9.Fields("activo2").Value) AndAlso rs9.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -348,6 +353,7 @@ Partial Module Module2_9
                                     Exit Try
                                 End If
 
+                                If Not IsDBNull(rs9.Fields("activo2").Value) AndAlso rs9.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -391,6 +397,7 @@ Partial Module Module2_9
                                     Exit Try
                                 End If
 
+                                If Not IsDBNull(rs9.Fields("activo2").Value) AndAlso rs9.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
                             End If

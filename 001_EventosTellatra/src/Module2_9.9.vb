@@ -124,6 +124,7 @@ Module Module2_9
                                         ' with 22:00/06:00: 22:00 is not before 10:00 and 06:00 is
                                         ' not after it. The partition is past closing, and True is
                                         ' returned at once without looking at schedule 2.
+                                        If Not IsDBNull(rs_99.Fields("activo2").Value) AndAlso rs_99.Fields("activo2").Value.ToString = "True" Then Exit Try
                                         pasada_cierre = True
                                         Exit Function
                                     End If
@@ -138,6 +139,7 @@ Module Module2_9
                                     ' At or after closing, for example exactly 18:00:00 with
                                     ' closing 18:00, the strict comparison fails and True is
                                     ' returned immediately.
+                                    If Not IsDBNull(rs_99.Fields("activo2").Value) AndAlso rs_99.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -185,6 +187,7 @@ Module Module2_9
                                         pasada_cierre = False
                                         Exit Try
                                     Else
+                                        If Not IsDBNull(rs_99.Fields("activo2").Value) AndAlso rs_99.Fields("activo2").Value.ToString = "True" Then Exit Try
                                         pasada_cierre = True
                                         ' True leaves the whole function here, so schedule 2 is
                                         ' never consulted on a Tuesday that schedule 1 already
@@ -195,6 +198,7 @@ Module Module2_9
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_99.Fields("activo2").Value) AndAlso rs_99.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -236,6 +240,7 @@ Module Module2_9
                                         pasada_cierre = False
                                         Exit Try
                                     Else
+                                        If Not IsDBNull(rs_99.Fields("activo2").Value) AndAlso rs_99.Fields("activo2").Value.ToString = "True" Then Exit Try
                                         pasada_cierre = True
                                         ' True ends the call here, even when schedule 2 is also
                                         ' active.
@@ -245,6 +250,7 @@ Module Module2_9
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_99.Fields("activo2").Value) AndAlso rs_99.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -287,6 +293,7 @@ Module Module2_9
                                         pasada_cierre = False
                                         Exit Try
                                     Else
+                                        If Not IsDBNull(rs_99.Fields("activo2").Value) AndAlso rs_99.Fields("activo2").Value.ToString = "True" Then Exit Try
                                         pasada_cierre = True
                                         Exit Function
                                     End If
@@ -294,6 +301,7 @@ Module Module2_9
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_99.Fields("activo2").Value) AndAlso rs_99.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -337,6 +345,7 @@ Module Module2_9
                                         pasada_cierre = False
                                         Exit Try
                                     Else
+                                        If Not IsDBNull(rs_99.Fields("activo2").Value) AndAlso rs_99.Fields("activo2").Value.ToString = "True" Then Exit Try
                                         pasada_cierre = True
                                         Exit Function
                                     End If
@@ -344,6 +353,7 @@ Module Module2_9
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_99.Fields("activo2").Value) AndAlso rs_99.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -384,6 +394,7 @@ Module Module2_9
                                         pasada_cierre = False
                                         Exit Try
                                     Else
+                                        If Not IsDBNull(rs_99.Fields("activo2").Value) AndAlso rs_99.Fields("activo2").Value.ToString = "True" Then Exit Try
                                         pasada_cierre = True
                                         Exit Function
                                     End If
@@ -391,6 +402,7 @@ Module Module2_9
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_99.Fields("activo2").Value) AndAlso rs_99.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If
@@ -430,6 +442,7 @@ Module Module2_9
                                         pasada_cierre = False
                                         Exit Try
                                     Else
+                                        If Not IsDBNull(rs_99.Fields("activo2").Value) AndAlso rs_99.Fields("activo2").Value.ToString = "True" Then Exit Try
                                         pasada_cierre = True
                                         Exit Function
                                     End If
@@ -437,6 +450,7 @@ Module Module2_9
                                     pasada_cierre = False
                                     Exit Try
                                 Else
+                                    If Not IsDBNull(rs_99.Fields("activo2").Value) AndAlso rs_99.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
                                 End If

@@ -129,6 +129,9 @@ Partial Public Class modulo_eventos
                                     Exit Try
                                 End If
 
+                                ' A True from schedule 1 ends the method at once, so schedule 2 is
+                                ' not consulted for today.
+                                If Not IsDBNull(rs1.Fields("activo2").Value) AndAlso rs1.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 ' The recordset is closed here because Exit Function skips the
                                 ' close at the end of the method.
                                 If Not rs1 Is Nothing Then
@@ -136,8 +139,6 @@ Partial Public Class modulo_eventos
                                     rs1 = Nothing
                                 End If
 
-                                ' A True from schedule 1 ends the method at once, so schedule 2 is
-                                ' not consulted for today.
                                 pasada_cierre = True
                                 Exit Function
                             End If
@@ -191,6 +192,7 @@ Partial Public Class modulo_eventos
                                     Exit Try
                                 End If
 
+                                If Not IsDBNull(rs1.Fields("activo2").Value) AndAlso rs1.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 If Not rs1 Is Nothing Then
                                     If rs1.State > 0 Then rs1.Close()
                                     rs1 = Nothing
@@ -243,6 +245,7 @@ Partial Public Class modulo_eventos
                                     Exit Try
                                 End If
 
+                                If Not IsDBNull(rs1.Fields("activo2").Value) AndAlso rs1.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 If Not rs1 Is Nothing Then
                                     If rs1.State > 0 Then rs1.Close()
                                     rs1 = Nothing
@@ -299,6 +302,7 @@ Partial Public Class modulo_eventos
                                     Exit Try
                                 End If
 
+                                If Not IsDBNull(rs1.Fields("activo2").Value) AndAlso rs1.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 If Not rs1 Is Nothing Then
                                     If rs1.State > 0 Then rs1.Close()
                                     rs1 = Nothing
@@ -350,6 +354,7 @@ Partial Public Class modulo_eventos
                                     Exit Try
                                 End If
 
+                                If Not IsDBNull(rs1.Fields("activo2").Value) AndAlso rs1.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 If Not rs1 Is Nothing Then
                                     If rs1.State > 0 Then rs1.Close()
                                     rs1 = Nothing
@@ -402,6 +407,7 @@ Partial Public Class modulo_eventos
                                     Exit Try
                                 End If
 
+                                If Not IsDBNull(rs1.Fields("activo2").Value) AndAlso rs1.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 If Not rs1 Is Nothing Then
                                     If rs1.State > 0 Then rs1.Close()
                                     rs1 = Nothing
@@ -452,6 +458,7 @@ Partial Public Class modulo_eventos
                                     Exit Try
                                 End If
 
+                                If Not IsDBNull(rs1.Fields("activo2").Value) AndAlso rs1.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 If Not rs1 Is Nothing Then
                                     If rs1.State > 0 Then rs1.Close()
                                     rs1 = Nothing
