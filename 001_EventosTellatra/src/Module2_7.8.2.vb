@@ -303,8 +303,8 @@ activo2:
                                 If IsDBNull(AccessRecordSet.Fields("lun_ci2").Value) = False AndAlso Format(Date.Parse(AccessRecordSet.Fields("lun_ci2").Value.ToString), "HH:mm:ss") <> Format(Date.Parse("00:00:00"), "HH:mm:ss") Then
                                     min_fin = Format(Date.Parse(AccessRecordSet.Fields("lun_ci2").Value.ToString), "HH:mm:ss")
                                 End If
-                                ' Same inclusive bounds as slot 1. A null opening raises inside
-                                ' Date.Parse and lands in the Catch, leaving the result False.
+                                ' Same inclusive bounds as slot 1. A null opening counts as out of
+                                ' window; OrElse keeps it away from Date.Parse.
                                 If IsDBNull(AccessRecordSet.Fields("lun_ap2").Value) = True OrElse Format(Date.Parse(AccessRecordSet.Fields("lun_ap2").Value.ToString), "HH:mm:ss") = Format(Date.Parse("00:00:00"), "HH:mm:ss") Or min_ini > horaUTC Or min_fin < horaUTC Then
                                     ' The recordset is closed here because the jump to
                                     ' fuera_apert_salir bypasses the cleanup below.
