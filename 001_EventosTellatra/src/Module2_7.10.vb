@@ -56,8 +56,9 @@ Partial Module Module2_7
             ' string before Replace runs.
             rejs9.Open("select * from usuarios where cuenta_mst = '" & Replace(empresa & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
 
-            ' An exception anywhere in this matching block is logged below, and control then
-            ' continues into the description-based fallback instead of leaving the method.
+            ' An exception anywhere in this matching block is logged below, and unless the matched
+            ' user's event was already recorded, control then continues into the description-based
+            ' fallback instead of leaving the method.
             Try
                 ' Per-user matching only runs when abre_q_pref is shorter than three characters. A
                 ' Nothing prefix has length 0 and qualifies. Longer prefixes go straight to the
@@ -230,8 +231,9 @@ Partial Module Module2_7
                 If evento_registrado Then GoTo fin_apertura
             End Try
             ' Fallback, reached when the prefix has three or more characters, verifica_evento
-            ' returns False, no user row matches, or the matching block threw. The schedule checks
-            ' are re-run here, and descrip replaces the user's table name in the labels.
+            ' returns False, no user row matches, or the matching block threw before recording the
+            ' event. The schedule checks are re-run here, and descrip replaces the user's table name
+            ' in the labels.
             If fuera_apert(empresa, num_part) = True Then
                 Try
                     rej = New ADODB.Recordset
