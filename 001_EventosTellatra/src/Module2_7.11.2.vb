@@ -360,7 +360,8 @@ Partial Module Module2_7
 
             ' Fallback path. It runs when array entry 14 is three or more characters long, when
             ' verifica_evento rejects the codes, when no usuarios row matches, or when the block
-            ' above threw. It names the user from array entry 6 instead of the usuarios table.
+            ' above threw before recording the event. It names the user from array entry 6 instead
+            ' of the usuarios table.
             If fuera_apert(cta_central, numero_cuenta) Then ''fuera de apertura
 
                 Try
