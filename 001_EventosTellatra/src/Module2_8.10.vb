@@ -334,8 +334,9 @@ Partial Module Module2_8
 
             ' Reached when no user row matched, when the message code had three or more
             ' characters, when verifica_evento returned false, or after an error in the block
-            ' above. It repeats the same classification, naming the user with descrip_usr from the
-            ' incoming array instead of the nombre column.
+            ' above that came before the user's opening was recorded. It repeats the same
+            ' classification, naming the user with descrip_usr from the incoming array instead of
+            ' the nombre column.
             If fuera_apert(cn, num_parte) = True Then
 
                 ' Each fallback branch has its own Try, so a failure here is logged under
