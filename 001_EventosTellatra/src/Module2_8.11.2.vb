@@ -222,8 +222,8 @@ Partial Module Module2_8
                 If evento_registrado Then GoTo cierre_rs
             End Try
 
-            ' Reached when the per-user path recorded nothing or failed. Here descrip takes the
-            ' place of the user name, e.g. "descrip - (zone)".
+            ' Reached when the per-user path recorded nothing, or failed before recording. Here
+            ' descrip takes the place of the user name, e.g. "descrip - (zone)".
             If fuera_apert(cuenta, num_part) Then 'fuera del horario
 
                 Try
