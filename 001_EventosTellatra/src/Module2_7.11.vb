@@ -203,7 +203,7 @@ Partial Module Module2_7
     ''' Finds the temporales rows for the account and num_part whose codigo equals each given code
     ''' and hands each row to hist_dat_id. Each row becomes a 14-item array: twelve of its columns,
     ''' a fixed registration label in the tenth slot, and Nothing last. Returns True when at least
-    ''' one row was handed over for any of the three codes.
+    ''' one row was handed over for any of the three codes and no code's query or hand-over failed.
     ''' </summary>
     Private Function reg_lv1_tmp_id(cuenta_mst_m7 As String, num_part_m7 As String, particion_m7 As String, nom_cuenta_m7 As String, codigo1_m7 As String, codigo2_m7 As String, codigo3_m7 As String) As Boolean
 
@@ -340,8 +340,8 @@ Partial Module Module2_7
     ''' </summary>
     Private Function elim_tmp(cuenta_mst_elim_tmp_m7 As String, num_part_elim_tmp_m7 As String, nom_cuenta_elim_tmp_m7 As String, particion_elim_tmp_m7 As String, codigo1_elim_tmp_m7 As String, codigo2_elim_tmp_m7 As String, codigo3_elim_tmp_m7 As String) As Boolean
         Try
-            ' The delete runs only when reg_lv1_tmp_id reports at least one row handed over. When
-            ' nothing matched, temporales is not touched.
+            ' The delete runs only when reg_lv1_tmp_id reports at least one row handed over and no
+            ' failure. When nothing matched, or a code failed, temporales is not touched.
             If reg_lv1_tmp_id(cuenta_mst_elim_tmp_m7, num_part_elim_tmp_m7, particion_elim_tmp_m7, nom_cuenta_elim_tmp_m7, codigo1_elim_tmp_m7, codigo2_elim_tmp_m7, codigo3_elim_tmp_m7) = True Then
                 ' SQL evaluates AND before OR, so this removes the rows for this account and
                 ' num_part whose codigo equals any of the three codes. The empty second and third

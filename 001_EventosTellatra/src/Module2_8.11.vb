@@ -195,12 +195,11 @@ Partial Module Module2_8
     ''' <summary>
     ''' Copies every temporales row for this account and partition whose codigo matches one of up to
     ''' three codes into history, one hist_dat_id_m8 call per row. Returns True if at least one row
-    ''' was handed over. elim_tmp relies on that to decide whether to delete. Note the parameter
-    ''' order: particion comes before nom_cuenta.
+    ''' was handed over and no code's query or copy failed. elim_tmp relies on that to decide
+    ''' whether to delete. Note the parameter order: particion comes before nom_cuenta.
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m8 As String, ByVal num_part_m8 As String, ByVal particion_m8 As String, ByVal nom_cuenta_m8 As String, ByVal codigo1_m8 As String, ByVal codigo2_m8 As String, ByVal codigo3_m8 As String) As Boolean
-        ' Stays False when no row matched any code, or when every query failed before reaching a
-        ' row.
+        ' Stays False when no row matched any code; any failed query or copy also returns False.
         reg_lv1_tmp_id = False
         Dim rs_temporales As Recordset
         Dim fallo_tmp_m8 As Boolean = False
@@ -333,8 +332,8 @@ Partial Module Module2_8
     End Function
 
     ''' <summary>
-    ''' Rows are only deleted after reg_lv1_tmp_id reports that at least one was passed to history.
-    ''' When nothing matched, the table is left untouched.
+    ''' Rows are only deleted after reg_lv1_tmp_id reports that at least one was passed to history
+    ''' and no code failed. When nothing matched, or a code failed, the table is left untouched.
     ''' </summary>
     Private Function elim_tmp(ByVal cuenta_mst_elim_tmp_m8 As String, ByVal num_part_elim_tmp_m8 As String, ByVal nom_cuenta_elim_tmp_m8 As String, ByVal particion_elim_tmp_m8 As String, ByVal codigo1_elim_tmp_m8 As String, ByVal codigo2_elim_tmp_m8 As String, ByVal codigo3_elim_tmp_m8 As String) As Boolean
     Try
