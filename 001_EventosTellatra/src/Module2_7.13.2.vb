@@ -127,8 +127,8 @@ Partial Module Module2_7
             '------------------------------------------------------------------------------------------------------------------------------------------
             Try
                 ' The fallback runs when the lookup was skipped, the event failed verify_evento,
-                ' no user row matched, or the lookup threw. The name shown is the zone-user text
-                ' from the event.
+                ' no user row matched, or the lookup threw before the history entry was written.
+                ' The name shown is the zone-user text from the event.
                 If (fuera_apert(cuenta_m7_nt_m7, num_part_apert_nt_m7)) = True Then
                     If idioma = "English" Then
                         hist_dat_id({cuenta_m7_nt_m7, num_part_apert_nt_m7, codigo_SIA_ap_nt_m7, "OPENING AFTER HOURS", "2", zona_usr_nt_m7 & " - (" & usr_nt_m7 & ")", zona_apert_nt_m7, particion_apert_nt_m7, Format(Now.ToUniversalTime().ToLocalTime(), "HH:mm:ss"), Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy"), "Automatic Dispatch System - No Procedure Selected Event", img_zn_usr_m7, ss_usr_m7_nt, Nothing})

@@ -53,8 +53,8 @@ Partial Module Module2_8
             ' para usuario dispositivos fuera de horario etc
             objrecordset.Open("select * from usuarios where cuenta_mst = '" & Replace(Convert.ToString(cuenta_mst_m8), "'", "''") & "' and num_part = '" & Replace(Convert.ToString(num_part_m8), "'", "''") & "'", dbs, 2, 1)
 
-            ' Errors in the per-user scan are logged and execution then continues into the
-            ' fallback block below.
+            ' Errors in the per-user scan are logged and, unless a user's history entry was
+            ' already written, execution then continues into the fallback block below.
             Try
 
                 ' Len of Nothing is 0, so a missing or short schedule such as "" enters the scan.
@@ -217,9 +217,9 @@ Partial Module Module2_8
             End Try
 
             ' Fallback, reached when the schedule has three or more characters, verifica_evento
-            ' rejects the event, no user matches the zone, or the scan threw. It mirrors the
-            ' scan's branches but describes the event with descripcion_m8, for example "Door 1 -
-            ' (4)".
+            ' rejects the event, no user matches the zone, or the scan threw before a user's
+            ' history entry was written. It mirrors the scan's branches but describes the event
+            ' with descripcion_m8, for example "Door 1 - (4)".
             Try
 
                 ' This fallback has no user check, so it records the event whatever the usuarios
