@@ -53,7 +53,7 @@ Partial Module Module2_6
                         hist_dat_id({cuenta_desh_m6, num_particion_m6, codigo_m6, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor_m6, linea_m6, Nothing})
                     End If
                 End If
-                ' The recordset is closed and cleared here, so the outer Catch only closes it if
+                ' The recordset is closed and cleared here, so the Catch below only closes it if
                 ' this point was never reached.
                 rs_deshm6.Close()
                 rs_deshm6 = Nothing
