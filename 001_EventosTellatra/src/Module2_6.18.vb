@@ -331,8 +331,8 @@ Partial Module Module2_6
 
             If schema_rs_notify.EOF = False Then
 
-                ' If carga_db cannot open the connection, the record is dropped without any log
-                ' entry.
+                ' If carga_db cannot open the connection, the record is dropped; carga_db logs the
+                ' error.
                 If carga_db(dbs_notify, "noty_tellatra") = True Then
 
                     comando_sql(dbs_notify, "insert into hst_noty(fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part) VALUES(?,?,?,?,?,?,?,?,?,?)", fecha_mon, hora_mon, cuenta_noty_m6, nom_cuenta_noty_m6, particion_noty_m6, tipo_noty_m6, evento_noty_m6, zona_noty_m6, cod_noty_m6, desc_noty_m6).Execute()

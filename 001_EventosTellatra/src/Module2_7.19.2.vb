@@ -315,7 +315,7 @@ Partial Module Module2_7
             consult_base_m7.Open("select schema_name from schemata WHERE schema_name = 'noty_tellatra'", base_ver)
 
             If Not consult_base_m7.EOF = True Then
-                ' If carga_db returns False, nothing is recorded and no error is logged.
+                ' If carga_db returns False, nothing is recorded; carga_db logs the error.
                 If carga_db(conn_insert_m7, "noty_tellatra") Then
                     ' Date and time come from fecha_mon and hora_mon as they stand when this runs,
                     ' not from the values sent with the event.
