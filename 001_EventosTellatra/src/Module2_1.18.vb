@@ -305,8 +305,8 @@ Partial Module Module2_1
                     dbs_noty.Execute("insert into hst_noty(fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part) VALUES('" & txt_sql_m21(fecha_mon) & "','" & txt_sql_m21(hora_mon) & "','" & txt_sql_m21(cuenta_mst_nty) & "','" & txt_sql_m21(nom_cuenta_nty) & "','" & txt_sql_m21(particion_nty) & "','" & txt_sql_m21(tipo_nty) & "','" & txt_sql_m21(prioridad_nty) & "','" & txt_sql_m21(codigo_nty) & "','" & txt_sql_m21(descripcion_nty) & "','" & txt_sql_m21(num_part_nty) & "')")
                 End If
             Else
-                ' Nothing is written if crear_basdat or carga_db returns False, and no error is
-                ' reported.
+                ' Nothing is written if crear_basdat or carga_db returns False; each logs its own
+                ' error.
                 If crear_basdat(base_ver, "noty_tellatra") = True Then
                     If carga_db(dbs_noty, "noty_tellatra") = True Then
                         ' IF NOT EXISTS lets this statement run safely even if the table is

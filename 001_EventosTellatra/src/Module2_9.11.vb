@@ -194,7 +194,7 @@ Partial Module Module2_9
     ''' <summary>
     ''' Copies every temporales row of this account and partition whose codigo matches one of up to
     ''' three codes into history through hist_dat_id. It returns True if at least one row was handed
-    ''' over. Example: two rows for the first code, an empty second code and no rows for the third
+    ''' over and no code failed. Example: two rows for the first code, an empty second code and no rows for the third
     ''' code give two history calls and True.
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m9 As String, ByVal num_part_m9 As String, ByVal particion_m9 As String, ByVal nom_cuenta_m9 As String, ByVal codigo1_m9 As String, ByVal codigo2_m9 As String, ByVal codigo3_m9 As String) As Boolean
