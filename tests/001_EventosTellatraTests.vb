@@ -272,6 +272,15 @@ Public Class EventosTellatraTests
         Assert.Equal("CIERRE PASADO DE HORARIO", Fila("select tipo from temporales where cuenta_mst = '9E01'"))
     End Sub
 
+    ' A closing inside the second shift is not late because the first shift closed earlier in the day.
+    <Fact>
+    Public Sub Cierre_en_el_segundo_turno_no_es_pasado_de_horario()
+        Horario("00:00:01", "00:00:02", ap2:="00:00:03", ci2:="23:59:59")
+        Trama("5011 189E01R40101005")
+        Assert.True(Llega("select count(*) from temporales where cuenta_mst = '9E01'"))
+        Assert.NotEqual("CIERRE PASADO DE HORARIO", Fila("select tipo from temporales where cuenta_mst = '9E01'"))
+    End Sub
+
     <Fact>
     Public Sub Cuenta_deshabilitada_solo_deja_historia()
         Trama("5011 189E02E13001003")
