@@ -5,7 +5,8 @@ Partial Module Module2
     ''' schedule 1 or schedule 2 of this account and partition. Otherwise it returns False. That
     ''' includes the cases where no row matches, where a schedule is inactive, and where a step
     ''' throws. Only the first row of the query result is read. Schedule 1 is tested before schedule
-    ''' 2. A True from schedule 1 returns at once, while a False from it falls through so schedule 2
+    ''' 2. A True from schedule 1 returns at once unless schedule 2 is active, while a False from it
+    ''' falls through so schedule 2
     ''' still decides. Every time value is formatted as "HH:mm:ss" and converted back to Date, so
     ''' all comparisons are between times of day and never across days.
     ''' </summary>
@@ -124,8 +125,8 @@ Partial Module Module2
                                 Else
                                     If Not IsDBNull(rs_horario.Fields("activo2").Value) AndAlso rs_horario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
-                                    ' A True from schedule 1 ends the function at once, so
-                                    ' schedule 2 is not consulted.
+                                    ' A True from schedule 1 ends the function at once when schedule 2
+                                    ' is not active; with schedule 2 active, schedule 2 gives the answer.
                                     Exit Function
                                 End If
                             End If
@@ -411,8 +412,9 @@ Partial Module Module2
                 'Activo 2----------------------------------------------------------------------------------------------
                 If Not IsDBNull(rs_horario.Fields("activo2").Value) Then
                     ' Schedule 2 is reached only when schedule 1 did not return True. That happens
-                    ' when schedule 1 is inactive, when today's block ended in False, or when it
-                    ' threw. As with schedule 1, only the exact text "True" enables it.
+                    ' when schedule 1 is inactive, when today's block ended in False or found closing
+                    ' passed with schedule 2 active, or when it threw. As with schedule 1, only the exact
+                    ' text "True" enables it.
                     If rs_horario.Fields("activo2").Value.ToString = "True" Then
                         'el lunes -----------------------------------------------
                         Try

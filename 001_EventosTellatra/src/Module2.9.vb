@@ -3,7 +3,8 @@ Partial Module Module2
     ''' <summary>
     ''' Gets its result only from a Return True inside one of the day blocks below. Every other path
     ''' ends False: no matching row, inactive or null flags, a caught exception, or no check
-    ''' passing. Schedule 1 runs first and its True returns at once. When schedule 1 finds the
+    ''' passing. Schedule 1 runs first and its True returns at once unless schedule 2 is active.
+    ''' When schedule 1 finds the
     ''' closing not yet passed, it jumps to siguiente_pc, so schedule 2 still gets a chance to
     ''' report True. Schedule 2's False or True is final.
     ''' </summary>
@@ -115,8 +116,8 @@ Partial Module Module2
                                 End If
                                 ' Now is at or after the effective closing. For example, close
                                 ' 18:30 and now 19:05 gives True. Open 22:00, close 06:00, now
-                                ' 10:00 also gives True. This return ends the function without
-                                ' consulting schedule 2.
+                                ' 10:00 also gives True. With schedule 2 active, schedule 2 gives
+                                ' the answer.
                                 If Not IsDBNull(rspassdm0.Fields("activo2").Value) AndAlso rspassdm0.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 Return True
                             End If
@@ -271,8 +272,8 @@ Partial Module Module2
                                     pasada_cierre = False
                                     GoTo siguiente_pc
                                 End If
-                                ' Schedule 1's Thursday answer is final when True. No later block
-                                ' is reached.
+                                ' Schedule 1's Thursday answer is final when True and schedule 2 is
+                                ' not active; with schedule 2 active, schedule 2 gives the answer.
                                 If Not IsDBNull(rspassdm0.Fields("activo2").Value) AndAlso rspassdm0.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 Return True
                             End If
@@ -317,8 +318,8 @@ Partial Module Module2
                                     pasada_cierre = False
                                     GoTo siguiente_pc
                                 End If
-                                ' Friday's closing has passed. Returning here skips schedule 2
-                                ' entirely.
+                                ' Friday's closing has passed. With schedule 2 active, schedule 2
+                                ' gives the answer.
                                 If Not IsDBNull(rspassdm0.Fields("activo2").Value) AndAlso rspassdm0.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 Return True
                             End If
@@ -418,7 +419,7 @@ Partial Module Module2
                     End If
                 End If
 ' Reached when schedule 1 is inactive, null or not "True", hit an error for today, or found its
-' closing still ahead. pasada_cierre is False at this point.
+' closing still ahead, or found it passed with schedule 2 active. pasada_cierre is False at this point.
 siguiente_pc:
                 '-----------------------------DIA CERRADO 2----------------------------------------
                 If IsDBNull(rspassdm0.Fields("activo2").Value) = False Then

@@ -87,7 +87,8 @@ Module Module2_1
                                         ' Exit Try leaves only this day's block. The remaining
                                         ' shift 1 blocks do not match d_week, so a False from
                                         ' shift 1 still lets shift 2 decide. Only a True from
-                                        ' shift 1 ends the method.
+                                        ' shift 1 ends the method, and only when shift 2 is
+                                        ' not active.
                                         Exit Try
                                     End If
                                     If hora <= aju And HIni > hora Then
@@ -102,8 +103,7 @@ Module Module2_1
                                     Exit Try
                                 End If
                                 ' True means hora is at or after HIni and, for a same-day window,
-                                ' not after HFin. This return ends the method, so shift 2 is not
-                                ' consulted.
+                                ' not after HFin. With shift 2 active, shift 2 gives the answer.
                                 If Not IsDBNull(arec_h1.Fields("activo2").Value) AndAlso arec_h1.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
@@ -347,9 +347,9 @@ Module Module2_1
 
                 'HORARIO2
                 If Not IsDBNull(arec_h1.Fields("activo2").Value) Then
-                    ' Shift 2 is reached only when shift 1 is inactive, has no True for today, or
-                    ' threw. HIni and HFin are not reset first, so an unset ci2 or ap2 field
-                    ' leaves shift 1's value in place.
+                    ' Shift 2 is reached only when shift 1 is inactive, has no True for today,
+                    ' threw, or found closing passed with shift 2 active. HIni and HFin are not
+                    ' reset first, so an unset ci2 or ap2 field leaves shift 1's value in place.
                     If arec_h1.Fields("activo2").Value.ToString() = "True" Then
                         Try
                             ' These are the same window rules as shift 1, using the ci2 and ap2

@@ -7,7 +7,8 @@ Partial Module Module2_1
     ''' weekday number to pick today's columns. Shift 1 and then shift 2 go through the same steps:
     ''' take the closing time, replace it with the SumarHoras result when a delay is set, take the
     ''' opening time, and compare both with the current local time of day. A True from either shift
-    ''' returns at once; a False from shift 1 falls through so shift 2 can still decide. Errors
+    ''' returns at once (from shift 1 only when shift 2 is inactive); a False from shift 1 falls
+    ''' through so shift 2 can still decide. Errors
     ''' inside one day's block are logged and evaluation goes on, and any other error is logged
     ''' while the result stays False.
     ''' </summary>
@@ -139,7 +140,7 @@ Partial Module Module2_1
                                 End If
                                 ' Reached only when hora_jor_fin is not after the current time.
                                 ' Equality counts as passed: at 18:00:00 with closing 18:00:00 the
-                                ' result is True. Shift 2 is not looked at.
+                                ' result is True. With shift 2 active, shift 2 gives the answer.
                                 If Not IsDBNull(rs.Fields("activo2").Value) AndAlso rs.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
@@ -306,8 +307,8 @@ Partial Module Module2_1
                                     pasada_cierre = bar_eve
                                     Exit Try
                                 End If
-                                ' True ends the function immediately, so shift 2 is not consulted
-                                ' on Thursday once shift 1 has passed its closing point.
+                                ' True ends the function immediately when shift 2 is not active;
+                                ' with shift 2 active, shift 2 gives the answer.
                                 If Not IsDBNull(rs.Fields("activo2").Value) AndAlso rs.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
@@ -422,7 +423,8 @@ Partial Module Module2_1
                         'Domingo
                         Try
                             ' Sunday block, the last for shift 1. After it, control reaches the
-                            ' activo2 check whether shift 1 gave False, failed or was inactive.
+                            ' activo2 check whether shift 1 gave False, failed, was inactive or
+                            ' found closing passed with shift 2 active.
                             If dia = 7 Then
                                 If Not IsDBNull(rs.Fields("dom_ci1").Value) AndAlso Format(DateTime.Parse(rs.Fields("dom_ci1").Value.ToString), "HH:mm:ss") <> Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Then
                                     ' Sunday uses dom_ci1 and ret_sal_dom; a midnight closing time
@@ -456,7 +458,7 @@ Partial Module Module2_1
                                     pasada_cierre = bar_eve
                                     Exit Try
                                 End If
-                                ' True for Sunday's shift 1 returns at once.
+                                ' True for Sunday's shift 1 returns at once unless shift 2 is active.
                                 If Not IsDBNull(rs.Fields("activo2").Value) AndAlso rs.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
@@ -562,13 +564,13 @@ Partial Module Module2_1
                                     End If
                                 End If
                                 ' With shift 1 active and already past its own closing point, this
-                                ' line is never reached, because shift 1 returned True first.
+                                ' line is still reached, because shift 1 leaves the answer to shift 2.
                                 If hora_jor_fin > time Then
                                     pasada_cierre = bar_eve
                                     Exit Function
                                 End If
-                                ' True here means shift 1 for today was inactive, still open, or
-                                ' failed, while shift 2's closing point has passed.
+                                ' True here means shift 2's closing point has passed, whatever shift 1
+                                ' found for today.
                                 pasada_cierre = True
                                 Exit Function
                             End If

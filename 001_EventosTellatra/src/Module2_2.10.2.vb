@@ -1,7 +1,8 @@
 Partial Module Module2_2
     ''' <summary>
     ''' Returns True only when today's closing time, plus any grace period, has passed for this
-    ''' account and partition. Schedule 1 is checked first, and a True from it is final. Otherwise
+    ''' account and partition. Schedule 1 is checked first, and a True from it is final unless
+    ''' schedule 2 is active. Otherwise
     ''' schedule 2 decides. It returns False when there is no horario row, when neither schedule is
     ''' active, when today's block throws, or when the current time is still inside the open period.
     ''' </summary>
@@ -87,7 +88,8 @@ Partial Module Module2_2
                                     If hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora1 < hora_actual Then
                                         pasada_cierre = False
                                         ' A False from schedule 1 is not final; schedule 2 still
-                                        ' gets to decide. Only a True ends the call here.
+                                        ' gets to decide. Only a True ends the call here, and only
+                                        ' when schedule 2 is not active.
                                         GoTo revisar_activo2
 
                                     ElseIf hora_actual <= Format(DateTime.Parse("23:59:59"), "HH:mm:ss") And hora2 > hora_actual Then
@@ -103,8 +105,8 @@ Partial Module Module2_2
                                     pasada_cierre = False
                                     GoTo revisar_activo2
                                 End If
-                                ' Closing has passed under schedule 1, and schedule 2 is not
-                                ' consulted.
+                                ' Closing has passed under schedule 1. With schedule 2 active,
+                                ' schedule 2 gives the answer.
                                 If Not IsDBNull(rst16.Fields("activo2").Value) AndAlso rst16.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
@@ -419,7 +421,8 @@ Partial Module Module2_2
                     End If
                 End If
 
-' This label is reached in three cases: schedule 1 reported not passed, schedule 1 is inactive, or
+' This label is reached in four cases: schedule 1 reported not passed, schedule 1 is inactive,
+' schedule 1 found closing passed with schedule 2 active, or
 ' today's schedule 1 block threw. hora1 and hora2 are not reset here. Any time left null or
 ' 00:00:00 in schedule 2 keeps the value from schedule 1, or the 00:00:00 default.
 revisar_activo2:

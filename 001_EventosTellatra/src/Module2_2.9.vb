@@ -118,7 +118,8 @@ Partial Module Module2_2
                                     Exit Try
                                 End If
                                 ' A sensor 1 closing that has passed ends the function at once
-                                ' with True, and sensor 2 is never examined.
+                                ' with True when sensor 2 is not active; with sensor 2 active,
+                                ' sensor 2 gives the answer.
                                 If Not IsDBNull(recActM("activo2").Value) AndAlso recActM("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
@@ -186,7 +187,7 @@ Partial Module Module2_2
                                     Exit Try
                                 End If
                                 ' Tuesday's closing has passed for sensor 1, so the function ends
-                                ' with True.
+                                ' with True unless sensor 2 is active.
                                 If Not IsDBNull(recActM("activo2").Value) AndAlso recActM("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
@@ -244,7 +245,7 @@ Partial Module Module2_2
                                     Exit Try
                                 End If
                                 ' Past closing on Wednesday for sensor 1, so the function returns
-                                ' True immediately.
+                                ' True immediately unless sensor 2 is active.
                                 If Not IsDBNull(recActM("activo2").Value) AndAlso recActM("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
@@ -299,7 +300,7 @@ Partial Module Module2_2
                                     Exit Try
                                 End If
                                 ' The Thursday sensor 1 closing has passed, so the function
-                                ' returns True.
+                                ' returns True unless sensor 2 is active.
                                 If Not IsDBNull(recActM("activo2").Value) AndAlso recActM("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
@@ -354,7 +355,7 @@ Partial Module Module2_2
                                     Exit Try
                                 End If
                                 ' Friday's sensor 1 closing has passed, so the function returns
-                                ' True.
+                                ' True unless sensor 2 is active.
                                 If Not IsDBNull(recActM("activo2").Value) AndAlso recActM("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
@@ -406,7 +407,7 @@ Partial Module Module2_2
                                     Exit Try
                                 End If
                                 ' Saturday's sensor 1 closing has passed, so the function returns
-                                ' True.
+                                ' True unless sensor 2 is active.
                                 If Not IsDBNull(recActM("activo2").Value) AndAlso recActM("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
@@ -459,7 +460,7 @@ Partial Module Module2_2
                                     Exit Try
                                 End If
                                 ' Sunday's sensor 1 closing has passed, so the function returns
-                                ' True.
+                                ' True unless sensor 2 is active.
                                 If Not IsDBNull(recActM("activo2").Value) AndAlso recActM("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
@@ -475,7 +476,8 @@ Partial Module Module2_2
                 'SENSOR2 - ACTIVO
                 If IsDBNull(recActM("activo2").Value) = False Then
                     ' Sensor 2 is reached when activo1 is not "True", when sensor 1 found the zone
-                    ' still open, or after a sensor 1 exception. It reads its own _ci2 and _ap2
+                    ' still open or past closing with sensor 2 active, or after a sensor 1
+                    ' exception. It reads its own _ci2 and _ap2
                     ' columns but the same ret_sal_ tolerance column of the day as sensor 1. A
                     ' null or midnight sensor 2 column reuses the hora_cierre or hora_apertura
                     ' left by sensor 1.

@@ -110,8 +110,9 @@ Partial Module Module2_3
                                 Else
                                     If Not IsDBNull(rshorario.Fields("activo2").Value) AndAlso rshorario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     res = True
-                                    ' This returns immediately with True. The second shift is then
-                                    ' never looked at, and the Finally closes the record set.
+                                    ' This returns immediately with True when the second shift is not
+                                    ' active; with it active, the second shift gives the answer. The
+                                    ' Finally closes the record set.
                                     Return res
                                 End If
 

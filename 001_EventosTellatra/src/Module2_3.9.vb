@@ -8,7 +8,8 @@ Partial Module Module2_3
     ''' Returns True when the current local time of day has reached today's closing time for the
     ''' account and partition. It returns False otherwise, including when there is no schedule row,
     ''' neither shift is active, or an error is caught. Shift 1 is checked first and can return True
-    ''' at once. A False from shift 1 only leaves its day block, so shift 2 is still evaluated and
+    ''' at once unless shift 2 is active. A False from shift 1 only leaves its day block, so
+    ''' shift 2 is still evaluated and
     ''' has the final say. Only times of day are compared: every Date here is built from an
     ''' "HH:mm:ss" string, so all of them share the same fixed date part.
     ''' </summary>
@@ -148,9 +149,8 @@ Partial Module Module2_3
                                     pasada_cierre = False
                                     Exit Try
                                 Else
-                                    ' Returning here skips shift 2, so a first shift past its
-                                    ' closing time decides the result for the whole day even when
-                                    ' shift 2 closes later.
+                                    ' Returning here happens only when shift 2 is not active; with
+                                    ' shift 2 active, shift 2 gives the answer.
                                     If Not IsDBNull(rs_3.Fields("activo2").Value) AndAlso rs_3.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
@@ -228,7 +228,8 @@ Partial Module Module2_3
                                 Else
                                     If Not IsDBNull(rs_3.Fields("activo2").Value) AndAlso rs_3.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
-                                    ' Returns True without evaluating shift 2.
+                                    ' Returns True when shift 2 is not active; with shift 2 active,
+                                    ' shift 2 gives the answer.
                                     Exit Function
                                 End If
 
@@ -361,7 +362,8 @@ Partial Module Module2_3
                                 Else
                                     If Not IsDBNull(rs_3.Fields("activo2").Value) AndAlso rs_3.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
-                                    ' True ends the method before any shift-2 block runs.
+                                    ' True ends the method when shift 2 is not active; with shift 2
+                                    ' active, shift 2 gives the answer.
                                     Exit Function
                                 End If
 
@@ -556,7 +558,8 @@ Partial Module Module2_3
                                 Else
                                     If Not IsDBNull(rs_3.Fields("activo2").Value) AndAlso rs_3.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
-                                    ' True ends the method before shift 2.
+                                    ' True ends the method when shift 2 is not active; with shift 2
+                                    ' active, shift 2 gives the answer.
                                     Exit Function
                                 End If
 
@@ -572,7 +575,8 @@ Partial Module Module2_3
                 End If
 
                 ' Reached when shift 1 is inactive, did not apply today, left its block with
-                ' False, or failed. entrada and salida still hold whatever shift 1 set.
+                ' False, found closing passed with shift 2 active, or failed. entrada and
+                ' salida still hold whatever shift 1 set.
                 If Not IsDBNull(rs_3.Fields("activo2").Value) Then
                     ' Same textual "True" test as activo1.
                     If rs_3.Fields("activo2").Value.ToString = "True" Then

@@ -94,7 +94,8 @@ Partial Module Module2_4
                                     pasada_cierre = False : GoTo Salida
                                 Else
                                     ' A shift-1 True jumps to Salida2 and ends the function at
-                                    ' once, so shift 2 is never looked at.
+                                    ' once when shift 2 is not active; with shift 2 active, shift 2
+                                    ' gives the answer.
                                     If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) AndAlso rs_pas_cierre.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True : GoTo Salida2
                                 End If
@@ -314,7 +315,8 @@ Partial Module Module2_4
                         End Try
                     End If
                 End If
-' Reached in three cases: shift 1 is inactive, shift 1 reported not past closing, or shift 1
+' Reached in four cases: shift 1 is inactive, shift 1 reported not past closing, shift 1 found
+' closing passed with shift 2 active, or shift 1
 ' raised an error. In every one of these cases pasada_cierre is still False here.
 Salida:         If Not IsDBNull(rs_pas_cierre.Fields("activo2").Value) Then
                     ' Shift 2 uses the same exact "True" text rule as activo1.

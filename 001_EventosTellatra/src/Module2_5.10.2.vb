@@ -146,8 +146,8 @@ Partial Module Module2_5
                                     Exit Try
                                 End If
 
-                                ' Slot 1's closing time has passed. The function returns at once,
-                                ' and slot 2 is not consulted.
+                                ' Slot 1's closing time has passed. The function returns at once when
+                                ' slot 2 is not active; with slot 2 active, slot 2 gives the answer.
                                 If Not IsDBNull(rs2.Fields("activo2").Value) AndAlso rs2.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
@@ -541,8 +541,9 @@ Partial Module Module2_5
                 '****************************************************************************************
                 'activo2
                 If Not IsDBNull(rs2.Fields("activo2").Value) Then
-                    ' Slot 2 is reached in four cases: slot 1 is off, slot 1 found its closing
-                    ' time still ahead, slot 1 failed, or slot 1's times were unset and left
+                    ' Slot 2 is reached in five cases: slot 1 is off, slot 1 found its closing
+                    ' time still ahead, slot 1 found it passed with slot 2 active, slot 1
+                    ' failed, or slot 1's times were unset and left
                     ' nothing to decide. The same exact "True" rule applies to activo2.
                     If rs2.Fields("activo2").Value.ToString = "True" Then
 
@@ -578,7 +579,7 @@ Partial Module Module2_5
                                         ' Unlike slot 1, every outcome in a slot-2 block ends the
                                         ' function. It returns False while the closing time is
                                         ' ahead and True once it has passed. The overall result is
-                                        ' therefore slot 1's True, or otherwise slot 2's answer.
+                                        ' therefore slot 2's answer, or slot 1's when slot 2 is inactive.
                                         Exit Function
 
                                     End If

@@ -134,8 +134,8 @@ Partial Module Module2_5
 
                                 ' Reaching this line means the closing time has passed and, for a
                                 ' same-day window, the opening has not. With closing 18:00,
-                                ' opening 22:00 and a check at 19:30, True is returned at once and
-                                ' shift 2 is never examined.
+                                ' opening 22:00 and a check at 19:30, True is returned at once when
+                                ' shift 2 is not active; with shift 2 active, shift 2 gives the answer.
                                 If Not IsDBNull(Sql.Fields("activo2").Value) AndAlso Sql.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 bol_result_m5 = True
                                 Return bol_result_m5
@@ -518,7 +518,8 @@ Partial Module Module2_5
                 If Not IsDBNull(Sql.Fields("activo2").Value) Then
 
                     ' Shift 2 is reached when shift 1 is disabled, has no block for today,
-                    ' produced False through Exit Try, or threw. Its flag is matched as the text
+                    ' left through Exit Try (False, or closing passed with shift 2 active), or
+                    ' threw. Its flag is matched as the text
                     ' "True", as with shift 1.
                     If Sql.Fields("activo2").Value.ToString = "True" Then
 

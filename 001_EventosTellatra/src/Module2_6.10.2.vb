@@ -51,7 +51,8 @@ Partial Module Module2_6
 
                         Try
                             ' Shift 1 returns from the function only when it finds the alarm
-                            ' overdue. Its not-overdue outcomes leave with Exit Try, so the shift
+                            ' overdue and shift 2 is not active. Its not-overdue outcomes leave
+                            ' with Exit Try, so the shift
                             ' 2 checks further down still run and can still report overdue.
                             If dia_semana = 1 Then 'Horarios activos 1
                                 ' A closing time of 00:00:00 is treated as not set, and final_dia
@@ -114,8 +115,8 @@ Partial Module Module2_6
                                     'debe ir en la funcion de evento sin senal
                                     If Not IsDBNull(rsHorario.Fields("activo2").Value) AndAlso rsHorario.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
-                                    ' Returning here skips the shift 2 checks, so an overdue shift
-                                    ' 1 decides the result on its own.
+                                    ' Returning here happens only when shift 2 is not active; with
+                                    ' shift 2 active, shift 2 gives the answer.
                                     Exit Function
                                 End If
                             End If

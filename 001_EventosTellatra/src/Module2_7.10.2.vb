@@ -2,7 +2,8 @@ Partial Module Module2_7
 
     ''' <summary>
     ''' Tells whether the current local time of day is past today's closing time for this account
-    ''' and partition. Slot 1 is checked first, and a True there ends the call. Otherwise slot 2
+    ''' and partition. Slot 1 is checked first, and a True there ends the call unless slot 2 is
+    ''' active. Otherwise slot 2
     ''' decides. No matching row, no enabled slot, or an error outside the per-day handlers gives
     ''' False.
     ''' </summary>
@@ -134,8 +135,8 @@ Partial Module Module2_7
                                     Exit Try
 
                                 Else
-                                    ' A True from slot 1 returns at once, and slot 2 is never
-                                    ' consulted.
+                                    ' A True from slot 1 returns at once when slot 2 is not active;
+                                    ' with slot 2 active, slot 2 gives the answer.
                                     If Not IsDBNull(rs_m7.Fields("activo2").Value) AndAlso rs_m7.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
@@ -455,7 +456,8 @@ Partial Module Module2_7
                 End If
                 ' Slot 2 applies the same checks to the ci2 and ap2 fields, but shares the ret_sal
                 ' delay fields with slot 1. It is reached when activo1 is not "True", when today's
-                ' slot 1 block ended False, or when that block threw.
+                ' slot 1 block ended False or found closing passed with slot 2 active, or
+                ' when that block threw.
                 If Not IsDBNull(rs_m7.Fields("activo2").Value) Then
                     If rs_m7.Fields("activo2").Value.ToString = "True" Then
                         Try

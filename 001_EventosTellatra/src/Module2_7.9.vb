@@ -3,7 +3,8 @@ Partial Module Module2_7
     ''' <summary>
     ''' Returns True once the current local time of day has reached today's start time in the
     ''' horario row for this account and partition, and False otherwise. Two slots are tried in
-    ''' order, first activo1 and then activo2. True from either one returns at once. No row, no
+    ''' order, first activo1 and then activo2. True from either one returns at once, from slot 1
+    ''' only when slot 2 is inactive. No row, no
     ''' active slot, a False from the slots, or any error all give False.
     ''' </summary>
     Private Function pasada_cierre(ByVal cuenta_m7 As String, ByVal num_part_m7 As String) As Boolean
@@ -116,8 +117,8 @@ Partial Module Module2_7
                                     pasada_cierre = False
                                     Exit Try
                                 Else
-                                    ' True is final. Exit Function skips the remaining blocks and
-                                    ' slot 2 entirely.
+                                    ' True is final when slot 2 is not active; with slot 2 active,
+                                    ' slot 2 gives the answer.
                                     If Not IsDBNull(rsh_m7.Fields("activo2").Value) AndAlso rsh_m7.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
@@ -311,7 +312,8 @@ Partial Module Module2_7
                                 Else
                                     If Not IsDBNull(rsh_m7.Fields("activo2").Value) AndAlso rsh_m7.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
-                                    ' A True here ends the call before slot 2 is looked at.
+                                    ' A True here ends the call when slot 2 is not active; with slot
+                                    ' 2 active, slot 2 gives the answer.
                                     Exit Function
 
                                 End If
@@ -501,8 +503,9 @@ Partial Module Module2_7
                 End If
 
 
-                ' Slot 2 is reached only when slot 1 was inactive, returned False, or failed,
-                ' because any True from slot 1 has already returned. HoraI and HoraF still hold
+                ' Slot 2 is reached only when slot 1 was inactive, returned False, failed, or
+                ' found True with slot 2 active; any other True from slot 1 has already
+                ' returned. HoraI and HoraF still hold
                 ' the values slot 1 computed for today.
                 If Not IsDBNull(rsh_m7.Fields("activo2").Value) Then
                     If rsh_m7.Fields("activo2").Value.ToString = "True" Then

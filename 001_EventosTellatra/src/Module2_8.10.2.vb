@@ -7,7 +7,8 @@ Partial Module Module2_8
     ''' <summary>
     ''' Returns True when today's closing time for this account and partition, after that weekday's
     ''' delay, has already passed. It reads two optional weekly schedules from the first matching
-    ''' "horario" row. A True from schedule 1 is final. Otherwise schedule 2, when active, gives the
+    ''' "horario" row. A True from schedule 1 is final unless schedule 2 is active. Otherwise
+    ''' schedule 2, when active, gives the
     ''' answer. Any other outcome returns False.
     ''' </summary>
     Private Function pasada_cierre(ByVal cuenta_m8 As String, ByVal num_part_m8 As String) As Boolean
@@ -104,8 +105,8 @@ Partial Module Module2_8
                                     pasada_cierre = False
                                     GoTo revisar_activo2
                                 Else
-                                    ' A passed close time in schedule 1 is final, and schedule 2
-                                    ' is not consulted.
+                                    ' A passed close time in schedule 1 is final when schedule 2 is
+                                    ' not active; with schedule 2 active, schedule 2 gives the answer.
                                     If Not IsDBNull(rs_m8.Fields("activo2").Value) AndAlso rs_m8.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
@@ -370,7 +371,8 @@ Partial Module Module2_8
                 End If
 
 ' Control reaches this point by a GoTo when schedule 1 said not passed. It also falls through when
-' schedule 1 is inactive or null, or when today's block failed.
+' schedule 1 is inactive or null, when today's block failed, or when schedule 1 found its close
+' time passed with schedule 2 active.
 revisar_activo2:
                 ' Schedule 2 follows the same "True" text rule as schedule 1.
                 If Not IsDBNull(rs_m8.Fields("activo2").Value) Then

@@ -8,7 +8,8 @@ Partial Module Module2_8
     ''' today's two configured schedule windows. It reads the first matching row of the horario
     ''' table and takes today's start field, which SumarHoras may replace using that day's delay. It
     ''' then takes today's end field and compares both with the current time. Window 1 is tried
-    ''' first: a True from it returns at once, while a False lets window 2 decide, and a False from
+    ''' first: a True from it returns at once unless window 2 is active, while a False lets window 2
+    ''' decide, and a False from
     ''' window 2 is final. Each day block logs its own exceptions and carries on; any outer failure
     ''' closes the recordset, logs, and returns False.
     ''' </summary>
@@ -128,8 +129,8 @@ Partial Module Module2_8
                                 ' onward when the end is not after the start.
                                 If Not IsDBNull(rs8a.Fields("activo2").Value) AndAlso rs8a.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
-                                ' Returns at once, so the second window isn't consulted once the
-                                ' first one matches.
+                                ' Returns at once when the second window is not active; with it
+                                ' active, the second window gives the answer.
                                 Exit Function
                             End If
                         Catch ex As Exception
@@ -452,7 +453,8 @@ Partial Module Module2_8
 
 
                     ' The second window is reached only when the first hasn't returned True: when
-                    ' window 1 is off or null, when today's block gave False, or when it threw.
+                    ' window 1 is off or null, when today's block gave False, or True with window 2
+                    ' active, or when it threw.
                     If rs8a.Fields("activo2").Value.ToString = "True" Then
                         ' Window 2 blocks differ from window 1 in one way: a False result leaves
                         ' with Exit Function, so it is final rather than passed on.

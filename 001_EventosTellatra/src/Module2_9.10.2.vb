@@ -114,8 +114,8 @@ Partial Module Module2_9
                                     Exit Try
                                 End If
 
-                                ' A True from shift 1 ends the function at once, so shift 2 is not
-                                ' consulted.
+                                ' A True from shift 1 ends the function at once when shift 2 is not
+                                ' active; with shift 2 active, shift 2 gives the answer.
                                 If Not IsDBNull(rs9.Fields("activo2").Value) AndAlso rs9.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 pasada_cierre = True
                                 Exit Function
@@ -411,7 +411,8 @@ Partial Module Module2_9
                 End If
 
                 ' Shift 2 is reached only when shift 1 is inactive, returned False through Exit
-                ' Try, or raised an error, because a True from shift 1 has already returned.
+                ' Try, found True with shift 2 active, or raised an error; any other True from
+                ' shift 1 has already returned.
                 If IsDBNull(rs9.Fields("activo2").Value) = False Then
                     If rs9.Fields("activo2").Value.ToString = "True" Then
 
@@ -440,7 +441,7 @@ Partial Module Module2_9
                                         pasada_cierre = False
                                         ' Shift 2 leaves with Exit Function, so its False is final
                                         ' and nothing after this block runs. Shift 1, by contrast,
-                                        ' ends the function only when it returns True.
+                                        ' ends the function only when it returns True with shift 2 inactive.
                                         Exit Function
                                     End If
 

@@ -123,7 +123,8 @@ Module Module2_9
                                         ' Between closing and the next opening, for example 10:00
                                         ' with 22:00/06:00: 22:00 is not before 10:00 and 06:00 is
                                         ' not after it. The partition is past closing, and True is
-                                        ' returned at once without looking at schedule 2.
+                                        ' returned at once when schedule 2 is not active; with schedule
+                                        ' 2 active, schedule 2 gives the answer.
                                         If Not IsDBNull(rs_99.Fields("activo2").Value) AndAlso rs_99.Fields("activo2").Value.ToString = "True" Then Exit Try
                                         pasada_cierre = True
                                         Exit Function
@@ -138,7 +139,7 @@ Module Module2_9
                                 Else
                                     ' At or after closing, for example exactly 18:00:00 with
                                     ' closing 18:00, the strict comparison fails and True is
-                                    ' returned immediately.
+                                    ' returned immediately unless schedule 2 is active.
                                     If Not IsDBNull(rs_99.Fields("activo2").Value) AndAlso rs_99.Fields("activo2").Value.ToString = "True" Then Exit Try
                                     pasada_cierre = True
                                     Exit Function
@@ -189,9 +190,9 @@ Module Module2_9
                                     Else
                                         If Not IsDBNull(rs_99.Fields("activo2").Value) AndAlso rs_99.Fields("activo2").Value.ToString = "True" Then Exit Try
                                         pasada_cierre = True
-                                        ' True leaves the whole function here, so schedule 2 is
-                                        ' never consulted on a Tuesday that schedule 1 already
-                                        ' reports as past closing.
+                                        ' True leaves the whole function here when schedule 2 is
+                                        ' not active; with schedule 2 active, schedule 2 gives the
+                                        ' answer.
                                         Exit Function
                                     End If
                                 ElseIf time_2 > hora_99 Then
@@ -242,8 +243,8 @@ Module Module2_9
                                     Else
                                         If Not IsDBNull(rs_99.Fields("activo2").Value) AndAlso rs_99.Fields("activo2").Value.ToString = "True" Then Exit Try
                                         pasada_cierre = True
-                                        ' True ends the call here, even when schedule 2 is also
-                                        ' active.
+                                        ' True ends the call here when schedule 2 is not active;
+                                        ' with schedule 2 active, schedule 2 gives the answer.
                                         Exit Function
                                     End If
                                 ElseIf time_2 > hora_99 Then
@@ -464,7 +465,8 @@ Module Module2_9
                     End If
                 End If
                 ' Schedule 2 is checked whenever activo2 is set. It is reached only when schedule
-                ' 1 is inactive, failed for today, or found the partition not yet past closing.
+                ' 1 is inactive, failed for today, found the partition not yet past closing, or
+                ' found it past closing with schedule 2 active.
                 If Not IsDBNull(rs_99.Fields("activo2").Value) Then
                     ' This is the same True text test as for activo1. Any other value skips
                     ' schedule 2, and the call ends with False at the close below.

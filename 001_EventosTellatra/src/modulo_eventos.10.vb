@@ -110,7 +110,7 @@ Partial Public Class modulo_eventos
                                         ' goes on through the other day blocks, whose inia test
                                         ' fails, and then into the activo2 section. A False from
                                         ' schedule 1 is therefore never final; only a True ends
-                                        ' the method here.
+                                        ' the method here, and only with schedule 2 inactive.
                                         Exit Try
 
                                     End If
@@ -129,8 +129,8 @@ Partial Public Class modulo_eventos
                                     Exit Try
                                 End If
 
-                                ' A True from schedule 1 ends the method at once, so schedule 2 is
-                                ' not consulted for today.
+                                ' A True from schedule 1 ends the method at once when schedule 2 is
+                                ' not active; with schedule 2 active, schedule 2 gives the answer.
                                 If Not IsDBNull(rs1.Fields("activo2").Value) AndAlso rs1.Fields("activo2").Value.ToString = "True" Then Exit Try
                                 ' The recordset is closed here because Exit Function skips the
                                 ' close at the end of the method.
@@ -475,7 +475,8 @@ Partial Public Class modulo_eventos
 
                 End If
                 ' Reached when activo1 is null or not "True", when today's schedule 1 block gave
-                ' no True, or when it threw. Because ent and sal carry over, a ci2 or ap2 field
+                ' no True or found closing passed with schedule 2 active, or when it threw.
+                ' Because ent and sal carry over, a ci2 or ap2 field
                 ' holding midnight leaves the schedule 1 value in place.
                 If IsDBNull(rs1.Fields("activo2").Value) = False Then
                     If rs1.Fields("activo2").Value.ToString = "True" Then
