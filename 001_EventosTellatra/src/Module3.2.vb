@@ -95,7 +95,10 @@ Module Module3
             xcel_file.Close()
         Catch ex As Exception
             Err.Clear()
+            errors_log(ex.Message, "Servidor - Module3 - reporte_excel")
+            Throw
         Finally
+            If xcel_file IsNot Nothing Then xcel_file.Close()
             xcel_file = Nothing
         End Try
     End Sub
