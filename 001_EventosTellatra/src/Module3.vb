@@ -120,10 +120,13 @@ Module Module3
 
             myFile.Close()
         Catch ex As Exception
-            ' Exceptions are swallowed without logging, so the caller cannot tell a complete
+            ' Exceptions are logged and passed on, so the caller can tell a complete
             ' export from one cut short.
             Err.Clear()
+            errors_log(ex.Message, "Servidor - Module3 - reporte_excel")
+            Throw
         Finally
+            If myFile IsNot Nothing Then myFile.Close()
             myFile = Nothing
         End Try
     End Sub
