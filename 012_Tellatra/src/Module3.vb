@@ -107,6 +107,7 @@ Module Module3
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Error")
             Err.Clear()
         Finally
+            objWriter.Close()
             objWriter = Nothing
         End Try
 
@@ -331,6 +332,7 @@ Module Module3
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Error")
             Err.Clear()
         Finally
+            objWriter.Close()
             objWriter = Nothing
         End Try
 
