@@ -8,7 +8,7 @@ Partial Module Module2_3
     ''' </summary>
     Private Function fuera_apert(ByVal cuenta_m3 As String, num_part_m3 As String) As Boolean
         ' The recordset is opened once and is closed and set to Nothing on every exit path: each
-        ' early True return, the normal end and the outer Catch.
+        ' early return, the normal end and the outer Catch.
         Dim rs As ADODB.Recordset
 
         Try

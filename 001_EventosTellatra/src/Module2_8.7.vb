@@ -9,7 +9,7 @@ Partial Module Module2_8
     ''' day's closing time.
     ''' </summary>
     Private Function fuera_apert(ByVal cuenta_m8 As String, ByVal num_part_m8 As String) As Boolean
-        ' rs2 is closed and set to Nothing on every exit path: before each early True return, in
+        ' rs2 is closed and set to Nothing on every exit path: before each early return, in
         ' the cleanup after the checks, and in the outer Catch.
         Dim rs2 As ADODB.Recordset 'Objeto Recordset
         Try
@@ -146,9 +146,9 @@ Partial Module Module2_8
                                             hora_fin = Format(DateTime.Parse(rs2.Fields("mar_ci1").Value.ToString()), "HH:mm:ss")
                                         End If
                                     End If
-                                    ' When this test is false the block ends without returning.
-                                    ' Control then passes the later day tests and reaches
-                                    ' Continuar.
+                                    ' When this test is false the time is inside shift 1.
+                                    ' dentro1 is set, and after the day blocks False is returned
+                                    ' without consulting shift 2.
                                     If IsDBNull(rs2.Fields("mar_ap1").Value) = True OrElse Format(DateTime.Parse(rs2.Fields("mar_ap1").Value.ToString()), "HH:mm:ss") = Format(DateTime.Parse("00:00:00"), "HH:mm:ss") Or hora_ini > hora_local Or hora_fin < hora_local Then
                                         If IsDBNull(rs2.Fields("activo2").Value) = False Then
                                             If rs2.Fields("activo2").Value.ToString = "True" Then
@@ -221,8 +221,7 @@ Partial Module Module2_8
                             ' Thursday, shift 1. Example with jue_ap1 09:00, no delay, jue_ci1
                             ' 17:00 and activo2 not "True". At 18:30, 17:00 < 18:30 and there is
                             ' no shift 2 to pass to, so the result is True. At 10:00 neither
-                            ' comparison holds, the block ends, and with shift 2 off the method
-                            ' returns False.
+                            ' comparison holds and the method returns False.
                             If day_week = 4 Then
                                 Try
                                     If IsDBNull(rs2.Fields("jue_ap1").Value) = False Then
