@@ -601,8 +601,8 @@ Partial Module Module2_8
                     End If
                 End If
             End If
-            ' The recordset is closed only when no period returned True and no error reached the
-            ' outer Catch.
+            ' On this path the recordset is closed here; after an early True return the Finally
+            ' closes it.
             periodos.Close()
             ' No period matched the current time on this day, so the result is False.
             pasada_apert = False
