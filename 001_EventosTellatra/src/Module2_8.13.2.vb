@@ -133,8 +133,8 @@ Partial Module Module2_8
 
             ' Fallback for when the partition code is three or more characters long,
             ' verifica_evento returns False, no user row matches, or the block above threw before
-            ' reaching the jump. It repeats the same three-way classification, using descrip in
-            ' place of the user's name.
+            ' a user's history record was written. It repeats the same three-way classification,
+            ' using descrip in place of the user's name.
             Try
                 If fuera_apert(cod_sia_ap_nt_m8, num_part_ap_nt_m8) Then
                     If idioma = "English" Then

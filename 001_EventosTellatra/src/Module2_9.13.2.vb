@@ -128,7 +128,8 @@ Partial Module Module2_9
                 If registrado_ap_nt_m9 Then GoTo salir_end2
             End Try
             ' Fallback path. It runs when no user matched, when the search was skipped, or when
-            ' the search threw. It uses descrip in place of the user's name.
+            ' the search threw before a history record was written. It uses descrip in place of
+            ' the user's name.
             Try
                 If fuera_apert(cuenta, no_part) Then
                     If idioma = "English" Then
