@@ -170,8 +170,9 @@ Partial Module Module2_1
             End Try
 
             ' Reached when the zone is three or more characters long, verifica_evento returns
-            ' false, no user row matched, or the lookup threw. It repeats the same three-way
-            ' classification, but shows descrip in place of the user's name from usuarios.
+            ' false, no user row matched, or the lookup threw before a user's history record was
+            ' written. It repeats the same three-way classification, but shows descrip in place
+            ' of the user's name from usuarios.
             Try
                 ' fuera_apert and pasada_apert are called again here rather than reusing the
                 ' earlier results. This is because the first block may never have reached them.

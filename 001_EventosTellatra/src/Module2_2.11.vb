@@ -53,8 +53,9 @@ Partial Module Module2_2
             rs_nt.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, 2, 1)
 
 
-            ' An exception in the per-user path is logged by its handler, and execution then
-            ' continues into the fallback block below as if no user had matched.
+            ' An exception in the per-user path is logged by its handler, and unless a user's
+            ' history record was already written, execution then continues into the fallback
+            ' block below as if no user had matched.
             Try
 
                 ' Only a description shorter than three characters, including an empty one, leads
@@ -170,9 +171,9 @@ Partial Module Module2_2
             Try
 
                 ' Reached when the per-user path found no matching user, was skipped by the
-                ' description length or by verifica_evento, or threw. The event is then described
-                ' by name_evento instead of a user's name, with the same three-way choice and the
-                ' same order as above.
+                ' description length or by verifica_evento, or threw before a user's history
+                ' record was written. The event is then described by name_evento instead of a
+                ' user's name, with the same three-way choice and the same order as above.
                 If fuera_apert(cuenta, num_part) Then
 
                     If idioma = "English" Then

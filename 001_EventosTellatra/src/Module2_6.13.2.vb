@@ -184,8 +184,8 @@ Partial Module Module2_6
 
             ' This block runs whenever the first did not jump to cierre_rs: no user row matched,
             ' the group has 3 or more characters, verifica_evento returned False, or the first
-            ' block threw. It repeats the same three cases, but the user text is the event
-            ' description rather than the usuarios name.
+            ' block threw before the history entry was written. It repeats the same three cases,
+            ' but the user text is the event description rather than the usuarios name.
             Try
 
                 Dim existe_m6 As Boolean
