@@ -175,8 +175,9 @@ Partial Module Module2_9
 
     ''' <summary>
     ''' Copies every temporales row matching the account, partition and each given code into
-    ''' history. Returns True once at least one row has been passed to hist_dat_id. particion comes
-    ''' before nom_cuenta here, which is the reverse of elim_tmp's order.
+    ''' history. Returns True if at least one row has been passed to hist_dat_id and no lookup or
+    ''' copy failed. particion comes before nom_cuenta here, which is the reverse of elim_tmp's
+    ''' order.
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m9 As String, ByVal num_part_m9 As String, ByVal particion_m9 As String, ByVal nom_cuenta_m9 As String, ByVal codigo1_m9 As String, ByVal codigo2_m9 As String, ByVal codigo3_m9 As String) As Boolean
         ' Stays False when no row matches any code, and is set back to False when any lookup or
