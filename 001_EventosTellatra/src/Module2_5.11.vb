@@ -236,9 +236,9 @@ Partial Module Module2_5
                         ' ************************************************************************************************************************************ Español
                     End If
                     ' The result is set after each call, so one recorded row from any of the three
-                    ' codes is enough to return True. For example, with codes "APNR", "RPAP" and
-                    ' "CINB" and a single RPAP row, the first query finds nothing, the second sets
-                    ' True and the third finds nothing.
+                    ' codes is enough to return True when no lookup or copy fails. For example, with
+                    ' codes "APNR", "RPAP" and "CINB" and a single RPAP row, the first query finds
+                    ' nothing, the second sets True and the third finds nothing.
                     reg_lv1_tmp_id = True
                     OpenRS2_m8.MoveNext()
                 End While

@@ -280,7 +280,8 @@ Partial Module Module2_8
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m8 As String, ByVal num_part_m8 As String, ByVal particion_m8 As String, ByVal nom_cuenta_m8 As String, ByVal codigo1_m8 As String, ByVal codigo2_m8 As String, ByVal codigo3_m8 As String) As Boolean
 
         ' Starts False and becomes True once any row, for any of the three codes, has been handed
-        ' to hist_dat_id_m8. elim_tmp uses this result to decide whether to delete.
+        ' to hist_dat_id_m8; a failed lookup or copy sets it back to False at the end. elim_tmp
+        ' uses this result to decide whether to delete.
         reg_lv1_tmp_id = False
 
         Dim rstReponer As ADODB.Recordset

@@ -185,7 +185,7 @@ Partial Public Class modulo_eventos
     ''' <summary>
     ''' Copies each temporales row for this account and partition whose codigo matches one of the
     ''' given codes into history. codigo1 is always queried, and codigo2 and codigo3 only when they
-    ''' are non-empty. Returns True once any row has been copied.
+    ''' are non-empty. Returns True once any row has been copied, unless a lookup or copy failed.
     ''' </summary>
     Private Function reg_lv1_tmp_id(ByVal cuenta_mst_m2 As String, ByVal num_part_m2 As String, ByVal particion_m2 As String, ByVal nom_cuenta_m2 As String, ByVal codigo1_m2 As String, ByVal codigo2_m2 As String, ByVal codigo3_m2 As String) As Boolean
         Dim rs As ADODB.Recordset
