@@ -401,9 +401,9 @@ Partial Module Module2_9
             End Try
 
             ' Reached when no user was reported: a procedure id of three or more characters,
-            ' verifica_evento False, no matching user, or an error above. The order is the same as
-            ' in the user path, after hours first and then past hours, but the shown name is
-            ' Descrip_Contacto_Apertura.
+            ' verifica_evento False, no matching user, or an error above before the user's event
+            ' was stored. The order is the same as in the user path, after hours first and then past
+            ' hours, but the shown name is Descrip_Contacto_Apertura.
             If fuera_apert(cuenta_Apertura, num_part_Apertura) = True Then
                 Try
                     rss_hab = New ADODB.Recordset
