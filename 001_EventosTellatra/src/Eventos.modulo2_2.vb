@@ -464,9 +464,9 @@ Partial Module Module2_2
 
         End Try
 
-        ' Reached when the match step was skipped, found no matching row, or threw. The user is
-        ' then named from descrip_us. This call sits outside the Try below, so an exception in it
-        ' goes to the outer Catch.
+        ' Reached when the match step was skipped, found no matching row, or threw before the
+        ' matched user's event was recorded. The user is then named from descrip_us. This call
+        ' sits outside the Try below, so an exception in it goes to the outer Catch.
         If (fuera_apert(cta, part) = True) Then
             Try
                 Dim r4 As New ADODB.Recordset

@@ -232,9 +232,9 @@ Partial Module Module2
             End Try
 
             ' Fallback path. It runs when no user matched, when nombre_usr had 3 or more
-            ' characters, when verifica_evento returned False, or after the exception above. It
-            ' repeats the same after-hours, late and normal decision, but labels the zone with
-            ' nombre_zona.
+            ' characters, when verifica_evento returned False, or after the exception above when
+            ' it came before the event was recorded. It repeats the same after-hours, late and
+            ' normal decision, but labels the zone with nombre_zona.
             If fuera_apert(cuenta_mst, num_part) Then
 
                 ' Each fallback branch has its own handler. A failure is logged with tag "2" or

@@ -256,8 +256,9 @@ Partial Module Module2_3
             End Try
 
             ' Account-level handling runs when no user was matched, or when the user stage was
-            ' skipped or threw. It repeats the same classification but labels the event with
-            ' descrip_ser and the zone instead of a user name.
+            ' skipped or threw before the user's event was filed. It repeats the same
+            ' classification but labels the event with descrip_ser and the zone instead of a user
+            ' name.
             If fuera_apert(cuenta_ser, num_part_ser) Then
                 Try
                     ' Each stage has its own Try, so a failure here is logged under "aperturaCID

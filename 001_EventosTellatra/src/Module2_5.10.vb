@@ -334,9 +334,9 @@ Partial Module Module2_5
             End Try
 
             ' The fallback runs when the zone is three or more characters long, verifica_evento
-            ' rejected the event, no usuarios row matched, or the user path threw. fuera_apert is
-            ' called again here outside any inner Try. An exception in this call goes to the outer
-            ' Catch.
+            ' rejected the event, no usuarios row matched, or the user path threw before the
+            ' matched user's event was written. fuera_apert is called again here outside any inner
+            ' Try. An exception in this call goes to the outer Catch.
             If fuera_apert(txtcuenta_apertura, txtnumpart_apertura) = True Then
 
                 Try

@@ -230,8 +230,9 @@ Partial Module Module2_6
             If fuera_apert(account_mst, num_part) Then
 
                 ' Reached when no user row matched, when the matching was skipped by the
-                ' info_extra or verifica_evento check, or when it threw. Here the user text is
-                ' built from descripcion rather than a user name, for example "Front door - (7)".
+                ' info_extra or verifica_evento check, or when it threw before the matched user's
+                ' event was recorded. Here the user text is built from descripcion rather than a
+                ' user name, for example "Front door - (7)".
                 Try
 
                     ' Runs the same deshabilita_est choice as the user-based branch. No row sends

@@ -235,9 +235,9 @@ Partial Public Class modulo_eventos
             End Try
 
             ' Reached when no user matched, when genera_reporte has three or more characters, when
-            ' verifica_evento rejected the event, or when the user pass threw. The same
-            ' after-hours, late and normal rules apply, but the label uses descrip instead of the
-            ' user's name.
+            ' verifica_evento rejected the event, or when the user pass threw before the matched
+            ' user's event was recorded. The same after-hours, late and normal rules apply, but the
+            ' label uses descrip instead of the user's name.
             If fuera_apert(numero_cuenta, numero_particion) Then
 
                 Try
