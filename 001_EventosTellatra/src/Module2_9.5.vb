@@ -91,8 +91,8 @@ Partial Module Module2_9
             Loop
             rs_sebin_5.Close()
         Catch ex As Exception
-            ' Any failure stops the rest of the email recipients for this event. It is only
-            ' logged, and the SMS section below still runs.
+            ' Any failure stops the rest of the email recipients for this event. It is
+            ' logged, its open recordsets are closed, and the SMS section below still runs.
             Err.Clear()
             Call errors_log(ex.Message, "Servidor - Module2.9 - SendSmsWhatsGroupGprs Correo" & cuenta & " - " & nom_cuenta & " num_part: " & num_partition & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)
             If rec_correo_config_gprs_t_7 IsNot Nothing AndAlso rec_correo_config_gprs_t_7.State > 0 Then rec_correo_config_gprs_t_7.Close()
