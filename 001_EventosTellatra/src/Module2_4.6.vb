@@ -157,7 +157,7 @@ Private Function carga_db_app(ByVal codigo_CDB_m4 As String, ByVal descripcion_C
 
             End If
 
-            ' The recordset is closed here only after a successful read.
+            ' The recordset is closed here after a successful read, and by the Catch after an error.
             rstch1a10.Close()
             rstch1a10 = Nothing
 

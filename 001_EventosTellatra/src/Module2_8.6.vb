@@ -169,7 +169,7 @@ Partial Module Module2_8
 
 
             End If
-            ' The recordset is closed here only when the code above finished without an exception.
+            ' The recordset is closed here on success, and by the Catch after an exception.
             rs_sms_msj_m8.Close()
             rs_sms_msj_m8 = Nothing
 
