@@ -9,8 +9,10 @@ Partial Module Module2_8
     End Function
 
     ''' <summary>
-    ''' Expects at least 15 slots, with index 0 as the account and index 14 as the longitude; a
-    ''' shorter array throws before the Try.
+    ''' Expects at least 15 slots in the callers' order: account, partition number, account name,
+    ''' partition, device time, device date, latitude, longitude, code, type, description, priority,
+    ''' receiver, line, device id. The local names do not follow that order, but the insert puts
+    ''' each value in its own column. A shorter array throws before the Try.
     ''' </summary>
     Private Function hist_dat_gps(array_hist_dat_gps_m8 As Object()) As Boolean
         Dim cuenta_mst_m8 = array_hist_dat_gps_m8.GetValue(0)

@@ -37,10 +37,12 @@ Partial Module Module2_8
     End Function
 
     ''' <summary>
-    ''' Expects a 15-element array in a fixed order: account, description, partition number, code,
-    ''' time, date, partition, operator, receiver, line, then four GPS readings and a fifteenth
-    ''' value. It logs the account through hist_cuenta, makes sure the hst_gps database, the
-    ''' historia table and its later columns exist, inserts one row, then closes the connection.
+    ''' Expects a 15-element array in the callers' order: account, partition number, account name,
+    ''' partition, device time, device date, latitude, longitude, code, type, description, priority,
+    ''' receiver, line, device id. The local names do not follow that order, but the insert puts
+    ''' each value in its own column. It logs the account through hist_cuenta, makes sure the
+    ''' hst_gps database, the historia table and its later columns exist, inserts one row, then
+    ''' closes the connection.
     ''' </summary>
     Private Function hist_dat_gps(ByVal ParamArray array_hist_dat_gps_m8() As Object) As Boolean
 

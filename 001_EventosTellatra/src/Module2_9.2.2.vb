@@ -116,7 +116,10 @@ Partial Module Module2_9
 
                 ' Binding is purely positional: the nth value after the SQL fills the nth ?. The
                 ' column list and the argument list must stay in the same order and both hold 18
-                ' entries.
+                ' entries. The local names do not follow the callers' slots: codigo_m9 holds the
+                ' account name, linea_m9 the code, opr_m9 the type, tipo_protocolo_teclado and
+                ' consola_teclado the latitude and longitude, lat_m9 and long_m9 the receiver and
+                ' line, receptor_m9 the device id, so each value lands in its own column.
                 comando_m9(dbs_ext_m9, "insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)", cuenta_mst_m9, fecha_mon, prioridad_m9, hora_mon, codigo_m9, particion_m9, opr_m9, linea_m9, descrip_m9, num_part_m9, hora_dat_gps, fecha_dat_gps, "Registro Automático del Sistema", lat_m9, long_m9, tipo_protocolo_teclado, consola_teclado, receptor_m9).Execute(, , ADODB.CommandTypeEnum.adCmdText)
                 hist_dat_gps = True
             Catch ex As Exception
