@@ -2,11 +2,6 @@ Partial Module Module2
 
 #Region "Rutina que copia evento a la tabla Historia"
     ''' <summary>
-    ''' Set while this thread runs a retry, so a retry that fails again is not retried once more.
-    ''' </summary>
-    <ThreadStatic> Private hist_m0_reponiendo As Boolean
-
-    ''' <summary>
     ''' Writes one received event into its account's history table in the hst_Tellatra database. The
     ''' array holds 13 values in fixed index order (0 to 12), and the same order is passed to
     ''' re_hist_dat_id on retry.
@@ -257,15 +252,8 @@ Partial Module Module2
             eventlog_control.WriteEntry("HIST_DAT - " & ex.Message)
             ' The retry is queued with the original fields, so the whole write is attempted again.
             Try
-                If Not hist_m0_reponiendo Then
-                    hist_m0_reponiendo = True
-                    Try
-                        re_hist_dat_id(cuenta_id, num_part, cod, tipo_mensaje_evento, num_evento, desc, tipo_mensaje,
-                                             part, fecha, fecha_ms, coment, receptor, linea)
-                    Finally
-                        hist_m0_reponiendo = False
-                    End Try
-                End If
+                re_hist_dat_id(cuenta_id, num_part, cod, tipo_mensaje_evento, num_evento, desc, tipo_mensaje,
+                                     part, fecha, fecha_ms, coment, receptor, linea)
             Catch ex_re As Exception
                 Err.Clear()
                 errors_log(ex_re.Message, "Servicio Eventos - Module2.0 - hist_dat_id_m0 - re_hist_dat_id - " & cuenta_id & " - " & fecha_ms & " - " & fecha)

@@ -1,7 +1,14 @@
 Partial Module Module2
+    ''' <summary>
+    ''' Set while this thread runs a retry, so a retry that fails again is not retried once more.
+    ''' </summary>
+    <ThreadStatic> Private reintento_hist As Boolean
+
     Private Sub re_hist_dat_id(cuenta_m0 As String, num_part_m0 As String, codigo_m0 As String, tipo_m0 As String, prioridad_m0 As Integer,
                                 descripcion_m0 As String, nom_cuenta_m0 As String, particion_m0 As String, hora_d_m0 As DateTime,
                                 fecha_d_m0 As DateTime, comentario_m0 As String, receptor_m0 As String, linea_m0 As String)
+        If reintento_hist Then Exit Sub
+        reintento_hist = True
         Try
 
             ' Slots are positional; CStr formats priority, hour and date with the current culture,
@@ -15,6 +22,7 @@ Partial Module Module2
             errors_log(ex.Message, "Servicio Eventos - Module2.0 - re-hist_dat_id_m0 -  " & cuenta_m0 & " - " & nom_cuenta_m0 & " num_part: " & num_part_m0 & " codigo: " & codigo_m0 & " particion:" & particion_m0 & " descrip: " & descripcion_m0)
         End Try
 
+        reintento_hist = False
     End Sub
 
 End Module

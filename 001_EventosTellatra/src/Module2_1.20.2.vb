@@ -19,11 +19,6 @@ Partial Module Module2_1
     End Function
 
     ''' <summary>
-    ''' Set while this thread runs a retry, so a retry that fails again is not retried once more.
-    ''' </summary>
-    <ThreadStatic> Private hist_m1_reponiendo As Boolean
-
-    ''' <summary>
     ''' Expects at least 13 elements, in the order read below (index 0 is the account, index 12 is
     ''' the line).
     ''' </summary>
@@ -263,14 +258,7 @@ Partial Module Module2_1
             ' cuenta_ may already hold the value from val_cuenta_id here. CInt and CDate can throw
             ' for input that cannot be converted; that failure is logged here.
             Try
-                If Not hist_m1_reponiendo Then
-                    hist_m1_reponiendo = True
-                    Try
-                        re_hist_dat_id(cuenta_, num_part_, codigo_, id_, CInt(particion_num_), descip_, par_, tipo_, CDate(hora_d_), CDate(fecha_d_), comentario_, receptor_, linea_)
-                    Finally
-                        hist_m1_reponiendo = False
-                    End Try
-                End If
+                re_hist_dat_id(cuenta_, num_part_, codigo_, id_, CInt(particion_num_), descip_, par_, tipo_, CDate(hora_d_), CDate(fecha_d_), comentario_, receptor_, linea_)
             Catch ex_re As Exception
                 Err.Clear()
                 errors_log(ex_re.Message, "Servicio Eventos - Module2.1 - hist_dat_id - re_hist_dat_id - " & cuenta_ & " - " & fecha_d_ & " - " & hora_d_)

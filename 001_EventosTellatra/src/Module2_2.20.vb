@@ -1,11 +1,6 @@
 Partial Module Module2_2
 
     ''' <summary>
-    ''' Set while this thread runs a retry, so a retry that fails again is not retried once more.
-    ''' </summary>
-    <ThreadStatic> Private hist_m2_reponiendo As Boolean
-
-    ''' <summary>
     ''' array_id must hold at least 13 items in this fixed order (0 = account ... 12 = line). A
     ''' shorter array throws before the first Try, so this Sub does not catch it.
     ''' </summary>
@@ -225,14 +220,7 @@ Partial Module Module2_2
             ' The retry takes the thirteen values as separate arguments, in the same order as
             ' array_id.
             Try
-                If Not hist_m2_reponiendo Then
-                    hist_m2_reponiendo = True
-                    Try
-                        Call re_hist_dat_id(ID, num_part, codigo, tipo, prioridad, descrip, nombre, particion, hora, fecha, comentario, receptor, linea)
-                    Finally
-                        hist_m2_reponiendo = False
-                    End Try
-                End If
+                Call re_hist_dat_id(ID, num_part, codigo, tipo, prioridad, descrip, nombre, particion, hora, fecha, comentario, receptor, linea)
             Catch ex_re As Exception
                 Err.Clear()
                 errors_log(ex_re.Message, "Servicio Eventos - Module2.2 - hist_dat_id - re_hist_dat_id - " & ID & " - " & fecha & " - " & hora)

@@ -1,10 +1,5 @@
 Partial Module Module2_3
     ''' <summary>
-    ''' Set while this thread runs a retry, so a retry that fails again is not retried once more.
-    ''' </summary>
-    <ThreadStatic> Private hist_m3_reponiendo As Boolean
-
-    ''' <summary>
     ''' Stores one alarm event in the account's history table. array_id must hold at least 13
     ''' entries, read by fixed position from 0 to 12.
     ''' </summary>
@@ -191,14 +186,7 @@ Partial Module Module2_3
             ' Any failure not caught by an inner handler passes the raw values, converted to typed
             ' arguments, to re_hist_dat_id.
             Try
-                If Not hist_m3_reponiendo Then
-                    hist_m3_reponiendo = True
-                    Try
-                        re_hist_dat_id(CStr(id), CStr(num_par), CStr(codigo), CStr(particion), CInt(cod_evt), CStr(descripcion), CStr(nombre), CStr(usuario), CDate(tiempo), CDate(tiempo3), CStr(comentario), CStr(tiempo_h), CStr(tiempo_f))
-                    Finally
-                        hist_m3_reponiendo = False
-                    End Try
-                End If
+                re_hist_dat_id(CStr(id), CStr(num_par), CStr(codigo), CStr(particion), CInt(cod_evt), CStr(descripcion), CStr(nombre), CStr(usuario), CDate(tiempo), CDate(tiempo3), CStr(comentario), CStr(tiempo_h), CStr(tiempo_f))
             Catch ex_re As Exception
                 Err.Clear()
                 errors_log(ex_re.Message, "Servicio Eventos - Module2.3 - hist_dat_id - re_hist_dat_id - " & " " & id & " - " & tiempo3 & " - " & tiempo)

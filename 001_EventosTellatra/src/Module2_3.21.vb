@@ -5,7 +5,14 @@ Imports System.Configuration.Install
 
 Partial Module Module2_3
 
+    ''' <summary>
+    ''' Set while this thread runs a retry, so a retry that fails again is not retried once more.
+    ''' </summary>
+    <ThreadStatic> Private reintento_hist As Boolean
+
     Private Sub re_hist_dat_id(ByVal cuenta_m3 As String, ByVal num_part_m3 As String, ByVal codigo_m3 As String, ByVal tipo_m3 As String, ByVal prioridad_m3 As Integer, ByVal descripcion_m3 As String, ByVal nom_cuenta_m3 As String, ByVal particion_m3 As String, ByVal hora_d_m3 As Date, ByVal fecha_d_m3 As Date, ByVal comentario_m3 As String, ByVal receptor_m3 As String, ByVal linea_m3 As String)
+        If reintento_hist Then Exit Sub
+        reintento_hist = True
 
         Try
 
@@ -23,6 +30,7 @@ Partial Module Module2_3
 
         End Try
 
+        reintento_hist = False
     End Sub
 
 End Module

@@ -3,11 +3,6 @@ Imports ADODB
 Partial Module Module2_4
 
     ''' <summary>
-    ''' Set while this thread runs a retry, so a retry that fails again is not retried once more.
-    ''' </summary>
-    <ThreadStatic> Private hist_m4_reponiendo As Boolean
-
-    ''' <summary>
     ''' Writes one alarm event to its account's history table. array_id must hold at least 13 items
     ''' in the order read below. A shorter array throws before any Try, so no log entry is written
     ''' and no retry is queued.
@@ -329,14 +324,7 @@ Partial Module Module2_4
             ' Only errors outside the inner Try blocks get here. cuenta may already hold the
             ' val_cuenta_id result.
             Try
-                If Not hist_m4_reponiendo Then
-                    hist_m4_reponiendo = True
-                    Try
-                        re_hist_dat_id(cuenta, num_part, codigo, particion, id_evento, descrip, TipoEvento, fecha_str_sql, fecha_d, hora_d, fecha_d2, clacificar, fecha_organizacion)
-                    Finally
-                        hist_m4_reponiendo = False
-                    End Try
-                End If
+                re_hist_dat_id(cuenta, num_part, codigo, particion, id_evento, descrip, TipoEvento, fecha_str_sql, fecha_d, hora_d, fecha_d2, clacificar, fecha_organizacion)
             Catch ex_re As Exception
                 Err.Clear()
                 errors_log(ex_re.Message, "Servicio Eventos - Module2.4 - hist_dat_id - re_hist_dat_id - " & cuenta & " - " & hora_d & " - " & fecha_d)

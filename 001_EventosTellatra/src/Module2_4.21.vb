@@ -6,9 +6,16 @@ Imports Eventos_Tellatra.CorreosEventosTableAdapters
 Partial Module Module2_4
 
     ''' <summary>
+    ''' Set while this thread runs a retry, so a retry that fails again is not retried once more.
+    ''' </summary>
+    <ThreadStatic> Private reintento_hist As Boolean
+
+    ''' <summary>
     ''' Any exception here is logged with the signal's details and never reaches the caller.
     ''' </summary>
     Private Sub re_hist_dat_id(ByVal cuenta_m4 As String, ByVal num_part_m4 As String, ByVal codigo_m4 As String, ByVal tipo_m4 As String, ByVal prioridad_m4 As Integer, ByVal descripcion_m4 As String, ByVal nom_cuenta_m4 As String, ByVal particion_m4 As String, ByVal hora_d_m4 As Date, ByVal fecha_d_m4 As Date, ByVal comentario_m4 As String, ByVal receptor_m4 As String, ByVal linea_m4 As String)
+        If reintento_hist Then Exit Sub
+        reintento_hist = True
         Try
             ' CStr converts the dates and priority using the current culture, so the stored text
             ' follows the service's regional settings.
@@ -18,6 +25,7 @@ Partial Module Module2_4
             Err.Clear()
             errors_log(ex.Message, "Servicio Eventos - Module2.4 - re-hist_dat_id -  " & cuenta_m4 & " - " & nom_cuenta_m4 & " num_part: " & num_part_m4 & " codigo: " & codigo_m4 & " particion:" & particion_m4 & " descrip: " & descripcion_m4)
         End Try
+        reintento_hist = False
     End Sub
 
 End Module

@@ -1,9 +1,4 @@
 Partial Module Module2_5
-    ''' <summary>
-    ''' Set while this thread runs a retry, so a retry that fails again is not retried once more.
-    ''' </summary>
-    <ThreadStatic> Private hist_m5_reponiendo As Boolean
-
     Private Sub hist_dat_id(ByVal array_id() As Object)
         Dim cte_clave As Object
         Dim comentario As Object
@@ -199,14 +194,7 @@ Partial Module Module2_5
             errors_log(ex.Message, "Servicio Eventos - Module2.5 - hist_dat_id -  " & cte_clave & " - " & nombre & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
             eventlog_control.WriteEntry("HIST_DAT - " & ex.Message)
             Try
-                If Not hist_m5_reponiendo Then
-                    hist_m5_reponiendo = True
-                    Try
-                        re_hist_dat_id(cte_clave, num_part, codigo, tipo, prioridad, descrip, nombre, particion, hora, fecha_d, comentario, receptor, linea)
-                    Finally
-                        hist_m5_reponiendo = False
-                    End Try
-                End If
+                re_hist_dat_id(cte_clave, num_part, codigo, tipo, prioridad, descrip, nombre, particion, hora, fecha_d, comentario, receptor, linea)
             Catch ex_re As Exception
                 Err.Clear()
                 errors_log(ex_re.Message, "Servicio Eventos - Module2.5 - hist_dat_id - re_hist_dat_id - " & cte_clave & " - " & fecha_d & " - " & hora)

@@ -24,11 +24,6 @@ Partial Module Module2_6
     End Function
 
     ''' <summary>
-    ''' Set while this thread runs a retry, so a retry that fails again is not retried once more.
-    ''' </summary>
-    <ThreadStatic> Private hist_m6_reponiendo As Boolean
-
-    ''' <summary>
     ''' Files one event in the account's history table. array_id must hold at least 13 items in the
     ''' fixed order read below. Only a failure outside the inner Try blocks leads to the retry call.
     ''' </summary>
@@ -262,14 +257,7 @@ Partial Module Module2_6
             eventlog_control.WriteEntry("HIST_DAT - " & ex.Message)
             ' cuenta_mst may already hold the val_cuenta_id result when this runs.
             Try
-                If Not hist_m6_reponiendo Then
-                    hist_m6_reponiendo = True
-                    Try
-                        re_hist_dat_id(cuenta_mst, num_part, codigo, particion, tipo, descripcion, nombre, cod_cliente, cod_evento, fecha_hora, fecha_hora_d, comentario, prioridad)
-                    Finally
-                        hist_m6_reponiendo = False
-                    End Try
-                End If
+                re_hist_dat_id(cuenta_mst, num_part, codigo, particion, tipo, descripcion, nombre, cod_cliente, cod_evento, fecha_hora, fecha_hora_d, comentario, prioridad)
             Catch ex_re As Exception
                 Err.Clear()
                 errors_log(ex_re.Message, "Servicio Eventos - Module2.6 - hist_dat_id - re_hist_dat_id - " & cuenta_mst & " - " & fecha_hora & " - " & cod_evento)

@@ -1,6 +1,11 @@
 Partial Module Module2_6
 
     ''' <summary>
+    ''' Set while this thread runs a retry, so a retry that fails again is not retried once more.
+    ''' </summary>
+    <ThreadStatic> Private reintento_hist As Boolean
+
+    ''' <summary>
     ''' FORZAR RE-PROCESAMIENTO DEL MENSAJE EN HISTORIAL
     ''' EN CASO DE QUE UNA ZONA / USUARIO SEA AÑADIDO DURANTE EL TIEMPO DE ESPERA
     ''' </summary>
@@ -8,6 +13,8 @@ Partial Module Module2_6
     descripcion_m6 As String, nom_cuenta_m6 As String, particion_m6 As String, _
     hora_d_m6 As DateTime, fecha_d_m6 As DateTime, _
      comentario_m6 As String, receptor_m6 As String, linea_m6 As String)
+        If reintento_hist Then Exit Sub
+        reintento_hist = True
 
         Try
 
@@ -25,6 +32,7 @@ Partial Module Module2_6
         End Try
 
 
+        reintento_hist = False
     End Sub
 
 

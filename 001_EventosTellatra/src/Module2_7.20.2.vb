@@ -1,11 +1,6 @@
 Partial Module Module2_7
 
     ''' <summary>
-    ''' Set while this thread runs a retry, so a retry that fails again is not retried once more.
-    ''' </summary>
-    <ThreadStatic> Private hist_m7_reponiendo As Boolean
-
-    ''' <summary>
     ''' array_id must hold at least 13 elements in the fixed order unpacked below.
     ''' </summary>
     Private Sub hist_dat_id(array_id As Object())
@@ -227,14 +222,7 @@ Partial Module Module2_7
             ' creation, cost-centre lookup or the insert are logged there and not retried.
             ' cuenta_hst may already hold the val_cuenta_id result here.
             Try
-                If Not hist_m7_reponiendo Then
-                    hist_m7_reponiendo = True
-                    Try
-                        re_hist_dat_id(cuenta_hst, num_part_hst, codigo_hst, tipo_hst, particion_hst, descripcion_hst, cuenta_mst_hst, prioridad_hst, fecha_hst, fecha_d_hst, opr_hst, receptor_hst, linea_hst)
-                    Finally
-                        hist_m7_reponiendo = False
-                    End Try
-                End If
+                re_hist_dat_id(cuenta_hst, num_part_hst, codigo_hst, tipo_hst, particion_hst, descripcion_hst, cuenta_mst_hst, prioridad_hst, fecha_hst, fecha_d_hst, opr_hst, receptor_hst, linea_hst)
             Catch ex_re As Exception
                 Err.Clear()
                 errors_log(ex_re.Message, "Servicio Eventos - Module2.7 - hist_dat_id - re_hist_dat_id - " & cuenta_hst & " - " & fecha_d_hst & " - " & fecha_hst)

@@ -1,11 +1,6 @@
 Partial Module Module2_8
 
     ''' <summary>
-    ''' Set while this thread runs a retry, so a retry that fails again is not retried once more.
-    ''' </summary>
-    <System.ThreadStatic> Private hist_m8_reponiendo As Boolean
-
-    ''' <summary>
     ''' Expects at least 13 positions, ordered cuenta, num_part, codigo, Tipo, prioridad,
     ''' Descripcion, Nombre, particion, hora, fecha, opr, receptor, linea.
     ''' </summary>
@@ -205,14 +200,7 @@ Partial Module Module2_8
             eventlog_control.WriteEntry("HIST_DAT - " & ex.Message)
             'Reponemos el evento
             Try
-                If Not hist_m8_reponiendo Then
-                    hist_m8_reponiendo = True
-                    Try
-                        re_hist_dat_id(cuenta, num_part, codigo, Tipo, prioridad, Descripcion, Nombre, particion, hora, fecha, opr, receptor, linea)
-                    Finally
-                        hist_m8_reponiendo = False
-                    End Try
-                End If
+                re_hist_dat_id(cuenta, num_part, codigo, Tipo, prioridad, Descripcion, Nombre, particion, hora, fecha, opr, receptor, linea)
             Catch ex_re As Exception
                 Err.Clear()
                 errors_log(ex_re.Message, "Servicio Eventos - Module2.8 - hist_dat_id_m8 - re_hist_dat_id - " & cuenta & " - " & fecha & " - " & hora)

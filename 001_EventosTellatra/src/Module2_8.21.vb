@@ -4,12 +4,19 @@ Option Explicit On
 Partial Module Module2_8
 
     ''' <summary>
+    ''' Set while this thread runs a retry, so a retry that fails again is not retried once more.
+    ''' </summary>
+    <ThreadStatic> Private reintento_hist As Boolean
+
+    ''' <summary>
     ''' Every argument goes through unchanged, and Nothing is passed as the last one. Exceptions
     ''' never reach the caller.
     ''' </summary>
     Private Sub re_hist_dat_id(ByVal cuenta_m8 As String, ByVal num_part_m8 As String, ByVal codigo_m8 As String, ByVal tipo_m8 As String, ByVal prioridad_m8 As Integer,
                           ByVal descripcion_m8 As String, ByVal nom_cuenta_m8 As String, ByVal particion_m8 As String, ByVal hora_d_m8 As Date, ByVal fecha_d_m8 As Date,
                           ByVal comentario_m8 As String, ByVal receptor_m8 As String, ByVal linea_m8 As String)
+        If reintento_hist Then Exit Sub
+        reintento_hist = True
 
         'MODULO RE-ENVIA EVENTOS para cuentas Ademco Express 
 
@@ -28,6 +35,7 @@ Partial Module Module2_8
 
         End Try
 
+        reintento_hist = False
     End Sub
 
 End Module

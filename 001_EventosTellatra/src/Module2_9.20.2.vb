@@ -3,11 +3,6 @@ Option Explicit On
 Imports ADODB
 Partial Module Module2_9
     ''' <summary>
-    ''' Set while this thread runs a retry, so a retry that fails again is not retried once more.
-    ''' </summary>
-    <ThreadStatic> Private hist_m9_reponiendo As Boolean
-
-    ''' <summary>
     ''' Stores one event in the per-account table t_&lt;account&gt;historia of database
     ''' hst_Tellatra. array_id must hold at least 13 items, in the order read below.
     ''' </summary>
@@ -264,14 +259,7 @@ Partial Module Module2_9
             ' The retry receives the raw fecha and hora, not the formatted strings. If the failure
             ' came after the val_cuenta_id call, used_account is already converted.
             Try
-                If Not hist_m9_reponiendo Then
-                    hist_m9_reponiendo = True
-                    Try
-                        re_hist_dat_id(used_account, num_part, codigo, tipo, prioridad, descripcion, nombre, particion, hora, fecha, comentario, receptor, linea)
-                    Finally
-                        hist_m9_reponiendo = False
-                    End Try
-                End If
+                re_hist_dat_id(used_account, num_part, codigo, tipo, prioridad, descripcion, nombre, particion, hora, fecha, comentario, receptor, linea)
             Catch ex_re As Exception
                 Err.Clear()
                 errors_log(ex_re.Message, "Servicio Eventos - Module2.9 - hist_dat_id - re_hist_dat_id - " & used_account & " - " & fecha & " - " & hora)

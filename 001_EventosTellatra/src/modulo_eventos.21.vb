@@ -6,11 +6,6 @@ Imports Microsoft.Win32
 Partial Public Class modulo_eventos
 
 
-    ''' <summary>
-    ''' Set while this thread runs a retry, so a retry that fails again is not retried once more.
-    ''' </summary>
-    <ThreadStatic> Private Shared hist_reponiendo As Boolean
-
     Private Sub hist_dat_id(ByVal array_id As Object())
         Dim cuenta As Object = array_id(0)
         Dim num_part As Object = array_id(1)
@@ -204,14 +199,7 @@ Partial Public Class modulo_eventos
             errors_log(ex.Message, "Servicio Eventos - Module2.2 - hist_dat_id -  " & cuenta & " - " & nombre & " num_part: " & num_part & " codigo: " & codigo & " particion:" & comentario & " descrip: " & descriopcion)
             eventlog_control.WriteEntry("HIST_DAT - " & ex.Message)
             Try
-                If Not hist_reponiendo Then
-                    hist_reponiendo = True
-                    Try
-                        re_hist_dat_id(cuenta, num_part, codigo, particion, tipo, descriopcion, nombre, comentario, hora_str, fecha_date, priopridad, receptor, linea)
-                    Finally
-                        hist_reponiendo = False
-                    End Try
-                End If
+                re_hist_dat_id(cuenta, num_part, codigo, particion, tipo, descriopcion, nombre, comentario, hora_str, fecha_date, priopridad, receptor, linea)
             Catch ex_re As Exception
                 Err.Clear()
                 errors_log(ex_re.Message, "Servicio Eventos - Module2.2 - hist_dat_id - re_hist_dat_id - " & cuenta & " - " & fecha_date & " - " & hora_str)
