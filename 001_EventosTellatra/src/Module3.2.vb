@@ -98,7 +98,7 @@ Module Module3
             errors_log(ex.Message, "Servidor - Module3 - reporte_excel")
             Throw
         Finally
-            If xcel_file IsNot Nothing Then xcel_file.Close()
+            xcel_file.Close()
             xcel_file = Nothing
         End Try
     End Sub

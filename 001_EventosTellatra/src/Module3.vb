@@ -126,7 +126,7 @@ Module Module3
             errors_log(ex.Message, "Servidor - Module3 - reporte_excel")
             Throw
         Finally
-            If myFile IsNot Nothing Then myFile.Close()
+            myFile.Close()
             myFile = Nothing
         End Try
     End Sub
