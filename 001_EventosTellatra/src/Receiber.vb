@@ -88,10 +88,10 @@ Partial Public Module Receiber
                             pos_bu = pos_va + 1
                         Else
 
-                            ' Loop segments take the zone from the fourth character onward, while
-                            ' the final segment takes it from the third. A segment containing "ri"
+                            ' Loop segments, like the final segment, take the zone from the third
+                            ' character onward. A segment containing "ri"
                             ' sets the partition for the segments after it.
-                            zona = Mid(evento, 4, Len(evento) - 2)
+                            zona = Mid(evento, 3, Len(evento) - 2)
                             If Len(zona) = 0 Then zona = "0"
                             ndx = val_int(ndx)
                             zona = val_int(zona)
