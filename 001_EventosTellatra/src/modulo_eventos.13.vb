@@ -146,6 +146,7 @@ Partial Public Class modulo_eventos
                 If rsm Is Nothing = False Then If rsm.State > 0 Then rsm.Close()
                 If registrado_ap_nt_m2 Then GoTo fin_apertura
             Finally
+                If rsm Is Nothing = False Then If rsm.State > 0 Then rsm.Close()
                 rsm = Nothing
             End Try
             '
