@@ -72,6 +72,8 @@ Partial Public Class modulo_eventos
                 End If
             Catch ex As Exception
                 Err.Clear()
+                eventlog_control.WriteEntry("error :Module2.2 - autotest_CID select" & ex.Message)
+                errors_log(ex.Message, "Servicio Eventos - Module2.2 - autotest_CID select - " & cuenta_tes & " - " & particion_test & " num_part: " & num_part_tes & " codigo: " & co_sub_id_tes & " particion:" & part_des_test & " descrip: " & zona_tes)
                 If Not tmp_registros Is Nothing Then
                     If tmp_registros.State > 0 Then tmp_registros.Close()
                 End If
