@@ -246,9 +246,10 @@ Partial Public Class modulo_eventos
                                     End If
                                 Catch ex As Exception
                                     ' Exceptions from the deshabilita_est lookup, recording or
-                                    ' cleanup end up here without a log entry. The matched user
+                                    ' cleanup end up here and are logged. The matched user
                                     ' still gets the notification thread below.
                                     Err.Clear()
+                                    errors_log(ex.Message, "Servicio Eventos - Module2.2 - Deshabilita Est - Cierre_CID - " & cuenta_mst & " - " & instalacion & " num_part: " & num_part & " codigo: " & cod_cuenta & " particion:" & zona & " descrip: " & descrip)
                                 Finally
                                     rcs = Nothing
                                 End Try
@@ -463,6 +464,7 @@ Partial Public Class modulo_eventos
                 End If
             Catch ex As Exception
                 Err.Clear()
+                errors_log(ex.Message, "Servicio Eventos - Module2.2 - Deshabilita Est - Cierre_CID - " & cuenta_mst & " - " & instalacion & " num_part: " & num_part & " codigo: " & cod_cuenta & " particion:" & zona & " descrip: " & descrip)
             Finally
                 rcs = Nothing
             End Try
