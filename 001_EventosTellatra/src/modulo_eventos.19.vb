@@ -63,7 +63,7 @@ Partial Public Class modulo_eventos
                 End If
             Catch ex As Exception
                 ' Failures in this block and the other inner blocks are cleared without being
-                ' logged. Only the outer Catch writes to errors_log.
+                ' logged, except the installed-account block below, which logs as the outer Catch does.
                 Err.Clear()
                 If Not rs_estacion_party Is Nothing Then
                     If rs_estacion_party.State > 0 Then rs_estacion_party.Close()
@@ -204,6 +204,7 @@ Partial Public Class modulo_eventos
                         End If
                     Catch ex As Exception
                         Err.Clear()
+                        errors_log(ex.Message, "Servicio Eventos - Module2.2 - event_call -  " + cuenta_evt_call0 + " num_part: " + num_part_evt_call0 + " codigo: " + codigo_evt_call0)
                         If Not rs_codigo_call Is Nothing Then
                             If rs_codigo_call.State > 0 Then rs_codigo_call.Close()
                         End If
@@ -340,12 +341,13 @@ salir:
                         If rs.State > 0 Then rs.Close()
                     End If
                 Catch ex As Exception
-                    ' A failed update or insert is cleared here without logging, and the function
-                    ' still returns True.
+                    ' A failed update or insert is passed on to the outer Catch, which logs it,
+                    ' and the function returns False.
                     Err.Clear()
                     If Not rs Is Nothing Then
                         If rs.State > 0 Then rs.Close()
                     End If
+                    Throw
                 Finally
                     rs = Nothing
                 End Try
