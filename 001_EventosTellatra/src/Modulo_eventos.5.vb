@@ -166,10 +166,13 @@ Partial Public Class modulo_eventos
                     rs_sms_msj_tipo.Close()
                     rs_sms_msj_conf.MoveNext()
                 End While
+                If Not rs_sms_msj_conf Is Nothing Then
+                    If rs_sms_msj_conf.State > 0 Then rs_sms_msj_conf.Close()
+                End If
 
             Catch ex As Exception
                 Err.Clear()
-
+                errors_log(ex.Message, "Servidor - Module2.2 - verifica_group_sms_mail_notify SMS" & cta_padre & " - " & proces & " num_part: " & zona_nombre & " codigo: " & mens_codigo & " particion:" & particion & " descrip: " & zona)
                 If Not rs_sms_msj_tipo Is Nothing Then
                     If rs_sms_msj_tipo.State > 0 Then rs_sms_msj_tipo.Close()
                 End If
@@ -368,6 +371,7 @@ Partial Public Class modulo_eventos
                             ' A failure here affects only this conf row. The loop goes on with
                             ' MoveNext.
                             Err.Clear()
+                            errors_log(ex.Message, "Servicio Eventos - Module2.2 - verifica_group_sms_mail_notify - grupo whats - Consulta Tipo" & cta_padre & " - " & proces & " num_part: " & zona_nombre & " codigo: " & mens_codigo & " particion:" & particion & " descrip: " & zona)
                             If Not rs_whats_msj_tipo2 Is Nothing Then
                                 If rs_whats_msj_tipo2.State > 0 Then rs_whats_msj_tipo2.Close()
                             End If
