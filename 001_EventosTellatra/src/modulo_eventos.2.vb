@@ -74,7 +74,6 @@ Partial Public Class modulo_eventos
                     Continue Do
                 Finally
                     hist_dat_gps_m2 = Nothing
-                    base_ver = Nothing
                 End Try
 
                 Exit Do
