@@ -13,17 +13,17 @@ Module Module1
             ' The mysql8 service is checked only when no service named MYSQL exists, so a stopped
             ' MYSQL service returns False without trying mysql8.
             If valida_isservices("MYSQL") = True Then
-                Dim serviceName As New ServiceController("mysql")
-                If serviceName.Status.Equals(ServiceControllerStatus.Running) Then
-                    serviceName = Nothing
-                    Return True
-                End If
+                Using serviceName As New ServiceController("mysql")
+                    If serviceName.Status.Equals(ServiceControllerStatus.Running) Then
+                        Return True
+                    End If
+                End Using
             ElseIf valida_isservices("MYSQL8") = True Then
-                Dim serviceName As New ServiceController("mysql8")
-                If serviceName.Status.Equals(ServiceControllerStatus.Running) Then
-                    serviceName = Nothing
-                    Return True
-                End If
+                Using serviceName As New ServiceController("mysql8")
+                    If serviceName.Status.Equals(ServiceControllerStatus.Running) Then
+                        Return True
+                    End If
+                End Using
             End If
             Return False
         Catch ex As Exception
@@ -41,8 +41,9 @@ Module Module1
             ' the current row of server_rst, so this must run first.
             server_rst.Open("select * from serv_com", serv_cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         Catch ex As Exception
-            ' Failures here are not written to the event log.
+            ' Failures here are written to the event log.
             Err.Clear()
+            eventlog_services_ctr.WriteEntry("Error base_dat - " & ex.Message)
         End Try
     End Sub
     Public Sub base_datver()

@@ -21,7 +21,6 @@ Module Module1
     Function Existe(ByVal dbs_his_dat As ADODB.Connection, ByVal La_Tabla As String) As Boolean 'valida si la tabla existe o no
         Try
             Dim rs_existe As New ADODB.Recordset
-            Dim Tablas() As String
             rs_existe = dbs_his_dat.OpenSchema(ADODB.SchemaEnum.adSchemaTables)
             If rs_existe.EOF = False Then
                 ' Every tab-separated field of the schema rowset is compared, not only the

@@ -6,6 +6,7 @@
 Imports System.ServiceProcess
 
 Public Class ServiceController
+    Implements IDisposable
     Private Shared ReadOnly programs As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
         {"Tellatra Eventos", "EventosTellatra"}, {"Tellatra Telegram", "CyveTor"}, {"CyveTor", "CyveTor"},
         {"Tellatra SMS", "MensajesSMS"}, {"Tellatra Mail", "PrinoRel"}, {"PrinoRel", "PrinoRel"},
@@ -79,6 +80,10 @@ Public Class ServiceController
         While Alive(pid)
             Threading.Thread.Sleep(100)
         End While
+    End Sub
+
+    ' Nothing is held open here; Dispose exists so the programs can release it with Using, as the real one.
+    Public Sub Dispose() Implements IDisposable.Dispose
     End Sub
 
     Private Shared Function IsMysql(name As String) As Boolean
