@@ -8,7 +8,7 @@ Public Class frm_aplicar_horarios
     End Sub
 
     Private Sub frm_aplicar_horarios_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
-        rst_part.Close()
+        If rst_part IsNot Nothing AndAlso rst_part.State = ADODB.ObjectStateEnum.adStateOpen Then rst_part.Close()
         rst_part = Nothing
     End Sub
 
@@ -40,6 +40,7 @@ Public Class frm_aplicar_horarios
             End If
             ' Clearing first keeps a repeated load from listing partitions twice.
             ListView1.Items.Clear()
+            If rst_part IsNot Nothing AndAlso rst_part.State = ADODB.ObjectStateEnum.adStateOpen Then rst_part.Close()
             rst_part = New ADODB.Recordset
             ' 2 and 1 are adOpenDynamic and adLockReadOnly.
             rst_part.Open("select num_part, particion, cuenta_mst, nom_cuenta from particiones", dbs, 2, 1)
