@@ -70,6 +70,7 @@ Public Class frm_gpsMap
                 reinicia_thread()
             End If
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
     End Sub
 
