@@ -23,18 +23,17 @@ Module Module1
             Dim rs_existe As New ADODB.Recordset
             rs_existe = dbs_his_dat.OpenSchema(ADODB.SchemaEnum.adSchemaTables)
             If rs_existe.EOF = False Then
-                ' Every tab-separated field of the schema rowset is compared, not only the
-                ' table-name column. The match ignores case and surrounding spaces.
-                Tablas = Split(rs_existe.GetString(ADODB.StringFormatEnum.adClipString), vbTab)
-                Dim i As Integer
-                For i = 0 To UBound(Tablas)
-                    If Trim(UCase(Tablas(i))) = Trim(UCase(La_Tabla)) Then
+                ' Only the table-name column of the schema rowset is compared. The match ignores
+                ' case and surrounding spaces.
+                Do While Not rs_existe.EOF
+                    If Trim(UCase(CStr(rs_existe.Fields("TABLE_NAME").Value))) = Trim(UCase(La_Tabla)) Then
                         ' When no field matches, or an error is caught, the result stays at its
                         ' default of False.
                         Existe = True
-                        Exit For
+                        Exit Do
                     End If
-                Next
+                    rs_existe.MoveNext()
+                Loop
             End If
             rs_existe.Close()
             rs_existe = Nothing
@@ -52,7 +51,8 @@ Module Module1
             Return True
         Catch ex As Exception
             crear_basdat = False
-            Module1.errors_log(ex.Message, "Servicio Eventos - Module1 - crear_basdat")
+            ' Failures go only to the event log, because errors_log itself calls this function.
+            eventlog_replica.WriteEntry("Error Servicio Eventos - Module1 - crear_basdat - " + ex.Message)
             Err().Clear()
         End Try
 
