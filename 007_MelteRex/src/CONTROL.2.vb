@@ -128,6 +128,8 @@ Partial Module control
                     Else
                         dbs.Execute("insert into control_servicios(elimina_ape_cie) value ('True')")
                     End If
+                    rst_horario.Close()
+                    rst_horario = Nothing
                 Catch ex As Exception
                     Err.Clear()
                     If rst_horario Is Nothing = False Then
