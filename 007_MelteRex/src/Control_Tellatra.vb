@@ -147,6 +147,7 @@ Public Class Control_Tellatra
                     Else
                         Module1.dbs.Execute("insert into control_servicios(polling) value ('True')")
                     End If
+                    rs_control_ser.Close()
                 Catch ex As Exception
                     Err.Clear()
                     If rs_control_ser Is Nothing = False Then
@@ -191,6 +192,7 @@ Public Class Control_Tellatra
                 Dim address As IPAddress = IPAddress.Parse(ip_polling)
 
                 Dim resping As PingReply = Hacer_Ping.Send(address)
+                Hacer_Ping.Dispose()
 
                 If resping.Status = Net.NetworkInformation.IPStatus.Success Then
                     estado_ping = True
@@ -216,6 +218,7 @@ Public Class Control_Tellatra
                             Dim resping_acum As New Ping
 
                             Dim resping_acum2 As PingReply = resping_acum.Send(address)
+                            resping_acum.Dispose()
 
                             If resping_acum2.Status = Net.NetworkInformation.IPStatus.Success Then
                                 estado_ping = True
@@ -348,8 +351,8 @@ Public Class Control_Tellatra
 
     ''' <summary>
     ''' Retries every 10 s until valida_service is true and server_rst is closed, then opens the
-    ''' tellatra database and starts the workers once. OnStart does not return while it waits, so
-    ''' the service stays in the starting state meanwhile.
+    ''' tellatra database and starts the workers once. The wait runs on a separate thread, so
+    ''' OnStart returns at once.
     ''' </summary>
     Protected Overrides Sub OnStart(ByVal args As String())
 
@@ -358,6 +361,7 @@ Public Class Control_Tellatra
         CultureInfo.DefaultThreadCurrentCulture = New CultureInfo("es-ES")
         CultureInfo.DefaultThreadCurrentUICulture = New CultureInfo("es-ES")
 
+        Dim inicio_th As New Thread(Sub()
         Try
             eventlog_control.WriteEntry("In OnStart")
             While True
@@ -471,6 +475,9 @@ Public Class Control_Tellatra
             Err.Clear()
             eventlog_control.WriteEntry("Fallo de Inicio - " & ubicacion & ex.Message)
         End Try
+                                    End Sub)
+        inicio_th.IsBackground = True
+        inicio_th.Start()
     End Sub
 
     Protected Overrides Sub OnStop()
@@ -584,6 +591,7 @@ Public Class Control_Tellatra
                     Else
                         dbs.Execute("insert into control_servicios(backup_thread_pro) value ('True')")
                     End If
+                    rs_control_ser.Close()
                 Catch ex As Exception
                     Err.Clear()
                     If rs_control_ser Is Nothing = False Then
@@ -830,6 +838,7 @@ Public Class Control_Tellatra
                     Else
                         dbs.Execute("insert into control_servicios(retorno_tmp) value ('True')")
                     End If
+                    rs_control_ser.Close()
                 Catch ex As Exception
                     Err.Clear()
                     If rs_control_ser Is Nothing = False Then
