@@ -114,6 +114,7 @@ Inatividad:
                                                         Else
                                                             tiempo_in = rs1.Fields("estacion").Value.ToString
                                                         End If
+                                                        rs2.Close()
                                                     Else
                                                         tiempo_in = "0"
                                                     End If
@@ -202,6 +203,7 @@ Inatividad:
                 Else
                     dbs.Execute("insert into control_servicios(inactividad) value ('True')")
                 End If
+                rs99.Close()
             Catch ex As Exception
                 Err.Clear()
                 If Not rs99 Is Nothing Then
@@ -319,6 +321,7 @@ Autotest:
                 Else
                     dbs.Execute("insert into control_servicios(autotest) value ('True')")
                 End If
+                rs99.Close()
             Catch ex As Exception
                 Err.Clear()
                 If Not rs99 Is Nothing Then
