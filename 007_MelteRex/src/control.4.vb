@@ -239,6 +239,7 @@ Partial Module control
                         ' after the first pass.
                         Call dbs.Execute("insert into control_servicios(busca_falla_retardo_cierres) value ('True')")
                     End If
+                    rs.Close()
 
                 Catch ex As Exception
                     Err.Clear()
