@@ -145,6 +145,13 @@ Partial Module control
 
                     End If
 
+                    If rs_sin_apertura_ret_cierr_1 IsNot Nothing Then
+                        If rs_sin_apertura_ret_cierr_1.State > 0 Then
+                            rs_sin_apertura_ret_cierr_1.Close()
+                        End If
+                        rs_sin_apertura_ret_cierr_1 = Nothing
+                    End If
+
                 End If
 
             End If
@@ -269,6 +276,8 @@ Partial Module control
                                             ' A malformed date ends the check with no event; only
                                             ' the event log records it. The same holds for the
                                             ' closing date and time below.
+                                            rs_sin_apertura_2.Close()
+                                            rs_sin_apertura_2 = Nothing
                                             Exit Function
                                         End Try
                                         ' Val turns a non-numeric apertura into 0, so such a row
@@ -296,6 +305,10 @@ Partial Module control
                                                         Catch ex As Exception
                                                             Err.Clear()
                                                             eventlog_control.WriteEntry("Servicio Control - control - sin_apertura - rst_apertura_sin_apert_sap fecha cierre err fecha- " & fecha_ap & ex.Message)
+                                                            rs_sin_apertura_2.Close()
+                                                            rs_sin_apertura_2 = Nothing
+                                                            rs_sin_apertura_cierr_2.Close()
+                                                            rs_sin_apertura_cierr_2 = Nothing
                                                             Exit Function
                                                         End Try
                                                         If Not IsDBNull(rs_sin_apertura_cierr_2.Fields("hora").Value) Then
@@ -305,6 +318,10 @@ Partial Module control
                                                             Catch ex As Exception
                                                                 Err.Clear()
                                                                 eventlog_control.WriteEntry("Servicio Control - control - sin_apertura - rst_apertura_sin_apert_sap hora cierre - " & hora_ap & ex.Message)
+                                                                rs_sin_apertura_2.Close()
+                                                                rs_sin_apertura_2 = Nothing
+                                                                rs_sin_apertura_cierr_2.Close()
+                                                                rs_sin_apertura_cierr_2 = Nothing
                                                                 Exit Function
                                                             End Try
                                                             ' fecha_mon must be "dd/MM/yyyy" text. If it fails
