@@ -42,7 +42,7 @@ Partial Module control
                             Err.Clear()
                         End Try
                         Try
-                            If fech_fer = fech_mon Then
+                            If fech_fer <> Nothing AndAlso fech_fer = fech_mon Then
                                 ' Once set, feriado stays True for the whole pass. A later
                                 ' non-matching row never clears it.
                                 feriado = True
@@ -579,18 +579,18 @@ Partial Module control
                                                     End If
                                                 End If
                                             End If
-                                            Try
-                                                ' The same positional 12-slot array as in the other
-                                                ' days. Its failures are logged with the "dia 6 -
-                                                ' Array" tag.
-                                                sin_apertura(New String() {rs2("cuenta_mst").Value.ToString, rs2("particion").Value.ToString, rs2("nom_cuenta").Value.ToString, rs2("num_part").Value.ToString, Format(hora_apertura, "HH:mm:ss"), Format(hora_cierre, "HH:mm:ss"), Str(hora_apertura_num), Str(hora_cierre_num), Format(Hora_aper_desdoble, "HH:mm:ss"), Format(Hora_ciere_desdoble, "HH:mm:ss"), feriado, Nothing})
-                                            Catch ex As Exception
-                                                Err.Clear()
-                                                errors_log(ex.Message, "Servicio Control - control - Crt_apr_cie activo 1- dia 6 - Array")
-                                            End Try
                                         Catch ex As Exception
                                             Err.Clear()
                                             errors_log(ex.Message, "Servicio Control - control - Crt_apr_cie activo 1- dia 6 - 3era")
+                                        End Try
+                                        Try
+                                            ' The same positional 12-slot array as in the other
+                                            ' days. Its failures are logged with the "dia 6 -
+                                            ' Array" tag.
+                                            sin_apertura(New String() {rs2("cuenta_mst").Value.ToString, rs2("particion").Value.ToString, rs2("nom_cuenta").Value.ToString, rs2("num_part").Value.ToString, Format(hora_apertura, "HH:mm:ss"), Format(hora_cierre, "HH:mm:ss"), Str(hora_apertura_num), Str(hora_cierre_num), Format(Hora_aper_desdoble, "HH:mm:ss"), Format(Hora_ciere_desdoble, "HH:mm:ss"), feriado, Nothing})
+                                        Catch ex As Exception
+                                            Err.Clear()
+                                            errors_log(ex.Message, "Servicio Control - control - Crt_apr_cie activo 1- dia 6 - Array")
                                         End Try
                                     End If
                                 Catch ex As Exception
@@ -1124,6 +1124,8 @@ siguiente2:
                     Else
                         dbs.Execute("insert into control_servicios(crt_aper_cie) value ('True')")
                     End If
+                    If rs.State > 0 Then rs.Close()
+                    rs = Nothing
                 Catch ex As Exception
                     ' A failure here is swallowed without logging, and polling carries on with the
                     ' next pass.
