@@ -62,6 +62,8 @@ Partial Module control
                                     ' leading zeros, so "07" becomes "7".
                                     deshabilita_est = Val(rsestacion.Fields("estacion").Value.ToString)
                                 End If
+                                rsestacion_sql.Close()
+                                rsestacion_sql = Nothing
                             Else
                                 deshabilita_est = "0"
                             End If
@@ -164,6 +166,8 @@ Partial Module control
                                 Else
                                     deshabilita_est = Val(rsestacion.Fields("estacion").Value.ToString)
                                 End If
+                                rsestacion_sql.Close()
+                                rsestacion_sql = Nothing
                             Else
                                 deshabilita_est = "0"
                             End If
