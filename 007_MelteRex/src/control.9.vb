@@ -26,6 +26,7 @@ Partial Module control
             If rs.EOF = False Then
                 rs.Close()
             Else
+                rs.Close()
                 rs = New Recordset
                 ' A match in temporales_bkp means the event was already archived; only when both
                 ' tables lack it is it notified and queued or archived.
