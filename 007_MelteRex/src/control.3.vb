@@ -266,7 +266,7 @@ Partial Module control
             writer.WriteLine("c:")
             writer.WriteLine("cd \")
             writer.WriteLine("cd %public%\tellatra_temp")
-            writer.WriteLine("mysqldump.exe --host=" & arg_bat(server_rst.Fields("campo_srv").Value.ToString()) & " --port=" & arg_bat(server_rst.Fields("campo_port").Value.ToString()) & " --user=" & arg_bat(server_rst.Fields("campo_usr").Value.ToString()) & " --password=" & arg_bat(server_rst.Fields("campo_psw").Value.ToString()) & " " & base & " -r " & arg_bat(str_dst & base & ".sql"))
+            writer.WriteLine(arg_bat(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "mysqldump.exe")) & " --host=" & arg_bat(server_rst.Fields("campo_srv").Value.ToString()) & " --port=" & arg_bat(server_rst.Fields("campo_port").Value.ToString()) & " --user=" & arg_bat(server_rst.Fields("campo_usr").Value.ToString()) & " " & base & " -r " & arg_bat(str_dst & base & ".sql"))
             writer.Close()
             writer = Nothing
         Catch ex As Exception
@@ -318,6 +318,7 @@ Partial Module control
             myp.StartInfo.RedirectStandardOutput = True
             myp.StartInfo.UseShellExecute = False
             myp.StartInfo.CreateNoWindow = True
+            myp.StartInfo.EnvironmentVariables("MYSQL_PWD") = server_rst.Fields("campo_psw").Value.ToString()
             myp.StartInfo.ErrorDialog = False
             myp.Start()
             myp.WaitForExit()
@@ -327,7 +328,7 @@ Partial Module control
             End If
         Catch ex As Exception
             Try
-                Diagnostics.EventLog.WriteEntry(ex.Message, "Servicio Control - control - backup")
+                eventlog_control.WriteEntry("Error: backup " & ex.Message)
                 errors_log(ex.Message, "Servicio Control - control - backup")
             Catch ex1 As Exception
                 Err.Clear()
