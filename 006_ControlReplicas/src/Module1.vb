@@ -190,22 +190,21 @@ Module Module1
     End Sub
     Function valida_service() As Boolean
         Try
-            Dim ControladorServicio As ServiceController
             ' mysql8 is checked only when no service named mysql exists. An installed but stopped
             ' mysql service returns False.
             If valida_isservices("MYSQL") Then
-                ControladorServicio = New ServiceController("mysql")
-                If ControladorServicio.Status.Equals(ServiceControllerStatus.Running) Then
-                    If ControladorServicio IsNot Nothing Then ControladorServicio = Nothing
-                    Return True
-                End If
-            Else
-                If valida_isservices("MYSQL8") Then
-                    ControladorServicio = New ServiceController("mysql8")
+                Using ControladorServicio As New ServiceController("mysql")
                     If ControladorServicio.Status.Equals(ServiceControllerStatus.Running) Then
-                        If ControladorServicio IsNot Nothing Then ControladorServicio = Nothing
                         Return True
                     End If
+                End Using
+            Else
+                If valida_isservices("MYSQL8") Then
+                    Using ControladorServicio As New ServiceController("mysql8")
+                        If ControladorServicio.Status.Equals(ServiceControllerStatus.Running) Then
+                            Return True
+                        End If
+                    End Using
                 End If
             End If
 

@@ -1436,28 +1436,22 @@ Module Module1
     ''' </summary>
     Public Function valida_service() As Boolean
         Try
-            Dim control As ServiceController
-
             If valida_isservices("MYSQL") Then
-                control = New ServiceController("mysql")
+                Using control As New ServiceController("mysql")
 
-                If Not control.Status.Equals(ServiceProcess.ServiceControllerStatus.Running) Then
-                    Return False
-                Else
-                    If Not control Is Nothing Then
-                        control = Nothing
+                    If Not control.Status.Equals(ServiceProcess.ServiceControllerStatus.Running) Then
+                        Return False
+                    Else
+                        Return True
                     End If
-                    Return True
-                End If
+                End Using
             ElseIf valida_isservices("MYSQL8") Then
-                control = New ServiceController("mysql8")
+                Using control As New ServiceController("mysql8")
 
-                If control.Status.Equals(ServiceProcess.ServiceControllerStatus.Running) Then
-                    If Not control Is Nothing Then
-                        control = Nothing
+                    If control.Status.Equals(ServiceProcess.ServiceControllerStatus.Running) Then
+                        Return True
                     End If
-                    Return True
-                End If
+                End Using
             End If
 
             Return False
