@@ -93,8 +93,9 @@ Public Class Dsc_Winsock
             End If
 
         Catch ex As Exception
-            ' Errors reaching here are dropped without any log entry.
+            ' Errors reaching here are written to the event log.
             Err.Clear()
+            eventlog_receiber.WriteEntry("Error handleClientIncomingData Puerto IP " & rec_numero & " : " & ex.Message)
         End Try
     End Sub
     Private Sub registra_fich_dsc(ByVal data_Dsc As Object)
