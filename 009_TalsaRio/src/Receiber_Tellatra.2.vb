@@ -42,6 +42,7 @@ Partial Public Class Receiber_Tellatra
             rset = Nothing
 
         Catch ex As Exception
+            If rset IsNot Nothing AndAlso rset.State = ADODB.ObjectStateEnum.adStateOpen Then rset.Close()
             rset = Nothing
             ' The message goes to the service event log and to errors_log, so a failed insert is
             ' still traceable after the exception is dropped.
@@ -81,6 +82,7 @@ Partial Public Class Receiber_Tellatra
             rset = Nothing
 
         Catch ex As Exception
+            If rset IsNot Nothing AndAlso rset.State = ADODB.ObjectStateEnum.adStateOpen Then rset.Close()
             rset = Nothing
             eventlog_receiber.WriteEntry("Error " & valida_textbox(ex.Message) & " - Registra Evento Falla Receiber Internet")
             errors_log(ex.Message, "Servicio Receiber - Receiber_Tellatra - registra_falla_internet")
@@ -139,6 +141,7 @@ Partial Public Class Receiber_Tellatra
             End Select
 
         Catch ex As Exception
+            If rset IsNot Nothing AndAlso rset.State = ADODB.ObjectStateEnum.adStateOpen Then rset.Close()
             rset = Nothing
             eventlog_receiber.WriteEntry("Error " & valida_textbox(ex.Message) & " - Registra Evento Falla Serial " & puerto)
             errors_log(ex.Message, "Servicio Receiber - Receiber_Tellatra - registra_falla_serial " & puerto)
