@@ -42,7 +42,7 @@ Partial Public Class Receiber_Tellatra
                 If idioma = "English" Then
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                                 "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000" & _
-                                "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION RISCO PORT','1','FRPI','FAILURE RISCO RECEPTION PORT','001','0','','','01','000')", , 1)
+                                "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION RISCO PORT','1','FPRI','FAILURE RISCO RECEPTION PORT','001','0','','','01','000')", , 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                             "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000" & _
@@ -55,6 +55,7 @@ Partial Public Class Receiber_Tellatra
             rs_eventos.Close()
             rs_eventos = Nothing
         Catch myerror As Exception
+            If rs_eventos.State = ADODB.ObjectStateEnum.adStateOpen Then rs_eventos.Close()
             rs_eventos = Nothing
             ' The port name in these log texts is the only way to tell which registration method
             ' failed.
@@ -92,7 +93,7 @@ Partial Public Class Receiber_Tellatra
                 If idioma = "English" Then
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                                 "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000" & _
-                                "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION NETIO PORT','1','FRPI','FAILURE NETIO RECEPTION PORT','001','0','','','01','000')", , 1)
+                                "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION NETIO PORT','1','FPRI','FAILURE NETIO RECEPTION PORT','001','0','','','01','000')", , 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                             "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000" & _
@@ -104,6 +105,7 @@ Partial Public Class Receiber_Tellatra
             rs_eventos.Close()
             rs_eventos = Nothing
         Catch myerror As Exception
+            If rs_eventos.State = ADODB.ObjectStateEnum.adStateOpen Then rs_eventos.Close()
             rs_eventos = Nothing
             eventlog_receiber.WriteEntry("Error " & valida_textbox(myerror.Message) & " - Registra Evento Falla Receiber RISCO")
             errors_log(myerror.Message, "Servicio Receiber - Receiber_Tellatra - registra_falla_RISCO")
@@ -137,7 +139,7 @@ Partial Public Class Receiber_Tellatra
                 If idioma = "English" Then
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                                 "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000" & _
-                                "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION SIA PORT','1','FRPI','FAILURE SIA RECEPTION PORT','001','0','','','01','000')", , 1)
+                                "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION SIA PORT','1','FPRI','FAILURE SIA RECEPTION PORT','001','0','','','01','000')", , 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                             "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000" & _
@@ -149,6 +151,7 @@ Partial Public Class Receiber_Tellatra
             rs_eventos.Close()
             rs_eventos = Nothing
         Catch myerror As Exception
+            If rs_eventos.State = ADODB.ObjectStateEnum.adStateOpen Then rs_eventos.Close()
             rs_eventos = Nothing
             eventlog_receiber.WriteEntry("Error " & valida_textbox(myerror.Message) & " - Registra Evento Falla Receiber SIA")
             errors_log(myerror.Message, "Servicio Receiber - Receiber_Tellatra - registra_falla_SIA")
@@ -182,7 +185,7 @@ Partial Public Class Receiber_Tellatra
                 If idioma = "English" Then
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                                 "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000" & _
-                                "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION SIA AJAX PORT','1','FRPI','FAILURE SIA AJAX RECEPTION PORT','001','0','','','01','000')", , 1)
+                                "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION SIA AJAX PORT','1','FPRI','FAILURE SIA AJAX RECEPTION PORT','001','0','','','01','000')", , 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                             "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000" & _
@@ -194,6 +197,7 @@ Partial Public Class Receiber_Tellatra
             rs_eventos.Close()
             rs_eventos = Nothing
         Catch myerror As Exception
+            If rs_eventos.State = ADODB.ObjectStateEnum.adStateOpen Then rs_eventos.Close()
             rs_eventos = Nothing
             eventlog_receiber.WriteEntry("Error " & valida_textbox(myerror.Message) & " - Registra Evento Falla Receiber SIA")
             errors_log(myerror.Message, "Servicio Receiber - Receiber_Tellatra - registra_falla_SIA AJAX")
