@@ -44,6 +44,7 @@ Partial Public Class Receiber_Tellatra
             rs.Close()
             rs = Nothing
         Catch ex As Exception
+            If rs IsNot Nothing AndAlso rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
             rs = Nothing
             ' Errors are logged to both the Windows event log and the error log, and they are not
             ' rethrown. The caller keeps running even when no event was written.
@@ -88,6 +89,7 @@ Partial Public Class Receiber_Tellatra
             rs.Close()
             rs = Nothing
         Catch ex As Exception
+            If rs IsNot Nothing AndAlso rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
             rs = Nothing
             ' Errors are logged and swallowed, so a failed insert leaves no pending event and
             ' raises nothing to the caller.
@@ -126,6 +128,7 @@ Partial Public Class Receiber_Tellatra
             rs.Close()
             rs = Nothing
         Catch ex As Exception
+            If rs IsNot Nothing AndAlso rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
             rs = Nothing
             ' Errors are logged and swallowed, so the caller cannot tell whether the event was
             ' written.
