@@ -415,9 +415,8 @@ Partial Public Class Receiber_Tellatra
                             End If
 
                             If contador_SIA_bosch_2 > 10 Then
-                                ' This uses a late-bound comparison with "" instead of ToString,
-                                ' unlike the channel 1 check above.
-                                If IsDBNull(rcb.Fields("puerto1").Value) = False And Not rcb.Fields("puerto1").Value = "" Then
+                                ' AndAlso skips the text comparison when puerto1 is null.
+                                If IsDBNull(rcb.Fields("puerto1").Value) = False AndAlso rcb.Fields("puerto1").Value.ToString <> "" Then
                                     If IsDBNull(rcb.Fields("puerto_sia_bosch_2").Value) = False Then
                                         If rcb.Fields("puerto_sia_bosch_2").Value.ToString <> "" Then
                                             If rcb.Fields("puerto_sia_bosch_2").Value.ToString = "True" Then
@@ -800,6 +799,10 @@ Partial Public Class Receiber_Tellatra
                     Else
                         dbs.Execute("insert into control_servicios(carga_ip_rcb) value ('True')")
                     End If
+                    If ip.State > 0 Then
+                        ip.Close()
+                    End If
+                    ip = Nothing
                 Catch ex As Exception
                     Err.Clear()
                     If ip IsNot Nothing Then
