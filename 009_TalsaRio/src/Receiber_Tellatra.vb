@@ -474,6 +474,13 @@ siguiente_linea:
             errors_log(ex.Message, "Servicio Receiber - Receiber_Tellatra - carga_ip 3")
             Err.Clear() : GoTo error_conexion_ip
 
+        Finally
+            If Not rst_puerto_ip Is Nothing Then
+                If rst_puerto_ip.State > 0 Then
+                    rst_puerto_ip.Close()
+                End If
+                rst_puerto_ip = Nothing
+            End If
         End Try
 
 error_conexion_ip:
@@ -570,6 +577,13 @@ error_conexion_ip:
             errors_log(ex.Message, "Servicio Receiber - Receiber_Tellatra - carga_ip 4")
             Err.Clear() : GoTo error_conexion_ip
 
+        Finally
+            If Not rst_puerto_ip Is Nothing Then
+                If rst_puerto_ip.State > 0 Then
+                    rst_puerto_ip.Close()
+                End If
+                rst_puerto_ip = Nothing
+            End If
         End Try
 
 error_conexion_ip:
