@@ -46,10 +46,13 @@ Public Class Tellatra_Receive
     End Sub
 
     Public Sub Recibir(ByVal ar As UdpClient)
+        Dim recibido As Boolean = False
+        Dim siguienteIniciado As Boolean = False
         Try
             Thread.CurrentThread.IsBackground = True
             Dim Remoto As IPEndPoint = New IPEndPoint(IPAddress.Any, IpLocal.Port)
             Dim datos As Byte() = ar.Receive(Remoto)
+            recibido = True
             Dim f As Integer = 0
 
             Dim tokenComprobador = Function(p1 As IEnumerable(Of Byte()), p2 As IEnumerable(Of Byte())) As Boolean
@@ -75,6 +78,7 @@ Public Class Tellatra_Receive
             If exit3 = "EXIT" Then
                 Me.Dispose()
                 Me.Close()
+                Return
             End If
 
 
@@ -126,14 +130,19 @@ Public Class Tellatra_Receive
 
             threadd = New Thread(AddressOf Recibir)
             threadd.Start(ar)
+            siguienteIniciado = True
 
             Dim strData As String = System.Text.Encoding.UTF8.GetString(datos)
 
             registrarLog(Fecha, tellatra3, receptor, emisor)
 
 
-        Catch
-
+        Catch ex As Exception
+            eventlog_receiber.WriteEntry("Error Recibir Tellatra_Receive : " & ex.Message)
+            If Not siguienteIniciado AndAlso ar IsNot Nothing AndAlso ar.Client IsNot Nothing AndAlso (recibido OrElse TypeOf ex Is SocketException) Then
+                threadd = New Thread(AddressOf Recibir)
+                threadd.Start(ar)
+            End If
         End Try
     End Sub
 
@@ -169,8 +178,8 @@ Public Class Tellatra_Receive
 
             RegistrarRunas(carpeta + nombreArchivo, idIncorporacion, justificador)
 
-        Catch
-
+        Catch ex As Exception
+            eventlog_receiber.WriteEntry("Error Impresor Tellatra_Receive : " & ex.Message)
         End Try
     End Sub
 
