@@ -31,7 +31,7 @@ Partial Module receiber_serial
             ' replaced.
             If serialport1.IsOpen Then
                 serialport1.Close()
-                serialport1 = Nothing
+                serialport1 = New SerialPort
             End If
 
             rs = New ADODB.Recordset
@@ -116,7 +116,7 @@ Partial Module receiber_serial
 
             If serialport2.IsOpen Then
                 serialport2.Close()
-                serialport2 = Nothing
+                serialport2 = New SerialPort
             End If
 
             rs = New ADODB.Recordset
@@ -175,7 +175,7 @@ Partial Module receiber_serial
 
             If serialport3.IsOpen Then
                 serialport3.Close()
-                serialport3 = Nothing
+                serialport3 = New SerialPort
             End If
 
             rs = New ADODB.Recordset
@@ -234,7 +234,7 @@ Partial Module receiber_serial
 
             If serialport4.IsOpen Then
                 serialport4.Close()
-                serialport4 = Nothing
+                serialport4 = New SerialPort
             End If
 
             rs = New ADODB.Recordset
@@ -293,7 +293,7 @@ Partial Module receiber_serial
 
             If serialport5.IsOpen Then
                 serialport5.Close()
-                serialport5 = Nothing
+                serialport5 = New SerialPort
             End If
 
             rs = New ADODB.Recordset
@@ -351,7 +351,7 @@ Partial Module receiber_serial
 
             If serialport6.IsOpen Then
                 serialport6.Close()
-                serialport6 = Nothing
+                serialport6 = New SerialPort
             End If
 
             rs = New ADODB.Recordset
