@@ -41,10 +41,11 @@ Partial Public Class Receiber_Tellatra
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION IP 3','1','FPRI','FALLA DE PUERTO DE RECEPCION IP 3','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, CommandTypeEnum.adCmdText)
                 End If
             End If
-            ' Close runs only on the success path. The Catch block just drops the reference.
+            ' Close runs on the success path here, and in the Catch block when still open.
             rs_parti.Close()
             rs_parti = Nothing
         Catch ex As Exception
+            If rs_parti IsNot Nothing AndAlso rs_parti.State = ObjectStateEnum.adStateOpen Then rs_parti.Close()
             rs_parti = Nothing
             ' The event log entry names the failing port, so the catch block is method specific.
             eventlog_receiber.WriteEntry("Error " & valida_textbox(ex.Message) & " - Registra Evento Falla Receiber IP 3")
