@@ -166,7 +166,7 @@ Public Class tcp_DSC
             If cliente_dsc IsNot Nothing Then cliente_dsc.Close()
 
             thread_listbox1_dsc = New Thread(AddressOf registra_fich_dsc)
-            thread_listbox1_dsc.Start("Rcb-Dsc - " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & " - cliente_dsc DSC desconectado por completo.")
+            thread_listbox1_dsc.Start("Rcb-Dsc - " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & " - cliente_dsc DSC desconectado por completo.")
         Catch ex As Exception
             Err.Clear()
 
@@ -195,7 +195,7 @@ Public Class tcp_DSC
             ' 4. Obtenemos el flujo si la conexión tuvo éxito
             flujo_dsc = cliente_dsc.GetStream()
             thread_listbox1_dsc = New Thread(AddressOf registra_fich_dsc)
-            thread_listbox1_dsc.Start("Rcb-Dsc - " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & " - DSC Client Connected!")
+            thread_listbox1_dsc.Start("Rcb-Dsc - " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & " - DSC Client Connected!")
 
             ' 5. Iniciamos el bucle de escucha delegándolo a un hilo en segundo plano
             ' Consume menos recursos que el Thread clásico y es más seguro al usar async/await
@@ -205,6 +205,7 @@ Public Class tcp_DSC
 
         Catch ex As Exception
             Err.Clear()
+            If cliente_dsc IsNot Nothing Then cliente_dsc.Close()
             eventlog_receiber.WriteEntry("Error al conectar Puerto IP " & num_receptor & " : " & ex.Message)
         End Try
 
@@ -230,7 +231,7 @@ Public Class tcp_DSC
                 ' Si bytesLeidos = 0, significa que el servidor cerró correctamente la conexión
                 If bytesLeidos_Dsc = 0 Then
                     thread_listbox1_dsc = New Thread(AddressOf registra_fich_dsc)
-                    thread_listbox1_dsc.Start("Rcb-DSC - " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & " - El servidor DSC ha cerrado la conexión.")
+                    thread_listbox1_dsc.Start("Rcb-DSC - " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & " - El servidor DSC ha cerrado la conexión.")
                     Exit While
                 End If
 
@@ -264,23 +265,26 @@ Public Class tcp_DSC
         Catch ex_obj As ObjectDisposedException
             Err.Clear()
             thread_listbox1_dsc = New Thread(AddressOf registra_fich_dsc)
-            thread_listbox1_dsc.Start("Rcb-DSC - " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & " - Escucha DSC finalizada.." & ex_obj.Message)
+            thread_listbox1_dsc.Start("Rcb-DSC - " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & " - Escucha DSC finalizada.." & ex_obj.Message)
             eventlog_receiber.WriteEntry("Error Escucha DSC finalizada.. Puerto IP 1 : " & ex_obj.Message)
 
 
         Catch ex As Exception
             Err.Clear()
             thread_listbox1_dsc = New Thread(AddressOf registra_fich_dsc)
-            thread_listbox1_dsc.Start("Rcb-DSC - " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & " - Error en la escucha: " & ex.Message)
+            thread_listbox1_dsc.Start("Rcb-DSC - " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & " - Error en la escucha: " & ex.Message)
             eventlog_receiber.WriteEntry("Error en la escucha: Puerto IP 1 : " & ex.Message)
 
         Finally
             ' El Finally asegura que pase lo que pase, se libere la conexión para la reconexión 
+            Dim cierre_manual_Dsc As Boolean = token_Dsc.IsCancellationRequested
             Desconectar_DSC()
-            ' Pausa de 5 segundos antes de reconectar de forma asíncrona en thread aparte
-            Thread.Sleep(5000)
-            ' Se invoca a   ConectarYEscuchar_dsc
-            ConectarYEscuchar_dsc(dsc_host_ip, dsc_host_puerto, num_receptor)
+            If Not cierre_manual_Dsc Then
+                ' Pausa de 5 segundos antes de reconectar de forma asíncrona en thread aparte
+                Thread.Sleep(5000)
+                ' Se invoca a   ConectarYEscuchar_dsc
+                ConectarYEscuchar_dsc(dsc_host_ip, dsc_host_puerto, num_receptor)
+            End If
         End Try
     End Function
 
