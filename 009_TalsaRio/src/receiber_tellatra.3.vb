@@ -88,6 +88,7 @@ Partial Public Class Receiber_Tellatra
             rs_parti.Close()
             rs_parti = Nothing
         Catch ex As Exception
+            If rs_parti IsNot Nothing AndAlso rs_parti.State = ObjectStateEnum.adStateOpen Then rs_parti.Close()
             rs_parti = Nothing
             eventlog_receiber.WriteEntry("Error " & valida_textbox(ex.Message) & " - Registra Evento Falla Receiber ADEMCO IP ")
             errors_log(ex.Message, "Servicio Receiber - Receiber_Tellatra - registra_falla_Ademco_IP")
@@ -124,6 +125,7 @@ Partial Public Class Receiber_Tellatra
             rs_parti.Close()
             rs_parti = Nothing
         Catch ex As Exception
+            If rs_parti IsNot Nothing AndAlso rs_parti.State = ObjectStateEnum.adStateOpen Then rs_parti.Close()
             rs_parti = Nothing
             eventlog_receiber.WriteEntry("Error " & valida_textbox(ex.Message) & " - Registra Evento Falla Receiber ADEMCO IP ")
             errors_log(ex.Message, "Servicio Receiber - Receiber_Tellatra - registra_falla_Ademco_IP")
@@ -160,6 +162,7 @@ Partial Public Class Receiber_Tellatra
             rs_parti.Close()
             rs_parti = Nothing
         Catch ex As Exception
+            If rs_parti IsNot Nothing AndAlso rs_parti.State = ObjectStateEnum.adStateOpen Then rs_parti.Close()
             rs_parti = Nothing
             ' The event log text identifies the listen port, so its entries can be told apart from
             ' the plain Ademco IP failure.
