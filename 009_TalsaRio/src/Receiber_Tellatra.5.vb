@@ -34,7 +34,7 @@ Partial Public Class Receiber_Tellatra
                 ' No partition row was found, so fixed account and partition labels are written
                 ' and num_part is set to '001'.
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION SIA BOSCH PORT" & puerto & "','1','FRPI - " & Strings.Replace(formato, "'", "''") & "','FAILURE SIA BOSCH RECEPTION PORT','001','0','','','01','000')", , 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION SIA BOSCH PORT" & puerto & "','1','FPRI - " & Strings.Replace(formato, "'", "''") & "','FAILURE SIA BOSCH RECEPTION PORT','001','0','','','01','000')", , 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION SIA BOSCH" & puerto & "','1','FPRI - " & Strings.Replace(formato, "'", "''") & "','FALLA DE PUERTO DE RECEPCION SIA BOSCH','001','0','','','01','000')", , 1)
                 End If
@@ -80,7 +80,7 @@ Partial Public Class Receiber_Tellatra
                 ' No partition row was found, so fixed account and partition labels are written
                 ' and num_part is set to '001'.
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION GPRS PORT','1','FRPI','FAILURE GPRS RECEPTION PORT','001','0','','','01','000')", , 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION GPRS PORT','1','FPRI','FAILURE GPRS RECEPTION PORT','001','0','','','01','000')", , 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION GPRS','1','FPRI','FALLA DE PUERTO DE RECEPCION GPRS','001','0','','','01','000')", , 1)
                 End If
@@ -120,7 +120,7 @@ Partial Public Class Receiber_Tellatra
                 ' No partition row was found, so fixed account and partition labels are written
                 ' and num_part is set to '001'.
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION IP 2 PORT','1','FRPI','FAILURE IP 2 RECEPTION PORT','001','0','','','01','000')", , 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION IP 2 PORT','1','FPRI','FAILURE IP 2 RECEPTION PORT','001','0','','','01','000')", , 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION IP 2','1','FPRI','FALLA DE PUERTO DE RECEPCION IP 2','001','0','','','01','000')", , 1)
                 End If
