@@ -38,7 +38,7 @@ Public Module Container_pop_up
             End If
 
         Catch ex As Exception
-
+            If frm1 IsNot Nothing AndAlso Not frm1.IsDisposed AndAlso Not frm1.InvokeRequired Then frm1.Cursor = Cursors.Default
         End Try
 
     End Sub
