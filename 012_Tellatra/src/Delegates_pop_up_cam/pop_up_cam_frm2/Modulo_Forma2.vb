@@ -19,7 +19,7 @@ Public Class CustomBorderlessForm
         For Each c As Control In Controls
             If c.Name = "AxVLCPlugin21" Then
                 Try
-                    With New axvlc_control(CType(c, AxVLCPlugin2))
+                    With CType(c, AxVLCPlugin2)
                         .Dispose()
                     End With
                 Catch ex As Exception
