@@ -247,6 +247,8 @@ Module Container_est
             End If
             Frm.Cursor = Cursors.Default
         Catch ex As Exception
+            If Frm IsNot Nothing AndAlso Not Frm.IsDisposed AndAlso Not Frm.InvokeRequired Then Frm.Cursor = Cursors.Default
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation)
             Err.Clear()
         End Try
     End Sub
@@ -332,6 +334,8 @@ Module Container_est
                 db_receptor = Nothing
             End If
         Catch ex As Exception
+            If rst_50 IsNot Nothing AndAlso (rst_50.State And ObjectStateEnum.adStateOpen) <> 0 Then rst_50.Close()
+            If db_receptor IsNot Nothing AndAlso (db_receptor.State And ObjectStateEnum.adStateOpen) <> 0 Then db_receptor.Close()
             Err.Clear()
         End Try
     End Sub
@@ -378,6 +382,8 @@ Module Container_est
                 db_receptor = Nothing
             End If
         Catch ex As Exception
+            If rst_50 IsNot Nothing AndAlso (rst_50.State And ObjectStateEnum.adStateOpen) <> 0 Then rst_50.Close()
+            If db_receptor IsNot Nothing AndAlso (db_receptor.State And ObjectStateEnum.adStateOpen) <> 0 Then db_receptor.Close()
             Err.Clear()
         End Try
     End Sub
@@ -424,6 +430,8 @@ Module Container_est
             db_receptor.Close()
             db_receptor = Nothing
         Catch ex As Exception
+            If rst_50 IsNot Nothing AndAlso (rst_50.State And ObjectStateEnum.adStateOpen) <> 0 Then rst_50.Close()
+            If db_receptor IsNot Nothing AndAlso (db_receptor.State And ObjectStateEnum.adStateOpen) <> 0 Then db_receptor.Close()
             Err.Clear()
         End Try
     End Sub
@@ -470,6 +478,8 @@ Module Container_est
             db_receptor.Close()
             db_receptor = Nothing
         Catch ex As Exception
+            If rst_50 IsNot Nothing AndAlso (rst_50.State And ObjectStateEnum.adStateOpen) <> 0 Then rst_50.Close()
+            If db_receptor IsNot Nothing AndAlso (db_receptor.State And ObjectStateEnum.adStateOpen) <> 0 Then db_receptor.Close()
             Err.Clear()
         End Try
     End Sub
