@@ -107,6 +107,7 @@ Public Class Frm_Siglas
                         Else
                             MsgBox("El Registro Ya Existe")
                         End If
+                        rs.Close()
                         Exit Sub
                     End If
                     ' Combo entries are built as "nombre - cuenta", so the last four characters
@@ -125,6 +126,19 @@ Public Class Frm_Siglas
                             answ = MsgBox("Desea Cambiar el registro??", MsgBoxStyle.YesNo)
                         End If
                         If answ = vbYes Then
+                            Dim rs_dup As New ADODB.Recordset
+                            rs_dup.Open(cmd_siglas("select id from siglas where sigla = ? and id <> " & indi_emp, TextBox1.Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
+                            If Not rs_dup.EOF Then
+                                If idioma = "English" Then
+                                    MsgBox("Already Exists Register")
+                                Else
+                                    MsgBox("El Registro Ya Existe")
+                                End If
+                                rs_dup.Close()
+                                rs.Close()
+                                Exit Sub
+                            End If
+                            rs_dup.Close()
                             ' Only the code changes; the row keeps its original customer even if
                             ' another one is now selected.
                             cmd_siglas("update siglas set sigla = ? where id = " & indi_emp, TextBox1.Text).Execute()
