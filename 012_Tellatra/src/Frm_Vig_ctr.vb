@@ -217,7 +217,7 @@ Public Class Frm_Vig_ctr
     ''' </summary>
     Private Sub limpia_ctr()
         Try
-            DateTimePicker1.Text = Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy")
+            DateTimePicker1.Value = Now.ToUniversalTime.ToLocalTime.Date
             ComboBox1.SelectedIndex = 0
             ComboBox2.SelectedIndex = 0
             ComboBox3.SelectedIndex = 0
@@ -412,14 +412,14 @@ Public Class Frm_Vig_ctr
                         ComboBox1.Text = Trim(rs.Fields("cliente").Value.ToString)
                         ComboBox2.Text = Trim(rs.Fields("turno").Value.ToString)
                         ComboBox3.Text = Trim(rs.Fields("puestos").Value.ToString)
-                        ' The stored "True"/"False" text converts implicitly to Boolean.
-                        CheckBox1.Checked = rs.Fields("lunes").Value.ToString
-                        CheckBox2.Checked = rs.Fields("martes").Value.ToString
-                        CheckBox3.Checked = rs.Fields("miercoles").Value.ToString
-                        CheckBox4.Checked = rs.Fields("jueves").Value.ToString
-                        CheckBox5.Checked = rs.Fields("viernes").Value.ToString
-                        CheckBox6.Checked = rs.Fields("sabado").Value.ToString
-                        CheckBox7.Checked = rs.Fields("domingo").Value.ToString
+                        ' Only the exact stored text "True" counts as selected; null is not selected.
+                        CheckBox1.Checked = (rs.Fields("lunes").Value.ToString = "True")
+                        CheckBox2.Checked = (rs.Fields("martes").Value.ToString = "True")
+                        CheckBox3.Checked = (rs.Fields("miercoles").Value.ToString = "True")
+                        CheckBox4.Checked = (rs.Fields("jueves").Value.ToString = "True")
+                        CheckBox5.Checked = (rs.Fields("viernes").Value.ToString = "True")
+                        CheckBox6.Checked = (rs.Fields("sabado").Value.ToString = "True")
+                        CheckBox7.Checked = (rs.Fields("domingo").Value.ToString = "True")
                         ComboBox4.Text = rs.Fields("empresa").Value.ToString
                     End If
                     rs.Close()
