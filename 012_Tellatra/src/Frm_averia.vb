@@ -74,6 +74,10 @@ Public Class Frm_averia
     End Function
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
+        Dim rst6 As ADODB.Recordset = Nothing
+        Dim rst5 As ADODB.Recordset = Nothing
+        Dim rst As ADODB.Recordset = Nothing
+        Dim rst2 As ADODB.Recordset = Nothing
         Try
             If ComboBox1.Text = "" Then
                 MsgBox("Ingrese una Agencia", MsgBoxStyle.Exclamation)
@@ -101,14 +105,14 @@ Public Class Frm_averia
                 ' Client items are "nombre - cuenta", and only the last four characters are taken
                 ' as the account, so an account of any other length is not matched.
                 agen = Microsoft.VisualBasic.Right(ComboBox1.Text, 4)
-                Dim rst6 As New ADODB.Recordset
+                rst6 = New ADODB.Recordset
                 ' Cursor 2 is adOpenDynamic and lock 1 is adLockReadOnly.
                 rst6.Open("select * from tecnicos where id = " & Val(Microsoft.VisualBasic.Right(ComboBox2.Text, Len(ComboBox2.Text) - ci_ag_tec)) & "", dbs, 2, 1)
                 ' The pizarra row is already inserted at this point; notifications are queued only
                 ' when the technician id resolves to a row.
                 If Not rst6.EOF Then
                     Dim maps_ag As String = ""
-                    Dim rst5 As New ADODB.Recordset
+                    rst5 = New ADODB.Recordset
                     rst5.Open("select cuenta,nombre,maps_google from cliente " & "where cuenta = '" & sql_txt(Microsoft.VisualBasic.Right(ComboBox1.Text, 4)) & "'", dbs, 2, 1)
                     If Not rst5.EOF Then
                         If Not IsDBNull(rst5.Fields("maps_google").Value) Then
@@ -125,7 +129,7 @@ Public Class Frm_averia
                     rst5 = Nothing
                     If Not IsDBNull(rst6.Fields("correo").Value) Then
                         If Not rst6.Fields("correo").Value.ToString = "" Then
-                            Dim rst As New ADODB.Recordset
+                            rst = New ADODB.Recordset
                             ' Each channel reads partition '001' of the client account for its
                             ' name and partition; with no such row that channel is skipped even
                             ' when the technician has a contact.
@@ -145,7 +149,7 @@ Public Class Frm_averia
                     End If
                     If Not IsDBNull(rst6.Fields("telefono").Value) Then
                         If Not rst6.Fields("telefono").Value.ToString = "" Then
-                            Dim rst2 As New ADODB.Recordset
+                            rst2 = New ADODB.Recordset
                             rst2.Open("select * from particiones where cuenta_mst = '" & sql_txt(agen) & "' and num_part = '001'", dbs, 2, 1)
                             If Not rst2.EOF Then
                                 If idioma = "English" Then
@@ -164,7 +168,7 @@ Public Class Frm_averia
                     End If
                     If Not IsDBNull(rst6.Fields("telegram").Value) Then
                         If Not rst6.Fields("telegram").Value.ToString = "" Then
-                            Dim rst As New ADODB.Recordset
+                            rst = New ADODB.Recordset
                             rst.Open("select * from particiones where cuenta_mst = '" & sql_txt(agen) & "' and num_part = '001'", dbs, 2, 1)
                             If Not rst.EOF Then
                                 If idioma = "English" Then
@@ -181,7 +185,7 @@ Public Class Frm_averia
                     End If
                     If Not IsDBNull(rst6.Fields("whatsapp").Value) Then
                         If Not rst6.Fields("whatsapp").Value.ToString = "" Then
-                            Dim rst As New ADODB.Recordset
+                            rst = New ADODB.Recordset
                             rst.Open("select * from particiones where cuenta_mst = '" & sql_txt(agen) & "' and num_part = '001'", dbs, 2, 1)
                             If Not rst.EOF Then
                                 If idioma = "English" Then
@@ -207,6 +211,10 @@ Public Class Frm_averia
             End If
         Catch ex As Exception
             ' There is no transaction, so inserts executed before an exception stay in place.
+            If rst IsNot Nothing AndAlso rst.State > 0 Then rst.Close()
+            If rst2 IsNot Nothing AndAlso rst2.State > 0 Then rst2.Close()
+            If rst5 IsNot Nothing AndAlso rst5.State > 0 Then rst5.Close()
+            If rst6 IsNot Nothing AndAlso rst6.State > 0 Then rst6.Close()
             MsgBox(ex.Message)
             Err.Clear()
         End Try
@@ -259,9 +267,14 @@ Public Class Frm_averia
                 dbs_err = Nothing
             End If
         Catch ex As Exception
-            ' Errors are cleared without a message, so the caller goes on to limpiar whether or
-            ' not the archive row was written.
+            ' The connection is closed and the error is passed to the caller, so limpiar is not
+            ' reached when the archive row was not written.
+            If dbs_err IsNot Nothing AndAlso dbs_err.State > 0 Then
+                dbs_err.Close()
+                dbs_err = Nothing
+            End If
             Err.Clear()
+            Throw
         End Try
     End Sub
     'metodo para limpiar variables y texboxes
@@ -391,20 +404,22 @@ salida:
             ' An entry being edited is saved before another is loaded; otherwise loading would
             ' overwrite the fields and the edited entry, already deleted from pizarra, would be
             ' gone.
+            Dim id_sel As String = ""
+            If ListView1.SelectedItems.Count > 0 Then id_sel = ListView1.FocusedItem.SubItems(5).Text
             If Not ComboBox1.Text = "" And Not ComboBox2.Text = "" And Not TextBox1.Text = "" Then
 
                 Button1_Click(Button1, Nothing)
 
             End If
             If ListView1.Items.Count > 0 Then
-                If ListView1.SelectedItems.Count > 0 Then
+                If Not id_sel = "" Then
                     ' A dynamic, optimistic cursor is needed so rst.Delete below can remove the
                     ' matched row.
                     rst.Open("select * from pizarra", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                     While Not rst.EOF
                         ' Ids are compared as text against the focused item; MultiSelect is off,
                         ' so it is the selected row.
-                        If rst.Fields("id").Value.ToString = ListView1.FocusedItem.SubItems(5).Text Then
+                        If rst.Fields("id").Value.ToString = id_sel Then
                             If Not IsDBNull(rst.Fields("cliente").Value) Then
                                 ComboBox1.Text = rst.Fields("cliente").Value.ToString
                             End If
@@ -424,7 +439,7 @@ salida:
                             ' only in the fields and in fecha_r/hora_r until Button1 re-inserts
                             ' it, Button2 archives it, or closing the form saves it.
                             rst.Delete(ADODB.AffectEnum.adAffectCurrent)
-                            ListView1.FocusedItem.Remove()
+                            If ListView1.FocusedItem IsNot Nothing Then ListView1.FocusedItem.Remove()
                             Exit While
                         End If
                         rst.MoveNext()
@@ -550,8 +565,11 @@ salida:
             rstp = Nothing
 
         Catch ex As Exception
-            rstp.Close()
+            If rstp IsNot Nothing AndAlso rstp.State > 0 Then
+                rstp.Close()
+            End If
             rstp = Nothing
+            MsgBox(ex.Message)
             Err.Clear()
         End Try
 
