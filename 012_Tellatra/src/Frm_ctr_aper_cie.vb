@@ -363,6 +363,7 @@ Public Class Frm_ctr_aper_cie
             End If
 
         Catch ex As Exception
+            MsgBox(ex.Message)
             rst.Close()
             rst = Nothing
             Err.Clear()
