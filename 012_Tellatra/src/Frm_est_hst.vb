@@ -220,6 +220,7 @@ Public Class Frm_est_hst
             rs.Close()
             rs = Nothing
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
             rs.Close()
             rs = Nothing
             Err.Clear()
@@ -354,6 +355,7 @@ Public Class Frm_est_hst
 
         rs_htsg.Open("select * from particiones order by cuenta_mst", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
 
+        Try
         Do While Not rs_htsg.EOF
 
             cliente = New registro_cli
@@ -375,8 +377,13 @@ Public Class Frm_est_hst
             If Not rs_hist.EOF Then
 
                 ' The stored fecha is parsed with the current culture and cut to a date. A value
-                ' that does not parse throws out of revisa_datos, because nothing here catches it.
-                fec_f = FormatDateTime(Date.Parse(rs_hist.Fields("fecha").Value.ToString), DateFormat.ShortDate)
+                ' that does not parse is treated as not dated today.
+                Dim fec_parse As Date
+                If Date.TryParse(rs_hist.Fields("fecha").Value.ToString, fec_parse) Then
+                    fec_f = FormatDateTime(fec_parse, DateFormat.ShortDate)
+                Else
+                    fec_f = Date.MinValue
+                End If
 
                 ' Only an exact match with today goes to the first list. Any other date, earlier
                 ' or later, goes to the second.
@@ -459,8 +466,12 @@ Public Class Frm_est_hst
             rs_htsg.MoveNext()
 
         Loop
-        rs_htsg.Close()
-        rs_htsg = Nothing
+        Finally
+            If rs_hist IsNot Nothing AndAlso rs_hist.State <> ObjectStateEnum.adStateClosed Then rs_hist.Close()
+            rs_hist = Nothing
+            If rs_htsg.State <> ObjectStateEnum.adStateClosed Then rs_htsg.Close()
+            rs_htsg = Nothing
+        End Try
 
     End Sub
 
