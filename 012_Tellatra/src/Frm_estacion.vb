@@ -48,8 +48,9 @@ Public Class Frm_estacion
                 rec = Nothing
             End If
         Catch ex As Exception
-            ' Errors here are not shown; the list keeps any rows added before the failure.
+            ' Errors here are shown; the list keeps any rows added before the failure.
             Err.Clear()
+            MsgBox(ex.Message)
             If Not rec Is Nothing Then
                 If rec.State > 0 Then rec.Close()
                 rec = Nothing
