@@ -47,6 +47,7 @@ Public Class Frm_img_logo
                 Catch ex As Exception
                     ' Pending field edits are discarded before Finally closes the recordset.
                     Err.Clear()
+                    MsgBox(ex.Message, MsgBoxStyle.OkOnly)
                     If rs IsNot Nothing Then
                         If rs.State > 0 Then
                             rs.CancelUpdate()
