@@ -34,6 +34,7 @@ Public Class Frm_lst_IP
                 .Add("Area", 250, HorizontalAlignment.Left)
                 .Add("Zona", 70, HorizontalAlignment.Left)
             End With
+            If Not rst_cam Is Nothing AndAlso rst_cam.State > 0 Then rst_cam.Close()
             rst_cam = New Recordset
             ' Single quotes are doubled so the account value stays inside the SQL string literal.
             rst_cam.Open("select * from camaraIP where cuenta_mst = '" & Replace(cuenta_mst, "'", "''") & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
@@ -281,5 +282,9 @@ Public Class Frm_lst_IP
                 form_web2.Show()
             End If
         End If
+    End Sub
+
+    Private Sub Frm_lst_IP_Shown(sender As Object, e As System.EventArgs) Handles Me.Shown
+        If frm_value_wb > 0 Then Me.Hide()
     End Sub
 End Class
