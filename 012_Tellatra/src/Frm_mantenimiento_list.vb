@@ -3,10 +3,10 @@ Public Class Frm_mantenimiento_list
 
     Private Sub Frm_mantenimiento_list_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         Try
-            ' Formatting to a date string and assigning it back drops the time part. Both pickers
+            ' Taking only the Date part drops the time part. Both pickers
             ' start at today.
-            DateTimePicker1.Value = Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy")
-            DateTimePicker2.Value = Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy")
+            DateTimePicker1.Value = Now.ToUniversalTime.ToLocalTime.Date
+            DateTimePicker2.Value = Now.ToUniversalTime.ToLocalTime.Date
             ' The client combo is loaded first. The maintenance connection must be open before
             ' actualiza_lv queries it.
             carga_cb1()
@@ -62,6 +62,8 @@ Public Class Frm_mantenimiento_list
                 End With
                 rst.MoveNext()
             Loop
+            rst.Close()
+            rst = Nothing
         Catch ex As Exception
             Err.Clear()
             MsgBox(ex.Message)
@@ -130,9 +132,13 @@ Public Class Frm_mantenimiento_list
                 Frm_mantenimiento.Label19.Text = cuenta
                 Frm_mantenimiento.Label18.Text = nombre
                 Dim rst As New ADODB.Recordset
-                ' The new record's id is read as the last row of this query. The zones copied
+                ' The new record's id is read as the highest id for this account. The zones copied
                 ' below and the state loaded into Frm_mantenimiento are both tied to that id.
-                rst.Open("select id from registros", dbs_mantenimiento, 2, 1)
+                Dim cmd As New ADODB.Command
+                cmd.ActiveConnection = dbs_mantenimiento
+                cmd.CommandText = "select id from registros where cuenta = ? order by id desc limit 1"
+                cmd.Parameters.Append(cmd.CreateParameter(, ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(cuenta)), cuenta))
+                rst.Open(cmd, , 2, 1)
                 If rst.EOF = False Then
                     rst.MoveLast()
                     Frm_mantenimiento.cargar_estado(Val(rst.Fields("id").Value.ToString))
