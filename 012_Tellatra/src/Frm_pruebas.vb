@@ -336,9 +336,9 @@ Public Class Frm_pruebas
                                 Dim trama As String = "5000000" & xtra_dig.Substring(0, 4)
                                 Dim ev As String = xtra_dig.Substring(6, 1)
                                 ' 1 becomes E and 3 becomes R; any other character is kept.
-                                If ev = 1 Then
+                                If ev = "1" Then
                                     ev = "E"
-                                ElseIf ev = 3 Then
+                                ElseIf ev = "3" Then
                                     ev = "R"
                                 End If
                                 trama &= ev
@@ -349,9 +349,13 @@ Public Class Frm_pruebas
 
                                 Dim replica As String = "False"
                                 If Tellatra.replica = True Then
-                                    replica = "False"
+                                    replica = "True"
                                 End If
-                                dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('" & trama & "','" & 1 & "','S-MODEM','" & replica & "')")
+                                Try
+                                    dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('" & trama & "','" & 1 & "','S-MODEM','" & replica & "')")
+                                Catch ex1 As Exception
+                                    errors_log(ex1.Message, "Servicio Receiber - receiber_modem_Serial - modem_serial1_DataReceived")
+                                End Try
                                 ' Blocks this handler for one second for each stored frame.
                                 Thread.Sleep(1000)
                             End If
