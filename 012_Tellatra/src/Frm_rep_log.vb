@@ -230,6 +230,8 @@ Public Class Frm_rep_log
             rst_ado.Close()
             dbs_ado.Close()
         Catch ex As Exception
+            If rst_ado.State <> ADODB.ObjectStateEnum.adStateClosed Then rst_ado.Close()
+            If dbs_ado.State <> ADODB.ObjectStateEnum.adStateClosed Then dbs_ado.Close()
             MsgBox(ex.Message)
             Err.Clear()
         End Try
