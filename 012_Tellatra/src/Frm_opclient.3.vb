@@ -421,9 +421,11 @@ Partial Public Class frm_opclient
                     End Select
                 End If
                 ' ShowDialog throws for a form that is not top-level, so this is set first. The
-                ' viewer opens modally even when no loader ran or a message was just shown.
-                Frm_reportes.TopLevel = True
-                Frm_reportes.ShowDialog()
+                ' viewer opens modally only when a loader ran above.
+                If RadioButton1.Checked AndAlso ((CheckBox1.Checked AndAlso client.Rows.Count > 0 AndAlso partic.Rows.Count > 0) OrElse (Not CheckBox1.Checked AndAlso (usr.Rows.Count > 0 OrElse zon.Rows.Count > 0 OrElse horario.Rows.Count > 0))) Then
+                    Frm_reportes.TopLevel = True
+                    Frm_reportes.ShowDialog()
+                End If
             ElseIf CheckBox5.Checked = True Then
                 ' In the export path, four disconnected recordsets are defined field by field.
                 ' Fields can only be appended while a recordset is closed. Every field is a

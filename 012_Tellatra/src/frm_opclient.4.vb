@@ -600,10 +600,11 @@ Partial Public Class frm_opclient
                         End If
                     End If
                 End If
-                ' The report form is shown even when no loader ran, for example when RadioButton1
-                ' is unchecked or an empty branch was reached.
-                Frm_reportes.TopLevel = True
-                Frm_reportes.ShowDialog()
+                ' The report form is shown only when a loader ran above.
+                If RadioButton1.Checked AndAlso ((CheckBox1.Checked AndAlso rpt_cliente.Rows.Count > 0 AndAlso rpt_part.Rows.Count > 0) OrElse (Not CheckBox1.Checked AndAlso (rpt_usr.Rows.Count > 0 OrElse rpt_zone.Rows.Count > 0 OrElse rpt_horario.Rows.Count > 0))) Then
+                    Frm_reportes.TopLevel = True
+                    Frm_reportes.ShowDialog()
+                End If
 
 
             ElseIf CheckBox5.Checked = True Then 'exportar a dat
