@@ -155,8 +155,8 @@ Partial Public Class Telegram
                         End If
                     End If
                 Catch ex As Exception
-                    Err.Clear()
                     eventlog_siss.WriteEntry("telegram_rst_emp Send Mesage 1" & -Err.Number)
+                    Err.Clear()
 
 
                     ' History rows take a yyyy-MM-dd date and a short local time.
