@@ -163,6 +163,8 @@ Partial Public Class Telegram
                     carga_hst_db(Format((Now.ToUniversalTime).ToLocalTime, "yyyy-MM-dd"), FormatDateTime((Now.ToUniversalTime).ToLocalTime, DateFormat.ShortTime), "Error Send Whatsapp Message- Envio - " & numero_msg_emp & " - " & text_messaje_msg_emp & " - " & Respuesta4 & " - " & ex.Message)
                     
                     Return False
+                Finally
+                    wbClient_rst.Dispose()
                 End Try
             End If
         Catch ex As Exception
@@ -315,6 +317,7 @@ Partial Public Class Telegram
                     If Respuesta2 = "" Then
                         carga_hst_db(Format((Now.ToUniversalTime).ToLocalTime, "yyyy-MM-dd"), FormatDateTime((Now.ToUniversalTime).ToLocalTime, DateFormat.ShortTime), "Error Send Whatsapp Server Message - " & numero1 & " - " & text_messaje1 & "- Sin Respuesta Whatsapp")
                     End If
+                    wbClient_rst.Dispose()
                 End Try
             End If
         Catch ex As Exception
