@@ -191,9 +191,9 @@ Partial Public Class Telegram
                                                         nm_template_api = rst_what_cfg.Fields("nm_template_api").Value.ToString
                                                         inicia_whats_api()
                                                         If idioma = "English" Then
-                                                            dbs.Execute("update whats_cfg set estado = 'True', mensaje = 'Start Whatsapp8'")
+                                                            dbs.Execute("update whats_cfg set estado = 'True', mensaje = 'Start Whatsapp API'")
                                                         Else
-                                                            dbs.Execute("update whats_cfg set estado = 'True', mensaje = 'Whatsapp8 Iniciado'")
+                                                            dbs.Execute("update whats_cfg set estado = 'True', mensaje = 'Whatsapp API Iniciado'")
                                                         End If
                                                     End If
                                                 End If
@@ -238,11 +238,14 @@ Partial Public Class Telegram
 
                         Else
                             ' Reached when carga_db cannot open the tellatra database.
-                            If idioma = "English" Then
-                                dbs.Execute("update whats_cfg set estado = 'False', mensaje = 'Error Telegram Server Configuration'")
-                            Else
-                                dbs.Execute("update whats_cfg set estado = 'False', mensaje = 'Error de Configuración de Servidor de Telegram'")
+                            If dbs IsNot Nothing AndAlso dbs.State > 0 Then
+                                If idioma = "English" Then
+                                    dbs.Execute("update whats_cfg set estado = 'False', mensaje = 'Error Telegram Server Configuration'")
+                                Else
+                                    dbs.Execute("update whats_cfg set estado = 'False', mensaje = 'Error de Configuración de Servidor de Telegram'")
+                                End If
                             End If
+                            eventlog_siss.WriteEntry("Error de Configuración de Servidor de Telegram")
 
                             Exit While
                         End If
@@ -254,7 +257,9 @@ Partial Public Class Telegram
         Catch ex As Exception
             ' Any exception during startup ends the retry loop. This status text is always written
             ' in Spanish, whatever idioma holds.
-            dbs.Execute("update whats_cfg set estado = 'False', mensaje = 'Error de Inicio de Servidor de Telegram'")
+            If dbs IsNot Nothing AndAlso dbs.State > 0 Then
+                dbs.Execute("update whats_cfg set estado = 'False', mensaje = 'Error de Inicio de Servidor de Telegram'")
+            End If
             eventlog_siss.WriteEntry("Error de Inicio de Servidor de Telegram")
             Err.Clear()
         End Try
@@ -266,8 +271,11 @@ Partial Public Class Telegram
             ' e.Result throws when the request failed or was cancelled, so network errors go to
             ' the Catch below.
             Dim message As New TelegramObject(e.Result)
-            Dim resultMessage As New User()
-            resultMessage.Map(message.result)
+            Dim resultMessage As User = Nothing
+            If message.result IsNot Nothing Then
+                resultMessage = New User()
+                resultMessage.Map(message.result)
+            End If
             If resultMessage IsNot Nothing Then
                 dbs.Execute("update whats_cfg set estado = 'True', mensaje = 'Telegram en línea'")
                 eventlog_siss.WriteEntry("Telegram en Línea")
@@ -374,7 +382,7 @@ Partial Public Class Telegram
             End If
 
         Catch ex As Exception
-            MsgBox(ex.Message)
+            eventlog_siss.WriteEntry(ex.Message)
             Err.Clear()
         End Try
 
