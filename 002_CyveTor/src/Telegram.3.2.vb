@@ -272,6 +272,10 @@ Partial Public Class Telegram
 
                     Catch ex As Exception
                         Err.Clear()
+                        If db_rec_whats IsNot Nothing Then
+                            If db_rec_whats.State > 0 Then db_rec_whats.Close()
+                            db_rec_whats = Nothing
+                        End If
                         ' Logged with the date as yyyy-MM-dd and the local short time; the loop
                         ' then continues with the next pass.
                         carga_hst_db(Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), FormatDateTime(Now.ToUniversalTime.ToLocalTime, DateFormat.ShortTime), "Whats_Ini Not Connected Whats_Ini Service, Verify Connections - " & ex.Message)
@@ -320,6 +324,7 @@ Partial Public Class Telegram
                         Dbs.Execute("insert into control_servicios(whats_init) value ('True')")
 
                     End If
+                    If Recordset_what_srv.State > 0 Then Recordset_what_srv.Close()
                 Catch ex As Exception
                     Err.Clear()
                     If Recordset_what_srv IsNot Nothing Then
