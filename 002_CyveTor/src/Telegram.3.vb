@@ -244,6 +244,12 @@ Partial Public Class Telegram
                     Catch ex As Exception
                         Err.Clear()
                         carga_hst_db(Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), FormatDateTime(Now.ToUniversalTime.ToLocalTime, DateFormat.ShortTime), "Whats_Ini Not Connected Whats_Ini Service, Verify Connections - " & ex.Message)
+                        If rs_whats Is Nothing = False Then
+                            If rs_whats.State > 0 Then
+                                rs_whats.Close()
+                            End If
+                            rs_whats = Nothing
+                        End If
                     End Try
                 Else
                     ' This branch runs on every pass while the network is down, so whats_cfg is
@@ -279,6 +285,10 @@ Partial Public Class Telegram
                     Else
                         dbs.Execute("insert into control_servicios(whats_init) value ('True')")
                     End If
+                    If rs_whats_id.State > 0 Then
+                        rs_whats_id.Close()
+                    End If
+                    rs_whats_id = Nothing
                 Catch ex As Exception
                     Err.Clear()
                     If rs_whats_id Is Nothing = False Then
