@@ -304,6 +304,9 @@ Partial Public Class Telegram
                         dbs.Execute("insert into control_servicios(whats_init) value ('True')")
                     End If
 
+                    If rstado_whats.State > 0 Then rstado_whats.Close()
+                    rstado_whats = Nothing
+
                 Catch ex As Exception
 
                     Err.Clear()
