@@ -199,6 +199,8 @@ Partial Public Class Telegram
                     Else
                         dbs.Execute("insert into control_servicios(whats_init) value ('True')")
                     End If
+                    rec_.Close()
+                    rec_ = Nothing
                 Catch ex As Exception
                     Err.Clear()
                     If rec_ Is Nothing = False Then
