@@ -146,6 +146,8 @@ Partial Public Class Telegram
                     Else
                         dbs.Execute("insert into control_servicios(mensaje_whats_api) value ('True')")
                     End If
+                    rs_control.Close()
+                    rs_control = Nothing
                 Catch ex As Exception
                     Err.Clear()
                     If Not rs_control Is Nothing Then
