@@ -152,6 +152,7 @@ siguiente:
                     Else
                         dbs.Execute("insert into control_servicios(mensaje_whats_api) value ('True')")
                     End If
+                    If rs_control_servicios.State > 0 Then rs_control_servicios.Close()
 
 
                 Catch ex As Exception
