@@ -113,7 +113,7 @@ Partial Public Class Telegram
                                                                           New JObject(New JProperty("type", "text"), New JProperty("parameter_name", "descripcion"), New JProperty("text", descripcion_whats_api & " - " & url_inm & msg_whats_api)))))))))
                 End If
 
-                Dim client As New HttpClient
+                Using client As New HttpClient
                 client.DefaultRequestHeaders.Authorization = New AuthenticationHeaderValue("Bearer", whats_api_TOKEN)
                 ' These ServicePointManager settings are process-wide and also apply to the
                 ' Telegram WebClient calls. Assigning Tls12 replaces the .NET 4.5 default of
@@ -125,7 +125,7 @@ Partial Public Class Telegram
                 ' .Result blocks this thread for the whole round trip, up to HttpClient's default
                 ' 100-second timeout. A network failure arrives as an AggregateException and is
                 ' handled by the outer Catch.
-                Dim response_post As HttpResponseMessage = client.PostAsync(whats_svr_api, New StringContent(post_parametersJson.ToString, System.Text.Encoding.UTF8, "application/json")).Result
+                Using response_post As HttpResponseMessage = client.PostAsync(whats_svr_api, New StringContent(post_parametersJson.ToString, System.Text.Encoding.UTF8, "application/json")).Result
 
                 Try
                     ' A 2xx status only means the API accepted the request; delivery to the phone
@@ -155,6 +155,8 @@ Partial Public Class Telegram
 
                     Err.Clear()
                 End Try
+                End Using
+                End Using
 
             End If
 
