@@ -282,6 +282,7 @@ Partial Public Class Telegram
                 ' below.
                 thread_whats_dist = New Thread(AddressOf distribuir_whats)
                 thread_whats_dist.Start(envio_whats)
+                envia_msg_whatsapp_svr = True
 
             Else
                 Dim account2 As String
@@ -332,6 +333,28 @@ Partial Public Class Telegram
                         event_name2 & account.ToLower() & "; " & date2 & event_type & time2 & event_name & "; " & account2 & account_name & account_name2 & zone_partition.ToLower() & "; " & partition_no2 & zone_no & partition_name2 & partition_no.ToLower() & "; " & event_type2 & account.ToLower() & "; " & descripcion2 & partition_name.ToLower() & " - " & event_time
 
                     End If
+
+                    Dim envio_whats(12) As String
+                    envio_whats(0) = CustomField1
+                    envio_whats(1) = numero
+                    envio_whats(2) = CustomField2
+                    envio_whats(3) = CustomField3
+                    envio_whats(4) = CustomField4
+                    envio_whats(5) = CustomField5
+                    envio_whats(6) = CustomField6
+                    envio_whats(7) = CustomField7
+                    envio_whats(8) = mensaje_whats1
+                    envio_whats(9) = event_date
+                    If System.IO.File.Exists(Environ("systemdrive") & "/sitios/tellatra" & image_path) = True Then
+                        envio_whats(10) = "send-media"
+                        envio_whats(11) = Environ("systemdrive") & "/sitios/tellatra" & image_path
+                    Else
+                        envio_whats(10) = "msg-text"
+                        envio_whats(11) = ""
+                    End If
+                    thread_whats_dist = New Thread(AddressOf distribuir_whats)
+                    thread_whats_dist.Start(envio_whats)
+                    envia_msg_whatsapp_svr = True
                 End If
 
             End If
