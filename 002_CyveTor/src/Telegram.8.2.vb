@@ -121,6 +121,7 @@ Partial Public Class Telegram
 
 
                 Finally
+                    Dim sin_respuesta_msg0 As Boolean = (responseBody_msg_snd0 = "")
                     ' Messages of type "test-telegram" get no success entry in the history.
                     If tipo_msg0 <> "test-telegram" Then
 
@@ -128,9 +129,10 @@ Partial Public Class Telegram
                             responseBody_msg_snd0 = ""
                         End If
                     End If
-                    If responseBody_msg_snd0 = "" Then
+                    If sin_respuesta_msg0 Then
                         carga_hst_db(Format(Now().ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), FormatDateTime(Now().ToUniversalTime.ToLocalTime, DateFormat.ShortTime), "Error Send Whatsapp Server Message - " & numero_msg0 & " - " & text_messaje_msg0 & "- Sin Respuesta Whatsapp")
                     End If
+                    webClient.Dispose()
                 End Try
             End If
         Catch ex As Exception
@@ -212,6 +214,8 @@ Partial Public Class Telegram
                     carga_hst_db(Format(Now().ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), FormatDateTime(Now().ToUniversalTime.ToLocalTime, DateFormat.ShortTime), "Error Send Whatsapp Message- Envio - " & numero_msg_emp & " - " & text_messaje_msg_emp & " - " & responseBody_msg_snd_emp0 & " - " & ex.Message)
 
                     Return False
+                Finally
+                    webClient.Dispose()
                 End Try
             End If
         Catch ex As Exception
@@ -315,6 +319,7 @@ Partial Public Class Telegram
                     If responseBody_msg_snd1 = "" Then
                         carga_hst_db(Format(Now().ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), FormatDateTime(Now().ToUniversalTime.ToLocalTime, DateFormat.ShortTime), "Error Send Whatsapp Server Message - " & numero1 & " - " & text_messaje1 & "- Sin Respuesta Whatsapp")
                     End If
+                    webClient.Dispose()
                 End Try
             End If
         Catch ex As Exception
