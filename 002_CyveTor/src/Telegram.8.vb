@@ -48,7 +48,6 @@ Partial Public Class Telegram
             ' instance has built so far, across every contact and account. It advances even when
             ' no text is produced.
             If contador_msg_diff = 1 Then
-                contador_msg_diff += 1
                 ' VB compares Nothing as equal to "", so a missing number behaves like an empty
                 ' one. The counter has still moved on.
                 If numero_whats <> "" Then
@@ -64,7 +63,6 @@ Partial Public Class Telegram
 
                 End If
             ElseIf contador_msg_diff = 2 Then
-                contador_msg_diff += 1
                 If numero_whats <> "" Then
                     If url_cam_whats <> "" Then
                         Dim url_envio_cam_whats As String = "http//" & server_url & url_cam_whats
@@ -77,7 +75,6 @@ Partial Public Class Telegram
                 End If
 
             ElseIf contador_msg_diff = 3 Then
-                contador_msg_diff += 1
                 If numero_whats <> "" Then
                     If url_cam_whats <> "" Then
                         Dim url_envio_cam_whats As String = "http//" & server_url & url_cam_whats
@@ -89,7 +86,6 @@ Partial Public Class Telegram
                     End If
                 End If
             ElseIf contador_msg_diff = 4 Then
-                contador_msg_diff += 1
                 If numero_whats <> "" Then
                     If url_cam_whats <> "" Then
                         Dim url_envio_cam_whats As String = "http//" & server_url & url_cam_whats
