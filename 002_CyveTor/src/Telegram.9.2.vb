@@ -162,6 +162,7 @@ Partial Public Class Telegram
                 Finally
                     ' Messages of type "test-telegram" get no "Send Whatsapp Server Message"
                     ' record, but an empty response is still recorded below.
+                    Dim sin_respuesta As Boolean = (responsebody = "")
                     If tipo5 <> "test-telegram" Then
                         If carga_hst_db(Format(Now.ToUniversalTime.ToLocalTime(), "yyyy-MM-dd"), FormatDateTime(Now.ToUniversalTime.ToLocalTime, DateFormat.ShortTime),
                                                  "Send Whatsapp Server Message - " & numero5 & " - " & text_messaje5 & "-" & responsebody) Then
@@ -170,7 +171,7 @@ Partial Public Class Telegram
                     End If
 
                     ' An empty body means the request threw or the gateway returned nothing.
-                    If responsebody = "" Then
+                    If sin_respuesta Then
                         carga_hst_db(Format(Now.ToUniversalTime.ToLocalTime(), "yyyy-MM-dd"), FormatDateTime(Now.ToUniversalTime.ToLocalTime, DateFormat.ShortTime),
                                 "Error Send Whatsapp Server Message - " & numero5 & " - " & text_messaje5 & "- Sin Respuesta Whatsapp")
                     End If
@@ -479,6 +480,7 @@ Partial Public Class Telegram
                     End Try
 
                 Finally
+                    Dim sin_respuesta As Boolean = (responsebody23 = "")
                     If tipo7 <> "test-telegram" Then
 
                         If carga_hst_db(Format(Now.ToUniversalTime.ToLocalTime(), "yyyy-MM-dd"), FormatDateTime(Now.ToUniversalTime.ToLocalTime, DateFormat.ShortTime),
@@ -487,7 +489,7 @@ Partial Public Class Telegram
                         End If
                     End If
 
-                    If responsebody23 = "" Then
+                    If sin_respuesta Then
                         carga_hst_db(Format(Now.ToUniversalTime.ToLocalTime(), "yyyy-MM-dd"), FormatDateTime(Now.ToUniversalTime.ToLocalTime, DateFormat.ShortTime),
                                 "Error Send Whatsapp Server Message - " & numero7 & " - " & text_messaje7 & "- Sin Respuesta Whatsapp")
                     End If
