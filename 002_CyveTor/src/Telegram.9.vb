@@ -35,10 +35,17 @@ Partial Public Class Telegram
        Dim sender As Object = variables_whats_dist(11)
        Try
 
-           ' Select Case True runs only the first Case whose condition is True. The cases cover
-           ' only patterns where the set slots form one unbroken run somewhere in slots 0 to 7.
-           ' Any other pattern matches no case and nothing is sent, for example slots 0 and 2 set
-           ' with slot 1 empty. All eight slots empty also matches nothing.
+           Dim slots() As Object = {mensagem, tel, versp, versp1, versp2, versp3, versp4, versp5}
+           Dim filled As Integer = 0
+           For Each slot As Object In slots
+               If slot <> "" Then filled += 1
+           Next
+           If count_whats >= filled Then count_whats = 0
+
+           ' Select Case True runs only the first Case whose condition is True. The named cases
+           ' cover patterns where the set slots form one unbroken run somewhere in slots 0 to 7.
+           ' Any other pattern falls to Case Else, which rotates over the set slots in slot order,
+           ' for example slots 0 and 2 set with slot 1 empty. All eight slots empty sends nothing.
            Select Case True
 
                ' With only slot 0 set there is nothing to rotate, so the counter is neither read
@@ -625,6 +632,47 @@ Partial Public Class Telegram
                Case mensagem = "" And tel = "" And versp = "" And versp1 = "" And versp2 = "" And versp3 = "" And versp4 = "" And versp5 <> ""
 
                    send_message7(versp6, versp7, versp5, returnn, sender, mensagem, tel, versp, versp1, versp2, versp3, versp4, versp5)
+
+               Case Else
+
+                   If filled > 0 Then
+                       Dim picked As Integer = -1
+                       Dim seen As Integer = -1
+                       For i As Integer = 0 To 7
+                           If slots(i) <> "" Then
+                               seen += 1
+                               If seen = count_whats Then
+                                   picked = i
+                                   Exit For
+                               End If
+                           End If
+                       Next
+
+                       Select Case picked
+                           Case 0
+                               send_message(versp6, versp7, mensagem, returnn, sender, mensagem, tel, versp, versp1, versp2, versp3, versp4, versp5)
+                           Case 1
+                               send_message1(versp6, versp7, tel, returnn, sender, mensagem, tel, versp, versp1, versp2, versp3, versp4, versp5)
+                           Case 2
+                               send_message2(versp6, versp7, versp, returnn, sender, mensagem, tel, versp, versp1, versp2, versp3, versp4, versp5)
+                           Case 3
+                               send_message3(versp6, versp7, versp1, returnn, sender, mensagem, tel, versp, versp1, versp2, versp3, versp4, versp5)
+                           Case 4
+                               send_message4(versp6, versp7, versp2, returnn, sender, mensagem, tel, versp, versp1, versp2, versp3, versp4, versp5)
+                           Case 5
+                               send_message5(versp6, versp7, versp3, returnn, sender, mensagem, tel, versp, versp1, versp2, versp3, versp4, versp5)
+                           Case 6
+                               send_message6(versp6, versp7, versp4, returnn, sender, mensagem, tel, versp, versp1, versp2, versp3, versp4, versp5)
+                           Case 7
+                               send_message7(versp6, versp7, versp5, returnn, sender, mensagem, tel, versp, versp1, versp2, versp3, versp4, versp5)
+                       End Select
+
+                       If count_whats + 1 >= filled Then
+                           count_whats = 0
+                       Else
+                           count_whats += 1
+                       End If
+                   End If
 
            End Select
 
