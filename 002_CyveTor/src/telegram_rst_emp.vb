@@ -135,6 +135,7 @@ Partial Public Class Telegram
                         thread_regis_fault_whats.Start(whats_svr_snd2)
                     End If
                 Finally
+                    clientwhats2.Dispose()
                     ' Test sends skip the normal entry only. The no-reply entry below is still
                     ' written for them.
                     If (tipo2 <> "test-telegram") Then
