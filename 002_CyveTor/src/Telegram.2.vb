@@ -286,9 +286,9 @@ Partial Public Class Telegram
                                                         inicia_whats_api()
 
                                                         If idioma = "English" Then
-                                                            dbs.Execute("update whats_cfg set estado = 'True', mensaje = 'Start Whatsapp8'")
+                                                            dbs.Execute("update whats_cfg set estado = 'True', mensaje = 'Start Whatsapp API'")
                                                         Else
-                                                            dbs.Execute("update whats_cfg set estado = 'True', mensaje = 'Whatsapp8 Iniciado'")
+                                                            dbs.Execute("update whats_cfg set estado = 'True', mensaje = 'Whatsapp API Iniciado'")
                                                         End If
 
                                                     End If
@@ -335,12 +335,15 @@ Partial Public Class Telegram
 
                         Else
                             ' Reached when carga_db fails; it writes the same text as an empty
-                            ' whats_cfg.
-                            If idioma = "English" Then
-                                dbs.Execute("update whats_cfg set estado = 'False', mensaje = 'Error Telegram Server Configuration'")
-                            Else
-                                dbs.Execute("update whats_cfg set estado = 'False', mensaje = 'Error de Configuración de Servidor de Telegram'")
+                            ' whats_cfg when dbs is open, and logs it in the event log.
+                            If dbs IsNot Nothing AndAlso dbs.State > 0 Then
+                                If idioma = "English" Then
+                                    dbs.Execute("update whats_cfg set estado = 'False', mensaje = 'Error Telegram Server Configuration'")
+                                Else
+                                    dbs.Execute("update whats_cfg set estado = 'False', mensaje = 'Error de Configuración de Servidor de Telegram'")
+                                End If
                             End If
+                            eventlog_siss.WriteEntry("Error de Configuración de Servidor de Telegram")
                         End If
 
                         ' Only reached after a load attempt, so a failed load is not retried.
@@ -357,7 +360,9 @@ Partial Public Class Telegram
         Catch ex As Exception
             ' Written in Spanish whatever idioma holds; threads already started before the
             ' exception keep running.
-            dbs.Execute("update whats_cfg set estado = 'False', mensaje = 'Error de Inicio de Servidor de Telegram'")
+            If dbs IsNot Nothing AndAlso dbs.State > 0 Then
+                dbs.Execute("update whats_cfg set estado = 'False', mensaje = 'Error de Inicio de Servidor de Telegram'")
+            End If
             eventlog_siss.WriteEntry("Error de Inicio de Servidor de Telegram")
             Err.Clear()
         End Try
@@ -491,9 +496,9 @@ Partial Public Class Telegram
 
 
         Catch ex As Exception
-            ' Errors are shown and cleared, not rethrown, so OnStart goes on to carga_db even when
+            ' Errors are logged and cleared, not rethrown, so OnStart goes on to carga_db even when
             ' this setup failed.
-            MsgBox(ex.Message)
+            eventlog_siss.WriteEntry(ex.Message)
             Err.Clear()
 
         End Try
