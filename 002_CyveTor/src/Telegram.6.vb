@@ -181,7 +181,7 @@ Partial Public Class Telegram
                         ))
                     ))
                 End If
-                Dim client As HttpClient = New HttpClient()
+                Using client As HttpClient = New HttpClient()
                 client.DefaultRequestHeaders.Authorization = New System.Net.Http.Headers.AuthenticationHeaderValue("Bearer", whats_api_TOKEN)
                 ' ServicePointManager settings are process-wide and apply to connections opened
                 ' afterwards. They are set before the request so the call uses TLS 1.2.
@@ -190,7 +190,7 @@ Partial Public Class Telegram
                 ' .Result blocks this thread until the API answers. A network failure throws from
                 ' here, outside the inner Try, so the outer Catch handles it with an event log
                 ' entry plus a history row.
-                Dim response As HttpResponseMessage = client.PostAsync(whats_svr_api, New StringContent(twt.ToString, System.Text.Encoding.UTF8, "application/json")).Result
+                Using response As HttpResponseMessage = client.PostAsync(whats_svr_api, New StringContent(twt.ToString, System.Text.Encoding.UTF8, "application/json")).Result
                 Try
                     If response.IsSuccessStatusCode Then
                         ' ToUniversalTime followed by ToLocalTime round-trips back to local time.
@@ -215,6 +215,8 @@ Partial Public Class Telegram
                     carga_hst_db(Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), FormatDateTime(Now.ToUniversalTime.ToLocalTime, DateFormat.ShortTime), "Error Send WhatsApp_api Message - Mensaje Enviado" & response.RequestMessage.ToString())
                     Err.Clear()
                 End Try
+                End Using
+                End Using
             End If
         Catch ex As Exception
             ' Err.Clear only resets the legacy Err object. The exception is recorded in both the
