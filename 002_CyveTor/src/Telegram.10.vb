@@ -180,6 +180,7 @@ Partial Public Class Telegram
 
                         carga_hst_db(Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), FormatDateTime(Now.ToUniversalTime.ToLocalTime, DateFormat.ShortTime), "Error Send Whatsapp Server Message - " & numero_msg0 & " - " & text_messaje_msg0 & "- Sin Respuesta Whatsapp")
                     End If
+                    client.Dispose()
 
                 End Try
 

@@ -159,6 +159,7 @@ Partial Public Class Telegram
                     If respuesta_whats = "" Then
                         carga_hst_db(Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), FormatDateTime(Now.ToUniversalTime.ToLocalTime, DateFormat.ShortTime), "Error Send Whatsapp Server Message - " & numero2 & " - " & text_messaje2 & "- Sin Respuesta Whatsapp")
                     End If
+                    WC.Dispose()
                 End Try
             End If
         Catch ex As Exception
