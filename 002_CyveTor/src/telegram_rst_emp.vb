@@ -285,8 +285,7 @@ Partial Public Class Telegram
     End Sub
 
     ''' <summary>
-    ''' Same flow as send_message3, with its own counter and verif field. The history step in
-    ''' Finally also feeds the no-reply check.
+    ''' Same flow as send_message3, with its own counter and verif field.
     ''' </summary>
     Private Sub send_message4(ByVal text_messaje4 As String, ByVal numero4 As String, ByVal whats_svr_snd4 As String, ByVal tipo4 As String, ByVal path_image4 As String, ByVal whats_svr_verif As String, ByVal whats_svr_verif1 As String, ByVal whats_svr_verif2 As String, ByVal whats_svr_verif3 As String, ByVal whats_svr_verif4 As String, ByVal whats_svr_verif5 As String, ByVal whats_svr_verif6 As String, ByVal whats_svr_verif7 As String)
         Dim html As String = ""
@@ -386,15 +385,16 @@ Partial Public Class Telegram
                         thread_regis_fault_whats.Start(whats_svr_snd4)
                     End If
                 Finally
+                    Dim sin_respuesta As Boolean = (html = "")
                     If (tipo4 <> "test-telegram") Then
-                        ' The check below reads html after this line. When the history write
-                        ' returns True, html is emptied and the no-reply entry is written as well.
+                        ' html is emptied when the history write returns True, so the no-reply
+                        ' check below uses the state taken before it.
                         If carga_hst_db(Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), FormatDateTime(Now.ToUniversalTime.ToLocalTime, DateFormat.ShortTime), "Send Whatsapp Server Message - " & numero4 & " - " & text_messaje4 & "-" & html) = True Then
                             html = ""
                         End If
 
                     End If
-                    If html = "" Then
+                    If sin_respuesta Then
                         carga_hst_db(Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), FormatDateTime(Now.ToUniversalTime.ToLocalTime, DateFormat.ShortTime), "Error Send Whatsapp Server Message - " & numero4 & " - " & text_messaje4 & "- Sin Respuesta Whatsapp")
                     End If
                 End Try
