@@ -350,6 +350,7 @@ Partial Public Class Telegram
                 ' one. This method does not wait for the send to finish.
                 thread_whats_dist = New Thread(AddressOf distribuir_whats)
                 thread_whats_dist.Start(mensaje_val)
+                envia_msg_whatsapp_svr = True
             End If
 
 
