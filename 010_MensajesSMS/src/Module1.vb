@@ -32,7 +32,11 @@ Module Module1
         Catch ex As Exception
             crear_basdat = False
 
-            errors_log(ex.Message, "Servicio Eventos - Module1 - crear_basdat")
+            If nom_base <> "errors_log" Then
+                errors_log(ex.Message, "Servicio Eventos - Module1 - crear_basdat")
+            Else
+                eventlog_sms.WriteEntry("error crear_basdat - " & ex.Message)
+            End If
             Err.Clear()
         End Try
 
@@ -55,7 +59,8 @@ Module Module1
             rs_current.Open("select schema_name from schemata WHERE schema_name = 'errors_log'", base_ver)
             If Not rs_current.EOF Then
                 If (carga_db(current_db, "errors_log")) Then
-                    ejecuta_parametros(current_db, "insert into errors_hst (fecha,hora,mensaje,evento) values (?,?,?,?)", Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), CStr(valida_textbox(msg_error)), campo_err)
+                    current_db.Execute("CREATE TABLE if not exists errors_hst (fecha  VARCHAR(255)  NULL,hora  VARCHAR(255)  NULL,mensaje  text  NULL,evento  VARCHAR(255)  NULL,id serial,temp3  VARCHAR(255)  NULL,temp1  VARCHAR(255)  NULL,temp2  VARCHAR(255)  NULL,temp4  VARCHAR(255)  NULL)")
+                    ejecuta_parametros(current_db, "insert into errors_hst (fecha,hora,mensaje,evento) values (?,?,?,?)", Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), CStr(valida_textbox(msg_error)), campo_err)
                 End If
             Else
                 ' The database is missing, so it is created and the table is created here before
@@ -64,7 +69,7 @@ Module Module1
                     If (carga_db(current_db, "errors_log")) Then
                         current_db.Execute("CREATE TABLE if not exists errors_hst (fecha  VARCHAR(255)  NULL,hora  VARCHAR(255)  NULL,mensaje  text  NULL,evento  VARCHAR(255)  NULL,id serial,temp3  VARCHAR(255)  NULL,temp1  VARCHAR(255)  NULL,temp2  VARCHAR(255)  NULL,temp4  VARCHAR(255)  NULL)")
 
-                        ejecuta_parametros(current_db, "insert into errors_hst (fecha,hora,mensaje,evento) values (?,?,?,?)", Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), CStr(valida_textbox(msg_error)), campo_err)
+                        ejecuta_parametros(current_db, "insert into errors_hst (fecha,hora,mensaje,evento) values (?,?,?,?)", Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), CStr(valida_textbox(msg_error)), campo_err)
                     End If
                 End If
             End If
@@ -173,11 +178,11 @@ Module Module1
     ''' </summary>
     Public Function carga_hst_db(ByVal modem As String, ByVal fecha As String, ByVal hora As String, ByVal mensaje As String) As Boolean
 
+        Dim current_db As New ADODB.Connection
+
+        Dim rs_current As New ADODB.Recordset
         Try
             carga_hst_db = False
-            Dim current_db As New ADODB.Connection
-
-            Dim rs_current As New ADODB.Recordset
 
             rs_current.Open("select schema_name from schemata WHERE schema_name = 'sms_msj_hst'", base_ver)
             If rs_current.EOF Then
@@ -210,6 +215,18 @@ Module Module1
             End If
 
         Catch e As Exception
+            If rs_current IsNot Nothing Then
+                If (rs_current.State > 0) Then
+                    rs_current.Close()
+                End If
+                rs_current = Nothing
+            End If
+            If current_db IsNot Nothing Then
+                If (current_db.State > 0) Then
+                    current_db.Close()
+                End If
+                current_db = Nothing
+            End If
             Err.Clear()
         End Try
     End Function
