@@ -132,6 +132,7 @@ Partial Public Class mensajes
                 Else
                     dbs.Execute("insert into control_servicios(puerto_5) value (" & Chr(39) & "True" & Chr(39) & ")")
                 End If
+                If rst_verifica.State > 0 Then rst_verifica.Close()
             Catch ex As Exception
                 ' Heartbeat errors are swallowed so they never interrupt the queue pass.
                 Err.Clear()
@@ -144,7 +145,7 @@ Partial Public Class mensajes
             inicialize_5()
 
         Catch ex As Exception
-            If rst_web.State > 0 Then rst_web.Close()
+            If Not rst_web Is Nothing AndAlso rst_web.State > 0 Then rst_web.Close()
 
             EventLog.WriteEntry(ex.Message, "Web Service 1")
             errors_log(ex.Message, "SMS Mesaje - frm_pri - Web Service")
@@ -273,6 +274,7 @@ Partial Public Class mensajes
                 Else
                     dbs.Execute("insert into control_servicios(puerto_6) value (" & Chr(39) & "True" & Chr(39) & ")")
                 End If
+                If rst_verifica.State > 0 Then rst_verifica.Close()
             Catch ex As Exception
                 Err.Clear()
                 If Not rst_verifica Is Nothing Then
@@ -284,7 +286,7 @@ Partial Public Class mensajes
             inicialize_6()
 
         Catch ex As Exception
-            If rst_web.State > 0 Then rst_web.Close()
+            If Not rst_web Is Nothing AndAlso rst_web.State > 0 Then rst_web.Close()
 
             EventLog.WriteEntry(ex.Message, "Web Service 2")
             errors_log(ex.Message, "SMS Mesaje - frm_pri - Web Service")
@@ -345,10 +347,14 @@ Partial Public Class mensajes
 
 
         Catch ex As Exception
-            app_7 = Nothing
             enviar_msg_7 = False
             EventLog.WriteEntry(Err.Description, "Just Remote Phone")
             errors_log(ex.Message, "SMS Mesaje - frm_pri - Envia Just Remote Phone")
+            Try
+                If Not app_7 Is Nothing Then app_7.BeginDisconnect()
+            Catch
+            End Try
+            app_7 = Nothing
             Err.Clear()
         End Try
 
@@ -472,7 +478,7 @@ Partial Public Class mensajes
 
                 Catch ex As Exception
                     app = Nothing
-                    If rst_web.State > 0 Then rst_web.Close()
+                    If Not rst_web Is Nothing AndAlso rst_web.State > 0 Then rst_web.Close()
 
                     EventLog.WriteEntry(ex.Message, "Just Remote Phone")
                     errors_log(ex.Message, "SMS Mesaje - frm_pri - Just Remote Phone")
@@ -496,6 +502,7 @@ Partial Public Class mensajes
                     Else
                         dbs.Execute("insert into control_servicios(puerto_7) value (" & Chr(39) & "True" & Chr(39) & ")")
                     End If
+                    If rst_verifica.State > 0 Then rst_verifica.Close()
                 Catch ex As Exception
                     Err.Clear()
                     If Not rst_verifica Is Nothing Then
