@@ -508,7 +508,7 @@ Partial Public Class mensajes
 
         Catch ex As Exception
 
-            System.Diagnostics.EventLog.WriteEntry(ex.Message, "Servicio Mensajes_SMS - mensajes - reinicia_modem")
+            eventlog_sms.WriteEntry("Servicio Mensajes_SMS - mensajes - reinicia_modem - " & ex.Message)
 
             errors_log(ex.Message, "Servicio Mensajes_SMS - mensajes - reinicia_modem")
 
@@ -628,10 +628,10 @@ Partial Public Class mensajes
         ' reading starts from the fourth character of the whole text.
         Dim indice As Integer = texto.IndexOf("CSQ:") + Len("CSQ:") + 1
         Dim cobertura As Double
-        ' The leftover text, such as "15,99", goes through the implicit String-to-Double
-        ' conversion, which follows the current culture's separators. Text that is not a number
+        ' The part of the leftover text before the comma, such as "15" from "15,99", goes
+        ' through the implicit String-to-Double conversion. Text that is not a number
         ' throws to the caller, because this function has no handler.
-        cobertura = Trim(Replace(Mid(texto, indice, Len(texto)), "OK", ""))
+        cobertura = Trim(Split(Replace(Mid(texto, indice, Len(texto)), "OK", ""), ",")(0))
 
         Return cobertura
     End Function
