@@ -43,13 +43,11 @@ Partial Public Class mensajes
             si = serialport1.ReadExisting.Trim.ToString
             ' InStr is 1-based and returns 0 when the text is absent. The CME and CMS checks are
             ' separate Ifs, so a chunk that holds both is handled by both blocks, each starting
-            ' from the same first colon.
+            ' from the colon of its own prefix.
             If InStr(si, "+CME ERROR:") > 0 Then
-                ' InStr finds the first colon anywhere in the chunk, not the one that belongs to
-                ' "+CME ERROR". The number read next is the error code only when nothing earlier
-                ' in the same chunk contains a colon. ReadExisting can return several replies at
-                ' once, so an earlier line with a colon moves the read to the wrong place.
-                Dim inicio = InStr(si, ":")
+                ' inicio is the colon that ends the "+CME ERROR" prefix, so an earlier reply with
+                ' a colon in the same chunk does not move the read to the wrong place.
+                Dim inicio = InStr(si, "+CME ERROR:") + Len("+CME ERROR")
 
                 ' Mid takes the four characters after that colon, and Val reads the number at
                 ' their start, skipping spaces. For "+CME ERROR: 10" the colon is at position 11,
@@ -270,10 +268,9 @@ Partial Public Class mensajes
 
 
             If InStr(si, "+CMS ERROR:") > 0 Then
-                ' This uses the same first-colon rule as the CME block. If a chunk holds a CME
-                ' error ahead of a CMS error, this colon is the CME one, and the CME number is
-                ' looked up in the CMS table below.
-                Dim inicio = InStr(si, ":")
+                ' As in the CME block, inicio is the colon that ends the "+CMS ERROR" prefix, so
+                ' a CME error or other colon earlier in the chunk does not change the number read.
+                Dim inicio = InStr(si, "+CMS ERROR:") + Len("+CMS ERROR")
                 Dim error_cel As Integer = CInt(Val(Mid(si, inicio + 1, 4)))
 
                 ' No CMS branch resets the modem; every listed code only writes a history row. A
