@@ -307,7 +307,7 @@ Partial Public Class mensajes
     End Function
 
     ''' <summary>
-    ''' Sends txtSMS to numero through modem 1 as one, two or three messages, with a 6-second wait
+    ''' Sends txtSMS to numero through modem 1 as one or more messages, with a 6-second wait
     ''' after each. True only means every write finished without an exception, since the modem
     ''' replies are discarded unread.
     ''' </summary>
@@ -327,8 +327,8 @@ Partial Public Class mensajes
                 If Len(sms_2) > 150 Then 'mensaje mayor al permitido por cada SMS
 
                     ' sms_3 must be taken before sms_2 is cut to 150 characters. Everything past
-                    ' character 300 goes into sms_3 whole, so no fourth part is made. For example,
-                    ' a 500-character text is sent as parts of 150, 150 and 200 characters.
+                    ' character 300 goes into sms_3 and is sent in parts of up to 150 characters. For
+                    ' example, a 500-character text is sent as parts of 150, 150, 150 and 50 characters.
                     sms_3 = Mid(sms_2, 151, Len(sms_2) - 150)
                     sms_2 = Left(sms_2, 150)
 
@@ -377,9 +377,11 @@ Partial Public Class mensajes
                         Application.DoEvents()
                     Loop
 
+                    Do While Len(sms_3) > 0
                     serialport1.Write("AT+CMGS=" & Chr(34) & numero & Chr(34) & Chr(13))
                     Thread.Sleep(1000)
-                    serialport1.Write(sms_3 & Chr(26))
+                    serialport1.Write(Left(sms_3, 150) & Chr(26))
+                    sms_3 = Mid(sms_3, 151)
                     Thread.Sleep(1000)
                     serialport1.DiscardInBuffer()
 
@@ -394,6 +396,7 @@ Partial Public Class mensajes
                     'Comparacion para ver si ya han pasado 6 segundos
                     Do While Now <= EsperaTemp
                         Application.DoEvents()
+                    Loop
                     Loop
                 Else
 
@@ -462,7 +465,7 @@ Partial Public Class mensajes
         Catch ex As Exception
             ' Parts written before the exception may already have been sent.
             enviar_msg_1 = False
-            EventLog.WriteEntry(ex.Message, "Servicio Mensajes_SMS - mensajes - enviar_msg_1")
+            eventlog_sms.WriteEntry(valida_textbox(ex.Message) & " - enviar_msg_1")
             errors_log(ex.Message, "Servicio Mensajes_SMS - mensajes - enviar_msg_1")
             Err.Clear()
         End Try
