@@ -352,6 +352,7 @@ Partial Public Class Form1
     Private Sub menu_receiber_opnened(sender As Object, e As EventArgs)
         Try
             Dim svc_ctrl As New ServiceController("Tellatra Receiber")
+            Dim receiber_parado As Boolean = svc_ctrl.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or svc_ctrl.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending)
             ' A status that is neither stopped, stop pending nor running (e.g. StartPending or
             ' Paused) leaves the items untouched in this check.
             If svc_ctrl.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or svc_ctrl.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
@@ -371,7 +372,7 @@ Partial Public Class Form1
                 svc_ctrl = Nothing
             End If
             Dim svc_ctrl2 As New ServiceController("Tellatra Eventos")
-            If svc_ctrl2.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or svc_ctrl2.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
+            If receiber_parado Or svc_ctrl2.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or svc_ctrl2.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                 menu_receiber_stop.Image = My.Resources._stop
                 menu_receiber_stop.Enabled = False
                 menu_receiber_start.Image = My.Resources.start
@@ -388,8 +389,7 @@ Partial Public Class Form1
                 svc_ctrl2 = Nothing
             End If
         Catch ex As Exception
-            NotifyIcon1.ShowBalloonTip(1000)
-            NotifyIcon1.BalloonTipText = "Error - " & Err.Description
+            NotifyIcon1.ShowBalloonTip(1000, NotifyIcon1.BalloonTipTitle, "Error - " & Err.Description, NotifyIcon1.BalloonTipIcon)
             Err.Clear()
         End Try
     End Sub
