@@ -38,19 +38,20 @@ Partial Public Class Form1
             End If
             If Not (estado_gps Is Nothing) Then
                 ' Libera los recursos servicerecursos.
+                estado_gps.Dispose()
                 estado_gps = Nothing
             End If
         Catch ex As Exception
-
-            ' Windows treats the balloon timeout as a hint and may apply its own minimum or
-            ' maximum.
-            NotifyIcon1.ShowBalloonTip(1000)
 
             ' Inside a Catch block VB fills the Err object from the caught exception, so
             ' Err.Description holds that exception's message. Clearing it keeps the value out of
             ' later Err checks.
             NotifyIcon1.BalloonTipText = "Error - " & Err.Description
             Err.Clear()
+
+            ' Windows treats the balloon timeout as a hint and may apply its own minimum or
+            ' maximum.
+            NotifyIcon1.ShowBalloonTip(1000)
 
         End Try
 
@@ -95,9 +96,9 @@ Partial Public Class Form1
                         If rs_1.Fields("mensaje_ip1").Value.ToString() <> "" Then
                             mensaje_tmp = menu_receiber_ip1_status.Text
 
-                            NotifyIcon1.ShowBalloonTip(2000)
-
                             NotifyIcon1.BalloonTipText = "Receiber IP 1" & " - " & rs_1.Fields("mensaje_ip1").Value.ToString()
+
+                            NotifyIcon1.ShowBalloonTip(2000)
                         End If
 
                     End If
@@ -147,9 +148,9 @@ Partial Public Class Form1
 
                             mensaje_tmp = menu_receiber_ip1_status.Text
 
-                            NotifyIcon1.ShowBalloonTip(2000)
-
                             NotifyIcon1.BalloonTipText = "Receiber ADEMCO IP 1" & " - " & rs_1.Fields("mensaje_ademco_ip1").Value.ToString()
+
+                            NotifyIcon1.ShowBalloonTip(2000)
                         End If
 
                     End If
@@ -194,9 +195,9 @@ Partial Public Class Form1
                         If rs_1.Fields("mensaje_pm").Value.ToString() <> "" Then
                             mensaje_tmp = menu_receiber_ip1_status.Text
 
-                            NotifyIcon1.ShowBalloonTip(2000)
-
                             NotifyIcon1.BalloonTipText = "Receiber POWER MANAGE" & " - " & rs_1.Fields("mensaje_pm").Value.ToString()
+
+                            NotifyIcon1.ShowBalloonTip(2000)
                         End If
 
                     End If
@@ -241,9 +242,9 @@ Partial Public Class Form1
                         If rs_1.Fields("mensaje_ademco_listen").Value.ToString() <> "" Then
                             mensaje_tmp = menu_receiber_ip1_status.Text
 
-                            NotifyIcon1.ShowBalloonTip(2000)
-
                             NotifyIcon1.BalloonTipText = "Receiber ADEMCO LISTEN" & " - " & rs_1.Fields("mensaje_ademco_listen").Value.ToString()
+
+                            NotifyIcon1.ShowBalloonTip(2000)
                         End If
 
                     End If
@@ -308,9 +309,9 @@ Partial Public Class Form1
 
                         If rs_1.Fields("mensaje_ip2").Value.ToString() <> "" Then
 
-                            NotifyIcon1.ShowBalloonTip(2000)
-
                             NotifyIcon1.BalloonTipText = "Receiber IP 2" & " - " & rs_1.Fields("mensaje_ip2").Value.ToString()
+
+                            NotifyIcon1.ShowBalloonTip(2000)
                         End If
 
                     End If
@@ -354,9 +355,9 @@ Partial Public Class Form1
 
                         If rs_1.Fields("mensaje_netio").Value.ToString() <> "" Then
 
-                            NotifyIcon1.ShowBalloonTip(2000)
-
                             NotifyIcon1.BalloonTipText = "Receiber IP NETIO" & " - " & rs_1.Fields("mensaje_netio").Value.ToString()
+
+                            NotifyIcon1.ShowBalloonTip(2000)
                         End If
 
                     End If
@@ -401,9 +402,9 @@ Partial Public Class Form1
 
                         If rs_1.Fields("mensaje_ajax").Value.ToString() <> "" Then
 
-                            NotifyIcon1.ShowBalloonTip(2000)
-
                             NotifyIcon1.BalloonTipText = "Receiber IP AJAX" & " - " & rs_1.Fields("mensaje_ajax").Value.ToString()
+
+                            NotifyIcon1.ShowBalloonTip(2000)
                         End If
 
                     End If
@@ -447,9 +448,9 @@ Partial Public Class Form1
 
                         If rs_1.Fields("mensaje_ip3").Value.ToString() <> "" Then
 
-                            NotifyIcon1.ShowBalloonTip(2000)
-
                             NotifyIcon1.BalloonTipText = "Receiber IP 3" & " - " & rs_1.Fields("mensaje_ip3").Value.ToString()
+
+                            NotifyIcon1.ShowBalloonTip(2000)
                         End If
 
                     End If
@@ -494,9 +495,9 @@ Partial Public Class Form1
 
                         If rs_1.Fields("mensaje_risco").Value.ToString() <> "" Then
 
-                            NotifyIcon1.ShowBalloonTip(2000)
-
                             NotifyIcon1.BalloonTipText = "Receiber Risco" & " - " & rs_1.Fields("mensaje_risco").Value.ToString()
+
+                            NotifyIcon1.ShowBalloonTip(2000)
                         End If
 
                     End If
@@ -541,9 +542,9 @@ Partial Public Class Form1
 
                         If rs_1.Fields("mensaje_sia").Value.ToString() <> "" Then
 
-                            NotifyIcon1.ShowBalloonTip(2000)
-
                             NotifyIcon1.BalloonTipText = "Receiber SIA" & " - " & rs_1.Fields("mensaje_sia").Value.ToString()
+
+                            NotifyIcon1.ShowBalloonTip(2000)
                         End If
 
                     End If
@@ -588,9 +589,9 @@ Partial Public Class Form1
 
                         If rs_1.Fields("mensaje_sky").Value.ToString() <> "" Then
 
-                            NotifyIcon1.ShowBalloonTip(2000)
-
                             NotifyIcon1.BalloonTipText = "Receiber GPS SKY PATROL" & " - " & rs_1.Fields("mensaje_sky").Value.ToString()
+
+                            NotifyIcon1.ShowBalloonTip(2000)
                         End If
 
                     End If
