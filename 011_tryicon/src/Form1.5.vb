@@ -587,11 +587,13 @@ Partial Public Class Form1
 
                 service.Start()
                 ' ServiceController caches Status, so Refresh is needed on each pass or the loop
-                ' would never see the change. The wait has no time limit and ends only when the
-                ' service reports Running. DoEvents keeps the tray pumping messages, so other menu
-                ' handlers can run while this one waits.
+                ' would never see the change. The wait ends when the service reports Running, or
+                ' when it still reads Stopped 30 seconds after the start. DoEvents keeps the tray
+                ' pumping messages, so other menu handlers can run while this one waits.
+                Dim limite As Date = Now.AddSeconds(30)
                 While Not service.Status.Equals(ServiceControllerStatus.Running)
                     service.Refresh()
+                    If service.Status.Equals(ServiceControllerStatus.Stopped) And Now > limite Then Exit While
                     System.Windows.Forms.Application.DoEvents()
                 End While
 
@@ -621,7 +623,7 @@ Partial Public Class Form1
         Try
             Dim service As New ServiceController("Tellatra SMS")
 
-            If service.Status.Equals(ServiceControllerStatus.Stopped) = False Or _
+            If service.Status.Equals(ServiceControllerStatus.Stopped) = False And _
             service.Status.Equals(ServiceControllerStatus.StopPending) = False Then
 
                 service.Stop()
@@ -666,8 +668,10 @@ Partial Public Class Form1
             service.Status.Equals(ServiceControllerStatus.StopPending) = True Then
 
                 service.Start()
+                Dim limite As Date = Now.AddSeconds(30)
                 While Not service.Status.Equals(ServiceControllerStatus.Running)
                     service.Refresh()
+                    If service.Status.Equals(ServiceControllerStatus.Stopped) And Now > limite Then Exit While
                     System.Windows.Forms.Application.DoEvents()
                 End While
 
@@ -684,15 +688,21 @@ Partial Public Class Form1
             End If
 
 
-            ' The events service is tried only after the receiver service has reached Running. If
-            ' starting the receiver throws, control jumps to the catch and this service is never
-            ' attempted. Unlike the receiver, its start is not waited on.
+            ' The events service is tried after the receiver service has reached Running or stayed
+            ' Stopped for 30 seconds. If starting the receiver throws, control jumps to the catch and this
+            ' service is never attempted. Its start is waited on the same way as the receiver's.
             Dim service_event As New ServiceController("Tellatra Eventos")
 
             If service_event.Status.Equals(ServiceControllerStatus.Stopped) = True Or _
                 service_event.Status.Equals(ServiceControllerStatus.StopPending) = True Then
 
                 service_event.Start()
+                Dim limite As Date = Now.AddSeconds(30)
+                While Not service_event.Status.Equals(ServiceControllerStatus.Running)
+                    service_event.Refresh()
+                    If service_event.Status.Equals(ServiceControllerStatus.Stopped) And Now > limite Then Exit While
+                    System.Windows.Forms.Application.DoEvents()
+                End While
 
                 If service_event.Status.Equals(ServiceControllerStatus.Running) Then
                     NotifyIcon1.BalloonTipText = "Servicio Tellatra Eventos Iniciado..!"
