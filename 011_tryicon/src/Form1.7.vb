@@ -54,6 +54,7 @@ Partial Public Class Form1
         Catch ex As Exception
             ' A missing column, a closed connection or any other failure ends here without telling
             ' the user. The click simply shows nothing.
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             ' Also resets the VB Err object, so code that later inspects Err.Number does not see
             ' this failure.
@@ -95,6 +96,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
@@ -151,6 +153,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
@@ -192,6 +195,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
@@ -233,6 +237,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
@@ -273,6 +278,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
@@ -314,6 +320,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
@@ -353,6 +360,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
@@ -395,6 +403,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
@@ -438,6 +447,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
@@ -479,6 +489,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
@@ -521,6 +532,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
@@ -563,6 +575,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
@@ -604,6 +617,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
@@ -645,6 +659,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
@@ -684,6 +699,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
@@ -724,6 +740,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
@@ -761,6 +778,7 @@ Partial Public Class Form1
         Catch ex As Exception
             ' A failed update is swallowed as well, so the user gets no indication of whether the
             ' flag was written.
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
@@ -791,6 +809,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
@@ -821,6 +840,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
@@ -850,6 +870,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            If recordx.State = ADODB.ObjectStateEnum.adStateOpen Then recordx.Close()
             recordx = Nothing
             Err.Clear()
         End Try
