@@ -20,6 +20,7 @@ Partial Public Class Form1
             server_rst.Close()
             server_rst = Nothing
         Catch ex As Exception
+            If server_rst IsNot Nothing AndAlso server_rst.State > 0 Then server_rst.Close()
             server_rst = Nothing
             Err.Clear()
         End Try
@@ -36,6 +37,7 @@ Partial Public Class Form1
             server_rst.Close()
             server_rst = Nothing
         Catch ex As Exception
+            If server_rst IsNot Nothing AndAlso server_rst.State > 0 Then server_rst.Close()
             server_rst = Nothing
             Err.Clear()
         End Try
@@ -52,6 +54,7 @@ Partial Public Class Form1
             server_rst.Close()
             server_rst = Nothing
         Catch ex As Exception
+            If server_rst IsNot Nothing AndAlso server_rst.State > 0 Then server_rst.Close()
             server_rst = Nothing
             Err.Clear()
         End Try
@@ -68,6 +71,7 @@ Partial Public Class Form1
             server_rst.Close()
             server_rst = Nothing
         Catch ex As Exception
+            If server_rst IsNot Nothing AndAlso server_rst.State > 0 Then server_rst.Close()
             server_rst = Nothing
             Err.Clear()
         End Try
@@ -84,6 +88,7 @@ Partial Public Class Form1
             server_rst.Close()
             server_rst = Nothing
         Catch ex As Exception
+            If server_rst IsNot Nothing AndAlso server_rst.State > 0 Then server_rst.Close()
             server_rst = Nothing
             Err.Clear()
         End Try
@@ -100,6 +105,7 @@ Partial Public Class Form1
             server_rst.Close()
             server_rst = Nothing
         Catch ex As Exception
+            If server_rst IsNot Nothing AndAlso server_rst.State > 0 Then server_rst.Close()
             server_rst = Nothing
             Err.Clear()
         End Try
@@ -119,6 +125,7 @@ Partial Public Class Form1
             server_rst.Close()
             server_rst = Nothing
         Catch ex As Exception
+            If server_rst IsNot Nothing AndAlso server_rst.State > 0 Then server_rst.Close()
             server_rst = Nothing
             Err.Clear()
         End Try
@@ -135,6 +142,7 @@ Partial Public Class Form1
             server_rst.Close()
             server_rst = Nothing
         Catch ex As Exception
+            If server_rst IsNot Nothing AndAlso server_rst.State > 0 Then server_rst.Close()
             server_rst = Nothing
             Err.Clear()
         End Try
@@ -148,7 +156,7 @@ Partial Public Class Form1
         Try
             Frm_accTable.Show()
         Catch ex As Exception
-            NotifyIcon1.Text = "Error " + ex.Message
+            NotifyIcon1.BalloonTipText = "Error " + ex.Message
             NotifyIcon1.ShowBalloonTip(5000)
             Err.Clear()
         End Try
