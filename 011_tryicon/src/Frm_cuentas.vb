@@ -85,6 +85,7 @@ Public Class Frm_cuentas
                                 cmd.CommandText = "delete from accesso_php where id = ?"
                                 cmd.Parameters.Append(cmd.CreateParameter("id", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 255, ListView1.FocusedItem.Text))
                                 cmd.Execute()
+                                actualiza_lv1()
                             End If
                         End If
                     Else
@@ -95,6 +96,7 @@ Public Class Frm_cuentas
                                 cmd.CommandText = "delete from accesso_php where id = ?"
                                 cmd.Parameters.Append(cmd.CreateParameter("id", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 255, ListView1.FocusedItem.Text))
                                 cmd.Execute()
+                                actualiza_lv1()
                             End If
                         End If
                     End If
