@@ -24,12 +24,13 @@ Public Class Frm_hst_receivers
     ''' only on the database name passed to carga_db.
     ''' </summary>
     Private Sub Frm_hst_receivers_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        Dim conn As ADODB.Connection = Nothing
         Try
             ' Without a key no database is asked for and no case runs.
             If historia_type <> "" Then
                 ' carga_db receives this connection together with a database name. The connection
-                ' is used and closed here only when carga_db returns True.
-                Dim conn As New ADODB.Connection
+                ' is used and closed here when carga_db returns True, or in Catch if still open.
+                conn = New ADODB.Connection
                 Select Case historia_type
                     Case "IP1"
                         ' The title is set before the database is tried, so the window still names
@@ -377,6 +378,9 @@ Public Class Frm_hst_receivers
             ' because the exception does not leave Load. Err.Clear resets the Visual Basic Err
             ' object so later checks of Err do not see this error.
             Err.Clear()
+            ' Closing the connection also closes any recordset still open on it.
+            If conn IsNot Nothing AndAlso (conn.State And ADODB.ObjectStateEnum.adStateOpen) <> 0 Then conn.Close()
+            conn = Nothing
             MsgBox(ex.Message)
         End Try
     End Sub
