@@ -2,13 +2,18 @@ Public Class Frm_pri
     Dim lengua As New lenguaje
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         ' The timer is stopped while the database work runs, so a slow refresh cannot be
-        ' re-entered by the next tick; it restarts only after actualiza_lv1 returns.
+        ' re-entered by the next tick; it restarts once that work ends, whether or not it succeeds.
         Timer1.Enabled = False
-        ' This placeholder row is deleted by actualiza_lv1 straight after, because any row whose
-        ' cuenta is "@" is removed when it is read.
-        dbs.Execute("insert into accesso_php (cuenta)values('@')")
-        actualiza_lv1()
-        Timer1.Enabled = True
+        Try
+            ' This placeholder row is deleted by actualiza_lv1 straight after, because any row whose
+            ' cuenta is "@" is removed when it is read.
+            dbs.Execute("insert into accesso_php (cuenta)values('@')")
+            actualiza_lv1()
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation)
+        Finally
+            Timer1.Enabled = True
+        End Try
     End Sub
     ''' <summary>
     ''' Rebuilds the list from accesso_php, showing only rows with no clave yet and a non-empty
@@ -160,8 +165,9 @@ Public Class Frm_pri
 
         Catch ex As Exception
             ' Any error ends the refresh and leaves the rows added so far. An open recordset has
-            ' State above zero and is closed here.
+            ' State above zero and is closed here. The error is shown to the user.
             If rat.State > 0 Then rat.Close()
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation)
 
         End Try
     End Sub
