@@ -12,7 +12,7 @@ Public Class frm_correo
             While Not rst_correos_hst.EOF
                 id = rst_correos_hst.Fields("id").Value.ToString
                 If ListView1.Items.Count > 0 Then
-                    If ListView1.FindItemWithText(Val(id)) Is Nothing Then
+                    If ListView1.FindItemWithText(id, True, 0, False) Is Nothing Then
                         With ListView1.Items.Add(Format(rst_correos_hst.Fields("fecha").Value, "dd/MM/yyyy"))
                             .SubItems.Add(1).Text = Format(rst_correos_hst.Fields("hora").Value, "HH:mm:ss")
                             .SubItems.Add(2).Text = rst_correos_hst.Fields("mensaje").Value.ToString
@@ -33,7 +33,7 @@ Public Class frm_correo
             If ListView1.Items.Count > 0 Then
                 Dim i As Integer
                 For i = 0 To ListView1.Items.Count - 1
-                    If ListView1.Items.Count = i - 1 Then
+                    If i >= ListView1.Items.Count Then
                         Exit For
                     End If
                     rst_correos_hst = New ADODB.Recordset
