@@ -21,7 +21,7 @@ Public Class frm_sms
             Do While rst_sms_hst.EOF = False
                 Dim vid As String = rst_sms_hst.Fields("id").Value.ToString
                 If ListView1.Items.Count > 0 Then
-                    Dim fSea As ListViewItem = ListView1.FindItemWithText(Val(vid))
+                    Dim fSea As ListViewItem = ListView1.FindItemWithText(vid, True, 0, False)
                     If fSea Is Nothing Then
                         ' The value given to Add is a placeholder; its Text is replaced at once.
                         Dim lvi As ListViewItem = ListView1.Items.Add(rst_sms_hst.Fields("modem").Value.ToString)
@@ -46,7 +46,7 @@ Public Class frm_sms
 
             If ListView1.Items.Count > 0 Then
                 For ars = 0 To ListView1.Items.Count - 1
-                    If ListView1.Items.Count = ars - 1 Then
+                    If ars >= ListView1.Items.Count Then
                         Exit For
                     End If
                     rst_sms_hst = New Recordset

@@ -20,7 +20,7 @@ Public Class frm_telegram
             Do While rst_telegram_hst.EOF = False
                 Dim vid As String = rst_telegram_hst.Fields("id").Value.ToString
                 If ListView1.Items.Count > 0 Then
-                    Dim fSea As ListViewItem = ListView1.FindItemWithText(Val(vid))
+                    Dim fSea As ListViewItem = ListView1.FindItemWithText(vid, True, 0, False)
                     If fSea Is Nothing Then
                         Dim lvi As ListViewItem = ListView1.Items.Add(Format(rst_telegram_hst.Fields("fecha").Value, "dd/MM/yyyy"))
                         lvi.SubItems.Add(1).Text = Format(rst_telegram_hst.Fields("hora").Value, "HH:mm:ss")
@@ -43,7 +43,7 @@ Public Class frm_telegram
 
             If ListView1.Items.Count > 0 Then
                 For ars = 0 To ListView1.Items.Count - 1
-                    If ListView1.Items.Count = ars - 1 Then
+                    If ars >= ListView1.Items.Count Then
                         Exit For
                     End If
                     rst_telegram_hst = New Recordset
