@@ -39,7 +39,7 @@ Partial Public Class Form1
     Private Sub stop_receiber_click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             Dim switch_service = New ServiceController("Tellatra Receiber")
-            If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
+            If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False And switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
                 switch_service.Stop()
                 ' Status is a cached value, so Refresh has to run on every pass; without it the
                 ' loop would never see the service reach Stopped. The wait has no upper bound and
@@ -61,7 +61,7 @@ Partial Public Class Form1
             ' Tellatra Eventos is only reached after Tellatra Receiber has been read as Stopped.
             ' If anything for Receiber throws, the catch runs and Eventos is left as it was.
             Dim switch_service1 = New ServiceController("Tellatra Eventos")
-            If switch_service1.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False Or switch_service1.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
+            If switch_service1.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False And switch_service1.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
                 switch_service1.Stop()
                 ' There is no wait loop for Eventos, so StopPending is accepted as well. The
                 ' balloon can therefore appear while the service is still shutting down.
@@ -98,8 +98,10 @@ Partial Public Class Form1
             Dim switch_service = New ServiceController("Tellatra Control")
             If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                 switch_service.Start()
+                Dim limite As Date = Now.AddSeconds(30)
                 Do Until switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Running)
                     switch_service.Refresh()
+                    If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) And Now > limite Then Exit Do
                     Application.DoEvents()
                 Loop
                 If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Running) Then
@@ -116,8 +118,10 @@ Partial Public Class Form1
             switch_service = New ServiceController("TellatraCtrRep")
             If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Then
                 switch_service.Start()
+                Dim limite As Date = Now.AddSeconds(30)
                 Do Until switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Running)
                     switch_service.Refresh()
+                    If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) And Now > limite Then Exit Do
                     Application.DoEvents()
                 Loop
             End If
@@ -134,7 +138,7 @@ Partial Public Class Form1
     Private Sub stop_control_click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             Dim switch_service = New ServiceController("Tellatra Control")
-            If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
+            If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False And switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
                 switch_service.Stop()
                 Do Until switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped)
                     switch_service.Refresh()
@@ -221,8 +225,10 @@ Partial Public Class Form1
             Dim switch_service = New ServiceController("Tellatra Telegram")
             If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                 switch_service.Start()
+                Dim limite As Date = Now.AddSeconds(30)
                 Do Until switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Running)
                     switch_service.Refresh()
+                    If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) And Now > limite Then Exit Do
                     Application.DoEvents()
                 Loop
                 If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Running) = True Then
@@ -242,7 +248,7 @@ Partial Public Class Form1
     Private Sub stop_telegram_click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             Dim switch_service = New ServiceController("Tellatra Telegram")
-            If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
+            If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False And switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
                 switch_service.Stop()
                 Do Until switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped)
                     switch_service.Refresh()
@@ -305,10 +311,12 @@ Partial Public Class Form1
             Dim switch_service = New ServiceController("Tellatra Mail")
             If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) Then
                 switch_service.Start()
-                ' The same unbounded Refresh and DoEvents wait as the other start handlers. It
-                ' returns only when Tellatra Mail is read as Running.
+                ' The same Refresh and DoEvents wait as the other start handlers. It returns when
+                ' Tellatra Mail is read as Running, or still reads Stopped 30 seconds after the start.
+                Dim limite As Date = Now.AddSeconds(30)
                 Do Until switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Running)
                     switch_service.Refresh()
+                    If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) And Now > limite Then Exit Do
                     Application.DoEvents()
                 Loop
                 If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Running) Then
@@ -329,7 +337,7 @@ Partial Public Class Form1
     Private Sub stop_correo_click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             Dim switch_service = New ServiceController("Tellatra Mail")
-            If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
+            If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False And switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
                 switch_service.Stop()
                 Do Until switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped)
                     switch_service.Refresh()
@@ -355,7 +363,7 @@ Partial Public Class Form1
     Private Sub stop_receiber_gps_click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             Dim switch_service = New ServiceController("Tellatra Receiber IP GPS")
-            If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False Or switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
+            If switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.Stopped) = False And switch_service.Status.Equals(ServiceProcess.ServiceControllerStatus.StopPending) = False Then
                 switch_service.Stop()
                 ' Stopping the GPS receiver waits for Stopped before showing the balloon. The
                 ' matching start handler does not wait.
