@@ -54,19 +54,18 @@ Partial Public Class mensajes
             ' trimmed text.
             buff = buff.Trim
             buff = buff.ToString
-            ' Holds the 1-based position of the first colon in the chunk, as found by InStr. Both
-            ' error checks below reuse it.
+            ' Holds the 1-based position of the colon that ends the error prefix, as found by
+            ' InStr. Each error check below sets it from its own prefix.
             Dim busy As Integer
 
             ' InStr returns a 1-based position, or 0 when the text is absent, so > 0 means the
             ' prefix appears anywhere in the chunk. The search text includes the colon, so a reply
             ' without the colon right after "ERROR" does not match.
             If InStr(buff, "+CME ERROR:") > 0 Then
-                ' This is the first colon anywhere in the chunk, not necessarily the one in the
-                ' error prefix. When the chunk starts with the reply, the positions line up. For
-                ' example, "+CME ERROR:" is eleven characters, so in "+CME ERROR: 21" the colon is
-                ' at 11.
-                busy = InStr(buff, ":")
+                ' This is the colon of the "+CME ERROR" prefix, wherever the reply sits in the
+                ' chunk. For example, "+CME ERROR:" is eleven characters, so in "+CME ERROR: 21"
+                ' the colon is at 11.
+                busy = InStr(buff, "+CME ERROR:") + Len("+CME ERROR")
                 ' Takes at most four characters after the colon and turns them into a number.
                 ' Continuing the example, Mid$ from position 12 gives " 21", and Val gives 21.
                 ' With one space after the colon, at most three digits are read, as in " 772". Val
@@ -520,9 +519,9 @@ Partial Public Class mensajes
             ' Rows from this list use the "Red Celular" label, while the +CME list uses "Modem",
             ' which keeps the two sources apart in the history.
             If InStr(buff, "+CMS ERROR:") > 0 Then
-                ' Same rule as the +CME check: this is the first colon in the whole trimmed chunk.
+                ' Same rule as the +CME check: this is the colon of the "+CMS ERROR" prefix.
                 ' The value is recomputed here because the +CME block may not have run.
-                busy = InStr(buff, ":")
+                busy = InStr(buff, "+CMS ERROR:") + Len("+CMS ERROR")
 
                 ' Parsed exactly like the +CME code: up to four characters after the colon, read
                 ' with Val. Int32 is the same type as Integer. For example, in "+CMS ERROR: 500"

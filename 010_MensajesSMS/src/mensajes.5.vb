@@ -45,11 +45,10 @@ Partial Public Class mensajes
             Dim msj_pos As Integer, Cod_Error As Integer
 
             If InStr(data_gsm7, "+CME ERROR:") > 0 Then
-                ' InStr finds the first colon anywhere in the chunk, not the one after the prefix.
-                ' The number is read correctly only when the error line is the first text in the
-                ' chunk that holds a colon. InStr is 1-based, so msj_pos + 1 is the first
-                ' character after that colon.
-                msj_pos = InStr(data_gsm7, ":")
+                ' msj_pos is the colon that ends the "+CME ERROR" prefix, so an earlier reply with
+                ' a colon in the same chunk does not move the read. InStr is 1-based, so msj_pos + 1
+                ' is the first character after that colon.
+                msj_pos = InStr(data_gsm7, "+CME ERROR:") + Len("+CME ERROR")
                 ' Val skips leading spaces, reads digits, and stops at the first other character,
                 ' so ": 10" gives 10 and ": 772" gives 772. Mid takes only four characters, which
                 ' leaves room for three digits after one space. If the modem reports the error as
@@ -311,10 +310,9 @@ Partial Public Class mensajes
 
 
             ' This is a separate If, not ElseIf, so a chunk holding both prefixes is handled by
-            ' both blocks. Both read the number after the same first colon, so both see the same
-            ' Cod_Error.
+            ' both blocks. Each reads the number after the colon of its own prefix.
             If InStr(data_gsm7, "+CMS ERROR:") > 0 Then
-                msj_pos = InStr(data_gsm7, ":")
+                msj_pos = InStr(data_gsm7, "+CMS ERROR:") + Len("+CMS ERROR")
                 Cod_Error = Val(Mid(data_gsm7, msj_pos + 1, 4))
                 ' Errors with the "+CMS ERROR:" prefix are logged as "Red Celular" faults, and
                 ' none of them resets or restarts the modem. Code 0 has no branch here. A CMS

@@ -14,7 +14,7 @@ Partial Public Class mensajes
     Inherits System.ServiceProcess.ServiceBase
 
     ''' <summary>
-    ''' Sends one text through the modem on serialport2 in up to three parts. Each part takes about
+    ''' Sends one text through the modem on serialport2 in 150-character parts. Each part takes about
     ''' 8 seconds (two 1-second sleeps and a 6-second wait), so a three-part text holds the caller
     ''' for about 24 seconds. Returns True when no write threw. Failures are logged and return False
     ''' instead of raising.
@@ -32,7 +32,7 @@ Partial Public Class mensajes
             ' Texts are split into 150-character parts, each sent as its own SMS. For example, 320
             ' characters become parts of 150, 150 and 20. Every Environment.NewLine in the text
             ' adds two characters to this length. Everything past 300 characters goes into the
-            ' third part, so that part is not capped at 150.
+            ' third part, which is sent in parts of up to 150 characters.
             If Len(txtSMS) > 150 Then
                 texto_1 = Left(txtSMS, 150)
                 texto_2 = Mid$(txtSMS, 151, Len(txtSMS) - 150)
@@ -78,9 +78,11 @@ Partial Public Class mensajes
                         Application.DoEvents()
                     Loop
 
+                    Do While Len(texto_3) > 0
                     serialport2.Write("AT+CMGS=" & Chr(34) & numero & Chr(34) & Chr(13))
                     Thread.Sleep(1000)
-                    serialport2.Write(texto_3 & Chr(26))
+                    serialport2.Write(Left(texto_3, 150) & Chr(26))
+                    texto_3 = Mid$(texto_3, 151)
                     Thread.Sleep(1000)
                     serialport2.DiscardInBuffer()
                     pasa = Now()
@@ -88,6 +90,7 @@ Partial Public Class mensajes
                     ahora = pasa.AddSeconds(tiempototal)
                     Do Until Now() > ahora
                         Application.DoEvents()
+                    Loop
                     Loop
                 Else
                     serialport2.Write("AT+CMGS=" & Chr(34) & numero & Chr(34) & Chr(13))
@@ -142,7 +145,7 @@ Partial Public Class mensajes
             enviar_msg_2 = True
         Catch ex As Exception
             enviar_msg_2 = False
-            EventLog.WriteEntry(ex.Message, "Servicio Mensajes_SMS - mensajes - enviar_msg_2")
+            eventlog_sms.WriteEntry(valida_textbox(ex.Message) & " - enviar_msg_2")
             errors_log(ex.Message, "Servicio Mensajes_SMS - mensajes - enviar_msg_2")
             Err.Clear()
         End Try
@@ -195,9 +198,11 @@ Partial Public Class mensajes
                         Application.DoEvents()
                     Loop
 
+                    Do While Len(texto_3) > 0
                     serialport3.Write("AT+CMGS=" & Chr(34) & numero & Chr(34) & Chr(13))
                     Thread.Sleep(1000)
-                    serialport3.Write(texto_3 & Chr(26))
+                    serialport3.Write(Left(texto_3, 150) & Chr(26))
+                    texto_3 = Mid$(texto_3, 151)
                     Thread.Sleep(1000)
                     serialport3.DiscardInBuffer()
                     pasa = Now()
@@ -205,6 +210,7 @@ Partial Public Class mensajes
                     ahora = pasa.AddSeconds(tiempototal)
                     Do Until Now() > ahora
                         Application.DoEvents()
+                    Loop
                     Loop
                 Else
                     serialport3.Write("AT+CMGS=" & Chr(34) & numero & Chr(34) & Chr(13))
@@ -259,7 +265,7 @@ Partial Public Class mensajes
             enviar_msg_3 = True
         Catch ex As Exception
             enviar_msg_3 = False
-            EventLog.WriteEntry(ex.Message, "Servicio Mensajes_SMS - mensajes - enviar_msg_3")
+            eventlog_sms.WriteEntry(valida_textbox(ex.Message) & " - enviar_msg_3")
             errors_log(ex.Message, "Servicio Mensajes_SMS - mensajes - enviar_msg_3")
             Err.Clear()
         End Try
@@ -311,9 +317,11 @@ Partial Public Class mensajes
                         Application.DoEvents()
                     Loop
 
+                    Do While Len(texto_3) > 0
                     serialport4.Write("AT+CMGS=" & Chr(34) & numero & Chr(34) & Chr(13))
                     Thread.Sleep(1000)
-                    serialport4.Write(texto_3 & Chr(26))
+                    serialport4.Write(Left(texto_3, 150) & Chr(26))
+                    texto_3 = Mid$(texto_3, 151)
                     Thread.Sleep(1000)
                     serialport4.DiscardInBuffer()
                     pasa = Now()
@@ -321,6 +329,7 @@ Partial Public Class mensajes
                     ahora = pasa.AddSeconds(tiempototal)
                     Do Until Now() > ahora
                         Application.DoEvents()
+                    Loop
                     Loop
                 Else
                     serialport4.Write("AT+CMGS=" & Chr(34) & numero & Chr(34) & Chr(13))
@@ -375,7 +384,7 @@ Partial Public Class mensajes
             enviar_msg_4 = True
         Catch ex As Exception
             enviar_msg_4 = False
-            EventLog.WriteEntry(ex.Message, "Servicio Mensajes_SMS - mensajes - enviar_msg_4")
+            eventlog_sms.WriteEntry(valida_textbox(ex.Message) & " - enviar_msg_4")
             errors_log(ex.Message, "Servicio Mensajes_SMS - mensajes - enviar_msg_4")
             Err.Clear()
         End Try
@@ -557,6 +566,7 @@ Partial Public Class mensajes
                     Else
                         dbs.Execute("insert into control_servicios(puerto_2) value ('True')")
                     End If
+                    If rst_serv.State > 0 Then rst_serv.Close()
                 Catch ex As Exception
                     Err.Clear()
 

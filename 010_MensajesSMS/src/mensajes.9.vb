@@ -69,6 +69,7 @@ Partial Public Class mensajes
                     Else
                         dbs.Execute("insert into control_servicios(puerto_3) value ('True')")
                     End If
+                    If rst_serv.State > 0 Then rst_serv.Close()
                 Catch ex As Exception
                     Err.Clear()
                     If Not rst_serv Is Nothing Then
@@ -158,6 +159,7 @@ Partial Public Class mensajes
                     Else
                         dbs.Execute("insert into control_servicios(puerto_4) value ('True')")
                     End If
+                    If rst_serv.State > 0 Then rst_serv.Close()
                 Catch ex As Exception
                     Err.Clear()
                     If Not rst_serv Is Nothing Then
@@ -195,7 +197,7 @@ Partial Public Class mensajes
             End If
             Dim buff As String = serialport4.ReadExisting().Trim
             If InStr(buff, "+CME ERROR:") > 0 Then
-                Dim cde As Integer = Val(Mid$(buff, InStr(buff, ":") + 1, 4))
+                Dim cde As Integer = Val(Mid$(buff, InStr(buff, "+CME ERROR:") + Len("+CME ERROR") + 1, 4))
                 carga_hst_db("Módem 4", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), "Error - Modem - " & buff)
                 If cde = 0 Or cde = 1 Then
                     reset_modem(4)

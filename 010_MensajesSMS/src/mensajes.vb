@@ -360,7 +360,7 @@ Partial Public Class mensajes
                 End If
             End If
         Catch ex As Exception
-            EventLog.WriteEntry(ex.Message, "Servicio Mensajes_SMS - mensajes - reset_modem")
+            eventlog_sms.WriteEntry("Servicio Mensajes_SMS - mensajes - reset_modem - " & ex.Message)
             errors_log(ex.Message, "Servicio Mensajes_SMS - mensajes - reset_modem")
             Err.Clear()
             ' On any failure, ports 1 to 4 are all marked as failed in sms_conf, whichever
@@ -504,6 +504,7 @@ Partial Public Class mensajes
 
                         dbs.Execute("insert into control_servicios(puerto_1) value ('True')")
                     End If
+                    If rst_control.State > 0 Then rst_control.Close()
                 Catch ex2 As Exception
                     Err.Clear()
 
