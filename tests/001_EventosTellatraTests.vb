@@ -189,6 +189,14 @@ Public Class EventosTellatraTests
         Assert.Equal("ROBO SIA|BA03 - (PM)|PUERTA PRINCIPAL - (3)", Fila("select concat_ws('|',tipo,codigo,descripcion) from temporales where cuenta_mst = '9E01'"))
     End Sub
 
+    ' A PM frame with one event per slash: each event keeps its whole zone, also those before the last.
+    <Fact>
+    Public Sub Trama_PM_con_varios_eventos()
+        Trama("S011[#9E01|Nri1/BA13/BA03]", "15", "PM")
+        Assert.True(Db.WaitFor(Function() Fila("select count(*) from temporales where cuenta_mst = '9E01'") = "2", 20))
+        Assert.Equal("ROBO SIA - (13)", Fila("select descripcion from temporales where cuenta_mst = '9E01' and codigo = 'BA13 - (PM)'"))
+    End Sub
+
     ' A baton's report (canal SKY) whose tag row has no name is queued as an unknown tag's is, by every copy.
     <Fact>
     Public Sub Reporte_de_baston_sin_nombre_queda_pendiente()

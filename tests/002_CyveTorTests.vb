@@ -100,6 +100,20 @@ Public Class CyveTorTests
         End Using
     End Sub
 
+    ' The rotation follows the relays that are up: a counter past a smaller set starts again at the first relay, and a
+    ' relay down between two others is skipped.
+    <Fact>
+    Public Sub RotationFollowsTheRelaysThatAreUp()
+        Using gw As New Gateway(18091)
+            Dim telegram As CyveTor.Telegram = Loaded()
+            For Each relays As String() In New String()() {({"/a", "/b", "/c"}), ({"/a", "/b", "/c"}), ({"/a", "/b", ""}), ({"/a", "", "/c"}), ({"/a", "", "/c"})}
+                Dim slots As String() = relays.Select(Function(r) If(r = "", "", gw.Url & r)).ToArray()
+                Run(telegram, "distribuir_whats", New Object() {New String() {slots(0), slots(1), slots(2), "", "", "", "", "", "texto", "593991000006", "msg-text", "", Nothing}})
+            Next
+            Assert.Equal({"/a", "/b", "/a", "/c", "/a"}, gw.Records("").Select(Function(r) r("path").ToString).ToArray())
+        End Using
+    End Sub
+
     ' Failover: a relay that does not answer is marked down and the message goes to the next relay 30 s later.
     <Fact>
     Public Sub UnansweredMessageFailsOverToTheNextRelay()
