@@ -200,7 +200,7 @@ Partial Public Class Receiber_Tellatra
 
                         ' puerto dsc listen
                         Try
-                            If IsDBNull(rs.Fields("puerto_ip3_dsc").Value) = False And Not (rs.Fields("puerto_ip3_dsc").Value = "") Then
+                            If IsDBNull(rs.Fields("puerto_ip3_dsc").Value) = False AndAlso rs.Fields("puerto_ip3_dsc").Value.ToString <> "" Then
                                 If Not IsDBNull(rs.Fields("dsc_ip3").Value) Then
                                     ' Only the text "True" enables this listener. A Boolean field
                                     ' converts to that, but a stored "1" or "true" would leave the
@@ -229,7 +229,7 @@ Partial Public Class Receiber_Tellatra
 
                         'Power Manage
                         Try
-                            If IsDBNull(rs.Fields("puerto_pm").Value) = False And Not (rs.Fields("puerto_pm").Value = "") Then
+                            If IsDBNull(rs.Fields("puerto_pm").Value) = False AndAlso rs.Fields("puerto_pm").Value.ToString <> "" Then
                                 If Not IsDBNull(rs.Fields("activo_pm").Value) Then
                                     If rs.Fields("activo_pm").Value.ToString = "True" Then
 
@@ -248,7 +248,7 @@ Partial Public Class Receiber_Tellatra
                         'AJAX
                         Try
 
-                            If IsDBNull(rs.Fields("puerto_ip3_ajax").Value) = False And Not (rs.Fields("puerto_ip3_ajax").Value = "") Then
+                            If IsDBNull(rs.Fields("puerto_ip3_ajax").Value) = False AndAlso rs.Fields("puerto_ip3_ajax").Value.ToString <> "" Then
                                 If Not IsDBNull(rs.Fields("ajax").Value) Then
                                     If rs.Fields("ajax").Value.ToString = "True" Then
                                         puerto_ajax = rs.Fields("puerto_ip3_ajax").Value.ToString
@@ -265,7 +265,7 @@ Partial Public Class Receiber_Tellatra
 
                         'Netio Socket
                         Try
-                            If IsDBNull(rs.Fields("puerto_netio").Value) = False And Not (rs.Fields("puerto_netio").Value = "") Then
+                            If IsDBNull(rs.Fields("puerto_netio").Value) = False AndAlso rs.Fields("puerto_netio").Value.ToString <> "" Then
                                 If Not IsDBNull(rs.Fields("activo_netio").Value) Then
                                     If rs.Fields("activo_netio").Value.ToString = "True" Then
                                         puerto_netio = rs.Fields("puerto_netio").Value.ToString
@@ -281,7 +281,7 @@ Partial Public Class Receiber_Tellatra
 
                         'Risco Socket
                         Try
-                            If IsDBNull(rs.Fields("puerto_ip3_risco").Value) = False And Not (rs.Fields("puerto_ip3_risco").Value = "") Then
+                            If IsDBNull(rs.Fields("puerto_ip3_risco").Value) = False AndAlso rs.Fields("puerto_ip3_risco").Value.ToString <> "" Then
 
                                 If Not IsDBNull(rs.Fields("risco").Value) Then
                                     If rs.Fields("risco").Value.ToString = "True" Then
@@ -299,7 +299,7 @@ Partial Public Class Receiber_Tellatra
 
                         'SIA DC7
                         Try
-                            If IsDBNull(rs.Fields("puerto_ip3_sia").Value) = False And Not (rs.Fields("puerto_ip3_sia").Value = "") Then
+                            If IsDBNull(rs.Fields("puerto_ip3_sia").Value) = False AndAlso rs.Fields("puerto_ip3_sia").Value.ToString <> "" Then
 
                                 If Not IsDBNull(rs.Fields("sia_ip3").Value) Then
                                     If rs.Fields("sia_ip3").Value.ToString = "True" Then

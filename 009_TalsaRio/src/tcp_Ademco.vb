@@ -144,11 +144,11 @@ Public Class tcp_Ademco
             If flujo IsNot Nothing Then flujo.Close()
             If cliente IsNot Nothing Then cliente.Close()
             thread_listbox1_ademco_ip1 = New Thread(AddressOf registra_fich_Ademco)
-            thread_listbox1_ademco_ip1.Start("Rcb-Ademco - " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & " - Cliente Ademco desconectado por completo.")
+            thread_listbox1_ademco_ip1.Start("Rcb-Ademco - " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & " - Cliente Ademco desconectado por completo.")
         Catch ex As Exception
             Err.Clear()
             thread_listbox1_ademco_ip1 = New Thread(AddressOf registra_fich_Ademco)
-            thread_listbox1_ademco_ip1.Start("Rcb-Ademco - Desconectar : " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & " - " & ex.Message)
+            thread_listbox1_ademco_ip1.Start("Rcb-Ademco - Desconectar : " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & " - " & ex.Message)
         End Try
     End Sub
     Public Async Function ConectarYEscuchar(ByVal ip As String, ByVal puerto As Integer) As Task
@@ -159,14 +159,15 @@ Public Class tcp_Ademco
             Await cliente.ConnectAsync(ip, puerto)
             flujo = cliente.GetStream()
             thread_listbox1_ademco_ip1 = New Thread(AddressOf registra_fich_Ademco)
-            thread_listbox1_ademco_ip1.Start("Rcb-Ademco - " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & " - Ademco Client Connected!")
+            thread_listbox1_ademco_ip1.Start("Rcb-Ademco - " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & " - Ademco Client Connected!")
             cts = New CancellationTokenSource()
             ' The loop is started and not awaited, so this method returns as soon as the
             ' connection is made.
             Task.Run(Function() BucleDeEscucha(cts.Token))
         Catch ex As Exception
+            If cliente IsNot Nothing Then cliente.Close()
             thread_listbox1_ademco_ip1 = New Thread(AddressOf registra_fich_Ademco)
-            thread_listbox1_ademco_ip1.Start("Rcb-Ademco -  Error al conectar: " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & " - " & ex.Message)
+            thread_listbox1_ademco_ip1.Start("Rcb-Ademco -  Error al conectar: " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & " - " & ex.Message)
         End Try
     End Function
 
@@ -184,7 +185,7 @@ Public Class tcp_Ademco
                 If bytesLeidos = 0 Then
                     Console.WriteLine("El servidor ha cerrado la conexión.")
                     thread_listbox1_ademco_ip1 = New Thread(AddressOf registra_fich_Ademco)
-                    thread_listbox1_ademco_ip1.Start("Rcb-Ademco - " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & " - El servidor ha cerrado la conexión.")
+                    thread_listbox1_ademco_ip1.Start("Rcb-Ademco - " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & " - El servidor ha cerrado la conexión.")
                     Exit Do
                 End If
                 mensaje = Encoding.UTF8.GetString(buffer, 0, bytesLeidos)
@@ -194,7 +195,7 @@ Public Class tcp_Ademco
                     thread_procesar_evento_ademco = New Thread(AddressOf procesar_evento_ademco)
                     thread_procesar_evento_ademco.Start(mensaje)
                     thread_listbox1_ademco_ip1 = New Thread(AddressOf registra_fich_Ademco)
-                    thread_listbox1_ademco_ip1.Start("Rcb-Ademco - " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & " - " & Valida_code_ademco(mensaje))
+                    thread_listbox1_ademco_ip1.Start("Rcb-Ademco - " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & " - " & Valida_code_ademco(mensaje))
                 End If
 
                 ' Chr(6) encodes to the single byte 6. It is sent after every non-empty read,
@@ -205,17 +206,20 @@ Public Class tcp_Ademco
             Loop
         Catch ex As ObjectDisposedException
             thread_listbox1_ademco_ip1 = New Thread(AddressOf registra_fich_Ademco)
-            thread_listbox1_ademco_ip1.Start("Rcb-Ademco - Escucha finalizada.: " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & " - " & ex.Message)
+            thread_listbox1_ademco_ip1.Start("Rcb-Ademco - Escucha finalizada.: " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & " - " & ex.Message)
         Catch ex As Exception
             thread_listbox1_ademco_ip1 = New Thread(AddressOf registra_fich_Ademco)
-            thread_listbox1_ademco_ip1.Start("Rcb-Ademco - Error en la escucha: " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & " - " & ex.Message)
+            thread_listbox1_ademco_ip1.Start("Rcb-Ademco - Error en la escucha: " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & " - " & ex.Message)
         Finally
             ' The Finally block runs on every way out of the loop: peer close, read error, or
-            ' cancellation from Desconectar. It always disconnects, waits 5 seconds and
-            ' reconnects, so calling Desconectar on its own does not stop the link coming back.
+            ' cancellation from Desconectar. It always disconnects; it waits 5 seconds and
+            ' reconnects unless Desconectar was called from outside to close the link.
+            Dim cierre_manual As Boolean = token.IsCancellationRequested
             Desconectar()
-            Thread.Sleep(5000)
-            ConectarYEscuchar(ademco_host_ip, ademco_puerto)
+            If Not cierre_manual Then
+                Thread.Sleep(5000)
+                ConectarYEscuchar(ademco_host_ip, ademco_puerto)
+            End If
         End Try
     End Function
 
