@@ -29,8 +29,8 @@ Public Class Service1
     End Sub
 
     ''' <summary>
-    ''' Does not return until valida_service returns True or a load step fails. Until then it checks
-    ''' again every 10 seconds.
+    ''' On a separate thread, waits until valida_service returns True or a load step fails, checking
+    ''' again every 10 seconds; OnStart returns at once.
     ''' </summary>
     Protected Overrides Sub OnStart(ByVal args() As String)
         ' Add code here to start your service. This method should set things
@@ -39,6 +39,7 @@ Public Class Service1
         Globalization.CultureInfo.DefaultThreadCurrentCulture = New System.Globalization.CultureInfo("es-ES")
         Globalization.CultureInfo.DefaultThreadCurrentUICulture = New System.Globalization.CultureInfo("es-ES")
 
+        Dim inicio_th As New System.Threading.Thread(Sub()
         Try
             While True
                 If valida_service() = True Then
@@ -67,6 +68,9 @@ Public Class Service1
             errors_log(ex.Message, "Error Replica Control - Service1 OnStart ")
             Err.Clear()
         End Try
+                                                      End Sub)
+        inicio_th.IsBackground = True
+        inicio_th.Start()
 
 
     End Sub
