@@ -132,7 +132,9 @@ Partial Public Class frm_opclient
                 rst_group.Close()
                 ' The loader chosen depends on the checked boxes and on which tables received
                 ' rows. Each loader's name lists the sections it shows. When RadioButton1 is
-                ' unchecked no loader runs, yet the viewer still opens below.
+                ' unchecked no loader runs, and the viewer, whose ReportSource every loader sets,
+                ' does not open below.
+                Frm_reportes.CrystalReportViewer1.ReportSource = Nothing
                 If RadioButton1.Checked = True Then
                     Select Case True
                         ' Select Case True runs the first Case whose expression is True, so the
@@ -422,7 +424,7 @@ Partial Public Class frm_opclient
                 End If
                 ' ShowDialog throws for a form that is not top-level, so this is set first. The
                 ' viewer opens modally only when a loader ran above.
-                If RadioButton1.Checked AndAlso ((CheckBox1.Checked AndAlso client.Rows.Count > 0 AndAlso partic.Rows.Count > 0) OrElse (Not CheckBox1.Checked AndAlso (usr.Rows.Count > 0 OrElse zon.Rows.Count > 0 OrElse horario.Rows.Count > 0))) Then
+                If Frm_reportes.CrystalReportViewer1.ReportSource IsNot Nothing Then
                     Frm_reportes.TopLevel = True
                     Frm_reportes.ShowDialog()
                 End If

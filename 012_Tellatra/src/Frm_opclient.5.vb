@@ -189,7 +189,8 @@ Partial Public Class frm_opclient
                 rst_clientes.Filter = ""
                 ' Picks a layout from the checked options and from which tables received rows.
                 ' When nothing is picked, for example with RadioButton1 clear, Frm_reportes is
-                ' not shown below.
+                ' not shown below: every loader sets the viewer's ReportSource.
+                Frm_reportes.CrystalReportViewer1.ReportSource = Nothing
                 If RadioButton1.Checked = True Then
                     ' With phones (CheckBox1), the cargar_datos_* layouts are used and clients and
                     ' partitions must both have rows. Without phones, the cargar_* layouts depend
@@ -601,7 +602,7 @@ Partial Public Class frm_opclient
                     End Select
                 End If
 
-                If RadioButton1.Checked AndAlso ((CheckBox1.Checked AndAlso tbrpt_cliente.Rows.Count > 0 AndAlso tbrpt_part.Rows.Count > 0) OrElse (Not CheckBox1.Checked AndAlso (tbrpt_usr.Rows.Count > 0 OrElse tbrpt_zone.Rows.Count > 0 OrElse tbrpt_horario.Rows.Count > 0))) Then
+                If Frm_reportes.CrystalReportViewer1.ReportSource IsNot Nothing Then
                     ' ShowDialog throws for a form that is not top-level, so TopLevel is set first.
                     Frm_reportes.TopLevel = True
 

@@ -290,6 +290,7 @@ Partial Public Class frm_opclient
                 End If
 
                 '=========================== cargamos el informe segun los datos.
+                Frm_reportes.CrystalReportViewer1.ReportSource = Nothing
                 If RadioButton1.Checked = True Then
                     ' The report loader is chosen from the checked boxes and from which tables got
                     ' rows. For example, with all four boxes checked and users and schedules found
@@ -600,8 +601,8 @@ Partial Public Class frm_opclient
                         End If
                     End If
                 End If
-                ' The report form is shown only when a loader ran above.
-                If RadioButton1.Checked AndAlso ((CheckBox1.Checked AndAlso rpt_cliente.Rows.Count > 0 AndAlso rpt_part.Rows.Count > 0) OrElse (Not CheckBox1.Checked AndAlso (rpt_usr.Rows.Count > 0 OrElse rpt_zone.Rows.Count > 0 OrElse rpt_horario.Rows.Count > 0))) Then
+                ' The report form is shown only when a loader above set its ReportSource.
+                If Frm_reportes.CrystalReportViewer1.ReportSource IsNot Nothing Then
                     Frm_reportes.TopLevel = True
                     Frm_reportes.ShowDialog()
                 End If
