@@ -447,27 +447,12 @@ siguiente_linea:
 
             End If
 
-            ' When neither branch matches, the recordset is closed here and the function returns
-            ' the default False.
-            If Not rst_puerto_ip Is Nothing Then
-                ' State > 0 means the recordset is not adStateClosed.
-                If rst_puerto_ip.State > 0 Then
-                    rst_puerto_ip.Close()
-                End If
-                rst_puerto_ip = Nothing
-            End If
+            ' When neither branch matches, the function returns the default False.
 
         Catch ex As Exception
 
 
-            ' After an error, the recordset is closed before logging, and the function returns
-            ' False.
-            If Not rst_puerto_ip Is Nothing Then
-                If rst_puerto_ip.State > 0 Then
-                    rst_puerto_ip.Close()
-                End If
-                rst_puerto_ip = Nothing
-            End If
+            ' After an error, the function returns False.
 
             eventlog_receiber.WriteEntry("Error " & valida_textbox(ex.Message) & " - Conectar Puerto IP 1 - Manual")
 
@@ -475,6 +460,8 @@ siguiente_linea:
             Err.Clear() : GoTo error_conexion_ip
 
         Finally
+            ' The recordset is closed on every way out, the Returns above included. State > 0
+            ' means it is not adStateClosed.
             If Not rst_puerto_ip Is Nothing Then
                 If rst_puerto_ip.State > 0 Then
                     rst_puerto_ip.Close()
@@ -556,21 +543,7 @@ error_conexion_ip:
 
             End If
 
-            If Not rst_puerto_ip Is Nothing Then
-                If rst_puerto_ip.State > 0 Then
-                    rst_puerto_ip.Close()
-                End If
-                rst_puerto_ip = Nothing
-            End If
-
         Catch ex As Exception
-
-            If Not rst_puerto_ip Is Nothing Then
-                If rst_puerto_ip.State > 0 Then
-                    rst_puerto_ip.Close()
-                End If
-                rst_puerto_ip = Nothing
-            End If
 
             eventlog_receiber.WriteEntry("Error " & valida_textbox(ex.Message) & " - Conectar Puerto IP 2 - Manual")
 
@@ -578,6 +551,8 @@ error_conexion_ip:
             Err.Clear() : GoTo error_conexion_ip
 
         Finally
+            ' The recordset is closed on every way out, the Returns above included. State > 0
+            ' means it is not adStateClosed.
             If Not rst_puerto_ip Is Nothing Then
                 If rst_puerto_ip.State > 0 Then
                     rst_puerto_ip.Close()
