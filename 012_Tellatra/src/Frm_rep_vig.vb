@@ -78,11 +78,11 @@ Public Class Frm_rep_vig
             If RadioButton1.Checked = True Or RadioButton2.Checked = True Or RadioButton3.Checked = True Then
                 Me.Cursor = Cursors.WaitCursor
                 Dim fech_i As String = Format(DateTimePicker1.Value, "yyyy-MM-dd")
-                ' The start bound is 00:00:01 and the end bound is 23:59:59, so BETWEEN covers the
+                ' The start bound is 00:00:00 and the end bound is 23:59:59, so BETWEEN covers the
                 ' chosen days up to the last whole second of the end date. The yyyy-MM-dd form
-                ' makes text order match date order, e.g. 2024-03-01 00:00:01 to 2024-03-05
+                ' makes text order match date order, e.g. 2024-03-01 00:00:00 to 2024-03-05
                 ' 23:59:59.
-                fech_i = fech_i & " 00:00:01"
+                fech_i = fech_i & " 00:00:00"
                 Dim fech_f As String = Format(DateTimePicker2.Value, "yyyy-MM-dd")
                 fech_f = fech_f & " 23:59:59"
                 Dim rep As New reportviewer
@@ -104,6 +104,7 @@ Public Class Frm_rep_vig
                         ' nombre & " - " & cuenta with four-character accounts. Quotes are doubled
                         ' before the value goes into the SQL text.
                         rs.Open("select * from registros where fecha between '" & fech_i & "' and '" & fech_f & "' and cuenta_mst = '" & Replace(Strings.Right(ComboBox1.Text, 4), "'", "''") & "'", dbs_vigilancia, 2, 1)
+                        Try
                         If rs.EOF = 0 Then
                             ' The export path hands the recordset straight to reporte_excel and
                             ' adds no rows to dt. Because of that, the viewer below is not opened.
@@ -147,9 +148,11 @@ Public Class Frm_rep_vig
                                     rs.MoveNext()
                                 End While
                             End If
+                        End If
+                        Finally
                             rs.Close()
                             rs = Nothing
-                        End If
+                        End Try
                     Else
                         rs = New ADODB.Recordset
                         rs.Open("select * from registros where fecha between '" & fech_i & "' and '" & fech_f & "'", dbs_vigilancia, 2, 1)
@@ -191,9 +194,9 @@ Public Class Frm_rep_vig
                                     rs.MoveNext()
                                 End While
                             End If
-                            rs.Close()
-                            rs = Nothing
                         End If
+                        rs.Close()
+                        rs = Nothing
                     End If
                     ' With no matching records, or after an export, dt has no rows and nothing
                     ' else is shown to the user.
@@ -251,9 +254,9 @@ Public Class Frm_rep_vig
                                     rs.MoveNext()
                                 End While
                             End If
-                            rs.Close()
-                            rs = Nothing
                         End If
+                        rs.Close()
+                        rs = Nothing
                     Else
                         rs = New ADODB.Recordset
                         rs.Open("select * from registros_repo where fecha between '" & fech_i & "' and '" & fech_f & "'", dbs_vigilancia, 2, 1)
@@ -292,9 +295,9 @@ Public Class Frm_rep_vig
                                     rs.MoveNext()
                                 End While
                             End If
-                            rs.Close()
-                            rs = Nothing
                         End If
+                        rs.Close()
+                        rs = Nothing
                     End If
                     If Not dt Is Nothing Then
                         If dt.Rows.Count > 0 Then
@@ -346,9 +349,9 @@ Public Class Frm_rep_vig
                                     rs.MoveNext()
                                 End While
                             End If
-                            rs.Close()
-                            rs = Nothing
                         End If
+                        rs.Close()
+                        rs = Nothing
                     Else
                         rs = New ADODB.Recordset
                         rs.Open("select * from novedades where concat(fecha,' ',hora) between '" & fech_i & "' and '" & fech_f & "'", dbs_vigilancia, 2, 1)
@@ -386,9 +389,9 @@ Public Class Frm_rep_vig
                                     rs.MoveNext()
                                 End While
                             End If
-                            rs.Close()
-                            rs = Nothing
                         End If
+                        rs.Close()
+                        rs = Nothing
                     End If
                     If Not dt Is Nothing Then
                         If dt.Rows.Count > 0 Then
