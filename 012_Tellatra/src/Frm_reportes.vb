@@ -26,7 +26,9 @@ Public Class Frm_reportes
                 ' lands in the Catch below and is discarded.
                 r.SetDataSource(dts)
                 ' From here on the viewer shows this report instead of any earlier one.
+                Dim anterior As Object = Me.CrystalReportViewer1.ReportSource
                 Me.CrystalReportViewer1.ReportSource = r
+                If TypeOf anterior Is ReportDocument Then CType(anterior, ReportDocument).Dispose()
                 Me.CrystalReportViewer1.Refresh()
                 ' Clearing the local only drops this method's reference. The viewer still holds
                 ' the report through ReportSource, so the report stays alive for as long as it is
@@ -35,7 +37,9 @@ Public Class Frm_reportes
             Else
                 Dim r As New Historicos
                 r.SetDataSource(dts)
+                Dim anterior As Object = Me.CrystalReportViewer1.ReportSource
                 Me.CrystalReportViewer1.ReportSource = r
+                If TypeOf anterior Is ReportDocument Then CType(anterior, ReportDocument).Dispose()
                 Me.CrystalReportViewer1.Refresh()
                 r = Nothing
             End If
@@ -627,7 +631,10 @@ Public Class Frm_reportes
         ' or closing its view is discarded, so closing the form always completes.
         Try
             Me.CrystalReportViewer1.ParameterFieldInfo.Clear()
+            Dim actual As Object = Me.CrystalReportViewer1.ReportSource
             Me.CrystalReportViewer1.CloseView(Me)
+            Me.CrystalReportViewer1.ReportSource = Nothing
+            If TypeOf actual Is ReportDocument Then CType(actual, ReportDocument).Dispose()
             rep_hist = Nothing
         Catch ex As Exception
             Err.Clear()
