@@ -53,7 +53,7 @@ Public Class Frm_smtp
     Private Sub Frm_smtp_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         ' The recordset is released here because Frm_smtp_Load opens a new one every time the form
         ' is shown.
-        rst_smtp.Close()
+        If rst_smtp.State = ADODB.ObjectStateEnum.adStateOpen Then rst_smtp.Close()
         rst_smtp = Nothing
     End Sub
 
