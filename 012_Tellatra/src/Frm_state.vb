@@ -1568,7 +1568,7 @@ Public Class Frm_state
 
         Catch ex As Exception
             ' Any error stops the refresh at the current partition; tiles added so far stay on
-            ' screen until the next refresh. The partition, apertura, cierre and horario
+            ' screen until the next refresh. The group, partition, apertura, cierre and horario
             ' recordsets are closed if still open; a State greater than 0 means open.
             If Not rst_part Is Nothing Then
                 If rst_part.State > 0 Then
@@ -1596,6 +1596,13 @@ Public Class Frm_state
                     rst_horario_p.Close()
                 End If
                 rst_horario_p = Nothing
+            End If
+
+            If Not rst_grp Is Nothing Then
+                If rst_grp.State > 0 Then
+                    rst_grp.Close()
+                End If
+                rst_grp = Nothing
             End If
 
             ' The error is discarded without logging; the next tick starts again from an empty
@@ -1673,6 +1680,8 @@ Public Class Frm_state
                             Return True
                         End If
                     End If
+                    rst.Close()
+                    rst = Nothing
                 End If
             End If
             Return False
