@@ -307,6 +307,7 @@ Public Class Frm_system
                         hist_aud(Label2.Text, "001", "ELIMINA REGISTRO", "ELIMINA SISTEMA - EQUIPOS", hora_mon & " - " & operador_trn & " -  Registro Automático del Sistema", Frmmon.Label3.Text & " - " & Frmmon.Label4.Text)
                         ' Actualizamos el LV
                         actualiza_lv1()
+                        id_system = 0
                         TextBox1.Text = ""
                     End If
                 Else
