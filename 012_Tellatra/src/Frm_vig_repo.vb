@@ -65,7 +65,26 @@ Public Class Frm_vig_repo
                                 End If
 
                                 If result = MsgBoxResult.Yes Then
-                                    dbs_vigilancia.Execute("update control_reportes set cuenta_mst = '" & sql_txt(cta) & "', cliente = '" & sql_txt(ComboBox1.Text) & "', hora_ini = '" & Format(DateTimePicker1.Value, "HH:mm:ss") & "', hora_fin = '" & Format(DateTimePicker2.Value, "HH:mm:ss") & "', intervalo = '" & Format(DateTimePicker3.Value, "HH:mm:ss") & "', empresa = '" & sql_txt(ComboBox2.Text) & "', puesto = '" & sql_txt(ComboBox3.Text) & "' where id = " & indice_vig)
+                                    ' Same account/post rule as the insert, leaving out the row being edited.
+                                    Dim cmd_dup As New ADODB.Command
+                                    cmd_dup.ActiveConnection = dbs_vigilancia
+                                    cmd_dup.CommandText = "select id from control_reportes where cuenta_mst = ? and puesto = ? and id <> ?"
+                                    cmd_dup.Parameters.Append(cmd_dup.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, cta))
+                                    cmd_dup.Parameters.Append(cmd_dup.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, ComboBox3.Text))
+                                    cmd_dup.Parameters.Append(cmd_dup.CreateParameter("", ADODB.DataTypeEnum.adInteger, ADODB.ParameterDirectionEnum.adParamInput, 0, indice_vig))
+                                    Dim rs_dup As ADODB.Recordset = New ADODB.Recordset
+                                    rs_dup.Open(cmd_dup, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
+                                    If rs_dup.EOF Then
+                                        dbs_vigilancia.Execute("update control_reportes set cuenta_mst = '" & sql_txt(cta) & "', cliente = '" & sql_txt(ComboBox1.Text) & "', hora_ini = '" & Format(DateTimePicker1.Value, "HH:mm:ss") & "', hora_fin = '" & Format(DateTimePicker2.Value, "HH:mm:ss") & "', intervalo = '" & Format(DateTimePicker3.Value, "HH:mm:ss") & "', empresa = '" & sql_txt(ComboBox2.Text) & "', puesto = '" & sql_txt(ComboBox3.Text) & "' where id = " & indice_vig)
+                                    Else
+                                        If idioma = "English" Then
+                                            MsgBox("Register already exists!!!")
+                                        Else
+                                            MsgBox("El Registro ya Existe")
+                                        End If
+                                    End If
+                                    rs_dup.Close()
+                                    rs_dup = Nothing
                                 End If
                             End If
                         End If
@@ -236,6 +255,7 @@ Public Class Frm_vig_repo
                         dbs_vigilancia.Execute("delete from control_reportes where id = " & Val(ListView1.FocusedItem.SubItems(6).Text))
                         carga_lv1("")
                         limpia_ctr()
+                        indice_vig = 0
                     End If
                 Else
                     If idioma = "English" Then
@@ -280,6 +300,8 @@ Public Class Frm_vig_repo
                         ' this list.
                         ComboBox3.Text = rs.Fields("puesto").Value.ToString
                     End If
+                    rs.Close()
+                    rs = Nothing
                 End If
             End If
         Catch ex As Exception
