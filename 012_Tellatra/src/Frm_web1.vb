@@ -34,6 +34,7 @@ Public Class Frm_web1
             ' address list is not shown again. A camera pop-up (named ..._pop_up_frm) does not show it.
             webbrowser_1.Navigate("about:Blank")
             Me.Controls.Remove(webbrowser_1)
+            webbrowser_1.Dispose()
             If Frm_lst_IP.Visible = False And InStr(Me.Name, "pop_up_frm") = 0 Then
                 Call Frm_lst_IP.Show()
             End If
