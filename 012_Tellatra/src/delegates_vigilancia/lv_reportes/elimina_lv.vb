@@ -37,7 +37,7 @@ Public Module elimina_lv
                 Try
                     If lv1.Items.Count > 0 Then
                         For i As Integer = 0 To lv1.Items.Count - 1
-                            If lv1.Items.Count = i - 1 Then
+                            If lv1.Items.Count <= i Then
                                 Exit For
                             End If
                             rst_elimina_fal = New Recordset
