@@ -30,7 +30,7 @@ Public Module elimina_lv
                     If carga_db(cn, "tellatra") Then
                         Dim i As Integer
                         For i = 0 To lv1.Items.Count - 1
-                            If lv1.Items.Count = i - 1 Then
+                            If i >= lv1.Items.Count Then
                                 Exit For
                             End If
                             RST_99 = New ADODB.Recordset

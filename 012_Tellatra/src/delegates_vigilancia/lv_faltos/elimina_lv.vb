@@ -39,7 +39,7 @@ Public Module elimina_lv
                     If lv1.Items.Count > 0 Then
 
                         For i As Integer = 0 To lv1.Items.Count - 1
-                            If lv1.Items.Count = i - 1 Then
+                            If i >= lv1.Items.Count Then
                                 Exit For
 
                             End If
