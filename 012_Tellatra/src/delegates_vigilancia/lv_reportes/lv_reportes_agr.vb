@@ -43,9 +43,9 @@ Public Module lv_reportes_agr
 
                     While (rst.EOF = False)
                         Dim idd As String = rst.Fields("id").Value.ToString
-                        ' Val normalises the id before the lookup, so "0012" is searched as "12".
-                        ' Or does not short-circuit, so the lookup also runs on an empty list.
-                        If lv.Items.Count <= 0 Or lv.FindItemWithText(Val(idd)) Is Nothing = True Then
+                        ' The id is compared exactly, as text, with the id column of each
+                        ' listed row.
+                        If Not id_listado(lv, idd) Then
                             Dim azul As Color = Color.Cyan
                             Dim blanco As Color = Color.AliceBlue
                             ' Columns are positional: cliente, empresa, puesto, id. The numbers
@@ -86,5 +86,12 @@ Public Module lv_reportes_agr
             Err.Clear()
         End Try
     End Sub
+
+    Private Function id_listado(ByVal lv As ListView, ByVal idd As String) As Boolean
+        For Each it As ListViewItem In lv.Items
+            If it.SubItems.Count > 3 AndAlso it.SubItems(3).Text = idd Then Return True
+        Next
+        Return False
+    End Function
 End Module
 End Namespace
