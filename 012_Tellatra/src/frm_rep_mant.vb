@@ -239,7 +239,7 @@ Public Class frm_rep_mant
 
                                                         t_fi = Format(DateTime.Parse(rst_ado.Fields.Item("fecha_ini").Value.ToString), "yyyy-MM-dd")
                                                         t_ff = Format(DateTime.Parse(rst_ado.Fields.Item("fecha_fin").Value.ToString), "yyyy-MM-dd")
-                                                        t_hi = Format(DateTime.Parse("00:00:01"), "HH:mm:ss")
+                                                        t_hi = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")
                                                         t_hf = Format(DateTime.Parse("23:59:00"), "HH:mm:ss")
 
                                                         rst_ado_t.Open(comando(dbs_ado_t, "select fecha,hora,cuenta_mst,num_part,tipo,nombre,particion,codigo,descripcion,comentario,opr,linea,receptor,prioridad from  t_" & cuenta_tabla(rst_ado.Fields.Item("cuenta").Value.ToString) & "historia where cuenta_mst = ? and concat(fecha,' ',hora) between concat(?,' ',?) and concat(?,' ',?) order by fecha, hora, cuenta_mst, num_part asc", rst_ado.Fields.Item("cuenta").Value.ToString, t_fi, t_hi, t_ff, t_hf), System.Reflection.Missing.Value, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockReadOnly)
@@ -549,7 +549,7 @@ Public Class frm_rep_mant
 
                                                         t_fi = Format(DateTime.Parse(rst_ado.Fields.Item("fecha_ini").Value.ToString), "yyyy-MM-dd")
                                                         t_ff = Format(DateTime.Parse(rst_ado.Fields.Item("fecha_fin").Value.ToString), "yyyy-MM-dd")
-                                                        t_hi = Format(DateTime.Parse("00:00:01"), "HH:mm:ss")
+                                                        t_hi = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")
                                                         t_hf = Format(DateTime.Parse("23:59:00"), "HH:mm:ss")
 
                                                         rst_ado_t.Open(comando(dbs_ado_t, "select fecha,hora,cuenta_mst,num_part,tipo,nombre,particion,codigo,descripcion,comentario,opr,linea,receptor,prioridad from  t_" & cuenta_tabla(rst_ado.Fields.Item("cuenta").Value.ToString) & "historia where cuenta_mst = ? and concat(fecha,' ',hora) between concat(?,' ',?) and concat(?,' ',?) order by fecha, hora, cuenta_mst, num_part asc", rst_ado.Fields.Item("cuenta").Value.ToString, t_fi, t_hi, t_ff, t_hf), System.Reflection.Missing.Value, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockReadOnly)
@@ -862,7 +862,7 @@ Public Class frm_rep_mant
 
                                     t_fi = Format(DateTime.Parse(fecha_ini), "yyyy-MM-dd")
                                     t_ff = Format(DateTime.Parse(fecha_fin), "yyyy-MM-dd")
-                                    t_hi = Format(DateTime.Parse("00:00:01"), "HH:mm:ss")
+                                    t_hi = Format(DateTime.Parse("00:00:00"), "HH:mm:ss")
                                     t_hf = Format(DateTime.Parse("23:59:00"), "HH:mm:ss")
 
                                     rst_ado_t.Open(comando(dbs_ado_t, "select fecha,hora,cuenta_mst,num_part,tipo,nombre,particion,codigo,descripcion,comentario,opr,linea,receptor,prioridad from  t_" & cuenta_tabla(cuenta) & "historia where cuenta_mst = ? and concat(fecha,' ',hora) between concat(?,' ',?) and concat(?,' ',?) order by fecha, hora, cuenta_mst, num_part asc", cuenta, t_fi, t_hi, t_ff, t_hf), System.Reflection.Missing.Value, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockReadOnly)
