@@ -355,6 +355,7 @@ Public Class Frm_Vig_ctr
 
                         carga_lv1("")
                         limpia_ctr()
+                        ind_vig = 0
                     End If
                 Else
                     If idioma = "English" Then
