@@ -71,7 +71,7 @@ Partial Public Class Frmmon
             End If
 
             If Not IsDBNull(rst104.Fields("com").Value) Then
-                If rst104.Fields("com").Value.ToString <> "" Or Not Val(rst104.Fields("com").Value.ToString) > 0 Then
+                If rst104.Fields("com").Value.ToString <> "" Or Val(rst104.Fields("com").Value.ToString) > 0 Then
                     frm_events.Label46.Text = rst104.Fields("com").Value.ToString
                 Else
                     frm_events.Label46.Text = "0"
@@ -437,7 +437,7 @@ Partial Public Class Frmmon
             rst6.Requery()
             ' The city lookup uses Label10's current text. If the account's city was null or
             ' empty, Label10 still holds earlier text, and that text is what gets searched.
-            rst6.Find("nombre = '" + frm_events.Label10.Text + "'")
+            rst6.Find("nombre = '" + Replace(frm_events.Label10.Text, "'", "''") + "'")
 
             If Not rst6.EOF Then
 
@@ -523,7 +523,7 @@ Partial Public Class Frmmon
                     ' If several users of the partition match, the last matching row decides
                     ' Label48.
                     If valor_us = valor_res Then
-                        If Not IsDBNull(rst19.Fields("cargo").Value) Or rst19.Fields("cargo").Value.ToString <> "" Then
+                        If Not IsDBNull(rst19.Fields("cargo").Value) And rst19.Fields("cargo").Value.ToString <> "" Then
                             frm_events.Label48.Text = rst19.Fields("cargo").Value.ToString
                         End If
                     End If
