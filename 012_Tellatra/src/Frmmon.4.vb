@@ -1,4 +1,5 @@
 Imports System.Threading
+Imports System.Globalization
 Imports Tellatra.Delegates_Lbl_dlgt
 
 Partial Public Class Frmmon
@@ -40,6 +41,8 @@ Partial Public Class Frmmon
                         Result = Result & Mid(Cuenta, J, 1)
                     End If
                 Next J
+                Dim valor_n As Integer
+                If Not Integer.TryParse(Result, valor_n) Then Result = "0"
                 Valor_usr = Result
             Else
                 Valor_usr = Result
@@ -111,8 +114,11 @@ Partial Public Class Frmmon
                         ' event stays pending if hist_dat throws.
                         dbs.Execute("delete from temporales where indice = " & indice_d)
                         If ListView1.Items.Count > 0 Then
-                            Dim myList As New ListViewItem
-                            myList = ListView1.FindItemWithText(indice_d)
+                            ' Subitem 9 holds the temporales indice; the item text is the priority.
+                            Dim myList As ListViewItem = Nothing
+                            For Each it As ListViewItem In ListView1.Items
+                                If it.SubItems.Count > 9 AndAlso it.SubItems(9).Text = CStr(indice_d) Then myList = it
+                            Next
                             If myList IsNot Nothing Then
                                 ListView1.Items.Remove(myList)
                                 myList = Nothing
@@ -143,8 +149,11 @@ Partial Public Class Frmmon
                                 hist_dat(datos1)
                                 dbs.Execute("delete from temporales where indice = " & indice_d)
                                 If ListView1.Items.Count > 0 Then
-                                    Dim myList As New ListViewItem
-                                    myList = ListView1.FindItemWithText(indice_d)
+                                    ' Subitem 9 holds the temporales indice; the item text is the priority.
+                                    Dim myList As ListViewItem = Nothing
+                                    For Each it As ListViewItem In ListView1.Items
+                                        If it.SubItems.Count > 9 AndAlso it.SubItems(9).Text = CStr(indice_d) Then myList = it
+                                    Next
                                     If myList IsNot Nothing Then
                                         ListView1.Items.Remove(myList)
                                         myList = Nothing
@@ -239,6 +248,7 @@ Partial Public Class Frmmon
                 rst_recordatorio.Open("select * from recordatorio", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 rst_recordatorio.Filter = "cuenta_mst = '" & cuenta & "'"
                 If Not rst_recordatorio.EOF Then
+                    Frm_Recordatorios1.TextBox1.Text = ""
                     Do Until rst_recordatorio.EOF
                         ' fecha_mon holds dd/MM/yyyy text, and CDate reads it and fecha_ini using
                         ' the current culture's date settings.
@@ -249,9 +259,8 @@ Partial Public Class Frmmon
                             " Mensaje : " & rst_recordatorio.Fields("mensaje").Value.ToString & vbCrLf & vbCrLf
 
                             Frm_Recordatorios1.Text = "Recordatorio " & nom_cuenta
-                            ' Because the box is emptied before each append, after the loop it
-                            ' holds only the last reminder that was due.
-                            Frm_Recordatorios1.TextBox1.Text = ""
+                            ' The box is emptied once before the loop, so after the loop it
+                            ' holds every reminder that was due.
                             Frm_Recordatorios1.TextBox1.Text = Frm_Recordatorios1.TextBox1.Text & mensaje_rec
                         End If
                         rst_recordatorio.MoveNext()
@@ -379,7 +388,7 @@ Partial Public Class Frmmon
             cnn_bit.Close()
             cnn_bit = Nothing
         Catch ex As Exception
-            If dbs.State > 0 Then
+            If cnn_bit.State > 0 Then
                 cnn_bit.Close()
                 cnn_bit = Nothing
             End If
@@ -471,14 +480,18 @@ Partial Public Class Frmmon
                 End If
             Else
                 If idioma = "English" Then
-                    If re_hist_dat(cuenta, num_part, codigo, tipo, prioridad, turno, nom_cuenta, particion, DateTime.Parse(hora_mon), DateTime.Parse(fecha_mon), hora_mon & " - " & operador_trn & " - " & "Automatic Dispatch System - No Procedure Selected Event", receptor, linea, "") Then
+                    If re_hist_dat(cuenta, num_part, codigo, tipo, prioridad, turno, nom_cuenta, particion, DateTime.Parse(hora_mon), DateTime.ParseExact(fecha_mon, "dd/MM/yyyy", CultureInfo.CurrentCulture), hora_mon & " - " & operador_trn & " - " & "Automatic Dispatch System - No Procedure Selected Event", receptor, linea, "") Then
                     End If
                 Else
-                    re_hist_dat(cuenta, num_part, codigo, tipo, prioridad, turno, nom_cuenta, particion, DateTime.Parse(hora_mon), DateTime.Parse(fecha_mon), hora_mon & " - " & operador_trn & " - " & "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor, linea, "")
+                    re_hist_dat(cuenta, num_part, codigo, tipo, prioridad, turno, nom_cuenta, particion, DateTime.Parse(hora_mon), DateTime.ParseExact(fecha_mon, "dd/MM/yyyy", CultureInfo.CurrentCulture), hora_mon & " - " & operador_trn & " - " & "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor, linea, "")
                 End If
             End If
             rst_des_est.Close()
         Catch ex As Exception
+            If rst_des_est IsNot Nothing AndAlso rst_des_est.State > 0 Then
+                rst_des_est.Close()
+            End If
+            MsgBox(ex.Message, 64)
             Err.Clear()
         End Try
     End Sub
@@ -495,6 +508,7 @@ Partial Public Class Frmmon
         'DESCRIPCION: Muestra la fecha y hora en la barra de
         '             herramientas
         '*************************************************************
+        Do
         Try
             ' The loop never returns, so this routine has to run on its own thread. On the UI
             ' thread, the one-second sleep would freeze the form.
@@ -509,9 +523,10 @@ Partial Public Class Frmmon
             Loop
         Catch ex As Exception
             Err.Clear()
-            ' After an error, the clock restarts by calling itself again.
-            fecha_hora()
+            ' After an error, the clock restarts after a one-second pause.
+            Thread.Sleep(1000)
         End Try
+        Loop
     End Sub
 
     Private Sub Frmmon_Activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated
