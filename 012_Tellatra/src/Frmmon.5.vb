@@ -428,6 +428,7 @@ Partial Public Class Frmmon
                     If ListView1.Items.Count > 0 Then ListView1.Items.Item(0).Selected = True
 
                 Else
+                    rst.Close()
                     ListView1.Enabled = True
                     If idioma = "English" Then
                         MsgBox("The Event was Attended by Another User", MsgBoxStyle.Exclamation)
@@ -484,8 +485,9 @@ Partial Public Class Frmmon
                 comando_sql("insert into operador (indice,nombre) values (?,?)", Label4.Text, Label3.Text).Execute()
             Else
 
-                comando_sql("update operador set nombre = ?, indice = ?", Label3.Text, Label4.Text).Execute()
+                comando_sql("update operador set nombre = ?, indice = ? where indice = ? and nombre = ?", Label3.Text, Label4.Text, Label4.Text, Label3.Text).Execute()
             End If
+            rst.Close()
         Catch ex As Exception
             Err.Clear()
             If rst.State > 0 Then
