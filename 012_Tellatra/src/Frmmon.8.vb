@@ -23,13 +23,13 @@ Partial Public Class Frmmon
             dbs_vigilancia.Execute("CREATE TABLE if not exists control_ingreso (id  serial,hora  VARCHAR(25)  NULL,hora_sal  VARCHAR(25)  NULL,cuenta_mst  VARCHAR(25)  NULL,cliente  VARCHAR(255)  NULL,empresa  VARCHAR(255)  NULL,turno  VARCHAR(100)  NULL,puestos  VARCHAR(100)  NULL,lunes  VARCHAR(10)  NULL,martes  VARCHAR(10)  NULL,miercoles  VARCHAR(10)  NULL,jueves  VARCHAR(10)  NULL,viernes  VARCHAR(10)  NULL,sabado  VARCHAR(10)  NULL,domingo  VARCHAR(10)  NULL, estacion varchar(25) null, id_emp varchar(25) null)")
             dbs_vigilancia.Execute("CREATE TABLE if not exists empresa (id  serial,nombre_emp  VARCHAR(255)  NULL,telefonos  VARCHAR(100)  NULL,correo  VARCHAR(100)  NULL, estacion varchar(25) null)")
             dbs_vigilancia.Execute("CREATE TABLE if not exists control_reportes (id  serial,cuenta_mst  VARCHAR(25)  NULL,cliente  VARCHAR(255)  NULL,hora_ini  VARCHAR(25)  NULL,hora_fin  VARCHAR(25)  NULL,intervalo  VARCHAR(25)  NULL,puesto  VARCHAR(100)  NULL,empresa  VARCHAR(255)  NULL, id_emp varchar(25) null, estacion varchar(25) null)")
-            dbs_vigilancia.Execute("CREATE TABLE if not exists no_reportes (id  serial,cuenta_mst  VARCHAR(25)  NULL,cliente  VARCHAR(255)  NULL,intervalo  VARCHAR(25)  NULL,puesto  VARCHAR(100)  NULL,empresa  VARCHAR(255)  NULL, id_emp varchar(15) null, estacion varchar(25) null)")
+            dbs_vigilancia.Execute("CREATE TABLE if not exists no_reportes (id  serial,cuenta_mst  VARCHAR(25)  NULL,cliente  VARCHAR(255)  NULL,intervalo  VARCHAR(25)  NULL,puesto  VARCHAR(100)  NULL,empresa  VARCHAR(255)  NULL, id_emp varchar(25) null, estacion varchar(25) null)")
             ' hora and fecha are stored as VARCHAR, so sorting or comparing them uses text order,
             ' not time order.
             dbs_vigilancia.Execute("CREATE TABLE if not exists reportes_vig (id  serial,cuenta_mst  VARCHAR(25)  NULL,cliente  VARCHAR(255)  NULL,hora  VARCHAR(25)  NULL,fecha  VARCHAR(25)  NULL,puesto  VARCHAR(100)  NULL,empresa  VARCHAR(255)  NULL, id_emp varchar(25) null, estacion varchar(25) null)")
             dbs_vigilancia.Execute("CREATE TABLE if not exists ingreso (id  serial,cuenta_mst  VARCHAR(25)  NULL,cliente  VARCHAR(255)  NULL,vigilante  VARCHAR(255)  NULL,empresa  VARCHAR(255)  NULL,fecha  VARCHAR(25)  NULL,turno  VARCHAR(100)  NULL,puestos  VARCHAR(100)  NULL, id_emp varchar(25) null, estacion varchar(25) null, evento varchar(30) null)")
-            dbs_vigilancia.Execute("CREATE TABLE if not exists no_ingreso (id  serial,cuenta_mst  VARCHAR(25)  NULL,cliente  VARCHAR(255)  NULL,fecha  VARCHAR(25)  NULL,turno  VARCHAR(100)  NULL,puesto  VARCHAR(100)  NULL,empresa  VARCHAR(25)  NULL, id_emp varchar(25) null, estacion varchar(25) null)")
-            dbs_vigilancia.Execute("CREATE TABLE if not exists rutas_asigned_vig (cuenta_mst  VARCHAR(10)  NULL,nom_cuenta  VARCHAR(255)  NULL,id_ruta  VARCHAR(20) NULL,id serial,estacion varchar(5) null,temp1  VARCHAR(255)  NULL,temp2  VARCHAR(255)  NULL,temp3  VARCHAR(255)  NULL,temp4  VARCHAR(255)  NULL)")
+            dbs_vigilancia.Execute("CREATE TABLE if not exists no_ingreso (id  serial,cuenta_mst  VARCHAR(25)  NULL,cliente  VARCHAR(255)  NULL,fecha  VARCHAR(25)  NULL,turno  VARCHAR(100)  NULL,puesto  VARCHAR(100)  NULL,empresa  VARCHAR(255)  NULL, id_emp varchar(25) null, estacion varchar(25) null)")
+            dbs_vigilancia.Execute("CREATE TABLE if not exists rutas_asigned_vig (cuenta_mst  VARCHAR(10)  NULL,nom_cuenta  VARCHAR(255)  NULL,id_ruta  VARCHAR(20) NULL,id serial,estacion varchar(25) null,temp1  VARCHAR(255)  NULL,temp2  VARCHAR(255)  NULL,temp3  VARCHAR(255)  NULL,temp4  VARCHAR(255)  NULL)")
             dbs_vigilancia.Execute("CREATE TABLE if not exists registros (cliente  VARCHAR(255) null,cuenta_mst varchar(10) null,vigilante  VARCHAR(255)  NULL,fecha  VARCHAR(25)  NULL,empresa  VARCHAR(255)  NULL,id  serial,turno  VARCHAR(100)  NULL,puestos  VARCHAR(100)  NULL,latitud varchar(30) null, longitud varchar(30),id_disp varchar(30) null,id_emp varchar(25) null, estacion varchar(25) null, evento varchar(30) null)")
             dbs_vigilancia.Execute("CREATE TABLE if not exists registros_repo (cliente  VARCHAR(255) null,cuenta_mst varchar(10) null,fecha  VARCHAR(25)  NULL,empresa  VARCHAR(255)  NULL,id  serial,notas  VARCHAR(255)  NULL,latitud varchar(30) null, longitud varchar(30),id_disp varchar(30) null, estacion varchar(25) null,id_emp varchar(25) null, puesto  VARCHAR(100)  NULL)")
             dbs_vigilancia.Execute("CREATE TABLE if not exists novedades (fecha  VARCHAR(25)  NULL,hora  VARCHAR(25)  NULL,vigilante  VARCHAR(255)  NULL,cliente  VARCHAR(255)  NULL,empresa  VARCHAR(100)  NULL,id_disp  VARCHAR(25)  NULL,id serial,estacion  VARCHAR(25)  NULL,comentario  TEXT  NULL,cuenta_mst  VARCHAR(25)  NULL)")
@@ -89,7 +89,7 @@ Partial Public Class Frmmon
             Try
                 ' An added column takes the width given in its ALTER, not the one in the CREATE.
                 ' Both have to be kept in step when a width changes.
-                dbs_vigilancia.Execute("alter table ingreso add evento varchar(25) null")
+                dbs_vigilancia.Execute("alter table ingreso add evento varchar(30) null")
             Catch ex As Exception
                 Err.Clear()
             End Try
@@ -199,7 +199,7 @@ Partial Public Class Frmmon
                 Err.Clear()
             End Try
             Try
-                dbs_vigilancia.Execute("alter table registros add evento varchar(25) null")
+                dbs_vigilancia.Execute("alter table registros add evento varchar(30) null")
             Catch ex As Exception
                 Err.Clear()
             End Try
