@@ -100,9 +100,10 @@ Partial Public Class Frmmon
             Frm_img_logo.TopLevel = True
             Frm_img_logo.ShowDialog()
         Catch ex As Exception
-            ' Unlike the other menu items, errors opening the logo dialog are dropped without any
+            ' As with the other menu items, errors opening the logo dialog are shown in a
             ' message.
             Err.Clear()
+            MsgBox(ex.Message)
         End Try
     End Sub
 
