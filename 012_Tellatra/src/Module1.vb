@@ -420,10 +420,10 @@ L0:
                             If rst20("lun_ci2").Value.ToString <> "" Then
                                 entrada = rst20("lun_ci2").Value.ToString
                             End If
-                            rst20.Close()
-                            rst20 = Nothing
                         End If
                     End If
+                    rst20.Close()
+                    rst20 = Nothing
                 End If
 
             Case = 2
@@ -774,9 +774,9 @@ L0:
         Try
             cuenta = val_cuenta(cuenta)
             Dim database As String = "aud_Tellatra"
-            ' The loop only ends once the schema lookup succeeds. After each failure base_ver
-            ' is dropped and rebuilt and the lookup runs again, with no pause and no retry
-            ' limit.
+            ' After a failed schema lookup base_ver is dropped and rebuilt and the lookup runs
+            ' once more. A second failure ends the attempt without writing the audit row.
+            Dim reintento As Boolean = False
             While True
                 Try
                     dbsrecord_exist = New ADODB.Recordset
@@ -811,6 +811,8 @@ L0:
                         End If
                     End If
                     base_datver()
+                    If reintento Then Throw
+                    reintento = True
                 End Try
             End While
 
@@ -926,6 +928,7 @@ L0:
             ' removed. For example "AB-12" and "AB 12" both write to t_AB12historia.
             cuenta = val_cuenta(cuenta)
             database = "hst_Tellatra"
+            Dim reintento As Boolean = False
             While True
                 Try
                     dbsrecord_exist = New ADODB.Recordset
@@ -959,6 +962,8 @@ L0:
                         End If
                     End If
                     base_datver()
+                    If reintento Then Throw
+                    reintento = True
                 End Try
             End While
             Try
@@ -1144,6 +1149,7 @@ L0:
         Dim linea As String = array_datos_m0(14)
         Dim indice As Double = array_datos_m0(15)
         Try
+            Dim rst_app_ext_send As New ADODB.Recordset
             Try
                 System.Net.ServicePointManager.Expect100Continue = True
                 ' These settings are process-wide. Every later request from this process uses
@@ -1169,7 +1175,6 @@ L0:
                 ' indice is a Double and is turned into text with the current culture. A
                 ' fractional value may be sent with a comma as the decimal separator.
                 objParams.Add("indice", indice)
-                Dim rst_app_ext_send As New ADODB.Recordset
                 ' Only the first row of app_ext_web is used. Nothing is posted unless its
                 ' address is non-empty and enable is true.
                 rst_app_ext_send.Open("select * from app_ext_web", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
@@ -1195,6 +1200,12 @@ L0:
                 rst_app_ext_send = Nothing
             Catch ex As Exception
                 errors_log(ex.Message, "Servicio Eventos - Reenvio App Ext Tellatra Modulo 1")
+                If Not rst_app_ext_send Is Nothing Then
+                    If rst_app_ext_send.State > 0 Then
+                        rst_app_ext_send.Close()
+                    End If
+                    rst_app_ext_send = Nothing
+                End If
                 Err.Clear()
             End Try
 
