@@ -23,25 +23,26 @@ Partial Public Class Frmmon
                 ' values. Otherwise it takes the account, partition and name fields from that row.
                 If rst12.EOF Then
                     If idioma = "English" Then
-                        ' Date.Parse throws if hora_mon or fecha_mon cannot be parsed. The Catch
-                        ' block then exits the app without running any of the cleanup below.
-                        If hist_dat({"0000", "001", "CIOP", "CLOSE OPERATOR", "9", Label3.Text & " - " & Label4.Text, "MONITORING SYSTEM", "MAINTENANCE", Date.Parse(hora_mon), Date.Parse(fecha_mon), hora_mon & " - " & operador_trn & " -    Automatic Registration System", "0", "0", "", Nothing}) Then
+                        ' Date.Parse throws if hora_mon cannot be parsed, and fecha_mon goes in as
+                        ' the dd/MM/yyyy text hist_dat expects. The Catch block then exits the app
+                        ' without running any of the cleanup below.
+                        If hist_dat({"0000", "001", "CIOP", "CLOSE OPERATOR", "9", Label3.Text & " - " & Label4.Text, "MONITORING SYSTEM", "MAINTENANCE", Date.Parse(hora_mon), fecha_mon, hora_mon & " - " & operador_trn & " -    Automatic Registration System", "0", "0", "", Nothing}) Then
                         End If
 
                     Else
 
-                        If hist_dat({"0000", "001", "CIOP", "CIERRE DE OPERADOR", "9", Label3.Text & " - " & Label4.Text, "SISTEMA DE MONITOREO", "MANTENIMIENTO", Date.Parse(hora_mon), Date.Parse(fecha_mon), hora_mon & " - " & operador_trn & " -    Registro Automático del Sistema", "0", "0", "", Nothing}) Then
+                        If hist_dat({"0000", "001", "CIOP", "CIERRE DE OPERADOR", "9", Label3.Text & " - " & Label4.Text, "SISTEMA DE MONITOREO", "MANTENIMIENTO", Date.Parse(hora_mon), fecha_mon, hora_mon & " - " & operador_trn & " -    Registro Automático del Sistema", "0", "0", "", Nothing}) Then
                         End If
                     End If
 
                 Else
                     If idioma = "English" Then
-                        If hist_dat({rst12.Fields("cuenta_mst").Value.ToString, rst12.Fields("num_part").Value.ToString, "CIOP", "CLOSE OPERATOR", "9", Label3.Text & " - " & Label4.Text, rst12.Fields("nom_cuenta").Value.ToString, rst12.Fields("particion").Value.ToString, Date.Parse(hora_mon), Date.Parse(fecha_mon), hora_mon & " - " & operador_trn & " -    Automatic Registration System", "0", "0", "", Nothing}) Then
+                        If hist_dat({rst12.Fields("cuenta_mst").Value.ToString, rst12.Fields("num_part").Value.ToString, "CIOP", "CLOSE OPERATOR", "9", Label3.Text & " - " & Label4.Text, rst12.Fields("nom_cuenta").Value.ToString, rst12.Fields("particion").Value.ToString, Date.Parse(hora_mon), fecha_mon, hora_mon & " - " & operador_trn & " -    Automatic Registration System", "0", "0", "", Nothing}) Then
                         End If
 
                     Else
 
-                        hist_dat({rst12.Fields("cuenta_mst").Value.ToString, rst12.Fields("num_part").Value.ToString, "CIOP", "CIERRE DE OPERADOR", "9", Label3.Text & " - " & Label4.Text, rst12.Fields("nom_cuenta").Value.ToString, rst12.Fields("particion").Value.ToString, Date.Parse(hora_mon), Date.Parse(fecha_mon), hora_mon & " - " & operador_trn & " -   Registro Automático del Sistema", "0", "0", "", Nothing})
+                        hist_dat({rst12.Fields("cuenta_mst").Value.ToString, rst12.Fields("num_part").Value.ToString, "CIOP", "CIERRE DE OPERADOR", "9", Label3.Text & " - " & Label4.Text, rst12.Fields("nom_cuenta").Value.ToString, rst12.Fields("particion").Value.ToString, Date.Parse(hora_mon), fecha_mon, hora_mon & " - " & operador_trn & " -   Registro Automático del Sistema", "0", "0", "", Nothing})
 
                     End If
                 End If

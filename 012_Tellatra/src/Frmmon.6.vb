@@ -311,18 +311,18 @@ Partial Public Class Frmmon
             ' them.
             If rst_co.EOF = True Then
                 If idioma = "English" Then
-                    If hist_dat({"0000", "001", "CIOP", "CHANGE OF OPERATOR", "9", Label3.Text + " - " + Label4.Text, "MONITORING SYSTEM", "MAINTENANCE", DateTime.Parse(hora_mon), DateTime.Parse(fecha_mon), hora_mon + " - " + operador_trn + " -    Automatic Registration System", "0", "0", "", Nothing}) Then
+                    If hist_dat({"0000", "001", "CIOP", "CHANGE OF OPERATOR", "9", Label3.Text + " - " + Label4.Text, "MONITORING SYSTEM", "MAINTENANCE", DateTime.Parse(hora_mon), fecha_mon, hora_mon + " - " + operador_trn + " -    Automatic Registration System", "0", "0", "", Nothing}) Then
                     End If
                 Else
-                    If hist_dat({"0000", "001", "CIOP", "CAMBIO DE OPERADOR", "9", Label3.Text + " - " + Label4.Text, "SISTEMA DE MONITOREO", "MANTENIMIENTO", DateTime.Parse(hora_mon), DateTime.Parse(fecha_mon), hora_mon + " - " + operador_trn + " -  Registro Automático del Sistema", "0", "0", "", Nothing}) Then
+                    If hist_dat({"0000", "001", "CIOP", "CAMBIO DE OPERADOR", "9", Label3.Text + " - " + Label4.Text, "SISTEMA DE MONITOREO", "MANTENIMIENTO", DateTime.Parse(hora_mon), fecha_mon, hora_mon + " - " + operador_trn + " -  Registro Automático del Sistema", "0", "0", "", Nothing}) Then
                     End If
                 End If
             Else
                 If idioma = "English" Then
-                    If hist_dat({rst_co.Fields("cuenta_mst").Value.ToString(), rst_co.Fields("num_part").Value.ToString(), "CIOP", "CHANGE OF OPERATOR", "9", Label3.Text + " - " + Label4.Text, rst_co.Fields("nom_cuenta").Value.ToString(), rst_co.Fields("particion").Value.ToString(), DateTime.Parse(hora_mon), DateTime.Parse(fecha_mon), hora_mon + " - " + operador_trn + " -  Automatic Registration System", "0", "0", "", Nothing}) Then
+                    If hist_dat({rst_co.Fields("cuenta_mst").Value.ToString(), rst_co.Fields("num_part").Value.ToString(), "CIOP", "CHANGE OF OPERATOR", "9", Label3.Text + " - " + Label4.Text, rst_co.Fields("nom_cuenta").Value.ToString(), rst_co.Fields("particion").Value.ToString(), DateTime.Parse(hora_mon), fecha_mon, hora_mon + " - " + operador_trn + " -  Automatic Registration System", "0", "0", "", Nothing}) Then
                     End If
                 Else
-                    hist_dat({rst_co.Fields("cuenta_mst").Value.ToString(), rst_co.Fields("num_part").Value.ToString(), "CIOP", "CAMBIO DE OPERADOR", "9", Label3.Text + " - " + Label4.Text, rst_co.Fields("nom_cuenta").Value.ToString(), rst_co.Fields("particion").Value.ToString(), DateTime.Parse(hora_mon), DateTime.Parse(fecha_mon), hora_mon + " - " + operador_trn + " -  Registro Automático del Sistema", "0", "0", "", Nothing})
+                    hist_dat({rst_co.Fields("cuenta_mst").Value.ToString(), rst_co.Fields("num_part").Value.ToString(), "CIOP", "CAMBIO DE OPERADOR", "9", Label3.Text + " - " + Label4.Text, rst_co.Fields("nom_cuenta").Value.ToString(), rst_co.Fields("particion").Value.ToString(), DateTime.Parse(hora_mon), fecha_mon, hora_mon + " - " + operador_trn + " -  Registro Automático del Sistema", "0", "0", "", Nothing})
                 End If
             End If
 

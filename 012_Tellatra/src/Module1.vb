@@ -817,10 +817,10 @@ L0:
             End While
 
             db_cn_aud.Execute("CREATE TABLE if not exists historia (fecha  VARCHAR(255)  NULL,hora  TIME  NULL,tipo  VARCHAR(255)  NULL,descripcion  TEXT  NULL,id serial,comentario  TEXT  NULL,num_part  VARCHAR(255)  NULL,cuenta_mst  VARCHAR(255)  NULL,opr  VARCHAR(255)  NULL)")
-            ' fecha_mon and hora_mon must parse with Date.Parse under the current culture.
-            ' Otherwise the Catch runs and no audit row is written. The date is stored as
-            ' yyyy-MM-dd and the time as HH:mm:ss.
-            comando_sql(db_cn_aud, "insert into historia (cuenta_mst,fecha,hora,tipo,descripcion,num_part,comentario,opr) VALUES (?,?,?,?,?,?,?,?)", cuenta, Format(Date.Parse(fecha_mon), "yyyy-MM-dd"), Format(Date.Parse(hora_mon), "HH:mm:ss"), tipo, descripcion, num_part, comentario, operador).Execute()
+            ' fecha_mon is read as the dd/MM/yyyy text it is written as, and hora_mon must parse
+            ' with Date.Parse. Otherwise the Catch runs and no audit row is written. The date is
+            ' stored as yyyy-MM-dd and the time as HH:mm:ss.
+            comando_sql(db_cn_aud, "insert into historia (cuenta_mst,fecha,hora,tipo,descripcion,num_part,comentario,opr) VALUES (?,?,?,?,?,?,?,?)", cuenta, Format(DateTime.ParseExact(fecha_mon, "dd/MM/yyyy", System.Globalization.CultureInfo.CurrentCulture), "yyyy-MM-dd"), Format(Date.Parse(hora_mon), "HH:mm:ss"), tipo, descripcion, num_part, comentario, operador).Execute()
             db_cn_aud.Close()
             db_cn_aud = Nothing
         Catch ex As Exception
