@@ -27,6 +27,10 @@ Module Module2
     ''' Reopened by every event_call for the station lookup and closed again there.
     ''' </summary>
     Public rst_des_est As Recordset
+    ''' <summary>
+    ''' Set while re_hist_dat_id is restarting a history write on this thread.
+    ''' </summary>
+    <ThreadStatic()> Private hist_reintento As Boolean
 
     '****************************************************************************************************************************************************************************
     Public Function val_cuenta_id(ByVal cuenta As String) As String
@@ -487,10 +491,10 @@ Module Module2
             rst_autotest.Close()
             rst_autotest = Nothing
         Catch ex As Exception
-            If rst_apertura.State > 0 Then rst_apertura.Close()
-            If rst_cierre.State > 0 Then rst_cierre.Close()
-            If rst_horario.State > 0 Then rst_horario.Close()
-            If rst_autotest.State > 0 Then rst_autotest.Close()
+            If Not rst_apertura Is Nothing AndAlso rst_apertura.State > 0 Then rst_apertura.Close()
+            If Not rst_cierre Is Nothing AndAlso rst_cierre.State > 0 Then rst_cierre.Close()
+            If Not rst_horario Is Nothing AndAlso rst_horario.State > 0 Then rst_horario.Close()
+            If Not rst_autotest Is Nothing AndAlso rst_autotest.State > 0 Then rst_autotest.Close()
             Err.Clear()
         End Try
     End Function
@@ -610,19 +614,19 @@ Module Module2
             rst_autotest.Close()
             rst_autotest = Nothing
         Catch ex As Exception
-            If rst_cierre.State > 0 Then
+            If Not rst_cierre Is Nothing AndAlso rst_cierre.State > 0 Then
                 rst_cierre.Close()
                 rst_cierre = Nothing
             End If
-            If rst_apertura.State > 0 Then
+            If Not rst_apertura Is Nothing AndAlso rst_apertura.State > 0 Then
                 rst_apertura.Close()
                 rst_apertura = Nothing
             End If
-            If rst_horario.State > 0 Then
+            If Not rst_horario Is Nothing AndAlso rst_horario.State > 0 Then
                 rst_horario.Close()
                 rst_horario = Nothing
             End If
-            If rst_autotest.State > 0 Then
+            If Not rst_autotest Is Nothing AndAlso rst_autotest.State > 0 Then
                 rst_autotest.Close()
             End If
             Err.Clear()
@@ -631,6 +635,7 @@ Module Module2
     '****************************************************************************************************************************************************************************
     Public Function cuenta_desh(ByVal cuenta As String, ByVal num_part As String, ByVal codigo As String, ByVal us_zn As String, ByVal canal As String, ByVal receptor As String, ByVal linea As String) As Boolean
         Dim rst_part As New Recordset
+        Dim rst_autotest As Recordset = Nothing
         Try
             ' Writes an account-disabled event straight to history with priority 9, never to
             ' temporales. Placeholder names are used when the partition is not found.
@@ -658,7 +663,7 @@ Module Module2
             End If
             rst_part.Close()
             rst_part = Nothing
-            Dim rst_autotest As New Recordset
+            rst_autotest = New Recordset
             ' Same restart as the opening and closing handlers, so a disabled account's signal
             ' also resets a non-synchronous autotest timer.
             rst_autotest.Open(comando_sql(dbs, "select * from autotest where cuenta_mst = ? and num_part = ?", cuenta, num_part), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
@@ -672,10 +677,11 @@ Module Module2
             rst_autotest.Close()
             rst_autotest = Nothing
         Catch ex As Exception
-            If rst_part.State > 0 Then
+            If Not rst_part Is Nothing AndAlso rst_part.State > 0 Then
                 rst_part.Close()
                 rst_part = Nothing
             End If
+            If Not rst_autotest Is Nothing AndAlso rst_autotest.State > 0 Then rst_autotest.Close()
             Err.Clear()
         End Try
     End Function
@@ -787,15 +793,16 @@ Module Module2
             rst_part.Close()
             rst_part = Nothing
         Catch ex As Exception
-            If rst_desh.State > 0 Then
+            If Not rst_desh Is Nothing AndAlso rst_desh.State > 0 Then
                 rst_desh.Close()
                 rst_desh = Nothing
             End If
-            If rst_part.State > 0 Then
+            If Not rst_des_est Is Nothing AndAlso rst_des_est.State > 0 Then rst_des_est.Close()
+            If Not rst_part Is Nothing AndAlso rst_part.State > 0 Then
                 rst_part.Close()
                 rst_part = Nothing
             End If
-            If rst_cliente.State > 0 Then
+            If Not rst_cliente Is Nothing AndAlso rst_cliente.State > 0 Then
                 rst_cliente.Close()
                 rst_cliente = Nothing
             End If
@@ -1046,9 +1053,10 @@ inicio:
             Catch ex As Exception
                 Err.Clear()
                 ' A failed create restarts the whole write through re_hist_dat_id, which calls
-                ' hist_dat_id again. When that returns, this call still goes on to the steps
-                ' below.
+                ' hist_dat_id again. When that returns, this call ends here.
                 re_hist_dat_id(cuenta_m, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea, clacificar)
+                If base_programa.State > 0 Then base_programa.Close()
+                Exit Function
             End Try
             ' These statements add, one at a time, the columns that older tables lack. Each has
             ' its own Try because the statement errors on a table that already has the column, and
@@ -1142,15 +1150,21 @@ inicio:
                 base_programa = Nothing
             End If
             ' Any other failure, including the client lookup, also restarts the whole write. A
-            ' write that keeps failing therefore keeps calling itself.
+            ' write that keeps failing is restarted only once.
             re_hist_dat_id(cuenta_m, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea, clacificar)
         End Try
     End Function
     '****************************************************************************************************************************************************************************
     Public Sub re_hist_dat_id(ByVal cuenta As String, ByVal num_part As String, ByVal codigo As String, ByVal tipo As String, ByVal prioridad As String, ByVal descripcion As String, ByVal nom_cuenta As String, ByVal particion As String, ByVal hora_d As String, ByVal fecha_d As String, ByVal comentario As String, ByVal receptor As String, ByVal linea As String, ByVal clacificar As String)
         ' Index 14 is Nothing and is never read by hist_dat_id. This is the path used to restart a
-        ' failed history write.
-        hist_dat_id({cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea, clacificar, Nothing})
+        ' failed history write; a restart that fails again is not restarted.
+        If hist_reintento Then Exit Sub
+        hist_reintento = True
+        Try
+            hist_dat_id({cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea, clacificar, Nothing})
+        Finally
+            hist_reintento = False
+        End Try
     End Sub
     '****************************************************************************************************************************************************************************
     Private Function comando_sql(ByVal conexion As Connection, ByVal texto_sql As String, ByVal ParamArray valores() As Object) As Command
