@@ -128,24 +128,27 @@ Module Module3
             Dim a As Integer
             Dim i As Integer
             Dim total_i As Integer
+            Dim fila_abierta As Boolean = False
             Dim j As Integer
 
             '--------Cliente
             Try
 
-                ' Each sheet has its own Try. An error there is dropped without a message and the
-                ' export moves on to the next sheet.
+                ' Each sheet has its own Try. An error there is dropped without a message, the
+                ' sheet's open tags are closed and the export moves on to the next sheet.
                 objWriter.WriteLine("<Worksheet ss:Name=""Client Data"">")
                 objWriter.WriteLine("  <ss:Table>")
 
                 a = rst3_ado_cli.Fields.Count
                 objWriter.WriteLine("    <ss:Row>")
+                fila_abierta = True
                 For i = 1 To rst3_ado_cli.Fields.Count
                     ' This workbook declares no styles, so header cells look the same as data
                     ' cells.
                     objWriter.WriteLine(String.Format("      <ss:Cell><ss:Data ss:Type=""String"">{0}</ss:Data></ss:Cell>", rst3_ado_cli.Fields(i - 1).Name))
                 Next
                 objWriter.WriteLine("    </ss:Row>")
+                fila_abierta = False
                 total_i = rst3_ado_cli.Fields.Count - 1
                 If rst3_ado_cli.EOF = False Or rst3_ado_cli.BOF = False Then
                     rst3_ado_cli.MoveFirst()
@@ -153,6 +156,7 @@ Module Module3
 
                 While Not rst3_ado_cli.EOF
                     objWriter.WriteLine("    <ss:Row>")
+                    fila_abierta = True
                     For j = 0 To total_i
                         Dim campo_rst As String
                         campo_rst = ""
@@ -170,6 +174,7 @@ Module Module3
                     Next
 
                     objWriter.WriteLine("    </ss:Row>")
+                    fila_abierta = False
                     rst3_ado_cli.MoveNext()
                 End While
 
@@ -178,6 +183,10 @@ Module Module3
 
             Catch ex As Exception
                 Err.Clear()
+                If fila_abierta Then objWriter.WriteLine("    </ss:Row>")
+                fila_abierta = False
+                objWriter.WriteLine("  </ss:Table>")
+                objWriter.WriteLine("</Worksheet>")
 
             End Try
 
@@ -189,10 +198,12 @@ Module Module3
 
                 a = rst3_ado_usr.Fields.Count
                 objWriter.WriteLine("    <ss:Row>")
+                fila_abierta = True
                 For i = 1 To rst3_ado_usr.Fields.Count
                     objWriter.WriteLine(String.Format("      <ss:Cell><ss:Data ss:Type=""String"">{0}</ss:Data></ss:Cell>", rst3_ado_usr.Fields(i - 1).Name))
                 Next
                 objWriter.WriteLine("    </ss:Row>")
+                fila_abierta = False
 
                 total_i = rst3_ado_usr.Fields.Count - 1
                 If rst3_ado_usr.EOF = False Or rst3_ado_usr.BOF = False Then
@@ -201,6 +212,7 @@ Module Module3
 
                 While Not rst3_ado_usr.EOF
                     objWriter.WriteLine("    <ss:Row>")
+                    fila_abierta = True
                     For j = 0 To total_i
                         Dim campo_rst As String
                         campo_rst = ""
@@ -218,6 +230,7 @@ Module Module3
                     Next
 
                     objWriter.WriteLine("    </ss:Row>")
+                    fila_abierta = False
                     rst3_ado_usr.MoveNext()
                 End While
 
@@ -226,6 +239,10 @@ Module Module3
 
             Catch ex As Exception
                 Err.Clear()
+                If fila_abierta Then objWriter.WriteLine("    </ss:Row>")
+                fila_abierta = False
+                objWriter.WriteLine("  </ss:Table>")
+                objWriter.WriteLine("</Worksheet>")
 
             End Try
             '-------------------------------------Horario
@@ -236,10 +253,12 @@ Module Module3
 
                 a = rst3_ado_hor.Fields.Count
                 objWriter.WriteLine("    <ss:Row>")
+                fila_abierta = True
                 For i = 1 To rst3_ado_hor.Fields.Count
                     objWriter.WriteLine(String.Format("      <ss:Cell><ss:Data ss:Type=""String"">{0}</ss:Data></ss:Cell>", rst3_ado_hor.Fields(i - 1).Name))
                 Next
                 objWriter.WriteLine("    </ss:Row>")
+                fila_abierta = False
 
 
                 total_i = rst3_ado_hor.Fields.Count - 1
@@ -249,6 +268,7 @@ Module Module3
 
                 While Not rst3_ado_hor.EOF
                     objWriter.WriteLine("    <ss:Row>")
+                    fila_abierta = True
                     For j = 0 To total_i
                         Dim campo_rst As String
                         campo_rst = ""
@@ -266,6 +286,7 @@ Module Module3
                     Next
 
                     objWriter.WriteLine("    </ss:Row>")
+                    fila_abierta = False
                     rst3_ado_hor.MoveNext()
                 End While
 
@@ -274,6 +295,10 @@ Module Module3
 
             Catch ex As Exception
                 Err.Clear()
+                If fila_abierta Then objWriter.WriteLine("    </ss:Row>")
+                fila_abierta = False
+                objWriter.WriteLine("  </ss:Table>")
+                objWriter.WriteLine("</Worksheet>")
 
             End Try
             '-------------------------------------Zona
@@ -284,10 +309,12 @@ Module Module3
 
                 a = rst3_ado_zon.Fields.Count
                 objWriter.WriteLine("    <ss:Row>")
+                fila_abierta = True
                 For i = 1 To rst3_ado_zon.Fields.Count
                     objWriter.WriteLine(String.Format("      <ss:Cell><ss:Data ss:Type=""String"">{0}</ss:Data></ss:Cell>", rst3_ado_zon.Fields(i - 1).Name))
                 Next
                 objWriter.WriteLine("    </ss:Row>")
+                fila_abierta = False
 
 
                 total_i = rst3_ado_zon.Fields.Count - 1
@@ -297,6 +324,7 @@ Module Module3
 
                 While Not rst3_ado_zon.EOF
                     objWriter.WriteLine("    <ss:Row>")
+                    fila_abierta = True
                     For j = 0 To total_i
                         Dim campo_rst As String
                         campo_rst = ""
@@ -314,6 +342,7 @@ Module Module3
                     Next
 
                     objWriter.WriteLine("    </ss:Row>")
+                    fila_abierta = False
                     rst3_ado_zon.MoveNext()
                 End While
 
@@ -322,6 +351,10 @@ Module Module3
 
             Catch ex As Exception
                 Err.Clear()
+                If fila_abierta Then objWriter.WriteLine("    </ss:Row>")
+                fila_abierta = False
+                objWriter.WriteLine("  </ss:Table>")
+                objWriter.WriteLine("</Worksheet>")
 
             End Try
 
