@@ -967,14 +967,16 @@ L0:
                 End Try
             End While
             Try
-                ' If the table can't be created, the row also goes to re_hist_dat_id. The
-                ' steps below still run.
+                ' If the table can't be created, the row goes to re_hist_dat_id instead and
+                ' this call ends there.
                 dbs_his_dat.Execute("CREATE TABLE if not exists t_" +
                 cuenta +
                 "historia (fecha  VARCHAR(255)  NULL,hora  TIME  NULL,fecha_d  VARCHAR(255)   NULL,fecha_organizacion  VARCHAR(25)  NULL,hora_organizacion  VARCHAR(25)  NULL,fecha_recepcion  VARCHAR(25)  NULL,hora_recepcion  VARCHAR(25)  NULL,fecha_despacho  VARCHAR(25)  NULL,hora_despacho  VARCHAR(25)  NULL,hora_apertura1  VARCHAR(25)  NULL,hora_apertura2  VARCHAR(25)  NULL,hora_cierre1  VARCHAR(25)  NULL,hora_cierre2  VARCHAR(25)  NULL,centro_costos  VARCHAR(25)  NULL,hora_d  TIME   NULL,nombre  VARCHAR(255)  NULL,particion  VARCHAR(255)  NULL,tipo  VARCHAR(255)  NULL,codigo  VARCHAR(255)  NULL,descripcion  VARCHAR(1000)  NULL,comentario  text  NULL,num_part  VARCHAR(255)  NULL,cuenta_mst  VARCHAR(255)  NULL,prioridad  VARCHAR(255)  NULL,receptor  VARCHAR(5)  NULL,linea  VARCHAR(5)  NULL,clacificar  VARCHAR(255)  NULL, opr  VARCHAR(255)  NULL, id serial)")
             Catch ex As Exception
                 Err.Clear()
                 re_hist_dat_id(cuenta, num_part, cod_evento, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea, clacificar)
+                If dbs_his_dat.State > 0 Then dbs_his_dat.Close()
+                Exit Function
             End Try
 
             Try
