@@ -318,14 +318,16 @@ Public Class frm_aplicar_horarios
     ''' Releases the recordset that cargar_evento opened.
     ''' </summary>
     Private Sub frm_aplicar_horarios_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        rst_part.Close()
+        If rst_part IsNot Nothing AndAlso rst_part.State = CInt(ObjectStateEnum.adStateOpen) Then
+            rst_part.Close()
+        End If
         rst_part = Nothing
     End Sub
 
     ''' <summary>
     ''' Must run before the form is shown. It sets the mode that the Exit handler and ItemCheck
-    ''' switch on, and it loads one row per partition. Any error is swallowed, which can leave the
-    ''' list partly filled with no message.
+    ''' switch on, and it loads one row per partition. Any error is shown in a message, and the
+    ''' list can be left partly filled.
     ''' </summary>
     Friend Sub cargar_evento(ByVal evento As String)
         Try
@@ -384,6 +386,8 @@ Public Class frm_aplicar_horarios
                 rst_part.MoveNext()
             Loop
         Catch ex As Exception
+            MsgBox(ex.Message)
+            Err.Clear()
         End Try
     End Sub
 
