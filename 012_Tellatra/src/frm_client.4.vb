@@ -217,7 +217,7 @@ Partial Public Class frm_client
         Dim ubica
         Dim miletra As String
         Try
-            If (e.Handled = Keys.F7) Then
+            If (e.KeyCode = Keys.F7) Then
                 Dim word As Object
                 Dim txtr As Control
                 Dim SeleCount As Object
@@ -232,8 +232,8 @@ Partial Public Class frm_client
                 word.WordBasic.SetDocumentVar("MyVar", word.WordBasic.Selection) 'Stores the selection in the MyVar variable.
                 word.Visible = False 'Make True for testing purposes.
                 MiVar = word.WordBasic.GetDocumentVar("MyVar") 'Retrieves the value of the MyVar variable.
-                minombre = minombre.Substring(8, 9)
-                TextBox1.Text = minombre.Chars(Strings.Left(MiVar, Len(MiVar) - 1))
+                minombre = Strings.Left(MiVar, Len(MiVar) - 1)
+                TextBox1.Text = minombre
                 word.Documents.Close(0)
                 word.Quit()
                 word = Nothing
