@@ -211,6 +211,7 @@ Public Class frm_correos
                                 If rst_tipos_sms.EOF = True Then
                                     dbs.Execute("insert into correos_tipo(cuenta,id_mail,tipo) values ('" & texto_sql(Label1.Text) & "','" & texto_sql(ListView1.FocusedItem.Text) & "','" & texto_sql(ListView2.Items(e.Index).Text) & "')")
                                 End If
+                                rst_tipos_sms.Close()
                             ElseIf ListView2.Items(e.Index).Checked = True Then
                                 dbs.Execute("delete from correos_tipo where id_mail = '" & texto_sql(ListView1.FocusedItem.Text) & "' and cuenta = '" & texto_sql(Label1.Text) & "' and tipo = '" & texto_sql(ListView2.Items(e.Index).Text) & "'")
                             End If
