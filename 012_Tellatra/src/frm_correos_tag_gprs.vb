@@ -225,6 +225,7 @@ Public Class frm_correos_tag_gprs
                                 If rst_tipos_sms.EOF Then
                                     dbs.Execute("insert into correos_tag_gprs_tipo(tag,id_mail,tipo) values ('" + texto_sql(Label1.Text) + "','" + texto_sql(ListView1.FocusedItem.Text) + "','" + texto_sql(ListView2.Items(e.Index).Text) + "')")
                                 End If
+                                rst_tipos_sms.Close()
                             ElseIf ListView2.Items(e.Index).Checked = True Then
                                 dbs.Execute("delete from correos_tag_gprs_tipo where id_mail = '" + texto_sql(ListView1.FocusedItem.Text) + "' and tag = '" + texto_sql(Label1.Text) + "' and tipo = '" + texto_sql(ListView2.Items(e.Index).Text) + "'")
                             End If
