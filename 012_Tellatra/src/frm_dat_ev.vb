@@ -270,11 +270,11 @@ Public Class frm_dat_ev
             rst_cliente.Close()
             rst_cliente = Nothing
         Catch ex As Exception
-            If rst_cliente.State > 0 Then
+            If rst_cliente IsNot Nothing AndAlso rst_cliente.State > 0 Then
                 rst_cliente.Close()
                 rst_cliente = Nothing
             End If
-            If rst_prt.State > 0 Then
+            If rst_prt IsNot Nothing AndAlso rst_prt.State > 0 Then
                 rst_prt.Close()
                 rst_prt = Nothing
             End If
@@ -329,24 +329,38 @@ Public Class frm_dat_ev
                 Dim it As ListViewItem = ListView1.Items.Add(horario1)
                 If IsDBNull(rst85.Fields("lun_ap1").Value) = False AndAlso rst85.Fields("lun_ap1").Value.ToString <> "" Then
                     it.SubItems.Add(1).Text = rst85.Fields("lun_ap1").Value.ToString
+                Else
+                    it.SubItems.Add(1).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("mar_ap1").Value) = False AndAlso rst85.Fields("mar_ap1").Value.ToString <> "" Then
                     it.SubItems.Add(2).Text = rst85.Fields("mar_ap1").Value.ToString
+                Else
+                    it.SubItems.Add(2).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("mie_ap1").Value) = False AndAlso rst85.Fields("mie_ap1").Value.ToString <> "" Then
                     it.SubItems.Add(3).Text = rst85.Fields("mie_ap1").Value.ToString
+                Else
+                    it.SubItems.Add(3).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("jue_ap1").Value) = False AndAlso rst85.Fields("jue_ap1").Value.ToString <> "" Then
                     it.SubItems.Add(4).Text = rst85.Fields("jue_ap1").Value.ToString
+                Else
+                    it.SubItems.Add(4).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("vie_ap1").Value) = False AndAlso rst85.Fields("vie_ap1").Value.ToString <> "" Then
                     it.SubItems.Add(5).Text = rst85.Fields("vie_ap1").Value.ToString
+                Else
+                    it.SubItems.Add(5).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("sab_ap1").Value) = False AndAlso rst85.Fields("sab_ap1").Value.ToString <> "" Then
                     it.SubItems.Add(6).Text = rst85.Fields("sab_ap1").Value.ToString
+                Else
+                    it.SubItems.Add(6).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("dom_ap1").Value) = False AndAlso rst85.Fields("dom_ap1").Value.ToString <> "" Then
                     it.SubItems.Add(7).Text = rst85.Fields("dom_ap1").Value.ToString
+                Else
+                    it.SubItems.Add(7).Text = ""
                 End If
                 ' The Active column is filled only when the text is exactly "True". Any other
                 ' value leaves it blank.
@@ -360,21 +374,33 @@ Public Class frm_dat_ev
                 Dim it1 As ListViewItem = ListView1.Items.Add("")
                 If IsDBNull(rst85.Fields("lun_ci1").Value) = False AndAlso rst85.Fields("lun_ci1").Value.ToString <> "" Then
                     it1.SubItems.Add(1).Text = rst85.Fields("lun_ci1").Value.ToString
+                Else
+                    it1.SubItems.Add(1).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("mar_ci1").Value) = False AndAlso rst85.Fields("mar_ci1").Value.ToString <> "" Then
                     it1.SubItems.Add(2).Text = rst85.Fields("mar_ci1").Value.ToString
+                Else
+                    it1.SubItems.Add(2).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("mie_ci1").Value) = False AndAlso rst85.Fields("mie_ci1").Value.ToString <> "" Then
                     it1.SubItems.Add(3).Text = rst85.Fields("mie_ci1").Value.ToString
+                Else
+                    it1.SubItems.Add(3).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("jue_ci1").Value) = False AndAlso rst85.Fields("jue_ci1").Value.ToString <> "" Then
                     it1.SubItems.Add(4).Text = rst85.Fields("jue_ci1").Value.ToString
+                Else
+                    it1.SubItems.Add(4).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("vie_ci1").Value) = False AndAlso rst85.Fields("vie_ci1").Value.ToString <> "" Then
                     it1.SubItems.Add(5).Text = rst85.Fields("vie_ci1").Value.ToString
+                Else
+                    it1.SubItems.Add(5).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("sab_ci1").Value) = False AndAlso rst85.Fields("sab_ci1").Value.ToString <> "" Then
                     it1.SubItems.Add(6).Text = rst85.Fields("sab_ci1").Value.ToString
+                Else
+                    it1.SubItems.Add(6).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("dom_ci1").Value) = False AndAlso rst85.Fields("dom_ci1").Value.ToString <> "" Then
                     it1.SubItems.Add(7).Text = rst85.Fields("dom_ci1").Value.ToString
@@ -383,24 +409,38 @@ Public Class frm_dat_ev
                 Dim it2 As ListViewItem = ListView1.Items.Add(horario2)
                 If IsDBNull(rst85.Fields("lun_ap2").Value) = False AndAlso rst85.Fields("lun_ap2").Value.ToString <> "" Then
                     it2.SubItems.Add(1).Text = rst85.Fields("lun_ap2").Value.ToString
+                Else
+                    it2.SubItems.Add(1).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("mar_ap2").Value) = False AndAlso rst85.Fields("mar_ap2").Value.ToString <> "" Then
                     it2.SubItems.Add(2).Text = rst85.Fields("mar_ap2").Value.ToString
+                Else
+                    it2.SubItems.Add(2).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("mie_ap2").Value) = False AndAlso rst85.Fields("mie_ap2").Value.ToString <> "" Then
                     it2.SubItems.Add(3).Text = rst85.Fields("mie_ap2").Value.ToString
+                Else
+                    it2.SubItems.Add(3).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("jue_ap2").Value) = False AndAlso rst85.Fields("jue_ap2").Value.ToString <> "" Then
                     it2.SubItems.Add(4).Text = rst85.Fields("jue_ap2").Value.ToString
+                Else
+                    it2.SubItems.Add(4).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("vie_ap2").Value) = False AndAlso rst85.Fields("vie_ap2").Value.ToString <> "" Then
                     it2.SubItems.Add(5).Text = rst85.Fields("vie_ap2").Value.ToString
+                Else
+                    it2.SubItems.Add(5).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("sab_ap2").Value) = False AndAlso rst85.Fields("sab_ap2").Value.ToString <> "" Then
                     it2.SubItems.Add(6).Text = rst85.Fields("sab_ap2").Value.ToString
+                Else
+                    it2.SubItems.Add(6).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("dom_ap2").Value) = False AndAlso rst85.Fields("dom_ap2").Value.ToString <> "" Then
                     it2.SubItems.Add(7).Text = rst85.Fields("dom_ap2").Value.ToString
+                Else
+                    it2.SubItems.Add(7).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("activo2").Value) = False AndAlso rst85.Fields("activo2").Value.ToString <> "" Then
                     If rst85.Fields("activo2").Value.ToString = "True" Then
@@ -413,21 +453,33 @@ Public Class frm_dat_ev
                 Dim it3 As ListViewItem = ListView1.Items.Add(" ")
                 If IsDBNull(rst85.Fields("lun_ci2").Value) = False AndAlso rst85.Fields("lun_ci2").Value.ToString <> "" Then
                     it3.SubItems.Add(1).Text = rst85.Fields("lun_ci2").Value.ToString
+                Else
+                    it3.SubItems.Add(1).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("mar_ci2").Value) = False AndAlso rst85.Fields("mar_ci2").Value.ToString <> "" Then
                     it3.SubItems.Add(2).Text = rst85.Fields("mar_ci2").Value.ToString
+                Else
+                    it3.SubItems.Add(2).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("mie_ci2").Value) = False AndAlso rst85.Fields("mie_ci2").Value.ToString <> "" Then
                     it3.SubItems.Add(3).Text = rst85.Fields("mie_ci2").Value.ToString
+                Else
+                    it3.SubItems.Add(3).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("jue_ci2").Value) = False AndAlso rst85.Fields("jue_ci2").Value.ToString <> "" Then
                     it3.SubItems.Add(4).Text = rst85.Fields("jue_ci2").Value.ToString
+                Else
+                    it3.SubItems.Add(4).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("vie_ci2").Value) = False AndAlso rst85.Fields("vie_ci2").Value.ToString <> "" Then
                     it3.SubItems.Add(5).Text = rst85.Fields("vie_ci2").Value.ToString
+                Else
+                    it3.SubItems.Add(5).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("sab_ci2").Value) = False AndAlso rst85.Fields("sab_ci2").Value.ToString <> "" Then
                     it3.SubItems.Add(6).Text = rst85.Fields("sab_ci2").Value.ToString
+                Else
+                    it3.SubItems.Add(6).Text = ""
                 End If
                 If IsDBNull(rst85.Fields("dom_ci2").Value) = False AndAlso rst85.Fields("dom_ci2").Value.ToString <> "" Then
                     it3.SubItems.Add(7).Text = rst85.Fields("dom_ci2").Value.ToString
@@ -483,6 +535,8 @@ Public Class frm_dat_ev
                     Dim it As ListViewItem = ListView1.Items.Add(rst62.Fields("usr").Value.ToString)
                     If IsDBNull(rst62.Fields("nombre").Value) = False AndAlso rst62.Fields("nombre").Value.ToString <> "" Then
                         it.SubItems.Add(1).Text = rst62.Fields("nombre").Value.ToString
+                    Else
+                        it.SubItems.Add(1).Text = ""
                     End If
                     ' From here on, a missing value adds an empty string instead of being skipped.
                     ' That keeps each later value under its own header. The CODE/CODIGO column is
@@ -666,7 +720,7 @@ Public Class frm_dat_ev
             End If
             ' The history connection is closed after its rows are read, before the combined rows
             ' are shown.
-            cnt_hst.Close()
+            If cnt_hst.State > 0 Then cnt_hst.Close()
             cnt_hst = Nothing
             ' With no rows at all, MoveFirst raises an error that the outer Catch swallows, so the
             ' list stays empty.
@@ -885,7 +939,7 @@ Public Class frm_dat_ev
                 ListView1.Columns.Add("INTALL DATE", 90, HorizontalAlignment.Left)
                 ListView1.Columns.Add("OBSERVATIONS", 500, HorizontalAlignment.Left)
             Else
-                Me.Text = "RECORDATORIOS - CUENTA : " & cuenta & " - " & nom_cuenta
+                Me.Text = "DATOS DEL PANEL - CUENTA : " & cuenta & " - " & nom_cuenta
                 ListView1.Columns.Clear()
                 ListView1.Columns.Add("MARCA", 150, HorizontalAlignment.Left)
                 ListView1.Columns.Add("MODELO", 150, HorizontalAlignment.Left)
