@@ -391,7 +391,8 @@ Public Class frm_desh
             End If
 
         Catch ex As Exception
-            ' Export failures are dropped without any message.
+            ' Export failures are shown to the user.
+            MsgBox(ex.Message)
             Err.Clear()
 
         End Try
