@@ -101,7 +101,13 @@ Public Class frm_equipos
                 ' The account is passed as the last 4 characters of "nombre - cuenta".
                 carga_cb1(Microsoft.VisualBasic.Right(ComboBox2.Text, 4))
             Else
-                ComboBox1.Items.Clear()
+                RemoveHandler ComboBox1.SelectedIndexChanged, AddressOf ComboBox1_SelectedIndexChanged
+                Try
+                    ComboBox1.Items.Clear()
+                Finally
+                    AddHandler ComboBox1.SelectedIndexChanged, AddressOf ComboBox1_SelectedIndexChanged
+                End Try
+                ListView1.Items.Clear()
             End If
         Catch ex As Exception
             Err.Clear()
