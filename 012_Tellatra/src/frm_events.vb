@@ -78,13 +78,14 @@ Public Class frm_events
     Dim rst_enlace_ap As New Recordset
     ''' <summary>
     ''' Stopping Timer2 ends the periodic reg_stacion updates once the event is attended or left
-    ''' pending. The Cyan highlight that Load gives Button10 is cleared here.
+    ''' pending. The Cyan highlights that Load gives Button10 and Button19 are cleared here.
     ''' </summary>
     Private Sub frm_events_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         rst_enlace_ap = Nothing
         Timer2.Stop()
         Timer1.Stop()
         Button10.BackColor = Color.Cornsilk
+        Button19.BackColor = Color.Cornsilk
     End Sub
 
     ''' <summary>
@@ -636,8 +637,11 @@ Public Class frm_events
 
         Catch ex As Exception
             Err.Clear()
-            ' Unlike the other handlers, errors here are shown to the operator.
+            ' Errors here are shown to the operator, and the recordset is closed.
             MsgBox(ex.Message)
+            If Not rst_enlace_ap Is Nothing Then
+                If rst_enlace_ap.State > 0 Then rst_enlace_ap.Close()
+            End If
         End Try
     End Sub
 
@@ -799,6 +803,7 @@ Public Class frm_events
             Me.Close()
         Catch ex As Exception
             Err.Clear()
+            MsgBox(ex.Message)
         End Try
     End Sub
 
