@@ -14,8 +14,8 @@ Public Class frm_hist
 
     Private Sub frm_hist_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         ' Both recordsets were opened in Load and are released here.
-        rst_hst_particiones.Close()
-        rst_hst_clientes.Close()
+        If rst_hst_particiones.State <> ADODB.ObjectStateEnum.adStateClosed Then rst_hst_particiones.Close()
+        If rst_hst_clientes.State <> ADODB.ObjectStateEnum.adStateClosed Then rst_hst_clientes.Close()
     End Sub
 
     Private Sub frm_hist_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
@@ -87,7 +87,12 @@ Public Class frm_hist
 
         Catch ex As Exception
             ' Any failure while loading leaves the form open with whatever was filled so far, and
-            ' no message is shown.
+            ' the error is shown.
+            If idioma = "English" Then
+                MsgBox(ex.Message, MsgBoxStyle.Critical, "Error Message")
+            Else
+                MsgBox(ex.Message, MsgBoxStyle.Critical, "Mensaje de Error")
+            End If
             Err.Clear()
         End Try
     End Sub
@@ -593,6 +598,11 @@ Public Class frm_hist
                 End If
             End If
         Catch ex As Exception
+            If idioma = "English" Then
+                MsgBox(ex.Message, MsgBoxStyle.Critical, "Error Message")
+            Else
+                MsgBox(ex.Message, MsgBoxStyle.Critical, "Mensaje de Error")
+            End If
             Err.Clear()
         End Try
     End Sub
@@ -665,7 +675,7 @@ Public Class frm_hist
     End Sub
 
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
-        If TextBox2.Text <> "" Then
+        If TextBox2.Text <> "" AndAlso rst_hst_clientes.EOF = False Then
             ' Continues from the current record without Requery and skips the current match, so it
             ' shows the next client whose name contains the text. It depends on where the cursor
             ' was left. Any other lookup in between makes the search resume from that client
