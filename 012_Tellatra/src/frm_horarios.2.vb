@@ -57,7 +57,7 @@ Partial Public Class frm_horarios
                 ' either path leaves it open.
                 Me.Close()
             Else
-                ' Reached when any closing hour falls before its opening hour. The message does
+                ' Reached when any closing time falls before its opening time. The message does
                 ' not say which day or shift failed.
                 If idioma = "English" Then
                     MsgBox("Error Assigned Schedule", MsgBoxStyle.Critical, "Schedule Error")
@@ -74,15 +74,15 @@ Partial Public Class frm_horarios
     End Sub
 
     ''' <summary>
-    ''' Returns True when hora1 is in a later hour than hora2, meaning an invalid pair where closing
+    ''' Returns True when hora1 is at a later hour and minute than hora2, meaning an invalid pair where closing
     ''' comes before opening.
     ''' </summary>
     Private Function ver_hora(ByVal hora1 As DateTime, ByVal hora2 As DateTime) As Boolean
-        ' Only the hour is compared and minutes are ignored. For example, opening 08:50 with
-        ' closing 08:10 passes because both hours are 8, while 22:00 to 06:00 is rejected, so a
+        ' The hour and minute are compared and seconds are ignored. For example, opening 08:50 with
+        ' closing 08:10 is rejected, and 22:00 to 06:00 is also rejected, so a
         ' shift cannot cross midnight.
-        Dim hora1h = Hour(hora1)
-        Dim hora2h = Hour(hora2)
+        Dim hora1h = Hour(hora1) * 60 + Minute(hora1)
+        Dim hora2h = Hour(hora2) * 60 + Minute(hora2)
         If hora1h > hora2h Then
             Return True
         Else
