@@ -587,12 +587,12 @@ Partial Public Class frm_horarios
 
 
             'activo1
-            If Not IsDBNull(rst83.Fields("activo1").Value) Then
+            If Not IsDBNull(rst83.Fields("activo1").Value) AndAlso rst83.Fields("activo1").Value.ToString <> "" Then
                 ' A non-null value is converted to Boolean by late binding. Boolean values convert
                 ' as they are, and for numbers zero gives unchecked and any other number checked.
                 ' A value that cannot convert, such as "abc", throws and ends the load here,
-                ' leaving CheckBox2 and CheckBox3 unchanged. A NULL field leaves the box
-                ' unchecked.
+                ' leaving CheckBox2 and CheckBox3 unchanged. A NULL or empty field (an XML import
+                ' writes NULL back as empty) leaves the box unchecked.
                 Me.CheckBox1.Checked = rst83.Fields("activo1").Value
             ElseIf rst83.Fields("activo1").Value.ToString <> "" Then
                 Me.CheckBox1.Checked = rst83.Fields("activo1").Value.ToString()
@@ -600,7 +600,7 @@ Partial Public Class frm_horarios
                 Me.CheckBox1.Checked = False
             End If
             'activo2
-            If Not IsDBNull(rst83.Fields("activo2").Value) Then
+            If Not IsDBNull(rst83.Fields("activo2").Value) AndAlso rst83.Fields("activo2").Value.ToString <> "" Then
                 ' Same conversion as activo1. A failure here leaves CheckBox2 and CheckBox3 as
                 ' they were.
                 Me.CheckBox2.Checked = rst83.Fields("activo2").Value
@@ -610,7 +610,7 @@ Partial Public Class frm_horarios
                 Me.CheckBox2.Checked = False
             End If
             '*ACTIVO RETIRO COLACION*
-            If Not IsDBNull(rst83.Fields("ret_cie_activo").Value) Then
+            If Not IsDBNull(rst83.Fields("ret_cie_activo").Value) AndAlso rst83.Fields("ret_cie_activo").Value.ToString <> "" Then
                 ' ret_cie_activo is the last field read, so a failure here leaves only this box
                 ' unchanged.
                 Me.CheckBox3.Checked = rst83.Fields("ret_cie_activo").Value
@@ -621,11 +621,11 @@ Partial Public Class frm_horarios
             End If
 
         Catch ex As Exception
-            ' Every failure ends up here and is dropped: a missing column, a recordset with no
-            ' current row, or a value that CDate or the Boolean conversion cannot read. Loading
-            ' stops at that field. Controls set before it show the new record, the rest keep what
-            ' they showed before, and the caller gets no sign of it.
-            Err.Clear()
+            ' Every failure ends up here and is passed on to the caller: a missing column, a
+            ' recordset with no current row, or a value that CDate or the Boolean conversion
+            ' cannot read. Loading stops at that field. Controls set before it show the new
+            ' record, the rest keep what they showed before.
+            Throw
         End Try
     End Sub
 
