@@ -111,9 +111,15 @@ Partial Public Class frm_horarios
                 End If
             End If
         Catch ex As Exception
-            ' Any failure ends the copy silently, with no message to the user.
+            ' Any failure ends the copy and shows the error to the user.
+            If Not rs Is Nothing AndAlso rs.State > 0 Then rs.Close()
             rs = Nothing
             Err.Clear()
+            If idioma = "English" Then
+                MsgBox("Schedule could not be copied; the form may be incomplete: " & ex.Message, vbCritical, "Error")
+            Else
+                MsgBox("No se pudo copiar el horario; el formulario puede estar incompleto: " & ex.Message, vbCritical, "Error")
+            End If
         End Try
 
     End Sub
