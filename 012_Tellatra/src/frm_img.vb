@@ -74,8 +74,10 @@ Public Class frm_img
             ' connecting to it. With no such schema the form reports no photos and closes.
             rst.Open("select schema_name from schemata WHERE schema_name = 'db_img'", base_ver)
             If Not rst.EOF Then
-                If carga_db(dbs_i, "db_img") Then
-
+                If Not carga_db(dbs_i, "db_img") Then
+                    rst.Close()
+                    Me.Close()
+                    Exit Sub
                 End If
             Else
                 If idioma = "English" Then
@@ -302,6 +304,9 @@ Public Class frm_img
 
             PictureBox1.Image = PictureBox4.Image
         Catch ex As Exception
+            If mystream.State > 0 Then
+                mystream.Close()
+            End If
             MsgBox(ex.Message)
             Err.Clear()
         End Try
@@ -423,11 +428,11 @@ Public Class frm_img
     ''' </summary>
     Private Sub IEbrowserFix()
 
+        Dim objRegistryKey As Microsoft.Win32.RegistryKey = Nothing
+        Dim appValue As Object = Nothing
         Try
 
-            Dim objRegistryKey As Microsoft.Win32.RegistryKey
             Dim appName As String
-            Dim appValue As Object
             Dim regKey As String
 
             regKey = ""
@@ -449,6 +454,7 @@ Public Class frm_img
 
                 If appValue Is Nothing Then
 
+                    objRegistryKey.Close()
                     objRegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(regKey, True)
                     appValue = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(regKey, RegistryKeyPermissionCheck.ReadWriteSubTree)
 
@@ -472,8 +478,11 @@ Public Class frm_img
             End If
 
         Catch ex As Exception
-            MsgBox("", "", ex.Message)
+            MsgBox(ex.Message)
             Exit Sub
+        Finally
+            If objRegistryKey IsNot Nothing Then objRegistryKey.Close()
+            If TypeOf appValue Is Microsoft.Win32.RegistryKey Then appValue.Close()
         End Try
 
     End Sub
@@ -484,8 +493,8 @@ Public Class frm_img
     ''' goes into the URL, and the raw value is passed along as well.
     ''' </summary>
     Private Sub MapaToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles MapaToolStripMenuItem.Click
+        Dim rst_gmap As New ADODB.Recordset
         Try
-            Dim rst_gmap As New ADODB.Recordset
             Dim cmd_gmap As New ADODB.Command
             cmd_gmap.ActiveConnection = dbs
             cmd_gmap.CommandText = "select cuenta,nombre,maps_google from cliente where cuenta = ?"
@@ -506,6 +515,10 @@ Public Class frm_img
         Catch ex As Exception
             MsgBox(ex.Message)
             Err.Clear()
+        Finally
+            If rst_gmap.State > 0 Then
+                rst_gmap.Close()
+            End If
         End Try
     End Sub
 End Class
