@@ -94,6 +94,8 @@ Partial Public Class frm_misc
     ''' free in cliente.
     ''' </summary>
     Private Sub Button26_Click(sender As Object, e As EventArgs) Handles Button26.Click
+        Dim rsmst1cons As ADODB.Recordset = Nothing
+        Dim enTransaccion As Boolean = False
         Try
             If ComboBox3.Text = "" Then
                 If idioma = "English" Then
@@ -114,7 +116,7 @@ Partial Public Class frm_misc
                     MsgBox("Ingrese cuentas de 4 Dígitos", MsgBoxStyle.Exclamation)
                 End If
             Else
-                Dim rsmst1cons As New ADODB.Recordset
+                rsmst1cons = New ADODB.Recordset
                 Dim cuentavieja As String
                 ' Single quotes are doubled so each value stays one SQL string literal.
                 Dim cuentanueva As String = Replace(TextBox15.Text, "'", "''")
@@ -127,8 +129,10 @@ Partial Public Class frm_misc
                 rsmst1cons.Open("select cuenta from cliente where cuenta = '" & cuentanueva & "'", dbs, 2, 1)
                 ' EOF means no client has the new number, so the move can go ahead.
                 If rsmst1cons.EOF Then
-                    ' Each statement runs on its own; if one fails, control jumps to the Catch and
-                    ' the statements already run stay applied.
+                    ' All statements run in one transaction; if one fails, control jumps to the Catch
+                    ' and the statements already run are rolled back.
+                    dbs.Execute("START TRANSACTION")
+                    enTransaccion = True
                     dbs.Execute("update accesso_php set cuenta = '" & cuentanueva & "' where cuenta = '" & cuentavieja & "'")
                     dbs.Execute("update apertura set cuenta_mst = '" & cuentanueva & "' where cuenta_mst = '" & cuentavieja & "'")
                     dbs.Execute("update autotest set cuenta_mst = '" & cuentanueva & "' where cuenta_mst = '" & cuentavieja & "'")
@@ -163,6 +167,8 @@ Partial Public Class frm_misc
                     dbs.Execute("update whats_msj_tag_gprs_conf set cuenta = '" & cuentanueva & "' where cuenta = '" & cuentavieja & "'")
                     dbs.Execute("update whats_msj_tipo set cuenta = '" & cuentanueva & "' where cuenta = '" & cuentavieja & "'")
                     dbs.Execute("update zonas set cuenta_mst = '" & cuentanueva & "' where cuenta_mst = '" & cuentavieja & "'")
+                    dbs.Execute("COMMIT")
+                    enTransaccion = False
 
                     If idioma = "English" Then
                         MsgBox("Account is Changed", MsgBoxStyle.Exclamation)
@@ -178,11 +184,18 @@ Partial Public Class frm_misc
                     End If
                 End If
                 ' Reached on both the free and the taken path, so the recordset is closed either
-                ' way; an exception skips this close.
+                ' way; after an exception the Catch closes it.
                 rsmst1cons.Close()
                 rsmst1cons = Nothing
             End If
         Catch ex As Exception
+            If enTransaccion Then
+                dbs.Execute("ROLLBACK")
+            End If
+            If rsmst1cons IsNot Nothing AndAlso (rsmst1cons.State And 1) <> 0 Then
+                rsmst1cons.Close()
+            End If
+            rsmst1cons = Nothing
             ' Inside a Catch, Visual Basic also fills Err, so Err.Description carries the
             ' exception's message.
             MsgBox(Err.Description)
