@@ -87,9 +87,8 @@ Partial Public Class frm_misc
                             ' account.
                             reg_cliente.Close()
                             reg_cliente = Nothing
-                            ' If any statement in this block fails, the remaining statements of
-                            ' the block are skipped and the error is discarded. The related tables
-                            ' of the file are still imported afterwards.
+                            ' If any statement in this block fails, the error is passed on to the
+                            ' outer handler, which ends the import.
                             Try
                                 If reg = True Then
                                     ' The cuenta value is only used to match the row and is never
@@ -183,7 +182,7 @@ Partial Public Class frm_misc
                                     dbs.Execute("insert into cliente(cuenta, nombre, direccion, ciudad, nota, estacion, ruc, cid, num_id, ini_monitoreo, maps_google)values('" & xn("cuenta").InnerText.Replace("'", "''") & "','" & xn("nombre").InnerText.Replace("'", "''") & "','" & xn("direccion").InnerText.Replace("'", "''") & "','" & xn("ciudad").InnerText.Replace("'", "''") & "','" & xn("nota").InnerText.Replace("'", "''") & "','" & xn("estacion").InnerText.Replace("'", "''") & "','" & xn("ruc").InnerText.Replace("'", "''") & "','" & xn("cid").InnerText.Replace("'", "''") & "','" & xn("num_id").InnerText.Replace("'", "''") & "','" & xn("ini_monitoreo").InnerText.Replace("'", "''") & "','" & xn("maps_google").InnerText.Replace("'", "''") & "')")
                                 End If
                             Catch ex As Exception
-                                Err.Clear()
+                                Throw
                             End Try
                         Next
                     End If
@@ -537,14 +536,18 @@ Partial Public Class frm_misc
                     End Try
 
                     'whats_msj_tipo
-                    xmlnode = xmldoc.SelectNodes("/tellatra/whats_msj_tipo/Items/Item")
-                    If xmlnode.Count > 0 Then
-                        For Each xn As XmlNode In xmlnode
-                            If xn.InnerText <> "" Then
-                                dbs.Execute("insert into whats_msj_tipo (cuenta,tipo,id_sms)values('" & xn("cuenta").InnerText.Replace("'", "''") & "','" & xn("tipo").InnerText.Replace("'", "''") & "','" & xn("id_sms").InnerText.Replace("'", "''") & "')")
-                            End If
-                        Next
-                    End If
+                    Try
+                        xmlnode = xmldoc.SelectNodes("/tellatra/whats_msj_tipo/Items/Item")
+                        If xmlnode.Count > 0 Then
+                            For Each xn As XmlNode In xmlnode
+                                If xn.InnerText <> "" Then
+                                    dbs.Execute("insert into whats_msj_tipo (cuenta,tipo,id_sms)values('" & xn("cuenta").InnerText.Replace("'", "''") & "','" & xn("tipo").InnerText.Replace("'", "''") & "','" & xn("id_sms").InnerText.Replace("'", "''") & "')")
+                                End If
+                            Next
+                        End If
+                    Catch ex As Exception
+                        Err.Clear()
+                    End Try
 
                     'whats_msj_tag_gprs_tipo
                     Try
@@ -595,8 +598,10 @@ siguiente_archivo:
 
         Catch ex As Exception
             ' Reports errors that escape the inner handlers: an unreadable file, a cliente item
-            ' without cuenta, or a failure in whats_msj_tipo. Files and rows processed before the
-            ' error stay written.
+            ' without cuenta, or a failed cliente statement. Files and rows processed before the
+            ' error stay written. The selection is cleared as after a completed import, so a
+            ' later cancel is not taken as the same files again.
+            OpenFileDialog1.Reset()
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Error")
             Err.Clear()
         End Try
