@@ -64,7 +64,7 @@ Partial Public Class frm_misc
             DateTimePicker2.Value = Today
             actualiza_lv6()
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
     End Sub
     Private Sub actualiza_lv6()
@@ -270,6 +270,7 @@ Partial Public Class frm_misc
 
         Catch ex As Exception
             Err.Clear()
+            MsgBox(ex.Message)
         End Try
     End Sub
 
@@ -303,9 +304,9 @@ Partial Public Class frm_misc
                 End If
                 If Not IO.Directory.Exists(Environ("public") & "\tellatra_temp") Then 'crear directorio temporal para los archivos necesarios
                     IO.Directory.CreateDirectory(Environ("public") & "\tellatra_temp")
-                    If Not IO.Directory.Exists(Environ("public") & "\tellatra_temp\check") Then
-                        IO.Directory.CreateDirectory(Environ("public") & "\tellatra_temp\check")
-                    End If
+                End If
+                If Not IO.Directory.Exists(Environ("public") & "\tellatra_temp\check") Then
+                    IO.Directory.CreateDirectory(Environ("public") & "\tellatra_temp\check")
                 End If
 
                 If Not FileIO.FileSystem.FileExists((Environ("public") & "\tellatra_temp\mysqlcheck.exe")) Then 'copiar ejecutable mysqlcheck en el directorio temporal
@@ -377,7 +378,7 @@ Partial Public Class frm_misc
             sw.WriteLine("c:")
             sw.WriteLine("cd \")
             sw.WriteLine("cd %public%\tellatra_temp")
-            sw.WriteLine("mysqlcheck.exe --host=" & CType(server_rst.Fields("campo_srv").Value, Object).ToString & " --port=" & CType(server_rst.Fields("campo_port").Value, Object).ToString & " --user=" & CType(server_rst.Fields("campo_usr").Value, Object).ToString & " --password=" & CType(server_rst.Fields("campo_psw").Value, Object).ToString & " --databases " & base & " --auto-repair --optimize")
+            sw.WriteLine("mysqlcheck.exe --host=" & CType(server_rst.Fields("campo_srv").Value, Object).ToString & " --port=" & CType(server_rst.Fields("campo_port").Value, Object).ToString & " --user=" & CType(server_rst.Fields("campo_usr").Value, Object).ToString & " --databases " & base & " --auto-repair --optimize")
             sw.Close()
             sw = Nothing
             Try
@@ -385,9 +386,10 @@ Partial Public Class frm_misc
                 Dim proc_bk As New Process
                 proc_bk.StartInfo.FileName = (Environ("public") & "\tellatra_temp\check\" & base & ".bat")
                 proc_bk.StartInfo.UseShellExecute = False
-                proc_bk.StartInfo.RedirectStandardError = True
+                proc_bk.StartInfo.EnvironmentVariables("MYSQL_PWD") = CType(server_rst.Fields("campo_psw").Value, Object).ToString
+                proc_bk.StartInfo.RedirectStandardError = False
                 proc_bk.StartInfo.RedirectStandardInput = False
-                proc_bk.StartInfo.RedirectStandardOutput = True
+                proc_bk.StartInfo.RedirectStandardOutput = False
                 proc_bk.StartInfo.UseShellExecute = False
                 proc_bk.StartInfo.CreateNoWindow = True
                 proc_bk.StartInfo.ErrorDialog = False
@@ -399,9 +401,11 @@ Partial Public Class frm_misc
                 End If
             Catch ex As Exception
                 Err.Clear()
+                MsgBox(ex.Message)
             End Try
         Catch ex As Exception
             Err.Clear()
+            MsgBox(ex.Message)
         End Try
 
     End Sub
