@@ -161,13 +161,14 @@ Partial Public Class frm_misc
 
         Try
             If carga_db(cnn_dbb, ruta_db_debug) = True Then
-                ' This purge formats both bounds as dd/MM/yyyy and uses >= and <=, so both ends
-                ' are inclusive, as with between.
-                Dim fecha_inicio_form As String = Format(Date.Parse(fecha_inicio), "dd/MM/yyyy")
-                Dim fecha_fin_form As String = Format(Date.Parse(fecha_fin), "dd/MM/yyyy")
+                ' errors_hst keeps fecha as dd/MM/yyyy text, so it is read back as a date with
+                ' str_to_date and compared with yyyy-MM-dd bounds. >= and <= make both ends
+                ' inclusive, as with between.
+                Dim fecha_inicio_form As String = Format(Date.Parse(fecha_inicio), "yyyy-MM-dd")
+                Dim fecha_fin_form As String = Format(Date.Parse(fecha_fin), "yyyy-MM-dd")
 
                 If Existe("errors_hst", "errors_log") = True Then
-                    cnn_dbb.Execute("delete from errors_hst where fecha >= '" & fecha_inicio_form & "' and fecha <= '" & fecha_fin_form & "'")
+                    cnn_dbb.Execute("delete from errors_hst where str_to_date(fecha, '%d/%m/%Y') >= '" & fecha_inicio_form & "' and str_to_date(fecha, '%d/%m/%Y') <= '" & fecha_fin_form & "'")
                 End If
             End If
             If Not cnn_dbb Is Nothing Then
@@ -236,12 +237,13 @@ Partial Public Class frm_misc
         Dim fecha_inicio As String = array_debug(1)
         Dim fecha_fin As String = array_debug(2)
         Dim cnn_dbb As ADODB.Connection = New ADODB.Connection
+        Dim rs_tabla As ADODB.Recordset = Nothing
 
         Try
             If carga_db(cnn_dbb, ruta_db_debug) = True Then
                 Dim fecha_inicio_form As String = Format(Date.Parse(fecha_inicio), "yyyy-MM-dd")
                 Dim fecha_fin_form As String = Format(Date.Parse(fecha_fin), "yyyy-MM-dd")
-                Dim rs_tabla As ADODB.Recordset = New ADODB.Recordset
+                rs_tabla = New ADODB.Recordset
                 rs_tabla.Open("select * from cliente", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 ' An exception on any client ends the loop, so later clients keep their rows and
@@ -272,6 +274,12 @@ Partial Public Class frm_misc
             thread_debug.Start("hst_tellatra")
         Catch ex As Exception
             Err.Clear()
+            If Not rs_tabla Is Nothing Then
+                If rs_tabla.State > 0 Then
+                    rs_tabla.Close()
+                End If
+                rs_tabla = Nothing
+            End If
             If Not cnn_dbb Is Nothing Then
                 If cnn_dbb.State > 0 Then
                     cnn_dbb.Close()
