@@ -28,6 +28,7 @@ Partial Public Class frm_opclient
                 Select Case True
                     Case ComboBox2.Text = "" And Not ComboBox1.Text = ""
                         Dim rst As New Recordset
+                        Try
                         ' Single quotes are doubled so group names with apostrophes still match,
                         ' e.g. O'Neil becomes O''Neil in the SQL text.
                         rst.Open("select grupos1.cuenta_mst,grupos1.id_grupo,grupos.id, grupos.nombre " & _
@@ -64,6 +65,10 @@ Partial Public Class frm_opclient
                             rst.MoveNext()
                         Loop
                         rst.Close()
+                        Finally
+                            rst_clientes.Filter = ""
+                            If rst.State > 0 Then rst.Close()
+                        End Try
                     Case ComboBox2.Text = "" And ComboBox1.Text = ""
                         ComboBox1.Text = ""
                         rst_clientes.Requery()
@@ -122,6 +127,7 @@ Partial Public Class frm_opclient
                 Select Case True
                     Case ComboBox2.Text = "" And Not ComboBox1.Text = ""
                         Dim rst As New Recordset
+                        Try
                         rst.Open("select grupos1.cuenta_mst,grupos1.id_grupo,grupos.id, grupos.nombre " & _
                                  " from grupos1, grupos " & _
                                  " where grupos.nombre = '" & Replace(ComboBox1.Text, "'", "''") & "' and grupos.id = grupos1.id_grupo", _
@@ -152,6 +158,10 @@ Partial Public Class frm_opclient
                             rst.MoveNext()
                         Loop
                         rst.Close()
+                        Finally
+                            rst_clientes.Filter = ""
+                            If rst.State > 0 Then rst.Close()
+                        End Try
 
                     Case ComboBox2.Text = "" And ComboBox1.Text = ""
                         ComboBox1.Text = ""
@@ -219,7 +229,7 @@ Partial Public Class frm_opclient
     End Sub
 
     ''' <summary>
-    ''' Rebuilds ListView1 from the full client list. Name and address subitems are added only when
+    ''' Rebuilds ListView1 from the full client list. Name and address text is shown only when
     ''' non-null and non-empty.
     ''' </summary>
     Public Sub act_lv1()
@@ -228,7 +238,7 @@ Partial Public Class frm_opclient
             rst_clientes.Requery()
             Do Until rst_clientes.EOF
                 ' SubItems.Add(1) and Add(2) pass the initial text, not a column index. A missing
-                ' name therefore shifts the address left into the name column.
+                ' name therefore gets an empty subitem so the address stays in its own column.
                 With ListView1.Items.Add(rst_clientes.Fields.Item("cuenta").Value.ToString)
                     If Not IsDBNull(rst_clientes.Fields.Item("nombre").Value) Then
                         If Not rst_clientes.Fields.Item("nombre").Value.ToString = "" Then
@@ -236,6 +246,7 @@ Partial Public Class frm_opclient
                         End If
 
                     End If
+                    If .SubItems.Count < 2 Then .SubItems.Add("")
                     If Not IsDBNull(rst_clientes.Fields.Item("direccion").Value) Then
                         If Not rst_clientes.Fields.Item("direccion").Value.ToString = "" Then
                             .SubItems.Add(2).Text = rst_clientes.Fields.Item("direccion").Value.ToString
