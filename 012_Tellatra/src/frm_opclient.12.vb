@@ -164,10 +164,10 @@ Partial Public Class frm_opclient
                         ' and the client form below still opens.
                         Err.Clear()
                         If rst_administra Is Nothing = False Then
-                            rst_administra.Close()
                             If rst_administra.State > 0 Then
-                                rst_administra = Nothing
+                                rst_administra.Close()
                             End If
+                            rst_administra = Nothing
                         End If
                     End Try
 
@@ -182,10 +182,11 @@ Partial Public Class frm_opclient
                     frm_client.ShowDialog()
 
                 Catch ex As Exception
-                    ' Errors from the existence check, the insert or the audit are cleared
-                    ' here and never reach errors_log. Only errors raised before this block
-                    ' are logged.
+                    ' Errors from the existence check, the insert or the audit are shown to
+                    ' the operator and written to errors_log.
                     Err.Clear()
+                    MsgBox(ex.Message)
+                    errors_log(ex.Message, "Error Frmopclient - crear_cli")
                 End Try
             End If
 
@@ -277,6 +278,7 @@ Partial Public Class frm_opclient
 
                     Dim rst_administra As ADODB.Recordset
                     rst_administra = New ADODB.Recordset
+                    Try
                     ' An error from this point on still leaves the account deleted. It jumps
                     ' to the outer handler, so no audit entry and no success message follow.
                     rst_administra.Open("select * from administracion", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
@@ -297,11 +299,11 @@ Partial Public Class frm_opclient
                         ''Envía Aviso de Alerta Por SMS
                         If CType(rst_administra.Fields("sms").Value, Object).ToString <> "" Then
                             If idioma = "English" Then
-                                If sms_msj(TextBox2.Text, CType(rst_clientes.Fields("nombre").Value, Object).ToString, "REMOVING PARTITION", "REMOVING ACCOUNT", "9", "CNCT", "REMOVING ACCOUNT", "001", CType(rst_administra.Fields("sms").Value, Object).ToString, "1", "") Then
+                                If sms_msj(TextBox2.Text, CType(rst_clientes.Fields("nombre").Value, Object).ToString, "REMOVING PARTITION", "REMOVING ACCOUNT", "9", "ENCT", "REMOVING ACCOUNT", "001", CType(rst_administra.Fields("sms").Value, Object).ToString, "1", "") Then
 
                                 End If
                             Else
-                                sms_msj(TextBox2.Text, CType(rst_clientes.Fields("nombre").Value, Object).ToString, "ELIMINACION DE PARTICION", "ELIMINACION DE CUENTA", "9", "CNCT", "ELIMINACION DE CUENTA", "001", CType(rst_administra.Fields("sms").Value, Object).ToString, "1", "")
+                                sms_msj(TextBox2.Text, CType(rst_clientes.Fields("nombre").Value, Object).ToString, "ELIMINACION DE PARTICION", "ELIMINACION DE CUENTA", "9", "ENCT", "ELIMINACION DE CUENTA", "001", CType(rst_administra.Fields("sms").Value, Object).ToString, "1", "")
                             End If
                         End If
 
@@ -323,8 +325,12 @@ Partial Public Class frm_opclient
 
 
                     End If
-                    rst_administra.Close()
+                    Finally
+                    If rst_administra.State > 0 Then
+                        rst_administra.Close()
+                    End If
                     rst_administra = Nothing
+                    End Try
 
                     ' The audit entry is written only after every delete and notice has
                     ' completed.
