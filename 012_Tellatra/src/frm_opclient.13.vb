@@ -112,7 +112,7 @@ Partial Public Class frm_opclient
             If Not rst_clientes.EOF Then
                 ComboBox2.Text = rst_clientes.Fields("nombre").Value.ToString & " - " & rst_clientes.Fields("cuenta").Value.ToString
             Else
-                ComboBox1.Text = ""
+                ComboBox2.Text = ""
             End If
         End If
     End Sub
