@@ -91,9 +91,10 @@ Partial Public Class frm_opclient
             rst_horario.Close()
             rst_horario = Nothing
         Catch ex As Exception
-            ' Any error ends the export for this partition with no message. Rows added before the
-            ' error stay in the report recordset.
+            ' Any error ends the export for this partition and goes up to the caller. Rows added
+            ' before the error stay in the report recordset.
             Err.Clear()
+            Throw
         End Try
 
     End Sub
@@ -135,8 +136,8 @@ Partial Public Class frm_opclient
     End Sub
 
     ''' <summary>
-    ''' Adds one report row for each zone of the partition. Errors are cleared here the same way as
-    ''' in agrega_horario_xls.
+    ''' Adds one report row for each zone of the partition. Errors go up to the caller the same way
+    ''' as in agrega_horario_xls.
     ''' </summary>
     Private Sub agrega_zone_rep_xls(cuenta_mst As String, num_part As String, rst_zone_rep As ADODB.Recordset, nom_cuenta As String, particion As String)
         Try
@@ -162,6 +163,7 @@ Partial Public Class frm_opclient
             rst_zone = Nothing
         Catch ex As Exception
             Err.Clear()
+            Throw
         End Try
 
     End Sub
