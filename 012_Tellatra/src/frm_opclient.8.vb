@@ -265,11 +265,11 @@ Partial Public Class frm_opclient
                             MsgBox("No se Seleccionó ningún Archivo", MsgBoxStyle.Exclamation)
                         End If
                     End If
-                    ' The in-memory recordset is closed only after the export has used it.
-                    If Not rs Is Nothing Then
-                        If rs.State > 0 Then rs.Close()
-                        rs = Nothing
-                    End If
+                End If
+                ' The in-memory recordset is closed only after the export has used it.
+                If Not rs Is Nothing Then
+                    If rs.State > 0 Then rs.Close()
+                    rs = Nothing
                 End If
             Else
                 MsgBox("No se Encontraron Registros", MsgBoxStyle.Critical, "Alerta")
