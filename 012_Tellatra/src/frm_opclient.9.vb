@@ -326,14 +326,14 @@ Partial Public Class frm_opclient
                             MsgBox("No se Seleccionó ningún Archivo", vbExclamation)
                         End If
                     End If
-                    ' The recordset is closed only while open (State above zero) and then
-                    ' released. This runs whether or not a file was written.
-                    If Not rst_info_excel Is Nothing Then
-                        If rst_info_excel.State > 0 Then
-                            Call rst_info_excel.Close()
-                        End If
-                        rst_info_excel = Nothing
+                End If
+                ' The recordset is closed only while open (State above zero) and then
+                ' released. This runs whether or not a file was written.
+                If Not rst_info_excel Is Nothing Then
+                    If rst_info_excel.State > 0 Then
+                        Call rst_info_excel.Close()
                     End If
+                    rst_info_excel = Nothing
                 End If
             Else
                 MsgBox("No se Encontraron Registros", MsgBoxStyle.Critical, "Alerta")
