@@ -95,9 +95,8 @@ Partial Public Class frm_opclient
             rstZone = Nothing
 
         Catch ex As Exception
-            ' Any failure is dropped silently. Zones added before the error stay in the table, and
-            ' the caller cannot tell the list is incomplete.
-            Err.Clear()
+            ' Any failure is passed on to the caller. Zones added before the error stay in the table.
+            Throw
         End Try
     End Sub
 
@@ -245,9 +244,9 @@ Partial Public Class frm_opclient
             rstHor.Close()
             rstHor = Nothing
         Catch ex As Exception
-            ' Any failure is dropped silently. The row is only added after every field is copied,
+            ' Any failure is passed on to the caller. The row is only added after every field is copied,
             ' so an error leaves no partial schedule row in the table.
-            Err.Clear()
+            Throw
         End Try
     End Sub
 #End Region
