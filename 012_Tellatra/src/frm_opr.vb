@@ -222,13 +222,13 @@ Public Class frm_opr
             ' it.
             Dim usuario_del As String = TextBox2.Text
 
-            ' Either the user number or the name alone is enough to go on.
-            If ComboBox1.Text <> "" Or TextBox2.Text <> "" Then
+            ' The user number is needed to go on; the name may be left empty.
+            If ComboBox1.Text <> "" Then
 
                 rst_pass.Requery()
                 Dim indice As Integer = Val(ComboBox1.Text)
-                ' Requery puts the cursor back on the first row, so Find searches every row; an
-                ' empty user number gives indice 0 here. When no row matches, EOF is True and the
+                ' Requery puts the cursor back on the first row, so Find searches every row.
+                ' When no row matches, EOF is True and the
                 ' entry is inserted instead.
                 rst_pass.Find("indice = '" & indice & "'", 0, ADODB.SearchDirectionEnum.adSearchForward)
                 If rst_pass.EOF = False Then
@@ -320,6 +320,7 @@ Public Class frm_opr
 
         Catch ex As Exception
             Err.Clear()
+            MsgBox(ex.Message)
         End Try
     End Sub
 
