@@ -364,6 +364,7 @@ Public Class frm_whats
             val_check = 0
 
         Catch ex As Exception
+            val_check = 0
             MsgBox(ex.Message)
             Err.Clear()
 
