@@ -294,15 +294,14 @@ Partial Public Class frm_opclient
 
                     End If
 
-                    ' The in-memory rows are released only here, inside the branch that had rows.
-                    If rst_carta_excel IsNot Nothing Then
-                        If rst_carta_excel.State > 0 Then
-                            rst_carta_excel.Close()
-                        End If
-                        rst_carta_excel = Nothing
+
+                End If
+                ' The in-memory rows are released whether or not any row was added.
+                If rst_carta_excel IsNot Nothing Then
+                    If rst_carta_excel.State > 0 Then
+                        rst_carta_excel.Close()
                     End If
-
-
+                    rst_carta_excel = Nothing
                 End If
             Else
                 MsgBox("No se Encontraron Registros", MsgBoxStyle.Critical, "Alerta")
