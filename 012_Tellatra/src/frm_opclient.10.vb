@@ -534,15 +534,15 @@ Partial Public Class frm_opclient
                             MsgBox("No se Seleccionó ningún Archivo", MsgBoxStyle.Exclamation)
                         End If
                     End If
+                End If
 
-                    If Not m_rst_exel_panel Is Nothing Then
-                        ' Close raises an error on a recordset that is already closed, so the
-                        ' state is checked first.
-                        If m_rst_exel_panel.State > ObjectStateEnum.adStateClosed Then
-                            m_rst_exel_panel.Close()
-                        End If
-                        m_rst_exel_panel = Nothing
+                If Not m_rst_exel_panel Is Nothing Then
+                    ' Close raises an error on a recordset that is already closed, so the
+                    ' state is checked first.
+                    If m_rst_exel_panel.State > ObjectStateEnum.adStateClosed Then
+                        m_rst_exel_panel.Close()
                     End If
+                    m_rst_exel_panel = Nothing
                 End If
             Else
                 MsgBox("No se Encontraron Registros", MsgBoxStyle.Critical, "Alerta")
