@@ -988,6 +988,9 @@ Partial Public Class frm_opclient
 
             End If
         Catch ex As Exception
+            ' The shared recordsets are left unfiltered when an error cuts a pass short.
+            rst_clientes.Filter = ""
+            rst_particiones.Filter = ""
             ' Any failure in either path ends here with its message shown. Tables filled so far
             ' are neither shown nor saved.
             MsgBox(ex.Message, MsgBoxStyle.Critical)
