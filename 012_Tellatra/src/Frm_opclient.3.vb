@@ -638,6 +638,9 @@ Partial Public Class frm_opclient
             End If
 
         Catch ex As Exception
+            ' The shared recordsets are left unfiltered when an error cuts a pass short.
+            rst_clientes.Filter = ""
+            rst_particiones.Filter = ""
             ' Any failure in either path ends here and shows its message. Rows already built are
             ' then neither shown nor exported. Err.Clear resets the VB Err object left by the
             ' failure.
