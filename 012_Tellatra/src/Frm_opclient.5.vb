@@ -876,6 +876,9 @@ Partial Public Class frm_opclient
                 End If
             End If
         Catch ex As Exception
+            ' The shared recordsets are left unfiltered when an error cuts a pass short.
+            rst_clientes.Filter = ""
+            rst_particiones.Filter = ""
             ' Any failure in either path lands here. Rows already built are discarded, and in the
             ' viewer path Frm_reportes is not shown.
             MsgBox(ex.Message, MsgBoxStyle.Critical)
