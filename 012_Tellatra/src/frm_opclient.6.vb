@@ -206,6 +206,9 @@ Partial Public Class frm_opclient
                 End If
             End If
         Catch ex As Exception
+            ' The shared recordsets are left unfiltered when an error cuts a pass short.
+            rst_clientes.Filter = ""
+            rst_particiones.Filter = ""
             ' Any failure in either branch ends here with a message box, and no report or file is
             ' produced.
             MsgBox(ex.Message, vbCritical)
