@@ -308,6 +308,8 @@ Partial Public Class frm_opclient
             End If
 
         Catch ex As Exception
+            ' The shared recordsets are left unfiltered when an error cuts a pass short.
+            rst_clientes.Filter = ""
             ' Any error from the queries, the report or the file write is shown as a message, and
             ' any rows built so far are dropped. Err.Clear resets the legacy Err object as well.
             MsgBox(ex.Message, MsgBoxStyle.Critical)
