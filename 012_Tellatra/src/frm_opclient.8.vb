@@ -275,6 +275,8 @@ Partial Public Class frm_opclient
                 MsgBox("No se Encontraron Registros", MsgBoxStyle.Critical, "Alerta")
             End If
         Catch ex As Exception
+            ' The shared recordsets are left unfiltered when an error cuts a pass short.
+            rst_clientes.Filter = ""
             ' Any failure while querying, filling or exporting ends the whole listing and shows
             ' only the error message.
             MsgBox(ex.Message, MsgBoxStyle.Critical)
