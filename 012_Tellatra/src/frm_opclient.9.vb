@@ -339,6 +339,8 @@ Partial Public Class frm_opclient
                 MsgBox("No se Encontraron Registros", MsgBoxStyle.Critical, "Alerta")
             End If
         Catch ex As Exception
+            ' The shared recordsets are left unfiltered when an error cuts a pass short.
+            rst_clientes.Filter = ""
             MsgBox(ex.Message, MsgBoxStyle.Critical)
             ' Resets the VB Err object so no stale error number remains after the message.
             Err.Clear()
