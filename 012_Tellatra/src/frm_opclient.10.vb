@@ -548,6 +548,8 @@ Partial Public Class frm_opclient
                 MsgBox("No se Encontraron Registros", MsgBoxStyle.Critical, "Alerta")
             End If
         Catch ex As Exception
+            ' The shared recordsets are left unfiltered when an error cuts a pass short.
+            rst_clientes.Filter = ""
             ' Any failure in either branch ends the listing and shows the exception text.
             ' Err.Clear resets the Err object so the error does not remain set for later code that
             ' checks Err.
