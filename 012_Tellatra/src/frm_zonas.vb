@@ -142,6 +142,8 @@ Public Class frm_zonas
                 TextBox1.Text = ""
                 CheckBox1.Checked = "False"
                 TextBox2.Text = ""
+                TextBox4.Text = ""
+                TextBox3.Text = ""
 
 
             End If
@@ -387,6 +389,8 @@ Public Class frm_zonas
 
     Private Sub CopiarUsuariosToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CopiarUsuariosToolStripMenuItem.Click
         Dim rst54 As New ADODB.Recordset
+        Dim rst55 As New ADODB.Recordset
+        Dim copia_inicio As Boolean = False
         Try
             ' Copying is allowed only into a partition with no zones yet. Lock type 1 opens this
             ' check read-only.
@@ -445,11 +449,11 @@ Public Class frm_zonas
                                 MsgBox("El Número de Partición debe tener 3 Digitos", MsgBoxStyle.Critical, "Error")
                             End If
                         Else
-                            Dim rst55 As New ADODB.Recordset
                             ' Source rows are read from the account and partition that were typed
                             ' in. Each copy takes this form's account and partition, plus the
                             ' partition and account names currently in frm_client.
                             rst55.Open("select * from zonas where cuenta_mst = '" & sql_txt(cuenta_cp) & "' and num_part = '" & sql_txt(particion_cp) & "'", dbs, 2, 1)
+                            copia_inicio = True
                             Do While Not rst55.EOF
                                 Dim inactiva_usr_cp As String = "False"
                                 If Not IsDBNull(rst55.Fields("inactiva").Value) Then
@@ -476,15 +480,16 @@ Public Class frm_zonas
                                     End If
                                 End If
 
-                                ' Rows are inserted one at a time. If one insert fails, the rows
-                                ' already inserted stay and the Catch ends the copy without a
-                                ' message. Null zona or descripcion values become empty text
+                                ' Rows are inserted one at a time. If one insert fails, the Catch
+                                ' deletes the rows already inserted and shows the error.
+                                ' Null zona or descripcion values become empty text
                                 ' through ToString.
                                 dbs.Execute("insert into zonas (cuenta_mst,zona,num_part,particion,nom_cuenta,descripcion,inactiva,url_cam,url_user,url_pass) values ('" & sql_txt(cuenta_zn) & "','" & sql_txt(rst55.Fields("zona").Value.ToString) & "','" & sql_txt(num_part_zn) & "','" & sql_txt(frm_client.TextBox4.Text) & "','" & sql_txt(frm_client.TextBox1.Text) & "','" & sql_txt(rst55.Fields("descripcion").Value.ToString) & "','" & sql_txt(inactiva_usr_cp) & "','" & sql_txt(url_cam_cp) & "','" & sql_txt(url_user_cp) & "','" & sql_txt(url_pass_cp) & "')")
                                 rst55.MoveNext()
                             Loop
                             rst55.Close()
                             rst55 = Nothing
+                            copia_inicio = False
                             ' Refreshes the list so the copied zones appear.
                             item_zonas()
                             If idioma = "English" Then
@@ -500,7 +505,28 @@ Public Class frm_zonas
             rst54 = Nothing
 
         Catch ex As Exception
+            If copia_inicio Then
+                ' The partition had no zones when the copy started, so deleting its zones
+                ' removes only the rows this copy inserted.
+                Try
+                    Dim cmd_cp As New ADODB.Command
+                    cmd_cp.ActiveConnection = dbs
+                    cmd_cp.CommandText = "delete from zonas where cuenta_mst = ? and num_part = ?"
+                    cmd_cp.Parameters.Append(cmd_cp.CreateParameter("cuenta_mst", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(cuenta_zn)), If(cuenta_zn, "")))
+                    cmd_cp.Parameters.Append(cmd_cp.CreateParameter("num_part", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(num_part_zn)), If(num_part_zn, "")))
+                    cmd_cp.Execute()
+                Catch ex_cp As Exception
+                    Err.Clear()
+                End Try
+            End If
+            If rst55 IsNot Nothing AndAlso rst55.State > 0 Then
+                rst55.Close()
+            End If
+            If rst54 IsNot Nothing AndAlso rst54.State > 0 Then
+                rst54.Close()
+            End If
             rst54 = Nothing
+            MsgBox(ex.Message)
             Err.Clear()
         End Try
     End Sub
