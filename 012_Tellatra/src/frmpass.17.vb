@@ -104,12 +104,10 @@ Partial Public Class frmpass
             Dim rulain As FileSystemAccessRule
             Dim cultura As String = System.Globalization.CultureInfo.CurrentCulture.ToString
 
-            ' Both branches grant the same rule. A culture starting with neither "en" nor "es"
-            ' leaves rulain as Nothing, AddAccessRule then throws, and the Catch below skips the
-            ' grant.
+            ' Both branches grant the same rule, so every culture gets the grant.
             If cultura.StartsWith("en") Then
                 rulain = New FileSystemAccessRule(Environment.UserDomainName & "\" & Environment.UserName, FileSystemRights.WriteData, AccessControlType.Allow)
-            ElseIf cultura.StartsWith("es") Then
+            Else
                 rulain = New FileSystemAccessRule(Environment.UserDomainName & "\" & Environment.UserName, FileSystemRights.WriteData, AccessControlType.Allow)
             End If
 
@@ -240,9 +238,8 @@ Partial Public Class frmpass
         If Char.IsNumber(e.KeyChar) Then
             e.Handled = False
         ElseIf Char.IsControl(e.KeyChar) Then
-            ' Control keys are rejected as well, so Backspace does not edit this box; only digits
-            ' get through.
-            e.Handled = True
+            ' Control keys such as Backspace are let through so the box can be edited.
+            e.Handled = False
         Else
             e.Handled = True
         End If
