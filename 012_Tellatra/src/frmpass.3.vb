@@ -272,7 +272,7 @@ Partial Public Class frmpass
             Dim mensaj As New Recordset
             mensaj.Open("select * from sms_conf", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If mensaj.EOF = True Then
-                dbs.Execute("Insert into sms_conf(estado,mensaje) values ('False','Servicios No Iniciados')")
+                dbs.Execute("Insert into sms_conf(estado1,mensaje1) values ('False','Servicios No Iniciados')")
             End If
             mensaj.Close()
 
@@ -307,10 +307,11 @@ Partial Public Class frmpass
 
         Catch ex As Exception
             ' Any error not handled by the two inner Try blocks ends up here. Every create and
-            ' seed after the failing statement is skipped. Err.Clear resets the legacy Err object
-            ' and no message is shown, so the method returns normally with the schema only partly
+            ' seed after the failing statement is skipped. The error message is shown and Err.Clear
+            ' resets the legacy Err object, so the method returns normally with the schema only partly
             ' set up. Because each step can be repeated, a later run picks up the missing tables
             ' and rows.
+            MsgBox(ex.Message)
             Err.Clear()
         End Try
     End Sub
