@@ -12,9 +12,8 @@ Partial Public Class frmpass
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Returns True when no exception escapes, and also when crear_basdat reports failure. The
-    ''' Catch path has no Return, so VB hands back the Boolean default, False; only an exception
-    ''' produces False.
+    ''' Returns True when no exception escapes, and False when crear_basdat reports failure. The
+    ''' Catch path has no Return, so VB hands back the Boolean default, False.
     ''' </summary>
     Function verifica_dbs() As Boolean
 
@@ -23,6 +22,8 @@ Partial Public Class frmpass
         Dim db_conn As New ADODB.Connection 'conexion
         ' Used once, for the schema lookup on base_ver.
         Dim rc As New ADODB.Recordset 'recordset
+        ' True once this run has created the tellatra schema.
+        Dim esquema_nuevo As Boolean = False
         Try
             base_datver()
             carga_db_app("db_app") 'dbs de la app
@@ -44,14 +45,15 @@ Partial Public Class frmpass
                 ' If the schema already exists, this whole branch is skipped. Tables added below
                 ' only reach installs whose schema is created from scratch.
                 If crear_basdat(base_ver, "tellatra") = False Then
-                    GoTo sale1
+                    rc.Close()
+                    Return False
                 Else
+                    esquema_nuevo = True
                     ' db_conn points at the new tellatra schema from here on, so the unqualified
                     ' table names below land in it.
                     carga_db(db_conn, "tellatra")
-                    ' Any statement that throws from here on jumps to Catch and leaves the schema
-                    ' holding only the tables made so far. Because the schema then exists, the
-                    ' next run skips this block.
+                    ' Any statement that throws from here on jumps to Catch, which drops the
+                    ' partly built schema so the next run creates it again.
                     db_conn.Execute("create table If Not exists tmp_netio_receiver
             (indice varchar(5) null, trama varchar(255) null, socket varchar(5) null, ide_netio varchar(25) null)")
                     db_conn.Execute(" create table if not exists hist_cuentas (cuenta_mst varchar(255) null, nom_cuenta varchar(255) null, particion varchar(255) null, num_part varchar(10) null, fecha varchar(15) null, hora varchar(15) null, codigo varchar(100) null, tipo varchar(255) null, descripcion varchar(255) null)")
@@ -277,10 +279,9 @@ Partial Public Class frmpass
                     db_conn = Nothing
                 End If
             End If
-            ' Skipped when the GoTo above jumps straight to sale1.
+            ' The failed-creation path closes rc itself before returning.
             rc.Close()
-' Reached after normal completion and also by the GoTo when crear_basdat returns False; both
-' report True.
+' Reached after normal completion, which reports True.
 sale1:
             Return True
         Catch ex As Exception
@@ -289,6 +290,13 @@ sale1:
             If db_conn.State > 0 Then
                 db_conn.Close()
                 db_conn = Nothing
+            End If
+            If esquema_nuevo = True Then
+                base_ver.Execute("DROP DATABASE IF EXISTS tellatra")
+            End If
+            If dbs_err IsNot Nothing AndAlso dbs_err.State > 0 Then
+                dbs_err.Close()
+                dbs_err = Nothing
             End If
             ' rc is open only if the exception came after rc.Open succeeded. Checking State avoids
             ' closing a recordset that never opened.
