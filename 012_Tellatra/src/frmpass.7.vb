@@ -57,8 +57,8 @@ Partial Public Class frmpass
         ' The keypad events use single codes ending in 0, next to the ranges 11..19, 21..29 and
         ' 31..39, and they skip the zone lookup.
         siss_dbs.Execute("insert into tabla (tabla,nombre,codigo,descripcion,tipo,prioridad,nin_tra,autotest,entrada,correo,salida,no_busca_zona) values ('30','FORMAT 4 + 2','10','KEYPAD FIRE ALARM','FIRE','1','False','False','False','False','False','True')")
-        siss_dbs.Execute("insert into tabla (tabla,nombre,codigo,descripcion,tipo,prioridad,nin_tra,autotest,entrada,correo,salida,no_busca_zona) values ('30','FORMAT 4 + 2','20','KEYPAD BURGLARY ALARM','PANIC','1','False','False','False','False','False','True')")
-        siss_dbs.Execute("insert into tabla (tabla,nombre,codigo,descripcion,tipo,prioridad,nin_tra,autotest,entrada,correo,salida,no_busca_zona) values ('30','FORMAT 4 + 2','30','KEYPAD MEDICAL ALARM','BURGLARY','1','False','False','False','False','False','True')")
+        siss_dbs.Execute("insert into tabla (tabla,nombre,codigo,descripcion,tipo,prioridad,nin_tra,autotest,entrada,correo,salida,no_busca_zona) values ('30','FORMAT 4 + 2','20','KEYPAD PANIC ALARM','PANIC','1','False','False','False','False','False','True')")
+        siss_dbs.Execute("insert into tabla (tabla,nombre,codigo,descripcion,tipo,prioridad,nin_tra,autotest,entrada,correo,salida,no_busca_zona) values ('30','FORMAT 4 + 2','30','KEYPAD BURGLARY ALARM','BURGLARY','1','False','False','False','False','False','True')")
 
     End Sub
 
