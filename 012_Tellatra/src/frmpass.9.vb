@@ -18,7 +18,7 @@ Partial Public Class frmpass
         ' here.
         siss_dbs.Execute("insert into tabla (tabla,nombre,codigo,descripcion,tipo,prioridad,nin_tra,autotest,entrada,correo,salida,no_busca_zona) values ('10','FORMAT SIA','UT0..UT9999','DOOR OPEN','INFORMATIVE','3','False','False','False','False','False','True')")
         siss_dbs.Execute("insert into tabla (tabla,nombre,codigo,descripcion,tipo,prioridad,nin_tra,autotest,entrada,correo,salida,no_busca_zona) values ('10','FORMAT SIA','UJ0..UJ9999','DOOR CLOSE','INFORMATIVE','3','False','False','False','False','False','True')")
-        siss_dbs.Execute("insert into tabla (tabla,nombre,codigo,descripcion,tipo,prioridad,nin_tra,autotest,entrada,correo,salida,no_busca_zona) values ('10','FORMAT SIA','YK0..YK9999','NETWORK TRANSMISSION','RESTORE','3','False','False','False','False','False','True')")
+        siss_dbs.Execute("insert into tabla (tabla,nombre,codigo,descripcion,tipo,prioridad,nin_tra,autotest,entrada,correo,salida,no_busca_zona) values ('10','FORMAT SIA','YK0..YK9999','NETWORK TRANSMISSION','RESTORE','7','False','False','False','False','False','True')")
         ' Priority numbers used across these rows: 1 for alarms, panic, medical and the most
         ' serious faults; 2 for other faults and most bypasses; 3 for most informative codes; 4
         ' for open; 5 for close; 7 for restores; 9 for the periodic test. tipo and prioridad are
