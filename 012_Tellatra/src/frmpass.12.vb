@@ -41,7 +41,7 @@ Partial Class frmpass
         ' and 31..39, so those ranges do not include them.
         siss_dbs.Execute("insert into tabla (tabla,nombre,codigo,descripcion,tipo,prioridad,nin_tra,autotest,entrada,correo,salida,no_busca_zona) values ('30','FORMATO 4 + 2','10','ALARMA DE INCENDIO DEL TECLADO','INCENDIO','1','False','False','False','False','False','True')")
         siss_dbs.Execute("insert into tabla (tabla,nombre,codigo,descripcion,tipo,prioridad,nin_tra,autotest,entrada,correo,salida,no_busca_zona) values ('30','FORMATO 4 + 2','20','ALARMA DE PANICO DEL TECLADO','PANICO','1','False','False','False','False','False','True')")
-        siss_dbs.Execute("insert into tabla (tabla,nombre,codigo,descripcion,tipo,prioridad,nin_tra,autotest,entrada,correo,salida,no_busca_zona) values ('30','FORMATO 4 + 2','30','ALARMA DE EMERGENCIA DEL TECLADO','ROBO','1','False','False','False','False','False','True')")
+        siss_dbs.Execute("insert into tabla (tabla,nombre,codigo,descripcion,tipo,prioridad,nin_tra,autotest,entrada,correo,salida,no_busca_zona) values ('30','FORMATO 4 + 2','30','ALARMA DE ROBO DEL TECLADO','ROBO','1','False','False','False','False','False','True')")
     End Sub
 
 
