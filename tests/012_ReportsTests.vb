@@ -106,7 +106,7 @@ Public Class ReportsTests
     <Fact>
     Public Sub GuardReportShowsTheCheckInsOfTheClient()
         Db.Exec("insert into cliente (cuenta, nombre) values ('T14V', 'T14 GUARDIAS')")
-        Db.Exec("insert into registros (cliente, cuenta_mst, vigilante, fecha, empresa, turno, puestos, evento, estacion) values ('T14 GUARDIAS', 'T14V', 'T14 VIGILANTE', date_format(now(), '%Y-%m-%d 10:00:00'), 'T14 EMPRESA', 'DIA', 'T14 PUESTO', 'INGRESO', '0')", "vigilancia")
+        Db.Exec("insert into registros (cliente, cuenta_mst, vigilante, fecha, empresa, turno, puestos, evento, estacion) values ('T14 GUARDIAS', 'T14V', 'T14 VIGILANTE', date_format(now(), '%Y-%m-%d 10:00:00'), 'T14 EMPRESA', 'DIA', 'T14 PUESTO', 'INGRESO', '0'), ('T14 GUARDIAS', 'T14V', 'T14 MEDIANOCHE', date_format(now(), '%Y-%m-%d 00:00:00'), 'T14 EMPRESA', 'NOCHE', 'T14 PUESTO', 'INGRESO', '0')", "vigilancia")
         ' Frm_Vig_Registros, the screen that opens this one, holds the guards database open while it shows.
         If Tellatra.Module1.dbs_vigilancia Is Nothing OrElse Tellatra.Module1.dbs_vigilancia.State = 0 Then Tellatra.Module1.dbs_vigilancia = Db.Open("vigilancia")
         Dim r = Abre(Function() Tellatra.My.MyProject.Forms.Frm_rep_vig, Sub(f)
@@ -114,7 +114,7 @@ Public Class ReportsTests
                                                                                f.ComboBox1.SelectedItem = "T14 GUARDIAS - T14V"
                                                                            End Sub)
         Assert.Equal("Vig_crt_ing", r.Reporte)
-        Assert.Equal({"T14 VIGILANTE"}, Filas(r.Tablas("rpt_ctr_vig"), "vigilante"))
+        Assert.Equal({"T14 VIGILANTE", "T14 MEDIANOCHE"}, Filas(r.Tablas("rpt_ctr_vig"), "vigilante"))
     End Sub
 
     <Fact>

@@ -87,8 +87,12 @@ Public Class TellatraTests
         EnMonitor()
         Db.Exec("delete from tipos where nombre like 'T13%'")
         Db.Exec("insert into tipos (nombre) values ('T13 ALARMA'), ('T13 APERTURA'), ('T13 FALLA')")
-        Evento("T13A", "T13 ALARMA", "1")
-        Evento("T13B", "T13 APERTURA", "5")
+        Dim alarma As String = Evento("T13A", "T13 ALARMA", "1")
+        Dim apertura As String = Evento("T13B", "T13 APERTURA", "5")
+        ' The opening's indice is also the start of the listed alarm's account name: the opening is still listed.
+        Dim indice As String = CStr(CLng(apertura) + 1000)
+        Db.Exec("update temporales set indice = " & indice & " where indice = " & apertura)
+        Db.Exec("update temporales set nom_cuenta = '" & indice & " CLIENTE' where indice = " & alarma)
         Dim falla As String = Evento("T13C", "T13 FALLA", "3")
         Try
             ' One pass of the list thread (agr_lv1 runs it every 2 s).
@@ -130,8 +134,14 @@ Public Class TellatraTests
     <Fact>
     Public Sub TakingAnEventBacksItUpOpensItAndDispatchesItsRepeats()
         EnMonitor()
+        ' Another account's event, listed first, whose account name is the repeat's indice: it stays listed.
+        Dim otro As String = Evento("T13G", "T13 ROBO", "1")
+        Dim repeticion As String = CStr(CLng(otro) + 1000)
+        Db.Exec("update temporales set nom_cuenta = '" & repeticion & " CLIENTE' where indice = " & otro)
+        En(Sub() Tellatra.delegates_agrega_lv.agrega_lv.apendtext(Monitor, Monitor.ListView1, 1))
         Dim indice As String = Evento("T13D", "T13 ROBO", "1", "E131")
         Dim repetido As String = Evento("T13D", "T13 ROBO", "1", "E131")
+        Db.Exec("update temporales set indice = " & repeticion & " where indice = " & repetido)
         Try
             En(Sub()
                    Tellatra.delegates_agrega_lv.agrega_lv.apendtext(Monitor, Monitor.ListView1, 1)
@@ -144,8 +154,9 @@ Public Class TellatraTests
             ' The repeat went to the account's history as dispatched by the system.
             Assert.Equal("1", Db.Scalar("select count(*) from t_T13Dhistoria where codigo = 'E131' and comentario like '%Despacho Autom_tico del Sistema por Atenci_n de Eventos'", "hst_Tellatra"))
             Assert.Empty(Lee(Function() Monitor.ListView1.Items.Cast(Of ListViewItem).Where(Function(i) i.SubItems(2).Text = "T13D").ToArray()))
+            Assert.Equal({otro}, Lee(Function() Monitor.ListView1.Items.Cast(Of ListViewItem).Where(Function(i) i.SubItems(2).Text = "T13G").Select(Function(i) i.SubItems(9).Text).ToArray()))
         Finally
-            Db.Exec("delete from temporales where cuenta_mst = 'T13D'")
+            Db.Exec("delete from temporales where cuenta_mst in ('T13D', 'T13G')")
             Db.Exec("delete from temporales_bkp where cuenta_mst = 'T13D'")
             Db.Exec("drop table if exists t_T13Dhistoria", "hst_Tellatra")
         End Try
