@@ -72,10 +72,7 @@ Public Class Frm_enlace
                 If Frmmon.ListView1.Items.Count > 0 Then
                     i_ndice = rst_enlace.Fields("indice").Value.ToString
                     ' The indice is matched whole against subitem 9, where agrega_lv writes it.
-                    itmX = Nothing
-                    For Each it As ListViewItem In Frmmon.ListView1.Items
-                        If it.SubItems.Count > 9 AndAlso it.SubItems(9).Text = i_ndice Then itmX = it : Exit For
-                    Next
+                    itmX = fila_con(Frmmon.ListView1, 9, i_ndice)
                     If Not itmX Is Nothing Then
                         Frmmon.ListView1.Items.Remove(itmX)
                     End If

@@ -115,10 +115,7 @@ Partial Public Class Frmmon
                         dbs.Execute("delete from temporales where indice = " & indice_d)
                         If ListView1.Items.Count > 0 Then
                             ' Subitem 9 holds the temporales indice; the item text is the priority.
-                            Dim myList As ListViewItem = Nothing
-                            For Each it As ListViewItem In ListView1.Items
-                                If it.SubItems.Count > 9 AndAlso it.SubItems(9).Text = CStr(indice_d) Then myList = it
-                            Next
+                            Dim myList As ListViewItem = fila_con(ListView1, 9, CStr(indice_d))
                             If myList IsNot Nothing Then
                                 ListView1.Items.Remove(myList)
                                 myList = Nothing
@@ -150,10 +147,7 @@ Partial Public Class Frmmon
                                 dbs.Execute("delete from temporales where indice = " & indice_d)
                                 If ListView1.Items.Count > 0 Then
                                     ' Subitem 9 holds the temporales indice; the item text is the priority.
-                                    Dim myList As ListViewItem = Nothing
-                                    For Each it As ListViewItem In ListView1.Items
-                                        If it.SubItems.Count > 9 AndAlso it.SubItems(9).Text = CStr(indice_d) Then myList = it
-                                    Next
+                                    Dim myList As ListViewItem = fila_con(ListView1, 9, CStr(indice_d))
                                     If myList IsNot Nothing Then
                                         ListView1.Items.Remove(myList)
                                         myList = Nothing

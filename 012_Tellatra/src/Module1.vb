@@ -1465,5 +1465,16 @@ L0:
         Catch ex As Exception
         End Try
     End Function
+    ''' <summary>
+    ''' The first row of lv whose subitem columna holds exactly texto, or Nothing. The lists keep
+    ''' their row ids in a subitem (the monitor's indice is subitem 9), and FindItemWithText would
+    ''' also match a prefix or another column.
+    ''' </summary>
+    Public Function fila_con(ByVal lv As ListView, ByVal columna As Integer, ByVal texto As String) As ListViewItem
+        For Each it As ListViewItem In lv.Items
+            If it.SubItems.Count > columna AndAlso it.SubItems(columna).Text = texto Then Return it
+        Next
+        Return Nothing
+    End Function
 
 End Module

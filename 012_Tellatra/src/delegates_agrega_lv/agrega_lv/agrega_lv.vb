@@ -71,7 +71,7 @@ Public Module agrega_lv
                                     ' Val makes the search text match the indice subitem, which
                                     ' tipo_prio1 writes from a Long. For example, "0012" is
                                     ' searched as "12".
-                                    If existe_indice(lv1, Val(indice).ToString) Then Exit Try ' ya esta el registro, no necesito mas busquedas
+                                    If fila_con(lv1, 9, Val(indice).ToString) IsNot Nothing Then Exit Try ' ya esta el registro, no necesito mas busquedas
                                 End If
                                 ' A null in any of these columns drops the row with no message. It
                                 ' is picked up by a later pass once every column is filled.
@@ -167,15 +167,6 @@ Public Module agrega_lv
         cmd.CommandText = sql
         cmd.Parameters.Append(cmd.CreateParameter(nombre, ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(valor)), valor))
         Return cmd
-    End Function
-    ''' <summary>
-    ''' True when a row's indice subitem (index 9) equals the given text exactly.
-    ''' </summary>
-    Private Function existe_indice(ByVal lv1 As ListView, ByVal indice As String) As Boolean
-        For Each it As ListViewItem In lv1.Items
-            If it.SubItems.Count > 9 AndAlso it.SubItems(9).Text = indice Then Return True
-        Next
-        Return False
     End Function
     ''' <summary>
     ''' Must match apendtext's parameters, because Invoke passes the object array to them by

@@ -45,7 +45,7 @@ Public Module lv_faltos_agr
                         Dim idd As String = rst.Fields("id").Value.ToString
                         ' The id is compared exactly, as text, with the id column of each
                         ' listed row.
-                        If Not id_listado(lv, idd) Then
+                        If fila_con(lv, 5, idd) Is Nothing Then
                             Dim azul As Color = Color.Cyan
                             Dim blanco As Color = Color.AliceBlue
                             ' Columns are positional: fecha, cliente, turno, empresa, puesto, id.
@@ -86,12 +86,5 @@ Public Module lv_faltos_agr
             Err.Clear()
         End Try
     End Sub
-
-    Private Function id_listado(ByVal lv As ListView, ByVal idd As String) As Boolean
-        For Each it As ListViewItem In lv.Items
-            If it.SubItems.Count > 5 AndAlso it.SubItems(5).Text = idd Then Return True
-        Next
-        Return False
-    End Function
 End Module
 End Namespace

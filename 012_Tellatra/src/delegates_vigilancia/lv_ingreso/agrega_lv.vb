@@ -45,7 +45,7 @@ Public Module agrega_lv
                         Dim idd As String = rst.Fields("id").Value.ToString
                         ' The id is matched whole against the id column, SubItems(6), only.
                         ' Or does not short-circuit, so the lookup also runs on an empty list.
-                        If lv.Items.Count <= 0 Or id_listado(lv, idd) = False Then
+                        If lv.Items.Count <= 0 Or fila_con(lv, 6, idd) Is Nothing Then
                             Dim azul As Color = Color.Green
                             Dim blanco As Color = Color.AliceBlue
 
@@ -92,11 +92,5 @@ Public Module agrega_lv
             Err.Clear()
         End Try
     End Sub
-    Private Function id_listado(ByVal lv As ListView, ByVal idd As String) As Boolean
-        For Each it As ListViewItem In lv.Items
-            If it.SubItems.Count > 6 AndAlso it.SubItems(6).Text = idd Then Return True
-        Next
-        Return False
-    End Function
 End Module
 End Namespace
