@@ -39,8 +39,7 @@ Partial Module Module2_7
         Dim date_fecha As Date = Now
         date_fecha = date_fecha.ToUniversalTime
         Dim fecha As Date = date_fecha.ToLocalTime
-        Dim mi_hora = date_fecha.ToLocalTime
-        Dim hora As Date = mi_hora
+        Dim hora As Date = date_fecha.ToLocalTime
         ' A map link is built only when both coordinates are non-empty; otherwise url_gps stays
         ' empty and every row stores an empty url. Longitude goes first: longitud "-58.38" and
         ' latitud "-34.60" give q=-58.38%2C-34.60, because EscapeDataString encodes the comma.
