@@ -1,5 +1,5 @@
-' The service's designer part (entry point and InitializeComponent), missing from the sources; the
-' service name is the installer's (ProjectInstaller.Designer.vb).
+' The service's designer part (entry point and InitializeComponent); the service name is the
+' installer's (ProjectInstaller.Designer.vb).
 Partial Class Telegram
 
     ' Punto de entrada principal del proceso

@@ -1,6 +1,6 @@
-' registra_falla_Whatsapp and SimpleExceptionHandling, called by the Telegram files but missing from
-' the sources; written after the fault recorders of the receivers (005 registra_falla_grps, 009
-' registra_falla_ip3) and module1's errors_log.
+' registra_falla_Whatsapp and SimpleExceptionHandling, called by the Telegram files: the fault is
+' recorded as the receivers record theirs (005 registra_falla_grps, 009 registra_falla_ip3) and errors
+' go to module1's errors_log.
 Partial Public Class Telegram
 
     ''' <summary>
