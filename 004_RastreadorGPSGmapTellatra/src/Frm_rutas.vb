@@ -231,9 +231,9 @@ Public Class Frm_rutas
                     Else
                         a1 = MsgBox("Desea Eliminar el Registro", MsgBoxStyle.YesNo, "Borrar Zona")
                     End If
-                    ' MsgBox returns 6 for Yes. The result goes through a string to a number
-                    ' before the comparison.
-                    If a1 = 6 Then
+                    ' The result goes through a string to a number before the comparison with
+                    ' MsgBoxResult.Yes.
+                    If a1 = MsgBoxResult.Yes Then
                         ' The id is sent as a quoted string literal, with any quotes doubled, and
                         ' the database compares it against the id column.
                         dbs.Execute("delete from rutas where id = '" & ListView1.FocusedItem.Text.Replace("'", "''") & "'")
