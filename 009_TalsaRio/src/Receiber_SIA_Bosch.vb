@@ -1,7 +1,7 @@
 ''' <summary>
-''' Bosch SIA receivers, channels 1 and 2 (puerto_ip.puerto/puerto1 with puerto_sia_bosch_1/2 = 'True'). Missing from
-''' the project; written from its callers (iniciar_comunicaciones "Iniciar Bosch SIA", carga_ip's SIA BOSCH checks)
-''' and what Module1 keeps for it (rst_sia_bosch, procesa_SIA, contador_SIA_bosch_1/2). The Bosch channels are received
+''' Bosch SIA receivers, channels 1 and 2 (puerto_ip.puerto/puerto1 with puerto_sia_bosch_1/2 = 'True'). Called by
+''' iniciar_comunicaciones ("Iniciar Bosch SIA") and carga_ip's SIA BOSCH checks; it uses what Module1 keeps for it
+''' (rst_sia_bosch, procesa_SIA, contador_SIA_bosch_1/2). The Bosch channels are received
 ''' by Receiber.exe, which receiber_ip1/receiber_ip2 start for them; its frames reach receiber_serial with canal
 ''' 'SIA BOSCH 1' or 'SIA BOSCH 2'. The thread started here follows those rows and resets the channel's counter, so
 ''' carga_ip records a failure only for a channel that stays silent; conecte_SIA_Bosch then starts the program again.

@@ -4,7 +4,7 @@ Imports System.Net.Sockets
 ''' <summary>
 ''' TCP listeners of the SIA DC7 (SIA_Socket), AJAX (SIA_Ajax_Socket) and Risco (Risco_Socket) receivers, started by
 ''' inicia_sia_socket/inicia_ajax_socket/inicia_risco_socket and stopped by desconectar from carga_ip and OnStop.
-''' They were missing from the project and are written from those callers, in the shape of pm_Socket and
+''' They follow the shape of pm_Socket and
 ''' DSC_Listen_Socket, with the frame path of the serial handlers: SIA frames end in Chr(19); one whose [ ] are two or
 ''' fewer apart is a heartbeat and only answered, any other is stored as tipo 7; each frame is answered with
 ''' trama_sia1. Risco frames are SurGard frames (Chr(20), tipo 1) and each read is answered with Chr(6), as on the DSC

@@ -3,7 +3,7 @@ Imports System.IO.Ports
 Partial Module receiber_serial
 
     ''' <summary>
-    ''' Frame handlers of ports 5 and 6 (AddHandler in conf_puerto5/conf_puerto6). They were missing and follow the
+    ''' Frame handlers of ports 5 and 6 (AddHandler in conf_puerto5/conf_puerto6). They follow the
     ''' handlers of ports 1 to 4: the format is the first flag of the puerto row that reads "True", in the order
     ''' surgard, fbi, d6500, sia, ademco, Silent, and valida_code_s5/valida_code_s6 filter the frame.
     ''' </summary>

@@ -3,8 +3,8 @@ Imports System.Threading
 
 ''' <summary>
 ''' Voice-modem receiver of a serial port set to modem mode (puerto.modem_ptoN = 'True'), started by
-''' receiber_serial.conf_puertoN with the port's name and number. Missing from the project; written from those callers
-''' and from the copy of its logic in 012's Frm_pruebas (conf_puerto1, modem_serial1_DataReceived, answer,
+''' receiber_serial.conf_puertoN with the port's name and number. Its logic follows the modem code
+''' in 012's Frm_pruebas (conf_puerto1, modem_serial1_DataReceived, answer,
 ''' handshake_dtmf, colgar, extraedigito; error tag "receiber_modem_Serial"): the modem answers the panel's call
 ''' (DLE R), every DLE-shielded DTMF digit is collected, and each 16 digits with "18" at positions 4-5 (Contact ID)
 ''' become a frame of canal S-MODEM; DLE b, d or e (busy, dial tone, end) hang up.

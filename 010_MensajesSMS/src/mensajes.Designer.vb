@@ -1,4 +1,4 @@
-' The designer part of the service class, missing from the checkout: entry point, Dispose and the service name
+' The designer part of the service class: entry point, Dispose and the service name
 ' under which the tray (011) and 006 control it.
 Partial Public Class mensajes
     Inherits System.ServiceProcess.ServiceBase
