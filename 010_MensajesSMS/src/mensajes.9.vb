@@ -197,11 +197,11 @@ Partial Public Class mensajes
             End If
             Dim buff As String = serialport4.ReadExisting().Trim
             If InStr(buff, "+CME ERROR:") > 0 Then
-                Dim cde As Integer = Val(Mid$(buff, InStr(buff, "+CME ERROR:") + Len("+CME ERROR") + 1, 4))
+                Dim error_cel As Integer = Val(Mid$(buff, InStr(buff, "+CME ERROR:") + Len("+CME ERROR") + 1, 4))
                 carga_hst_db("Módem 4", Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd"), Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss"), "Error - Modem - " & buff)
-                If cde = 0 Or cde = 1 Then
+                If error_cel = 0 Or error_cel = 1 Then
                     reset_modem(4)
-                ElseIf cde = 21 Then
+                ElseIf error_cel = 21 Then
                     reinicia_modem(4)
                 End If
             End If
