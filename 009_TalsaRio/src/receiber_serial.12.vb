@@ -15,7 +15,7 @@ Partial Module receiber_serial
         recibe_trama_serial(serialport6, "6", AddressOf valida_code_s6, contador_serial6, contador_local_s6)
     End Sub
 
-    Private Sub recibe_trama_serial(ByVal puerto As SerialPort, ByVal n As String, ByVal valida_code As Func(Of String, String), ByRef contador_serial As Integer, ByRef contador_local As Integer)
+    Private Sub recibe_trama_serial(ByVal puerto As SerialPort, ByVal num_puerto As String, ByVal valida_code As Func(Of String, String), ByRef contador_serial As Integer, ByRef contador_local As Integer)
         Dim rs As ADODB.Recordset = Nothing
         ' Flag, tipo and terminator of each format, in the order the flags are checked.
         Dim formatos As String() = {"surgard", "fbi", "d6500", "sia", "ademco", "Silent"}
@@ -25,14 +25,14 @@ Partial Module receiber_serial
         Threading.Thread.Sleep(200)
         Try
             If valida_registro = False Then
-                dbs.Execute("update puerto set estado" & n & " = 'False', mensaje" & n & " = 'Registro Tellatra Bloqueado'")
+                dbs.Execute("update puerto set estado" & num_puerto & " = 'False', mensaje" & num_puerto & " = 'Registro Tellatra Bloqueado'")
                 Exit Sub
             End If
             rs = New ADODB.Recordset
-            rs.Open("select surgard" & n & ",fbi" & n & ",d6500" & n & ",sia" & n & ",ademco" & n & ",Silent" & n & " from puerto", dbs, 2, 1)
+            rs.Open("select surgard" & num_puerto & ",fbi" & num_puerto & ",d6500" & num_puerto & ",sia" & num_puerto & ",ademco" & num_puerto & ",Silent" & num_puerto & " from puerto", dbs, 2, 1)
             If rs.EOF = False AndAlso puerto.BytesToRead > 0 Then
                 For f As Integer = 0 To 5
-                    If rs.Fields(formatos(f) & n).Value.ToString = "True" Then
+                    If rs.Fields(formatos(f) & num_puerto).Value.ToString = "True" Then
                         Dim trama As String = ""
                         Do
                             Dim caracter As String = Chr(puerto.ReadChar)
@@ -47,16 +47,16 @@ Partial Module receiber_serial
                             If f = 5 Then contador_serial = 0
                             contador_local += 1
                             If contador_local > 10 Then
-                                ejecuta_con_trama("insert into receiber_serial (trama,tipo,canal,replica) values ('@',?,?,?)", tipos(f), "S" & n, replica_txt)
+                                ejecuta_con_trama("insert into receiber_serial (trama,tipo,canal,replica) values ('@',?,?,?)", tipos(f), "S" & num_puerto, replica_txt)
                                 contador_local = 0
                             End If
                             Exit For
                         End If
                         trama = valida_code(trama)
-                        ejecuta_con_trama("insert into receiber_serial (trama,tipo,canal,replica) values (?,?,?,?)", trama, tipos(f), "S" & n, replica_txt)
+                        ejecuta_con_trama("insert into receiber_serial (trama,tipo,canal,replica) values (?,?,?,?)", trama, tipos(f), "S" & num_puerto, replica_txt)
                         threaf_reg_arch = New Threading.Thread(AddressOf registra_fich)
-                        threaf_reg_arch.Start(New String() {"Rcb-Serial" & n & " - " & Format(Now, "yyyy-MM-dd") & " - " & Format(Now, "dd/MM/yyyy") & " - " & trama, n})
-                        ejecuta_con_trama("update puerto set estado" & n & " = 'True', mensaje" & n & " = ?", trama)
+                        threaf_reg_arch.Start(New String() {"Rcb-Serial" & num_puerto & " - " & Format(Now, "yyyy-MM-dd") & " - " & Format(Now, "dd/MM/yyyy") & " - " & trama, num_puerto})
+                        ejecuta_con_trama("update puerto set estado" & num_puerto & " = 'True', mensaje" & num_puerto & " = ?", trama)
                         contador_serial = 0
                         ' FBI gets no ACK, as on ports 1 to 4; SIA gets its reply frame.
                         If f = 3 Then
@@ -71,10 +71,10 @@ Partial Module receiber_serial
             If rs.State > 0 Then rs.Close()
         Catch ex As Exception
             If rs IsNot Nothing AndAlso rs.State > 0 Then rs.Close()
-            If n = "5" Then conf_puerto5() Else conf_puerto6()
+            If num_puerto = "5" Then conf_puerto5() Else conf_puerto6()
             contador_serial += 1
-            ejecuta_con_trama("update puerto set estado" & n & " = 'False', mensaje" & n & " = ?", Format(Now, "dd/MM/yyyy") & " " & Format(Now, "HH:mm:ss") & " " & ex.Message)
-            errors_log(ex.Message, "Servicio Receiber - receiber_Serial - Serial" & n & "_DataReceived")
+            ejecuta_con_trama("update puerto set estado" & num_puerto & " = 'False', mensaje" & num_puerto & " = ?", Format(Now, "dd/MM/yyyy") & " " & Format(Now, "HH:mm:ss") & " " & ex.Message)
+            errors_log(ex.Message, "Servicio Receiber - receiber_Serial - Serial" & num_puerto & "_DataReceived")
         End Try
     End Sub
 
