@@ -183,9 +183,9 @@ Module Module1
     End Function
     Private Function valida_isservices(ByVal servicio As String) As Boolean
         Try
-            Dim ser() As ServiceController = ServiceController.GetServices
-            For i As Integer = 0 To ser.Length - 1
-                If StrConv(ser(i).ServiceName, VbStrConv.Uppercase) = servicio Then
+            Dim servicios() As ServiceController = ServiceController.GetServices
+            For i As Integer = 0 To servicios.Length - 1
+                If StrConv(servicios(i).ServiceName, VbStrConv.Uppercase) = servicio Then
                     Return True
                 End If
             Next
