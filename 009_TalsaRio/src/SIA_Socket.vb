@@ -84,7 +84,7 @@ Public Class SIA_Socket
                     End If
                 Loop
             End Using
-        Catch ex As SocketException When ex.ErrorCode = 10054
+        Catch ex As SocketException When ex.ErrorCode = SocketError.ConnectionReset
             Err.Clear()
         Catch ex As Exception
             eventlog_receiber.WriteEntry(FormatDateTime(Now(), DateFormat.ShortDate) & " " & FormatDateTime(Now(), DateFormat.LongTime) & " " & ex.Message & " - AtenderClienteAsync " & canal)
