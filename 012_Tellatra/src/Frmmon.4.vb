@@ -485,7 +485,7 @@ Partial Public Class Frmmon
             If rst_des_est IsNot Nothing AndAlso rst_des_est.State > 0 Then
                 rst_des_est.Close()
             End If
-            MsgBox(ex.Message, 64)
+            MsgBox(ex.Message, MsgBoxStyle.Information)
             Err.Clear()
         End Try
     End Sub
