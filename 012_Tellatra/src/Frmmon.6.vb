@@ -5,7 +5,7 @@ Imports RemoteHandset
 Imports System.IO.Ports
 Imports System.IO.File
 Imports System.Runtime.InteropServices
-' Imports Interop.TAPI: out, since net48's System.dll holds a Friend type Interop and the import is error BC30389.
+' Imports Interop.TAPI is not used: net48's System.dll holds a Friend type Interop, so that import is error BC30389.
 Imports System.Security.Cryptography
 
 Partial Public Class Frmmon
