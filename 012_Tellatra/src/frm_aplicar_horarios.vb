@@ -318,7 +318,7 @@ Public Class frm_aplicar_horarios
     ''' Releases the recordset that cargar_evento opened.
     ''' </summary>
     Private Sub frm_aplicar_horarios_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        If rst_part IsNot Nothing AndAlso rst_part.State = CInt(ObjectStateEnum.adStateOpen) Then
+        If rst_part IsNot Nothing AndAlso rst_part.State = ObjectStateEnum.adStateOpen Then
             rst_part.Close()
         End If
         rst_part = Nothing
