@@ -81,9 +81,9 @@ Partial Public Class frm_horarios
         ' The hour and minute are compared and seconds are ignored. For example, opening 08:50 with
         ' closing 08:10 is rejected, and 22:00 to 06:00 is also rejected, so a
         ' shift cannot cross midnight.
-        Dim hora1h = Hour(hora1) * 60 + Minute(hora1)
-        Dim hora2h = Hour(hora2) * 60 + Minute(hora2)
-        If hora1h > hora2h Then
+        Dim minutos1 = Hour(hora1) * 60 + Minute(hora1)
+        Dim minutos2 = Hour(hora2) * 60 + Minute(hora2)
+        If minutos1 > minutos2 Then
             Return True
         Else
             Return False
