@@ -59,17 +59,17 @@ Namespace ADODB
             End If
             If TypeOf ActiveConnection Is Connection Then Me.ActiveConnection = ActiveConnection
             Dim sql As String, values As IList(Of Object) = Nothing
-            Dim c2 As Connection = TryCast(Me.ActiveConnection, Connection)
+            Dim cn As Connection = TryCast(Me.ActiveConnection, Connection)
             If TypeOf Source Is Command Then
                 Dim cmd = CType(Source, Command)
-                c2 = cmd.ActiveConnection
+                cn = cmd.ActiveConnection
                 sql = cmd.CommandText
                 values = cmd.Values(Nothing)
                 srcCmd = cmd
             Else
                 sql = If(TypeOf Source Is String, CStr(Source), "")
             End If
-            If c2 Is Nothing OrElse sql = "" Then
+            If cn Is Nothing OrElse sql = "" Then
                 If Defs.Count = 0 Then Throw New InvalidOperationException("Operation is not allowed on an object referencing a closed or invalid connection.")
                 Dim t As New DataTable
                 For Each d In Defs
@@ -79,7 +79,7 @@ Namespace ADODB
                 Return
             End If
             Dim affected As Integer
-            Attach(c2, sql, values, c2.Run(sql, values, affected))
+            Attach(cn, sql, values, cn.Run(sql, values, affected))
         End Sub
 
         ' Takes the results of a query: the first becomes the rows, the rest wait for NextRecordset.
