@@ -20,7 +20,7 @@ Namespace HexideSockets
         Public Event ListenError(ByVal Message As String)
         Public Event SendDataError(ByVal Sock As Integer, ByVal Message As String)
 
-        Private Shared ReadOnly texto As Text.Encoding = Text.Encoding.GetEncoding(28591)
+        Private Shared ReadOnly latin1 As Text.Encoding = Text.Encoding.GetEncoding(28591)
         Private listener As TcpListener
         Private clientes() As TcpClient = New TcpClient() {}
 
@@ -51,7 +51,7 @@ Namespace HexideSockets
         End Sub
 
         Public Sub Send(ByVal Sock As Integer, ByVal Data As String)
-            Send(Sock, texto.GetBytes(Data))
+            Send(Sock, latin1.GetBytes(Data))
         End Sub
 
         Public Sub Send(ByVal Sock As Integer, ByVal Data As Byte())
@@ -99,7 +99,7 @@ Namespace HexideSockets
                     If leidos = 0 Then Exit While
                     Dim bytes(leidos - 1) As Byte
                     Array.Copy(buffer, bytes, leidos)
-                    Dim cadena As String = texto.GetString(bytes)
+                    Dim cadena As String = latin1.GetString(bytes)
                     RaiseEvent IncomingData(Sock, cadena)
                     RaiseEvent IncomingDataBin(Sock, bytes)
                 End While
