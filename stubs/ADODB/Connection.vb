@@ -18,12 +18,12 @@ Namespace ADODB
 
         Public ReadOnly Property State As Integer
             Get
-                Return If(Cn IsNot Nothing AndAlso Cn.State = ConnectionState.Open, 1, 0)
+                Return If(Cn IsNot Nothing AndAlso Cn.State = ConnectionState.Open, ObjectStateEnum.adStateOpen, ObjectStateEnum.adStateClosed)
             End Get
         End Property
 
         Public Sub Open(Optional ConnectionString As String = "", Optional UserID As String = "", Optional Password As String = "", Optional Options As Integer = -1)
-            If State = 1 Then Throw New InvalidOperationException("Operation is not allowed when the object is open.")
+            If State = ObjectStateEnum.adStateOpen Then Throw New InvalidOperationException("Operation is not allowed when the object is open.")
             If ConnectionString <> "" Then Me.ConnectionString = ConnectionString
             Dim odbc As String = ToOdbc(Me.ConnectionString)
             If UserID <> "" Then odbc &= ";UID=" & UserID
@@ -50,7 +50,7 @@ Namespace ADODB
         End Function
 
         Public Sub Close()
-            If State = 0 Then Throw New InvalidOperationException("Operation is not allowed when the object is closed.")
+            If State = ObjectStateEnum.adStateClosed Then Throw New InvalidOperationException("Operation is not allowed when the object is closed.")
             Cn.Close()
             Cn = Nothing
         End Sub
@@ -78,7 +78,7 @@ Namespace ADODB
         ' Runs one statement (or batch) with positional "?" values; returns every result that has columns,
         ' each as a DataTable of Object columns, and the rows affected.
         Friend Function Run(sql As String, values As IList(Of Object), ByRef affected As Integer) As List(Of DataTable)
-            If State = 0 Then Throw New InvalidOperationException("Operation is not allowed when the object is closed.")
+            If State = ObjectStateEnum.adStateClosed Then Throw New InvalidOperationException("Operation is not allowed when the object is closed.")
             Dim result As New List(Of DataTable)
             SyncLock Me
                 Using cmd As New OdbcCommand(sql, Cn)

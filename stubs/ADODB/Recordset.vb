@@ -44,7 +44,7 @@ Namespace ADODB
 
         Public ReadOnly Property State As Integer
             Get
-                Return If(tbl Is Nothing, 0, 1)
+                Return If(tbl Is Nothing, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
             End Get
         End Property
 
@@ -471,7 +471,7 @@ Namespace ADODB
 
         ' Defines a column of a recordset made in memory (before Open with no connection).
         Public Sub Append(Name As String, Type As DataTypeEnum, Optional DefinedSize As Integer = 0, Optional Attrib As FieldAttributeEnum = FieldAttributeEnum.adFldUnspecified, Optional FieldValue As Object = Nothing)
-            If rs.State = 1 Then Throw New InvalidOperationException("Operation is not allowed when the object is open.")
+            If rs.State = ObjectStateEnum.adStateOpen Then Throw New InvalidOperationException("Operation is not allowed when the object is open.")
             rs.Defs.Add(Name)
         End Sub
 

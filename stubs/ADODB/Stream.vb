@@ -9,7 +9,7 @@ Namespace ADODB
 
         Public ReadOnly Property State As Integer
             Get
-                Return If(buf Is Nothing, 0, 1)
+                Return If(buf Is Nothing, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
             End Get
         End Property
 
