@@ -79,7 +79,7 @@ Public Class AccountSettingsTests
     End Sub
 
     <Fact>
-    Public Sub T15B_HolidaysAreStoredAsDayMonthYearWhenAddedAndWhenEdited()
+    Public Sub HolidaysAreStoredAsDayMonthYearWhenAddedAndWhenEdited()
         ' Added on a machine whose short date is month first, the holiday is still stored day first.
         Misc(3, Sub(f)
                  Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
@@ -98,7 +98,7 @@ Public Class AccountSettingsTests
     End Sub
 
     <Fact>
-    Public Sub T15B_BackupFolderAndIntervalKeepOneRowAndBackupNowMovesTheDateBack()
+    Public Sub BackupFolderAndIntervalKeepOneRowAndBackupNowMovesTheDateBack()
         Db.WithTableSaved("backup", Sub()
                              Misc(4, Sub(f)
                                       f.ComboBox1.Text = "3"
@@ -116,7 +116,7 @@ Public Class AccountSettingsTests
     End Sub
 
     <Fact>
-    Public Sub T15B_DisabledStationIsListedOnceAndAuditedByTheOperator()
+    Public Sub DisabledStationIsListedOnceAndAuditedByTheOperator()
         Db.WithTableSaved("deshabilita_est", Sub()
                                       Misc(5, Sub(f)
                                                f.ComboBox2.Text = "7"
@@ -130,7 +130,7 @@ Public Class AccountSettingsTests
     End Sub
 
     <Fact>
-    Public Sub T15B_AccountRenumberingMovesTheClientAndItsRowsOnEnter()
+    Public Sub AccountRenumberingMovesTheClientAndItsRowsOnEnter()
         Db.Exec("insert into cliente (cuenta, nombre) values ('T15B', 'CLIENTE T15B')")
         Db.Exec("insert into particiones (cuenta_mst, num_part, particion) values ('T15B', '001', 'OFICINA')")
         Db.Exec("insert into zonas (cuenta_mst, zona, num_part, descripcion) values ('T15B', '001', '001', 'PUERTA')")
@@ -143,7 +143,7 @@ Public Class AccountSettingsTests
     End Sub
 
     <Fact>
-    Public Sub T15B_EventDelayIsStoredPerType()
+    Public Sub EventDelayIsStoredPerType()
         Misc(7, Sub(f)
                  f.ComboBox4.SelectedItem = "T15B TIPO"
                  f.DateTimePicker2.Value = Today.AddMinutes(5)
@@ -154,7 +154,7 @@ Public Class AccountSettingsTests
     End Sub
 
     <Fact>
-    Public Sub T15B_ClassificationsAreAddedAndMadeCompulsory()
+    Public Sub ClassificationsAreAddedAndMadeCompulsory()
         Db.WithTableSaved("clacifi_obl", Sub()
                                   Misc(8, Sub(f)
                                            Llama(f, "Button32_Click", f, EventArgs.Empty)
@@ -169,7 +169,7 @@ Public Class AccountSettingsTests
     End Sub
 
     <Fact>
-    Public Sub T15B_XmlExportOfAnAccountImportsBackAfterItIsDeleted()
+    Public Sub XmlExportOfAnAccountImportsBackAfterItIsDeleted()
         Dim carpeta As String = "/tmp/t15b_xml"
         If IO.Directory.Exists(carpeta) Then IO.Directory.Delete(carpeta, True)
         IO.Directory.CreateDirectory(carpeta)
@@ -196,7 +196,7 @@ Public Class AccountSettingsTests
     End Sub
 
     <Fact>
-    Public Sub T15B_GroupMadeInMiscGetsMailContactsWithTheirTypes()
+    Public Sub GroupMadeInMiscGetsMailContactsWithTheirTypes()
         Misc(1, Sub(f)
                  f.TextBox11.Text = "T15B GRUPO"
                  f.TextBox12.Text = "BANCOS"
@@ -214,7 +214,7 @@ Public Class AccountSettingsTests
     End Sub
 
     <Fact>
-    Public Sub T15B_GroupSmsAndWhatsAppContactsGetTheirTypes()
+    Public Sub GroupSmsAndWhatsAppContactsGetTheirTypes()
         Db.Exec("insert into grupos (nombre, descripcion) values ('T15B GRUPO', 'BANCOS')")
         Misc(1, Sub(f)
                  Elige(f.ListView2, "T15B GRUPO")
@@ -238,7 +238,7 @@ Public Class AccountSettingsTests
     End Sub
 
     <Fact>
-    Public Sub T15B_StockCommentsAndAdministrationContactsFromMisc()
+    Public Sub StockCommentsAndAdministrationContactsFromMisc()
         Db.WithTableSaved("administracion", Sub()
                                      Misc(0, Sub(f)
                                               Modal(Of Tellatra.frm_comentarios)(f, "ToolStripMenuItem1_Click", Sub(c)
@@ -256,7 +256,7 @@ Public Class AccountSettingsTests
     End Sub
 
     <Fact>
-    Public Sub T15B_AccountSmsMailAndWhatsAppContactsGetTheirTypes()
+    Public Sub AccountSmsMailAndWhatsAppContactsGetTheirTypes()
         DesdeCliente(Of Tellatra.frm_sms)("Button6_Click", Sub(c)
                                                                                           c.TextBox1.Text = "0991518"
                                                                                           c.RadioButton1.Checked = True
@@ -283,7 +283,7 @@ Public Class AccountSettingsTests
     End Sub
 
     <Fact>
-    Public Sub T15B_ExternalAppTypesAreTickedPerAccount()
+    Public Sub ExternalAppTypesAreTickedPerAccount()
         DesdeCliente(Of Tellatra.Frm_App_Ext_Tipo)("Button14_Click", Sub(c) Marca(c.ListView2, "T15B TIPO"))
         Assert.Equal("1", Db.Scalar("select count(*) from app_ext_web_tipo where cuenta = 'T15B' and tipo = 'T15B TIPO'"))
         DesdeCliente(Of Tellatra.Frm_App_Ext_Tipo)("Button14_Click", Sub(c)
@@ -295,7 +295,7 @@ Public Class AccountSettingsTests
     End Sub
 
     <Fact>
-    Public Sub T15B_AccountJoinsAndLeavesAGroup()
+    Public Sub AccountJoinsAndLeavesAGroup()
         Db.Exec("insert into grupos (nombre, descripcion) values ('T15B GRUPO', 'BANCOS')")
         DesdeCliente(Of Tellatra.Frm_grupo)("Button8_Click", Sub(f)
                                                                          f.ComboBox1.SelectedItem = "T15B GRUPO"
@@ -312,7 +312,7 @@ Public Class AccountSettingsTests
     End Sub
 
     <Fact>
-    Public Sub T15B_PanelDataIsSavedOnLeavingTheScreen()
+    Public Sub PanelDataIsSavedOnLeavingTheScreen()
         DesdeCliente(Of Tellatra.Frm_panel)("ToolStripMenuItem1_Click", Sub(f)
                                                                          f.TextBox1.Text = "DSC"
                                                                          f.TextBox2.Text = "PC1864"
@@ -329,7 +329,7 @@ Public Class AccountSettingsTests
     End Sub
 
     <Fact>
-    Public Sub T15B_IpCameraIsAddedEditedAndDeleted()
+    Public Sub IpCameraIsAddedEditedAndDeleted()
         DesdeCliente(Of Tellatra.Frm_Cam_IP)("CámarasIPToolStripMenuItem_Click", Sub(f)
                                                                           Llama(f, "Button1_Click", f, EventArgs.Empty)
                                                                           f.TextBox1.Text = "127.0.0.1:8015"

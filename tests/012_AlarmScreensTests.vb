@@ -100,7 +100,7 @@ Public Class AlarmScreensTests
 
     ' F9 on the monitor: the client is found by account, its partition chosen, and the closing tolerance of today saved.
     <Fact>
-    Public Sub T18_F9FindsTheClientAndSavesTodaysClosingTolerance()
+    Public Sub F9FindsTheClientAndSavesTodaysClosingTolerance()
         Db.Exec("insert into horario (cuenta_mst, num_part, particion) values ('T18B', '001', 'T18 OFICINA')")
         Dim hist = Muestra(Of Tellatra.frm_hist)(Sub() Llama(Monitor, "Frmmon_KeyDown", Monitor, New KeyEventArgs(Keys.F9)))
         Dim tolerancia As Date = Today.AddMinutes(25)
@@ -120,7 +120,7 @@ Public Class AlarmScreensTests
 
     ' The link button pulls the partition's pending events: the ticked one goes to the history, the rest back to temporales.
     <Fact>
-    Public Sub T18_PulledEventsGoTickedToTheHistoryAndTheRestBackToPending()
+    Public Sub PulledEventsGoTickedToTheHistoryAndTheRestBackToPending()
         Dim indice As String = Evento("E301")
         Evento("E302")
         Evento("E303")
@@ -140,7 +140,7 @@ Public Class AlarmScreensTests
 
     ' frm_dat_ev's history view: the partition's pending events (not the one being attended) and its archived ones, newest first.
     <Fact>
-    Public Sub T18_HistoryViewListsPendingAndArchivedEvents()
+    Public Sub HistoryViewListsPendingAndArchivedEvents()
         Dim indice As String = Evento("E311")
         Evento("E312")
         Tellatra.Module1.hist_dat(New Object() {"T18B", "001", "E310", "T18 ROBO", "3", "EVENTO E310", "T18 CLIENTE B", "T18 OFICINA", "09:00:00", "17/12/2025", "T18 ARCHIVADO", "1", "1", "Sin Clasificar", Nothing})
@@ -153,7 +153,7 @@ Public Class AlarmScreensTests
 
     ' Follow-up notes: a note added from the event is stored with the operator and exported to an .xls file.
     <Fact>
-    Public Sub T18_FollowUpNoteIsStoredAndExportedToXls()
+    Public Sub FollowUpNoteIsStoredAndExportedToXls()
         Dim carpeta = IO.Path.Combine(IO.Path.GetTempPath(), "T18B_xls")
         If IO.Directory.Exists(carpeta) Then IO.Directory.Delete(carpeta, True)
         IO.Directory.CreateDirectory(carpeta)
@@ -179,7 +179,7 @@ Public Class AlarmScreensTests
     ' A reminder added in Frm_Recordatorios (from the client's menu; spell-checked with F7) shows in Frm_Recordatorios1 when an event of the
     ' account is opened on a day it covers.
     <Fact>
-    Public Sub T18_ReminderIsStoredAndShownWhenTheAccountsEventOpens()
+    Public Sub ReminderIsStoredAndShownWhenTheAccountsEventOpens()
         Dim avisos_antes As Integer = Avisos
         Dim cliente = Lee(Function() Tellatra.My.MyProject.Forms.frm_client)
         En(Sub()
@@ -211,7 +211,7 @@ Public Class AlarmScreensTests
 
     ' The procedure button shows the event's procedure.
     <Fact>
-    Public Sub T18_ProcedureButtonShowsTheEventsProcedure()
+    Public Sub ProcedureButtonShowsTheEventsProcedure()
         Abre(Evento("E340", "T18 LLAMAR A LA POLICIA Y AL GERENTE"))
         Dim procedimiento = Muestra(Of Tellatra.Frm_procedimiento_evt)(Sub() Llama(Eventos, "Button14_Click", Eventos.Button14, EventArgs.Empty))
         Dim texto As String = Lee(Function() procedimiento.TextBox1.Text)
@@ -222,7 +222,7 @@ Public Class AlarmScreensTests
     ' The stored photos: a click on the third saves it to %APPDATA%\tellatra under its stored file name; Mapa opens the
     ' client's place in the map window.
     <Fact>
-    Public Sub T18_StoredPhotoIsSavedUnderItsNameAndTheMapOpens()
+    Public Sub StoredPhotoIsSavedUnderItsNameAndTheMapOpens()
         Dim bytes As Byte() = Foto()
         Db.Exec("insert into imagenes (cuenta_mst, nom_cuenta, nombre3, ubicacion3) values ('T18B', 'T18 CLIENTE B', 'T18B_patio.png', X'" & BitConverter.ToString(bytes).Replace("-", "") & "')", "db_img")
         Dim datos = IO.Path.Combine(IO.Path.GetTempPath(), "T18B_appdata")
@@ -244,7 +244,7 @@ Public Class AlarmScreensTests
     ' The photo log of the partition: a click loads the photo from the station's image server
     ' (http://<host_est>:8031/images/<file>; host_est is the settings file's server, this machine here).
     <Fact>
-    Public Sub T18_PhotoLogLoadsThePhotoFromTheStationsImageServer()
+    Public Sub PhotoLogLoadsThePhotoFromTheStationsImageServer()
         Dim bytes As Byte() = Foto()
         Db.Exec("insert into images_hst (cuenta_mst, num_part, fecha, hora, file_ubic) values ('T18B', 1, '18/12/2025', '10:00:00', 'T18B/foto1.png')", "images_log")
         Dim servidor As New HttpListener
@@ -278,7 +278,7 @@ Public Class AlarmScreensTests
 
     ' Receiver IP (Configuración menu): IP 1 and IP 2 addresses and ports into the first puerto_ip row, read by the receiver service.
     <Fact>
-    Public Sub T17_ReceiverIpScreenWritesTheAddressesAndPortsTheServiceReads()
+    Public Sub ReceiverIpScreenWritesTheAddressesAndPortsTheServiceReads()
         Db.Exec("delete from puerto_ip")
         Try
             Modal(Of Tellatra.frm_conf_rec_ip)(Monitor, "ReceiberIPToolStripMenuItem1_Click", Sub(f)
@@ -303,7 +303,7 @@ Public Class AlarmScreensTests
     ' Bitácora de novedades: a novelty typed by the operator goes into bit_Tellatra.historia with the operator; Modify
     ' changes it; without the news text nothing is saved.
     <Fact>
-    Public Sub T17_BitacoraAddsAndModifiesANovelty()
+    Public Sub BitacoraAddsAndModifiesANovelty()
         Dim avisos_antes As Integer = Avisos
         En(Sub()
                Llama(Monitor, "BitácoraDeNovedadesToolStripMenuItem_Click", Monitor, EventArgs.Empty)
@@ -326,7 +326,7 @@ Public Class AlarmScreensTests
     ' Browser cameras (Frm_web1): one opened from the camera list gets the address with the camera's credentials and shows
     ' the list again when closed; an alarm pop-up (named <n>_pop_up_frm) closes without bringing the list up.
     <Fact>
-    Public Sub T18_BrowserCameraShowsTheListAgainOnlyWhenOpenedFromIt()
+    Public Sub BrowserCameraShowsTheListAgainOnlyWhenOpenedFromIt()
         Dim resultado As String = Lee(Function()
                                           Dim lista = Tellatra.My.MyProject.Forms.Frm_lst_IP
                                           Tellatra.Delegates_pop_up_cam.pop_up_cam_frm1.Container_pop_up.appendtext(Monitor, {"http://127.0.0.1:8081/", "T18B", "T18 CLIENTE B", "T18 PUERTA", "9018_pop_up_frm"})

@@ -56,7 +56,7 @@ Public Class BatonNoticesTests
     End Sub
 
     <Fact>
-    Public Sub TB8_BatonReportQueuesTheNoticesOfTheContactsSetUpInItsScreens()
+    Public Sub BatonReportQueuesTheNoticesOfTheContactsSetUpInItsScreens()
         Modal(Of Tellatra.frm_batones)(Monitor, "BastonesGPRSEBSToolStripMenuItem_Click", Sub(b)
                                                                                           b.TextBox1.Text = "TB8TAG"
                                                                                           b.TextBox2.Text = "TB8 BASTON"

@@ -54,7 +54,7 @@ Public Class GuardsTests
     End Function
 
     <Fact>
-    Public Sub T19G_CheckInWritesTheArrivalListsItAndClearsTheMissedShift()
+    Public Sub CheckInWritesTheArrivalListsItAndClearsTheMissedShift()
         Turno_y_puesto()
         Db.Exec("insert into vigilantes (nombre_vig, nominativo, empresa, cuenta_mst) values ('T19G GUARDIA', 'T19GN', 'T19G EMPRESA - 1', 'T19G')", "vigilancia")
         Db.Exec("insert into no_ingreso (cuenta_mst, cliente, turno, puesto) values ('T19G', '" & Cliente & "', 'T19G DIA', 'T19G PUERTA')", "vigilancia")
@@ -75,7 +75,7 @@ Public Class GuardsTests
     End Sub
 
     <Fact>
-    Public Sub T19G_CheckInWithoutAPostWritesNothing()
+    Public Sub CheckInWithoutAPostWritesNothing()
         Turno_y_puesto()
         Db.Exec("insert into vigilantes (nombre_vig, nominativo, cuenta_mst) values ('T19G GUARDIA', 'T19GN', 'T19G')", "vigilancia")
         Dim f = Vigilancia()
@@ -91,7 +91,7 @@ Public Class GuardsTests
     End Sub
 
     <Fact>
-    Public Sub T19G_MissedPatrolReportIsRegisteredByTheOperator()
+    Public Sub MissedPatrolReportIsRegisteredByTheOperator()
         Db.Exec("insert into no_reportes (cuenta_mst, cliente, empresa, puesto, intervalo) values ('T19G', '" & Cliente & "', 'T19G EMPRESA - 1', 'T19G RONDA', '01:00:00')", "vigilancia")
         Dim f = Vigilancia()
         En(Sub() f.ComboBox1.SelectedItem = Cliente)
@@ -107,7 +107,7 @@ Public Class GuardsTests
     End Sub
 
     <Fact>
-    Public Sub T19G_ClosingTheGuardScreenEndsItsRefreshThread()
+    Public Sub ClosingTheGuardScreenEndsItsRefreshThread()
         Dim f = Vigilancia()
         Dim hilo = CType(GetType(Tellatra.Frm_Vig_Registros).GetField("thr_listview", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f), Threading.Thread)
         Assert.True(hilo.IsAlive)
@@ -116,7 +116,7 @@ Public Class GuardsTests
     End Sub
 
     <Fact>
-    Public Sub T19G_SiglaScreenSavesTheCodeACheckInCanNameTheClientBy()
+    Public Sub SiglaScreenSavesTheCodeACheckInCanNameTheClientBy()
         Dim f = Vigilancia()
         Modal(Of Tellatra.Frm_Siglas)(f, "SiglasToolStripMenuItem_Click", Sub(s)
                                                                             s.ComboBox1.SelectedItem = Cliente
@@ -128,7 +128,7 @@ Public Class GuardsTests
     End Sub
 
     <Fact>
-    Public Sub T19G_ShiftScreenSavesAShiftOfTheAccount()
+    Public Sub ShiftScreenSavesAShiftOfTheAccount()
         Dim f = Vigilancia()
         Modal(Of Tellatra.Frm_turnos)(f, "TurnosToolStripMenuItem_Click", Sub(s)
                                                                             s.ComboBox1.SelectedItem = Cliente
@@ -139,7 +139,7 @@ Public Class GuardsTests
     End Sub
 
     <Fact>
-    Public Sub T19G_PostScreenSavesAPostOfTheAccount()
+    Public Sub PostScreenSavesAPostOfTheAccount()
         Dim f = Vigilancia()
         Modal(Of Tellatra.Frm_puestos)(f, "PuestosToolStripMenuItem_Click", Sub(s)
                                                                               s.ComboBox1.SelectedItem = Cliente
@@ -150,7 +150,7 @@ Public Class GuardsTests
     End Sub
 
     <Fact>
-    Public Sub T19G_CompanyScreenSavesAGuardCompany()
+    Public Sub CompanyScreenSavesAGuardCompany()
         Dim f = Vigilancia()
         Modal(Of Tellatra.Frm_Vig_empresa)(f, "EmpresasToolStripMenuItem_Click", Sub(s)
                                                                                    s.TextBox1.Text = "T19G EMPRESA"
@@ -162,7 +162,7 @@ Public Class GuardsTests
     End Sub
 
     <Fact>
-    Public Sub T19G_GuardScreenSavesTheGuardAndItsPhoneAndListsItByCompany()
+    Public Sub GuardScreenSavesTheGuardAndItsPhoneAndListsItByCompany()
         Dim emp = Empresa()
         Dim f = Vigilancia()
         Dim listados As Integer = -1
@@ -184,7 +184,7 @@ Public Class GuardsTests
     End Sub
 
     <Fact>
-    Public Sub T19G_CheckInScheduleOffersTheAccountsShiftsAndSavesTheRowTheControlServiceReads()
+    Public Sub CheckInScheduleOffersTheAccountsShiftsAndSavesTheRowTheControlServiceReads()
         Turno_y_puesto()
         Dim emp = Empresa()
         Dim f = Vigilancia()
@@ -201,7 +201,7 @@ Public Class GuardsTests
     End Sub
 
     <Fact>
-    Public Sub T19G_ReportScheduleOffersTheAccountsPostsAndSavesTheRowTheControlServiceReads()
+    Public Sub ReportScheduleOffersTheAccountsPostsAndSavesTheRowTheControlServiceReads()
         Turno_y_puesto()
         Dim emp = Empresa()
         Dim f = Vigilancia()
@@ -218,7 +218,7 @@ Public Class GuardsTests
     End Sub
 
     <Fact>
-    Public Sub T19G_BatonScreenSavesAGprsTag()
+    Public Sub BatonScreenSavesAGprsTag()
         Modal(Of Tellatra.frm_batones)(Monitor, "BastonesGPRSEBSToolStripMenuItem_Click", Sub(b)
                                                                                           b.TextBox1.Text = "T19GTAG"
                                                                                           b.TextBox2.Text = "T19G BASTON"
@@ -228,7 +228,7 @@ Public Class GuardsTests
     End Sub
 
     <Fact>
-    Public Sub T19G_BatonScreenOpensTheTagsMailSmsAndTelegramContacts()
+    Public Sub BatonScreenOpensTheTagsMailSmsAndTelegramContacts()
         Db.Exec("insert into tag_gprs (tag, nombre, cuenta_mst, num_part) values ('T19GTAG', 'T19G BASTON', '', '')")
         Modal(Of Tellatra.frm_batones)(Monitor, "BastonesGPRSEBSToolStripMenuItem_Click", Sub(b)
                                                                                           Dim fila = b.ListView1.Items.Cast(Of ListViewItem).First(Function(i) i.SubItems(1).Text = "T19GTAG")

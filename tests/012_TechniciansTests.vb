@@ -62,7 +62,7 @@ Public Class TechniciansTests
     End Sub
 
     <Fact>
-    Public Sub T19T_BoardSavesATaskAndQueuesTheNoticesForItsTechnician()
+    Public Sub BoardSavesATaskAndQueuesTheNoticesForItsTechnician()
         Modal(Of Tellatra.Frm_averia)(Monitor, "PizarraDigitalToolStripMenuItem_Click",
                                       Sub(f)
                                           Tecnico(f)
@@ -84,7 +84,7 @@ Public Class TechniciansTests
     End Sub
 
     <Fact>
-    Public Sub T19T_BoardRefusesATaskWithoutClient()
+    Public Sub BoardRefusesATaskWithoutClient()
         Dim antes = Avisos
         Modal(Of Tellatra.Frm_averia)(Monitor, "PizarraDigitalToolStripMenuItem_Click",
                                       Sub(f)
@@ -97,7 +97,7 @@ Public Class TechniciansTests
     End Sub
 
     <Fact>
-    Public Sub T19T_BoardArchivesAReopenedTaskAndTheReportExportsIt()
+    Public Sub BoardArchivesAReopenedTaskAndTheReportExportsIt()
         Dim archivo = "/tmp/T19T/T19T_averia.xls"
         IO.Directory.CreateDirectory("/tmp/T19T")
         Dim informe As String = ""
@@ -147,7 +147,7 @@ Public Class TechniciansTests
     End Sub
 
     <Fact>
-    Public Sub T19T_MaintenanceAuditCopiesTheZonesAndSavesEachCheck()
+    Public Sub MaintenanceAuditCopiesTheZonesAndSavesEachCheck()
         Db.Exec("insert into zonas (cuenta_mst, num_part, zona, descripcion) values ('T19T', '001', '001', 'PUERTA PRINCIPAL')")
         En(Sub() Llama(Monitor, "AuditoriaMantenimientosToolStripMenuItem_Click", Monitor, EventArgs.Empty))
         Dim lista = Lee(Function() Tellatra.My.MyProject.Forms.Frm_mantenimiento_list)
@@ -185,7 +185,7 @@ Public Class TechniciansTests
     End Sub
 
     <Fact>
-    Public Sub T19T_SystemAndItsDeviceAreListedByAccount()
+    Public Sub SystemAndItsDeviceAreListedByAccount()
         Modal(Of Tellatra.frm_equipos)(Monitor, "RegistroEquiposToolStripMenuItem_Click",
                                        Sub(eq)
                                            eq.ComboBox2.SelectedItem = Cliente
@@ -211,7 +211,7 @@ Public Class TechniciansTests
     End Sub
 
     <Fact>
-    Public Sub T19T_StatusBoardsListOpenPartitionsAndLastEvents()
+    Public Sub StatusBoardsListOpenPartitionsAndLastEvents()
         Db.Exec("insert into apertura (cuenta_mst, num_part, apertura, nom_cuenta, particion) values ('T19T', '001', '1', 'CLIENTE T19T', 'OFICINA')")
         Db.Exec("insert into hist_cuentas (cuenta_mst, nom_cuenta, particion, num_part, fecha, hora, codigo, tipo, descripcion) values ('T19T', 'CLIENTE T19T', 'OFICINA', '001', '" & Format(Now, "dd/MM/yyyy") & "', '10:00:00', 'OP001', 'APERTURA', 'APERTURA T19T')")
         Modal(Of Tellatra.Frm_ctr_aper_cie)(Monitor, "EstadoDeCuentasToolStripMenuItem_Click",
