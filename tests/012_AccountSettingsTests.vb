@@ -1,6 +1,6 @@
 Imports System.Windows.Forms
 
-' 012 Tellatra, the account settings screens (issues 15/16, part B) behind the licence check: frm_misc from the
+' 012 Tellatra, the account settings screens behind the licence check: frm_misc from the
 ' monitor's menu and the screens it opens, the notice-contact screens of an account and of a group, and the account
 ' screens frm_client opens (groups, panel, IP cameras, external-app types). Each test works a screen through its
 ' own handlers on the UI thread of TellatraUi and reads the rows it wrote.

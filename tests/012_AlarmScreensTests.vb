@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Threading
 Imports System.Windows.Forms
 
-' 012 Tellatra, the screens around an alarm (issue 18) and the receiver and bitácora screens of the menus (issue 17),
+' 012 Tellatra, the screens around an alarm and the receiver and bitácora screens of the menus,
 ' behind the licence check (as in AttendTests: what frmpass_Load runs after it, then a login): each screen is opened
 ' through its opener's handler (the monitor's F9 and menus, frm_events' buttons) and worked through its own handlers.
 Public Class AlarmScreensTests

@@ -2,7 +2,7 @@ Imports System.Data
 Imports System.Windows.Forms
 Imports System.Xml.Linq
 
-' 012 Tellatra, the reports (issue 14; frm_repf and frm_rep_bit of issue 17), behind the licence check: each report
+' 012 Tellatra, the reports, behind the licence check: each report
 ' screen is opened, filled as the operator fills it and its button pressed; its own code fills the report DataSet
 ' (reportviewer) and opens Frm_reportes, whose viewer (the Crystal stand-in) shows the DataSet's tables. The tests read
 ' the report class and the rows the viewer shows, then close the report window.
