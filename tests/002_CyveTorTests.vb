@@ -8,7 +8,7 @@ Public Class CyveTorTests
     Private Shared ReadOnly bin As String = IO.Path.GetDirectoryName(GetType(CyveTor.Telegram).Assembly.Location)
     Private Const Down As String = "http://127.0.0.1:1/"
 
-    ' Job 1, 2 and 7: getMe sets the status (a bot id above 2^31), each queued Telegram row is sent with its whole text,
+    ' The getMe call sets the status (a bot id above 2^31), each queued Telegram row is sent with its whole text,
     ' with the company's bot where the account's company has one, and the history and heartbeat rows are written.
     <Fact>
     Public Sub TelegramRowsAreSentWithTheirBotAndWholeText()
@@ -40,7 +40,7 @@ Public Class CyveTorTests
         End Using
     End Sub
 
-    ' Jobs 4 and 5: the relay is tested first (test-telegram), then the queued row is posted to it and logged as sent.
+    ' The relay is tested first (test-telegram), then the queued row is posted to it and logged as sent.
     <Fact>
     Public Sub WhatsappRowGoesToTheVerifiedRelay()
         Using gw As New Gateway(18091)
@@ -58,7 +58,7 @@ Public Class CyveTorTests
         End Using
     End Sub
 
-    ' Job 6: with the Cloud API set, the row is posted as a template message with the Bearer token and logged.
+    ' With the Cloud API set, the row is posted as a template message with the Bearer token and logged.
     <Fact>
     Public Sub WhatsappRowGoesToTheCloudApi()
         Using gw As New Gateway(18091)
@@ -75,7 +75,7 @@ Public Class CyveTorTests
         End Using
     End Sub
 
-    ' Job 3: a company's own relay is tested, then sent the message.
+    ' A company's own relay is tested, then sent the message.
     <Fact>
     Public Sub CompanyRelayIsTestedThenSent()
         Using gw As New Gateway(18091)
