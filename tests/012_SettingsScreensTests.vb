@@ -30,7 +30,7 @@ Public Class SettingsScreensTests
     End Sub
 
     <Fact>
-    Public Sub T19SCodeTableScreenCreatesATableAndSavesACode()
+    Public Sub CodeTableScreenCreatesATableAndSavesACode()
         Db.Exec("delete from tablas where tabla = '97'")
         Db.Exec("delete from tabla where tabla = '97'")
         Db.Exec("insert into tipos (nombre) values ('T19S TIPO')")
@@ -55,7 +55,7 @@ Public Class SettingsScreensTests
 
     ' A table that has no name yet is named when it is picked; the name goes to tablas, where the list reads it.
     <Fact>
-    Public Sub T19SCodeTableScreenNamesAnUnnamedTable()
+    Public Sub CodeTableScreenNamesAnUnnamedTable()
         Db.Exec("delete from tablas where tabla = '97'")
         Db.Exec("insert into tablas (tabla) values ('97')")
         Try
@@ -73,7 +73,7 @@ Public Class SettingsScreensTests
     End Sub
 
     <Fact>
-    Public Sub T19SOperatorScreenAddsAnOperatorWithHisRights()
+    Public Sub OperatorScreenAddsAnOperatorWithHisRights()
         Try
             Dim listado As Boolean
             Modal(Of Tellatra.frm_opr)(Monitor, "OToolStripMenuItem_Click", Sub(f)
@@ -94,7 +94,7 @@ Public Class SettingsScreensTests
 
     ' A code without its event type: the screen asks for it and saves nothing.
     <Fact>
-    Public Sub T19SCodeTableScreenWithoutEventTypeSavesNothing()
+    Public Sub CodeTableScreenWithoutEventTypeSavesNothing()
         Db.Exec("delete from tablas where tabla = '97'")
         Db.Exec("delete from tabla where tabla = '97'")
         Db.Exec("insert into tablas (tabla, nombre) values ('97', 'T19S TABLA')")
@@ -114,7 +114,7 @@ Public Class SettingsScreensTests
     End Sub
 
     <Fact>
-    Public Sub T19SMailServerScreenWritesTheRowTheMailServiceReads()
+    Public Sub MailServerScreenWritesTheRowTheMailServiceReads()
         Db.Exec("drop table if exists smtp_t19s")
         Db.Exec("create table smtp_t19s as select * from smtp")
         Try
@@ -138,7 +138,7 @@ Public Class SettingsScreensTests
     End Sub
 
     <Fact>
-    Public Sub T19SLogoScreenStoresThePictureChosenAsJpeg()
+    Public Sub LogoScreenStoresThePictureChosenAsJpeg()
         Db.Exec("create database if not exists db_img")
         Db.Exec("create table if not exists logo_tellatra (id serial, enable varchar(10) null, logo LONGBLOB)", "db_img")
         Db.Exec("drop table if exists logo_tellatra_t19s", "db_img")
@@ -165,7 +165,7 @@ Public Class SettingsScreensTests
 
     ' Disabling an account lists it and stops its polling; picking it in the list and answering Yes enables it again.
     <Fact>
-    Public Sub T19SDisabledAccountsScreenDisablesAndEnablesAnAccount()
+    Public Sub DisabledAccountsScreenDisablesAndEnablesAnAccount()
         Limpia_T19S()
         Db.Exec("insert into particiones (cuenta_mst, num_part, nom_cuenta, particion) values ('T19S', '001', 'T19S CASA', 'PRINCIPAL')")
         Db.Exec("insert into polling (cuenta, activo) values ('T19S', 'True')")
@@ -203,7 +203,7 @@ Public Class SettingsScreensTests
 
     ' The station numbers of the account open in frm_client (the screen is opened by nothing; it is shown as is).
     <Fact>
-    Public Sub T19SStationNumbersScreenAddsANumberToTheAccount()
+    Public Sub StationNumbersScreenAddsANumberToTheAccount()
         Db.Exec("delete from estaciones_cli where cuenta_mst = 'T19S'")
         Try
             Dim listado As Boolean
@@ -227,7 +227,7 @@ Public Class SettingsScreensTests
     ' The licence stays in force: a serial that is not this machine's is refused and nothing is registered
     ' (frm_reg from frm_misc's Registro menu).
     <Fact>
-    Public Sub T19SRegistrationRefusesASerialThatIsNotThisMachines()
+    Public Sub RegistrationRefusesASerialThatIsNotThisMachines()
         Dim empresa As String = Nothing
         Modal(Of Tellatra.frm_misc)(Monitor, "MiscelaneasToolStripMenuItem_Click",
                   Sub(m) Modal(Of Tellatra.frm_reg)(m, "RegistroToolStripMenuItem_Click", Sub(f)
@@ -241,7 +241,7 @@ Public Class SettingsScreensTests
     ' The modem test opens the modem of table puerto (COM59: the serial stand-in's 127.0.0.1:61059, where this test
     ' listens as the modem); its sample call is answered and its Contact ID frames reach receiber_serial.
     <Fact>
-    Public Sub T19SModemTestAnswersTheSampleCallAndStoresItsFrames()
+    Public Sub ModemTestAnswersTheSampleCallAndStoresItsFrames()
         Db.Exec("drop table if exists puerto_t19s")
         Db.Exec("create table puerto_t19s as select * from puerto")
         Db.Exec("delete from puerto")
