@@ -166,7 +166,7 @@ Public Class SettingsScreensTests
     ' Disabling an account lists it and stops its polling; picking it in the list and answering Yes enables it again.
     <Fact>
     Public Sub DisabledAccountsScreenDisablesAndEnablesAnAccount()
-        Limpia_T19S()
+        LimpiaCuenta()
         Db.Exec("insert into particiones (cuenta_mst, num_part, nom_cuenta, particion) values ('T19S', '001', 'T19S CASA', 'PRINCIPAL')")
         Db.Exec("insert into polling (cuenta, activo) values ('T19S', 'True')")
         Try
@@ -187,11 +187,11 @@ Public Class SettingsScreensTests
                                                                                 End Sub)
             Assert.Equal("0", Db.Scalar("select count(*) from deshabilitada where cuenta_mst = 'T19S'"))
         Finally
-            Limpia_T19S()
+            LimpiaCuenta()
         End Try
     End Sub
 
-    Private Shared Sub Limpia_T19S()
+    Private Shared Sub LimpiaCuenta()
         For Each tabla As String In {"deshabilitada", "particiones"}
             Db.Exec("delete from " & tabla & " where cuenta_mst = 'T19S'")
         Next
