@@ -325,8 +325,8 @@ Public Class TalsaRioTests
     ' desconectar on any instance stops the running listener, so the port can be taken again.
     <Fact>
     Public Sub DesconectarFreesTheListenerPort()
-        Dim a As New TalsaRio.pm_Socket
-        a.IniciarServidorAsync_pm(39020)
+        Dim servidor As New TalsaRio.pm_Socket
+        servidor.IniciarServidorAsync_pm(39020)
         Assert.Throws(Of SocketException)(Sub() Call New TcpListener(IPAddress.Any, 39020).Start())
         Call New TalsaRio.pm_Socket().desconectar()
         Dim otro As New TcpListener(IPAddress.Any, 39020)

@@ -32,8 +32,8 @@ Public Class AccountsTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If admin IsNot Nothing Then
-            Dim a = admin.Split("|"c)
-            Db.Exec("update administracion set correo = '" & a(1) & "', telegram = '" & a(2) & "' where id = " & a(0))
+            Dim campos = admin.Split("|"c)
+            Db.Exec("update administracion set correo = '" & campos(1) & "', telegram = '" & campos(2) & "' where id = " & campos(0))
         End If
         Limpia()
     End Sub

@@ -140,17 +140,17 @@ Public Class ReportsTests
         Dim informe = Function(radio As String, marcas As String())
                           Return Abre(Of Form)(Function() CType(CallByName(Tellatra.My.MyProject.Forms, "frm_opclient", CallType.Get), Form),
                                                Sub(f)
-                                                   Dim c = Function(nombre As String) As Object
+                                                   Dim busca = Function(nombre As String) As Object
                                                                Return f.Controls.Find(nombre, True).Single()
                                                            End Function
-                                                   c("TabControl1").SelectedTab = c("TabPage3")
+                                                   busca("TabControl1").SelectedTab = busca("TabPage3")
                                                    Llama(f, "TabPage3_Click", f, EventArgs.Empty)
-                                                   c(radio).Checked = True
+                                                   busca(radio).Checked = True
                                                    For Each marca In marcas
-                                                       c(marca).Checked = True
+                                                       busca(marca).Checked = True
                                                    Next
-                                                   c("ComboBox2").SelectedItem = "T14 CUENTA - T14C"
-                                                   c("ListView2").Items(0).Selected = True
+                                                   busca("ComboBox2").SelectedItem = "T14 CUENTA - T14C"
+                                                   busca("ListView2").Items(0).Selected = True
                                                End Sub, "Button4_Click")
                       End Function
         Dim r = informe("RadioButton1", {"RadioButton11", "CheckBox1", "CheckBox3"})

@@ -138,14 +138,14 @@ Public Module TellatraUi
                                     Ui.Invoke(Sub()
                                                   Dim f As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso x.Modal AndAlso (x.GetType() Is GetType(Form) OrElse {"MessageBoxForm", "DialogForm"}.Contains(x.GetType().Name)))
                                                   If f Is Nothing OrElse (f.GetType().Name = "DialogForm" AndAlso Not Leido(f)) Then Return
-                                                  Dim r As String = pendientes.Dequeue()
+                                                  Dim respuesta As String = pendientes.Dequeue()
                                                   If f.GetType().Name = "MessageBoxForm" Then
-                                                      f.Controls.OfType(Of Button).First(Function(b) b.Text = r).PerformClick()
+                                                      f.Controls.OfType(Of Button).First(Function(b) b.Text = respuesta).PerformClick()
                                                   ElseIf f.GetType().Name = "DialogForm" Then
-                                                      f.Controls.OfType(Of ComboBox).First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = r
+                                                      f.Controls.OfType(Of ComboBox).First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = respuesta
                                                       f.AcceptButton.PerformClick()
                                                   Else
-                                                      f.Controls.OfType(Of TextBox).First().Text = r
+                                                      f.Controls.OfType(Of TextBox).First().Text = respuesta
                                                       f.AcceptButton.PerformClick()
                                                   End If
                                               End Sub)
