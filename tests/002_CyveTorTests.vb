@@ -203,7 +203,7 @@ Public Class CyveTorTests
     ' A Telegram instance with the program's connections open, as OnStart opens them.
     Private Shared Function Loaded() As CyveTor.Telegram
         Dim telegram As New CyveTor.Telegram
-        If CyveTor.Module1.server_rst.State = 0 Then
+        If CyveTor.Module1.server_rst.State = ADODB.ObjectStateEnum.adStateClosed Then
             Run(telegram, "base_dat")
             CyveTor.Module1.base_datver()
             CyveTor.Module1.carga_db(CyveTor.Module1.dbs, "tellatra")

@@ -13,8 +13,8 @@ Imports Rastreador_GPS_Gmap_Tellatra
 Public Class RastreadorGPSGmapTellatraTests
     Public Sub New()
         En(Sub()
-               If Module1.server_rst.State = 0 Then Llama(New frm_gpsMap, "base_dat")
-               If Module1.dbs.State = 0 Then Module1.carga_db(Module1.dbs, "tellatra")
+               If Module1.server_rst.State = ADODB.ObjectStateEnum.adStateClosed Then Llama(New frm_gpsMap, "base_dat")
+               If Module1.dbs.State = ADODB.ObjectStateEnum.adStateClosed Then Module1.carga_db(Module1.dbs, "tellatra")
            End Sub)
     End Sub
 

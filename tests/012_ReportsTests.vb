@@ -80,7 +80,7 @@ Public Class ReportsTests
         Dim sistema = Db.Scalar("select id from sistemas where cuenta_mst = 'T14E'", "reg_equipos")
         Db.Exec("insert into dispositivos (id_sistema, nombre, marca, direccion_ip, estado, estacion) values ('" & sistema & "', 'T14 GRABADOR', 'T14 MARCA', '10.0.0.14', 'OK', '0')", "reg_equipos")
         ' frm_equipos, the screen that opens this one, holds the equipment database open while it shows.
-        If Tellatra.Module1.dbs_reg_equipos Is Nothing OrElse Tellatra.Module1.dbs_reg_equipos.State = 0 Then Tellatra.Module1.dbs_reg_equipos = Db.Open("reg_equipos")
+        If Tellatra.Module1.dbs_reg_equipos Is Nothing OrElse Tellatra.Module1.dbs_reg_equipos.State = ADODB.ObjectStateEnum.adStateClosed Then Tellatra.Module1.dbs_reg_equipos = Db.Open("reg_equipos")
         Dim r = Abre(Function() Tellatra.My.MyProject.Forms.frm_report_eq, Sub(f)
                                                                                  f.ComboBox1.SelectedItem = "T14 EQUIPOS - T14E"
                                                                                  f.ComboBox2.SelectedItem = "T14 CCTV(" & sistema & ")"
@@ -108,7 +108,7 @@ Public Class ReportsTests
         Db.Exec("insert into cliente (cuenta, nombre) values ('T14V', 'T14 GUARDIAS')")
         Db.Exec("insert into registros (cliente, cuenta_mst, vigilante, fecha, empresa, turno, puestos, evento, estacion) values ('T14 GUARDIAS', 'T14V', 'T14 VIGILANTE', date_format(now(), '%Y-%m-%d 10:00:00'), 'T14 EMPRESA', 'DIA', 'T14 PUESTO', 'INGRESO', '0'), ('T14 GUARDIAS', 'T14V', 'T14 MEDIANOCHE', date_format(now(), '%Y-%m-%d 00:00:00'), 'T14 EMPRESA', 'NOCHE', 'T14 PUESTO', 'INGRESO', '0')", "vigilancia")
         ' Frm_Vig_Registros, the screen that opens this one, holds the guards database open while it shows.
-        If Tellatra.Module1.dbs_vigilancia Is Nothing OrElse Tellatra.Module1.dbs_vigilancia.State = 0 Then Tellatra.Module1.dbs_vigilancia = Db.Open("vigilancia")
+        If Tellatra.Module1.dbs_vigilancia Is Nothing OrElse Tellatra.Module1.dbs_vigilancia.State = ADODB.ObjectStateEnum.adStateClosed Then Tellatra.Module1.dbs_vigilancia = Db.Open("vigilancia")
         Dim r = Abre(Function() Tellatra.My.MyProject.Forms.Frm_rep_vig, Sub(f)
                                                                                f.RadioButton1.Checked = True
                                                                                f.ComboBox1.SelectedItem = "T14 GUARDIAS - T14V"

@@ -75,7 +75,7 @@ Public Module TellatraUi
 
     ' What frmpass_Load runs after the licence check, once per process.
     Public Sub Prepara()
-        If Tellatra.Module1.dbs Is Nothing OrElse Tellatra.Module1.dbs.State = 0 Then En(Sub() Llama(Tellatra.My.MyProject.Forms.frmpass, "base_dat"))
+        If Tellatra.Module1.dbs Is Nothing OrElse Tellatra.Module1.dbs.State = ADODB.ObjectStateEnum.adStateClosed Then En(Sub() Llama(Tellatra.My.MyProject.Forms.frmpass, "base_dat"))
     End Sub
 
     ' The operator logs in on frmpass; Activated (which Xvfb without a window manager does not raise) sets the clock.

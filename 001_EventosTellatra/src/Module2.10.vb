@@ -59,7 +59,7 @@ Partial Module Module2
             ' Loads every user of this account and partition, read-only (cursor type 2, lock type
             ' 1). Appending "" turns a Nothing value into an empty string, and doubling single
             ' quotes keeps a value such as O'Brien inside the SQL literal.
-            rs_apertura_us.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_m0 & "", "'", "''") & "' and num_part = '" & Replace(num_part_m0 & "", "'", "''") & "'", dbs, 2, 1)
+            rs_apertura_us.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_m0 & "", "'", "''") & "' and num_part = '" & Replace(num_part_m0 & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' Errors in the user pass are logged here, and execution then continues into the
             ' fallback pass below unless the matched user's event was already recorded.
@@ -95,7 +95,7 @@ Partial Module Module2
                                     ' Looks up the event type in deshabilita_est. A row there
                                     ' means this type needs no operator work and is recorded as
                                     ' already dispatched; no row means it is left pending.
-                                    rs_rec_evento_deshabilita.Open("select * from deshabilita_est where numero = '" & Replace(tipo_evento_eventos & "", "'", "''") & "'", dbs, 2, 1)
+                                    rs_rec_evento_deshabilita.Open("select * from deshabilita_est where numero = '" & Replace(tipo_evento_eventos & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                     ' No row was found, so the event goes to the pending list
                                     ' through temp_dat_id_m0 with status "O". The language setting
@@ -197,7 +197,7 @@ Partial Module Module2
                                     ' varios_apertura, notify) with the past-schedule label.
                                     rs_rec_evento_deshabilita = New ADODB.Recordset
 
-                                    rs_rec_evento_deshabilita.Open("select * from deshabilita_est where numero = '" & Replace(tipo_evento_eventos & "", "'", "''") & "'", dbs, 2, 1)
+                                    rs_rec_evento_deshabilita.Open("select * from deshabilita_est where numero = '" & Replace(tipo_evento_eventos & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                     If rs_rec_evento_deshabilita.EOF Then
 
@@ -271,7 +271,7 @@ Partial Module Module2
                                     ' description the caller supplied.
                                     rs_rec_evento_deshabilita = New ADODB.Recordset
 
-                                    rs_rec_evento_deshabilita.Open("select * from deshabilita_est where numero = '" & Replace(tipo_evento_eventos & "", "'", "''") & "'", dbs, 2, 1)
+                                    rs_rec_evento_deshabilita.Open("select * from deshabilita_est where numero = '" & Replace(tipo_evento_eventos & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
 
                                     If rs_rec_evento_deshabilita.EOF Then
@@ -356,7 +356,7 @@ Partial Module Module2
                 Try
 
                     rs_rec_evento_deshabilita = New ADODB.Recordset
-                    rs_rec_evento_deshabilita.Open("select * from deshabilita_est where numero = '" & Replace(tipo_evento_eventos & "", "'", "''") & "'", dbs, 2, 1)
+                    rs_rec_evento_deshabilita.Open("select * from deshabilita_est where numero = '" & Replace(tipo_evento_eventos & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     If rs_rec_evento_deshabilita.EOF Then
                         If idioma = "English" Then
@@ -439,7 +439,7 @@ Partial Module Module2
 
                         rs_rec_evento_deshabilita = New ADODB.Recordset
 
-                        rs_rec_evento_deshabilita.Open("select * from deshabilita_est where numero = '" & Replace(tipo_evento_eventos & "", "'", "''") & "'", dbs, 2, 1)
+                        rs_rec_evento_deshabilita.Open("select * from deshabilita_est where numero = '" & Replace(tipo_evento_eventos & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If rs_rec_evento_deshabilita.EOF Then
                             If idioma = "English" Then
@@ -523,7 +523,7 @@ Partial Module Module2
                         ' event description is used with the zone description as the name.
                         rs_rec_evento_deshabilita = New ADODB.Recordset
 
-                        rs_rec_evento_deshabilita.Open("select * from deshabilita_est where numero = '" & Replace(tipo_evento_eventos & "", "'", "''") & "'", dbs, 2, 1)
+                        rs_rec_evento_deshabilita.Open("select * from deshabilita_est where numero = '" & Replace(tipo_evento_eventos & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If rs_rec_evento_deshabilita.EOF Then
                             ' The record is written with status "O", the same as in every other

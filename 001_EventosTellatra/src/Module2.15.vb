@@ -53,7 +53,7 @@ Partial Module Module2
                 ' The recordset takes its connection from the command. ADO cursor type 2 (dynamic)
                 ' and lock type 1 (read-only) are used here only to test whether a matching row
                 ' exists.
-                adoRecordset0.Open(sql_cmd("select cuenta_mst,num_part from cierre where cuenta_mst = ? and num_part = ?", cuenta_m0, num_part_m0), System.Type.Missing, 2, 1)
+                adoRecordset0.Open(sql_cmd("select cuenta_mst,num_part from cierre where cuenta_mst = ? and num_part = ?", cuenta_m0, num_part_m0), System.Type.Missing, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' This is an upsert keyed on cuenta_mst and num_part. An existing row is marked
                 ' closed and stamped with fecha_mon and hora_mon; otherwise a new row also stores
                 ' the account name and partition.
@@ -79,7 +79,7 @@ Partial Module Module2
 
             Try
                 adoRecordset_ape = New ADODB.Recordset
-                adoRecordset_ape.Open(sql_cmd("select cuenta_mst,num_part from apertura where cuenta_mst = ? and num_part = ?", cuenta_m0, num_part_m0), System.Type.Missing, 2, 1)
+                adoRecordset_ape.Open(sql_cmd("select cuenta_mst,num_part from apertura where cuenta_mst = ? and num_part = ?", cuenta_m0, num_part_m0), System.Type.Missing, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' The opening flag is cleared only when a row already exists; no apertura row is
                 ' created here.
                 If Not adoRecordset_ape.EOF Then
@@ -96,7 +96,7 @@ Partial Module Module2
 
             Try
                 adoRecordset_cie = New ADODB.Recordset
-                adoRecordset_cie.Open(sql_cmd("select cuenta_mst,num_part from horario where cuenta_mst = ? and num_part = ?", cuenta_m0, num_part_m0), System.Type.Missing, 2, 1)
+                adoRecordset_cie.Open(sql_cmd("select cuenta_mst,num_part from horario where cuenta_mst = ? and num_part = ?", cuenta_m0, num_part_m0), System.Type.Missing, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' When a schedule row exists, it is set to closed and not open in a single update.
                 If Not adoRecordset_cie.EOF Then
                     sql_cmd("update horario set apertura = '0', cierre = '1' where cuenta_mst = ? and num_part = ?", cuenta_m0, num_part_m0).Execute()
@@ -116,7 +116,7 @@ Partial Module Module2
 
             Try
                 adoRecordset_auto = New ADODB.Recordset
-                adoRecordset_auto.Open(sql_cmd("select * from autotest where cuenta_mst = ? and num_part = ?", cuenta_m0, num_part_m0), System.Type.Missing, 2, 1)
+                adoRecordset_auto.Open(sql_cmd("select * from autotest where cuenta_mst = ? and num_part = ?", cuenta_m0, num_part_m0), System.Type.Missing, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If Not adoRecordset_auto.EOF Then
 

@@ -191,7 +191,7 @@ Partial Module Module2
                 ' variable-length parameter.
                 cmd_cost.Parameters.Append(cmd_cost.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, texto_cuenta.Length), texto_cuenta))
                 Dim rs_Test3 As New ADODB.Recordset
-                rs_Test3.Open(cmd_cost, , 2, 1)
+                rs_Test3.Open(cmd_cost, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs_Test3.EOF Then
                     ' Only the first matching row is used.
                     cent_cost = rs_Test3.Fields("cent_cost").Value.ToString
@@ -227,7 +227,7 @@ Partial Module Module2
                     cmd_hist.Parameters.Append(cmd_hist.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, texto_hist.Length), If(TypeOf valor_hist Is DBNull, CObj(DBNull.Value), CObj(texto_hist))))
                 Next
                 ' Option 1 is adCmdText.
-                cmd_hist.Execute(, , 1)
+                cmd_hist.Execute(, , ADODB.CommandTypeEnum.adCmdText)
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.0 - hist_dat_id_m0 - Graba Registro Hst -  " & cuenta_id & " - " & tipo_mensaje &

@@ -37,7 +37,7 @@ Partial Module Module2
             tag_rs_gprs = New ADODB.Recordset
             ' Single quotes are doubled so the tag can sit inside the SQL literal. Cursor type 2
             ' and lock type 1 are adOpenDynamic and adLockReadOnly.
-            tag_rs_gprs.Open("select * from tag_gprs where  tag = '" + Replace(tag_gprs_m0, "'", "''") + "'", dbs, 2, 1)
+            tag_rs_gprs.Open("select * from tag_gprs where  tag = '" + Replace(tag_gprs_m0, "'", "''") + "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If tag_rs_gprs.EOF = False Then
 
                 ' A tag row whose name is null or empty is queued without a name, as an unknown
@@ -47,7 +47,7 @@ Partial Module Module2
                     est_d_rs_gprs = New ADODB.Recordset
                     ' A row for this state number marks it as disabled. EOF, meaning no row, means
                     ' the state is enabled.
-                    est_d_rs_gprs.Open("select * from deshabilita_est where numero = '" + Replace(num_est_bt_gprs_m0, "'", "''") + "'", dbs, 2, 1)
+                    est_d_rs_gprs.Open("select * from deshabilita_est where numero = '" + Replace(num_est_bt_gprs_m0, "'", "''") + "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     ' For an enabled state, the queued code gets the channel appended. For
                     ' example, code "E120" on channel "3" becomes "E120 - (3)". The description
                     ' gets the tag name and user/zone, so "Panic" with name "Unit 5" and zone "U1"

@@ -38,7 +38,7 @@ Partial Module Module2
             ' Replace doubles each apostrophe in the account and partition values so they stay
             ' inside their quoted SQL literals. The row must match both cuenta_mst and num_part.
             ' Only the first returned row is ever read, because the code never moves the cursor.
-            rs_horario.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_m0, "'", "''") & "' and num_part = '" & Replace(num_part_m0, "'", "''") & "'", dbs, 2, 1)
+            rs_horario.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_m0, "'", "''") & "' and num_part = '" & Replace(num_part_m0, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' If no schedule row exists for the pair, all checks are skipped and the function
             ' falls through to cleanup and returns False.

@@ -41,7 +41,7 @@ Partial Module Module2
 
             ' In ADODB, cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly. The row
             ' is only read here, never written.
-            rs_horario.Open(sql_horario, dbs, 2, 1)
+            rs_horario.Open(sql_horario, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' When no schedule row matches, both schedules are skipped and the function returns
             ' False at the end.

@@ -59,7 +59,7 @@ Partial Module Module2_1
             ' Single quotes are doubled so that account and partition values containing an
             ' apostrophe stay inside the SQL literal. The & "" turns a Nothing value into an empty
             ' string before Replace runs.
-            rs.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_mst & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, 2, 1)
+            rs.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_mst & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' Any exception in this matching stage is logged with the tag "aperturaCID 1", and
             ' unless the matched user's event was already recorded, execution then continues into
@@ -87,7 +87,7 @@ Partial Module Module2_1
                                     ' With a row it goes straight to history as an automatic
                                     ' dispatch. The same lookup and split repeat in every branch
                                     ' below.
-                                    rs1.Open("select * from deshabilita_est where numero = '" & Replace(episodio & "", "'", "''") & "'", dbs, 2, 1)
+                                    rs1.Open("select * from deshabilita_est where numero = '" & Replace(episodio & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                     ' EOF on a fresh recordset means no row matched the episode
                                     ' number.
@@ -209,7 +209,7 @@ Partial Module Module2_1
                                         ' Same episode lookup as the after-hours branch, which
                                         ' decides between queueing and writing directly to
                                         ' history.
-                                        rs1.Open("select * from deshabilita_est where numero = '" & Replace(episodio & "", "'", "''") & "'", dbs, 2, 1)
+                                        rs1.Open("select * from deshabilita_est where numero = '" & Replace(episodio & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                         If rs1.EOF Then
 
@@ -299,7 +299,7 @@ Partial Module Module2_1
                                         ' passed on with its own event text param1 and priority
                                         ' param2 rather than a fixed label.
                                         rs1 = New ADODB.Recordset
-                                        rs1.Open("select * from deshabilita_est where numero = '" & Replace(episodio & "", "'", "''") & "'", dbs, 2, 1)
+                                        rs1.Open("select * from deshabilita_est where numero = '" & Replace(episodio & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                         If rs1.EOF Then
 
@@ -385,7 +385,7 @@ Partial Module Module2_1
                     rs1 = New ADODB.Recordset
                     ' Same episode lookup as in the matching stage, which chooses between queueing
                     ' and a direct history entry.
-                    rs1.Open("select * from deshabilita_est where numero = '" & Replace(episodio & "", "'", "''") & "'", dbs, 2, 1)
+                    rs1.Open("select * from deshabilita_est where numero = '" & Replace(episodio & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     If rs1.EOF Then
 
@@ -490,7 +490,7 @@ Partial Module Module2_1
                     ' classifies the opening the same way.
                     If pasada_apert(cuenta_mst, num_part) Then
                         rs1 = New ADODB.Recordset
-                        rs1.Open("select * from deshabilita_est where numero = '" & Replace(episodio & "", "'", "''") & "'", dbs, 2, 1)
+                        rs1.Open("select * from deshabilita_est where numero = '" & Replace(episodio & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If rs1.EOF Then
 
@@ -573,7 +573,7 @@ Partial Module Module2_1
                         ' A normal opening with no matched user follows the same queue-or-history
                         ' split, using param1 and param2 as received.
                         rs1 = New ADODB.Recordset
-                        rs1.Open("select * from deshabilita_est where numero = '" & Replace(episodio & "", "'", "''") & "'", dbs, 2, 1)
+                        rs1.Open("select * from deshabilita_est where numero = '" & Replace(episodio & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If rs1.EOF Then
 

@@ -54,7 +54,7 @@ Partial Module Module2_1
             cmd_ap_nt_m1.Parameters.Append(cmd_ap_nt_m1.CreateParameter("num_part", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, "" & num_part))
             ' Opens a dynamic (2), read-only (1) recordset over every user row of this account and
             ' partition. It stays open until the label below or the outer handler closes it.
-            rs_ap_nt_m1.Open(cmd_ap_nt_m1, , 2, 1)
+            rs_ap_nt_m1.Open(cmd_ap_nt_m1, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Try
                 ' Only zones shorter than three characters get the per-user lookup. "12"
                 ' qualifies, "123" does not, and Nothing has length 0 so it qualifies. Longer

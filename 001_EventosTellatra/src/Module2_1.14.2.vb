@@ -23,7 +23,7 @@ Partial Module Module2_1
             ' Doubling single quotes lets the values sit inside the quoted SQL literals below.
             Dim cta_sql As String = Convert.ToString(num_cta).Replace("'", "''")
             Dim rec_sql As String = Convert.ToString(num_rec).Replace("'", "''")
-            rst_test.Open("select * from autotest where cuenta_mst = '" & cta_sql & "' and num_part = '" & rec_sql & "'", dbs, 2, 1)
+            rst_test.Open("select * from autotest where cuenta_mst = '" & cta_sql & "' and num_part = '" & rec_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' One row per account and partition pair: refresh it when found, otherwise create it,
             ' so repeated tests never add duplicates.
             If rst_test.EOF = False Then

@@ -38,7 +38,7 @@ Partial Module Module2_1
             ' Single quotes are doubled so each value stays inside its SQL string literal. Options
             ' 2 and 1 are ADODB adOpenDynamic and adLockReadOnly. Note that cuenta_mst is matched
             ' to num_part and num_part to cta_msr.
-            Datos_usr.Open("select * from usuarios where cuenta_mst = '" & Replace(CStr(num_part), "'", "''") & "' and num_part = '" & Replace(CStr(cta_msr), "'", "''") & "'", dbs, 2, 1)
+            Datos_usr.Open("select * from usuarios where cuenta_mst = '" & Replace(CStr(num_part), "'", "''") & "' and num_part = '" & Replace(CStr(cta_msr), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             'if error
             Try
                 'omitir_cierre_autom
@@ -55,7 +55,7 @@ Partial Module Module2_1
                                 ' An event number with no row in deshabilita_est is stored as
                                 ' pending with flag "C". An event number that has a row is written
                                 ' straight to history as auto-dispatched.
-                                myrevento.Open("select * from deshabilita_est where numero = '" & Replace(CStr(cod_interno), "'", "''") & "'", dbs, 2, 1)
+                                myrevento.Open("select * from deshabilita_est where numero = '" & Replace(CStr(cod_interno), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                 If myrevento.EOF Then
                                     Try
                                         ' A late closing replaces the event description with the
@@ -157,7 +157,7 @@ Partial Module Module2_1
             ' This is the account-level path. It is reached when user_rl has 3 or more characters,
             ' when verifica_evento rejects the code, when no user matches, or after an error
             ' above. num_zn takes the place of the user name.
-            myrevento.Open("select * from deshabilita_est where numero = '" & Replace(CStr(cod_interno), "'", "''") & "'", dbs, 2, 1)
+            myrevento.Open("select * from deshabilita_est where numero = '" & Replace(CStr(cod_interno), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If myrevento.EOF Then
                 'verificar_pasada de cierre
                 Try

@@ -31,7 +31,7 @@ Partial Module Module2_1
                 ' Cursor type 2 is dynamic and lock type 1 is read-only. The recordset is only
                 ' used to test whether a row exists for this account and partition, so it decides
                 ' between an update and an insert.
-                ADOLk.Open(comando_sql("select cuenta_mst,num_part from cierre where cuenta_mst = ? and num_part = ?", cuenta_m1, num_part_m1), , 2, 1)
+                ADOLk.Open(comando_sql("select cuenta_mst,num_part from cierre where cuenta_mst = ? and num_part = ?", cuenta_m1, num_part_m1), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not ADOLk.EOF Then
                     ' An existing row gets its closing flag set to '1' and its date and time
                     ' overwritten with the module-level `fecha_mon` and `hora_mon`. The insert
@@ -63,7 +63,7 @@ Partial Module Module2_1
             End Try
             Try
                 ADOLk1 = New ADODB.Recordset
-                ADOLk1.Open(comando_sql("select cuenta_mst,num_part from apertura where cuenta_mst = ? and num_part = ?", cuenta_m1, num_part_m1), , 2, 1)
+                ADOLk1.Open(comando_sql("select cuenta_mst,num_part from apertura where cuenta_mst = ? and num_part = ?", cuenta_m1, num_part_m1), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' The opening flag is only cleared on an existing row; when no row exists, nothing
                 ' is inserted into `apertura`.
                 If Not ADOLk1.EOF Then
@@ -87,7 +87,7 @@ Partial Module Module2_1
             End Try
             Try
                 ADOLk2 = New ADODB.Recordset
-                ADOLk2.Open(comando_sql("select cuenta_mst,num_part from horario where cuenta_mst = ? and num_part = ?", cuenta_m1, num_part_m1), , 2, 1)
+                ADOLk2.Open(comando_sql("select cuenta_mst,num_part from horario where cuenta_mst = ? and num_part = ?", cuenta_m1, num_part_m1), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not ADOLk2.EOF Then
                     ' The schedule row is switched to closed (`apertura` '0', `cierre` '1') only
                     ' if it already exists, matching the opening step above.
@@ -115,7 +115,7 @@ Partial Module Module2_1
             elim_tmp(cuenta_m1, num_part_m1, nom_cuenta_m1, particion_m1, "CINR", "RPCI", "")
             Try
                 ADOLk3 = New ADODB.Recordset
-                ADOLk3.Open(comando_sql("select * from autotest where cuenta_mst = ? and num_part = ?", cuenta_m1, num_part_m1), , 2, 1)
+                ADOLk3.Open(comando_sql("select * from autotest where cuenta_mst = ? and num_part = ?", cuenta_m1, num_part_m1), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not ADOLk3.EOF Then
                     ' Only a non-null `sincronico` whose text form is "False" resets the timer. A
                     ' null or "True" value leaves the self-test row unchanged.

@@ -45,7 +45,7 @@ Partial Module Module2_1
             ' Single quotes are doubled so the values cannot break the SQL literal, and "& """
             ' turns Nothing into an empty string. 2 and 1 are the ADODB values for a dynamic
             ' cursor and read-only locking.
-            RecordsetPtrc.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_mst & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, 2, 1)
+            RecordsetPtrc.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_mst & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Try
 
                 ' Len of Nothing is 0, so a missing contenido also takes the user-lookup path;

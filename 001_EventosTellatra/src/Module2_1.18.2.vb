@@ -24,7 +24,7 @@ Partial Module Module2_1
             Try
                 ' Doubling single quotes keeps the value inside the SQL literal. Cursor type 2 is
                 ' adOpenDynamic and lock type 1 is adLockReadOnly.
-                rec_m1.Open("select * from particiones where cuenta_mst = '" & Replace(cuenta_m1, "'", "''") & "' and num_part = '" & Replace(num_part_m1, "'", "''") & "'", dbs, 2, 1)
+                rec_m1.Open("select * from particiones where cuenta_mst = '" & Replace(cuenta_m1, "'", "''") & "' and num_part = '" & Replace(num_part_m1, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 ' The event is logged even when the partition row is missing, with placeholder
                 ' names in place of account and partition names.
@@ -53,7 +53,7 @@ Partial Module Module2_1
             End Try
 
             Try
-                rec_m2.Open("select * from autotest where cuenta_mst = '" & Replace(cuenta_m1, "'", "''") & "' and num_part = '" & Replace(num_part_m1, "'", "''") & "'", dbs, 2, 1)
+                rec_m2.Open("select * from autotest where cuenta_mst = '" & Replace(cuenta_m1, "'", "''") & "' and num_part = '" & Replace(num_part_m1, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If Not (rec_m2.EOF) Then
                     ' The timer is reset only when sincronico is non-null and reads exactly
@@ -114,11 +114,11 @@ Partial Module Module2_1
         Try
             ' conex_call falls back to "0" when the client is missing, its station is null or
             ' empty, or the station number has no row in estaciones.
-            rec_m1.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, 2, 1)
+            rec_m1.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not (rec_m1.EOF) Then
                 If Not (IsDBNull(rec_m1.Fields("estacion").Value)) And rec_m1.Fields("estacion").Value.ToString <> "" Then
                     Dim rec_m4 As New ADODB.RecordsetClass
-                    rec_m4.Open("select * from estaciones where numero = " & rec_m1.Fields("estacion").Value.ToString, dbs, 2, 1)
+                    rec_m4.Open("select * from estaciones where numero = " & rec_m1.Fields("estacion").Value.ToString, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rec_m4.EOF Then
                         conex_call = "0"
                     Else
@@ -144,7 +144,7 @@ Partial Module Module2_1
 
             ' This check comes before the partition lookup, so a disabled account never reaches
             ' the operator queue.
-            rec_m2.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, 2, 1)
+            rec_m2.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not (rec_m2.EOF) Then
                 ' The field keeps only the latest thread. Earlier threads keep running after their
                 ' reference is replaced.
@@ -160,13 +160,13 @@ Partial Module Module2_1
                 rec_m2.Close()
             End If
 
-            rec_m3.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "' and num_part = '" & Replace(num_part_evt_call0, "'", "''") & "'", dbs, 2, 1)
+            rec_m3.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "' and num_part = '" & Replace(num_part_evt_call0, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' An unknown partition is still reported, as type "3" with placeholder names. A known
             ' one becomes type "8" with its stored names.
             If rec_m3.EOF Then
                 rec_m7 = New ADODB.RecordsetClass
-                rec_m7.Open("select * from deshabilita_est where numero = '" & Replace(conex_call, "'", "''") & "'", dbs, 2, 1)
+                rec_m7.Open("select * from deshabilita_est where numero = '" & Replace(conex_call, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' An empty result means the station is not disabled, so the event goes to the
                 ' operator queue. A listed station goes directly to history instead.
                 If rec_m7.EOF Then
@@ -185,7 +185,7 @@ Partial Module Module2_1
                 rec_m7.Close()
             Else
                 rec_m6 = New ADODB.RecordsetClass
-                rec_m6.Open("select * from deshabilita_est where numero = '" & Replace(conex_call, "'", "''") & "'", dbs, 2, 1)
+                rec_m6.Open("select * from deshabilita_est where numero = '" & Replace(conex_call, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rec_m6.EOF Then
                     If idioma = "English" Then
                         temp_dat_id_m1({cuenta_evt_call0, rec_m3.Fields("nom_cuenta").Value.ToString, rec_m3.Fields("particion").Value.ToString, "DETECTION PHONE", "8", codigo_evt_call0 & " - (" & canal_evt_call0 & ")", "CALL ID - " & codigo_evt_call0, num_part_evt_call0, conex_call, "", "", receptor_evt_call0, linea_evt_call0, "", Nothing})

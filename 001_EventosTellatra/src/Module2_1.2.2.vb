@@ -178,7 +178,7 @@ Partial Module Module2_1
             ' CRD part is added even when no user row is found.
             If id_bosh_m1 > 0 Then
                 rs_id_m1 = New ADODB.Recordset
-                rs_id_m1.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m1 & "'", dbs, 2, 1)
+                rs_id_m1.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m1 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs_id_m1.EOF Then
                     msn_add_m1 = msn_add_m1 & " - ID: " & rs_id_m1.Fields("nombre").Value.ToString & " - " & id_bosh_m1
                 End If
@@ -252,7 +252,7 @@ Partial Module Module2_1
             rs_camaraip_m1 = New ADODB.Recordset
             ' zona is compared as a number through CAST, so a stored '05' matches zone 5. Only the
             ' first camaraip row is read.
-            rs_camaraip_m1.Open("select cuenta_mst,direccion_IP,chrome,usuario,password,grabador,area,vlc_player,CAST(zona AS SIGNED) as tmp_zone from camaraip where cuenta_mst = '" & sql_txt(cuenta_m1) & "' and CAST(zona AS SIGNED) = " & zone_popup_m1, dbs, 2, 1)
+            rs_camaraip_m1.Open("select cuenta_mst,direccion_IP,chrome,usuario,password,grabador,area,vlc_player,CAST(zona AS SIGNED) as tmp_zone from camaraip where cuenta_mst = '" & sql_txt(cuenta_m1) & "' and CAST(zona AS SIGNED) = " & zone_popup_m1, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rs_camaraip_m1.EOF Then
                 Try
                     If Not IsDBNull(rs_camaraip_m1.Fields("vlc_player").Value) Then
@@ -276,7 +276,7 @@ Partial Module Module2_1
                 Try
                     ' This lookup runs whether or not a row was inserted above, so a pop-up queued
                     ' earlier is still found and its id returned.
-                    rs_pop_up_m1.Open("select cuenta_mst,CAST(zona AS SIGNED) as tmp_zone,id from pop_up_cam where cuenta_mst = '" & sql_txt(cuenta_m1) & "' and CAST(zona AS SIGNED) = " & zone_popup_m1, dbs, 2, 1)
+                    rs_pop_up_m1.Open("select cuenta_mst,CAST(zona AS SIGNED) as tmp_zone,id from pop_up_cam where cuenta_mst = '" & sql_txt(cuenta_m1) & "' and CAST(zona AS SIGNED) = " & zone_popup_m1, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If Not rs_pop_up_m1.EOF Then
                         Dim id_cam_pop_up_cam_m1 As String = rs_pop_up_m1.Fields("id").Value.ToString
                         rs_pop_up_m1.Close()

@@ -76,7 +76,7 @@ Partial Module Module2_1
             rs_zn = New ADODB.Recordset
             ' Cursor type 2 and lock type 1 are the ADODB dynamic, read-only settings. The query
             ' loads every zone row for this account and partition.
-            rs_zn.Open("select * from zonas where cuenta_mst = '" & txt_sql(cuenta_mst) & "' and num_part = '" & txt_sql(num_part) & "'", dbs, 2, 1)
+            rs_zn.Open("select * from zonas where cuenta_mst = '" & txt_sql(cuenta_mst) & "' and num_part = '" & txt_sql(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' The zone check runs only when all three conditions hold. The first needs
             ' id_dispcrea_gps shorter than three characters, so "" or "12" passes but "123" skips
             ' the loop. The second needs verifica_evento to accept the code and type, and the
@@ -107,7 +107,7 @@ Partial Module Module2_1
                             ' A row in deshabilita_est matching this event number means the event
                             ' is not queued for an operator. It is written straight to history as
                             ' auto-dispatched instead.
-                            rs_inac.Open("select * from deshabilita_est where numero = '" & txt_sql(id_evento) & "'", dbs, 2, 1)
+                            rs_inac.Open("select * from deshabilita_est where numero = '" & txt_sql(id_evento) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If rs_inac.EOF Then
                                 Try
                                     ' Queued with status "A" and the camera address found earlier.
@@ -195,7 +195,7 @@ Partial Module Module2_1
                 rs_inac = New ADODB.Recordset
                 ' Uses the same disable check as the zone path, but builds the text from the
                 ' event's own descripcion, since no zone row matched.
-                rs_inac.Open("select * from deshabilita_est where numero = '" & txt_sql(id_evento) & "'", dbs, 2, 1)
+                rs_inac.Open("select * from deshabilita_est where numero = '" & txt_sql(id_evento) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs_inac.EOF Then
                     Try
                         temp_dat_id_m1(New String() {cuenta_mst, nom_cuenta, particion, tipo, prioridad, codigo & " - (" & IP_o_fono & ")", descripcion & leyenda_bos & " - (" & zona & ")", num_part, id_evento, "A", id_eve_id, receptor, linea, camera_ip_en_eve, Nothing})
@@ -245,9 +245,9 @@ revisa_gps:
                     ' The lookup key picks which row gets updated. It uses the device id when there is
                     ' one, otherwise the account, so each keeps a single current gps_reg row.
                     If id_disp_gps <> "" Then
-                        rs_est.Open("select id_disp from gps_reg where id_disp = '" & txt_sql(id_disp_gps) & "'", dbs, 2, 1)
+                        rs_est.Open("select id_disp from gps_reg where id_disp = '" & txt_sql(id_disp_gps) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Else
-                        rs_est.Open("select cuenta_mst from gps_reg where cuenta_mst = '" & txt_sql(cuenta_mst) & "'", dbs, 2, 1)
+                        rs_est.Open("select cuenta_mst from gps_reg where cuenta_mst = '" & txt_sql(cuenta_mst) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     End If
 
                     ' No existing row means a new one is inserted, and otherwise the keyed row is
@@ -277,7 +277,7 @@ revisa_gps:
 ' Also reached directly from an inactive zone, so every event that gets this far resets the
 ' self-test timer.
 revisa_autotest:
-            rs_auto.Open("select * from autotest where cuenta_mst = '" & txt_sql(cuenta_mst) & "' and num_part = '" & txt_sql(num_part) & "'", dbs, 2, 1)
+            rs_auto.Open("select * from autotest where cuenta_mst = '" & txt_sql(cuenta_mst) & "' and num_part = '" & txt_sql(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rs_auto.EOF Then
                 If Not IsDBNull(rs_auto("sincronico").Value) Then
                     ' Only a row whose sincronico reads "False" is reset. A NULL value or any

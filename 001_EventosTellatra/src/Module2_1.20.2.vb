@@ -236,7 +236,7 @@ Partial Module Module2_1
                     cmd_hst.Parameters.Append(cmd_hst.CreateParameter("", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Math.Max(1, texto_hst.Length), If(TypeOf valor_hst Is DBNull, valor_hst, texto_hst)))
                 Next
                 ' Option 1 is adCmdText.
-                cmd_hst.Execute(, , 1)
+                cmd_hst.Execute(, , CommandTypeEnum.adCmdText)
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.1 - Hist_dat_id - Graba Registro Hst -  " & cuenta_ & " - " & par_ & " num_part: " & num_part_ & " codigo: " & codigo_ & " particion:" & tipo_ & " descrip: " & descip_)

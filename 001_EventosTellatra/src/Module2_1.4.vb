@@ -46,7 +46,7 @@ Partial Module Module2_1
 
             ' Cursor type 2 (adOpenDynamic) and lock type 1 (adLockReadOnly) are used for every
             ' query in this method; only the first matching client row is read.
-            rec011.Open(crea_comando_param("Select cuenta,nombre,maps_google from cliente where cuenta = ?", cuenta_tsk), , 2, 1)
+            rec011.Open(crea_comando_param("Select cuenta,nombre,maps_google from cliente where cuenta = ?", cuenta_tsk), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rec011.EOF Then
                 ' The link is built only from a non-null, non-empty maps_google value, passed
                 ' through borra_space and then Uri.EscapeDataString, so a comma in it becomes %2C
@@ -107,11 +107,11 @@ Partial Module Module2_1
                 ' its id to this event type for the account, so an address listed twice gets two
                 ' rows.
                 Try
-                    rec02.Open(crea_comando_param("select * from correos_conf where cuenta = ?", cuenta_tsk), , 2, 1)
+                    rec02.Open(crea_comando_param("select * from correos_conf where cuenta = ?", cuenta_tsk), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While Not rec02.EOF
                         Dim rec03 As New Recordset
                         Try
-                            rec03.Open(crea_comando_param("select * from correos_tipo where cuenta = ? and id_mail = ? and tipo = ?", cuenta_tsk, rec02.Fields("id").Value.ToString, tipo_tsk), , 2, 1)
+                            rec03.Open(crea_comando_param("select * from correos_tipo where cuenta = ? and id_mail = ? and tipo = ?", cuenta_tsk, rec02.Fields("id").Value.ToString, tipo_tsk), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If Not rec03.EOF Then
                                 ' The command is built and executed at once; its values bind in order to
                                 ' the thirteen ? markers, and the stored url_cam is the relative path of
@@ -139,11 +139,11 @@ Partial Module Module2_1
             ' notifications still run.
             Dim rec01 As New Recordset
             Try
-                rec01.Open(crea_comando_param("select * from sms_msj_conf where cuenta = ?", cuenta_tsk), , 2, 1)
+                rec01.Open(crea_comando_param("select * from sms_msj_conf where cuenta = ?", cuenta_tsk), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 While Not rec01.EOF
                     Dim rec02 As New Recordset
                     Try
-                        rec02.Open(crea_comando_param("select * from sms_msj_tipo where cuenta = ? and id_sms = ? and tipo = ?", cuenta_tsk, rec01.Fields("id").Value.ToString, tipo_tsk), , 2, 1)
+                        rec02.Open(crea_comando_param("select * from sms_msj_tipo where cuenta = ? and id_sms = ? and tipo = ?", cuenta_tsk, rec01.Fields("id").Value.ToString, tipo_tsk), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rec02.EOF Then
                             ' sms_msj receives the number, port and map link but not the snapshot path.
                             sms_msj(cuenta_tsk, nom_ct_tsk, part_final_tsk, tipo_tsk, num_evt_tsk, cod_cod_tsk, descrip_tsk, part_tsk, rec01.Fields("num_sms").Value.ToString, rec01.Fields("puerto").Value.ToString, link_maps)
@@ -166,7 +166,7 @@ Partial Module Module2_1
 
             Try
                 Dim rec05 As New Recordset
-                rec05.Open(crea_comando_param("select * from whats_msj_conf where cuenta = ?", cuenta_tsk), , 2, 1)
+                rec05.Open(crea_comando_param("select * from whats_msj_conf where cuenta = ?", cuenta_tsk), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 While Not rec05.EOF
                     ' When both flags are "True", WhatsApp wins because it is checked second; with
                     ' neither, service is stored as an empty string. Only the exact text "True"
@@ -190,7 +190,7 @@ Partial Module Module2_1
 
                     Try
                         Dim rec06 As New Recordset
-                        rec06.Open(crea_comando_param("select * from whats_msj_tipo where cuenta = ? and id_sms = ? and tipo = ?", cuenta_tsk, rec05.Fields("id").Value.ToString, tipo_tsk), , 2, 1)
+                        rec06.Open(crea_comando_param("select * from whats_msj_tipo where cuenta = ? and id_sms = ? and tipo = ?", cuenta_tsk, rec05.Fields("id").Value.ToString, tipo_tsk), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rec06.EOF Then
                             ' Only the insert is guarded here, so carga_db_app still runs when the
                             ' insert fails.
@@ -224,17 +224,17 @@ Partial Module Module2_1
             Dim rec10 As New Recordset
             ' Groups are matched through grupos1.cuenta_mst. The group's nombre, not its id, is
             ' the key for every group configuration table below.
-            rec10.Open(crea_comando_param("select * from grupos, grupos1 where grupos1.cuenta_mst = ? and grupos1.id_grupo =  grupos.id", cuenta_tsk), , 2, 1)
+            rec10.Open(crea_comando_param("select * from grupos, grupos1 where grupos1.cuenta_mst = ? and grupos1.id_grupo =  grupos.id", cuenta_tsk), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While Not rec10.EOF
                 ' Each channel of a group has its own Try, so a failure in one channel is logged
                 ' and the other channels and groups continue.
                 Dim rec00 As New Recordset
                 Dim recg02 As Recordset = Nothing
                 Try
-                    rec00.Open(crea_comando_param("select * from correos_group_conf where grupo = ?", rec10.Fields("nombre").Value.ToString), , 2, 1)
+                    rec00.Open(crea_comando_param("select * from correos_group_conf where grupo = ?", rec10.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While Not rec00.EOF
                         recg02 = New Recordset
-                        recg02.Open(crea_comando_param("select * from correos_group_tipo where grupo = ? and id_mail = ? and tipo = ?", rec10.Fields("nombre").Value.ToString, rec00.Fields("id").Value.ToString, tipo_tsk), , 2, 1)
+                        recg02.Open(crea_comando_param("select * from correos_group_tipo where grupo = ? and id_mail = ? and tipo = ?", rec10.Fields("nombre").Value.ToString, rec00.Fields("id").Value.ToString, tipo_tsk), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not recg02.EOF Then
                             ' This uses the same row layout as the account-level e-mail insert, so
                             ' an address configured both on the account and on a group gets two
@@ -254,10 +254,10 @@ Partial Module Module2_1
 
                 Dim recg01 As New Recordset
                 Try
-                    recg01.Open(crea_comando_param("select * from sms_msj_group_conf where grupo = ?", rec10.Fields("nombre").Value.ToString), , 2, 1)
+                    recg01.Open(crea_comando_param("select * from sms_msj_group_conf where grupo = ?", rec10.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While Not recg01.EOF
                         recg02 = New Recordset
-                        recg02.Open(crea_comando_param("select * from sms_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", rec10.Fields("nombre").Value.ToString, recg01.Fields("id").Value.ToString, tipo_tsk), , 2, 1)
+                        recg02.Open(crea_comando_param("select * from sms_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", rec10.Fields("nombre").Value.ToString, recg01.Fields("id").Value.ToString, tipo_tsk), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not recg02.EOF Then
                             sms_msj(cuenta_tsk, nom_ct_tsk, part_final_tsk, tipo_tsk, num_evt_tsk, cod_cod_tsk, descrip_tsk, part_tsk, recg01.Fields("num_sms").Value.ToString, recg01.Fields("puerto").Value.ToString, link_maps)
                         End If
@@ -275,7 +275,7 @@ Partial Module Module2_1
                 Dim rec05 As New Recordset
                 Dim rec06 As Recordset = Nothing
                 Try
-                    rec05.Open(crea_comando_param("select * from whats_msj_group_conf where grupo = ?", rec10.Fields("nombre").Value.ToString), , 2, 1)
+                    rec05.Open(crea_comando_param("select * from whats_msj_group_conf where grupo = ?", rec10.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While Not rec05.EOF
 
                         ' The same flag rule as at account level applies: WhatsApp overrides
@@ -298,7 +298,7 @@ Partial Module Module2_1
                         End If
 
                         rec06 = New Recordset
-                        rec06.Open(crea_comando_param("select * from whats_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", rec10.Fields("nombre").Value.ToString, rec05.Fields("id").Value.ToString, tipo_tsk), , 2, 1)
+                        rec06.Open(crea_comando_param("select * from whats_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", rec10.Fields("nombre").Value.ToString, rec05.Fields("id").Value.ToString, tipo_tsk), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rec06.EOF Then
                             ' As in the account-level step, this insert has its own Try. A failure
                             ' is logged, and carga_db_app and the remaining configurations of this

@@ -30,7 +30,7 @@ Partial Module Module2_1
             rs1 = New ADODB.Recordset
             ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly. Every query here
             ' only reads.
-            rs1.Open("Select cuenta,nombre,maps_google from cliente where cuenta = '" & sql_texto(cta_sms1) & "'", dbs, 2, 1)
+            rs1.Open("Select cuenta,nombre,maps_google from cliente where cuenta = '" & sql_texto(cta_sms1) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rs1.EOF Then
                 If Not IsDBNull(rs1.Fields("maps_google").Value) Then
                     If rs1.Fields("maps_google").Value.ToString <> "" Then
@@ -81,10 +81,10 @@ Partial Module Module2_1
                 ' A recipient gets the event only if its *_tipo table has a row with the same
                 ' account, recipient id and event tipo. Every channel below follows the same
                 ' two-step lookup.
-                rs9.Open("select * from correos_conf where cuenta = '" & sql_texto(cta_sms1) & "'", dbs, 2, 1)
+                rs9.Open("select * from correos_conf where cuenta = '" & sql_texto(cta_sms1) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 While Not rs9.EOF
                     rs14 = New ADODB.Recordset
-                    rs14.Open("select * from correos_tipo where cuenta = '" & sql_texto(cta_sms1) & "' and id_mail = '" & sql_texto(rs9.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, 2, 1)
+                    rs14.Open("select * from correos_tipo where cuenta = '" & sql_texto(cta_sms1) & "' and id_mail = '" & sql_texto(rs9.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If Not rs14.EOF Then
                         dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora,url_cam) VALUES ('" & sql_texto(cta_sms1) & "','" & sql_texto(descripcion) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(prioridad) & "','" & sql_texto(codigo) & "','" & sql_texto(descript_ev_sms) & "','" & sql_texto(num_part) & "','" & sql_texto(maps_google) & "','" & sql_texto(rs9.Fields("mail").Value.ToString) & "','" & fecha_mon & "','" & hora_mon & "','" & "/images/" & sql_texto(file_path) & "')", ADODB.RecordTypeEnum.adSimpleRecord, ADODB.CommandTypeEnum.adCmdText)
                     End If
@@ -105,10 +105,10 @@ Partial Module Module2_1
             ' notifications still run.
             Try
             rs2 = New ADODB.Recordset
-            rs2.Open("select * from sms_msj_conf where cuenta = '" & sql_texto(cta_sms1) & "'", dbs, 2, 1)
+            rs2.Open("select * from sms_msj_conf where cuenta = '" & sql_texto(cta_sms1) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While Not rs2.EOF
                 rs6 = New ADODB.Recordset
-                rs6.Open("select * from sms_msj_tipo where cuenta = '" & sql_texto(cta_sms1) & "' and id_sms = '" & sql_texto(rs2.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, 2, 1)
+                rs6.Open("select * from sms_msj_tipo where cuenta = '" & sql_texto(cta_sms1) & "' and id_sms = '" & sql_texto(rs2.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs6.EOF Then
                     ' SMS is handed to sms_msj with the recipient's number and port rather than
                     ' inserted here.
@@ -129,7 +129,7 @@ Partial Module Module2_1
 
             Try
                 rs3 = New ADODB.Recordset
-                rs3.Open("select * from whats_msj_conf where cuenta = '" & sql_texto(cta_sms1) & "'", dbs, 2, 1)
+                rs3.Open("select * from whats_msj_conf where cuenta = '" & sql_texto(cta_sms1) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 While Not rs3.EOF
                     Dim service As String = ""
                     ' Telegram is checked first and WhatsApp second, so when both flags are "True"
@@ -151,7 +151,7 @@ Partial Module Module2_1
                     End If
                     Try
                         rs7 = New ADODB.Recordset
-                        rs7.Open("select * from whats_msj_tipo where cuenta = '" & sql_texto(cta_sms1) & "' and id_sms = '" & sql_texto(rs3.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, 2, 1)
+                        rs7.Open("select * from whats_msj_tipo where cuenta = '" & sql_texto(cta_sms1) & "' and id_sms = '" & sql_texto(rs3.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rs7.EOF Then
                             ' The insert has its own Try, so carga_db_app below still runs when
                             ' queuing the message fails.
@@ -182,16 +182,16 @@ Partial Module Module2_1
             rs8 = New ADODB.Recordset
             ' One row per group linked to the account. Group recipient tables are keyed by the
             ' group name, not the id.
-            rs8.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_texto(cta_sms1) & "' and grupos1.id_grupo =  grupos.id", dbs, 2, 1)
+            rs8.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_texto(cta_sms1) & "' and grupos1.id_grupo =  grupos.id", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While Not rs8.EOF
                 ' Each channel for a group is wrapped separately. A failure in group email still
                 ' lets group SMS and WhatsApp run, and the loop continues with the next group.
                 Try
                     rs1 = New ADODB.Recordset
-                    rs1.Open("select * from correos_group_conf where grupo = '" & sql_texto(rs8.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    rs1.Open("select * from correos_group_conf where grupo = '" & sql_texto(rs8.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While Not rs1.EOF
                         rs3 = New ADODB.Recordset
-                        rs3.Open("select * from correos_group_tipo where grupo = '" & sql_texto(rs8.Fields("nombre").Value.ToString) & "' and id_mail = '" & sql_texto(rs1.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, 2, 1)
+                        rs3.Open("select * from correos_group_tipo where grupo = '" & sql_texto(rs8.Fields("nombre").Value.ToString) & "' and id_mail = '" & sql_texto(rs1.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rs3.EOF Then
                             dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora,url_cam) VALUES ('" & sql_texto(cta_sms1) & "','" & sql_texto(descripcion) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(prioridad) & "','" & sql_texto(codigo) & "','" & sql_texto(descript_ev_sms) & "','" & sql_texto(num_part) & "','" & sql_texto(maps_google) & "','" & sql_texto(rs1.Fields("mail").Value.ToString) & "','" & fecha_mon & "','" & hora_mon & "','" & "/images/" & sql_texto(file_path) & "')", ADODB.RecordTypeEnum.adSimpleRecord, ADODB.CommandTypeEnum.adCmdText)
                         End If
@@ -207,10 +207,10 @@ Partial Module Module2_1
                 End Try
                 Try
                     rs2 = New ADODB.Recordset
-                    rs2.Open("select * from sms_msj_group_conf where grupo = '" & sql_texto(rs8.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    rs2.Open("select * from sms_msj_group_conf where grupo = '" & sql_texto(rs8.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While Not rs2.EOF
                         rs6 = New ADODB.Recordset
-                        rs6.Open("select * from sms_msj_group_tipo where grupo = '" & sql_texto(rs8.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_texto(rs2.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, 2, 1)
+                        rs6.Open("select * from sms_msj_group_tipo where grupo = '" & sql_texto(rs8.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_texto(rs2.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rs6.EOF Then
                             sms_msj(cta_sms1, descripcion, particion, tipo, prioridad, codigo, descript_ev_sms, num_part, rs2.Fields("num_sms").Value.ToString, rs2.Fields("puerto").Value.ToString, maps_google)
                         End If
@@ -226,7 +226,7 @@ Partial Module Module2_1
                 End Try
                 Try
                     rs3 = New ADODB.Recordset
-                    rs3.Open("select * from whats_msj_group_conf where grupo = '" & sql_texto(rs8.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    rs3.Open("select * from whats_msj_group_conf where grupo = '" & sql_texto(rs8.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While Not rs3.EOF
                         Dim service As String = ""
                         If Not IsDBNull(rs3.Fields("send_telegram").Value) Then
@@ -244,7 +244,7 @@ Partial Module Module2_1
                             End If
                         End If
                         rs7 = New ADODB.Recordset
-                        rs7.Open("select * from whats_msj_group_tipo where grupo = '" & sql_texto(rs8.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_texto(rs3.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, 2, 1)
+                        rs7.Open("select * from whats_msj_group_tipo where grupo = '" & sql_texto(rs8.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_texto(rs3.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rs7.EOF Then
                             ' As in the account block, this insert has its own Try. A failure is
                             ' logged, and carga_db_app and the remaining WhatsApp recipients of this

@@ -71,18 +71,18 @@ Partial Module Module2_1
             rs_correo_g = New ADODB.RecordsetClass
             ' Open arguments 2 and 1 are the ADODB dynamic cursor and read-only lock. Any
             ' exception skips the rest of the tag e-mail recipients.
-            rs_correo_g.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_txt_gps(cuenta) & "' and tag = '" & sql_txt_gps(tag) & "'", dbs, 2, 1)
+            rs_correo_g.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_txt_gps(cuenta) & "' and tag = '" & sql_txt_gps(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not rs_correo_g.EOF
                 rs_correo_tipo = New ADODB.RecordsetClass
                 ' A recipient is alerted only if a tipo row matches this tag, this recipient id
                 ' and the event qualifier. Any number of matching rows still produce a single
                 ' insert.
-                rs_correo_tipo.Open("select * from correos_tag_gprs_tipo where tag = '" & sql_txt_gps(tag) & "' and id_mail = '" & sql_txt_gps(rs_correo_g.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_gps(event_qualifier) & "'", dbs, 2, 1)
+                rs_correo_tipo.Open("select * from correos_tag_gprs_tipo where tag = '" & sql_txt_gps(tag) & "' and id_mail = '" & sql_txt_gps(rs_correo_g.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_gps(event_qualifier) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs_correo_tipo.EOF Then
                     ' The e-mail description reads "descrip - zona - (particion_desc)", for
                     ' example "Alarma - 3 - (Casa)". Date and time are written as text in
                     ' dd/MM/yyyy and HH:mm:ss form.
-                    dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES ('" & sql_txt_gps(cuenta) & "','" & sql_txt_gps(group_nom) & "','" & sql_txt_gps(particion) & "','" & sql_txt_gps(event_qualifier) & "','" & sql_txt_gps(prioridad) & "','" & sql_txt_gps(codigo) & "','" & sql_txt_gps(descrip) & " - " & sql_txt_gps(zona) & " - (" & sql_txt_gps(particion_desc) & ")" & "','" & sql_txt_gps(num_part) & "','" & sql_txt_gps(gmaps.ToString) & "','" & sql_txt_gps(rs_correo_g.Fields("mail").Value.ToString) & "','" & Format(date_sql, "dd/MM/yyyy") & "','" & Format(hour_sql, "HH:mm:ss") & "')", , 1)
+                    dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES ('" & sql_txt_gps(cuenta) & "','" & sql_txt_gps(group_nom) & "','" & sql_txt_gps(particion) & "','" & sql_txt_gps(event_qualifier) & "','" & sql_txt_gps(prioridad) & "','" & sql_txt_gps(codigo) & "','" & sql_txt_gps(descrip) & " - " & sql_txt_gps(zona) & " - (" & sql_txt_gps(particion_desc) & ")" & "','" & sql_txt_gps(num_part) & "','" & sql_txt_gps(gmaps.ToString) & "','" & sql_txt_gps(rs_correo_g.Fields("mail").Value.ToString) & "','" & Format(date_sql, "dd/MM/yyyy") & "','" & Format(hour_sql, "HH:mm:ss") & "')", , ADODB.CommandTypeEnum.adCmdText)
                 End If
                 rs_correo_tipo.Close()
                 rs_correo_g.MoveNext()
@@ -99,10 +99,10 @@ Partial Module Module2_1
         'SMS
         Try
             rs_sms_m = New ADODB.RecordsetClass
-            rs_sms_m.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_txt_gps(cuenta) & "' and tag = '" & sql_txt_gps(tag) & "'", dbs, 2, 1)
+            rs_sms_m.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_txt_gps(cuenta) & "' and tag = '" & sql_txt_gps(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not rs_sms_m.EOF
                 rs_msj_sms_tag_gprs_tipo = New ADODB.RecordsetClass
-                rs_msj_sms_tag_gprs_tipo.Open("select * from sms_msj_tag_gprs_tipo where tag = '" & sql_txt_gps(tag) & "' and id_sms = '" & sql_txt_gps(rs_sms_m.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_gps(event_qualifier) & "'", dbs, 2, 1)
+                rs_msj_sms_tag_gprs_tipo.Open("select * from sms_msj_tag_gprs_tipo where tag = '" & sql_txt_gps(tag) & "' and id_sms = '" & sql_txt_gps(rs_sms_m.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_gps(event_qualifier) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs_msj_sms_tag_gprs_tipo.EOF Then
                     ' The SMS and WhatsApp descriptions use a different layout from e-mail. With
                     ' descrip "Alarma", zona "3" and particion_desc "Casa", the result is "Alarma
@@ -124,7 +124,7 @@ Partial Module Module2_1
         'WHATSAPP
         Try
             rs_whats_m = New ADODB.RecordsetClass
-            rs_whats_m.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_txt_gps(cuenta) & "' and tag = '" & sql_txt_gps(tag) & "'", dbs, 2, 1)
+            rs_whats_m.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_txt_gps(cuenta) & "' and tag = '" & sql_txt_gps(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not rs_whats_m.EOF
                 ' If both send_telegram and send_whatsapp read "True", WhatsApp wins because it is
                 ' checked last. If neither does, the service column gets an empty string.
@@ -144,9 +144,9 @@ Partial Module Module2_1
                     End If
                 End If
                 rs_msj_whats_tag_gprs_tipo = New ADODB.RecordsetClass
-                rs_msj_whats_tag_gprs_tipo.Open("select * from whats_msj_tag_gprs_tipo where tag = '" & sql_txt_gps(tag) & "' and id_sms = '" & sql_txt_gps(rs_whats_m.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_gps(event_qualifier) & "'", dbs, 2, 1)
+                rs_msj_whats_tag_gprs_tipo.Open("select * from whats_msj_tag_gprs_tipo where tag = '" & sql_txt_gps(tag) & "' and id_sms = '" & sql_txt_gps(rs_whats_m.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_gps(event_qualifier) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs_msj_whats_tag_gprs_tipo.EOF Then
-                    dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & sql_txt_gps(cuenta) & "','" & sql_txt_gps(group_nom) & "','" & sql_txt_gps(particion) & "','" & sql_txt_gps(event_qualifier) & "','" & sql_txt_gps(prioridad) & "','" & sql_txt_gps(codigo) & "','" & sql_txt_gps(descrip) & " - (" & sql_txt_gps(zona) & " - (" & sql_txt_gps(particion_desc) & ")" & "','" & sql_txt_gps(num_part) & "','" & sql_txt_gps(gmaps.ToString) & "','" & Format(date_sql, "dd/MM/yyyy") & "','" & Format(hour_sql, "HH:mm:ss") & "','" & sql_txt_gps(rs_whats_m.Fields("num_sms").Value.ToString) & "','" & send_service & "')", , 1)
+                    dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & sql_txt_gps(cuenta) & "','" & sql_txt_gps(group_nom) & "','" & sql_txt_gps(particion) & "','" & sql_txt_gps(event_qualifier) & "','" & sql_txt_gps(prioridad) & "','" & sql_txt_gps(codigo) & "','" & sql_txt_gps(descrip) & " - (" & sql_txt_gps(zona) & " - (" & sql_txt_gps(particion_desc) & ")" & "','" & sql_txt_gps(num_part) & "','" & sql_txt_gps(gmaps.ToString) & "','" & Format(date_sql, "dd/MM/yyyy") & "','" & Format(hour_sql, "HH:mm:ss") & "','" & sql_txt_gps(rs_whats_m.Fields("num_sms").Value.ToString) & "','" & send_service & "')", , ADODB.CommandTypeEnum.adCmdText)
                     ' Called once for every WhatsApp/Telegram row queued, and only after its
                     ' insert succeeds.
                     carga_db_app(codigo, descrip, cuenta, group_nom, num_part, particion, event_qualifier)
@@ -169,25 +169,25 @@ Partial Module Module2_1
             rs = New ADODB.RecordsetClass
             ' Selects the groups whose grupos1 link names this account as cuenta_mst. Each group's
             ' recipients are then looked up by its nombre.
-            rs.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_txt_gps(cuenta) & "' and grupos1.id_grupo =  grupos.id", dbs, 2, 1)
+            rs.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_txt_gps(cuenta) & "' and grupos1.id_grupo =  grupos.id", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' Nothing removes duplicates, so an address set up both on the tag and on a group, or
             ' in two groups, is queued once for each.
             Do While Not rs.EOF
                 'CORREOS
                 Try
                     rs_correo_g = New ADODB.RecordsetClass
-                    rs_correo_g.Open("select * from correos_group_conf where grupo = '" & sql_txt_gps(rs.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    rs_correo_g.Open("select * from correos_group_conf where grupo = '" & sql_txt_gps(rs.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While Not rs_correo_g.EOF
                         rs_correo_tipo = New ADODB.RecordsetClass
-                        rs_correo_tipo.Open("select * from correos_group_tipo where grupo = '" & sql_txt_gps(rs.Fields("nombre").Value.ToString) & "' and id_mail = '" & sql_txt_gps(rs_correo_g.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_gps(event_qualifier) & "'", dbs, 2, 1)
+                        rs_correo_tipo.Open("select * from correos_group_tipo where grupo = '" & sql_txt_gps(rs.Fields("nombre").Value.ToString) & "' and id_mail = '" & sql_txt_gps(rs_correo_g.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_gps(event_qualifier) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rs_correo_tipo.EOF Then
                             rs_tag_conf = New ADODB.RecordsetClass
                             ' Group e-mail recipients get the alert only when the account's tag
                             ' also has at least one row in correos_tag_gprs_conf. The first such
                             ' row's nombre takes the place of zona in the description.
-                            rs_tag_conf.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_txt_gps(cuenta) & "' and tag = '" & sql_txt_gps(tag) & "'", dbs, 2, 1)
+                            rs_tag_conf.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_txt_gps(cuenta) & "' and tag = '" & sql_txt_gps(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If Not rs_tag_conf.EOF Then
-                                dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES ('" & sql_txt_gps(cuenta) & "','" & sql_txt_gps(group_nom) & "','" & sql_txt_gps(particion) & "','" & sql_txt_gps(event_qualifier) & "','" & sql_txt_gps(prioridad) & "','" & sql_txt_gps(codigo) & "','" & sql_txt_gps(descrip) & " - " & sql_txt_gps(rs_tag_conf.Fields("nombre").Value.ToString) & " - (" & sql_txt_gps(particion_desc) & ")" & "','" & sql_txt_gps(num_part) & "','" & sql_txt_gps(gmaps.ToString) & "','" & sql_txt_gps(rs_correo_g.Fields("mail").Value.ToString) & "','" & Format(date_sql, "dd/MM/yyyy") & "','" & Format(hour_sql, "HH:mm:ss") & "')", , 1)
+                                dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES ('" & sql_txt_gps(cuenta) & "','" & sql_txt_gps(group_nom) & "','" & sql_txt_gps(particion) & "','" & sql_txt_gps(event_qualifier) & "','" & sql_txt_gps(prioridad) & "','" & sql_txt_gps(codigo) & "','" & sql_txt_gps(descrip) & " - " & sql_txt_gps(rs_tag_conf.Fields("nombre").Value.ToString) & " - (" & sql_txt_gps(particion_desc) & ")" & "','" & sql_txt_gps(num_part) & "','" & sql_txt_gps(gmaps.ToString) & "','" & sql_txt_gps(rs_correo_g.Fields("mail").Value.ToString) & "','" & Format(date_sql, "dd/MM/yyyy") & "','" & Format(hour_sql, "HH:mm:ss") & "')", , ADODB.CommandTypeEnum.adCmdText)
                             End If
                             rs_tag_conf.Close()
                         End If
@@ -205,15 +205,15 @@ Partial Module Module2_1
                 'SMS
                 Try
                     rs_sms_m = New ADODB.RecordsetClass
-                    rs_sms_m.Open("select * from sms_msj_group_conf where grupo = '" & sql_txt_gps(rs.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    rs_sms_m.Open("select * from sms_msj_group_conf where grupo = '" & sql_txt_gps(rs.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While Not rs_sms_m.EOF
                         rs_msj_sms_tag_gprs_tipo = New ADODB.RecordsetClass
-                        rs_msj_sms_tag_gprs_tipo.Open("select * from sms_msj_group_tipo where grupo = '" & sql_txt_gps(rs.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_txt_gps(rs_sms_m.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_gps(event_qualifier) & "'", dbs, 2, 1)
+                        rs_msj_sms_tag_gprs_tipo.Open("select * from sms_msj_group_tipo where grupo = '" & sql_txt_gps(rs.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_txt_gps(rs_sms_m.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_gps(event_qualifier) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rs_msj_sms_tag_gprs_tipo.EOF Then
                             rs_tag_conf = New ADODB.RecordsetClass
                             ' For group SMS, the tag must likewise have a row in
                             ' sms_msj_tag_gprs_conf, and its first nombre replaces zona.
-                            rs_tag_conf.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_txt_gps(cuenta) & "' and tag = '" & sql_txt_gps(tag) & "'", dbs, 2, 1)
+                            rs_tag_conf.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_txt_gps(cuenta) & "' and tag = '" & sql_txt_gps(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If Not rs_tag_conf.EOF Then
                                 sms_msj(cuenta, group_nom, particion, event_qualifier, prioridad, codigo, descrip & " - (" & rs_tag_conf.Fields("nombre").Value.ToString & " - (" & particion_desc & ")", num_part, rs_sms_m.Fields("num_sms").Value.ToString, rs_sms_m.Fields("puerto").Value.ToString, gmaps.ToString)
                             End If
@@ -234,7 +234,7 @@ Partial Module Module2_1
                 'WHATSAPP
                 Try
                     rs_whats_m = New ADODB.RecordsetClass
-                    rs_whats_m.Open("select * from whats_msj_group_conf where grupo = '" & sql_txt_gps(rs.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    rs_whats_m.Open("select * from whats_msj_group_conf where grupo = '" & sql_txt_gps(rs.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While Not rs_whats_m.EOF
                         Dim send_service As String = ""
                         If (Not IsDBNull(rs_whats_m.Fields("send_telegram").Value)) Then
@@ -252,14 +252,14 @@ Partial Module Module2_1
                             End If
                         End If
                         rs_msj_whats_tag_gprs_tipo = New ADODB.RecordsetClass
-                        rs_msj_whats_tag_gprs_tipo.Open("select * from whats_msj_group_tipo where grupo = '" & sql_txt_gps(rs.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_txt_gps(rs_whats_m.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_gps(event_qualifier) & "'", dbs, 2, 1)
+                        rs_msj_whats_tag_gprs_tipo.Open("select * from whats_msj_group_tipo where grupo = '" & sql_txt_gps(rs.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_txt_gps(rs_whats_m.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_gps(event_qualifier) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rs_msj_whats_tag_gprs_tipo.EOF Then
                             rs_tag_conf = New ADODB.RecordsetClass
                             ' For group WhatsApp/Telegram, the tag must likewise have a row in
                             ' whats_msj_tag_gprs_conf, and its first nombre replaces zona.
-                            rs_tag_conf.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_txt_gps(cuenta) & "' and tag = '" & sql_txt_gps(tag) & "'", dbs, 2, 1)
+                            rs_tag_conf.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_txt_gps(cuenta) & "' and tag = '" & sql_txt_gps(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If Not rs_tag_conf.EOF Then
-                                dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & sql_txt_gps(cuenta) & "','" & sql_txt_gps(group_nom) & "','" & sql_txt_gps(particion) & "','" & sql_txt_gps(event_qualifier) & "','" & sql_txt_gps(prioridad) & "','" & sql_txt_gps(codigo) & "','" & sql_txt_gps(descrip) & " - (" & sql_txt_gps(rs_tag_conf.Fields("nombre").Value.ToString) & " - (" & sql_txt_gps(particion_desc) & ")" & "','" & sql_txt_gps(num_part) & "','" & sql_txt_gps(gmaps.ToString) & "','" & Format(date_sql, "dd/MM/yyyy") & "','" & Format(hour_sql, "HH:mm:ss") & "','" & sql_txt_gps(rs_whats_m.Fields("num_sms").Value.ToString) & "','" & send_service & "')", , 1)
+                                dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & sql_txt_gps(cuenta) & "','" & sql_txt_gps(group_nom) & "','" & sql_txt_gps(particion) & "','" & sql_txt_gps(event_qualifier) & "','" & sql_txt_gps(prioridad) & "','" & sql_txt_gps(codigo) & "','" & sql_txt_gps(descrip) & " - (" & sql_txt_gps(rs_tag_conf.Fields("nombre").Value.ToString) & " - (" & sql_txt_gps(particion_desc) & ")" & "','" & sql_txt_gps(num_part) & "','" & sql_txt_gps(gmaps.ToString) & "','" & Format(date_sql, "dd/MM/yyyy") & "','" & Format(hour_sql, "HH:mm:ss") & "','" & sql_txt_gps(rs_whats_m.Fields("num_sms").Value.ToString) & "','" & send_service & "')", , ADODB.CommandTypeEnum.adCmdText)
                                 carga_db_app(codigo, descrip, cuenta, group_nom, num_part, particion, event_qualifier)
                             End If
                             rs_tag_conf.Close()

@@ -47,7 +47,7 @@ Partial Module Module2_1
             ' Single quotes in both keys are doubled before they go into the SQL text. The values
             ' 2 and 1 are the ADO settings for a dynamic cursor and read-only locking. dbs is an
             ' open connection defined outside this function.
-            rs.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_m1, "'", "''") & "' and num_part = '" & Replace(num_part_m1, "'", "''") & "'", dbs, 2, 1)
+            rs.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_m1, "'", "''") & "' and num_part = '" & Replace(num_part_m1, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' With no horario row nothing is checked, and control drops to the end of the
             ' function, which returns False.

@@ -117,7 +117,7 @@ Partial Module Module2_1
 
             Try
                 dbs_2.Execute("insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) " & _
-                       "VALUES ('" & txt_sql_m2_1(cuenta_mst) & "','" & fecha_mon & "','" & txt_sql_m2_1(prioridad) & "','" & hora_mon & "','" & txt_sql_m2_1(nombre) & "','" & txt_sql_m2_1(particion) & "','" & txt_sql_m2_1(tipo_) & "','" & txt_sql_m2_1(codigo) & "','" & txt_sql_m2_1(descrip) & "','" & txt_sql_m2_1(num_part) & "','" & hora_d_mng & "','" & fecha_d_mng & "','" & "Registro Automático del Sistema" & "','" & txt_sql_m2_1(receptor_) & "','" & txt_sql_m2_1(cant_lin) & "'" & ",'" & txt_sql_m2_1(latitud_) & "'" & ",'" & txt_sql_m2_1(longitud_) & "'" & ",'" & txt_sql_m2_1(id_disp_) & "')", , 1)
+                       "VALUES ('" & txt_sql_m2_1(cuenta_mst) & "','" & fecha_mon & "','" & txt_sql_m2_1(prioridad) & "','" & hora_mon & "','" & txt_sql_m2_1(nombre) & "','" & txt_sql_m2_1(particion) & "','" & txt_sql_m2_1(tipo_) & "','" & txt_sql_m2_1(codigo) & "','" & txt_sql_m2_1(descrip) & "','" & txt_sql_m2_1(num_part) & "','" & hora_d_mng & "','" & fecha_d_mng & "','" & "Registro Automático del Sistema" & "','" & txt_sql_m2_1(receptor_) & "','" & txt_sql_m2_1(cant_lin) & "'" & ",'" & txt_sql_m2_1(latitud_) & "'" & ",'" & txt_sql_m2_1(longitud_) & "'" & ",'" & txt_sql_m2_1(id_disp_) & "')", , ADODB.CommandTypeEnum.adCmdText)
                 hist_dat_gps = True
             Catch ex As Exception
                 Err.Clear()

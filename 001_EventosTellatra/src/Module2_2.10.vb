@@ -23,7 +23,7 @@ Partial Module Module2_2
                 ' insert, so there is at most one apertura row per account and partition. The
                 ' arguments 2 and 1 are ADODB's dynamic cursor and read-only lock, and are used
                 ' the same way in every Open here.
-                rs_apt_.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & Replace(cuenta_m2, "'", "''") & "' and num_part = '" & Replace(num_part_m2, "'", "''") & "'", dbs, 2, 1)
+                rs_apt_.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & Replace(cuenta_m2, "'", "''") & "' and num_part = '" & Replace(num_part_m2, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' Existing row: only the open flag and the module-level fecha_mon and hora_mon
                 ' change. nom_cuenta and particion keep the values written when the row was first
                 ' inserted.
@@ -74,7 +74,7 @@ Partial Module Module2_2
                 rsc_apt_ = New ADODB.Recordset
                 ' A cierre row is only cleared, never created. An account with no cierre row gets
                 ' no change here, and the step is silent.
-                rsc_apt_.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & Replace(cuenta_m2, "'", "''") & "' and num_part = '" & Replace(num_part_m2, "'", "''") & "'", dbs, 2, 1)
+                rsc_apt_.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & Replace(cuenta_m2, "'", "''") & "' and num_part = '" & Replace(num_part_m2, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rsc_apt_.EOF = False Then
                     ' Sets cierre to '0' so the partition no longer reads as closed after this
                     ' opening.
@@ -104,7 +104,7 @@ Partial Module Module2_2
                 rsh = New ADODB.Recordset
                 ' Same pattern for the schedule table: the row is looked up first, and only an
                 ' existing row is updated.
-                rsh.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & Replace(cuenta_m2, "'", "''") & "' and num_part = '" & Replace(num_part_m2, "'", "''") & "'", dbs, 2, 1)
+                rsh.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & Replace(cuenta_m2, "'", "''") & "' and num_part = '" & Replace(num_part_m2, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rsh.EOF = False Then
                     ' Both flags are written in one statement so the schedule row never shows open
                     ' and closed at once.
@@ -138,7 +138,7 @@ Partial Module Module2_2
             Try
                 rsa = New ADODB.Recordset
                 ' Reads every column because the sincronico flag is checked below.
-                rsa.Open("select * from autotest where cuenta_mst = '" & Replace(cuenta_m2, "'", "''") & "' and num_part = '" & Replace(num_part_m2, "'", "''") & "'", dbs, 2, 1)
+                rsa.Open("select * from autotest where cuenta_mst = '" & Replace(cuenta_m2, "'", "''") & "' and num_part = '" & Replace(num_part_m2, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rsa.EOF = False Then
                     ' A null sincronico skips the restart, which is the same result as a
                     ' synchronous panel.
@@ -232,7 +232,7 @@ Partial Module Module2_2
             Try
                 rs_reg_lv1_tmp_id = New ADODB.Recordset
                 ' The first code is always queried, even when it is empty.
-                rs_reg_lv1_tmp_id.Open("select * from temporales where cuenta_mst = '" & Replace(cuenta_mst_m2, "'", "''") & "' and num_part = '" & Replace(num_part_m2, "'", "''") & "' and codigo = '" & Replace(codigo1_m2, "'", "''") & "'", dbs, 2, 1)
+                rs_reg_lv1_tmp_id.Open("select * from temporales where cuenta_mst = '" & Replace(cuenta_mst_m2, "'", "''") & "' and num_part = '" & Replace(num_part_m2, "'", "''") & "' and codigo = '" & Replace(codigo1_m2, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' One history record per matching row. Field values pass through ToString, so a
                 ' null column becomes an empty string in the copied record.
                 Do While rs_reg_lv1_tmp_id.EOF = False
@@ -284,7 +284,7 @@ Partial Module Module2_2
                     rs_reg_lv1_tmp_id = New ADODB.Recordset
                     ' Same query and copy loop as for the first code, with only the code value
                     ' changed.
-                    rs_reg_lv1_tmp_id.Open("select * from temporales where cuenta_mst = '" & Replace(cuenta_mst_m2, "'", "''") & "' and num_part = '" & Replace(num_part_m2, "'", "''") & "' and codigo = '" & Replace(codigo2_m2, "'", "''") & "'", dbs, 2, 1)
+                    rs_reg_lv1_tmp_id.Open("select * from temporales where cuenta_mst = '" & Replace(cuenta_mst_m2, "'", "''") & "' and num_part = '" & Replace(num_part_m2, "'", "''") & "' and codigo = '" & Replace(codigo2_m2, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While rs_reg_lv1_tmp_id.EOF = False
                         If idioma = "English" Then
                             hist_dat_id(New String() {rs_reg_lv1_tmp_id.Fields("cuenta_mst").Value.ToString, rs_reg_lv1_tmp_id.Fields("num_part").Value.ToString, rs_reg_lv1_tmp_id.Fields("codigo").Value.ToString, rs_reg_lv1_tmp_id.Fields("tipo").Value.ToString, rs_reg_lv1_tmp_id.Fields("prioridad").Value.ToString, rs_reg_lv1_tmp_id.Fields("descripcion").Value.ToString, rs_reg_lv1_tmp_id.Fields("nom_cuenta").Value.ToString, rs_reg_lv1_tmp_id.Fields("particion").Value.ToString, rs_reg_lv1_tmp_id.Fields("hora").Value.ToString, rs_reg_lv1_tmp_id.Fields("fecha").Value.ToString, "Automatic Registration System", rs_reg_lv1_tmp_id.Fields("receptor").Value.ToString, rs_reg_lv1_tmp_id.Fields("linea").Value.ToString, Nothing})
@@ -319,7 +319,7 @@ Partial Module Module2_2
             If codigo3_m2 <> "" Then
                 Try
                     rs_reg_lv1_tmp_id = New ADODB.Recordset
-                    rs_reg_lv1_tmp_id.Open("select * from temporales where cuenta_mst = '" & Replace(cuenta_mst_m2, "'", "''") & "' and num_part = '" & Replace(num_part_m2, "'", "''") & "' and codigo = '" & Replace(codigo3_m2, "'", "''") & "'", dbs, 2, 1)
+                    rs_reg_lv1_tmp_id.Open("select * from temporales where cuenta_mst = '" & Replace(cuenta_mst_m2, "'", "''") & "' and num_part = '" & Replace(num_part_m2, "'", "''") & "' and codigo = '" & Replace(codigo3_m2, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While rs_reg_lv1_tmp_id.EOF = False
                         If idioma = "English" Then
                             hist_dat_id(New String() {rs_reg_lv1_tmp_id.Fields("cuenta_mst").Value.ToString, rs_reg_lv1_tmp_id.Fields("num_part").Value.ToString, rs_reg_lv1_tmp_id.Fields("codigo").Value.ToString, rs_reg_lv1_tmp_id.Fields("tipo").Value.ToString, rs_reg_lv1_tmp_id.Fields("prioridad").Value.ToString, rs_reg_lv1_tmp_id.Fields("descripcion").Value.ToString, rs_reg_lv1_tmp_id.Fields("nom_cuenta").Value.ToString, rs_reg_lv1_tmp_id.Fields("particion").Value.ToString, rs_reg_lv1_tmp_id.Fields("hora").Value.ToString, rs_reg_lv1_tmp_id.Fields("fecha").Value.ToString, "Automatic Registration System", rs_reg_lv1_tmp_id.Fields("receptor").Value.ToString, rs_reg_lv1_tmp_id.Fields("linea").Value.ToString, Nothing})

@@ -50,7 +50,7 @@ Partial Module Module2_2
             ' its literal, e.g. O'Hara becomes O''Hara. CursorType 2 and LockType 1 are
             ' adOpenDynamic and adLockReadOnly. Both blocks below share this recordset, and it is
             ' closed at cierre_rs.
-            rs_nt.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, 2, 1)
+            rs_nt.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
 
             ' An exception in the per-user path is logged by its handler, and unless a user's

@@ -25,7 +25,7 @@ Partial Module Module2_2
                 ' Cursor type 2 and lock type 1 are the ADO dynamic cursor and read-only lock. The
                 ' recordset is only used to check whether the row exists, to choose between update
                 ' and insert.
-                rs.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & texto_sql(cuenta_m2) & "' and num_part = '" & texto_sql(num_part_m2) & "'", dbs, 2, 1)
+                rs.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & texto_sql(cuenta_m2) & "' and num_part = '" & texto_sql(num_part_m2) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs.EOF <> True Then
                     Try
                         ' An existing row keeps its account name and partition; only the flag,
@@ -66,7 +66,7 @@ Partial Module Module2_2
             Try
                 rs_cierre = New ADODB.Recordset
                 ' Only an existing closing row is reset. When none exists, nothing is inserted.
-                rs_cierre.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & texto_sql(cuenta_m2) & "' and num_part = '" & texto_sql(num_part_m2) & "'", dbs, 2, 1)
+                rs_cierre.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & texto_sql(cuenta_m2) & "' and num_part = '" & texto_sql(num_part_m2) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs_cierre.EOF <> True Then
                     dbs.Execute("update cierre set cierre = '0' where cuenta_mst = '" & texto_sql(cuenta_m2) & "' and num_part = '" & texto_sql(num_part_m2) & "'")
                 End If
@@ -88,7 +88,7 @@ Partial Module Module2_2
             End Try
             Try
                 rs_horario2 = New ADODB.Recordset
-                rs_horario2.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & texto_sql(cuenta_m2) & "' and num_part = '" & texto_sql(num_part_m2) & "'", dbs, 2, 1)
+                rs_horario2.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & texto_sql(cuenta_m2) & "' and num_part = '" & texto_sql(num_part_m2) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs_horario2.EOF <> True Then
                     ' The schedule row gets opening set and closing cleared in one statement. A
                     ' partition with no schedule row is left without one.
@@ -115,7 +115,7 @@ Partial Module Module2_2
             elim_tmp(cuenta_m2, num_part_m2, nom_cuenta_m2, particion_m2, "APNR", "RPAP", "CINB")
             Try
                 rs_autotest = New ADODB.Recordset
-                rs_autotest.Open("select * from autotest where cuenta_mst = '" & texto_sql(cuenta_m2) & "' and num_part = '" & texto_sql(num_part_m2) & "'", dbs, 2, 1)
+                rs_autotest.Open("select * from autotest where cuenta_mst = '" & texto_sql(cuenta_m2) & "' and num_part = '" & texto_sql(num_part_m2) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs_autotest.EOF <> True Then
                     ' The timer is only restarted when sincronico holds a value whose text is
                     ' exactly "False". A null or any other value leaves the self-test row
@@ -190,7 +190,7 @@ Partial Module Module2_2
         Try
             Try
                 rs = New ADODB.Recordset
-                rs.Open("select * from temporales where cuenta_mst = '" & texto_sql(cuenta_mst_m2) & "' and num_part = '" & texto_sql(num_part_m2) & "' and codigo = '" & texto_sql(codigo1_m2) & "'", dbs, 2, 1)
+                rs.Open("select * from temporales where cuenta_mst = '" & texto_sql(cuenta_mst_m2) & "' and num_part = '" & texto_sql(num_part_m2) & "' and codigo = '" & texto_sql(codigo1_m2) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 Do Until rs.EOF
                     ' The note is in English only when idioma is exactly "English"; any other
                     ' value gives the Spanish note.
@@ -230,7 +230,7 @@ Partial Module Module2_2
                     ' rs is reused for each code. The block before it already closed it and set it
                     ' to Nothing, so the outer handler only sees the recordset opened last.
                     rs = New ADODB.Recordset
-                    rs.Open("select * from temporales where cuenta_mst = '" & texto_sql(cuenta_mst_m2) & "' and num_part = '" & texto_sql(num_part_m2) & "' and codigo = '" & texto_sql(codigo2_m2) & "'", dbs, 2, 1)
+                    rs.Open("select * from temporales where cuenta_mst = '" & texto_sql(cuenta_mst_m2) & "' and num_part = '" & texto_sql(num_part_m2) & "' and codigo = '" & texto_sql(codigo2_m2) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do Until rs.EOF
                         If idioma = "English" Then
                             hist_dat_id({rs.Fields("cuenta_mst").Value.ToString, rs.Fields("num_part").Value.ToString, rs.Fields("codigo").Value.ToString, rs.Fields("tipo").Value.ToString, rs.Fields("prioridad").Value.ToString, rs.Fields("descripcion").Value.ToString, rs.Fields("nom_cuenta").Value.ToString, rs.Fields("particion").Value.ToString, rs.Fields("hora").Value.ToString, rs.Fields("fecha").Value.ToString, "Automatic Registration System", rs.Fields("receptor").Value.ToString, rs.Fields("linea").Value.ToString, Nothing})
@@ -262,7 +262,7 @@ Partial Module Module2_2
             If codigo3_m2 <> "" Then
                 Try
                     rs = New ADODB.Recordset
-                    rs.Open("select * from temporales where cuenta_mst = '" & texto_sql(cuenta_mst_m2) & "' and num_part = '" & texto_sql(num_part_m2) & "' and codigo = '" & texto_sql(codigo3_m2) & "'", dbs, 2, 1)
+                    rs.Open("select * from temporales where cuenta_mst = '" & texto_sql(cuenta_mst_m2) & "' and num_part = '" & texto_sql(num_part_m2) & "' and codigo = '" & texto_sql(codigo3_m2) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do Until rs.EOF
                         If idioma = "English" Then
                             hist_dat_id({rs.Fields("cuenta_mst").Value.ToString, rs.Fields("num_part").Value.ToString, rs.Fields("codigo").Value.ToString, rs.Fields("tipo").Value.ToString, rs.Fields("prioridad").Value.ToString, rs.Fields("descripcion").Value.ToString, rs.Fields("nom_cuenta").Value.ToString, rs.Fields("particion").Value.ToString, rs.Fields("hora").Value.ToString, rs.Fields("fecha").Value.ToString, "Automatic Registration System", rs.Fields("receptor").Value.ToString, rs.Fields("linea").Value.ToString, Nothing})

@@ -56,7 +56,7 @@ Partial Module Module2_2
             ' comando_cierre binds the account and partition number to the two placeholders;
             ' cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly, and no connection
             ' is passed because the command already carries dbs.
-            tabla_usr.Open(comando_cierre("select * from usuarios where cuenta_mst = ? and num_part = ?", New Object() {cuenta_sr, num_part_sr}), , 2, 1)
+            tabla_usr.Open(comando_cierre("select * from usuarios where cuenta_mst = ? and num_part = ?", New Object() {cuenta_sr, num_part_sr}), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' An exception anywhere in this block is logged below and then execution continues
             ' into the fallback block, so a failure part-way through a matched user can still be
@@ -85,7 +85,7 @@ Partial Module Module2_2
                                 ' A row in deshabilita_est for this number sends the event to
                                 ' history via hist_dat_id; no row (EOF) records it as a pending
                                 ' alarm via temp_dat_id_m2.
-                                tabla_desh_est.Open(comando_cierre("select * from deshabilita_est where numero = ?", New Object() {numero_sr}), , 2, 1)
+                                tabla_desh_est.Open(comando_cierre("select * from deshabilita_est where numero = ?", New Object() {numero_sr}), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                 If tabla_desh_est.EOF Then
 
@@ -357,7 +357,7 @@ Partial Module Module2_2
             ' Fallback block, reached whenever no matched-user branch jumped to the exit label; it
             ' mirrors that branch but names the event after usuario_sr from the report.
             tabla_desh_est = New ADODB.Recordset
-            tabla_desh_est.Open(comando_cierre("select * from deshabilita_est where numero = ?", New Object() {numero_sr}), , 2, 1)
+            tabla_desh_est.Open(comando_cierre("select * from deshabilita_est where numero = ?", New Object() {numero_sr}), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' Same split as the matched branch: no deshabilita_est row gives a pending alarm, an
             ' existing row gives a history entry.

@@ -33,7 +33,7 @@ Partial Module Module2_2
                 ' The partition row supplies the account and partition names for the history
                 ' record. Values go through txt_sql_m2_2, so any embedded quotes are doubled
                 ' inside the quoted literals.
-                rs_part_desh_m2.Open("select * from particiones where cuenta_mst = '" & txt_sql_m2_2(cuenta_desh_m2) & "' and num_part = '" & txt_sql_m2_2(num_part_desh_m2) & "'", dbs, CursorTypeEnum.adOpenDynamic, 1)
+                rs_part_desh_m2.Open("select * from particiones where cuenta_mst = '" & txt_sql_m2_2(cuenta_desh_m2) & "' and num_part = '" & txt_sql_m2_2(num_part_desh_m2) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                 ' If the row is found, the history record carries the stored names. If it is not
                 ' found, placeholder text in the configured language fills both name fields, so
                 ' the event is still logged.
@@ -65,7 +65,7 @@ Partial Module Module2_2
             End Try
             Try
                 ' Looks up the self-test row for the same account and partition used above.
-                rs_evt_desh_m2.Open("select * from autotest where cuenta_mst = '" & txt_sql_m2_2(cuenta_desh_m2) & "' and num_part = '" & txt_sql_m2_2(num_part_desh_m2) & "'", dbs, CursorTypeEnum.adOpenDynamic, 1)
+                rs_evt_desh_m2.Open("select * from autotest where cuenta_mst = '" & txt_sql_m2_2(cuenta_desh_m2) & "' and num_part = '" & txt_sql_m2_2(num_part_desh_m2) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                 If rs_evt_desh_m2.EOF = False Then
                     ' Only a non-null sincronico whose text is exactly "False" triggers the reset.
                     ' A null value, "True" or any other text leaves the row untouched.
@@ -124,13 +124,13 @@ Partial Module Module2_2
             ' The station resolves to "0" when the account is missing, when its estacion is null
             ' or empty, or when no estaciones row has that number. Otherwise the account's own
             ' station text is kept.
-            rs_cuenta_call_m2.Open("select cuenta,estacion from cliente where cuenta = '" & txt_sql_m2_2(cuenta_evt_call0) & "'", dbs, CursorTypeEnum.adOpenDynamic, 1)
+            rs_cuenta_call_m2.Open("select cuenta,estacion from cliente where cuenta = '" & txt_sql_m2_2(cuenta_evt_call0) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If rs_cuenta_call_m2.EOF = False Then
                 If IsDBNull(rs_cuenta_call_m2.Fields("estacion").Value) = False And rs_cuenta_call_m2.Fields("estacion").Value.ToString <> "" Then
                     Dim rs_estacion_call As New Recordset
                     ' CLng throws on non-numeric station text. That goes to the outer Catch, and
                     ' the event is logged as an error instead of being processed.
-                    rs_estacion_call.Open("select * from estaciones where numero = " & CLng(rs_cuenta_call_m2.Fields("estacion").Value.ToString), dbs, CursorTypeEnum.adOpenDynamic, 1)
+                    rs_estacion_call.Open("select * from estaciones where numero = " & CLng(rs_cuenta_call_m2.Fields("estacion").Value.ToString), dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                     If rs_estacion_call.EOF = True Then
                         estacion_evt_call_m2 = "0"
                     Else
@@ -155,7 +155,7 @@ Partial Module Module2_2
             num_part_evt_call0 = Format(int_part_call_m2, "000")
             ' Any row in deshabilitada for the account diverts the event, whatever the partition.
             ' The event goes to cuenta_desh, and none of the queue or history paths below run.
-            rs_evt_cuenta_call_m2.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & txt_sql_m2_2(cuenta_evt_call0) & "'", dbs, CursorTypeEnum.adOpenDynamic, 1)
+            rs_evt_cuenta_call_m2.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & txt_sql_m2_2(cuenta_evt_call0) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If rs_evt_cuenta_call_m2.EOF = False Then
                 ' The array has eight elements ending in Nothing, but cuenta_desh reads only the
                 ' first seven. A String array is accepted where Object() is expected because of
@@ -167,14 +167,14 @@ Partial Module Module2_2
                 Exit Function
             End If
             rs_evt_cuenta_call_m2.Close()
-            rs_part_evt_call_m2.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & txt_sql_m2_2(cuenta_evt_call0) & "' and num_part = '" & txt_sql_m2_2(num_part_evt_call0) & "'", dbs, CursorTypeEnum.adOpenDynamic, 1)
+            rs_part_evt_call_m2.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & txt_sql_m2_2(cuenta_evt_call0) & "' and num_part = '" & txt_sql_m2_2(num_part_evt_call0) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             ' Two choices are made here. Whether the partition is known sets the names and the
             ' type value ("3" without a partition, "8" with one). Whether the station is in
             ' deshabilita_est then sets queue versus direct history.
             If rs_part_evt_call_m2.EOF = True Then
                 rs_evt_deshabilita = New Recordset
                 ' When the station resolved to "0", this looks up numero '0'.
-                rs_evt_deshabilita.Open("select * from deshabilita_est where numero = '" & txt_sql_m2_2(estacion_evt_call_m2) & "'", dbs, CursorTypeEnum.adOpenDynamic, 1)
+                rs_evt_deshabilita.Open("select * from deshabilita_est where numero = '" & txt_sql_m2_2(estacion_evt_call_m2) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                 ' With no deshabilita_est row, the event is queued with placeholder names, the
                 ' code plus channel in brackets, and a "CALL ID - " description.
                 If rs_evt_deshabilita.EOF = True Then
@@ -196,7 +196,7 @@ Partial Module Module2_2
                 rs_evt_deshabilita.Close()
             Else
                 rs_evt_deshabilita = New Recordset
-                rs_evt_deshabilita.Open("select * from deshabilita_est where numero = '" & txt_sql_m2_2(estacion_evt_call_m2) & "'", dbs, CursorTypeEnum.adOpenDynamic, 1)
+                rs_evt_deshabilita.Open("select * from deshabilita_est where numero = '" & txt_sql_m2_2(estacion_evt_call_m2) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                 If rs_evt_deshabilita.EOF = True Then
                     If idioma = "English" Then
                         ' Partition names are read from the recordset opened above, which is

@@ -113,7 +113,7 @@ Partial Module Module2_2
                     proce_mnc_mon,
                     receptor_mnc_mon,
                     linea_mnc_mon,
-                    id_popup).Execute(, , 1)
+                    id_popup).Execute(, , CommandTypeEnum.adCmdText)
 
             '----------- buscar ultimo id
             Try

@@ -52,7 +52,7 @@ Partial Module Module2_2
                 carga_db(cn_hist, base)
             End If
             recordset.Close()
-            If cn_hist.State = 0 Then
+            If cn_hist.State = ADODB.ObjectStateEnum.adStateClosed Then
                 Throw New Exception("No se pudo abrir la base historica " & base)
             End If
             Try
@@ -195,7 +195,7 @@ Partial Module Module2_2
                                 "fecha_organizacion,hora_organizacion,fecha_recepcion,hora_recepcion,fecha_despacho,hora_despacho,centro_costos) VALUES ('" &
                                 hist_txt_sql(ID) & "','" & fecha_hist & "','" & hist_txt_sql(prioridad) & "'," & If(hora_hist = "", "NULL", "'" & hora_hist & "'") & ",'" & hist_txt_sql(nombre) & "','" & hist_txt_sql(particion) & "','" & hist_txt_sql(tipo) & "','" & hist_txt_sql(codigo) & "','" & hist_txt_sql(descrip) &
                                 "','" & hist_txt_sql(num_part) & "','" & hora_mon & "','" & fecha_mon & "','" & hist_txt_sql(comentario) & "','" & hist_txt_sql(comentario_hist) & "','" & hist_txt_sql(receptor) & "','" & hist_txt_sql(linea) &
-                                "','" & hist_txt_sql(comentario_hist) & "','" & fecha_hist & "','" & hora_hist & "','" & fecha_hist & "','" & hora_hist & "','" & fecha_mon & "','" & hora_mon & "','" & hist_txt_sql(costos_cent) & "')", , 1)
+                                "','" & hist_txt_sql(comentario_hist) & "','" & fecha_hist & "','" & hora_hist & "','" & fecha_hist & "','" & hora_hist & "','" & fecha_mon & "','" & hora_mon & "','" & hist_txt_sql(costos_cent) & "')", , ADODB.CommandTypeEnum.adCmdText)
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.2 - Hist_dat_id - Graba Registro Hst -  " & ID & " - " & nombre & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)

@@ -44,7 +44,7 @@ Partial Module Module2_2
             Dim rs_cli As New Recordset
             ' Cursor type 2 and lock type 1 are the ADODB dynamic cursor and read-only lock. The
             ' same pair is used for every lookup here.
-            rs_cli.Open("Select cuenta,nombre,maps_google from cliente where cuenta = '" & sql_txt(cue) & "'", dbs, 2, 1)
+            rs_cli.Open("Select cuenta,nombre,maps_google from cliente where cuenta = '" & sql_txt(cue) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rs_cli.EOF Then
                 If Not IsDBNull(rs_cli.Fields("maps_google").Value) Then
                     If rs_cli.Fields("maps_google").Value.ToString <> "" Then
@@ -94,11 +94,11 @@ Partial Module Module2_2
             ' Mail has its own Try, so a mail failure does not stop the SMS and WhatsApp steps.
             Try
                 rs_mail = New Recordset
-                rs_mail.Open("select * from correos_conf where cuenta = '" & sql_txt(cue) & "'", dbs, 2, 1)
+                rs_mail.Open("select * from correos_conf where cuenta = '" & sql_txt(cue) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 Do While Not rs_mail.EOF
                     rs_mail_tipo = New Recordset
-                    rs_mail_tipo.Open("select * from correos_tipo where cuenta = '" & sql_txt(cue) & "' and id_mail = '" & sql_txt(rs_mail.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'", dbs, 2, 1)
+                    rs_mail_tipo.Open("select * from correos_tipo where cuenta = '" & sql_txt(cue) & "' and id_mail = '" & sql_txt(rs_mail.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     ' A contact gets a notice only if a tipo row for its id matches this event's
                     ' tipo.
                     If Not rs_mail_tipo.EOF Then
@@ -124,10 +124,10 @@ Partial Module Module2_2
             ' notices still run.
             Try
             rs_sms_msj = New Recordset
-            rs_sms_msj.Open("select * from sms_msj_conf where cuenta = '" & sql_txt(cue) & "'", dbs, 2, 1)
+            rs_sms_msj.Open("select * from sms_msj_conf where cuenta = '" & sql_txt(cue) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not rs_sms_msj.EOF
                 rs_sms_msj_tipo = New Recordset
-                rs_sms_msj_tipo.Open("select * from sms_msj_tipo where cuenta = '" & sql_txt(cue) & "' and id_sms = '" & sql_txt(rs_sms_msj.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'", dbs, 2, 1)
+                rs_sms_msj_tipo.Open("select * from sms_msj_tipo where cuenta = '" & sql_txt(cue) & "' and id_sms = '" & sql_txt(rs_sms_msj.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs_sms_msj_tipo.EOF Then
                     sms_msj(cue, cue_nom, part, tipo, prior, cod, descrip, num_part, rs_sms_msj.Fields("num_sms").Value.ToString, rs_sms_msj.Fields("puerto").Value.ToString, coor_link)
                 End If
@@ -145,7 +145,7 @@ Partial Module Module2_2
 
             Try
                 rs_whats_msj = New Recordset
-                rs_whats_msj.Open("select * from whats_msj_conf where cuenta = '" & sql_txt(cue) & "'", dbs, 2, 1)
+                rs_whats_msj.Open("select * from whats_msj_conf where cuenta = '" & sql_txt(cue) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 Do While Not rs_whats_msj.EOF
                     ' The WhatsApp check runs last, so it wins when both flags are "True". If
@@ -168,7 +168,7 @@ Partial Module Module2_2
 
                     Try
                         rs_whats_msj_tipo = New Recordset
-                        rs_whats_msj_tipo.Open("select * from whats_msj_tipo where cuenta = '" & sql_txt(cue) & "' and id_sms = '" & sql_txt(rs_whats_msj.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'", dbs, 2, 1)
+                        rs_whats_msj_tipo.Open("select * from whats_msj_tipo where cuenta = '" & sql_txt(cue) & "' and id_sms = '" & sql_txt(rs_whats_msj.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rs_whats_msj_tipo.EOF Then
                             ' A failed insert is only logged, and carga_db_app still runs for this
                             ' contact.
@@ -215,10 +215,10 @@ Partial Module Module2_2
                 ' for that group only.
                 Try
                     rs_mail = New Recordset
-                    rs_mail.Open("select * from correos_group_conf where grupo = '" & sql_txt(rs_grupo1.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    rs_mail.Open("select * from correos_group_conf where grupo = '" & sql_txt(rs_grupo1.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While Not rs_mail.EOF
                         rs_mail_tipo = New Recordset
-                        rs_mail_tipo.Open("select * from correos_group_tipo where grupo = '" & sql_txt(rs_grupo1.Fields("nombre").Value.ToString) & "' and id_mail = '" & sql_txt(rs_mail.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'", dbs, 2, 1)
+                        rs_mail_tipo.Open("select * from correos_group_tipo where grupo = '" & sql_txt(rs_grupo1.Fields("nombre").Value.ToString) & "' and id_mail = '" & sql_txt(rs_mail.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rs_mail_tipo.EOF Then
 
                             dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora,url_cam) " &
@@ -241,10 +241,10 @@ Partial Module Module2_2
 
                 Try
                     rs_sms_msj = New Recordset
-                    rs_sms_msj.Open("select * from sms_msj_group_conf where grupo = '" & sql_txt(rs_grupo1.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    rs_sms_msj.Open("select * from sms_msj_group_conf where grupo = '" & sql_txt(rs_grupo1.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While Not rs_sms_msj.EOF
                         rs_sms_msj_tipo = New Recordset
-                        rs_sms_msj_tipo.Open("select * from sms_msj_group_tipo where grupo = '" & sql_txt(rs_grupo1.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_txt(rs_sms_msj.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'", dbs, 2, 1)
+                        rs_sms_msj_tipo.Open("select * from sms_msj_group_tipo where grupo = '" & sql_txt(rs_grupo1.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_txt(rs_sms_msj.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rs_sms_msj_tipo.EOF Then
                             sms_msj(cue, cue_nom, part, tipo, prior, cod, descrip, num_part, rs_sms_msj.Fields("num_sms").Value.ToString, rs_sms_msj.Fields("puerto").Value.ToString, coor_link)
                         End If
@@ -261,7 +261,7 @@ Partial Module Module2_2
 
                 Try
                     rs_whats_msj = New Recordset
-                    rs_whats_msj.Open("select * from whats_msj_group_conf where grupo = '" & sql_txt(rs_grupo1.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    rs_whats_msj.Open("select * from whats_msj_group_conf where grupo = '" & sql_txt(rs_grupo1.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     Do While Not rs_whats_msj.EOF
                         Dim service As String = ""
@@ -280,7 +280,7 @@ Partial Module Module2_2
                             End If
                         End If
                         rs_whats_msj_tipo = New Recordset
-                        rs_whats_msj_tipo.Open("select * from whats_msj_group_tipo where grupo = '" & sql_txt(rs_grupo1.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_txt(rs_whats_msj.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'", dbs, 2, 1)
+                        rs_whats_msj_tipo.Open("select * from whats_msj_group_tipo where grupo = '" & sql_txt(rs_grupo1.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_txt(rs_whats_msj.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         ' As in the account step, a failed insert here is logged by its own Try. The
                         ' remaining WhatsApp contacts of this group are still processed, and
                         ' carga_db_app is still called.

@@ -65,11 +65,11 @@ Partial Module Module2_2
             rs4_m = New ADODB.Recordset
             ' Cursor type 2 and lock type 1 are the ADODB values for a dynamic, read-only cursor.
             ' Every recordset in this routine is only read and walked forward.
-            rs4_m.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_texto(id_cuenta) & "' and tag = '" & sql_texto(tag) & "'", dbs, 2, 1)
+            rs4_m.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_texto(id_cuenta) & "' and tag = '" & sql_texto(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While (Not rs4_m.EOF)
 
                 rs1_m = New ADODB.Recordset
-                rs1_m.Open("select * from correos_tag_gprs_tipo where tag = '" & sql_texto(tag) & "' and id_mail = '" & sql_texto(rs4_m.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, 2, 1)
+                rs1_m.Open("select * from correos_tag_gprs_tipo where tag = '" & sql_texto(tag) & "' and id_mail = '" & sql_texto(rs4_m.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs1_m.EOF = False Then
                     ' The description is built as code description, prefix and partition name, for
                     ' example "Alarma - P1 - (Casa)". The address comes from the conf row, not the
@@ -117,11 +117,11 @@ Partial Module Module2_2
             ' row here, it hands each matching number and its puerto to sms_msj, together with the
             ' map link.
             rs_t_1 = New ADODB.Recordset
-            rs_t_1.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_texto(id_cuenta) & "' and tag = '" & sql_texto(tag) & "'", dbs, 2, 1)
+            rs_t_1.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_texto(id_cuenta) & "' and tag = '" & sql_texto(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While (Not rs_t_1.EOF)
 
                 rs_t_2 = New ADODB.Recordset
-                rs_t_2.Open("select * from sms_msj_tag_gprs_tipo where tag = '" & sql_texto(tag) & "' and id_sms = '" & sql_texto(rs_t_1.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, 2, 1)
+                rs_t_2.Open("select * from sms_msj_tag_gprs_tipo where tag = '" & sql_texto(tag) & "' and id_sms = '" & sql_texto(rs_t_1.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs_t_2.EOF = False Then
                     ' The description passed here puts " - (" before the prefix, unlike the e-mail
                     ' rows. Anything that parses these texts sees a different shape per channel.
@@ -154,7 +154,7 @@ Partial Module Module2_2
             ' Tag WhatsApp/Telegram: conf rows for this account and tag are matched on id_sms and
             ' tipo, and each match is queued into whats_msj.
             rs3_m = New ADODB.Recordset
-            rs3_m.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_texto(id_cuenta) & "' and tag = '" & sql_texto(tag) & "'", dbs, 2, 1)
+            rs3_m.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_texto(id_cuenta) & "' and tag = '" & sql_texto(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While (Not rs3_m.EOF)
 
                 ' service starts empty for every conf row. The Telegram flag is read first and the
@@ -180,7 +180,7 @@ Partial Module Module2_2
                 End If
 
                 rs1_w = New ADODB.Recordset
-                rs1_w.Open("select * from whats_msj_tag_gprs_tipo where tag = '" & sql_texto(tag) & "' and id_sms = '" & sql_texto(rs3_m.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, 2, 1)
+                rs1_w.Open("select * from whats_msj_tag_gprs_tipo where tag = '" & sql_texto(tag) & "' and id_sms = '" & sql_texto(rs3_m.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs1_w.EOF = False Then
                     ' The recipient number goes into num_sms1 and the chosen service into service.
                     ' The url, date and time match the e-mail rows queued in this call.
@@ -239,7 +239,7 @@ Partial Module Module2_2
             ' through cuenta_mst. The group's nombre is the key used by all the group conf and
             ' tipo tables below.
             rs_gr_1 = New ADODB.Recordset
-            rs_gr_1.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_texto(id_cuenta) & "' and grupos1.id_grupo =  grupos.id", dbs, 2, 1)
+            rs_gr_1.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_texto(id_cuenta) & "' and grupos1.id_grupo =  grupos.id", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While (Not rs_gr_1.EOF)
 
                 'correos sms a los que referencia el GRUPO
@@ -248,17 +248,17 @@ Partial Module Module2_2
                     ' correos_group_tipo for this tipo. There is no check against the tag rows, so
                     ' an address listed for both the tag and a group is queued twice.
                     rs4_m = New ADODB.Recordset
-                    rs4_m.Open("select * from correos_group_conf where grupo = '" & sql_texto(rs_gr_1.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    rs4_m.Open("select * from correos_group_conf where grupo = '" & sql_texto(rs_gr_1.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While (Not rs4_m.EOF)
                         rs1_m = New ADODB.Recordset
-                        rs1_m.Open("select * from correos_group_tipo where grupo = '" & sql_texto(rs_gr_1.Fields("nombre").Value.ToString) & "' and id_mail = '" & sql_texto(rs4_m.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, 2, 1)
+                        rs1_m.Open("select * from correos_group_tipo where grupo = '" & sql_texto(rs_gr_1.Fields("nombre").Value.ToString) & "' and id_mail = '" & sql_texto(rs4_m.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs1_m.EOF = False Then
                             rs_t_3 = New ADODB.Recordset
                             ' A matched group address is queued only if the account and tag also
                             ' have at least one tag e-mail conf row. With no tag e-mail rows,
                             ' group e-mails are skipped entirely. This query is repeated for every
                             ' matched address.
-                            rs_t_3.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_texto(id_cuenta) & "' and tag = '" & sql_texto(tag) & "'", dbs, 2, 1)
+                            rs_t_3.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_texto(id_cuenta) & "' and tag = '" & sql_texto(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If rs_t_3.EOF = False Then
                                 ' The description uses the nombre field of the first tag conf row
                                 ' found, not the partition prefix used in the tag section.
@@ -307,13 +307,13 @@ Partial Module Module2_2
                     ' filtered by sms_msj_group_tipo, then gated on the account and tag having an
                     ' sms_msj_tag_gprs_conf row, before sms_msj is called.
                     rs_t_1 = New ADODB.Recordset
-                    rs_t_1.Open("select * from sms_msj_group_conf where grupo = '" & sql_texto(rs_gr_1.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    rs_t_1.Open("select * from sms_msj_group_conf where grupo = '" & sql_texto(rs_gr_1.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While (Not rs_t_1.EOF)
                         rs_t_2 = New ADODB.Recordset
-                        rs_t_2.Open("select * from sms_msj_group_tipo where grupo = '" & sql_texto(rs_gr_1.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_texto(rs_t_1.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, 2, 1)
+                        rs_t_2.Open("select * from sms_msj_group_tipo where grupo = '" & sql_texto(rs_gr_1.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_texto(rs_t_1.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs_t_2.EOF = False Then
                             rs_t_3 = New ADODB.Recordset
-                            rs_t_3.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_texto(id_cuenta) & "' and tag = '" & sql_texto(tag) & "'", dbs, 2, 1)
+                            rs_t_3.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_texto(id_cuenta) & "' and tag = '" & sql_texto(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If rs_t_3.EOF = False Then
                                 sms_msj(id_cuenta, nom_cuenta, num_particion, tipo, prioridad, codigo, descrip_code & " - (" & _
                                         rs_t_3.Fields("nombre").Value.ToString & " - (" & _
@@ -348,7 +348,7 @@ Partial Module Module2_2
                     ' WhatsApp wins when both flags are true. The tipo filter comes from
                     ' whats_msj_group_tipo and the gate from whats_msj_tag_gprs_conf.
                     rs3_m = New ADODB.Recordset
-                    rs3_m.Open("select * from whats_msj_group_conf where grupo = '" & sql_texto(rs_gr_1.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    rs3_m.Open("select * from whats_msj_group_conf where grupo = '" & sql_texto(rs_gr_1.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While (Not rs3_m.EOF)
 
                         Dim service As String = ""
@@ -369,13 +369,13 @@ Partial Module Module2_2
                         End If
 
                         rs1_w = New ADODB.Recordset
-                        rs1_w.Open("select * from whats_msj_group_tipo where grupo = '" & sql_texto(rs_gr_1.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_texto(rs3_m.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, 2, 1)
+                        rs1_w.Open("select * from whats_msj_group_tipo where grupo = '" & sql_texto(rs_gr_1.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_texto(rs3_m.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs1_w.EOF = False Then
                             rs_t_3 = New ADODB.Recordset
                             ' Without any WhatsApp tag conf row for this account and tag, group
                             ' WhatsApp and Telegram messages are not queued, even when the group
                             ' and tipo match.
-                            rs_t_3.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_texto(id_cuenta) & "' and tag = '" & sql_texto(tag) & "'", dbs, 2, 1)
+                            rs_t_3.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_texto(id_cuenta) & "' and tag = '" & sql_texto(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If rs_t_3.EOF = False Then
                                 dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) " & _
                                         "VALUES ('" & sql_texto(id_cuenta) & "','" & _

@@ -177,7 +177,7 @@ Partial Module Module2_2
                 ' the same order. The fecha and hora columns take the module's fecha_mon and
                 ' hora_mon values. The event's own formatted date and time go to fecha_d and
                 ' hora_d, and opr always gets the fixed system-record text.
-                cmd_parametros_m2(com, "insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)", cta_gps_m2, fecha_mon, prioridad_m2, hora_mon, npadre_gps_m2, tdc_gps_m2, tipo_bus_m2, tda_gps_m2, nombre_bus_m2, tdd_gps_m2, srt_hora_d_m2, srt_fecha_d_m2, "Registro Automático del Sistema", opr_m2, tipo_mon_m2, latitud_m2, longitud_m2, cdigo_gps_m2).Execute(, , 1)
+                cmd_parametros_m2(com, "insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)", cta_gps_m2, fecha_mon, prioridad_m2, hora_mon, npadre_gps_m2, tdc_gps_m2, tipo_bus_m2, tda_gps_m2, nombre_bus_m2, tdd_gps_m2, srt_hora_d_m2, srt_fecha_d_m2, "Registro Automático del Sistema", opr_m2, tipo_mon_m2, latitud_m2, longitud_m2, cdigo_gps_m2).Execute(, , ADODB.CommandTypeEnum.adCmdText)
                 hist_dat_gps = True
             Catch exyz As Exception
                 Err.Clear()
@@ -220,7 +220,7 @@ Partial Module Module2_2
             If id_bosh_m2 > 0 Then
                 rs_id = New ADODB.Recordset
                 ' The id is matched as quoted text against usr in usuarios on the dbs connection.
-                rs_id.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m2 & "'", dbs, 2, 1)
+                rs_id.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m2 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs_id.EOF Then
                     ' This name part is added only when a user row is found. The CRD part below is
                     ' added whether or not the user exists. For example, id 12 with ti 30 gives "
@@ -289,7 +289,7 @@ Partial Module Module2_2
             rs_info = New ADODB.Recordset
             ' The account is bound as a parameter, while the already-converted integer zone is
             ' placed directly into the SQL text.
-            rs_info.Open(cmd_parametros_m2(dbs, "select cuenta_mst,direccion_IP,chrome,usuario,password,grabador,area,vlc_player,CAST(zona AS SIGNED) as tmp_zone from camaraip where cuenta_mst = ? and CAST(zona AS SIGNED) = " & zona_tmp_m1, cuenta_m2), , 2, 1)
+            rs_info.Open(cmd_parametros_m2(dbs, "select cuenta_mst,direccion_IP,chrome,usuario,password,grabador,area,vlc_player,CAST(zona AS SIGNED) as tmp_zone from camaraip where cuenta_mst = ? and CAST(zona AS SIGNED) = " & zona_tmp_m1, cuenta_m2), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rs_info.EOF Then
                 Try
                     If Not IsDBNull(rs_info.Fields("vlc_player").Value) Then
@@ -313,7 +313,7 @@ Partial Module Module2_2
                 ' for the zone is still returned.
                 rs_lopd = New ADODB.Recordset
                 Try
-                    rs_lopd.Open(cmd_parametros_m2(dbs, "select cuenta_mst,CAST(zona AS SIGNED) as tmp_zone,id from pop_up_cam where cuenta_mst = ? and  CAST(zona AS SIGNED) = " & zona_tmp_m1, cuenta_m2), , 2, 1)
+                    rs_lopd.Open(cmd_parametros_m2(dbs, "select cuenta_mst,CAST(zona AS SIGNED) as tmp_zone,id from pop_up_cam where cuenta_mst = ? and  CAST(zona AS SIGNED) = " & zona_tmp_m1, cuenta_m2), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If Not rs_lopd.EOF Then
                         ' Only the first matching row's id is returned.
                         verifica_camera_ip_m2 = rs_lopd.Fields("id").Value.ToString

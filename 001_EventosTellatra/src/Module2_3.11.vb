@@ -36,7 +36,7 @@ Partial Module Module2_3
                 ' Cursor type 2 and lock type 1 are ADO's dynamic cursor and read-only lock. The
                 ' recordset is only used to test, through EOF, whether the account and partition
                 ' already have a row.
-                cierre_rec.Open(comando_sql("select cuenta_mst,num_part from apertura where cuenta_mst = ? and num_part = ?", cuenta_m3, num_part_m3), , 2, 1)
+                cierre_rec.Open(comando_sql("select cuenta_mst,num_part from apertura where cuenta_mst = ? and num_part = ?", cuenta_m3, num_part_m3), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' When a row exists it is updated in place, so a repeated opening for the same
                 ' partition refreshes its date and time instead of inserting again.
                 If cierre_rec.EOF = False Then
@@ -86,7 +86,7 @@ Partial Module Module2_3
                 apertura_rec = New ADODB.Recordset
                 ' Only an existing cierre row is touched; a partition with no cierre row gets none
                 ' created.
-                apertura_rec.Open(comando_sql("select cuenta_mst,num_part from cierre where cuenta_mst = ? and num_part = ?", cuenta_m3, num_part_m3), , 2, 1)
+                apertura_rec.Open(comando_sql("select cuenta_mst,num_part from cierre where cuenta_mst = ? and num_part = ?", cuenta_m3, num_part_m3), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If apertura_rec.EOF = False Then
                     ' Setting cierre to '0' marks the partition as no longer closed.
                     comando_sql("update cierre set cierre = '0' where cuenta_mst = ? and num_part = ?", cuenta_m3, num_part_m3).Execute()
@@ -112,7 +112,7 @@ Partial Module Module2_3
 
             Try
                 horario_rec = New ADODB.Recordset
-                horario_rec.Open(comando_sql("select cuenta_mst,num_part from horario where cuenta_mst = ? and num_part = ?", cuenta_m3, num_part_m3), , 2, 1)
+                horario_rec.Open(comando_sql("select cuenta_mst,num_part from horario where cuenta_mst = ? and num_part = ?", cuenta_m3, num_part_m3), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If horario_rec.EOF = False Then
                     ' Sets both schedule flags in one statement, so the horario row reads as open
                     ' and not closed. As with cierre, nothing is inserted when no row exists.
@@ -145,7 +145,7 @@ Partial Module Module2_3
             Try
                 autotest_rec = New ADODB.Recordset
                 ' Uses select * because the sincronico field is read below.
-                autotest_rec.Open(comando_sql("select * from autotest where cuenta_mst = ? and num_part = ?", cuenta_m3, num_part_m3), , 2, 1)
+                autotest_rec.Open(comando_sql("select * from autotest where cuenta_mst = ? and num_part = ?", cuenta_m3, num_part_m3), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If autotest_rec.EOF = False Then
 
                     ' A null sincronico leaves the self-test row unchanged.
@@ -232,7 +232,7 @@ Partial Module Module2_3
         Try
             Try
                 AccessoBd = New ADODB.Recordset
-                AccessoBd.Open(comando_sql("select * from temporales where cuenta_mst = ? and num_part = ? and codigo = ?", cuenta_mst_m3, num_part_m3, codigo1_m3), , 2, 1)
+                AccessoBd.Open(comando_sql("select * from temporales where cuenta_mst = ? and num_part = ? and codigo = ?", cuenta_mst_m3, num_part_m3, codigo1_m3), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' Each row goes to hist_dat_id as a 14-element array in a fixed order: cuenta_mst,
                 ' num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora,
                 ' fecha, operator text, receptor, linea, Nothing. A DBNull field becomes ""
@@ -276,7 +276,7 @@ Partial Module Module2_3
                 Try
                     AccessoBd = New ADODB.Recordset
                     ' Same query as for codigo1, with codigo2 bound to the third placeholder.
-                    AccessoBd.Open(comando_sql("select * from temporales where cuenta_mst = ? and num_part = ? and codigo = ?", cuenta_mst_m3, num_part_m3, codigo2_m3), , 2, 1)
+                    AccessoBd.Open(comando_sql("select * from temporales where cuenta_mst = ? and num_part = ? and codigo = ?", cuenta_mst_m3, num_part_m3, codigo2_m3), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While AccessoBd.EOF = False
                         If idioma = "English" Then
                             Call hist_dat_id(New String() {AccessoBd.Fields("cuenta_mst").Value.ToString, AccessoBd.Fields("num_part").Value.ToString, AccessoBd.Fields("codigo").Value.ToString, AccessoBd.Fields("tipo").Value.ToString, AccessoBd.Fields("prioridad").Value.ToString, AccessoBd.Fields("descripcion").Value.ToString, AccessoBd.Fields("nom_cuenta").Value.ToString, AccessoBd.Fields("particion").Value.ToString, AccessoBd.Fields("hora").Value.ToString, AccessoBd.Fields("fecha").Value.ToString, "Automatic Registration System", AccessoBd.Fields("receptor").Value.ToString, AccessoBd.Fields("linea").Value.ToString, Nothing})
@@ -309,7 +309,7 @@ Partial Module Module2_3
                     AccessoBd = New ADODB.Recordset
                     ' Same query again for codigo3; the recordset variable is reused after the
                     ' previous one was closed and set to Nothing.
-                    AccessoBd.Open(comando_sql("select * from temporales where cuenta_mst = ? and num_part = ? and codigo = ?", cuenta_mst_m3, num_part_m3, codigo3_m3), , 2, 1)
+                    AccessoBd.Open(comando_sql("select * from temporales where cuenta_mst = ? and num_part = ? and codigo = ?", cuenta_mst_m3, num_part_m3, codigo3_m3), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While AccessoBd.EOF = False
                         If idioma = "English" Then
                             Call hist_dat_id(New String() {AccessoBd.Fields("cuenta_mst").Value.ToString, AccessoBd.Fields("num_part").Value.ToString, AccessoBd.Fields("codigo").Value.ToString, AccessoBd.Fields("tipo").Value.ToString, AccessoBd.Fields("prioridad").Value.ToString, AccessoBd.Fields("descripcion").Value.ToString, AccessoBd.Fields("nom_cuenta").Value.ToString, AccessoBd.Fields("particion").Value.ToString, AccessoBd.Fields("hora").Value.ToString, AccessoBd.Fields("fecha").Value.ToString, "Automatic Registration System", AccessoBd.Fields("receptor").Value.ToString, AccessoBd.Fields("linea").Value.ToString, Nothing})

@@ -57,7 +57,7 @@ Partial Module Module2_3
             cmd_cliente.Parameters.Append(cmd_cliente.CreateParameter("num_part", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 255, Convert.ToString(num_part)))
             ' CursorType 2 and LockType 1 are adOpenDynamic and adLockReadOnly, so the user rows
             ' are only read while the loop walks them.
-            rs_cliente_esta.Open(cmd_cliente, , 2, 1)
+            rs_cliente_esta.Open(cmd_cliente, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try
                 ' Only a comentario_3 shorter than three characters, and an event accepted by
@@ -81,7 +81,7 @@ Partial Module Module2_3
                                 rs_esta_remoto = New ADODB.Recordset
                                 ' Opened with the same dynamic, read-only cursor. The only thing
                                 ' tested is whether num_soc_cms has any row in deshabilita_est.
-                                rs_esta_remoto.Open(cmd_esta, , 2, 1)
+                                rs_esta_remoto.Open(cmd_esta, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                 ' With no row for the number, the event is stored as pending
                                 ' through temp_dat_id_m3. With a row, it is written straight to
                                 ' history with an automatic-dispatch note. The two outcomes never
@@ -206,7 +206,7 @@ saltar_rs:
             cmd_esta.CommandText = "select * from deshabilita_est where numero = ?"
             cmd_esta.Parameters.Append(cmd_esta.CreateParameter("numero", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 255, Convert.ToString(num_soc_cms)))
             rs_esta_remoto = New ADODB.Recordset
-            rs_esta_remoto.Open(cmd_esta, , 2, 1)
+            rs_esta_remoto.Open(cmd_esta, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If rs_esta_remoto.EOF Then
 

@@ -39,7 +39,7 @@ Partial Module Module2_3
 
             ' Single quotes are doubled so the values stay inside the SQL literals. Open uses
             ' cursor type 2 (adOpenDynamic) and lock type 1 (adLockReadOnly).
-            dato.Open("select * from usuarios where cuenta_mst = '" & Replace(CStr(cuenta), "'", "''") & "' and num_part = '" & Replace(CStr(num_part), "'", "''") & "'", dbs, 2, 1)
+            dato.Open("select * from usuarios where cuenta_mst = '" & Replace(CStr(cuenta), "'", "''") & "' and num_part = '" & Replace(CStr(num_part), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try
                 ' Only codes shorter than three characters go through the per-user lookup. Longer
@@ -57,7 +57,7 @@ Partial Module Module2_3
                             If us_zn1_id(dato.Fields("usr").Value.ToString(), zona) Then
 
                                 dato2 = New ADODB.Recordset
-                                dato2.Open("select * from deshabilita_est where numero = '" & Replace(CStr(est_num), "'", "''") & "'", dbs, 2, 1)
+                                dato2.Open("select * from deshabilita_est where numero = '" & Replace(CStr(est_num), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                 ' If est_num has no row in deshabilita_est, the event is queued
                                 ' through temp_dat_id_m3. If a row exists, it is recorded through
                                 ' hist_dat_id with the automatic-dispatch text.
@@ -170,7 +170,7 @@ Partial Module Module2_3
             ' verifica_evento returns false, when no user passes us_zn1_id, or when the inner
             ' block throws. It labels the event with descrip instead of a user name.
             dato2 = New ADODB.Recordset
-            dato2.Open("select * from deshabilita_est where numero = '" & Replace(CStr(est_num), "'", "''") & "'", dbs, 2, 1)
+            dato2.Open("select * from deshabilita_est where numero = '" & Replace(CStr(est_num), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If dato2.EOF Then
                 Try
                     If pasada_cierre(cuenta, num_part) Then

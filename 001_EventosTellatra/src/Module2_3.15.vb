@@ -22,7 +22,7 @@ Partial Module Module2_3
                 ' The arguments 2 and 1 are ADODB's adOpenDynamic cursor and adLockReadOnly lock;
                 ' the recordset is only read to test whether a row exists, and all writes go
                 ' through dbs.Execute.
-                rs_cierre.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, 2, 1)
+                rs_cierre.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' EOF is False when at least one row matches this account and partition; the row
                 ' is then updated in place, otherwise a new row is inserted. nom_cuenta and
                 ' particion are written only on insert, and an update leaves them unchanged.
@@ -54,7 +54,7 @@ Partial Module Module2_3
             Try
                 'inicia tabla apertura
                 rs_apertura = New ADODB.Recordset
-                rs_apertura.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, 2, 1)
+                rs_apertura.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' The apertura flag is cleared only if a row already exists; unlike cierre, no row
                 ' is inserted when none is found.
                 If rs_apertura.EOF = False Then
@@ -79,7 +79,7 @@ Partial Module Module2_3
             Try
                 'inicia tabla horario
                 rs_horario = New ADODB.Recordset
-                rs_horario.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, 2, 1)
+                rs_horario.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs_horario.EOF = False Then
                     ' Both schedule flags change in one statement, so apertura '0' and cierre '1'
                     ' are never left half-updated for a matched row.
@@ -111,7 +111,7 @@ Partial Module Module2_3
                 'actualizar el autotest
                 rs_autotest = New ADODB.Recordset
                 ' All columns are selected because the sincronico field is read below.
-                rs_autotest.Open("select * from autotest where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, 2, 1)
+                rs_autotest.Open("select * from autotest where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs_autotest.EOF = False Then
                     ' A NULL sincronico leaves the row untouched. Only a value whose text is
                     ' exactly "False" resets the timer, so "True" or any other text also skips the

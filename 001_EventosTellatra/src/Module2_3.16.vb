@@ -45,7 +45,7 @@ Partial Module Module2_3
             ' Single quotes are doubled before being concatenated into the SQL, so a value like
             ' O'Neil stays inside its literal. Cursor type 2 is dynamic and lock type 1 is
             ' read-only, which is enough for reading the user rows.
-            usuarios.Open("select * from usuarios where cuenta_mst = '" & Replace(codigo_SIA_CI_NT_m3 & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, 2, 1)
+            usuarios.Open("select * from usuarios where cuenta_mst = '" & Replace(codigo_SIA_CI_NT_m3 & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try
 

@@ -20,7 +20,7 @@ Partial Module Module2_3
 
             Try
 
-                rec_part_m0.Open("select * from particiones where cuenta_mst = '" & Replace(cuenta_Cta_desh_m3, "'", "''") & "' and num_part = '" & num_part_Cta_desh_m3 & "'", dbs, 2, 1)
+                rec_part_m0.Open("select * from particiones where cuenta_mst = '" & Replace(cuenta_Cta_desh_m3, "'", "''") & "' and num_part = '" & num_part_Cta_desh_m3 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
 
                 If rec_part_m0.EOF = False Then
@@ -73,7 +73,7 @@ Partial Module Module2_3
 
             Try
 
-                rec_auto_m0.Open("select * from autotest where cuenta_mst = '" & Replace(cuenta_Cta_desh_m3, "'", "''") & "' and num_part = '" & num_part_Cta_desh_m3 & "'", dbs, 2, 1)
+                rec_auto_m0.Open("select * from autotest where cuenta_mst = '" & Replace(cuenta_Cta_desh_m3, "'", "''") & "' and num_part = '" & num_part_Cta_desh_m3 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If rec_auto_m0.EOF = False Then
 
@@ -145,11 +145,11 @@ Partial Module Module2_3
 
         Try
 
-            rec_cliente_evt_call0.Open("select cuenta,estacion from cliente where cuenta = '" + Replace(cuenta_evt_call0, "'", "''") + "'", dbs, 2, 1)
+            rec_cliente_evt_call0.Open("select cuenta,estacion from cliente where cuenta = '" + Replace(cuenta_evt_call0, "'", "''") + "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rec_cliente_evt_call0.EOF = False Then
                 If Not IsDBNull(rec_cliente_evt_call0.Fields("estacion").Value) And rec_cliente_evt_call0.Fields("estacion").Value.ToString <> "" Then
                     Dim blo_estacion As New Recordset
-                    blo_estacion.Open("select * from estaciones where numero = " + rec_cliente_evt_call0.Fields("estacion").Value.ToString, dbs, 2, 1)
+                    blo_estacion.Open("select * from estaciones where numero = " + rec_cliente_evt_call0.Fields("estacion").Value.ToString, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If blo_estacion.EOF = True Then
                         numero_estacion_evt_call0 = "0"
                     Else
@@ -172,7 +172,7 @@ Partial Module Module2_3
 
             num_part_evt_call0 = Format(part_evt_call0, "000")
 
-            rec_dsh_rt1_evt_call0.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" + Replace(cuenta_evt_call0, "'", "''") + "'", dbs, 2, 1)
+            rec_dsh_rt1_evt_call0.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" + Replace(cuenta_evt_call0, "'", "''") + "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rec_dsh_rt1_evt_call0.EOF = False Then
                 Dim array_desh_m3(7) As String
                 array_desh_m3(0) = cuenta_evt_call0
@@ -191,13 +191,13 @@ Partial Module Module2_3
             End If
             rec_dsh_rt1_evt_call0.Close()
 
-            rec_part_evt_call0.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" + Replace(cuenta_evt_call0, "'", "''") + "' and num_part = '" + num_part_evt_call0 + "'", dbs, 2, 1)
+            rec_part_evt_call0.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" + Replace(cuenta_evt_call0, "'", "''") + "' and num_part = '" + num_part_evt_call0 + "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rec_part_evt_call0.EOF = True Then
 
 
                 dsh_est_evt_call0 = New Recordset
 
-                dsh_est_evt_call0.Open("select * from deshabilita_est where numero = '" + numero_estacion_evt_call0 + "'", dbs, 2, 1)
+                dsh_est_evt_call0.Open("select * from deshabilita_est where numero = '" + numero_estacion_evt_call0 + "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If dsh_est_evt_call0.EOF = True Then
                     If idioma = "English" Then
@@ -258,7 +258,7 @@ Partial Module Module2_3
 
                 dsh_est_evt_call0 = New Recordset
 
-                dsh_est_evt_call0.Open("select * from deshabilita_est where numero = '" + numero_estacion_evt_call0 + "'", dbs, 2, 1)
+                dsh_est_evt_call0.Open("select * from deshabilita_est where numero = '" + numero_estacion_evt_call0 + "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If dsh_est_evt_call0.EOF = True Then
                     If idioma = "English" Then

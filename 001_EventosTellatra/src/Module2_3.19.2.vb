@@ -14,7 +14,7 @@ Partial Module Module2_3
                 ' hist_cuentas keeps one row per cuenta_mst and num_part, so the latest event
                 ' replaces the previous one and a new pair is inserted. Cursor 2 is adOpenDynamic
                 ' and lock 1 is adLockReadOnly.
-                rs.Open("select cuenta_mst, num_part from hist_cuentas where cuenta_mst = '" & texto_sql(cuenta_mst_hst_cta0) & "' and num_part = '" & texto_sql(num_part_hst_cta0) & "'", dbs, 2, 1)
+                rs.Open("select cuenta_mst, num_part from hist_cuentas where cuenta_mst = '" & texto_sql(cuenta_mst_hst_cta0) & "' and num_part = '" & texto_sql(num_part_hst_cta0) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs.EOF = False Then
                     dbs.Execute("update hist_cuentas set fecha = '" & texto_sql(fecha_hst_cta0) & "', hora = '" & texto_sql(hora_hst_cta0) & "', nom_cuenta = '" & texto_sql(nom_cuenta_hst_cta0) & "', particion = '" & texto_sql(particion_hst_cta0) & "', codigo = '" & texto_sql(codigo_hst_cta0) & "', tipo = '" & texto_sql(tipo_hst_cta0) & "', descripcion = '" & texto_sql(descripcion_hst_cta) & "' where cuenta_mst = '" & texto_sql(cuenta_mst_hst_cta0) & "' and num_part = '" & texto_sql(num_part_hst_cta0) & "'")
                 Else
@@ -160,7 +160,7 @@ Partial Module Module2_3
                 Dim rs As New ADODB.Recordset
                 ' Forwarding happens only when app_ext_web_tipo has a row for this account and
                 ' event type.
-                rs.Open("select * from app_ext_web_tipo where cuenta = '" & texto_sql(cuenta_mst) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, 2, 1)
+                rs.Open("select * from app_ext_web_tipo where cuenta = '" & texto_sql(cuenta_mst) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs.EOF = False Then
                     Dim array_enviar_notificaciones(8) As String
                     array_enviar_notificaciones(0) = cuenta_mst
@@ -206,7 +206,7 @@ Partial Module Module2_3
                         mp.Add("indice", indice)
 
                         ' Only the first row of app_ext_web is used as the endpoint.
-                        rs_app_ext_web.Open("select * from app_ext_web", dbs, 2, 1)
+                        rs_app_ext_web.Open("select * from app_ext_web", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs_app_ext_web.EOF = False Then
                             If IsDBNull(rs_app_ext_web.Fields("address").Value) = False AndAlso IsDBNull(rs_app_ext_web.Fields("enable").Value) = False Then
                                 ' enable is compared as a Boolean, so its text must convert (True,

@@ -140,7 +140,7 @@ Partial Module Module2_3
                 ' The size is at least 1 so an empty account text still yields a valid
                 ' variable-length parameter.
                 cmd_cc.Parameters.Append(cmd_cc.CreateParameter("", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(cuenta_txt.Length, 1), cuenta_txt))
-                reg_cent_costos.Open(cmd_cc, , 2, 1)
+                reg_cent_costos.Open(cmd_cc, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' With no matching client, the centre is stored as an empty string.
                 If reg_cent_costos.EOF = False Then
                     cent_costos = (reg_cent_costos.Fields.Item("cent_cost").Value).ToString

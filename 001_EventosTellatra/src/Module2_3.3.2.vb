@@ -72,7 +72,7 @@ Partial Module Module2_3
             rs_d = New ADODB.RecordsetClass
             ' Cursor type 2 and lock type 1 open a dynamic, read-only recordset. Every later query
             ' uses the same pair.
-            rs_d.Open("select * from zonas where cuenta_mst = '" & sql_texto_cid(cliente_CID) & "' and num_part = '" & sql_texto_cid(num_part_CID) & "'", dbs, 2, 1)
+            rs_d.Open("select * from zonas where cuenta_mst = '" & sql_texto_cid(cliente_CID) & "' and num_part = '" & sql_texto_cid(num_part_CID) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             '_________________________________________________________________________________________________________________
             If Len(origen_gps) < 3 Then
 
@@ -115,7 +115,7 @@ Partial Module Module2_3
                                     ' If deshabilita_est has a row for reasing, the alarm goes
                                     ' straight to history instead of the queue. Notifications are
                                     ' sent either way.
-                                    rs_des.Open("select * from deshabilita_est where numero = '" & sql_texto_cid(reasing) & "'", dbs, 2, 1)
+                                    rs_des.Open("select * from deshabilita_est where numero = '" & sql_texto_cid(reasing) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                     If rs_des.EOF = True Then
                                         temp_dat_id_m3(New String() {cliente_CID, nomb_cuenta_CID, part_CID, tipo_CID, prioridad_CID, codigo_CID & " - (" & temp_id_CID & ")", rs_d.Fields("descripcion").Value.ToString & mensaje_CID & " - (" & zona_CID & ")", num_part_CID, reasing, "A", rerpot_ev, receptor_CID, linea_CID, verifica_instalador, Nothing})
@@ -183,7 +183,7 @@ Partial Module Module2_3
             Else
 
                 Dim rs_des As New ADODB.RecordsetClass
-                rs_des.Open("select * from deshabilita_est where numero = '" & sql_texto_cid(reasing) & "'", dbs, 2, 1)
+                rs_des.Open("select * from deshabilita_est where numero = '" & sql_texto_cid(reasing) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If rs_des.EOF = True Then
                     temp_dat_id_m3(New String() {cliente_CID, nomb_cuenta_CID, part_CID, tipo_CID, prioridad_CID, codigo_CID & " - (" & temp_id_CID & ")", siglas_CID & mensaje_CID & " - (" & zona_CID & ")", num_part_CID, reasing, "A", rerpot_ev, receptor_CID, linea_CID, verifica_instalador, Nothing})
@@ -217,9 +217,9 @@ verifica_gps:
                 ' The existing row is looked up by device id when one is known, otherwise by
                 ' account.
                 If part_id_gps <> "" Then
-                    rs_d_gps.Open("select id_disp from gps_reg where id_disp = '" & sql_texto_cid(part_id_gps) & "'", dbs, 2, 1)
+                    rs_d_gps.Open("select id_disp from gps_reg where id_disp = '" & sql_texto_cid(part_id_gps) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 Else
-                    rs_d_gps.Open("select cuenta_mst from gps_reg where cuenta_mst = '" & sql_texto_cid(cliente_CID) & "'", dbs, 2, 1)
+                    rs_d_gps.Open("select cuenta_mst from gps_reg where cuenta_mst = '" & sql_texto_cid(cliente_CID) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 End If
 
                 ' No row means insert. An update by cuenta_mst rewrites every gps_reg row of that
@@ -243,7 +243,7 @@ verifica_gps:
             '_______________________________________________________________________________
 verifica_autotest:
             ' Every path that does not throw ends here, including inactive zones.
-            rs_ver_temp.Open("select * from autotest where cuenta_mst = '" & sql_texto_cid(cliente_CID) & "' and num_part = '" & sql_texto_cid(num_part_CID) & "'", dbs, 2, 1)
+            rs_ver_temp.Open("select * from autotest where cuenta_mst = '" & sql_texto_cid(cliente_CID) & "' and num_part = '" & sql_texto_cid(num_part_CID) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If rs_ver_temp.EOF = False Then
                 ' Only a non-null "False" in sincronico restarts the timer. Rows with null or

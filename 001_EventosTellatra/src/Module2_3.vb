@@ -230,7 +230,7 @@ Partial Module Module2_3
 
                 ' Cursor type 2 and lock type 1 are the ADODB dynamic cursor and read-only lock;
                 ' the card id is looked up as a user number in usuarios.
-                usr_bosh.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m3 & "'", dbs, 2, 1)
+                usr_bosh.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m3 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If usr_bosh.EOF = False Then
 
@@ -339,7 +339,7 @@ Partial Module Module2_3
             ' The account is a bound parameter, while the integer zone is written into the text;
             ' both sides compare zona as a signed integer, so a stored "05" matches 5. Only the
             ' first matching camera row is used.
-            select_camera_ip_m3.Open(comando_parametros_sql(dbs, "select cuenta_mst,direccion_IP,chrome,usuario,password,grabador,area,vlc_player,CAST(zona AS SIGNED) as tmp_zone from camaraip where cuenta_mst = ? and CAST(zona AS SIGNED) = " & us_zn, cuenta_m3), , 2, 1)
+            select_camera_ip_m3.Open(comando_parametros_sql(dbs, "select cuenta_mst,direccion_IP,chrome,usuario,password,grabador,area,vlc_player,CAST(zona AS SIGNED) as tmp_zone from camaraip where cuenta_mst = ? and CAST(zona AS SIGNED) = " & us_zn, cuenta_m3), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If select_camera_ip_m3.EOF = False Then
 
@@ -373,7 +373,7 @@ Partial Module Module2_3
 
                     ' The id lookup runs even when vlc_player is not True, so a pop-up queued
                     ' earlier for this account and zone still returns its id.
-                    id_popup_cam.Open(comando_parametros_sql(dbs, "select cuenta_mst,CAST(zona AS SIGNED) as tmp_zone,id from pop_up_cam where cuenta_mst = ? and CAST(zona AS SIGNED) = " & us_zn, cuenta_m3), , 2, 1)
+                    id_popup_cam.Open(comando_parametros_sql(dbs, "select cuenta_mst,CAST(zona AS SIGNED) as tmp_zone,id from pop_up_cam where cuenta_mst = ? and CAST(zona AS SIGNED) = " & us_zn, cuenta_m3), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     If id_popup_cam.EOF = False Then
 

@@ -44,7 +44,7 @@ Partial Module Module2_4
             ' Single quotes are doubled so the values stay inside the SQL string literals, and
             ' appending "" turns a Nothing value into an empty string. Cursor type 2 and lock type
             ' 1 are the ADO dynamic cursor and read-only lock.
-            rec_user.Open("select * from usuarios where cuenta_mst = '" & Replace(cta & "", "'", "''") & "' and num_part = '" & Replace(particion & "", "'", "''") & "'", dbs, 2, 1)
+            rec_user.Open("select * from usuarios where cuenta_mst = '" & Replace(cta & "", "'", "''") & "' and num_part = '" & Replace(particion & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Dim usuario_encontrado As Boolean = False
             '****************************************** ANTES DE APERTURA
@@ -68,7 +68,7 @@ Partial Module Module2_4
                                     ' No row in deshabilita_est for this id means the event is
                                     ' queued for operators. A row means it goes straight to
                                     ' history as auto-dispatched.
-                                    rec_desh_id.Open("select * from deshabilita_est where numero = '" & Replace(id & "", "'", "''") & "'", dbs, 2, 1)
+                                    rec_desh_id.Open("select * from deshabilita_est where numero = '" & Replace(id & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                     If (rec_desh_id.EOF = True) Then
 
                                         If idioma = "English" Then
@@ -120,7 +120,7 @@ Partial Module Module2_4
                                     End If
                                 ElseIf pasada_apert(cta, particion) = True Then
                                     rec_desh_id = New ADODB.Recordset
-                                    rec_desh_id.Open("select * from deshabilita_est where numero = '" & Replace(id & "", "'", "''") & "'", dbs, 2, 1)
+                                    rec_desh_id.Open("select * from deshabilita_est where numero = '" & Replace(id & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                     If (rec_desh_id.EOF = True) Then
 
                                         If idioma = "English" Then
@@ -156,7 +156,7 @@ Partial Module Module2_4
                                     End If
                                 Else
                                     rec_desh_id = New ADODB.Recordset
-                                    rec_desh_id.Open("select * from deshabilita_est where numero = '" & Replace(id & "", "'", "''") & "'", dbs, 2, 1)
+                                    rec_desh_id.Open("select * from deshabilita_est where numero = '" & Replace(id & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                     If (rec_desh_id.EOF = True) Then
 
                                         ' A normal opening keeps codden and prioridad as received,
@@ -210,7 +210,7 @@ Partial Module Module2_4
                 If fuera_apert(cta, particion) = True Then
                     Try
                         rec_desh_id = New ADODB.Recordset
-                        rec_desh_id.Open("select * from deshabilita_est where numero = '" & Replace(id & "", "'", "''") & "'", dbs, 2, 1)
+                        rec_desh_id.Open("select * from deshabilita_est where numero = '" & Replace(id & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If (rec_desh_id.EOF = True) Then
 
                             If idioma = "English" Then
@@ -251,7 +251,7 @@ Partial Module Module2_4
                     Try
                         If pasada_apert(cta, particion) = True Then
                             rec_desh_id = New ADODB.Recordset
-                            rec_desh_id.Open("select * from deshabilita_est where numero = '" & Replace(id & "", "'", "''") & "'", dbs, 2, 1)
+                            rec_desh_id.Open("select * from deshabilita_est where numero = '" & Replace(id & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                             If (rec_desh_id.EOF = True) Then
                                 If idioma = "English" Then
@@ -286,7 +286,7 @@ Partial Module Module2_4
                             End If
                         Else
                             rec_desh_id = New ADODB.Recordset
-                            rec_desh_id.Open("select * from deshabilita_est where numero = '" & Replace(id & "", "'", "''") & "'", dbs, 2, 1)
+                            rec_desh_id.Open("select * from deshabilita_est where numero = '" & Replace(id & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                             If (rec_desh_id.EOF = True) Then
                                 array_temp_dat_id_m4(New String() {cta, codigo_mg, mg_forma, codden, prioridad, codigo & " - (" & dbcode & ")", des & " - (" & zona_num & ")", particion, id, "O", mg_tecnologia, mg_tipo, tipo_receptor, "", Nothing})

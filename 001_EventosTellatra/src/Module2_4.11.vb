@@ -59,7 +59,7 @@ Partial Module Module2_4
             cmd.Parameters.Append(cmd.CreateParameter("num_part", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(num_part_param)), num_part_param))
             ' CursorType 2 and LockType 1 are adOpenDynamic and adLockReadOnly; the rows are only
             ' read here.
-            rs1.Open(cmd, , 2, 1)
+            rs1.Open(cmd, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Try
                 ' Only events whose reference is shorter than three characters go through the user
                 ' lookup. For example, "" or "12" enter it, while "ABC" goes straight to the

@@ -27,7 +27,7 @@ Partial Module Module2_4
         Try
             ' Quotes are doubled to keep values inside the SQL literals; appending "" turns
             ' Nothing into an empty string.
-            rs.Open("select * from autotest where cuenta_mst = '" & Replace(cod_prev & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, 2, 1)
+            rs.Open("select * from autotest where cuenta_mst = '" & Replace(cod_prev & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' Keeps one autotest row per account and partition: inserts it when absent, otherwise
             ' resets temp1 to '0' and restamps the time.
             If rs.EOF Then

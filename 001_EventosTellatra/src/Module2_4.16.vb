@@ -25,7 +25,7 @@ Partial Module Module2_4
                 ' The account code has single quotes doubled, but the partition is concatenated as
                 ' is, so it must already be the three-digit string from event_call. Cursor type
                 ' 2 and lock type 1 are ADO's dynamic cursor and read-only lock.
-                rs_particiones_desh_m4.Open("select * from particiones where cuenta_mst = '" & Replace(CStr(codigo_desh_m4), "'", "''") & "' and num_part = '" & num_part_desh_m4 & "'", dbs, 2, 1)
+                rs_particiones_desh_m4.Open("select * from particiones where cuenta_mst = '" & Replace(CStr(codigo_desh_m4), "'", "''") & "' and num_part = '" & num_part_desh_m4 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 ' Only the first matching partition row is read; its nom_cuenta and particion fill
                 ' the two name slots of the history record, and the "not found" texts stand in
@@ -65,7 +65,7 @@ Partial Module Module2_4
             End Try
 
             Try
-                rs_autotest_TEMP_desh_m4.Open("select * from autotest where cuenta_mst = '" & Replace(CStr(codigo_desh_m4), "'", "''") & "' and num_part = '" & num_part_desh_m4 & "'", dbs, 2, 1)
+                rs_autotest_TEMP_desh_m4.Open("select * from autotest where cuenta_mst = '" & Replace(CStr(codigo_desh_m4), "'", "''") & "' and num_part = '" & num_part_desh_m4 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' The reset happens only when an autotest row exists, its sincronico value is not
                 ' null, and that value's text is exactly "False". A Boolean False prints as
                 ' "False"; a null is skipped.
@@ -127,7 +127,7 @@ Partial Module Module2_4
             ' non-null and non-empty, and estaciones has that numero. Every other case yields "0".
             ' Example: estacion 12 with an estaciones row 12 gives "12"; without that row it gives
             ' "0".
-            rs_cliente_evt_call0.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, 2, 1)
+            rs_cliente_evt_call0.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If rs_cliente_evt_call0.EOF = False Then
                 If IsDBNull(rs_cliente_evt_call0.Fields("estacion").Value) = False And rs_cliente_evt_call0.Fields("estacion").Value.ToString = "" = False Then
@@ -135,7 +135,7 @@ Partial Module Module2_4
                     Dim rs_estaciones As New ADODB.RecordsetClass
                     ' The estacion value goes in unquoted, so a non-numeric value makes the query
                     ' fail and jumps to the handler with nothing recorded.
-                    rs_estaciones.Open("select * from estaciones where numero = " & rs_cliente_evt_call0.Fields("estacion").Value.ToString, dbs, 2, 1)
+                    rs_estaciones.Open("select * from estaciones where numero = " & rs_cliente_evt_call0.Fields("estacion").Value.ToString, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rs_estaciones.EOF = True Then
                         num_estacion = "0"
                     Else
@@ -162,7 +162,7 @@ Partial Module Module2_4
             num_part_evt_call0 = Format(num_part_temp, "000")
             'Fin módulo de particiones
 
-            rs_desh_evt_call0.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, 2, 1)
+            rs_desh_evt_call0.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' The disabled check happens before the partition lookup, so disabled accounts never
             ' reach the queue or the code "3"/"8" history records.
             If rs_desh_evt_call0.EOF = False Then '# Cuenta deshabilitada - Envia a tramitar Zona 
@@ -176,13 +176,13 @@ Partial Module Module2_4
             End If
             rs_desh_evt_call0.Close()
 
-            rs_part_evt_call0.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "' and num_part = '" & num_part_evt_call0 & "'", dbs, 2, 1)
+            rs_part_evt_call0.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "' and num_part = '" & num_part_evt_call0 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If rs_part_evt_call0.EOF = True Then '# Partición no encontrada
                 rs_desh_est_evt_call0 = New ADODB.RecordsetClass
                 ' Here the station number is quoted as text, unlike the numeric estaciones query.
                 ' An unresolved station is looked up as '0'.
-                rs_desh_est_evt_call0.Open("select * from deshabilita_est where numero = '" & num_estacion & "'", dbs, 2, 1)
+                rs_desh_est_evt_call0.Open("select * from deshabilita_est where numero = '" & num_estacion & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs_desh_est_evt_call0.EOF = True Then
                     If idioma = "English" Then 'Idioma Sistema
                         ' array_temp_dat_id_m4 slot order differs from hist_dat_id: account,
@@ -208,7 +208,7 @@ Partial Module Module2_4
                 rs_desh_est_evt_call0.Close()
             Else
                 rs_desh_est = New ADODB.RecordsetClass
-                rs_desh_est.Open("select * from deshabilita_est where numero = '" & num_estacion & "'", dbs, 2, 1)
+                rs_desh_est.Open("select * from deshabilita_est where numero = '" & num_estacion & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs_desh_est.EOF = True Then
                     If idioma = "English" Then 'Idioma Sistema
                         ' The partition names are read here, while rs_part_evt_call0 is still

@@ -222,7 +222,7 @@ Partial Module Module2_4
                     cmd.Parameters.Append(cmd.CreateParameter(, DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Math.Max(texto.Length, 1), If(IsDBNull(valor), valor, texto)))
                 Next
                 ' Option 1 is adCmdText, so the command text is run as a plain SQL statement.
-                cmd.Execute(, , 1)
+                cmd.Execute(, , CommandTypeEnum.adCmdText)
             Catch ex As Exception
                 Err.Clear()
                 ' An insert failure is handled here, not by the outer Catch. It is logged but

@@ -151,7 +151,7 @@ Partial Module Module2_4
             Try
                 ' fecha and hora take the module's fecha_mon and hora_mon, while fecha_d and
                 ' hora_d take the event's own date and time. Option 1 is adCmdText.
-                dbc_log_m4.Execute("insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES ('" & sql_txt_m4(cuenta_mst) & "','" & fecha_mon & "','" & sql_txt_m4(tipo_us) & "','" & hora_mon & "','" & sql_txt_m4(nombre) & "','" & sql_txt_m4(particion) & "','" & sql_txt_m4(tipo_evento) & "','" & sql_txt_m4(cod_evento) & "','" & sql_txt_m4(descrip_evento) & "','" & sql_txt_m4(num_part) & "','" & horapr & "','" & fechpr & "','" & "Registro Automático del Sistema" & "','" & sql_txt_m4(receptor) & "','" & sql_txt_m4(linea) & "','" & sql_txt_m4(latitud) & "','" & sql_txt_m4(longitud) & "','" & sql_txt_m4(id_disp) & "')", , 1)
+                dbc_log_m4.Execute("insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES ('" & sql_txt_m4(cuenta_mst) & "','" & fecha_mon & "','" & sql_txt_m4(tipo_us) & "','" & hora_mon & "','" & sql_txt_m4(nombre) & "','" & sql_txt_m4(particion) & "','" & sql_txt_m4(tipo_evento) & "','" & sql_txt_m4(cod_evento) & "','" & sql_txt_m4(descrip_evento) & "','" & sql_txt_m4(num_part) & "','" & horapr & "','" & fechpr & "','" & "Registro Automático del Sistema" & "','" & sql_txt_m4(receptor) & "','" & sql_txt_m4(linea) & "','" & sql_txt_m4(latitud) & "','" & sql_txt_m4(longitud) & "','" & sql_txt_m4(id_disp) & "')", , ADODB.CommandTypeEnum.adCmdText)
                 hist_dat_gps = True
             Catch ex As Exception
                 Err.Clear()
@@ -197,7 +197,7 @@ Partial Module Module2_4
             ' pi 5 give " - RG:2 - SDI:5".
             If id_bosh_m4 > 0 Then
 
-                rs_idbosch_m4.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m4 & "'", dbs, 2, 1)
+                rs_idbosch_m4.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m4 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs_idbosch_m4.EOF = False Then
                     namebosch = namebosch & " - ID: " & rs_idbosch_m4.Fields("nombre").Value.ToString & " - " & id_bosh_m4
                 End If
@@ -261,7 +261,7 @@ Partial Module Module2_4
             Dim rs_pop_cam_m4 As New ADODB.Recordset
             ' Casting zona to signed lets a stored "03" match zone 3. Only the first matching
             ' camera is used.
-            rs_pop_cam_m4.Open("select cuenta_mst,direccion_IP,chrome,usuario,password,grabador,area,vlc_player,CAST(zona AS SIGNED) as tmp_zone from camaraip where cuenta_mst = '" & sql_txt_m4(cuenta_m4) & "' and CAST(zona AS SIGNED) = " & zone_m4.ToString & "", dbs, 2, 1)
+            rs_pop_cam_m4.Open("select cuenta_mst,direccion_IP,chrome,usuario,password,grabador,area,vlc_player,CAST(zona AS SIGNED) as tmp_zone from camaraip where cuenta_mst = '" & sql_txt_m4(cuenta_m4) & "' and CAST(zona AS SIGNED) = " & zone_m4.ToString & "", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rs_pop_cam_m4.EOF = False Then
                 Try
                     If Not IsDBNull(rs_pop_cam_m4.Fields("vlc_player").Value) AndAlso rs_pop_cam_m4.Fields("vlc_player").Value.ToString = "True" Then
@@ -277,7 +277,7 @@ Partial Module Module2_4
                 Try
                     ' This runs even when vlc_player is not "True", so a row queued earlier is
                     ' still returned.
-                    rs_pop_cam_id_m4.Open("select cuenta_mst,CAST(zona AS SIGNED) as tmp_zone,id from pop_up_cam where cuenta_mst = '" & sql_txt_m4(cuenta_m4) & "' and CAST(zona AS SIGNED) = " & zone_m4.ToString & "", dbs, 2, 1)
+                    rs_pop_cam_id_m4.Open("select cuenta_mst,CAST(zona AS SIGNED) as tmp_zone,id from pop_up_cam where cuenta_mst = '" & sql_txt_m4(cuenta_m4) & "' and CAST(zona AS SIGNED) = " & zone_m4.ToString & "", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rs_pop_cam_id_m4.EOF = False Then
                         Dim us_pp_id_prcs As String = rs_pop_cam_id_m4.Fields("id").Value.ToString
                         rs_pop_cam_id_m4.Close()

@@ -291,7 +291,7 @@ Partial Module Module2_4
                                 sql_txt(cuenta) & "','" & fecha_formato & "','" & sql_txt(id_evento) & "'," & If(hora_formato = "", "NULL", "'" & hora_formato & "'") & ",'" & sql_txt(TipoEvento) & "','" & sql_txt(fecha_str_sql) & "','" & _
                                 sql_txt(particion) & "','" & sql_txt(codigo) & "','" & sql_txt(descrip) & "','" & sql_txt(num_part) & "','" & hora_mon & "','" & fecha_mon & "','" & sql_txt(fecha_d2) & "','" & comentario & "','" & _
                                 sql_txt(clacificar) & "','" & sql_txt(fecha_organizacion) & "','" & comentario & "','" & fecha_formato & "','" & hora_formato & "','" & fecha_formato & "','" & hora_formato & "','" & _
-                                fecha_mon & "','" & hora_mon & "','" & sql_txt(cent_cost) & "')", , 1)
+                                fecha_mon & "','" & hora_mon & "','" & sql_txt(cent_cost) & "')", , CommandTypeEnum.adCmdText)
 
             Catch ex As Exception
                 Err.Clear()

@@ -52,12 +52,12 @@ Partial Module Module2_4
             rs_evento = New ADODB.Recordset
             ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly. The connection
             ' comes from the Command, so no connection argument is passed.
-            rs_evento.Open(sql_cmd_gps("select * from correos_tag_gprs_conf where cuenta = ? and tag = ?", cuenta_gps_send_sms_msj_whats, tag_gps_send_sms_msj_whats), , 2, 1)
+            rs_evento.Open(sql_cmd_gps("select * from correos_tag_gprs_conf where cuenta = ? and tag = ?", cuenta_gps_send_sms_msj_whats, tag_gps_send_sms_msj_whats), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While rs_evento.EOF = False
                 rs2_gps = New ADODB.Recordset
                 ' This type table works as a filter. Only the existence of a row for this
                 ' recipient id and event type matters, and none of its fields are read.
-                rs2_gps.Open(sql_cmd_gps("select * from correos_tag_gprs_tipo where tag = ? and id_mail = ? and tipo = ?", tag_gps_send_sms_msj_whats, rs_evento.Fields("id").Value.ToString, tipo_gps_send_sms_msj_whats), , 2, 1)
+                rs2_gps.Open(sql_cmd_gps("select * from correos_tag_gprs_tipo where tag = ? and id_mail = ? and tipo = ?", tag_gps_send_sms_msj_whats, rs_evento.Fields("id").Value.ToString, tipo_gps_send_sms_msj_whats), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs2_gps.EOF = False Then
                     ' The e-mail description reads "description - name - (zone)", for example
                     ' "Ignition - Truck 7 - (Z1)".
@@ -79,10 +79,10 @@ Partial Module Module2_4
         End Try
         Try
             rs6_gps = New ADODB.Recordset
-            rs6_gps.Open(sql_cmd_gps("select * from sms_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta_gps_send_sms_msj_whats, tag_gps_send_sms_msj_whats), , 2, 1)
+            rs6_gps.Open(sql_cmd_gps("select * from sms_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta_gps_send_sms_msj_whats, tag_gps_send_sms_msj_whats), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While rs6_gps.EOF = False
                 rs5_gps = New ADODB.Recordset
-                rs5_gps.Open(sql_cmd_gps("select * from sms_msj_tag_gprs_tipo where tag = ? and id_sms = ? and tipo = ?", tag_gps_send_sms_msj_whats, rs6_gps.Fields("id").Value.ToString, tipo_gps_send_sms_msj_whats), , 2, 1)
+                rs5_gps.Open(sql_cmd_gps("select * from sms_msj_tag_gprs_tipo where tag = ? and id_sms = ? and tipo = ?", tag_gps_send_sms_msj_whats, rs6_gps.Fields("id").Value.ToString, tipo_gps_send_sms_msj_whats), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs5_gps.EOF = False Then
                     ' SMS and WhatsApp text uses a different layout from e-mail: "description -
                     ' (name - (zone)". For example, "Ignition - (Truck 7 - (Z1)".
@@ -100,7 +100,7 @@ Partial Module Module2_4
         End Try
         Try
             rs7_gps = New ADODB.Recordset
-            rs7_gps.Open(sql_cmd_gps("select * from whats_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta_gps_send_sms_msj_whats, tag_gps_send_sms_msj_whats), , 2, 1)
+            rs7_gps.Open(sql_cmd_gps("select * from whats_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta_gps_send_sms_msj_whats, tag_gps_send_sms_msj_whats), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While rs7_gps.EOF = False
                 Dim service As String = ""
                 ' If both send_telegram and send_whatsapp read "True", WhatsApp wins because it is
@@ -122,7 +122,7 @@ Partial Module Module2_4
                 End If
 
                 rs2_evento = New ADODB.Recordset
-                rs2_evento.Open(sql_cmd_gps("select * from whats_msj_tag_gprs_tipo where tag = ? and id_sms = ? and tipo = ?", tag_gps_send_sms_msj_whats, rs7_gps.Fields("id").Value.ToString, tipo_gps_send_sms_msj_whats), , 2, 1)
+                rs2_evento.Open(sql_cmd_gps("select * from whats_msj_tag_gprs_tipo where tag = ? and id_sms = ? and tipo = ?", tag_gps_send_sms_msj_whats, rs7_gps.Fields("id").Value.ToString, tipo_gps_send_sms_msj_whats), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs2_evento.EOF = False Then
                     sql_cmd_gps("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?)", cuenta_gps_send_sms_msj_whats, nom_cuenta_gps_send_sms_msj_whats, particion_gps_send_sms_msj_whats, tipo_gps_send_sms_msj_whats, prioridad_gps_send_sms_msj_whats, codigo_gps_send_sms_msj_whats, descripcion_gps_send_sms_msj_whats & " - (" & nombre_gps_send_sms_msj_whats & " - (" & zona_gps_send_sms_msj_whats & ")", num_part_gps_send_sms_msj_whats, gps_google.ToString, Format(date_log_gps_send_sms_msj_whats, "dd/MM/yyyy"), Format(time_log_gps_send_sms_msj_whats, "HH:mm:ss"), rs7_gps.Fields("num_sms").Value.ToString, service).Execute()
                     ' carga_db_app runs once for each WhatsApp or Telegram recipient queued, so it
@@ -146,23 +146,23 @@ Partial Module Module2_4
             rs_gps = New ADODB.Recordset
             ' Only groups linked to this account through grupos1.cuenta_mst are used.
             ' grupos.nombre is the key for the per-group config tables below.
-            rs_gps.Open(sql_cmd_gps("select * from grupos, grupos1 where grupos1.cuenta_mst = ? and grupos1.id_grupo =  grupos.id", cuenta_gps_send_sms_msj_whats), , 2, 1)
+            rs_gps.Open(sql_cmd_gps("select * from grupos, grupos1 where grupos1.cuenta_mst = ? and grupos1.id_grupo =  grupos.id", cuenta_gps_send_sms_msj_whats), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While rs_gps.EOF = False
                 ' The Try for each channel sits inside the group loop, so one group's failure does
                 ' not stop the next group. The outer Catch covers only the group query and the
                 ' loop cursor.
                 Try
                     rs_evento = New ADODB.Recordset
-                    rs_evento.Open(sql_cmd_gps("select * from correos_group_conf where grupo = ?", rs_gps.Fields("nombre").Value.ToString), , 2, 1)
+                    rs_evento.Open(sql_cmd_gps("select * from correos_group_conf where grupo = ?", rs_gps.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While rs_evento.EOF = False
                         rs2_gps = New ADODB.Recordset
-                        rs2_gps.Open(sql_cmd_gps("select * from correos_group_tipo where grupo = ? and id_mail = ? and tipo = ?", rs_gps.Fields("nombre").Value.ToString, rs_evento.Fields("id").Value.ToString, tipo_gps_send_sms_msj_whats), , 2, 1)
+                        rs2_gps.Open(sql_cmd_gps("select * from correos_group_tipo where grupo = ? and id_mail = ? and tipo = ?", rs_gps.Fields("nombre").Value.ToString, rs_evento.Fields("id").Value.ToString, tipo_gps_send_sms_msj_whats), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs2_gps.EOF = False Then
                             rs8_gps = New ADODB.Recordset
                             ' A group recipient is queued only when the tracker itself has at
                             ' least one e-mail row for this account and tag. The description takes
                             ' nombre from the first such row, not from the event's own name.
-                            rs8_gps.Open(sql_cmd_gps("select * from correos_tag_gprs_conf where cuenta = ? and tag = ?", cuenta_gps_send_sms_msj_whats, tag_gps_send_sms_msj_whats), , 2, 1)
+                            rs8_gps.Open(sql_cmd_gps("select * from correos_tag_gprs_conf where cuenta = ? and tag = ?", cuenta_gps_send_sms_msj_whats, tag_gps_send_sms_msj_whats), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If rs8_gps.EOF = False Then
                                 sql_cmd_gps("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES (?,?,?,?,?,?,?,?,?,?,?,?)", cuenta_gps_send_sms_msj_whats, nom_cuenta_gps_send_sms_msj_whats, particion_gps_send_sms_msj_whats, tipo_gps_send_sms_msj_whats, prioridad_gps_send_sms_msj_whats, codigo_gps_send_sms_msj_whats, descripcion_gps_send_sms_msj_whats & " - " & rs8_gps.Fields("nombre").Value.ToString & " - (" & zona_gps_send_sms_msj_whats & ")", num_part_gps_send_sms_msj_whats, gps_google.ToString, rs_evento.Fields("mail").Value.ToString, Format(date_log_gps_send_sms_msj_whats, "dd/MM/yyyy"), Format(time_log_gps_send_sms_msj_whats, "HH:mm:ss")).Execute()
                             End If
@@ -181,15 +181,15 @@ Partial Module Module2_4
                 End Try
                 Try
                     rs6_gps = New ADODB.Recordset
-                    rs6_gps.Open(sql_cmd_gps("select * from sms_msj_group_conf where grupo = ?", rs_gps.Fields("nombre").Value.ToString), , 2, 1)
+                    rs6_gps.Open(sql_cmd_gps("select * from sms_msj_group_conf where grupo = ?", rs_gps.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While rs6_gps.EOF = False
                         rs5_gps = New ADODB.Recordset
-                        rs5_gps.Open(sql_cmd_gps("select * from sms_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", rs_gps.Fields("nombre").Value.ToString, rs6_gps.Fields("id").Value.ToString, tipo_gps_send_sms_msj_whats), , 2, 1)
+                        rs5_gps.Open(sql_cmd_gps("select * from sms_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", rs_gps.Fields("nombre").Value.ToString, rs6_gps.Fields("id").Value.ToString, tipo_gps_send_sms_msj_whats), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs5_gps.EOF = False Then
                             rs8_gps = New ADODB.Recordset
                             ' The SMS for a group recipient also depends on the tracker's own SMS
                             ' config existing. Its name comes from that config's first row.
-                            rs8_gps.Open(sql_cmd_gps("select * from sms_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta_gps_send_sms_msj_whats, tag_gps_send_sms_msj_whats), , 2, 1)
+                            rs8_gps.Open(sql_cmd_gps("select * from sms_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta_gps_send_sms_msj_whats, tag_gps_send_sms_msj_whats), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If rs8_gps.EOF = False Then
                                 sms_msj(cuenta_gps_send_sms_msj_whats, nom_cuenta_gps_send_sms_msj_whats, particion_gps_send_sms_msj_whats, tipo_gps_send_sms_msj_whats, prioridad_gps_send_sms_msj_whats, codigo_gps_send_sms_msj_whats, descripcion_gps_send_sms_msj_whats & " - (" & rs8_gps.Fields("nombre").Value.ToString & " - (" & zona_gps_send_sms_msj_whats & ")", num_part_gps_send_sms_msj_whats, rs6_gps.Fields("num_sms").Value.ToString, rs6_gps.Fields("puerto").Value.ToString, gps_google.ToString)
                             End If
@@ -208,7 +208,7 @@ Partial Module Module2_4
                 End Try
                 Try
                     rs7_gps = New ADODB.Recordset
-                    rs7_gps.Open(sql_cmd_gps("select * from whats_msj_group_conf where grupo = ?", rs_gps.Fields("nombre").Value.ToString), , 2, 1)
+                    rs7_gps.Open(sql_cmd_gps("select * from whats_msj_group_conf where grupo = ?", rs_gps.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While rs7_gps.EOF = False
                         Dim service As String = ""
                         ' The same precedence applies here: a later "True" in send_whatsapp
@@ -229,13 +229,13 @@ Partial Module Module2_4
                         End If
 
                         rs2_evento = New ADODB.Recordset
-                        rs2_evento.Open(sql_cmd_gps("select * from whats_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", rs_gps.Fields("nombre").Value.ToString, rs7_gps.Fields("id").Value.ToString, tipo_gps_send_sms_msj_whats), , 2, 1)
+                        rs2_evento.Open(sql_cmd_gps("select * from whats_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", rs_gps.Fields("nombre").Value.ToString, rs7_gps.Fields("id").Value.ToString, tipo_gps_send_sms_msj_whats), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs2_evento.EOF = False Then
                             rs8_gps = New ADODB.Recordset
                             ' The WhatsApp or Telegram message for a group recipient likewise
                             ' requires a per-tag WhatsApp row. Its name comes from that row's
                             ' nombre.
-                            rs8_gps.Open(sql_cmd_gps("select * from whats_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta_gps_send_sms_msj_whats, tag_gps_send_sms_msj_whats), , 2, 1)
+                            rs8_gps.Open(sql_cmd_gps("select * from whats_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta_gps_send_sms_msj_whats, tag_gps_send_sms_msj_whats), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If rs8_gps.EOF = False Then
                                 sql_cmd_gps("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?)", cuenta_gps_send_sms_msj_whats, nom_cuenta_gps_send_sms_msj_whats, particion_gps_send_sms_msj_whats, tipo_gps_send_sms_msj_whats, prioridad_gps_send_sms_msj_whats, codigo_gps_send_sms_msj_whats, descripcion_gps_send_sms_msj_whats & " - (" & rs8_gps.Fields("nombre").Value.ToString & " - (" & zona_gps_send_sms_msj_whats & ")", num_part_gps_send_sms_msj_whats, gps_google.ToString, Format(date_log_gps_send_sms_msj_whats, "dd/MM/yyyy"), Format(time_log_gps_send_sms_msj_whats, "HH:mm:ss"), rs7_gps.Fields("num_sms").Value.ToString, service).Execute()
                                 ' As with tracker recipients, carga_db_app runs once for each

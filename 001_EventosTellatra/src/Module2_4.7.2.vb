@@ -90,7 +90,7 @@ Module Module2_4
         Try
             ' Only the first sms_conf row is read. Cursor type 2 is dynamic and lock type 1 is
             ' read-only.
-            tableX1_sms_msj_m4.Open("select * from sms_conf", dbs, 2, 1)
+            tableX1_sms_msj_m4.Open("select * from sms_conf", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If tableX1_sms_msj_m4.EOF = False Then
                 ' The port string is compared as a number. A non-numeric port throws here and
                 ' again at the port 7 check, and each throw is logged by its own catch.

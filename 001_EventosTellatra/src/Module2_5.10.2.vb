@@ -48,7 +48,7 @@ Partial Module Module2_5
             ' 2 and 1 are the ADO values for a dynamic cursor and read-only locking. Only the
             ' first matching row is read. Any further rows for the same account and partition play
             ' no part.
-            rs2.Open(cmd_horario, , 2, 1)
+            rs2.Open(cmd_horario, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ''objeto activo?
             If Not rs2.EOF Then

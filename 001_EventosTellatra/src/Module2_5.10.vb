@@ -56,7 +56,7 @@ Partial Module Module2_5
             ' Single quotes are doubled so a value such as O'Brien becomes O''Brien inside the
             ' literal. Appending "" turns Nothing into an empty string before Replace. The cursor
             ' type is 2 (dynamic) and the lock type is 1 (read-only), so rows are only read.
-            rs_apertura.Open("select * from usuarios where cuenta_mst = '" & Replace(txtcuenta_apertura & "", "'", "''") & "' and num_part = '" & Replace(txtnumpart_apertura & "", "'", "''") & "'", dbs, 2, 1)
+            rs_apertura.Open("select * from usuarios where cuenta_mst = '" & Replace(txtcuenta_apertura & "", "'", "''") & "' and num_part = '" & Replace(txtnumpart_apertura & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try
 
@@ -88,7 +88,7 @@ Partial Module Module2_5
                                     ' event goes. No row sends it to the pending table. A row
                                     ' sends it straight to history marked as automatically
                                     ' dispatched.
-                                    rs_dese.Open("select * from deshabilita_est where numero = '" & Replace(txtnumero_apertura & "", "'", "''") & "'", dbs, 2, 1)
+                                    rs_dese.Open("select * from deshabilita_est where numero = '" & Replace(txtnumero_apertura & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                     If rs_dese.EOF Then
 
@@ -183,7 +183,7 @@ Partial Module Module2_5
                                     If pasada_apert(txtcuenta_apertura, txtnumpart_apertura) = True Then
 
                                         rs_dese = New ADODB.RecordsetClass
-                                        rs_dese.Open("select * from deshabilita_est where numero = '" & Replace(txtnumero_apertura & "", "'", "''") & "'", dbs, 2, 1)
+                                        rs_dese.Open("select * from deshabilita_est where numero = '" & Replace(txtnumero_apertura & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                         If rs_dese.EOF Then
 
@@ -258,7 +258,7 @@ Partial Module Module2_5
                                         ' stored with its own state and description instead of a
                                         ' schedule label.
                                         rs_dese = New ADODB.RecordsetClass
-                                        rs_dese.Open("select * from deshabilita_est where numero = '" & Replace(txtnumero_apertura & "", "'", "''") & "'", dbs, 2, 1)
+                                        rs_dese.Open("select * from deshabilita_est where numero = '" & Replace(txtnumero_apertura & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                         If rs_dese.EOF Then
 
@@ -342,7 +342,7 @@ Partial Module Module2_5
                 Try
 
                     rs_dese = New ADODB.RecordsetClass
-                    rs_dese.Open("select * from deshabilita_est where numero = '" & Replace(txtnumero_apertura & "", "'", "''") & "'", dbs, 2, 1)
+                    rs_dese.Open("select * from deshabilita_est where numero = '" & Replace(txtnumero_apertura & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     If rs_dese.EOF Then
 
@@ -430,7 +430,7 @@ Partial Module Module2_5
                 If pasada_apert(txtcuenta_apertura, txtnumpart_apertura) = True Then
 
                     rs_dese = New ADODB.RecordsetClass
-                    rs_dese.Open("select * from deshabilita_est where numero = '" & Replace(txtnumero_apertura & "", "'", "''") & "'", dbs, 2, 1)
+                    rs_dese.Open("select * from deshabilita_est where numero = '" & Replace(txtnumero_apertura & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     If rs_dese.EOF Then
 
@@ -498,7 +498,7 @@ Partial Module Module2_5
                     ' The event is neither out of hours nor past schedule, so it is stored with
                     ' its own state and description and the cidevento-based user label.
                     rs_dese = New ADODB.RecordsetClass
-                    rs_dese.Open("select * from deshabilita_est where numero = '" & Replace(txtnumero_apertura & "", "'", "''") & "'", dbs, 2, 1)
+                    rs_dese.Open("select * from deshabilita_est where numero = '" & Replace(txtnumero_apertura & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     If rs_dese.EOF Then
 

@@ -42,7 +42,7 @@ Partial Module Module2_5
             ' Single quotes are doubled so the values stay inside the SQL string literals, e.g.
             ' ab'c becomes ab''c. The cursor arguments are adOpenDynamic (2) and adLockReadOnly
             ' (1).
-            res_users_notify.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_master & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, 2, 1)
+            res_users_notify.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_master & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Try
                 ' The per-user search runs only when una_zona is shorter than 3 characters and
                 ' verifica_evento accepts the code. Otherwise nothing here runs and the block
@@ -57,7 +57,7 @@ Partial Module Module2_5
                                 ' both is reported only as after-hours.
                                 If fuera_apert(cuenta_master, num_part) = True Then
                                     res_desh_apert = New ADODB.Recordset
-                                    res_desh_apert.Open("select * from deshabilita_est where numero = '" & Replace(n_i & "", "'", "''") & "'", dbs, 2, 1)
+                                    res_desh_apert.Open("select * from deshabilita_est where numero = '" & Replace(n_i & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                     ' No deshabilita_est row for n_i means the event is queued for
                                     ' the operators through temp_dat_id_m5. A row means it is
                                     ' written straight to history with the automatic-dispatch
@@ -99,7 +99,7 @@ Partial Module Module2_5
                                     ' Late opening is tested only after after-hours has failed.
                                     If pasada_apert(cuenta_master, num_part) = True Then
                                         res_desh_apert = New ADODB.Recordset
-                                        res_desh_apert.Open("select * from deshabilita_est where numero = '" & Replace(n_i & "", "'", "''") & "'", dbs, 2, 1)
+                                        res_desh_apert.Open("select * from deshabilita_est where numero = '" & Replace(n_i & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                         If res_desh_apert.EOF = True Then
                                             If idioma = "English" Then
                                                 temp_dat_id_m5({cuenta_master, fecha_evento, hora_evento, "OPENING HOURS LAST", descrip_zona, codigo & " - (" & usr & ")", res_users_notify.Fields("nombre").Value.ToString & " - (" & num_zona & ")", num_part, n_i, "O", latitud_evento, longitud_evento, estado_veri, "", Nothing})
@@ -131,7 +131,7 @@ Partial Module Module2_5
                                         ' descrip_evento and descrip_zona, the same in both
                                         ' languages.
                                         res_desh_apert = New ADODB.Recordset
-                                        res_desh_apert.Open("select * from deshabilita_est where numero = '" & Replace(n_i & "", "'", "''") & "'", dbs, 2, 1)
+                                        res_desh_apert.Open("select * from deshabilita_est where numero = '" & Replace(n_i & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                         If res_desh_apert.EOF = True Then
                                             temp_dat_id_m5({cuenta_master, fecha_evento, hora_evento, descrip_evento, descrip_zona, codigo & " - (" & usr & ")", res_users_notify.Fields("nombre").Value.ToString & " - (" & num_zona & ")", num_part, n_i, "O", latitud_evento, longitud_evento, estado_veri, "", Nothing})
                                             evento_registrado = True
@@ -178,7 +178,7 @@ Partial Module Module2_5
                     res_desh_apert = New ADODB.Recordset
                     ' Same rule as in the loop: no deshabilita_est row for n_i means the event is
                     ' queued for the operators, a row means it is written to history.
-                    res_desh_apert.Open("select * from deshabilita_est where numero = '" & Replace(n_i & "", "'", "''") & "'", dbs, 2, 1)
+                    res_desh_apert.Open("select * from deshabilita_est where numero = '" & Replace(n_i & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If res_desh_apert.EOF = True Then
                         If idioma = "English" Then
                             temp_dat_id_m5({cuenta_master, fecha_evento, hora_evento, "OPENING AFTER HOURS", "2", codigo & " - (" & usr & ")", usuario_desactiva & " - (" & num_zona & ")", num_part, n_i, "O", latitud_evento, longitud_evento, estado_veri, "", Nothing})
@@ -216,7 +216,7 @@ Partial Module Module2_5
                     ' never apply to the same event.
                     If pasada_apert(cuenta_master, num_part) = True Then
                         res_desh_apert = New ADODB.Recordset
-                        res_desh_apert.Open("select * from deshabilita_est where numero = '" & Replace(n_i & "", "'", "''") & "'", dbs, 2, 1)
+                        res_desh_apert.Open("select * from deshabilita_est where numero = '" & Replace(n_i & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If res_desh_apert.EOF = True Then
                             If idioma = "English" Then
                                 temp_dat_id_m5({cuenta_master, fecha_evento, hora_evento, "OPENING HOURS LAST", descrip_zona, codigo & " - (" & usr & ")", usuario_desactiva & " - (" & num_zona & ")", num_part, n_i, "O", latitud_evento, longitud_evento, estado_veri, "", Nothing})
@@ -245,7 +245,7 @@ Partial Module Module2_5
                         ' Neither after-hours nor late: the event keeps its own descrip_evento and
                         ' descrip_zona.
                         res_desh_apert = New ADODB.Recordset
-                        res_desh_apert.Open("select * from deshabilita_est where numero = '" & Replace(n_i & "", "'", "''") & "'", dbs, 2, 1)
+                        res_desh_apert.Open("select * from deshabilita_est where numero = '" & Replace(n_i & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If res_desh_apert.EOF = True Then
                             temp_dat_id_m5({cuenta_master, fecha_evento, hora_evento, descrip_evento, descrip_zona, codigo & " - (" & usr & ")", usuario_desactiva & " - (" & num_zona & ")", num_part, n_i, "O", latitud_evento, longitud_evento, estado_veri, "", Nothing})
                             If varios_apertura(cuenta_master, num_part, fecha_evento, hora_evento) = True Then

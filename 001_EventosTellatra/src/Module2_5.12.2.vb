@@ -21,7 +21,7 @@ Partial Module Module2_5
                 rec_apertura_hmi = New ADODB.Recordset
                 ' 2 and 1 are the ADO values for a dynamic cursor and a read-only lock; the
                 ' recordset is only used to test whether the row exists.
-                rec_apertura_hmi.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & sql_texto_m5(cuenta_m5) & "' and num_part = '" & sql_texto_m5(num_part_m5) & "'", dbs, 2, 1)
+                rec_apertura_hmi.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & sql_texto_m5(cuenta_m5) & "' and num_part = '" & sql_texto_m5(num_part_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 ' If a row exists for this account and partition it is updated; otherwise a new
                 ' row is inserted with apertura = 1 and the account and partition names.
@@ -63,7 +63,7 @@ Partial Module Module2_5
                 ' Unlike apertura, a missing cierre row is not created; the flag is reset to 0
                 ' only where a row already exists.
                 rec_cierre_hmi = New ADODB.Recordset
-                rec_cierre_hmi.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & sql_texto_m5(cuenta_m5) & "' and num_part = '" & sql_texto_m5(num_part_m5) & "'", dbs, 2, 1)
+                rec_cierre_hmi.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & sql_texto_m5(cuenta_m5) & "' and num_part = '" & sql_texto_m5(num_part_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If rec_cierre_hmi.EOF = False Then
                     dbs.Execute("update cierre set cierre = '" & "0" & "' where cuenta_mst = '" & sql_texto_m5(cuenta_m5) & "' and num_part = '" & sql_texto_m5(num_part_m5) & "'", oblig)
@@ -86,7 +86,7 @@ Partial Module Module2_5
             'Horario
             Try
                 rec_horario = New ADODB.Recordset
-                rec_horario.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & sql_texto_m5(cuenta_m5) & "' and num_part = '" & sql_texto_m5(num_part_m5) & "'", dbs, 2, 1)
+                rec_horario.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & sql_texto_m5(cuenta_m5) & "' and num_part = '" & sql_texto_m5(num_part_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' Only an existing schedule row is changed, setting apertura to 1 and cierre to 0
                 ' together.
                 If rec_horario.EOF = False Then
@@ -113,7 +113,7 @@ Partial Module Module2_5
                 ' This step runs after the temporaries have been recorded and removed, and it uses
                 ' its own recordset, so an error in the earlier steps does not stop it.
                 rec_auto_test = New ADODB.Recordset
-                rec_auto_test.Open("select * from autotest where cuenta_mst = '" & sql_texto_m5(cuenta_m5) & "' and num_part = '" & sql_texto_m5(num_part_m5) & "'", dbs, 2, 1)
+                rec_auto_test.Open("select * from autotest where cuenta_mst = '" & sql_texto_m5(cuenta_m5) & "' and num_part = '" & sql_texto_m5(num_part_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If rec_auto_test.EOF = False Then
                     ' A null sincronico skips the reset entirely.
@@ -185,7 +185,7 @@ Partial Module Module2_5
 
                 ' select * is needed because every column below is read by name; a missing column
                 ' raises an error, which is logged for this code.
-                rec_temporales.Open("select * from temporales where cuenta_mst = '" & sql_texto_m5(cuenta_mst_m5) & "' and num_part = '" & sql_texto_m5(num_part_m5) & "' and codigo = '" & sql_texto_m5(codigo1_m5) & "'", dbs, 2, 1)
+                rec_temporales.Open("select * from temporales where cuenta_mst = '" & sql_texto_m5(cuenta_mst_m5) & "' and num_part = '" & sql_texto_m5(num_part_m5) & "' and codigo = '" & sql_texto_m5(codigo1_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' Every matching row for the code is copied, so several rows with the same code
                 ' each produce a history entry.
                 Do Until rec_temporales.EOF = True
@@ -225,7 +225,7 @@ Partial Module Module2_5
                 Try
                     rec_temporales = New ADODB.Recordset
 
-                    rec_temporales.Open("select * from temporales where cuenta_mst = '" & sql_texto_m5(cuenta_mst_m5) & "' and num_part = '" & sql_texto_m5(num_part_m5) & "' and codigo = '" & sql_texto_m5(codigo2_m5) & "'", dbs, 2, 1)
+                    rec_temporales.Open("select * from temporales where cuenta_mst = '" & sql_texto_m5(cuenta_mst_m5) & "' and num_part = '" & sql_texto_m5(num_part_m5) & "' and codigo = '" & sql_texto_m5(codigo2_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do Until rec_temporales.EOF = True
 
 
@@ -257,7 +257,7 @@ Partial Module Module2_5
             If codigo3_m5 <> "" Then
                 Try
                     rec_temporales = New ADODB.Recordset
-                    rec_temporales.Open("select * from temporales where cuenta_mst = '" & sql_texto_m5(cuenta_mst_m5) & "' and num_part = '" & sql_texto_m5(num_part_m5) & "' and codigo = '" & sql_texto_m5(codigo3_m5) & "'", dbs, 2, 1)
+                    rec_temporales.Open("select * from temporales where cuenta_mst = '" & sql_texto_m5(cuenta_mst_m5) & "' and num_part = '" & sql_texto_m5(num_part_m5) & "' and codigo = '" & sql_texto_m5(codigo3_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     Do Until rec_temporales.EOF = True
                         If idioma = "English" Then

@@ -52,7 +52,7 @@ Partial Module Module2_5
             ' Single quotes in both values are doubled so they stay inside the SQL string
             ' literals; 2 and 1 are the ADODB dynamic cursor and read-only lock, opened on the
             ' shared dbs connection.
-            rs_ap_nt_m5.Open("select * from usuarios where cuenta_mst = '" & Replace(codigo_SIA_ap_nt_m5 & "", "'", "''") & "' and num_part = '" & Replace(numero_particion_ap_nt_m5 & "", "'", "''") & "'", dbs, 2, 1)
+            rs_ap_nt_m5.Open("select * from usuarios where cuenta_mst = '" & Replace(codigo_SIA_ap_nt_m5 & "", "'", "''") & "' and num_part = '" & Replace(numero_particion_ap_nt_m5 & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Try
                 ' Len of Nothing is 0, so a missing raw zone also enters the user scan; a zone of
                 ' "12" enters it, "123" goes straight to the description-based block below.

@@ -39,7 +39,7 @@ Partial Module Module2_5
             Try
 
                 ' ADODB arguments 2 and 1 open a dynamic cursor with read-only locking.
-                temp_part_m5.Open("select * from particiones where cuenta_mst = '" & txt_sql_m5(cuenta_desh_m5) & "' and num_part = '" & txt_sql_m5(num_part_desh_m5) & "'", dbs, 2, 1)
+                temp_part_m5.Open("select * from particiones where cuenta_mst = '" & txt_sql_m5(cuenta_desh_m5) & "' and num_part = '" & txt_sql_m5(num_part_desh_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If temp_part_m5.EOF = False Then
                     ' Any language setting other than exactly "English" gets the Spanish text.
@@ -73,7 +73,7 @@ Partial Module Module2_5
             ' lets the self-test timer reset.
             Try
 
-                temp_autotest_m5.Open("select * from autotest where cuenta_mst = '" & txt_sql_m5(cuenta_desh_m5) & "' and num_part = '" & txt_sql_m5(num_part_desh_m5) & "'", dbs, 2, 1)
+                temp_autotest_m5.Open("select * from autotest where cuenta_mst = '" & txt_sql_m5(cuenta_desh_m5) & "' and num_part = '" & txt_sql_m5(num_part_desh_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If temp_autotest_m5.EOF = False Then
 
@@ -140,7 +140,7 @@ Partial Module Module2_5
 
         Try
 
-            cuenta_evt_call.Open("select cuenta,estacion from cliente where cuenta = '" & txt_sql_m5(cuenta_evt_call0) & "'", dbs, 2, 1)
+            cuenta_evt_call.Open("select cuenta,estacion from cliente where cuenta = '" & txt_sql_m5(cuenta_evt_call0) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If cuenta_evt_call.EOF = False Then
                 If IsDBNull(cuenta_evt_call.Fields("estacion").Value) = False And cuenta_evt_call.Fields("estacion").Value.ToString <> "" Then
@@ -149,7 +149,7 @@ Partial Module Module2_5
 
                     ' The station number goes into the query unquoted and without txt_sql_m5, so
                     ' it must be numeric text. Otherwise the Open throws into the outer Catch.
-                    est_evt_call.Open("select * from estaciones where numero = " & cuenta_evt_call.Fields("estacion").Value.ToString, dbs, 2, 1)
+                    est_evt_call.Open("select * from estaciones where numero = " & cuenta_evt_call.Fields("estacion").Value.ToString, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     ' A station missing from estaciones gets "0", the same as an empty or null
                     ' station or an unknown account.
                     If est_evt_call.EOF = True Then
@@ -180,7 +180,7 @@ Partial Module Module2_5
 
             ' The disabled-account check comes before the partition lookup, so a disabled account
             ' is never queued as a pending event.
-            deshabilitada_evt_call.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & txt_sql_m5(cuenta_evt_call0) & "'", dbs, 2, 1)
+            deshabilitada_evt_call.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & txt_sql_m5(cuenta_evt_call0) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If deshabilitada_evt_call.EOF = False Then
 
@@ -202,7 +202,7 @@ Partial Module Module2_5
 
             deshabilitada_evt_call.Close()
 
-            desh_evt_call.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & txt_sql_m5(cuenta_evt_call0) & "' and num_part = '" & txt_sql_m5(num_part_evt_call0) & "'", dbs, 2, 1)
+            desh_evt_call.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & txt_sql_m5(cuenta_evt_call0) & "' and num_part = '" & txt_sql_m5(num_part_evt_call0) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' Without a matching partition the event uses type "3" and not-found names. With a
             ' match it uses type "8" and the stored account and partition names.
@@ -211,7 +211,7 @@ Partial Module Module2_5
 
                 ' A row in deshabilita_est means the station is disabled. The event then goes
                 ' straight to history instead of being queued as pending.
-                est_desh_evt_call.Open("select * from deshabilita_est where numero = '" & txt_sql_m5(estacion_evt_call0) & "'", dbs, 2, 1)
+                est_desh_evt_call.Open("select * from deshabilita_est where numero = '" & txt_sql_m5(estacion_evt_call0) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If est_desh_evt_call.EOF = True Then
                     If idioma = "English" Then
@@ -231,7 +231,7 @@ Partial Module Module2_5
             Else
                 est_desh_evt_call2 = New Recordset
 
-                est_desh_evt_call2.Open("select * from deshabilita_est where numero = '" & txt_sql_m5(estacion_evt_call0) & "'", dbs, 2, 1)
+                est_desh_evt_call2.Open("select * from deshabilita_est where numero = '" & txt_sql_m5(estacion_evt_call0) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If est_desh_evt_call2.EOF = True Then
                     If idioma = "English" Then

@@ -153,7 +153,7 @@ Partial Module Module2_5
                 cmd_cc.CommandType = ADODB.CommandTypeEnum.adCmdText
                 cmd_cc.CommandText = "select cuenta,cent_cost from cliente where cuenta = ?"
                 agregar_param(cmd_cc, cte_clave)
-                rsta_.Open(cmd_cc, , 2, 1)
+                rsta_.Open(cmd_cc, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rsta_.EOF = False Then
                     cent_cost_ = rsta_.Fields("cent_cost").Value.ToString
                 End If

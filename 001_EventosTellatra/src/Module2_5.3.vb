@@ -19,7 +19,7 @@ Partial Module Module2_5
 
             ' Looks up the device tag, with single quotes doubled. Mode 2 and lock 1 are the ADODB
             ' dynamic cursor and read-only lock.
-            rs_tag_gprs_baston_gprs_m5.Open("select * from tag_gprs where  tag = '" & Replace(tag_gprs_m5, "'", "''") & "'", dbs, 2, 1)
+            rs_tag_gprs_baston_gprs_m5.Open("select * from tag_gprs where  tag = '" & Replace(tag_gprs_m5, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rs_tag_gprs_baston_gprs_m5.EOF Then
                 ' A tag row with an empty or null name is queued without a name, as an unknown tag
                 ' is, and not recorded in history.
@@ -27,7 +27,7 @@ Partial Module Module2_5
                     rs_des_est_baston_gprs_m5 = New ADODB.Recordset
                     ' A row in deshabilita_est for this station number means the station is
                     ' disabled.
-                    rs_des_est_baston_gprs_m5.Open("select * from deshabilita_est where numero = '" & Replace(num_est_bt_gprs_m5, "'", "''") & "'", dbs, 2, 1)
+                    rs_des_est_baston_gprs_m5.Open("select * from deshabilita_est where numero = '" & Replace(num_est_bt_gprs_m5, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     ' No disabled-station row was found, so the event goes to the operator queue.
                     If rs_des_est_baston_gprs_m5.EOF Then
 

@@ -51,7 +51,7 @@ Partial Module Module2_5
             Dim rs_maps_google As New Recordset
             ' Cursor type 2 and lock type 1 are the ADO values for a dynamic, read-only cursor;
             ' every query in this method opens with them.
-            rs_maps_google.Open("Select cuenta,nombre,maps_google from cliente where cuenta = '" & texto_sql(cuenta) & "'", dbs, 2, 1)
+            rs_maps_google.Open("Select cuenta,nombre,maps_google from cliente where cuenta = '" & texto_sql(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rs_maps_google.EOF = False Then
                 If IsDBNull(rs_maps_google.Fields("maps_google").Value) = False Then
                     If rs_maps_google.Fields("maps_google").Value.ToString <> "" Then
@@ -119,11 +119,11 @@ Partial Module Module2_5
                 rs_correos_conf = New Recordset
                 ' Each correos_conf row is a recipient. A row is queued only when correos_tipo has
                 ' an entry linking that recipient's id to this event's tipo.
-                rs_correos_conf.Open("select * from correos_conf where cuenta = '" & texto_sql(cuenta) & "'", dbs, 2, 1)
+                rs_correos_conf.Open("select * from correos_conf where cuenta = '" & texto_sql(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 Do While rs_correos_conf.EOF = False
 
                     rs_correos_tipo = New Recordset
-                    rs_correos_tipo.Open("select * from correos_tipo where cuenta = '" & texto_sql(cuenta) & "' and id_mail = '" & texto_sql((rs_correos_conf.Fields("id").Value).ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, 2, 1)
+                    rs_correos_tipo.Open("select * from correos_tipo where cuenta = '" & texto_sql(cuenta) & "' and id_mail = '" & texto_sql((rs_correos_conf.Fields("id").Value).ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rs_correos_tipo.EOF = False Then
                         ' The id is compared as text. Every value goes through texto_sql, so
                         ' embedded single quotes are doubled rather than ending the literal.
@@ -148,11 +148,11 @@ Partial Module Module2_5
             ' logged, and WhatsApp, the app notification and all group channels still run.
             Try
             rs_sms_msj_conf = New Recordset
-            rs_sms_msj_conf.Open("select * from sms_msj_conf where cuenta = '" & texto_sql(cuenta) & "'", dbs, 2, 1)
+            rs_sms_msj_conf.Open("select * from sms_msj_conf where cuenta = '" & texto_sql(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While rs_sms_msj_conf.EOF = False
 
                 rs_sms_msj_tipo = New Recordset
-                rs_sms_msj_tipo.Open("select * from sms_msj_tipo where cuenta = '" & texto_sql(cuenta) & "' and id_sms = '" & texto_sql((rs_sms_msj_conf.Fields("id").Value).ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, 2, 1)
+                rs_sms_msj_tipo.Open("select * from sms_msj_tipo where cuenta = '" & texto_sql(cuenta) & "' and id_sms = '" & texto_sql((rs_sms_msj_conf.Fields("id").Value).ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs_sms_msj_tipo.EOF = False Then
                     ' SMS is not queued through a table here; each matching recipient's num_sms
                     ' and puerto are handed to sms_msj with the map link.
@@ -174,7 +174,7 @@ Partial Module Module2_5
             Try
 
                 rs_whats_conf = New Recordset
-                rs_whats_conf.Open("select * from whats_msj_conf where cuenta = '" & texto_sql(cuenta) & "'", dbs, 2, 1)
+                rs_whats_conf.Open("select * from whats_msj_conf where cuenta = '" & texto_sql(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 Do While rs_whats_conf.EOF = False
 
                     ' The service is reset for every recipient. WhatsApp is tested after Telegram,
@@ -204,7 +204,7 @@ Partial Module Module2_5
                     ' so a failing recipient is logged and the loop goes on to the next one.
                     Try
                         rs_whats_tipo = New Recordset
-                        rs_whats_tipo.Open("select * from whats_msj_tipo where cuenta = '" & texto_sql(cuenta) & "' and id_sms = '" & texto_sql((rs_whats_conf.Fields("id").Value).ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, 2, 1)
+                        rs_whats_tipo.Open("select * from whats_msj_tipo where cuenta = '" & texto_sql(cuenta) & "' and id_sms = '" & texto_sql((rs_whats_conf.Fields("id").Value).ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs_whats_tipo.EOF = False Then
                             ' The insert has its own Try, so carga_db_app still runs when queuing
                             ' the message fails.
@@ -240,7 +240,7 @@ Partial Module Module2_5
             ' grupos1 links the account (cuenta_mst) to group ids. The group's nombre is then the
             ' key in every group configuration table, so renaming a group detaches its recipients.
             grupos = New Recordset
-            grupos.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & texto_sql(cuenta) & "' and grupos1.id_grupo =  grupos.id", dbs, 2, 1)
+            grupos.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & texto_sql(cuenta) & "' and grupos1.id_grupo =  grupos.id", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While grupos.EOF = False
 
                 ' Each group channel has its own Try, so one channel failing does not stop the
@@ -248,11 +248,11 @@ Partial Module Module2_5
                 Try
 
                     rs_correos_conf = New Recordset
-                    rs_correos_conf.Open("select * from correos_group_conf where grupo = '" & texto_sql((grupos.Fields("nombre").Value).ToString) & "'", dbs, 2, 1)
+                    rs_correos_conf.Open("select * from correos_group_conf where grupo = '" & texto_sql((grupos.Fields("nombre").Value).ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While rs_correos_conf.EOF = False
 
                         rs_correos_tipo = New Recordset
-                        rs_correos_tipo.Open("select * from correos_group_tipo where grupo = '" & texto_sql((grupos.Fields("nombre").Value).ToString) & "' and id_mail = '" & texto_sql((rs_correos_conf.Fields("id").Value).ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, 2, 1)
+                        rs_correos_tipo.Open("select * from correos_group_tipo where grupo = '" & texto_sql((grupos.Fields("nombre").Value).ToString) & "' and id_mail = '" & texto_sql((rs_correos_conf.Fields("id").Value).ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs_correos_tipo.EOF = False Then
                             ' Account and group lists are not merged. An address configured in
                             ' both produces two correos rows for the same event.
@@ -273,11 +273,11 @@ Partial Module Module2_5
 
                 Try
                     rs_sms_msj_conf = New Recordset
-                    rs_sms_msj_conf.Open("select * from sms_msj_group_conf where grupo = '" & texto_sql((grupos.Fields("nombre").Value).ToString) & "'", dbs, 2, 1)
+                    rs_sms_msj_conf.Open("select * from sms_msj_group_conf where grupo = '" & texto_sql((grupos.Fields("nombre").Value).ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While rs_sms_msj_conf.EOF = False
 
                         rs_sms_msj_tipo = New Recordset
-                        rs_sms_msj_tipo.Open("select * from sms_msj_group_tipo where grupo = '" & texto_sql((grupos.Fields("nombre").Value).ToString) & "' and id_sms = '" & texto_sql((rs_sms_msj_conf.Fields("id").Value).ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, 2, 1)
+                        rs_sms_msj_tipo.Open("select * from sms_msj_group_tipo where grupo = '" & texto_sql((grupos.Fields("nombre").Value).ToString) & "' and id_sms = '" & texto_sql((rs_sms_msj_conf.Fields("id").Value).ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs_sms_msj_tipo.EOF = False Then
                             ' The group SMS path calls sms_msj the same way as the account path,
                             ' using the group recipient's number and port.
@@ -299,7 +299,7 @@ Partial Module Module2_5
                 Try
 
                     rs_whats_conf = New Recordset
-                    rs_whats_conf.Open("select * from whats_msj_group_conf where grupo = '" & texto_sql((grupos.Fields("nombre").Value).ToString) & "'", dbs, 2, 1)
+                    rs_whats_conf.Open("select * from whats_msj_group_conf where grupo = '" & texto_sql((grupos.Fields("nombre").Value).ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     ' The service choice below follows the same rule as the account loop, with
                     ' WhatsApp overriding Telegram.
@@ -322,7 +322,7 @@ Partial Module Module2_5
                         End If
 
                         rs_whats_tipo = New Recordset
-                        rs_whats_tipo.Open("select * from whats_msj_group_tipo where grupo = '" & texto_sql((grupos.Fields("nombre").Value).ToString) & "' and id_sms = '" & texto_sql((rs_whats_conf.Fields("id").Value).ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, 2, 1)
+                        rs_whats_tipo.Open("select * from whats_msj_group_tipo where grupo = '" & texto_sql((grupos.Fields("nombre").Value).ToString) & "' and id_sms = '" & texto_sql((rs_whats_conf.Fields("id").Value).ToString) & "' and tipo = '" & texto_sql(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs_whats_tipo.EOF = False Then
 
                             ' As in the account loop, this insert has its own Try, so carga_db_app

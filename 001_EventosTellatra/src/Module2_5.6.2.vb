@@ -51,12 +51,12 @@ Partial Module Module2_5
         Try
             rs2_c = New ADODB.Recordset
             ' Cursor type 2 and lock type 1 are the ADODB dynamic cursor and read-only lock.
-            rs2_c.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_txt_m5(cuenta_m5) & "' and tag = '" & sql_txt_m5(tag_m5) & "'", dbs, 2, 1)
+            rs2_c.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_txt_m5(cuenta_m5) & "' and tag = '" & sql_txt_m5(tag_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While rs2_c.EOF = False
                 rs1_c = New ADODB.Recordset
                 ' A configured recipient is queued only if a type row matches this event's tipo.
                 ' One match is enough, and extra matches add no duplicate rows.
-                rs1_c.Open("select * from correos_tag_gprs_tipo where tag = '" & sql_txt_m5(tag_m5) & "' and id_mail = '" & sql_txt_m5(rs2_c.Fields("id").Value) & "' and tipo = '" & sql_txt_m5(tipo_m5) & "'", dbs, 2, 1)
+                rs1_c.Open("select * from correos_tag_gprs_tipo where tag = '" & sql_txt_m5(tag_m5) & "' and id_mail = '" & sql_txt_m5(rs2_c.Fields("id").Value) & "' and tipo = '" & sql_txt_m5(tipo_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs1_c.EOF = False Then
                     ' Date and time are written as text in dd/MM/yyyy and HH:mm:ss. The e-mail
                     ' description reads "descrip - descrip51 - (descrip52)", which differs from
@@ -77,10 +77,10 @@ Partial Module Module2_5
         'coneccion planes de accion sms
         Try
             rs11 = New ADODB.Recordset
-            rs11.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_txt_m5(cuenta_m5) & "' and tag = '" & sql_txt_m5(tag_m5) & "'", dbs, 2, 1)
+            rs11.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_txt_m5(cuenta_m5) & "' and tag = '" & sql_txt_m5(tag_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While rs11.EOF = False
                 rs111 = New ADODB.Recordset
-                rs111.Open("select * from sms_msj_tag_gprs_tipo where tag = '" & sql_txt_m5(tag_m5) & "' and id_sms = '" & sql_txt_m5(rs11.Fields("id").Value) & "' and tipo = '" & sql_txt_m5(tipo_m5) & "'", dbs, 2, 1)
+                rs111.Open("select * from sms_msj_tag_gprs_tipo where tag = '" & sql_txt_m5(tag_m5) & "' and id_sms = '" & sql_txt_m5(rs11.Fields("id").Value) & "' and tipo = '" & sql_txt_m5(tipo_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs111.EOF = False Then
                     ' SMS go through sms_msj with this recipient's number and port instead of
                     ' being inserted here.
@@ -100,7 +100,7 @@ Partial Module Module2_5
         'coneccion planes de accion whatsap
         Try
             rs22 = New ADODB.Recordset
-            rs22.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_txt_m5(cuenta_m5) & "' and tag = '" & sql_txt_m5(tag_m5) & "'", dbs, 2, 1)
+            rs22.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_txt_m5(cuenta_m5) & "' and tag = '" & sql_txt_m5(tag_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While rs22.EOF = False
                 ' servicecol starts empty for each recipient. send_whatsapp is tested after
                 ' send_telegram, so when both are "True" the row is queued as Whatsapp. When
@@ -118,7 +118,7 @@ Partial Module Module2_5
                 End If
 
                 rs222 = New ADODB.Recordset
-                rs222.Open("select * from whats_msj_tag_gprs_tipo where tag = '" & sql_txt_m5(tag_m5) & "' and id_sms = '" & sql_txt_m5(rs22.Fields("id").Value) & "' and tipo = '" & sql_txt_m5(tipo_m5) & "'", dbs, 2, 1)
+                rs222.Open("select * from whats_msj_tag_gprs_tipo where tag = '" & sql_txt_m5(tag_m5) & "' and id_sms = '" & sql_txt_m5(rs22.Fields("id").Value) & "' and tipo = '" & sql_txt_m5(tipo_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs222.EOF = False Then
                     dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & sql_txt_m5(cuenta_m5) & "','" & sql_txt_m5(nom_cuenta_m5) & "','" & sql_txt_m5(particion_m5) & "','" & sql_txt_m5(tipo_m5) & "','" & sql_txt_m5(prioridad_m5) & "','" & sql_txt_m5(codigo_m5) & "','" & sql_txt_m5(descrip_m5) & " - (" & sql_txt_m5(descrip_m51) & " - (" & sql_txt_m5(descrip_m52) & ")" & "','" & sql_txt_m5(num_part_m5) & "','" & sql_txt_m5(gps_link.ToString) & "','" & Format(fecha, "dd/MM/yyyy") & "','" & Format(hora, "HH:mm:ss") & "','" & sql_txt_m5(rs22.Fields("num_sms").Value) & "','" & servicecol & "')")
 
@@ -143,22 +143,22 @@ Partial Module Module2_5
             rs33 = New ADODB.Recordset
             ' Groups are linked to the account through grupos1.cuenta_mst, and the per-group
             ' tables below are keyed by grupos.nombre.
-            rs33.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_txt_m5(cuenta_m5) & "' and grupos1.id_grupo =  grupos.id", dbs, 2, 1)
+            rs33.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_txt_m5(cuenta_m5) & "' and grupos1.id_grupo =  grupos.id", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Do While rs33.EOF = False
                 'envio de correo por grupos
                 Try
                     rs2_c = New ADODB.Recordset
-                    rs2_c.Open("select * from correos_group_conf where grupo = '" & sql_txt_m5(rs33.Fields("nombre").Value) & "'", dbs, 2, 1)
+                    rs2_c.Open("select * from correos_group_conf where grupo = '" & sql_txt_m5(rs33.Fields("nombre").Value) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While rs2_c.EOF = False
                         rs1_c = New ADODB.Recordset
-                        rs1_c.Open("select * from correos_group_tipo where grupo = '" & sql_txt_m5(rs33.Fields("nombre").Value) & "' and id_mail = '" & sql_txt_m5(rs2_c.Fields("id").Value) & "' and tipo = '" & sql_txt_m5(tipo_m5) & "'", dbs, 2, 1)
+                        rs1_c.Open("select * from correos_group_tipo where grupo = '" & sql_txt_m5(rs33.Fields("nombre").Value) & "' and id_mail = '" & sql_txt_m5(rs2_c.Fields("id").Value) & "' and tipo = '" & sql_txt_m5(tipo_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs1_c.EOF = False Then
                             rs1 = New ADODB.Recordset
                             ' Group e-mails go out only if the account's tag also has a row in
                             ' correos_tag_gprs_conf. The description then uses that first row's
                             ' nombre in place of descrip_m51.
-                            rs1.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_txt_m5(cuenta_m5) & "' and tag = '" & sql_txt_m5(tag_m5) & "'", dbs, 2, 1)
+                            rs1.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_txt_m5(cuenta_m5) & "' and tag = '" & sql_txt_m5(tag_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If rs1.EOF = False Then
                                 dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES ('" & sql_txt_m5(cuenta_m5) & "','" & sql_txt_m5(nom_cuenta_m5) & "','" & sql_txt_m5(particion_m5) & "','" & sql_txt_m5(tipo_m5) & "','" & sql_txt_m5(prioridad_m5) & "','" & sql_txt_m5(codigo_m5) & "','" & sql_txt_m5(descrip_m5) & " - " & sql_txt_m5(rs1.Fields("nombre").Value) & " - (" & sql_txt_m5(descrip_m52) & ")" & "','" & sql_txt_m5(num_part_m5) & "','" & sql_txt_m5(gps_link.ToString) & "','" & sql_txt_m5(rs2_c.Fields("mail").Value) & "','" & Format(fecha, "dd/MM/yyyy") & "','" & Format(hora, "HH:mm:ss") & "')")
                             End If
@@ -182,16 +182,16 @@ Partial Module Module2_5
                 'envio de sms por grupos
                 Try
                     rs11 = New ADODB.Recordset
-                    rs11.Open("select * from sms_msj_group_conf where grupo = '" & sql_txt_m5(rs33.Fields("nombre").Value) & "'", dbs, 2, 1)
+                    rs11.Open("select * from sms_msj_group_conf where grupo = '" & sql_txt_m5(rs33.Fields("nombre").Value) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While rs11.EOF = False
                         rs111 = New ADODB.Recordset
-                        rs111.Open("select * from sms_msj_group_tipo where grupo = '" & sql_txt_m5(rs33.Fields("nombre").Value) & "' and id_sms = '" & sql_txt_m5(rs11.Fields("id").Value) & "' and tipo = '" & sql_txt_m5(tipo_m5) & "'", dbs, 2, 1)
+                        rs111.Open("select * from sms_msj_group_tipo where grupo = '" & sql_txt_m5(rs33.Fields("nombre").Value) & "' and id_sms = '" & sql_txt_m5(rs11.Fields("id").Value) & "' and tipo = '" & sql_txt_m5(tipo_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs111.EOF = False Then
                             rs1 = New ADODB.Recordset
                             ' Same gate for group SMS. Without an sms_msj_tag_gprs_conf row for
                             ' this account and tag, no group SMS is sent, and the first row's
                             ' nombre replaces descrip_m51.
-                            rs1.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_txt_m5(cuenta_m5) & "' and tag = '" & sql_txt_m5(tag_m5) & "'", dbs, 2, 1)
+                            rs1.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_txt_m5(cuenta_m5) & "' and tag = '" & sql_txt_m5(tag_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If rs1.EOF = False Then
                                 'agregar sms busca si hay relacion en la bd para enviar sms
                                 sms_msj(cuenta_m5, nom_cuenta_m5, particion_m5, tipo_m5, prioridad_m5, codigo_m5, descrip_m5 & " - (" & rs1.Fields("nombre").Value.ToString & " - (" & descrip_m52 & ")", num_part_m5, rs11.Fields("num_sms").Value.ToString, rs11.Fields("puerto").Value.ToString, gps_link.ToString)
@@ -213,7 +213,7 @@ Partial Module Module2_5
                 'envio de menaje watsapp por grupos
                 Try
                     rs22 = New ADODB.Recordset
-                    rs22.Open("select * from whats_msj_group_conf where grupo = '" & sql_txt_m5(rs33.Fields("nombre").Value) & "'", dbs, 2, 1)
+                    rs22.Open("select * from whats_msj_group_conf where grupo = '" & sql_txt_m5(rs33.Fields("nombre").Value) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While rs22.EOF = False
                         Dim servicecol = ""
                         If IsDBNull(rs22.Fields("send_telegram").Value) Then
@@ -227,12 +227,12 @@ Partial Module Module2_5
                             servicecol = "Whatsapp"
                         End If
                         rs222 = New ADODB.Recordset
-                        rs222.Open("select * from whats_msj_group_tipo where grupo = '" & sql_txt_m5(rs33.Fields("nombre").Value) & "' and id_sms = '" & sql_txt_m5(rs22.Fields("id").Value) & "' and tipo = '" & sql_txt_m5(tipo_m5) & "'", dbs, 2, 1)
+                        rs222.Open("select * from whats_msj_group_tipo where grupo = '" & sql_txt_m5(rs33.Fields("nombre").Value) & "' and id_sms = '" & sql_txt_m5(rs22.Fields("id").Value) & "' and tipo = '" & sql_txt_m5(tipo_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs222.EOF = False Then
                             rs1 = New ADODB.Recordset
                             ' Same gate for group WhatsApp/Telegram, with the first
                             ' whats_msj_tag_gprs_conf row's nombre in the description.
-                            rs1.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_txt_m5(cuenta_m5) & "' and tag = '" & sql_txt_m5(tag_m5) & "'", dbs, 2, 1)
+                            rs1.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_txt_m5(cuenta_m5) & "' and tag = '" & sql_txt_m5(tag_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If rs1.EOF = False Then
                                 dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & sql_txt_m5(cuenta_m5) & "','" & sql_txt_m5(nom_cuenta_m5) & "','" & sql_txt_m5(particion_m5) & "','" & sql_txt_m5(tipo_m5) & "','" & sql_txt_m5(prioridad_m5) & "','" & sql_txt_m5(codigo_m5) & "','" & sql_txt_m5(descrip_m5) & " - (" & sql_txt_m5(rs1.Fields("nombre").Value) & " - (" & sql_txt_m5(descrip_m52) & ")" & "','" & sql_txt_m5(num_part_m5) & "','" & sql_txt_m5(gps_link.ToString) & "','" & Format(fecha, "dd/MM/yyyy") & "','" & Format(hora, "HH:mm:ss") & "','" & sql_txt_m5(rs22.Fields("num_sms").Value) & "','" & servicecol & "')")
                                 carga_db_app(codigo_m5, descrip_m5, cuenta_m5, nom_cuenta_m5, num_part_m5, particion_m5, tipo_m5)

@@ -87,7 +87,7 @@ Partial Module Module2_5
         Try
             ' Only the first row of sms_conf is read. It opens with a dynamic cursor and a
             ' read-only lock. If the table is empty, no port from 1 to 6 is queued.
-            rst_sms_msj_c.Open("select * from sms_conf", dbs, 2, 1)
+            rst_sms_msj_c.Open("select * from sms_conf", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If rst_sms_msj_c.EOF = False Then
 

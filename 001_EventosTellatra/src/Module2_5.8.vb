@@ -48,7 +48,7 @@ Partial Module Module2_5
             hora_actual_solo = Format(DateAndTime.Now.ToUniversalTime.ToLocalTime(), "HH:mm:ss")
 
             'consultar horario
-            rsretorno4_5.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_m5, "'", "''") & "' and num_part = '" & Replace(num_part_m5, "'", "''") & "'", dbs, 2, 1)
+            rsretorno4_5.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_m5, "'", "''") & "' and num_part = '" & Replace(num_part_m5, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             'cuando existe horario
             If Not rsretorno4_5.EOF Then
 

@@ -41,7 +41,7 @@ Partial Module Module2_5
             ' both values stay inside their SQL string literals. Cursor type 2 and lock type 1 are
             ' ADO's adOpenDynamic and adLockReadOnly. Only the current, first row is read, so any
             ' further matching rows are ignored.
-            Sql.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_m5, "'", "''") & "' and num_part = '" & Replace(num_part_m5, "'", "''") & "'", dbs, 2, 1)
+            Sql.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_m5, "'", "''") & "' and num_part = '" & Replace(num_part_m5, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' With no schedule row, nothing below applies, and execution goes straight to the
             ' Close near the end and returns False.

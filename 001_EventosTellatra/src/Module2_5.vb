@@ -160,7 +160,7 @@ Partial Module Module2_5
                 ' prioridad, and opr always gets the fixed system text. Element values pass
                 ' through texto_sql_m5, but the date and time strings are concatenated directly.
                 ' The final argument 1 runs the string as SQL text.
-                conem.Execute("insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES ('" & texto_sql_m5(cuenta_mst_m5) & "','" & fecha_mon & "','" & texto_sql_m5(opr_m5) & "','" & hora_mon & "','" & texto_sql_m5(id_m5) & "','" & texto_sql_m5(particion_m5) & "','" & texto_sql_m5(tipo_m5) & "','" & texto_sql_m5(code_m5) & "','" & texto_sql_m5(descripcion_m5) & "','" & texto_sql_m5(num_part_m5) & "','" & hora_format_m5 & "','" & fecha_format_m5 & "','" & "Registro Automático del Sistema" & "','" & texto_sql_m5(receptor_m5) & "','" & texto_sql_m5(linea_m5) & "','" & texto_sql_m5(latitud_m5) & "','" & texto_sql_m5(longitud_m5) & "','" & texto_sql_m5(id_disp_m5) & "')", , 1)
+                conem.Execute("insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES ('" & texto_sql_m5(cuenta_mst_m5) & "','" & fecha_mon & "','" & texto_sql_m5(opr_m5) & "','" & hora_mon & "','" & texto_sql_m5(id_m5) & "','" & texto_sql_m5(particion_m5) & "','" & texto_sql_m5(tipo_m5) & "','" & texto_sql_m5(code_m5) & "','" & texto_sql_m5(descripcion_m5) & "','" & texto_sql_m5(num_part_m5) & "','" & hora_format_m5 & "','" & fecha_format_m5 & "','" & "Registro Automático del Sistema" & "','" & texto_sql_m5(receptor_m5) & "','" & texto_sql_m5(linea_m5) & "','" & texto_sql_m5(latitud_m5) & "','" & texto_sql_m5(longitud_m5) & "','" & texto_sql_m5(id_disp_m5) & "')", , ADODB.CommandTypeEnum.adCmdText)
 
                 hist_dat_gps = True
             Catch ex As Exception
@@ -207,7 +207,7 @@ Partial Module Module2_5
 
                 ' Looks up the user's name by its number. The cursor type is 2 and the lock type
                 ' is 1, which means read-only.
-                ra_tmp_user.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m5 & "'", dbs, 2, 1)
+                ra_tmp_user.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m5 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If Not ra_tmp_user.EOF Then
                     ' The name part is added only when a user row exists. " - CRD: id" below is
@@ -301,7 +301,7 @@ Partial Module Module2_5
             Dim ra_cmr_m5 As New ADODB.Recordset
             ' Casting zona to a signed number lets "07" and "7" match the same zone. Only the
             ' first matching camera row is used.
-            ra_cmr_m5.Open("select cuenta_mst,direccion_IP,chrome,usuario,password,grabador,area,vlc_player,CAST(zona AS SIGNED) as tmp_zone from camaraip where cuenta_mst = '" & texto_sql_m5(cuenta_m5) & "' and CAST(zona AS SIGNED) = " & us_zn_tmp_m5, dbs, 2, 1)
+            ra_cmr_m5.Open("select cuenta_mst,direccion_IP,chrome,usuario,password,grabador,area,vlc_player,CAST(zona AS SIGNED) as tmp_zone from camaraip where cuenta_mst = '" & texto_sql_m5(cuenta_m5) & "' and CAST(zona AS SIGNED) = " & us_zn_tmp_m5, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not ra_cmr_m5.EOF Then
 
@@ -329,7 +329,7 @@ Partial Module Module2_5
 
                     ' This lookup does not depend on the insert above. A pop-up row left from an
                     ' earlier alarm is returned even when vlc_player is not "True".
-                    ra_cmr_m5_2.Open("select cuenta_mst,CAST(zona AS SIGNED) as tmp_zone,id from pop_up_cam where cuenta_mst = '" & texto_sql_m5(cuenta_m5) & "' and CAST(zona AS SIGNED) = " & us_zn_tmp_m5, dbs, 2, 1)
+                    ra_cmr_m5_2.Open("select cuenta_mst,CAST(zona AS SIGNED) as tmp_zone,id from pop_up_cam where cuenta_mst = '" & texto_sql_m5(cuenta_m5) & "' and CAST(zona AS SIGNED) = " & us_zn_tmp_m5, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     If Not ra_cmr_m5_2.EOF Then
 

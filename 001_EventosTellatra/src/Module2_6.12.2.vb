@@ -22,7 +22,7 @@ Partial Module Module2_6
                 ' The 2 and 1 are the ADODB cursor and lock types, a dynamic read-only cursor. The
                 ' recordset is only used to test whether a row exists; all writes go through
                 ' dbs.Execute.
-                rec_apertura.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & sql_txt_m6(cuenta_m6) & "' and num_part = '" & sql_txt_m6(num_part_m6) & "'", dbs, 2, 1)
+                rec_apertura.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & sql_txt_m6(cuenta_m6) & "' and num_part = '" & sql_txt_m6(num_part_m6) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' Update when the account and partition already have a row, insert otherwise, so
                 ' apertura keeps one row per cuenta_mst and num_part. nom_cuenta and particion are
                 ' only written on insert and are not refreshed on later openings.
@@ -62,7 +62,7 @@ Partial Module Module2_6
 
             Try
                 rec_cierre = New ADODB.Recordset
-                rec_cierre.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & sql_txt_m6(cuenta_m6) & "' and num_part = '" & sql_txt_m6(num_part_m6) & "'", dbs, 2, 1)
+                rec_cierre.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & sql_txt_m6(cuenta_m6) & "' and num_part = '" & sql_txt_m6(num_part_m6) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' Only an existing cierre row is reset to '0'. No row is created when the
                 ' partition has none.
                 If Not rec_cierre.EOF Then
@@ -87,7 +87,7 @@ Partial Module Module2_6
 
             Try
                 rec_horario = New ADODB.Recordset
-                rec_horario.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & sql_txt_m6(cuenta_m6) & "' and num_part = '" & sql_txt_m6(num_part_m6) & "'", dbs, 2, 1)
+                rec_horario.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & sql_txt_m6(cuenta_m6) & "' and num_part = '" & sql_txt_m6(num_part_m6) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' The schedule row is marked open and not closed, but only when one already
                 ' exists.
                 If Not rec_horario.EOF Then
@@ -115,7 +115,7 @@ Partial Module Module2_6
 
             Try
                 rec_autotest = New ADODB.Recordset
-                rec_autotest.Open("select * from autotest where cuenta_mst = '" & sql_txt_m6(cuenta_m6) & "' and num_part = '" & sql_txt_m6(num_part_m6) & "'", dbs, 2, 1)
+                rec_autotest.Open("select * from autotest where cuenta_mst = '" & sql_txt_m6(cuenta_m6) & "' and num_part = '" & sql_txt_m6(num_part_m6) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rec_autotest.EOF Then
                     ' The self-test timer restarts only when sincronico is set and reads "False".
                     ' A null value or any other text leaves autotest untouched.
@@ -188,7 +188,7 @@ Partial Module Module2_6
         Try
             Try
                 rec_tmp = New ADODB.Recordset
-                rec_tmp.Open("select * from temporales where cuenta_mst = '" & sql_txt_m6(cuenta_mst_m6) & "' and num_part = '" & sql_txt_m6(num_part_m6) & "' and codigo = '" & sql_txt_m6(codigo1_m6) & "'", dbs, 2, 1)
+                rec_tmp.Open("select * from temporales where cuenta_mst = '" & sql_txt_m6(cuenta_mst_m6) & "' and num_part = '" & sql_txt_m6(num_part_m6) & "' and codigo = '" & sql_txt_m6(codigo1_m6) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 While Not rec_tmp.EOF
                     ' Only the operator label differs between languages. All other values come
                     ' from the row as strings, and a null field becomes an empty string.
@@ -225,7 +225,7 @@ Partial Module Module2_6
             If codigo2_m6 <> "" Then
                 Try
                     rec_tmp = New ADODB.Recordset
-                    rec_tmp.Open("select * from temporales where cuenta_mst = '" & sql_txt_m6(cuenta_mst_m6) & "' and num_part = '" & sql_txt_m6(num_part_m6) & "' and codigo = '" & sql_txt_m6(codigo2_m6) & "'", dbs, 2, 1)
+                    rec_tmp.Open("select * from temporales where cuenta_mst = '" & sql_txt_m6(cuenta_mst_m6) & "' and num_part = '" & sql_txt_m6(num_part_m6) & "' and codigo = '" & sql_txt_m6(codigo2_m6) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While Not rec_tmp.EOF
                         If idioma = "English" Then
                             hist_dat_id({rec_tmp.Fields("cuenta_mst").Value.ToString, rec_tmp.Fields("num_part").Value.ToString, rec_tmp.Fields("codigo").Value.ToString, rec_tmp.Fields("tipo").Value.ToString, rec_tmp.Fields("prioridad").Value.ToString, rec_tmp.Fields("descripcion").Value.ToString, rec_tmp.Fields("nom_cuenta").Value.ToString, rec_tmp.Fields("particion").Value.ToString, rec_tmp.Fields("hora").Value.ToString, rec_tmp.Fields("fecha").Value.ToString, "Automatic Registration System", rec_tmp.Fields("receptor").Value.ToString, rec_tmp.Fields("linea").Value.ToString, Nothing})
@@ -256,7 +256,7 @@ Partial Module Module2_6
             If codigo3_m6 <> "" Then
                 Try
                     rec_tmp = New ADODB.Recordset
-                    rec_tmp.Open("select * from temporales where cuenta_mst = '" & sql_txt_m6(cuenta_mst_m6) & "' and num_part = '" & sql_txt_m6(num_part_m6) & "' and codigo = '" & sql_txt_m6(codigo3_m6) & "'", dbs, 2, 1)
+                    rec_tmp.Open("select * from temporales where cuenta_mst = '" & sql_txt_m6(cuenta_mst_m6) & "' and num_part = '" & sql_txt_m6(num_part_m6) & "' and codigo = '" & sql_txt_m6(codigo3_m6) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While Not rec_tmp.EOF
                         If idioma = "English" Then
                             hist_dat_id({rec_tmp.Fields("cuenta_mst").Value.ToString, rec_tmp.Fields("num_part").Value.ToString, rec_tmp.Fields("codigo").Value.ToString, rec_tmp.Fields("tipo").Value.ToString, rec_tmp.Fields("prioridad").Value.ToString, rec_tmp.Fields("descripcion").Value.ToString, rec_tmp.Fields("nom_cuenta").Value.ToString, rec_tmp.Fields("particion").Value.ToString, rec_tmp.Fields("hora").Value.ToString, rec_tmp.Fields("fecha").Value.ToString, "Automatic Registration System", rec_tmp.Fields("receptor").Value.ToString, rec_tmp.Fields("linea").Value.ToString, Nothing})

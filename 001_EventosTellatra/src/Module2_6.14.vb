@@ -47,7 +47,7 @@ Partial Module Module2_6
             ' Quotes are doubled so each value stays inside its SQL literal. Cursor type 2 is
             ' dynamic and lock type 1 is read-only. The recordset stays open until the
             ' cerrar_usuarios label or the outer Catch closes it.
-            rs_us.Open("select * from usuarios where cuenta_mst = '" & Replace(Convert.ToString(cuenta), "'", "''") & "' and num_part = '" & Replace(Convert.ToString(num_part), "'", "''") & "'", dbs, 2, 1)
+            rs_us.Open("select * from usuarios where cuenta_mst = '" & Replace(Convert.ToString(cuenta), "'", "''") & "' and num_part = '" & Replace(Convert.ToString(num_part), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try
                 ' Len of Nothing is 0, so an empty dato_14 enters the user scan. A value such as
@@ -65,7 +65,7 @@ Partial Module Module2_6
                                 ' EOF on this lookup means deshabilita_est has no row for numero.
                                 ' That case writes a pending record. A found row writes a history
                                 ' record instead.
-                                rs_d.Open("select * from deshabilita_est where numero = '" & Replace(Convert.ToString(numero), "'", "''") & "'", dbs, 2, 1)
+                                rs_d.Open("select * from deshabilita_est where numero = '" & Replace(Convert.ToString(numero), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                 If rs_d.EOF = True Then
                                     Try
                                         ' When pasada_cierre returns True, the fixed late-closing
@@ -189,7 +189,7 @@ Partial Module Module2_6
             ' False, no user matched, or the scan threw. It repeats the same pending-or-history
             ' choice, but builds the name slot from descrip instead of a user name.
             rs_d = New ADODB.Recordset
-            rs_d.Open("select * from deshabilita_est where numero = '" & Replace(Convert.ToString(numero), "'", "''") & "'", dbs, 2, 1)
+            rs_d.Open("select * from deshabilita_est where numero = '" & Replace(Convert.ToString(numero), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rs_d.EOF = True Then
                 Try
                     If pasada_cierre(cuenta, num_part) = True Then

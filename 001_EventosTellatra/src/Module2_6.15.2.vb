@@ -49,7 +49,7 @@ Partial Module Module2_6
 
             ' Cursor 2 and lock 1 are adOpenDynamic and adLockReadOnly. Single quotes are doubled
             ' so each value stays inside its SQL literal.
-            rs_usuarios.Open("select * from usuarios where cuenta_mst = '" & Replace(cid, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'", dbs, 2, 1)
+            rs_usuarios.Open("select * from usuarios where cuenta_mst = '" & Replace(cid, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try
 
@@ -66,7 +66,7 @@ Partial Module Module2_6
 
                                 rs_cuentas = New Recordset
 
-                                rs_cuentas.Open("select * from deshabilita_est where numero = '" & Replace(numero, "'", "''") & "'", dbs, 2, 1)
+                                rs_cuentas.Open("select * from deshabilita_est where numero = '" & Replace(numero, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                 ' With no deshabilita_est row for numero, the event goes to the
                                 ' pending list. With a row, it goes straight to history marked as
@@ -197,7 +197,7 @@ Partial Module Module2_6
             ' the same store and varios_cierre steps with descrip in place of the user name.
             rs_cuentas = New Recordset
 
-            rs_cuentas.Open("select * from deshabilita_est where numero = '" & Replace(numero, "'", "''") & "'", dbs, 2, 1)
+            rs_cuentas.Open("select * from deshabilita_est where numero = '" & Replace(numero, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If rs_cuentas.EOF Then
 

@@ -47,7 +47,7 @@ Partial Module Module2_6
                 ' A read-only lookup (cursor type 2, lock type 1) only decides whether the pair
                 ' already has a row. The update and insert below run as separate commands, not
                 ' through this recordset.
-                rs_hist_cta.Open(comando_sql(dbs, "select cuenta_mst, num_part from hist_cuentas where cuenta_mst = ? and num_part = ?", cuenta_mst_hst_cta0, num_part_hst_cta0), , 2, 1)
+                rs_hist_cta.Open(comando_sql(dbs, "select cuenta_mst, num_part from hist_cuentas where cuenta_mst = ? and num_part = ?", cuenta_mst_hst_cta0, num_part_hst_cta0), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' A row already exists for this account and partition number, so it is overwritten
                 ' in place. This keeps exactly one row per pair instead of adding a new one.
                 If rs_hist_cta.EOF = False Then
@@ -201,7 +201,7 @@ Partial Module Module2_6
 
             Try
                 Dim reg_app_ext_tipo_m6 As New ADODB.Recordset
-                reg_app_ext_tipo_m6.Open(comando_sql(dbs, "select * from app_ext_web_tipo where cuenta = ? and tipo = ?", cuenta_mst_app_ext_m6, evento_app_ext_m6), , 2, 1)
+                reg_app_ext_tipo_m6.Open(comando_sql(dbs, "select * from app_ext_web_tipo where cuenta = ? and tipo = ?", cuenta_mst_app_ext_m6, evento_app_ext_m6), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' The lookup row acts only as a filter. When the account and type are listed, the
                 ' notification is logged in the history database before the POST is attempted, so
                 ' it is recorded even if the send fails.
@@ -245,7 +245,7 @@ Partial Module Module2_6
 
                         ' Only the first row of app_ext_web is used. It must have a non-null,
                         ' non-empty address and a non-null enable value before anything is posted.
-                        app_ext_web_rs.Open("select * from app_ext_web", dbs, 2, 1)
+                        app_ext_web_rs.Open("select * from app_ext_web", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If app_ext_web_rs.EOF = False Then
 
                             If IsDBNull(app_ext_web_rs.Fields("address").Value) = False Then
@@ -327,7 +327,7 @@ Partial Module Module2_6
 
             ' Checks the schemata table on base_ver to see whether the noty_tellatra schema exists
             ' before connecting to it.
-            schema_rs_notify.Open("select schema_name from schemata WHERE schema_name = 'noty_tellatra'", base_ver, -1, -1)
+            schema_rs_notify.Open("select schema_name from schemata WHERE schema_name = 'noty_tellatra'", base_ver, ADODB.CursorTypeEnum.adOpenUnspecified, ADODB.LockTypeEnum.adLockUnspecified)
 
             If schema_rs_notify.EOF = False Then
 

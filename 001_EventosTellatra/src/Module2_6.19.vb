@@ -235,7 +235,7 @@ Partial Module Module2_6
                     Dim texto As String = valor & ""
                     cmd_hist.Parameters.Append(cmd_hist.CreateParameter(, DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Math.Max(texto.Length, 1), If(TypeOf valor Is DBNull, valor, texto)))
                 Next
-                cmd_hist.Execute(, , 1)
+                cmd_hist.Execute(, , CommandTypeEnum.adCmdText)
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.6 - Hist_dat_id - Graba Registro Hst -  " & id & " - " & tipo & " num_part: " & num_part & " codigo: " & codigo & " particion:" & nombre & " descrip: " & descrip)

@@ -207,7 +207,7 @@ Partial Module Module2_6
                 Dim rs1 As New ADODB.Recordset
                 ' If no client row matches or the query fails, the cost centre stays empty and the
                 ' insert still runs.
-                rs1.Open("select cuenta,cent_cost from cliente where cuenta = '" & hist_sql_txt(cuenta_mst) & "'", dbs, 2, 1)
+                rs1.Open("select cuenta,cent_cost from cliente where cuenta = '" & hist_sql_txt(cuenta_mst) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs1.EOF = False Then
                     cent_cos = rs1.Fields("cent_cost").Value.ToString()
                 End If
@@ -231,7 +231,7 @@ Partial Module Module2_6
                             "fecha_organizacion,hora_organizacion,fecha_recepcion,hora_recepcion,fecha_despacho,hora_despacho,centro_costos) VALUES ('" & _
                             hist_sql_txt(cuenta_mst) & "','" & fecha & "','" & hist_sql_txt(tipo) & "'," & If(hora = "", "NULL", "'" & hora & "'") & ",'" & hist_sql_txt(nombre) & "','" & hist_sql_txt(cod_cliente) & "','" & hist_sql_txt(particion) & "','" & hist_sql_txt(codigo) & "','" & hist_sql_txt(descripcion) & "','" & hist_sql_txt(num_part) & "','" & _
                             hora_mon & "','" & fecha_mon & "','" & hist_sql_txt(fecha_hora_d) & "','" & comen & "','" & hist_sql_txt(comentario) & "','" & hist_sql_txt(prioridad) & "','" & comen & "','" & _
-                            fecha & "','" & hora & "','" & fecha & "','" & hora & "','" & fecha_mon & "','" & hora_mon & "','" & hist_sql_txt(cent_cos) & "')", , 1)
+                            fecha & "','" & hora & "','" & fecha & "','" & hora & "','" & fecha_mon & "','" & hora_mon & "','" & hist_sql_txt(cent_cos) & "')", , ADODB.CommandTypeEnum.adCmdText)
             Catch ex As Exception
                 ' An insert failure is caught here, so it is only logged and never reaches the
                 ' retry below.

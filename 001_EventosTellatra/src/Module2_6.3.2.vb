@@ -67,7 +67,7 @@ Partial Module Module2_6
             sql_param = New ADODB.Recordset
             ' Cursor type 2 is a dynamic cursor and lock type 1 is read-only. All zones of the
             ' account and partition are scanned below.
-            sql_param.Open("select * from zonas where cuenta_mst = '" & sql_valor(num) & "' and num_part = '" & sql_valor(part) & "'", dbs, 2, 1)
+            sql_param.Open("select * from zonas where cuenta_mst = '" & sql_valor(num) & "' and num_part = '" & sql_valor(part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' Zone matching runs only when codigo_cliente is under 3 characters. An empty value
             ' has length 0, so it still matches zones.
             If Len(codigo_cliente) < 3 Then
@@ -96,7 +96,7 @@ Partial Module Module2_6
                                     ' A row in deshabilita_est for nz1 marks the account as
                                     ' disabled. Its events go straight to history instead of the
                                     ' pending queue.
-                                    sql_param_des.Open("select * from deshabilita_est where numero = '" & sql_valor(nz1) & "'", dbs, 2, 1)
+                                    sql_param_des.Open("select * from deshabilita_est where numero = '" & sql_valor(nz1) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                     If sql_param_des.EOF Then
                                         temp_dat_id_m6(New String() {num, nom, particion, tipo_al, prioridad, cod_al & " - (" & res_cid & ")", sql_param.Fields("descripcion").Value.ToString & num_cid & " - (" & zn1 & ")", part, nz1, "A", nombre_al_cid, receptor, linea, ip_cam, Nothing})
                                     Else
@@ -162,7 +162,7 @@ Partial Module Module2_6
                     If id_disp_al = "" Then id_disp_al = id_baston
                 Else
                     Dim sql_param_des As New ADODB.Recordset
-                    sql_param_des.Open("select * from deshabilita_est where numero = '" & sql_valor(nz1) & "'", dbs, 2, 1)
+                    sql_param_des.Open("select * from deshabilita_est where numero = '" & sql_valor(nz1) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If sql_param_des.EOF Then
                         temp_dat_id_m6(New String() {num, nom, particion, tipo_al, prioridad, cod_al & " - (" & res_cid & ")", descrip & num_cid & " - (" & zn1 & ")", part, nz1, "A", nombre_al_cid, receptor, linea, ip_cam, Nothing})
                     Else
@@ -200,9 +200,9 @@ Partial Module Module2_6
                     ' The lookup key is the device id when there is one, otherwise the account. A
                     ' single row per key is kept up to date.
                     If id_disp_al <> "" Then
-                        sql_param_gps.Open("select id_disp from gps_reg where id_disp = '" & sql_valor(id_disp_al) & "'", dbs, 2, 1)
+                        sql_param_gps.Open("select id_disp from gps_reg where id_disp = '" & sql_valor(id_disp_al) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Else
-                        sql_param_gps.Open("select cuenta_mst from gps_reg where cuenta_mst = '" & sql_valor(num) & "'", dbs, 2, 1)
+                        sql_param_gps.Open("select cuenta_mst from gps_reg where cuenta_mst = '" & sql_valor(num) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     End If
                     If sql_param_gps.EOF Then
                         ' The row holds both receive time (fecha_mon/hora_mon) and device-reported
@@ -224,7 +224,7 @@ Partial Module Module2_6
                 End If
             End If
             ' The autotest reset runs after any handled event, inactive zones included.
-            RS_deshabilitacion.Open("select * from autotest where cuenta_mst = '" & sql_valor(num) & "' and num_part = '" & sql_valor(part) & "'", dbs, 2, 1)
+            RS_deshabilitacion.Open("select * from autotest where cuenta_mst = '" & sql_valor(num) & "' and num_part = '" & sql_valor(part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If RS_deshabilitacion.EOF = False Then
                 If IsDBNull(RS_deshabilitacion.Fields("sincronico").Value) = False Then
                     ' Only a non-synchronous test timer is restarted. Any event from the panel

@@ -70,14 +70,14 @@ Partial Module Module2_6
             recset_part_cam = New ADODB.Recordset
             ' Options 2 and 1 are adOpenDynamic and adLockReadOnly. The connection comes from the
             ' Command built by comando_sql_m6, so none is passed here.
-            recset_part_cam.Open(comando_sql_m6("select * from correos_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, tag), , 2, 1)
+            recset_part_cam.Open(comando_sql_m6("select * from correos_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             While recset_part_cam.EOF = False
 
                 recset_tipo = New ADODB.Recordset
                 ' This checks whether this tag e-mail contact is enabled for the event's tipo.
                 ' Only the existence of a row matters, not its contents.
-                recset_tipo.Open(comando_sql_m6("select * from correos_tag_gprs_tipo where tag = ? and id_mail = ? and tipo = ?", tag, recset_part_cam.Fields("id").Value.ToString, tipo), , 2, 1)
+                recset_tipo.Open(comando_sql_m6("select * from correos_tag_gprs_tipo where tag = ? and id_mail = ? and tipo = ?", tag, recset_part_cam.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If recset_tipo.EOF = False Then
 
@@ -110,12 +110,12 @@ Partial Module Module2_6
             rec_sms_msj_part = New ADODB.Recordset
             ' The SMS stage follows the same contact-then-tipo pattern as e-mail, using the
             ' sms_msj_tag_gprs tables.
-            rec_sms_msj_part.Open(comando_sql_m6("select * from sms_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, tag), , 2, 1)
+            rec_sms_msj_part.Open(comando_sql_m6("select * from sms_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             While rec_sms_msj_part.EOF = False
 
                 rec_sms_msj_tipo = New ADODB.Recordset
-                rec_sms_msj_tipo.Open(comando_sql_m6("select * from sms_msj_tag_gprs_tipo where tag = ? and id_sms = ? and tipo = ?", tag, rec_sms_msj_part.Fields("id").Value.ToString, tipo), , 2, 1)
+                rec_sms_msj_tipo.Open(comando_sql_m6("select * from sms_msj_tag_gprs_tipo where tag = ? and id_sms = ? and tipo = ?", tag, rec_sms_msj_part.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If rec_sms_msj_tipo.EOF = False Then
 
@@ -145,7 +145,7 @@ Partial Module Module2_6
 
             'whats
             rec_whats_msj_part = New ADODB.Recordset
-            rec_whats_msj_part.Open(comando_sql_m6("select * from whats_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, tag), , 2, 1)
+            rec_whats_msj_part.Open(comando_sql_m6("select * from whats_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             While rec_whats_msj_part.EOF = False
 
@@ -176,7 +176,7 @@ Partial Module Module2_6
                 rec_whats_msj_tipo = New ADODB.Recordset
                 ' The WhatsApp tipo table is keyed by a column named id_sms, which holds the
                 ' contact's id from whats_msj_tag_gprs_conf.
-                rec_whats_msj_tipo.Open(comando_sql_m6("select * from whats_msj_tag_gprs_tipo where tag = ? and id_sms = ? and tipo = ?", tag, rec_whats_msj_part.Fields("id").Value.ToString, tipo), , 2, 1)
+                rec_whats_msj_tipo.Open(comando_sql_m6("select * from whats_msj_tag_gprs_tipo where tag = ? and id_sms = ? and tipo = ?", tag, rec_whats_msj_part.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If rec_whats_msj_tipo.EOF = False Then
 
@@ -207,7 +207,7 @@ Partial Module Module2_6
             recset = New ADODB.Recordset
             ' The join returns one row per group whose grupos1 link has this account as
             ' cuenta_mst. Each group's nombre drives the three channel lookups below.
-            recset.Open(comando_sql_m6("select * from grupos, grupos1 where grupos1.cuenta_mst = ? and grupos1.id_grupo =  grupos.id", cuenta), , 2, 1)
+            recset.Open(comando_sql_m6("select * from grupos, grupos1 where grupos1.cuenta_mst = ? and grupos1.id_grupo =  grupos.id", cuenta), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' Each channel gets its own Try inside the group loop, so a failure in one channel of
             ' one group is logged and the other channels and groups continue. The outer Catch
@@ -218,7 +218,7 @@ Partial Module Module2_6
                     recset_part_cam = New ADODB.Recordset
                     ' Group e-mail contacts are found by the group's nombre, not by account or
                     ' tag.
-                    recset_part_cam.Open(comando_sql_m6("select * from correos_group_conf where grupo = ?", recset.Fields("nombre").Value.ToString), , 2, 1)
+                    recset_part_cam.Open(comando_sql_m6("select * from correos_group_conf where grupo = ?", recset.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     While recset_part_cam.EOF = False
                         '########################
@@ -227,7 +227,7 @@ Partial Module Module2_6
                         recset_tipo = New ADODB.Recordset
                         ' This applies the same tipo filter as the tag stage, but against
                         ' correos_group_tipo for this group and contact.
-                        recset_tipo.Open(comando_sql_m6("select * from correos_group_tipo where grupo = ? and id_mail = ? and tipo = ?", recset.Fields("nombre").Value.ToString, recset_part_cam.Fields("id").Value.ToString, tipo), , 2, 1)
+                        recset_tipo.Open(comando_sql_m6("select * from correos_group_tipo where grupo = ? and id_mail = ? and tipo = ?", recset.Fields("nombre").Value.ToString, recset_part_cam.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If recset_tipo.EOF = False Then
                             '##########################
@@ -238,7 +238,7 @@ Partial Module Module2_6
                             ' least one tag e-mail row. The first such row's nombre replaces
                             ' nom_part in the description, so a row named "Oficina" gives "Alarma
                             ' - Oficina - (G1)".
-                            rec_tag_gprs_sms_correo_whats_msj.Open(comando_sql_m6("select * from correos_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, tag), , 2, 1)
+                            rec_tag_gprs_sms_correo_whats_msj.Open(comando_sql_m6("select * from correos_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                             If rec_tag_gprs_sms_correo_whats_msj.EOF = False Then
 
@@ -272,14 +272,14 @@ Partial Module Module2_6
                     rec_sms_msj_part = New ADODB.Recordset
                     ' Group SMS contacts are read from sms_msj_group_conf, matched by the group's
                     ' nombre.
-                    rec_sms_msj_part.Open(comando_sql_m6("select * from sms_msj_group_conf where grupo = ?", recset.Fields("nombre").Value.ToString), , 2, 1)
+                    rec_sms_msj_part.Open(comando_sql_m6("select * from sms_msj_group_conf where grupo = ?", recset.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     While rec_sms_msj_part.EOF = False
                         '########################
                         'VERIFICO TIPO DE SMS
                         '########################
                         rec_sms_msj_tipo = New ADODB.Recordset
-                        rec_sms_msj_tipo.Open(comando_sql_m6("select * from sms_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", recset.Fields("nombre").Value.ToString, rec_sms_msj_part.Fields("id").Value.ToString, tipo), , 2, 1)
+                        rec_sms_msj_tipo.Open(comando_sql_m6("select * from sms_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", recset.Fields("nombre").Value.ToString, rec_sms_msj_part.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If rec_sms_msj_tipo.EOF = False Then
                             '##########################
@@ -289,7 +289,7 @@ Partial Module Module2_6
                             ' This mirrors the e-mail rule: the group SMS is sent only when the
                             ' account has a tag SMS row, and that row's nombre is placed in the
                             ' description.
-                            rec_tag_gprs_sms_correo_whats_msj.Open(comando_sql_m6("select * from sms_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, tag), , 2, 1)
+                            rec_tag_gprs_sms_correo_whats_msj.Open(comando_sql_m6("select * from sms_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                             If rec_tag_gprs_sms_correo_whats_msj.EOF = False Then
 
@@ -325,7 +325,7 @@ Partial Module Module2_6
                     rec_whats_msj_part = New ADODB.Recordset
                     ' Group WhatsApp contacts are read from whats_msj_group_conf, with the same
                     ' flag handling as the tag stage.
-                    rec_whats_msj_part.Open(comando_sql_m6("select * from whats_msj_group_conf where grupo = ?", recset.Fields("nombre").Value.ToString), , 2, 1)
+                    rec_whats_msj_part.Open(comando_sql_m6("select * from whats_msj_group_conf where grupo = ?", recset.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     While rec_whats_msj_part.EOF = False
                         '########################
@@ -354,13 +354,13 @@ Partial Module Module2_6
                         rec_whats_msj_tipo = New ADODB.Recordset
                         ' The group tipo filter uses the group's nombre and the contact's id,
                         ' stored in the id_sms column.
-                        rec_whats_msj_tipo.Open(comando_sql_m6("select * from whats_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", recset.Fields("nombre").Value.ToString, rec_whats_msj_part.Fields("id").Value.ToString, tipo), , 2, 1)
+                        rec_whats_msj_tipo.Open(comando_sql_m6("select * from whats_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", recset.Fields("nombre").Value.ToString, rec_whats_msj_part.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If rec_whats_msj_tipo.EOF = False Then
                             rec_tag_gprs_sms_correo_whats_msj = New ADODB.Recordset
                             ' The group WhatsApp notice requires a tag WhatsApp row for this
                             ' account and tag. Its nombre is used in the description.
-                            rec_tag_gprs_sms_correo_whats_msj.Open(comando_sql_m6("select * from whats_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, tag), , 2, 1)
+                            rec_tag_gprs_sms_correo_whats_msj.Open(comando_sql_m6("select * from whats_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                             If rec_tag_gprs_sms_correo_whats_msj.EOF = False Then
 

@@ -55,7 +55,7 @@ Partial Module Module2_6
         Try
             ' Only the first row of sms_conf is read. If the table is empty, no channel from 1 to
             ' 6 is queued.
-            rs.Open("select * from sms_conf", dbs, 2, 1)
+            rs.Open("select * from sms_conf", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rs.EOF = False Then
                 ' The string is compared numerically here. A non-numeric value throws and is
                 ' logged, and then it throws again at the channel-7 test and is logged a second

@@ -44,7 +44,7 @@ Partial Module Module2_6
             ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly. Only the current
             ' row is ever read; there is no MoveNext, so when several rows match, only the first
             ' decides the result.
-            rst.Open(cmd, , 2, 1)
+            rst.Open(cmd, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' With no matching row every schedule check is skipped, and the method falls through
             ' to the cleanup and returns False.
             If Not (rst.EOF) Then

@@ -41,7 +41,7 @@ Partial Module Module2_6
             Dim hora_ci As Date
             ' Quotes in both keys are doubled so the values stay inside their SQL string literals;
             ' the query runs on the connection dbs, and only the first matching row is ever read.
-            rstemp.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_m6, "'", "''") & "' and num_part = '" & Replace(num_part_m6, "'", "''") & "'", dbs, 2, 1)
+            rstemp.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_m6, "'", "''") & "' and num_part = '" & Replace(num_part_m6, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' With no schedule row for the account and zone nothing is checked, and the function
             ' closes the recordset and returns False.
             If rstemp.EOF = False Then

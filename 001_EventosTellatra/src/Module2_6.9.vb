@@ -62,7 +62,7 @@ Partial Module Module2_6
             cmd_m6.Parameters.Append(cmd_m6.CreateParameter("num_part", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(num_part_m6)), num_part_m6 & ""))
             ' The values 2 and 1 are the ADO CursorType adOpenDynamic and LockType adLockReadOnly.
             ' The recordset is only read in this function.
-            result_filtro_m6.Open(cmd_m6, , 2, 1)
+            result_filtro_m6.Open(cmd_m6, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' Only the first returned row is used. With no row, all schedule logic is skipped and
             ' the function reaches the close at the end with False.
             If result_filtro_m6.EOF = False Then

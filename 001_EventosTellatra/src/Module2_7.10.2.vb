@@ -48,7 +48,7 @@ Partial Module Module2_7
             cmd_m7.Parameters.Append(cmd_m7.CreateParameter("num_part", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Len(num_part_m7) + 1, If(num_part_m7, "")))
             ' CursorType 2 is adOpenDynamic and LockType 1 is adLockReadOnly. The row is only
             ' read, never written.
-            rs_m7.Open(cmd_m7, , 2, 1)
+            rs_m7.Open(cmd_m7, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' No schedule row for this account and partition skips straight to the end, giving
             ' False.

@@ -53,7 +53,7 @@ Partial Module Module2_7
             ' Single quotes are doubled so a value such as ab'c stays inside the SQL literal.
             ' Appending "" turns Nothing into empty text before Replace. CursorType 2 and LockType
             ' 1 are ADO's dynamic cursor and read-only lock.
-            rs_cta.Open("select * from usuarios where cuenta_mst = '" & Replace(cta_central & "", "'", "''") & "' and num_part = '" & Replace(numero_cuenta & "", "'", "''") & "'", dbs, 2, 1)
+            rs_cta.Open("select * from usuarios where cuenta_mst = '" & Replace(cta_central & "", "'", "''") & "' and num_part = '" & Replace(numero_cuenta & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try
 
@@ -76,7 +76,7 @@ Partial Module Module2_7
 
                                     rs_eventos_deshab = New ADODB.Recordset
 
-                                    rs_eventos_deshab.Open("select * from deshabilita_est where numero = '" & Replace(evento_id & "", "'", "''") & "'", dbs, 2, 1)
+                                    rs_eventos_deshab.Open("select * from deshabilita_est where numero = '" & Replace(evento_id & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                     ' No deshabilita_est row for this event id means the code is
                                     ' active, so the opening goes to the pending table through
@@ -192,7 +192,7 @@ Partial Module Module2_7
 
                                     rs_eventos_deshab = New ADODB.Recordset
 
-                                    rs_eventos_deshab.Open("select * from deshabilita_est where numero = '" & Replace(evento_id & "", "'", "''") & "'", dbs, 2, 1)
+                                    rs_eventos_deshab.Open("select * from deshabilita_est where numero = '" & Replace(evento_id & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                     If rs_eventos_deshab.EOF = True Then ''si el codigo cid no esta deshabilitado
 
@@ -277,7 +277,7 @@ Partial Module Module2_7
 
                                     rs_eventos_deshab = New ADODB.Recordset
 
-                                    rs_eventos_deshab.Open("select * from deshabilita_est where numero = '" & Replace(evento_id & "", "'", "''") & "'", dbs, 2, 1)
+                                    rs_eventos_deshab.Open("select * from deshabilita_est where numero = '" & Replace(evento_id & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                     If rs_eventos_deshab.EOF = True Then ''si el codigo cid no esta deshabilitado
 
@@ -370,7 +370,7 @@ Partial Module Module2_7
                     ' the deshabilita_est lookup has to be made in all six copies.
                     rs_eventos_deshab = New ADODB.Recordset
 
-                    rs_eventos_deshab.Open("select * from deshabilita_est where numero = '" & Replace(evento_id & "", "'", "''") & "'", dbs, 2, 1)
+                    rs_eventos_deshab.Open("select * from deshabilita_est where numero = '" & Replace(evento_id & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     If rs_eventos_deshab.EOF = True Then ''si el codigo cid no esta deshabilitado
 
@@ -466,7 +466,7 @@ Partial Module Module2_7
 
                         rs_eventos_deshab = New ADODB.Recordset
 
-                        rs_eventos_deshab.Open("select * from deshabilita_est where numero = '" & Replace(evento_id & "", "'", "''") & "'", dbs, 2, 1)
+                        rs_eventos_deshab.Open("select * from deshabilita_est where numero = '" & Replace(evento_id & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If rs_eventos_deshab.EOF = True Then ''si el codigo cid no esta deshabilitado
 
@@ -547,7 +547,7 @@ Partial Module Module2_7
 
                         rs_eventos_deshab = New ADODB.Recordset
 
-                        rs_eventos_deshab.Open("select * from deshabilita_est where numero = '" & Replace(evento_id & "", "'", "''") & "'", dbs, 2, 1)
+                        rs_eventos_deshab.Open("select * from deshabilita_est where numero = '" & Replace(evento_id & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If rs_eventos_deshab.EOF = True Then ''si el codigo cid no esta deshabilitado
 

@@ -32,7 +32,7 @@ Partial Module Module2_7
 
             ' & "" turns Nothing into an empty string before Replace. Doubling single quotes keeps
             ' them inside the SQL string literal.
-            rt_apert_nt_m7_nt_m7.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_m7_nt_m7 & "", "'", "''") & "' and num_part = '" & Replace(num_part_apert_nt_m7 & "", "'", "''") & "'", dbs, 2, 1) 'adOpenDynamic, adLockReadOnly
+            rt_apert_nt_m7_nt_m7.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_m7_nt_m7 & "", "'", "''") & "' and num_part = '" & Replace(num_part_apert_nt_m7 & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly) 'adOpenDynamic, adLockReadOnly
             '------------------------------------------------------------------------------------------------------------------------------------------
             Try
                 ' The user lookup only runs when this value is shorter than 3 characters (Nothing

@@ -69,7 +69,7 @@ Partial Module Module2_7
 
             ' Quotes are doubled so the values stay inside the SQL literals. Cursor type 2 and
             ' lock type 1 are ADODB's dynamic cursor and read-only lock.
-            Call rs_cierre_usr.Open("select * from usuarios where cuenta_mst = '" & Replace(tx_cod_usuario & "", "'", "''") & "' and num_part = '" & Replace(tx_num_part & "", "'", "''") & "'", Module1.dbs, 2, 1)
+            Call rs_cierre_usr.Open("select * from usuarios where cuenta_mst = '" & Replace(tx_cod_usuario & "", "'", "''") & "' and num_part = '" & Replace(tx_num_part & "", "'", "''") & "'", Module1.dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try
 
@@ -94,7 +94,7 @@ Partial Module Module2_7
                                 ' No row in deshabilita_est for this number means the closing
                                 ' becomes a pending entry for an operator. A row means it goes
                                 ' straight to history as auto-dispatched.
-                                rs_cierre_usr_added.Open("select * from deshabilita_est where numero = '" & Replace(my_codigo & "", "'", "''") & "'", Module1.dbs, 2, 1)
+                                rs_cierre_usr_added.Open("select * from deshabilita_est where numero = '" & Replace(my_codigo & "", "'", "''") & "'", Module1.dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
 
                                 If rs_cierre_usr_added.EOF Then
@@ -235,7 +235,7 @@ espera_addednot:
             ' as the user branch.
             rs_cierre_usr_added = New ADODB.Recordset
 
-            rs_cierre_usr_added.Open("select * from deshabilita_est where numero = '" & Replace(my_codigo & "", "'", "''") & "'", Module1.dbs, 2, 1)
+            rs_cierre_usr_added.Open("select * from deshabilita_est where numero = '" & Replace(my_codigo & "", "'", "''") & "'", Module1.dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
 
             If rs_cierre_usr_added.EOF Then

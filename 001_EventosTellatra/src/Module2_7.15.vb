@@ -27,7 +27,7 @@ Module Module2_7
                 RCierre_m7 = New ADODB.Recordset
                 ' Opens a dynamic, read-only cursor (CursorType 2, LockType 1). The recordset only
                 ' tests whether a row exists, and every write goes through dbs.Execute.
-                RCierre_m7.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & sql_txt(cuenta_m7) & "' and num_part = '" & sql_txt(num_part_m7) & "'", dbs, 2, 1)
+                RCierre_m7.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & sql_txt(cuenta_m7) & "' and num_part = '" & sql_txt(num_part_m7) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If RCierre_m7.EOF <> True Then
                     ' When a row exists, cierre is set to '1' and stamped with fecha_mon and
                     ' hora_mon, so the row always carries the latest closing time.
@@ -60,7 +60,7 @@ Module Module2_7
             End Try
             Try
                 rs1 = New ADODB.Recordset
-                rs1.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & sql_txt(cuenta_m7) & "' and num_part = '" & sql_txt(num_part_m7) & "'", dbs, 2, 1)
+                rs1.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & sql_txt(cuenta_m7) & "' and num_part = '" & sql_txt(num_part_m7) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' Unlike cierre, apertura is only updated here; when no row exists, nothing is
                 ' inserted.
                 If rs1.EOF <> True Then
@@ -84,7 +84,7 @@ Module Module2_7
             End Try
             Try
                 rs2 = New ADODB.Recordset
-                rs2.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & sql_txt(cuenta_m7) & "' and num_part = '" & sql_txt(num_part_m7) & "'", dbs, 2, 1)
+                rs2.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & sql_txt(cuenta_m7) & "' and num_part = '" & sql_txt(num_part_m7) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs2.EOF <> True Then
                     ' Both flags change in one statement, so horario shows the partition as closed
                     ' and not open. As with apertura, no row is created if one is missing.
@@ -113,7 +113,7 @@ Module Module2_7
 
             Try
                 rs3 = New ADODB.Recordset
-                rs3.Open("select * from autotest where cuenta_mst = '" & sql_txt(cuenta_m7) & "' and num_part = '" & sql_txt(num_part_m7) & "'", dbs, 2, 1)
+                rs3.Open("select * from autotest where cuenta_mst = '" & sql_txt(cuenta_m7) & "' and num_part = '" & sql_txt(num_part_m7) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs3.EOF <> True Then
                     ' A null sincronico leaves the autotest row untouched.
                     If Not IsDBNull(rs3.Fields("sincronico").Value) Then

@@ -26,7 +26,7 @@ Partial Module Module2_7
                 rs5_m = New ADODB.Recordset
                 ' This read only tests whether a row exists, which decides between update and
                 ' insert, so the closing row is created on first use.
-                rs5_m.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, 2, 1)
+                rs5_m.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs5_m.EOF Then
                     dbs.Execute("update cierre set cierre = '1', fecha = '" & fecha_mon & "', hora = '" & hora_mon & "' where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", , -1)
                 Else
@@ -54,7 +54,7 @@ Partial Module Module2_7
                 rs6_m = New ADODB.Recordset
                 ' Unlike cierre, apertura and horario are only updated, never inserted, so a
                 ' partition with no row there is left without one.
-                rs6_m.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, 2, 1)
+                rs6_m.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs6_m.EOF Then
                     dbs.Execute("update apertura set apertura = '0' where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", , -1)
                 End If
@@ -75,7 +75,7 @@ Partial Module Module2_7
             Try
 
                 rs7_m = New ADODB.Recordset
-                rs7_m.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, 2, 1)
+                rs7_m.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs7_m.EOF Then
                     dbs.Execute("update horario set apertura = '0', cierre = '1' where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", , -1)
                 End If
@@ -100,7 +100,7 @@ Partial Module Module2_7
             Try
 
                 rs8_m = New ADODB.Recordset
-                rs8_m.Open("select * from autotest where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, 2, 1)
+                rs8_m.Open("select * from autotest where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs8_m.EOF Then
                     If Not IsDBNull(rs8_m.Fields("sincronico").Value) Then
                         ' Boolean ToString gives "False", so only a stored false matches; a null

@@ -37,7 +37,7 @@ Partial Module Module2_7
             Try
 
                 '----LLENAR ARRAY TEMP ----
-                rs_def_m7.Open("select * from particiones where cuenta_mst = '" & Replace(CStr(Cuenta), "'", "''") & "' and num_part = '" & Replace(CStr(Num_part), "'", "''") & "'", dbs, 2, 1)
+                rs_def_m7.Open("select * from particiones where cuenta_mst = '" & Replace(CStr(Cuenta), "'", "''") & "' and num_part = '" & Replace(CStr(Num_part), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs_def_m7.EOF = False Then
 
 
@@ -103,7 +103,7 @@ Partial Module Module2_7
 
                 ' Uses the same account and partition keys as the partition lookup, so the padded
                 ' partition text from event_call has to match the stored num_part.
-                autotest_cta_desh_m7.Open("select * from autotest where cuenta_mst = '" & Replace(CStr(Cuenta), "'", "''") & "' and num_part = '" & Replace(CStr(Num_part), "'", "''") & "'", dbs, 2, 1)
+                autotest_cta_desh_m7.Open("select * from autotest where cuenta_mst = '" & Replace(CStr(Cuenta), "'", "''") & "' and num_part = '" & Replace(CStr(Num_part), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 ' The reset happens only when an autotest row exists, its sincronico column is not
                 ' null and reads as the text "False". Rows whose sincronico is null or any other
@@ -194,7 +194,7 @@ Partial Module Module2_7
             ' The station from cliente is used only if it is non-empty and a matching row exists
             ' in estaciones. A missing client, an empty station or an unknown station all give
             ' "0".
-            estac.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, 2, 1)
+            estac.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If estac.EOF = False Then
 
@@ -204,7 +204,7 @@ Partial Module Module2_7
                     ' The station value is concatenated unquoted, so estaciones.numero is compared
                     ' as a number here, while deshabilita_est later compares the station as quoted
                     ' text.
-                    estac_2.Open("select * from estaciones where numero = " & estac.Fields("estacion").Value.ToString, dbs, 2, 1)
+                    estac_2.Open("select * from estaciones where numero = " & estac.Fields("estacion").Value.ToString, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     If estac_2.EOF Then
 
@@ -252,7 +252,7 @@ Partial Module Module2_7
 
             ' The disabled check is by account only, so every partition of a listed account takes
             ' the cuenta_desh path.
-            deshab_part.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, 2, 1)
+            deshab_part.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If deshab_part.EOF = False Then
 
@@ -269,7 +269,7 @@ Partial Module Module2_7
 
                 ' Looked up with the padded partition number, so a row stored in another format
                 ' counts as not found.
-                rs_tmp_part.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "' and num_part = '" & Replace(num_part_evt_call0, "'", "''") & "'", dbs, 2, 1)
+                rs_tmp_part.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "' and num_part = '" & Replace(num_part_evt_call0, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If rs_tmp_part.EOF Then
 
@@ -278,7 +278,7 @@ Partial Module Module2_7
                     ' A row for the station in deshabilita_est means its events go straight to
                     ' history instead of the operator queue. A station resolved to "0" is looked
                     ' up as "0".
-                    deshabilita_est_m7_rs.Open("select * from deshabilita_est where numero = '" & Replace(estacion_call, "'", "''") & "'", dbs, 2, 1)
+                    deshabilita_est_m7_rs.Open("select * from deshabilita_est where numero = '" & Replace(estacion_call, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     If deshabilita_est_m7_rs.EOF Then
 
@@ -318,7 +318,7 @@ Partial Module Module2_7
 
                     deshabilita_est_m7_rs = New ADODB.Recordset
 
-                    deshabilita_est_m7_rs.Open("select * from deshabilita_est where numero = '" & Replace(estacion_call, "'", "''") & "'", dbs, 2, 1)
+                    deshabilita_est_m7_rs.Open("select * from deshabilita_est where numero = '" & Replace(estacion_call, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     If deshabilita_est_m7_rs.EOF Then
 

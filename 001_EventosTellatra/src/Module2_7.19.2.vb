@@ -18,7 +18,7 @@ Partial Module Module2_7
 
                 ' hist_cuentas holds one row per cuenta_mst and num_part pair. An existing row is
                 ' updated, otherwise one is inserted.
-                cta_temp.Open(comando_param_m7(dbs, "select cuenta_mst, num_part from hist_cuentas where cuenta_mst = ? and num_part = ?", {cuenta_mst_hst_cta0, num_part_hst_cta0}), , 2, 1)
+                cta_temp.Open(comando_param_m7(dbs, "select cuenta_mst, num_part from hist_cuentas where cuenta_mst = ? and num_part = ?", {cuenta_mst_hst_cta0, num_part_hst_cta0}), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If Not cta_temp.EOF = True Then
                     comando_param_m7(dbs, "update hist_cuentas set fecha = ?, hora = ?, nom_cuenta = ?, particion = ?, codigo = ?, tipo = ?, descripcion = ? where cuenta_mst = ? and num_part = ?", {fecha_hst_cta0, hora_hst_cta0, nom_cuenta_hst_cta0, particion_hst_cta0, codigo_hst_cta0, tipo_hst_cta0, descripcion_hst_cta, cuenta_mst_hst_cta0, num_part_hst_cta0}).Execute()
@@ -115,7 +115,7 @@ Partial Module Module2_7
                     ' after the temporales insert, with no other insert on dbs in between. If it
                     ' returns no row, the index stays 0 and the event is posted with indice 0. If
                     ' it fails, the handler below logs it and the event is not posted.
-                    cta_t_m7.Open("SELECT LAST_INSERT_ID() AS UltimoID", dbs, 3, 1)
+                    cta_t_m7.Open("SELECT LAST_INSERT_ID() AS UltimoID", dbs, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockReadOnly)
                     If Not cta_t_m7.EOF Then
                         valor_temp_t_m7 = Convert.ToInt64(cta_t_m7.Fields("UltimoID").Value)
                     End If
@@ -206,7 +206,7 @@ Partial Module Module2_7
 
                 ' Forwarding happens only when app_ext_web_tipo has a row for this account and
                 ' type.
-                app_ext_tipo_m7.Open(comando_param_m7(dbs, "select * from app_ext_web_tipo where cuenta = ? and tipo = ?", {array_cuenta_m7, array_tipo_m7}), , 2, 1)
+                app_ext_tipo_m7.Open(comando_param_m7(dbs, "select * from app_ext_web_tipo where cuenta = ? and tipo = ?", {array_cuenta_m7, array_tipo_m7}), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If app_ext_tipo_m7.EOF = False Then
 
@@ -247,7 +247,7 @@ Partial Module Module2_7
                         ' Only the first app_ext_web row is used. Posting needs a non-empty
                         ' address and an enable value that CBool reads as True. A value CBool
                         ' cannot read throws and is logged below.
-                        dt_app_ext_m7.Open("select * from app_ext_web", dbs, 2, 1)
+                        dt_app_ext_m7.Open("select * from app_ext_web", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If dt_app_ext_m7.EOF = False Then
                             If Not IsDBNull(dt_app_ext_m7.Fields("address").Value) = True _

@@ -73,7 +73,7 @@ Partial Module Module2_7
             rst2 = New ADODB.Recordset
             ' The command already carries the connection, so the connection argument is
             ' Type.Missing; 2 and 1 are adOpenDynamic and adLockReadOnly.
-            rst2.Open(comando_sql("select * from zonas where cuenta_mst = ? and num_part = ?", cuenta_mst, num_part), Type.Missing, 2, 1)
+            rst2.Open(comando_sql("select * from zonas where cuenta_mst = ? and num_part = ?", cuenta_mst, num_part), Type.Missing, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' Zone matching runs only when all three tests pass: semaforo is shorter than three
             ' characters, verifica_evento accepts the code and type, and evento_a_guardar is
             ' False. If any test fails, zona_encontrada stays False and the event takes the
@@ -136,7 +136,7 @@ Partial Module Module2_7
                                     ' event goes to temp_dat_id_m7 with status "A". With a row, it
                                     ' is written straight to history as an automatic dispatch, in
                                     ' the language set by idioma.
-                                    rstdes_est.Open(comando_sql("select * from deshabilita_est where numero = ?", modelo), Type.Missing, 2, 1)
+                                    rstdes_est.Open(comando_sql("select * from deshabilita_est where numero = ?", modelo), Type.Missing, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                     If rstdes_est.EOF Then
                                         ' The code slot joins code and reader, e.g. codigo "E130"
                                         ' and lectora "3" give "E130 - (3)". The description joins
@@ -243,7 +243,7 @@ Partial Module Module2_7
                 Else
                     Dim rstdes_est As New ADODB.Recordset
 
-                    rstdes_est.Open(comando_sql("select * from deshabilita_est where numero = ?", modelo), Type.Missing, 2, 1)
+                    rstdes_est.Open(comando_sql("select * from deshabilita_est where numero = ?", modelo), Type.Missing, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rstdes_est.EOF Then
                         temp_dat_id_m7(New String() {cuenta_mst, nom_cuenta, particion, tipo, prioridad, codigo & " - (" & lectora & ")", descripcion & num & " - (" & zona & ")", num_part, modelo, "A", analista, receptor, linea, id_disp, Nothing})
                     Else
@@ -314,9 +314,9 @@ Partial Module Module2_7
                     ' so gps_reg keeps the latest position while hist_dat_gps below keeps each
                     ' report.
                     If id_proceso <> "" Then
-                        rst_gps.Open(comando_sql("select id_disp from gps_reg where id_disp = ?", id_proceso), Type.Missing, 2, 1)
+                        rst_gps.Open(comando_sql("select id_disp from gps_reg where id_disp = ?", id_proceso), Type.Missing, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Else
-                        rst_gps.Open(comando_sql("select cuenta_mst from gps_reg where cuenta_mst = ?", cuenta_mst), Type.Missing, 2, 1)
+                        rst_gps.Open(comando_sql("select cuenta_mst from gps_reg where cuenta_mst = ?", cuenta_mst), Type.Missing, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     End If
                     If rst_gps.EOF Then
                         ' fecha_mon and hora_mon are not declared in this method. DateTime.Parse
@@ -343,7 +343,7 @@ Partial Module Module2_7
 
             ' The self-test row is checked for every event that gets this far, whichever path
             ' handled it above.
-            rstautotest.Open(comando_sql("select * from autotest where cuenta_mst = ? and num_part = ?", cuenta_mst, num_part), Type.Missing, 2, 1)
+            rstautotest.Open(comando_sql("select * from autotest where cuenta_mst = ? and num_part = ?", cuenta_mst, num_part), Type.Missing, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rstautotest.EOF = False Then
                 If Not IsDBNull(rstautotest.Fields("sincronico").Value) Then
                     ' Only a non-null sincronico of "False" restarts the timer: temp1 goes back to

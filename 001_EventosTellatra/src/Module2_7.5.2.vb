@@ -19,7 +19,7 @@ Partial Module Module2_7
             rs = New ADODB.Recordset
             ' With ADODB, 2 and 1 are adOpenDynamic and adLockReadOnly. The same arguments are
             ' used for every query below.
-            rs.Open("Select cuenta,nombre,maps_google from cliente where cuenta = '" & sql_txt_m7(cuenta) & "'", dbs, 2, 1)
+            rs.Open("Select cuenta,nombre,maps_google from cliente where cuenta = '" & sql_txt_m7(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rs.EOF = False Then
                 If IsDBNull(rs.Fields("maps_google").Value) = False Then
                     If rs.Fields("maps_google").Value.ToString <> "" Then
@@ -71,10 +71,10 @@ Partial Module Module2_7
                 rs1 = New ADODB.Recordset
                 ' Each configured address gets a row in correos only when correos_tipo links its
                 ' id to this event type.
-                rs1.Open("select * from correos_conf where cuenta = '" & sql_txt_m7(cuenta) & "'", dbs, 2, 1)
+                rs1.Open("select * from correos_conf where cuenta = '" & sql_txt_m7(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 While rs1.EOF = False
                     rs2 = New ADODB.Recordset
-                    rs2.Open("select * from correos_tipo where cuenta = '" & sql_txt_m7(cuenta) & "' and id_mail = '" & sql_txt_m7(rs1.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_m7(tipo) & "'", dbs, 2, 1)
+                    rs2.Open("select * from correos_tipo where cuenta = '" & sql_txt_m7(cuenta) & "' and id_mail = '" & sql_txt_m7(rs1.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_m7(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rs2.EOF = False Then
                         dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora,url_cam) VALUES ('" & sql_txt_m7(cuenta) & "','" & sql_txt_m7(nom_cuenta) & "','" & sql_txt_m7(particion) & "','" & sql_txt_m7(tipo) & "','" & sql_txt_m7(prioridad) & "','" & sql_txt_m7(codigo) & "','" & sql_txt_m7(descrip) & "','" & sql_txt_m7(num_part) & "','" & sql_txt_m7(maps_mon) & "','" & sql_txt_m7(rs1.Fields("mail").Value.ToString) & "','" & sql_txt_m7(fecha_mon) & "','" & sql_txt_m7(hora_mon) & "','" & "/images/" & sql_txt_m7(file_cam) & "')")
                     End If
@@ -96,10 +96,10 @@ Partial Module Module2_7
             Try
             rs3 = New ADODB.Recordset
 
-            rs3.Open("select * from sms_msj_conf where cuenta = '" & sql_txt_m7(cuenta) & "'", dbs, 2, 1)
+            rs3.Open("select * from sms_msj_conf where cuenta = '" & sql_txt_m7(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While rs3.EOF = False
                 rs4 = New ADODB.Recordset
-                rs4.Open("select * from sms_msj_tipo where cuenta = '" & sql_txt_m7(cuenta) & "' and id_sms = '" & sql_txt_m7(rs3.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_m7(tipo) & "'", dbs, 2, 1)
+                rs4.Open("select * from sms_msj_tipo where cuenta = '" & sql_txt_m7(cuenta) & "' and id_sms = '" & sql_txt_m7(rs3.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_m7(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs4.EOF = False Then
                     ' sms_msj is called once per matching number and port.
                     sms_msj(cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descrip, num_part, rs3.Fields("num_sms").Value.ToString, rs3.Fields("puerto").Value.ToString, maps_mon)
@@ -118,7 +118,7 @@ Partial Module Module2_7
 
             Try
                 rs5 = New ADODB.Recordset
-                rs5.Open("select * from whats_msj_conf where cuenta = '" & sql_txt_m7(cuenta) & "'", dbs, 2, 1)
+                rs5.Open("select * from whats_msj_conf where cuenta = '" & sql_txt_m7(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 While rs5.EOF = False
                     ' When both flags are "True", WhatsApp wins because it is checked last. When
                     ' neither is set, service is stored as an empty string. The match against
@@ -142,7 +142,7 @@ Partial Module Module2_7
                         rs6 = New ADODB.Recordset
                         ' This per-row Try lets a failed query skip only this configuration, and
                         ' the loop goes on with the next one.
-                        rs6.Open("select * from whats_msj_tipo where cuenta = '" & sql_txt_m7(cuenta) & "' and id_sms = '" & sql_txt_m7(rs5.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_m7(tipo) & "'", dbs, 2, 1)
+                        rs6.Open("select * from whats_msj_tipo where cuenta = '" & sql_txt_m7(cuenta) & "' and id_sms = '" & sql_txt_m7(rs5.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_m7(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs6.EOF = False Then
                             ' An insert failure here is only logged, so carga_db_app still runs
                             ' for this row.
@@ -174,18 +174,18 @@ Partial Module Module2_7
             ' Groups are found through grupos1.cuenta_mst, and group settings are keyed by
             ' grupos.nombre, not by id. Nothing removes duplicates, so an address in several
             ' groups, or in both account and group settings, gets a row for each.
-            rs.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_txt_m7(cuenta) & "' and grupos1.id_grupo =  grupos.id", dbs, 2, 1)
+            rs.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_txt_m7(cuenta) & "' and grupos1.id_grupo =  grupos.id", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While rs.EOF = False
 
                 Try
                     rs1 = New ADODB.Recordset
                     ' A failure inside one group's e-mail, SMS or WhatsApp block is logged, and
                     ' the other channels and groups still run.
-                    rs1.Open("select * from correos_group_conf where grupo = '" & sql_txt_m7(rs.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    rs1.Open("select * from correos_group_conf where grupo = '" & sql_txt_m7(rs.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While rs1.EOF = False
 
                         rs2 = New ADODB.Recordset
-                        rs2.Open("select * from correos_group_tipo where grupo = '" & sql_txt_m7(rs.Fields("nombre").Value.ToString) & "' and id_mail = '" & sql_txt_m7(rs1.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_m7(tipo) & "'", dbs, 2, 1)
+                        rs2.Open("select * from correos_group_tipo where grupo = '" & sql_txt_m7(rs.Fields("nombre").Value.ToString) & "' and id_mail = '" & sql_txt_m7(rs1.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_m7(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs2.EOF = False Then
                             dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora,url_cam) VALUES ('" & sql_txt_m7(cuenta) & "','" & sql_txt_m7(nom_cuenta) & "','" & sql_txt_m7(particion) & "','" & sql_txt_m7(tipo) & "','" & sql_txt_m7(prioridad) & "','" & sql_txt_m7(codigo) & "','" & sql_txt_m7(descrip) & "','" & sql_txt_m7(num_part) & "','" & sql_txt_m7(maps_mon) & "','" & sql_txt_m7(rs1.Fields("mail").Value.ToString) & "','" & sql_txt_m7(fecha_mon) & "','" & sql_txt_m7(hora_mon) & "','" & "/images/" & sql_txt_m7(file_cam) & "')")
                         End If
@@ -201,10 +201,10 @@ Partial Module Module2_7
                 End Try
                 Try
                     rs3 = New ADODB.Recordset
-                    rs3.Open("select * from sms_msj_group_conf where grupo = '" & sql_txt_m7(rs.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    rs3.Open("select * from sms_msj_group_conf where grupo = '" & sql_txt_m7(rs.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While rs3.EOF = False
                         rs4 = New ADODB.Recordset
-                        rs4.Open("select * from sms_msj_group_tipo where grupo = '" & sql_txt_m7(rs.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_txt_m7(rs3.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_m7(tipo) & "'", dbs, 2, 1)
+                        rs4.Open("select * from sms_msj_group_tipo where grupo = '" & sql_txt_m7(rs.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_txt_m7(rs3.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_m7(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs4.EOF = False Then
                             sms_msj(cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descrip, num_part, rs3.Fields("num_sms").Value.ToString, rs3.Fields("puerto").Value.ToString, maps_mon)
                         End If
@@ -220,7 +220,7 @@ Partial Module Module2_7
                 End Try
                 Try
                     rs5 = New ADODB.Recordset
-                    rs5.Open("select * from whats_msj_group_conf where grupo = '" & sql_txt_m7(rs.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    rs5.Open("select * from whats_msj_group_conf where grupo = '" & sql_txt_m7(rs.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While rs5.EOF = False
                         Dim send_tp_ws = ""
                         If IsDBNull(rs5.Fields("send_telegram").Value) = False Then
@@ -238,7 +238,7 @@ Partial Module Module2_7
                             End If
                         End If
                         rs6 = New ADODB.Recordset
-                        rs6.Open("select * from whats_msj_group_tipo where grupo = '" & sql_txt_m7(rs.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_txt_m7(rs5.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_m7(tipo) & "'", dbs, 2, 1)
+                        rs6.Open("select * from whats_msj_group_tipo where grupo = '" & sql_txt_m7(rs.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_txt_m7(rs5.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt_m7(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs6.EOF = False Then
                             ' Unlike the account block, the tipo query has no inner Try; a failure
                             ' there ends the remaining WhatsApp rows for this group. The insert has

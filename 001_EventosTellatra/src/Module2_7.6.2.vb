@@ -69,14 +69,14 @@ Partial Module Module2_7
             ' or WhatsApp. Rows inserted before a failure stay queued. The 2 and 1 are ADODB
             ' adOpenDynamic and adLockReadOnly; the recordsets are only read, and inserts here go
             ' through dbs.Execute.
-            Rst_correos_tag_gps_conf_m7.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_texto_m7(cuenta_m7) & "' and tag = '" & sql_texto_m7(tag_m7) & "'", dbs, 2, 1)
+            Rst_correos_tag_gps_conf_m7.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_texto_m7(cuenta_m7) & "' and tag = '" & sql_texto_m7(tag_m7) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not Rst_correos_tag_gps_conf_m7.EOF
 
                 'buscamos el mail que tenga configurado para los puertos
                 Rst_correos_tag_gps_tipo_m7 = New ADODB.Recordset
                 ' A contact gets the alert only if its id has a row for this event's tipo. Only
                 ' EOF is tested, so duplicate tipo rows still yield a single alert.
-                Rst_correos_tag_gps_tipo_m7.Open("select * from correos_tag_gprs_tipo where tag = '" & sql_texto_m7(tag_m7) & "' and id_mail = '" & sql_texto_m7(Rst_correos_tag_gps_conf_m7.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m7(tipo_m7) & "'", dbs, 2, 1)
+                Rst_correos_tag_gps_tipo_m7.Open("select * from correos_tag_gprs_tipo where tag = '" & sql_texto_m7(tag_m7) & "' and id_mail = '" & sql_texto_m7(Rst_correos_tag_gps_conf_m7.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m7(tipo_m7) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not Rst_correos_tag_gps_tipo_m7.EOF Then
 
                     ' The text joins descripcion, detalle and referencia, e.g. "Panico - Zona 1 -
@@ -104,12 +104,12 @@ Partial Module Module2_7
 
             'buscamos el tag donde se hizo el evento y mandamos el SMS
             Rst_sms_msj_tag_gps_conf_m7 = New ADODB.Recordset
-            Rst_sms_msj_tag_gps_conf_m7.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_texto_m7(cuenta_m7) & "' and tag = '" & sql_texto_m7(tag_m7) & "'", dbs, 2, 1)
+            Rst_sms_msj_tag_gps_conf_m7.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_texto_m7(cuenta_m7) & "' and tag = '" & sql_texto_m7(tag_m7) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not Rst_sms_msj_tag_gps_conf_m7.EOF
 
                 'buscamos el mail que tenga configurado para los puertos
                 Rst_sms_msj_tag_gps_tipo_m7 = New ADODB.Recordset
-                Rst_sms_msj_tag_gps_tipo_m7.Open("select * from sms_msj_tag_gprs_tipo where tag = '" & sql_texto_m7(tag_m7) & "' and id_sms = '" & sql_texto_m7(Rst_sms_msj_tag_gps_conf_m7.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m7(tipo_m7) & "'", dbs, 2, 1)
+                Rst_sms_msj_tag_gps_tipo_m7.Open("select * from sms_msj_tag_gprs_tipo where tag = '" & sql_texto_m7(tag_m7) & "' and id_sms = '" & sql_texto_m7(Rst_sms_msj_tag_gps_conf_m7.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m7(tipo_m7) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not Rst_sms_msj_tag_gps_tipo_m7.EOF Then
 
                     ' SMS is handed to sms_msj with the contact's number and port instead of being
@@ -135,7 +135,7 @@ Partial Module Module2_7
 
             'buscamos el tag donde se hizo el evento y mandamos el whats
             Rst_whats_msj_tag_gps_conf_m7 = New ADODB.Recordset
-            Rst_whats_msj_tag_gps_conf_m7.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_texto_m7(cuenta_m7) & "' and tag = '" & sql_texto_m7(tag_m7) & "'", dbs, 2, 1)
+            Rst_whats_msj_tag_gps_conf_m7.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_texto_m7(cuenta_m7) & "' and tag = '" & sql_texto_m7(tag_m7) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not Rst_whats_msj_tag_gps_conf_m7.EOF
 
                 'verificamos si es telegram o whatsapp esto es porque uno le dice que use uno u el otro
@@ -157,7 +157,7 @@ Partial Module Module2_7
 
                 'buscamos el mail que tenga configurado para los puertos
                 Rst_whats_msj_tag_gps_tipo_m7 = New ADODB.Recordset
-                Rst_whats_msj_tag_gps_tipo_m7.Open("select * from whats_msj_tag_gprs_tipo where tag = '" & sql_texto_m7(tag_m7) & "' and id_sms = '" & sql_texto_m7(Rst_whats_msj_tag_gps_conf_m7.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m7(tipo_m7) & "'", dbs, 2, 1)
+                Rst_whats_msj_tag_gps_tipo_m7.Open("select * from whats_msj_tag_gprs_tipo where tag = '" & sql_texto_m7(tag_m7) & "' and id_sms = '" & sql_texto_m7(Rst_whats_msj_tag_gps_conf_m7.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m7(tipo_m7) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not Rst_whats_msj_tag_gps_tipo_m7.EOF Then
 
 
@@ -188,7 +188,7 @@ Partial Module Module2_7
             Rst_correos_group_m7 = New ADODB.Recordset
             ' One row per group linked to the account through grupos1. The group's "nombre" keys
             ' the three channel lookups below.
-            Rst_correos_group_m7.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_texto_m7(cuenta_m7) & "' and grupos1.id_grupo =  grupos.id", dbs, 2, 1)
+            Rst_correos_group_m7.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_texto_m7(cuenta_m7) & "' and grupos1.id_grupo =  grupos.id", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not Rst_correos_group_m7.EOF
                 'buscamos el tag del grupo
                 Try
@@ -196,12 +196,12 @@ Partial Module Module2_7
                     ' goes on with the remaining channels and groups. These variables are reused
                     ' from the tag section above, which already closed them.
                     Rst_correos_tag_gps_conf_m7 = New ADODB.Recordset
-                    Rst_correos_tag_gps_conf_m7.Open("select * from correos_group_conf where grupo = '" & sql_texto_m7(Rst_correos_group_m7.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    Rst_correos_tag_gps_conf_m7.Open("select * from correos_group_conf where grupo = '" & sql_texto_m7(Rst_correos_group_m7.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While Not Rst_correos_tag_gps_conf_m7.EOF
 
                         'buscamos el mail que tenga configurado para los puertos
                         Rst_correos_tag_gps_tipo_m7 = New ADODB.Recordset
-                        Rst_correos_tag_gps_tipo_m7.Open("select * from correos_group_tipo where grupo = '" & sql_texto_m7(Rst_correos_group_m7.Fields("nombre").Value.ToString) & "' and id_mail = '" & sql_texto_m7(Rst_correos_tag_gps_conf_m7.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m7(tipo_m7) & "'", dbs, 2, 1)
+                        Rst_correos_tag_gps_tipo_m7.Open("select * from correos_group_tipo where grupo = '" & sql_texto_m7(Rst_correos_group_m7.Fields("nombre").Value.ToString) & "' and id_mail = '" & sql_texto_m7(Rst_correos_tag_gps_conf_m7.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m7(tipo_m7) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not Rst_correos_tag_gps_tipo_m7.EOF Then
 
                             'como si estaba configurado el grupo con el tipo de evento, le enviamos el correo a todos las personas que esten en el grupo quiero decir que buscamos si esta el tipo del envio de correo a la cuenta
@@ -210,7 +210,7 @@ Partial Module Module2_7
                             ' tag contact row for this tag in the same channel. The tipo of that
                             ' row is not checked. The first row's "nombre" takes the place of
                             ' detalle in the text.
-                            RStemp_m7.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_texto_m7(cuenta_m7) & "' and tag = '" & sql_texto_m7(tag_m7) & "'", dbs, 2, 1)
+                            RStemp_m7.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_texto_m7(cuenta_m7) & "' and tag = '" & sql_texto_m7(tag_m7) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If Not RStemp_m7.EOF Then
 
                                 dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES ('" & sql_texto_m7(cuenta_m7) & "','" & sql_texto_m7(nom_cuenta_m7) & "','" & sql_texto_m7(particion_m7) & "','" & sql_texto_m7(tipo_m7) & "','" & sql_texto_m7(prioridad_m7) & "','" & sql_texto_m7(codigo_m7) & "','" & sql_texto_m7(descripcion_m7 & " - " & RStemp_m7.Fields("nombre").Value.ToString & " - (" & referencia_m7 & ")") & "','" & sql_texto_m7(num_part_m7) & "','" & url_m7.ToString() & "','" & sql_texto_m7(Rst_correos_tag_gps_conf_m7.Fields("mail").Value.ToString()) & "','" & Format(fecha_actual_m7, "dd/MM/yyyy") & "','" & Format(hora_actual_m7, "HH:mm:ss") & "')")
@@ -237,18 +237,18 @@ Partial Module Module2_7
                 'buscamos el tag del grupo
                 Try
                     Rst_sms_msj_tag_gps_conf_m7 = New ADODB.Recordset
-                    Rst_sms_msj_tag_gps_conf_m7.Open("select * from sms_msj_group_conf where grupo = '" & sql_texto_m7(Rst_correos_group_m7.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    Rst_sms_msj_tag_gps_conf_m7.Open("select * from sms_msj_group_conf where grupo = '" & sql_texto_m7(Rst_correos_group_m7.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While Not Rst_sms_msj_tag_gps_conf_m7.EOF
 
                         'buscamos el mail que tenga configurado para los puertos
                         Rst_sms_msj_tag_gps_tipo_m7 = New ADODB.Recordset
-                        Rst_sms_msj_tag_gps_tipo_m7.Open("select * from sms_msj_group_tipo where grupo = '" & sql_texto_m7(Rst_correos_group_m7.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_texto_m7(Rst_sms_msj_tag_gps_conf_m7.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m7(tipo_m7) & "'", dbs, 2, 1)
+                        Rst_sms_msj_tag_gps_tipo_m7.Open("select * from sms_msj_group_tipo where grupo = '" & sql_texto_m7(Rst_correos_group_m7.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_texto_m7(Rst_sms_msj_tag_gps_conf_m7.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m7(tipo_m7) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not Rst_sms_msj_tag_gps_tipo_m7.EOF Then
 
                             'como si estaba configurado el grupo con el tipo de evento, le enviamos el correo a todos las personas que esten en el grupo quiero decir que buscamos si esta el tipo del envio de correo a la cuenta
                             RStemp_m7 = New ADODB.Recordset
                             ' Same gate as for email, using the account's SMS tag contacts.
-                            RStemp_m7.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_texto_m7(cuenta_m7) & "' and tag = '" & sql_texto_m7(tag_m7) & "'", dbs, 2, 1)
+                            RStemp_m7.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_texto_m7(cuenta_m7) & "' and tag = '" & sql_texto_m7(tag_m7) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If Not RStemp_m7.EOF Then
                                 sms_msj(cuenta_m7, nom_cuenta_m7, particion_m7, tipo_m7, prioridad_m7, codigo_m7, descripcion_m7 & " - (" & RStemp_m7.Fields("nombre").Value.ToString & " - (" & referencia_m7 & ")", num_part_m7, Rst_sms_msj_tag_gps_conf_m7.Fields("num_sms").Value.ToString(), Rst_sms_msj_tag_gps_conf_m7.Fields("puerto").Value.ToString(), url_m7.ToString())
 
@@ -274,7 +274,7 @@ Partial Module Module2_7
                 'buscamos el tag del grupo
                 Try
                     Rst_whats_msj_tag_gps_conf_m7 = New ADODB.Recordset
-                    Rst_whats_msj_tag_gps_conf_m7.Open("select * from whats_msj_group_conf where grupo = '" & sql_texto_m7(Rst_correos_group_m7.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    Rst_whats_msj_tag_gps_conf_m7.Open("select * from whats_msj_group_conf where grupo = '" & sql_texto_m7(Rst_correos_group_m7.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While Not Rst_whats_msj_tag_gps_conf_m7.EOF
 
                         'verificamos si es telegram o whatsapp esto es porque uno le dice que use uno u el otro
@@ -293,14 +293,14 @@ Partial Module Module2_7
 
                         'buscamos el mail que tenga configurado para los puertos
                         Rst_whats_msj_tag_gps_tipo_m7 = New ADODB.Recordset
-                        Rst_whats_msj_tag_gps_tipo_m7.Open("select * from whats_msj_group_tipo where grupo = '" & sql_texto_m7(Rst_correos_group_m7.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_texto_m7(Rst_whats_msj_tag_gps_conf_m7.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m7(tipo_m7) & "'", dbs, 2, 1)
+                        Rst_whats_msj_tag_gps_tipo_m7.Open("select * from whats_msj_group_tipo where grupo = '" & sql_texto_m7(Rst_correos_group_m7.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_texto_m7(Rst_whats_msj_tag_gps_conf_m7.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m7(tipo_m7) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not Rst_whats_msj_tag_gps_tipo_m7.EOF Then
 
                             'como si estaba configurado el grupo con el tipo de evento, le enviamos el correo a todos las personas que esten en el grupo quiero decir que buscamos si esta el tipo del envio de correo a la cuenta
                             RStemp_m7 = New ADODB.Recordset
                             ' Same gate as for email, using the account's WhatsApp/Telegram tag
                             ' contacts.
-                            RStemp_m7.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_texto_m7(cuenta_m7) & "' and tag = '" & sql_texto_m7(tag_m7) & "'", dbs, 2, 1)
+                            RStemp_m7.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_texto_m7(cuenta_m7) & "' and tag = '" & sql_texto_m7(tag_m7) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If Not RStemp_m7.EOF Then
 
                                 dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & sql_texto_m7(cuenta_m7) & "','" & sql_texto_m7(nom_cuenta_m7) & "','" & sql_texto_m7(particion_m7) & "','" & sql_texto_m7(tipo_m7) & "','" & sql_texto_m7(prioridad_m7) & "','" & sql_texto_m7(codigo_m7) & "','" & sql_texto_m7(descripcion_m7 & " - (" & RStemp_m7.Fields("nombre").Value.ToString & " - (" & referencia_m7 & ")") & "','" & sql_texto_m7(num_part_m7) & "','" & url_m7.ToString() & "','" & Format(fecha_actual_m7, "dd/MM/yyyy") & "','" & Format(hora_actual_m7, "HH:mm:ss") & "','" & sql_texto_m7(Rst_whats_msj_tag_gps_conf_m7.Fields("num_sms").Value.ToString()) & "','" & service_m7 & "')")

@@ -179,7 +179,7 @@ Partial Module Module2_7
                                        sql_texto_m7(c_r) & "','" &
                                        sql_texto_m7(tip_zp_1) & "','" &
                                        sql_texto_m7(prio) & "','" &
-                                       sql_texto_m7(lat) & "')", , 1)
+                                       sql_texto_m7(lat) & "')", , ADODB.CommandTypeEnum.adCmdText)
 
                 hist_dat_gps = True
             Catch noact As Exception
@@ -237,7 +237,7 @@ Partial Module Module2_7
             If id_bosh_m7 > 0 Then
                 ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly; the query only
                 ' reads.
-                rs_id_bob.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m7 & "'", dbs, 2, 1)
+                rs_id_bob.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m7 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs_id_bob.EOF Then
                     msg_evt = msg_evt & " - ID: " & rs_id_bob.Fields("nombre").Value.ToString & " - " & id_bosh_m7
                 End If
@@ -333,7 +333,7 @@ Partial Module Module2_7
             rs_me_cm = New ADODB.Recordset
             ' Zones are compared as integers through CAST(zona AS SIGNED), so a stored zone of 05
             ' matches 5. Only the first matching camera row is used.
-            rs_me_cm.Open("select cuenta_mst,direccion_IP,chrome,usuario,password,grabador,area,vlc_player,CAST(zona AS SIGNED) as tmp_zone from camaraip where cuenta_mst = '" & sql_texto_m7(cuenta_m7) & "' and CAST(zona AS SIGNED) = " & zona, dbs, 2, 1)
+            rs_me_cm.Open("select cuenta_mst,direccion_IP,chrome,usuario,password,grabador,area,vlc_player,CAST(zona AS SIGNED) as tmp_zone from camaraip where cuenta_mst = '" & sql_texto_m7(cuenta_m7) & "' and CAST(zona AS SIGNED) = " & zona, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rs_me_cm.EOF Then
 
 

@@ -21,7 +21,7 @@ Partial Module Module2_8
                 recordset_apertura = New ADODB.Recordset
                 ' The recordset only checks whether the row exists. Cursor type 2 is adOpenDynamic
                 ' and lock type 1 is adLockReadOnly, so all changes go through dbs.Execute.
-                recordset_apertura.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & sql_txt_m8(cuenta_m8) & "' and num_part = '" & sql_txt_m8(num_part_m8) & "'", dbs, 2, 1)
+                recordset_apertura.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & sql_txt_m8(cuenta_m8) & "' and num_part = '" & sql_txt_m8(num_part_m8) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 ' This is an upsert on cuenta_mst and num_part: an existing row is reopened with
                 ' fresh fecha and hora, and a missing row is created already open.
@@ -90,7 +90,7 @@ Partial Module Module2_8
             Try
                 '* Abriendo recordset cierre
                 recordset_cierre = New ADODB.Recordset
-                recordset_cierre.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & sql_txt_m8(cuenta_m8) & "' and num_part = '" & sql_txt_m8(num_part_m8) & "'", dbs, 2, 1)
+                recordset_cierre.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & sql_txt_m8(cuenta_m8) & "' and num_part = '" & sql_txt_m8(num_part_m8) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 ' Without a cierre row nothing is written, because this step never inserts. The
                 ' row stays absent until some other code creates it.
@@ -132,7 +132,7 @@ Partial Module Module2_8
             Try
                 '* Abriendo recordset horario 
                 rstHor = New ADODB.Recordset
-                rstHor.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & sql_txt_m8(cuenta_m8) & "' and num_part = '" & sql_txt_m8(num_part_m8) & "'", dbs, 2, 1)
+                rstHor.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & sql_txt_m8(cuenta_m8) & "' and num_part = '" & sql_txt_m8(num_part_m8) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 ' Same rule as cierre: horario is only updated, never inserted. Both flags change
                 ' in one statement, so apertura '1' and cierre '0' are never left out of step.
@@ -177,7 +177,7 @@ Partial Module Module2_8
                 '* Abriendo recordset autotest 
                 rstAutotest = New ADODB.Recordset
                 ' The row is read with select * because the sincronico column is checked below.
-                rstAutotest.Open("select * from autotest where cuenta_mst = '" & sql_txt_m8(cuenta_m8) & "' and num_part = '" & sql_txt_m8(num_part_m8) & "'", dbs, 2, 1)
+                rstAutotest.Open("select * from autotest where cuenta_mst = '" & sql_txt_m8(cuenta_m8) & "' and num_part = '" & sql_txt_m8(num_part_m8) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If rstAutotest.EOF = False Then
 
@@ -293,7 +293,7 @@ Partial Module Module2_8
                 rstReponer = New ADODB.Recordset
                 ' The first code is always queried. Each code's rows are only read here, and
                 ' deleting them is left to elim_tmp.
-                rstReponer.Open("select * from temporales where cuenta_mst = '" & sql_txt_m8(cuenta_mst_m8) & "' and num_part = '" & sql_txt_m8(num_part_m8) & "' and codigo = '" & sql_txt_m8(codigo1_m8) & "'", dbs, 2, 1)
+                rstReponer.Open("select * from temporales where cuenta_mst = '" & sql_txt_m8(cuenta_mst_m8) & "' and num_part = '" & sql_txt_m8(num_part_m8) & "' and codigo = '" & sql_txt_m8(codigo1_m8) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 ' Every matching row is copied, not just the first one, so duplicate pending
                 ' events under the same code each get their own history entry.
@@ -359,7 +359,7 @@ Partial Module Module2_8
                     ' Nothing, so this catch block can only close the recordset opened for this
                     ' code.
                     rstReponer = New ADODB.Recordset
-                    rstReponer.Open("select * from temporales where cuenta_mst = '" & sql_txt_m8(cuenta_mst_m8) & "' and num_part = '" & sql_txt_m8(num_part_m8) & "' and codigo = '" & sql_txt_m8(codigo2_m8) & "'", dbs, 2, 1)
+                    rstReponer.Open("select * from temporales where cuenta_mst = '" & sql_txt_m8(cuenta_mst_m8) & "' and num_part = '" & sql_txt_m8(num_part_m8) & "' and codigo = '" & sql_txt_m8(codigo2_m8) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     While rstReponer.EOF = False
 
@@ -415,7 +415,7 @@ Partial Module Module2_8
 
                 Try
                     rstReponer = New ADODB.Recordset
-                    rstReponer.Open("select * from temporales where cuenta_mst = '" & sql_txt_m8(cuenta_mst_m8) & "' and num_part = '" & sql_txt_m8(num_part_m8) & "' and codigo = '" & sql_txt_m8(codigo3_m8) & "'", dbs, 2, 1)
+                    rstReponer.Open("select * from temporales where cuenta_mst = '" & sql_txt_m8(cuenta_mst_m8) & "' and num_part = '" & sql_txt_m8(num_part_m8) & "' and codigo = '" & sql_txt_m8(codigo3_m8) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     While rstReponer.EOF = False
 

@@ -51,7 +51,7 @@ Partial Module Module2_8
             End If
 
             ' para usuario dispositivos fuera de horario etc
-            objrecordset.Open("select * from usuarios where cuenta_mst = '" & Replace(Convert.ToString(cuenta_mst_m8), "'", "''") & "' and num_part = '" & Replace(Convert.ToString(num_part_m8), "'", "''") & "'", dbs, 2, 1)
+            objrecordset.Open("select * from usuarios where cuenta_mst = '" & Replace(Convert.ToString(cuenta_mst_m8), "'", "''") & "' and num_part = '" & Replace(Convert.ToString(num_part_m8), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' Errors in the per-user scan are logged and, unless a user's history entry was
             ' already written, execution then continues into the fallback block below.

@@ -26,7 +26,7 @@ Partial Module Module2_8
             ' Looks up the existing self-test row for this account and partition number.
             ' Concatenating with "" turns Nothing into an empty string, and doubling single quotes
             ' keeps each value inside its SQL literal.
-            rs_grupo_msj.Open("select * from autotest where cuenta_mst = '" & Replace(cuenta_mst & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, 2, 1)
+            rs_grupo_msj.Open("select * from autotest where cuenta_mst = '" & Replace(cuenta_mst & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rs_grupo_msj.EOF = False Then
                 Try
                     ' Existing row: reset temp1 to '0' and stamp the local time and date. For

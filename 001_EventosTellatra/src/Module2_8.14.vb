@@ -45,7 +45,7 @@ Partial Module Module2_8
             ' Quotes are doubled so names containing an apostrophe still form valid SQL, and & ""
             ' turns Nothing into an empty string. Cursor type 2 is adOpenDynamic and lock type 1
             ' is adLockReadOnly, so the rows are only read.
-            rs2.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_pas & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, 2, 1)
+            rs2.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_pas & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Try
                 ' The user path runs only for a filter code shorter than 3 characters; Len of
                 ' Nothing is 0, so a missing filter also qualifies. Longer codes skip directly to
@@ -63,7 +63,7 @@ Partial Module Module2_8
                                 ' event goes to the pending table via temp_dat_id_m8. If a row
                                 ' does exist, the code below writes it straight to history
                                 ' instead.
-                                rs3.Open("select * from deshabilita_est where numero = '" & Replace(codigo_SIA_CI_custom & "", "'", "''") & "'", dbs, 2, 1)
+                                rs3.Open("select * from deshabilita_est where numero = '" & Replace(codigo_SIA_CI_custom & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                 If rs3.EOF = True Then
                                     Try
                                         ' When pasada_cierre reports a late closing, the event
@@ -188,7 +188,7 @@ sale2:
             ' user matches, or the user path threw. It repeats the pending/history choice using
             ' descrip in place of a user name.
             rs3 = New ADODB.Recordset
-            rs3.Open("select * from deshabilita_est where numero = '" & Replace(codigo_SIA_CI_custom & "", "'", "''") & "'", dbs, 2, 1)
+            rs3.Open("select * from deshabilita_est where numero = '" & Replace(codigo_SIA_CI_custom & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' No matching deshabilita_est row means the event is queued as pending, as in the user
             ' branch.
             If rs3.EOF = True Then

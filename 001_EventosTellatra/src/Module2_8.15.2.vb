@@ -46,7 +46,7 @@ Partial Module Module2_8
             ' Single quotes are doubled and Nothing becomes "" before the values go into the SQL
             ' text; for example a'b becomes a''b. Cursor type 2 is dynamic and lock type 1 is
             ' read-only.
-            Un_recordset_m8.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_mst_m8 & "", "'", "''") & "' and num_part = '" & Replace(num_part_m8 & "", "'", "''") & "'", dbs, 2, 1)
+            Un_recordset_m8.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_mst_m8 & "", "'", "''") & "' and num_part = '" & Replace(num_part_m8 & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try
                 ' Per-user matching runs only when the variant text is shorter than 3 characters,
@@ -58,7 +58,7 @@ Partial Module Module2_8
                         If us_zn1_id(CInt(Un_recordset_m8.Fields("usr").Value.ToString), id_auto_m8) Then
 
                             Un_recordset_varios_m8 = New ADODB.Recordset
-                            Un_recordset_varios_m8.Open("select * from deshabilita_est where numero = '" & Replace(fecha_parte_m8 & "", "'", "''") & "'", dbs, 2, 1)
+                            Un_recordset_varios_m8.Open("select * from deshabilita_est where numero = '" & Replace(fecha_parte_m8 & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                             ' With no deshabilita_est row for this value, the event goes to the
                             ' pending list. With a matching row, it goes straight to history with
@@ -172,7 +172,7 @@ Partial Module Module2_8
             ' characters, when verifica_evento was false, or when the block above threw. Here
             ' particion_num_m8 takes the place of the user name in every record and alert.
             Un_recordset_varios_m8 = New ADODB.Recordset
-            Un_recordset_varios_m8.Open("select * from deshabilita_est where numero = '" & Replace(fecha_parte_m8 & "", "'", "''") & "'", dbs, 2, 1)
+            Un_recordset_varios_m8.Open("select * from deshabilita_est where numero = '" & Replace(fecha_parte_m8 & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Un_recordset_varios_m8.EOF Then
                 Try

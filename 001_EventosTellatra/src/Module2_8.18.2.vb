@@ -26,7 +26,7 @@ Partial Module Module2_8
 
                 ' Cursor 2 with lock 1 is a dynamic, read-only ADODB cursor. Single quotes are
                 ' doubled so the values stay inside the SQL literals.
-                rs_dat_desh_m8.Open("select * from particiones where cuenta_mst = '" & Replace(cuenta_get_desh_m8, "'", "''") & "' and num_part = '" & Replace(particion_get_desh_m8, "'", "''") & "'", dbs, 2, 1)
+                rs_dat_desh_m8.Open("select * from particiones where cuenta_mst = '" & Replace(cuenta_get_desh_m8, "'", "''") & "' and num_part = '" & Replace(particion_get_desh_m8, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If rs_dat_desh_m8.EOF = False Then
 
@@ -79,7 +79,7 @@ Partial Module Module2_8
 
             Try
 
-                rs_test_desh_m8.Open("select * from autotest where cuenta_mst = '" & Replace(cuenta_get_desh_m8, "'", "''") & "' and num_part = '" & Replace(particion_get_desh_m8, "'", "''") & "'", dbs, 2, 1)
+                rs_test_desh_m8.Open("select * from autotest where cuenta_mst = '" & Replace(cuenta_get_desh_m8, "'", "''") & "' and num_part = '" & Replace(particion_get_desh_m8, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If rs_test_desh_m8.EOF = False Then
 
@@ -162,7 +162,7 @@ Partial Module Module2_8
 
             ' The station stays "0" when the client is missing, its station is null or empty, or
             ' no estaciones row has that number.
-            rs_desh_est_m8.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, 2, 1)
+            rs_desh_est_m8.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If rs_desh_est_m8.EOF = False Then
 
@@ -172,7 +172,7 @@ Partial Module Module2_8
 
                     ' The station value is concatenated without quotes, so it is compared as a
                     ' number.
-                    rs_estacion.Open("select * from estaciones where numero = " & rs_desh_est_m8.Fields("estacion").Value.ToString, dbs, 2, 1)
+                    rs_estacion.Open("select * from estaciones where numero = " & rs_desh_est_m8.Fields("estacion").Value.ToString, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     If rs_estacion.EOF = True Then
 
@@ -216,7 +216,7 @@ Partial Module Module2_8
             ' num_part value matched in particiones, here and in cuenta_desh.
             num_part_evt_call0 = Format(num_part_m8, "000")
 
-            rs_des_m8.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, 2, 1)
+            rs_des_m8.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' A row in deshabilitada hands the event to cuenta_desh on its own thread and skips
             ' queueing. Slots follow event_call's parameters: 2 is the event code, 3 is us_zn, 4
@@ -240,7 +240,7 @@ Partial Module Module2_8
 
             rs_des_m8.Close()
 
-            rs_dat_evt_call0.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "' and num_part = '" & num_part_evt_call0 & "'", dbs, 2, 1)
+            rs_dat_evt_call0.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "' and num_part = '" & num_part_evt_call0 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' With no partition row the event is still handled, using "NO FOUND"/"NO ENCONTRADO"
             ' for the names and type "3" instead of "8".
@@ -252,7 +252,7 @@ Partial Module Module2_8
                 ' goes straight to history as auto-dispatched instead of the operator queue.
                 ' Unresolved stations use "0", so a row numbered '0' covers every account without
                 ' a valid station.
-                rs_dia_evt_call0.Open("select * from deshabilita_est where numero = '" & numero_est_m8 & "'", dbs, 2, 1)
+                rs_dia_evt_call0.Open("select * from deshabilita_est where numero = '" & numero_est_m8 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If rs_dia_evt_call0.EOF = True Then
 
@@ -292,7 +292,7 @@ Partial Module Module2_8
 
                 rs_dia_evt_m8 = New ADODB.RecordsetClass
 
-                rs_dia_evt_m8.Open("select * from deshabilita_est where numero = '" & numero_est_m8 & "'", dbs, 2, 1)
+                rs_dia_evt_m8.Open("select * from deshabilita_est where numero = '" & numero_est_m8 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If rs_dia_evt_m8.EOF = True Then
 

@@ -33,7 +33,7 @@ Partial Module Module2_8
             End If
             ' Arguments 2 and 1 are adOpenDynamic and adLockReadOnly. The recordset is only used
             ' to test whether the row exists.
-            query_hst_cta.Open(comando_param_m8(dbs, "select cuenta_mst, num_part from hist_cuentas where cuenta_mst = ? and num_part = ?", cuenta_mst_hst_cta0, num_part_hst_cta0), , 2, 1)
+            query_hst_cta.Open(comando_param_m8(dbs, "select cuenta_mst, num_part from hist_cuentas where cuenta_mst = ? and num_part = ?", cuenta_mst_hst_cta0, num_part_hst_cta0), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If query_hst_cta.EOF = False Then
                 ' The update keeps the key columns in the WHERE clause, so its parameter order
                 ' differs from the insert below.
@@ -190,7 +190,7 @@ Partial Module Module2_8
                 Dim query_Ext_Web_Tipo As ADODB.Recordset
                 Dim query_Ext_WebM8 As ADODB.Recordset
                 query_Ext_Web_Tipo = New ADODB.Recordset
-                query_Ext_Web_Tipo.Open(comando_param_m8(dbs, "select * from app_ext_web_tipo where cuenta = ? and tipo = ?", cuenta_mst_aux_m8, tipo_aux_m8), , 2, 1)
+                query_Ext_Web_Tipo.Open(comando_param_m8(dbs, "select * from app_ext_web_tipo where cuenta = ? and tipo = ?", cuenta_mst_aux_m8, tipo_aux_m8), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If query_Ext_Web_Tipo.EOF = False Then
                     ' The notification row is written before the post is tried, so it is stored
@@ -224,7 +224,7 @@ Partial Module Module2_8
 
                         query_Ext_WebM8 = New ADODB.Recordset
                         ' Only the first row of app_ext_web is used as the target.
-                        query_Ext_WebM8.Open("select * from app_ext_web", dbs, 2, 1)
+                        query_Ext_WebM8.Open("select * from app_ext_web", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If query_Ext_WebM8.EOF = False Then
                             If IsDBNull(query_Ext_WebM8.Fields("address").Value) = False AndAlso IsDBNull(query_Ext_WebM8.Fields("enable").Value) = False Then
                                 If query_Ext_WebM8.Fields("address").Value.ToString() <> "" Then

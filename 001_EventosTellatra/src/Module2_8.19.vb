@@ -190,7 +190,7 @@ Partial Module Module2_8
                 ' gets a usable size.
                 consulta.Parameters.Append(consulta.CreateParameter(, ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(Len(cuenta_txt), 1), cuenta_txt))
                 ' 2 and 1 are adOpenDynamic and adLockReadOnly.
-                recordset.Open(consulta, , 2, 1)
+                recordset.Open(consulta, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not recordset.EOF Then
                     ' When no cliente row matches, centro_costos stays empty. A DBNull value also
                     ' gives an empty string through ToString.
@@ -223,7 +223,7 @@ Partial Module Module2_8
                 Next
                 ' 1 is adCmdText. A failed insert is logged inside its own Catch and does not
                 ' reach the retry path.
-                comando.Execute(, , 1)
+                comando.Execute(, , ADODB.CommandTypeEnum.adCmdText)
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.8 - hist_dat_id_m8 - Graba Registro Hst -  " & cuenta & " - " & nombre & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)

@@ -159,7 +159,7 @@ tags5:
         Try
             If id_bosh_m8 > 0 Then
                 ' Cursor type 2 and lock type 1 open a dynamic, read-only recordset.
-                rcd96.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m8 & "'", dbs, 2, 1)
+                rcd96.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m8 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rcd96.EOF Then
                     mesage = mesage & " - ID: " & rcd96.Fields("nombre").Value.ToString & " - " & id_bosh_m8
                 End If
@@ -234,7 +234,7 @@ tags5:
         Try
             Dim rcd96 As New ADODB.Recordset
             ' CAST(zona AS SIGNED) compares zones as numbers, so a stored "03" matches zone 3.
-            rcd96.Open(comando_m8(dbs, "select cuenta_mst,direccion_IP,chrome,usuario,password,grabador,area,vlc_player,CAST(zona AS SIGNED) as tmp_zone from camaraip where cuenta_mst = ? and CAST(zona AS SIGNED) = " & zone_m8, New Object() {cuenta_m8}), , 2, 1)
+            rcd96.Open(comando_m8(dbs, "select cuenta_mst,direccion_IP,chrome,usuario,password,grabador,area,vlc_player,CAST(zona AS SIGNED) as tmp_zone from camaraip where cuenta_mst = ? and CAST(zona AS SIGNED) = " & zone_m8, New Object() {cuenta_m8}), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rcd96.EOF Then
                 Try
                     If Not IsDBNull(rcd96.Fields("vlc_player").Value) Then
@@ -256,7 +256,7 @@ tags5:
 
                 Dim rcd97 As New ADODB.Recordset
                 Try
-                    rcd97.Open(comando_m8(dbs, "select cuenta_mst,CAST(zona AS SIGNED) as tmp_zone,id from pop_up_cam where cuenta_mst = ? and CAST(zona AS SIGNED) = " & zone_m8, New Object() {cuenta_m8}), , 2, 1)
+                    rcd97.Open(comando_m8(dbs, "select cuenta_mst,CAST(zona AS SIGNED) as tmp_zone,id from pop_up_cam where cuenta_mst = ? and CAST(zona AS SIGNED) = " & zone_m8, New Object() {cuenta_m8}), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If Not rcd97.EOF Then
                         Dim idxx = rcd97.Fields("id").Value.ToString
                         rcd97.Close()

@@ -101,7 +101,7 @@ Partial Module Module2_8
             usr_zonas = New ADODB.Recordset
             ' Loads every zone row of this account and partition; the loop below scans them in
             ' recordset order and stops at the first accepted row.
-            usr_zonas.Open("select * from zonas where cuenta_mst = '" & sql_txt(CUENTA_MST) & "' and num_part = '" & sql_txt(NUM_PART) & "'", dbs, 2, 1)
+            usr_zonas.Open("select * from zonas where cuenta_mst = '" & sql_txt(CUENTA_MST) & "' and num_part = '" & sql_txt(NUM_PART) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             '***    SEMAFORO Y HISTORIAL    ***
             If Len(CAMPO_ESPECIAL) < 3 Then
@@ -133,7 +133,7 @@ Partial Module Module2_8
                                     ' routing: no row sends the event to temp_dat_id_m8 with
                                     ' status "A", a row sends it to history with the
                                     ' automatic-dispatch text in the configured language.
-                                    rs_dS.Open("select * from deshabilita_est where numero = '" & sql_txt(USUARIO) & "'", dbs, 2, 1)
+                                    rs_dS.Open("select * from deshabilita_est where numero = '" & sql_txt(USUARIO) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                     If rs_dS.EOF = True Then
                                         temp_dat_id_m8({CUENTA_MST, NOM_CUENTA, PARTICION, TIPO, ZONA_INT, CODIGO & " - (" & COD_ALARMA & ")", usr_zonas.Fields!descripcion.Value.ToString & descrip_zona & " - (" & ZONA & ")", NUM_PART, USUARIO, "A", C_BATERIA, RECEPTOR, LINEA, CAMERA_URL, vbNullString})
 
@@ -225,7 +225,7 @@ Partial Module Module2_8
                         Dim rs_dS As New ADODB.Recordset
                         ' Same queue-or-history routing as the matched-zone path, but the
                         ' description comes from the event's DESCRIPCION instead of the zone row.
-                        rs_dS.Open("select * from deshabilita_est where numero = '" & sql_txt(USUARIO) & "'", dbs, 2, 1)
+                        rs_dS.Open("select * from deshabilita_est where numero = '" & sql_txt(USUARIO) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs_dS.EOF = True Then
                             temp_dat_id_m8({CUENTA_MST, NOM_CUENTA, PARTICION, TIPO, ZONA_INT, CODIGO & " - (" & COD_ALARMA & ")", DESCRIPCION & descrip_zona & " - (" & ZONA & ")", NUM_PART, USUARIO, "A", C_BATERIA, RECEPTOR, LINEA, CAMERA_URL, vbNullString})
                         ElseIf idioma = "English" Then
@@ -267,9 +267,9 @@ Partial Module Module2_8
                     ' The row is found by device id when there is one, otherwise by account, so
                     ' one account without device ids shares a single gps_reg row.
                     If ID_DISP <> "" Then
-                        RsGps.Open("select id_disp from gps_reg where id_disp = '" & sql_txt(ID_DISP) & "'", dbs, 2, 1)
+                        RsGps.Open("select id_disp from gps_reg where id_disp = '" & sql_txt(ID_DISP) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Else
-                        RsGps.Open("select cuenta_mst from gps_reg where cuenta_mst = '" & sql_txt(CUENTA_MST) & "'", dbs, 2, 1)
+                        RsGps.Open("select cuenta_mst from gps_reg where cuenta_mst = '" & sql_txt(CUENTA_MST) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     End If
                     ' No existing row means an insert. Otherwise the row is updated under the same
                     ' key used for the lookup, so the position, times and event fields are
@@ -296,7 +296,7 @@ Partial Module Module2_8
 
             ' Runs for every event that reaches this point, whatever the zone outcome, restarting
             ' the account's periodic test timer.
-            auton_sn.Open("select * from autotest where cuenta_mst = '" & sql_txt(CUENTA_MST) & "' and num_part = '" & sql_txt(NUM_PART) & "'", dbs, 2, 1)
+            auton_sn.Open("select * from autotest where cuenta_mst = '" & sql_txt(CUENTA_MST) & "' and num_part = '" & sql_txt(NUM_PART) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not auton_sn.EOF = True Then
                 If Not IsDBNull(auton_sn.Fields!sincronico.Value) Then
                     ' Only rows with sincronico exactly "False" are reset: temp1 back to '0' and

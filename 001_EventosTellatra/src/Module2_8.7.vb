@@ -39,7 +39,7 @@ Partial Module Module2_8
             ' is doubled so it stays inside its SQL string literal. Only the first returned row is
             ' ever examined. The last two arguments are ADODB's numeric cursor-type and lock-type
             ' codes, and dbs is a connection declared outside this method.
-            rs2.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_m8, "'", "''") & "' and num_part = '" & Replace(num_part_m8, "'", "''") & "'", dbs, 2, 1)
+            rs2.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_m8, "'", "''") & "' and num_part = '" & Replace(num_part_m8, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' With no matching row nothing is checked, and the method falls through to the cleanup
             ' and returns False.
             If rs2.EOF = False Then

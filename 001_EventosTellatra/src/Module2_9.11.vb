@@ -26,7 +26,7 @@ Partial Module Module2_9
                 ' Cursor type 2 and lock type 1 are ADODB's dynamic cursor and read-only lock. The
                 ' recordset is used only to test whether a row exists for this account and
                 ' partition.
-                dbs_m9Error.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & sql_m9(cuenta_m9) & "' and num_part = '" & sql_m9(num_part_m9) & "'", dbs, 2, 1)
+                dbs_m9Error.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & sql_m9(cuenta_m9) & "' and num_part = '" & sql_m9(num_part_m9) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' An existing row is updated in place and a missing one is inserted, so apertura
                 ' ends up with one opening row per account and partition. The row carries the date
                 ' and time held in fecha_mon and hora_mon.
@@ -72,7 +72,7 @@ Partial Module Module2_9
                 dbs_m9 = New ADODB.Recordset
                 ' cierre is only updated, never inserted. An account with no cierre row is left
                 ' without one.
-                dbs_m9.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & sql_m9(cuenta_m9) & "' and num_part = '" & sql_m9(num_part_m9) & "'", dbs, 2, 1)
+                dbs_m9.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & sql_m9(cuenta_m9) & "' and num_part = '" & sql_m9(num_part_m9) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If dbs_m9.EOF = False Then
                     ' Resets the closing flag to '0' because the partition is now open.
                     dbs.Execute("update cierre set cierre = '0' where cuenta_mst = '" & sql_m9(cuenta_m9) & "' and num_part = '" & sql_m9(num_part_m9) & "'", RegAffected)
@@ -95,7 +95,7 @@ Partial Module Module2_9
             End Try
             Try
                 dbs_m9Comand = New ADODB.Recordset
-                dbs_m9Comand.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & sql_m9(cuenta_m9) & "' and num_part = '" & sql_m9(num_part_m9) & "'", dbs, 2, 1)
+                dbs_m9Comand.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & sql_m9(cuenta_m9) & "' and num_part = '" & sql_m9(num_part_m9) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' The schedule row gets apertura '1' and cierre '0' together, so the two flags
                 ' agree after an opening.
                 If dbs_m9Comand.EOF = False Then
@@ -126,7 +126,7 @@ Partial Module Module2_9
                 dbs_m9Autotest = New ADODB.Recordset
                 ' All columns are read because sincronico is checked. The row itself is not
                 ' edited; the change goes through a separate UPDATE.
-                dbs_m9Autotest.Open("select * from autotest where cuenta_mst = '" & sql_m9(cuenta_m9) & "' and num_part = '" & sql_m9(num_part_m9) & "'", dbs, 2, 1)
+                dbs_m9Autotest.Open("select * from autotest where cuenta_mst = '" & sql_m9(cuenta_m9) & "' and num_part = '" & sql_m9(num_part_m9) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If dbs_m9Autotest.EOF = False Then
                     ' A null sincronico skips the reset. A non-null value resets the timer only
                     ' when its text is exactly "False", which is how a false Boolean column
@@ -208,7 +208,7 @@ Partial Module Module2_9
                 dbs_m9 = New ADODB.Recordset
                 ' The first code is always queried, even when it is empty. The second and third
                 ' codes are skipped when empty.
-                dbs_m9.Open("select * from temporales where cuenta_mst = '" & sql_m9(cuenta_mst_m9) & "' and num_part = '" & sql_m9(num_part_m9) & "' and codigo = '" & sql_m9(codigo1_m9) & "'", dbs, 2, 1)
+                dbs_m9.Open("select * from temporales where cuenta_mst = '" & sql_m9(cuenta_mst_m9) & "' and num_part = '" & sql_m9(num_part_m9) & "' and codigo = '" & sql_m9(codigo1_m9) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 While dbs_m9.EOF = False
                     ' Both branches pass the same 14 values in the same order and differ only in
                     ' the eleventh, the system note, which follows the global language setting.
@@ -248,7 +248,7 @@ Partial Module Module2_9
                     dbs_m9 = New ADODB.Recordset
                     ' The same lookup and copy as for the first code, reusing the dbs_m9 variable.
                     ' The previous recordset has already been closed and set to Nothing.
-                    dbs_m9.Open("select * from temporales where cuenta_mst = '" & sql_m9(cuenta_mst_m9) & "' and num_part = '" & sql_m9(num_part_m9) & "' and codigo = '" & sql_m9(codigo2_m9) & "'", dbs, 2, 1)
+                    dbs_m9.Open("select * from temporales where cuenta_mst = '" & sql_m9(cuenta_mst_m9) & "' and num_part = '" & sql_m9(num_part_m9) & "' and codigo = '" & sql_m9(codigo2_m9) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While dbs_m9.EOF = False
                         If idioma = "English" Then
                             hist_dat_id({(dbs_m9.Fields("cuenta_mst").Value).ToString, (dbs_m9.Fields("num_part").Value).ToString, (dbs_m9.Fields("codigo").Value).ToString, (dbs_m9.Fields("tipo").Value).ToString, (dbs_m9.Fields("prioridad").Value).ToString, (dbs_m9.Fields("descripcion").Value).ToString, (dbs_m9.Fields("nom_cuenta").Value).ToString, (dbs_m9.Fields("particion").Value).ToString, (dbs_m9.Fields("hora").Value).ToString, (dbs_m9.Fields("fecha").Value).ToString, "Automatic Registration System", (dbs_m9.Fields("receptor").Value).ToString, (dbs_m9.Fields("linea").Value).ToString, Nothing})
@@ -282,7 +282,7 @@ Partial Module Module2_9
                     dbs_m9 = New ADODB.Recordset
                     ' The same lookup and copy again. A failure here is logged under its own
                     ' label, and the result is then False.
-                    dbs_m9.Open("select * from temporales where cuenta_mst = '" & sql_m9(cuenta_mst_m9) & "' and num_part = '" & sql_m9(num_part_m9) & "' and codigo = '" & sql_m9(codigo3_m9) & "'", dbs, 2, 1)
+                    dbs_m9.Open("select * from temporales where cuenta_mst = '" & sql_m9(cuenta_mst_m9) & "' and num_part = '" & sql_m9(num_part_m9) & "' and codigo = '" & sql_m9(codigo3_m9) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While dbs_m9.EOF = False
                         If idioma = "English" Then
                             hist_dat_id({(dbs_m9.Fields("cuenta_mst").Value).ToString, (dbs_m9.Fields("num_part").Value).ToString, (dbs_m9.Fields("codigo").Value).ToString, (dbs_m9.Fields("tipo").Value).ToString, (dbs_m9.Fields("prioridad").Value).ToString, (dbs_m9.Fields("descripcion").Value).ToString, (dbs_m9.Fields("nom_cuenta").Value).ToString, (dbs_m9.Fields("particion").Value).ToString, (dbs_m9.Fields("hora").Value).ToString, (dbs_m9.Fields("fecha").Value).ToString, "Automatic Registration System", (dbs_m9.Fields("receptor").Value).ToString, (dbs_m9.Fields("linea").Value).ToString, Nothing})

@@ -20,7 +20,7 @@ Partial Module Module2_9
                 rts = New ADODB.Recordset
                 ' Cursor type 2 and lock type 1 are adOpenDynamic and adLockReadOnly. The
                 ' recordset only checks whether the row exists; writes go through dbs.Execute.
-                rts.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" + cuenta_sql + "' and num_part = '" + num_part_sql + "'", dbs, 2, 1)
+                rts.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" + cuenta_sql + "' and num_part = '" + num_part_sql + "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' An existing row keeps its stored nom_cuenta and particion. Only a newly inserted
                 ' row records them.
                 If rts.EOF = False Then
@@ -48,7 +48,7 @@ Partial Module Module2_9
 
             Try
                 rts1 = New ADODB.Recordset
-                rts1.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" + cuenta_sql + "' and num_part = '" + num_part_sql + "'", dbs, 2, 1)
+                rts1.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" + cuenta_sql + "' and num_part = '" + num_part_sql + "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' No apertura row is created when none exists. Only an existing one is cleared.
                 If rts1.EOF = False Then
                     dbs.Execute("update apertura set apertura = '0' where cuenta_mst = '" + cuenta_sql + "' and num_part = '" + num_part_sql + "'")
@@ -73,7 +73,7 @@ Partial Module Module2_9
 
             Try
                 rts2 = New ADODB.Recordset
-                rts2.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" + cuenta_sql + "' and num_part = '" + num_part_sql + "'", dbs, 2, 1)
+                rts2.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" + cuenta_sql + "' and num_part = '" + num_part_sql + "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rts2.EOF = False Then
                     dbs.Execute("update horario set apertura = '0', cierre = '1' where cuenta_mst = '" + cuenta_sql + "' and num_part = '" + num_part_sql + "'")
                 End If
@@ -99,7 +99,7 @@ Partial Module Module2_9
 
             Try
                 rts3 = New ADODB.Recordset
-                rts3.Open("select * from autotest where cuenta_mst = '" + cuenta_sql + "' and num_part = '" + num_part_sql + "'", dbs, 2, 1)
+                rts3.Open("select * from autotest where cuenta_mst = '" + cuenta_sql + "' and num_part = '" + num_part_sql + "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rts3.EOF = False Then
                     ' A null sincronico, or any value other than the text "False", leaves the
                     ' self-test timer untouched.

@@ -132,7 +132,7 @@ Partial Module Module2_9
             ' cuenta_est ends as the client's station number only when the client exists, has a
             ' non-empty estacion and that number exists in estaciones. Every other case yields
             ' "0".
-            rs_callid.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, 2, 1)
+            rs_callid.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rs_callid.EOF = False Then
                 ' VB's And does not short-circuit, so ToString also runs on a DBNull value.
                 ' DBNull.ToString returns an empty string, so this test does not throw.
@@ -140,7 +140,7 @@ Partial Module Module2_9
                     rs_estcallid = New ADODB.RecordsetClass
                     ' The station value is concatenated without quotes, so it is compared as a
                     ' number.
-                    rs_estcallid.Open("select * from estaciones where numero = " & rs_callid.Fields("estacion").Value.ToString, dbs, 2, 1)
+                    rs_estcallid.Open("select * from estaciones where numero = " & rs_callid.Fields("estacion").Value.ToString, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rs_estcallid.EOF Then
                         cuenta_est = "0"
                     Else
@@ -165,7 +165,7 @@ Partial Module Module2_9
             ' passed on.
             num_part_evt_call0 = Format(num_part_i, "000")
             ' Disabled status is checked per account only, whatever the partition.
-            rs_call_deshab.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, 2, 1)
+            rs_call_deshab.Open("select cuenta_mst from deshabilitada where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rs_call_deshab.EOF = False Then
                 ' An upper bound of 7 gives eight slots. Index 7 is never filled and stays
                 ' Nothing.
@@ -187,7 +187,7 @@ Partial Module Module2_9
                 rs_call_deshab.Close()
                 ' This query uses the padded partition, so a stored num_part with different
                 ' padding does not match and the not-found route is taken.
-                rs_call_part.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "' and num_part = '" & num_part_evt_call0 & "'", dbs, 2, 1)
+                rs_call_part.Open("select cuenta_mst,nom_cuenta,num_part,particion from particiones where cuenta_mst ='" & Replace(cuenta_evt_call0, "'", "''") & "' and num_part = '" & num_part_evt_call0 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' An unknown partition is filed with event class "3" and not-found names. A known
                 ' partition, further down, uses class "8" and the stored names.
                 If rs_call_part.EOF Then

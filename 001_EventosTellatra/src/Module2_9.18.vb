@@ -344,7 +344,7 @@ Partial Module Module2_9
             sSQL_reg_noty_m9 = "select schema_name from schemata WHERE schema_name = 'noty_tellatra'"
             ' The unqualified schemata table is read through base_ver. The -1 arguments leave
             ' cursor type and lock type unspecified.
-            reg_reg_noty_m9.Open(sSQL_reg_noty_m9, base_ver, -1, -1)
+            reg_reg_noty_m9.Open(sSQL_reg_noty_m9, base_ver, CursorTypeEnum.adOpenUnspecified, LockTypeEnum.adLockUnspecified)
 
             If reg_reg_noty_m9.EOF = False Then
                 ' On this branch the schema already exists, and hst_noty is assumed to exist

@@ -7,7 +7,7 @@ Module Module2_9
             If Not (val_cuenta_rpt(codigo_hst_cta0)) Then
                 ' hist_cuentas keeps one row per cuenta_mst and num_part pair. An existing row is
                 ' overwritten with the newest event, otherwise a row is inserted.
-                rses_hst_cta.Open(comando_sql(dbs, "select cuenta_mst, num_part from hist_cuentas where cuenta_mst = ? and num_part = ?", cuenta_mst_hst_cta0, num_part_hst_cta0), , 2, 1)
+                rses_hst_cta.Open(comando_sql(dbs, "select cuenta_mst, num_part from hist_cuentas where cuenta_mst = ? and num_part = ?", cuenta_mst_hst_cta0, num_part_hst_cta0), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rses_hst_cta.EOF Then
                     comando_sql(dbs, "update hist_cuentas set fecha = ?, hora = ?, nom_cuenta = ?, particion = ?, codigo = ?, tipo = ?, descripcion = ? where cuenta_mst = ? and num_part = ?", fecha_hst_cta0, hora_hst_cta0, nom_cuenta_hst_cta0, particion_hst_cta0, codigo_hst_cta0, tipo_hst_cta0, descripcion_hst_cta, cuenta_mst_hst_cta0, num_part_hst_cta0).Execute()
                 Else
@@ -65,7 +65,7 @@ Module Module2_9
                     ' the temporales insert. That is why hist_cuenta runs before that insert and
                     ' not after it. If this read fails, the handler below logs it and the event
                     ' is not forwarded.
-                    rs_idp.Open("SELECT LAST_INSERT_ID() AS UltimoID", dbs, 3, 1)
+                    rs_idp.Open("SELECT LAST_INSERT_ID() AS UltimoID", dbs, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockReadOnly)
                     If Not rs_idp.EOF Then
                         idemf_m9 = Convert.ToInt64(rs_idp.Fields("UltimoID").Value)
                     End If
@@ -127,7 +127,7 @@ Module Module2_9
                 Dim rses_app_ext As New ADODB.Recordset
                 ' Only events whose account and type have a row in app_ext_web_tipo are stored as
                 ' notifications and forwarded.
-                rses_app_ext.Open(comando_sql(dbs, "select * from app_ext_web_tipo where cuenta = ? and tipo = ?", cuenta_mst_app_ext_m9, tipo_app_ext_m9), , 2, 1)
+                rses_app_ext.Open(comando_sql(dbs, "select * from app_ext_web_tipo where cuenta = ? and tipo = ?", cuenta_mst_app_ext_m9, tipo_app_ext_m9), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rses_app_ext.EOF Then
 
                     ' The notification is stored before the POST, so it is kept even when the
@@ -161,7 +161,7 @@ Module Module2_9
 
                         ' Only the first row of app_ext_web is used. A null or empty address, or a
                         ' null enable flag, means nothing is posted.
-                        rses_app_ext_web.Open("select * from app_ext_web", dbs, 2, 1)
+                        rses_app_ext_web.Open("select * from app_ext_web", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rses_app_ext_web.EOF Then
                             If Not IsDBNull(rses_app_ext_web.Fields("address").Value) AndAlso Not IsDBNull(rses_app_ext_web.Fields("enable").Value) Then
                                 If Not rses_app_ext_web.Fields("address").Value.ToString() = "" Then

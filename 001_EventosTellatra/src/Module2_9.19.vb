@@ -194,7 +194,7 @@ Partial Module Module2_9
                 cmd_cc.ActiveConnection = dbs
                 cmd_cc.CommandText = "select cuenta,cent_cost from cliente where cuenta = ?"
                 cmd_cc.Parameters.Append(param_texto(cmd_cc, cuenta))
-                rso_1.Open(cmd_cc, , 2, 1)
+                rso_1.Open(cmd_cc, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If Not rso_1.EOF Then
                     centro_costos_txt = rso_1.Fields("cent_cost").Value.ToString
@@ -216,7 +216,7 @@ Partial Module Module2_9
                 For Each valor As Object In New Object() {cuenta, fecha_t, tipo, If(hora_t = "", CObj(DBNull.Value), hora_t), point, zonas, particion, codigo, descrip, num_part, hora_mon, fecha_mon, operador, eventos_txt, centro_costos, classificar, eventos_txt, fecha_t, hora_t, fecha_t, hora_t, fecha_mon, hora_mon, centro_costos_txt}
                     cmd_h.Parameters.Append(param_texto(cmd_h, valor))
                 Next
-                cmd_h.Execute(, , 1)
+                cmd_h.Execute(, , ADODB.CommandTypeEnum.adCmdText)
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.9 - Hist_dat_id - Graba Registro Hst -  " & cuenta & " - " & point & " num_part: " & num_part & " codigo: " & codigo & " particion:" & zonas & " descrip: " & descrip)

@@ -232,7 +232,7 @@ Partial Module Module2_9
                     cmd_hst.Parameters.Append(cmd_hst.CreateParameter("", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Math.Max(Len(texto_hst), 1), If(TypeOf valor_hst Is DBNull, valor_hst, texto_hst)))
                 Next
                 ' 1 is adCmdText.
-                cmd_hst.Execute(, , 1)
+                cmd_hst.Execute(, , CommandTypeEnum.adCmdText)
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.9 - Hist_dat_id - Graba Registro Hst -  " & used_account & " - " & nombre & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descripcion)

@@ -15,7 +15,7 @@ Partial Module Module2_9
         Try
             ' Doubling apostrophes keeps a tag containing one inside the SQL literal. Open
             ' arguments 2 and 1 are the ADO dynamic cursor and read-only lock.
-            rs_dispositivos.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m9, "'", "''") & "'", dbs, 2, 1)
+            rs_dispositivos.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m9, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rs_dispositivos.EOF Then
                 ' A tag row whose name is null or empty is queued without a name, as an unknown
                 ' tag is, and sends no alert. DBNull.ToString gives "", so the second test does
@@ -24,7 +24,7 @@ Partial Module Module2_9
                     rss_dis = New ADODB.Recordset
                     ' Any deshabilita_est row for this station number marks it disabled. No row
                     ' means the normal queue and alert path.
-                    rss_dis.Open("select * from deshabilita_est where numero = '" & Replace(num_est_bt_gprs_m9, "'", "''") & "'", dbs, 2, 1)
+                    rss_dis.Open("select * from deshabilita_est where numero = '" & Replace(num_est_bt_gprs_m9, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rss_dis.EOF Then
                         ' The code and channel are joined for display, e.g. code "1120" with
                         ' channel "3" gives "1120 - (3)".

@@ -52,7 +52,7 @@ Partial Module Module2_9
             Dim fecha_mon_aj2 As String
 
             Dim Rsfs As New ADODB.Recordset
-            Rsfs.Open("Select cuenta,nombre,maps_google from cliente where cuenta = '" & sql_txt(cuenta) & "'", dbs, 2, 1)
+            Rsfs.Open("Select cuenta,nombre,maps_google from cliente where cuenta = '" & sql_txt(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not Rsfs.EOF Then
                 If Not IsDBNull(Rsfs.Fields("maps_google").Value) Then
                     If Not Rsfs.Fields("maps_google").Value.ToString = "" Then
@@ -112,11 +112,11 @@ Partial Module Module2_9
             Try
                 _Comando = New ADODB.Recordset
                 _Consult = "select * from correos_conf where cuenta = '" & sql_txt(cuenta) & "'"
-                _Comando.Open(_Consult, dbs, 2, 1)
+                _Comando.Open(_Consult, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 Do While Not _Comando.EOF
                     _Comando2 = New ADODB.Recordset
                     _Consult = "select * from correos_tipo where cuenta = '" & sql_txt(cuenta) & "' and id_mail = '" & sql_txt(_Comando.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'"
-                    _Comando2.Open(_Consult, dbs, 2, 1)
+                    _Comando2.Open(_Consult, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     ' A recipient in correos_conf gets mail only if correos_tipo lists this event
                     ' tipo for that recipient's id. One correos row is queued per matching
                     ' recipient.
@@ -140,11 +140,11 @@ Partial Module Module2_9
             Try
             _Comando4 = New ADODB.Recordset
             _Consult = "select * from sms_msj_conf where cuenta = '" & sql_txt(cuenta) & "'"
-            _Comando4.Open(_Consult, dbs, 2, 1)
+            _Comando4.Open(_Consult, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not _Comando4.EOF
                 _Comando5 = New ADODB.Recordset
                 _Consult = "select * from sms_msj_tipo where cuenta = '" & sql_txt(cuenta) & "' and id_sms = '" & sql_txt(_Comando4.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'"
-                _Comando5.Open(_Consult, dbs, 2, 1)
+                _Comando5.Open(_Consult, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not _Comando5.EOF Then
                     sms_msj(cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descrip, num_part, _Comando4.Fields("num_sms").Value.ToString, _Comando4.Fields("puerto").Value.ToString, maps_google_web)
                 End If
@@ -163,7 +163,7 @@ Partial Module Module2_9
             Try
                 Dim _ComandoWhats As New ADODB.Recordset
                 _Consult = "select * from whats_msj_conf where cuenta = '" & sql_txt(cuenta) & "'"
-                _ComandoWhats.Open(_Consult, dbs, 2, 1)
+                _ComandoWhats.Open(_Consult, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 Do While Not _ComandoWhats.EOF
                     Dim whats_service As String = ""
                     If Not IsDBNull(_ComandoWhats.Fields("send_telegram").Value) Then
@@ -186,7 +186,7 @@ Partial Module Module2_9
                     Try
                         Dim _Comandowhats2 As New ADODB.Recordset
                         _Consult = "select * from whats_msj_tipo where cuenta = '" & sql_txt(cuenta) & "' and id_sms = '" & sql_txt(_ComandoWhats.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'"
-                        _Comandowhats2.Open(_Consult, dbs, 2, 1)
+                        _Comandowhats2.Open(_Consult, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not _Comandowhats2.EOF Then
                             ' An insert failure is only logged. carga_db_app below still runs for
                             ' this recipient.
@@ -220,7 +220,7 @@ Partial Module Module2_9
             ' Groups are found through grupos1.cuenta_mst. The group nombre, not its id, is the
             ' key into the *_group_conf and *_group_tipo tables.
             _Consult = "select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_txt(cuenta) & "' and grupos1.id_grupo =  grupos.id"
-            _ComandoGruposMst.Open(_Consult, dbs, 2, 1)
+            _ComandoGruposMst.Open(_Consult, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Do While Not _ComandoGruposMst.EOF
 
@@ -230,11 +230,11 @@ Partial Module Module2_9
                 Try
                     _Comando = New ADODB.Recordset
                     _Consult = "select * from correos_group_conf where grupo = '" & sql_txt(_ComandoGruposMst.Fields("nombre").Value.ToString) & "'"
-                    _Comando.Open(_Consult, dbs, 2, 1)
+                    _Comando.Open(_Consult, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While Not _Comando.EOF
                         _Comando2 = New ADODB.Recordset
                         _Consult = "select * from correos_group_tipo where grupo = '" & sql_txt(_ComandoGruposMst.Fields("nombre").Value.ToString) & "' and id_mail = '" & sql_txt(_Comando.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'"
-                        _Comando2.Open(_Consult, dbs, 2, 1)
+                        _Comando2.Open(_Consult, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not _Comando2.EOF Then
                             ' Nothing removes duplicates across account and group settings. An
                             ' address set up in both, or in two groups, gets one row for each.
@@ -253,11 +253,11 @@ Partial Module Module2_9
                 Try
                     _Comando4 = New ADODB.Recordset
                     _Consult = "select * from sms_msj_group_conf where grupo = '" & sql_txt(_ComandoGruposMst.Fields("nombre").Value.ToString) & "'"
-                    _Comando4.Open(_Consult, dbs, 2, 1)
+                    _Comando4.Open(_Consult, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While Not _Comando4.EOF
                         _Comando5 = New ADODB.Recordset
                         _Consult = "select * from sms_msj_group_tipo where grupo = '" & sql_txt(_ComandoGruposMst.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_txt(_Comando4.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'"
-                        _Comando5.Open(_Consult, dbs, 2, 1)
+                        _Comando5.Open(_Consult, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not _Comando5.EOF Then
                             sms_msj(cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descrip, num_part, _Comando4.Fields("num_sms").Value.ToString, _Comando4.Fields("puerto").Value.ToString, maps_google_web)
                         End If
@@ -276,7 +276,7 @@ Partial Module Module2_9
                 Dim _Comandowhats2 As ADODB.Recordset = Nothing
                 Try
                     _Consult = "select * from whats_msj_group_conf where grupo = '" & sql_txt(_ComandoGruposMst.Fields("nombre").Value.ToString) & "'"
-                    _ComandoWhats.Open(_Consult, dbs, 2, 1)
+                    _ComandoWhats.Open(_Consult, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While Not _ComandoWhats.EOF
                         Dim whats_service As String = ""
                         If Not IsDBNull(_ComandoWhats.Fields("send_telegram").Value) Then
@@ -296,7 +296,7 @@ Partial Module Module2_9
 
                         _Comandowhats2 = New ADODB.Recordset
                         _Consult = "select * from whats_msj_group_tipo where grupo = '" & sql_txt(_ComandoGruposMst.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_txt(_ComandoWhats.Fields("id").Value.ToString) & "' and tipo = '" & sql_txt(tipo) & "'"
-                        _Comandowhats2.Open(_Consult, dbs, 2, 1)
+                        _Comandowhats2.Open(_Consult, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not _Comandowhats2.EOF Then
                             ' As in the account-level path, an insert failure here is logged by its
                             ' own Try; the WhatsApp loop for this group goes on and carga_db_app is

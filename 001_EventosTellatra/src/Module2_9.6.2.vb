@@ -75,17 +75,17 @@ Partial Module Module2_9
             ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly. Each configured
             ' e-mail recipient for this account and tag is notified only if a tipo row links its
             ' id to this event type.
-            recordset46.Open("select * from correos_tag_gprs_conf where cuenta = '" & texto_sql_m9(cuenta_sel_m9_0) & "' and tag = '" & texto_sql_m9(tag_sel_m9_3) & "'", dbs, 2, 1)
+            recordset46.Open("select * from correos_tag_gprs_conf where cuenta = '" & texto_sql_m9(cuenta_sel_m9_0) & "' and tag = '" & texto_sql_m9(tag_sel_m9_3) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While recordset46.EOF = False
 
                 recordset47 = New ADODB.Recordset
-                recordset47.Open("select * from correos_tag_gprs_tipo where tag = '" & texto_sql_m9(tag_sel_m9_3) & "' and id_mail = '" & texto_sql_m9(recordset46.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql_m9(tipo_m9_8) & "'", dbs, 2, 1)
+                recordset47.Open("select * from correos_tag_gprs_tipo where tag = '" & texto_sql_m9(tag_sel_m9_3) & "' and id_mail = '" & texto_sql_m9(recordset46.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql_m9(tipo_m9_8) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' Any number of matching tipo rows still gives a single insert per recipient.
                 If recordset47.EOF = False Then
 
                     ' Builds the description as "descrip - nombre - (direc)", e.g. "Panic - Truck
                     ' 7 - (Main St)". Option 1 is adCmdText.
-                    dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES ('" & texto_sql_m9(cuenta_sel_m9_0) & "','" & texto_sql_m9(nom_cuenta_sel_m9_2) & "','" & texto_sql_m9(particion_sel_m9_12) & "','" & texto_sql_m9(tipo_m9_8) & "','" & texto_sql_m9(prioridad_sel_m9_9) & "','" & texto_sql_m9(codigo_sel_m9_10) & "','" & texto_sql_m9(descrip_sel_m9_11 & " - " & nombre_m9_14 & " - (" & direc_v_m9_13 & ")") & "','" & texto_sql_m9(num_part_sel_m9_1) & "','" & texto_sql_m9(ffff_maps.ToString) & "','" & texto_sql_m9(recordset46.Fields("mail").Value.ToString) & "','" & Format(dia_msj, "dd/MM/yyyy") & "','" & Format(hora_msj, "HH:mm:ss") & "')", , 1)
+                    dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES ('" & texto_sql_m9(cuenta_sel_m9_0) & "','" & texto_sql_m9(nom_cuenta_sel_m9_2) & "','" & texto_sql_m9(particion_sel_m9_12) & "','" & texto_sql_m9(tipo_m9_8) & "','" & texto_sql_m9(prioridad_sel_m9_9) & "','" & texto_sql_m9(codigo_sel_m9_10) & "','" & texto_sql_m9(descrip_sel_m9_11 & " - " & nombre_m9_14 & " - (" & direc_v_m9_13 & ")") & "','" & texto_sql_m9(num_part_sel_m9_1) & "','" & texto_sql_m9(ffff_maps.ToString) & "','" & texto_sql_m9(recordset46.Fields("mail").Value.ToString) & "','" & Format(dia_msj, "dd/MM/yyyy") & "','" & Format(hora_msj, "HH:mm:ss") & "')", , ADODB.CommandTypeEnum.adCmdText)
 
                 End If
                 recordset47.Close()
@@ -106,11 +106,11 @@ Partial Module Module2_9
 
 
             recordset50 = New ADODB.Recordset
-            recordset50.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & texto_sql_m9(cuenta_sel_m9_0) & "' and tag = '" & texto_sql_m9(tag_sel_m9_3) & "'", dbs, 2, 1)
+            recordset50.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & texto_sql_m9(cuenta_sel_m9_0) & "' and tag = '" & texto_sql_m9(tag_sel_m9_3) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While recordset50.EOF = False
 
                 recordset49 = New ADODB.Recordset
-                recordset49.Open("select * from sms_msj_tag_gprs_tipo where tag = '" & texto_sql_m9(tag_sel_m9_3) & "' and id_sms = '" & texto_sql_m9(recordset50.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql_m9(tipo_m9_8) & "'", dbs, 2, 1)
+                recordset49.Open("select * from sms_msj_tag_gprs_tipo where tag = '" & texto_sql_m9(tag_sel_m9_3) & "' and id_sms = '" & texto_sql_m9(recordset50.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql_m9(tipo_m9_8) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If recordset49.EOF = False Then
 
                     ' SMS rows are not inserted here. sms_msj receives the recipient's num_sms and
@@ -133,7 +133,7 @@ Partial Module Module2_9
         Try
 
             recordset48 = New ADODB.Recordset
-            recordset48.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & texto_sql_m9(cuenta_sel_m9_0) & "' and tag = '" & texto_sql_m9(tag_sel_m9_3) & "'", dbs, 2, 1)
+            recordset48.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & texto_sql_m9(cuenta_sel_m9_0) & "' and tag = '" & texto_sql_m9(tag_sel_m9_3) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While recordset48.EOF = False
 
                 ' Whatsapp is tested last, so when both flags read "True" it wins over Telegram.
@@ -155,9 +155,9 @@ Partial Module Module2_9
                 End If
 
                 recordset51 = New ADODB.Recordset
-                recordset51.Open("select * from whats_msj_tag_gprs_tipo where tag = '" & texto_sql_m9(tag_sel_m9_3) & "' and id_sms = '" & texto_sql_m9(recordset48.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql_m9(tipo_m9_8) & "'", dbs, 2, 1)
+                recordset51.Open("select * from whats_msj_tag_gprs_tipo where tag = '" & texto_sql_m9(tag_sel_m9_3) & "' and id_sms = '" & texto_sql_m9(recordset48.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql_m9(tipo_m9_8) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If recordset51.EOF = False Then
-                    dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & texto_sql_m9(cuenta_sel_m9_0) & "','" & texto_sql_m9(nom_cuenta_sel_m9_2) & "','" & texto_sql_m9(particion_sel_m9_12) & "','" & texto_sql_m9(tipo_m9_8) & "','" & texto_sql_m9(prioridad_sel_m9_9) & "','" & texto_sql_m9(codigo_sel_m9_10) & "','" & texto_sql_m9(descrip_sel_m9_11 & " - (" & nombre_m9_14 & " - (" & direc_v_m9_13 & ")") & "','" & texto_sql_m9(num_part_sel_m9_1) & "','" & texto_sql_m9(ffff_maps.ToString) & "','" & Format(dia_msj, "dd/MM/yyyy") & "','" & Format(hora_msj, "HH:mm:ss") & "','" & texto_sql_m9(recordset48.Fields("num_sms").Value.ToString) & "','" & service & "')", , 1)
+                    dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & texto_sql_m9(cuenta_sel_m9_0) & "','" & texto_sql_m9(nom_cuenta_sel_m9_2) & "','" & texto_sql_m9(particion_sel_m9_12) & "','" & texto_sql_m9(tipo_m9_8) & "','" & texto_sql_m9(prioridad_sel_m9_9) & "','" & texto_sql_m9(codigo_sel_m9_10) & "','" & texto_sql_m9(descrip_sel_m9_11 & " - (" & nombre_m9_14 & " - (" & direc_v_m9_13 & ")") & "','" & texto_sql_m9(num_part_sel_m9_1) & "','" & texto_sql_m9(ffff_maps.ToString) & "','" & Format(dia_msj, "dd/MM/yyyy") & "','" & Format(hora_msj, "HH:mm:ss") & "','" & texto_sql_m9(recordset48.Fields("num_sms").Value.ToString) & "','" & service & "')", , ADODB.CommandTypeEnum.adCmdText)
 
                     ' Called once per queued WhatsApp or Telegram row, only after its insert
                     ' succeeded, so the app gets one entry per recipient.
@@ -182,7 +182,7 @@ Partial Module Module2_9
             recordset44 = New ADODB.Recordset
             ' Lists every group the account belongs to, through grupos1.cuenta_mst joined to
             ' grupos.id. Group recipients are matched by the group's nombre, not its id.
-            recordset44.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & texto_sql_m9(cuenta_sel_m9_0) & "' and grupos1.id_grupo =  grupos.id", dbs, 2, 1)
+            recordset44.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & texto_sql_m9(cuenta_sel_m9_0) & "' and grupos1.id_grupo =  grupos.id", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While recordset44.EOF = False
 
                 ''------------------------correos_group
@@ -193,11 +193,11 @@ Partial Module Module2_9
                     ' other channels and the remaining groups still run. The outer Try only ends
                     ' the group loop when the group query itself or moving through it fails.
                     recordset46 = New ADODB.Recordset
-                    recordset46.Open("select * from correos_group_conf where grupo = '" & texto_sql_m9(recordset44.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    recordset46.Open("select * from correos_group_conf where grupo = '" & texto_sql_m9(recordset44.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While recordset46.EOF = False
 
                         recordset47 = New ADODB.Recordset
-                        recordset47.Open("select * from correos_group_tipo where grupo = '" & texto_sql_m9(recordset44.Fields("nombre").Value.ToString) & "' and id_mail = '" & texto_sql_m9(recordset46.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql_m9(tipo_m9_8) & "'", dbs, 2, 1)
+                        recordset47.Open("select * from correos_group_tipo where grupo = '" & texto_sql_m9(recordset44.Fields("nombre").Value.ToString) & "' and id_mail = '" & texto_sql_m9(recordset46.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql_m9(tipo_m9_8) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If recordset47.EOF = False Then
 
                             ' A group recipient is queued only if the unit's tag also has at least
@@ -205,10 +205,10 @@ Partial Module Module2_9
                             ' first row's nombre goes into the description, in place of
                             ' nombre_m9_14.
                             recordset45 = New ADODB.Recordset
-                            recordset45.Open("select * from correos_tag_gprs_conf where cuenta = '" & texto_sql_m9(cuenta_sel_m9_0) & "' and tag = '" & texto_sql_m9(tag_sel_m9_3) & "'", dbs, 2, 1)
+                            recordset45.Open("select * from correos_tag_gprs_conf where cuenta = '" & texto_sql_m9(cuenta_sel_m9_0) & "' and tag = '" & texto_sql_m9(tag_sel_m9_3) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If recordset45.EOF = False Then
 
-                                dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES ('" & texto_sql_m9(cuenta_sel_m9_0) & "','" & texto_sql_m9(nom_cuenta_sel_m9_2) & "','" & texto_sql_m9(particion_sel_m9_12) & "','" & texto_sql_m9(tipo_m9_8) & "','" & texto_sql_m9(prioridad_sel_m9_9) & "','" & texto_sql_m9(codigo_sel_m9_10) & "','" & texto_sql_m9(descrip_sel_m9_11 & " - " & recordset45.Fields("nombre").Value.ToString & " - (" & direc_v_m9_13 & ")") & "','" & texto_sql_m9(num_part_sel_m9_1) & "','" & texto_sql_m9(ffff_maps.ToString) & "','" & texto_sql_m9(recordset46.Fields("mail").Value.ToString) & "','" & Format(dia_msj, "dd/MM/yyyy") & "','" & Format(hora_msj, "HH:mm:ss") & "')", , 1)
+                                dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES ('" & texto_sql_m9(cuenta_sel_m9_0) & "','" & texto_sql_m9(nom_cuenta_sel_m9_2) & "','" & texto_sql_m9(particion_sel_m9_12) & "','" & texto_sql_m9(tipo_m9_8) & "','" & texto_sql_m9(prioridad_sel_m9_9) & "','" & texto_sql_m9(codigo_sel_m9_10) & "','" & texto_sql_m9(descrip_sel_m9_11 & " - " & recordset45.Fields("nombre").Value.ToString & " - (" & direc_v_m9_13 & ")") & "','" & texto_sql_m9(num_part_sel_m9_1) & "','" & texto_sql_m9(ffff_maps.ToString) & "','" & texto_sql_m9(recordset46.Fields("mail").Value.ToString) & "','" & Format(dia_msj, "dd/MM/yyyy") & "','" & Format(hora_msj, "HH:mm:ss") & "')", , ADODB.CommandTypeEnum.adCmdText)
 
                             End If
                             recordset45.Close()
@@ -230,18 +230,18 @@ Partial Module Module2_9
 
 
                     recordset50 = New ADODB.Recordset
-                    recordset50.Open("select * from sms_msj_group_conf where grupo = '" & texto_sql_m9(recordset44.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    recordset50.Open("select * from sms_msj_group_conf where grupo = '" & texto_sql_m9(recordset44.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While recordset50.EOF = False
 
                         recordset49 = New ADODB.Recordset
-                        recordset49.Open("select * from sms_msj_group_tipo where grupo = '" & texto_sql_m9(recordset44.Fields("nombre").Value.ToString) & "' and id_sms = '" & texto_sql_m9(recordset50.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql_m9(tipo_m9_8) & "'", dbs, 2, 1)
+                        recordset49.Open("select * from sms_msj_group_tipo where grupo = '" & texto_sql_m9(recordset44.Fields("nombre").Value.ToString) & "' and id_sms = '" & texto_sql_m9(recordset50.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql_m9(tipo_m9_8) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If recordset49.EOF = False Then
 
                             recordset45 = New ADODB.Recordset
                             ' The same rule applies to SMS: the group SMS is sent only if the tag
                             ' has at least one sms_msj_tag_gprs_conf row, and the first row
                             ' supplies nombre.
-                            recordset45.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & texto_sql_m9(cuenta_sel_m9_0) & "' and tag = '" & texto_sql_m9(tag_sel_m9_3) & "'", dbs, 2, 1)
+                            recordset45.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & texto_sql_m9(cuenta_sel_m9_0) & "' and tag = '" & texto_sql_m9(tag_sel_m9_3) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If recordset45.EOF = False Then
 
                                 sms_msj(cuenta_sel_m9_0, nom_cuenta_sel_m9_2, particion_sel_m9_12, tipo_m9_8, prioridad_sel_m9_9, codigo_sel_m9_10, descrip_sel_m9_11 & " - (" & recordset45.Fields("nombre").Value.ToString & " - (" & direc_v_m9_13 & ")", num_part_sel_m9_1, recordset50.Fields("num_sms").Value.ToString, recordset50.Fields("puerto").Value.ToString, ffff_maps.ToString)
@@ -266,7 +266,7 @@ Partial Module Module2_9
                 Try
 
                     recordset48 = New ADODB.Recordset
-                    recordset48.Open("select * from whats_msj_group_conf where grupo = '" & texto_sql_m9(recordset44.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    recordset48.Open("select * from whats_msj_group_conf where grupo = '" & texto_sql_m9(recordset44.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While recordset48.EOF = False
 
                         Dim service As String = ""
@@ -286,17 +286,17 @@ Partial Module Module2_9
                         End If
 
                         recordset51 = New ADODB.Recordset
-                        recordset51.Open("select * from whats_msj_group_tipo where grupo = '" & texto_sql_m9(recordset44.Fields("nombre").Value.ToString) & "' and id_sms = '" & texto_sql_m9(recordset48.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql_m9(tipo_m9_8) & "'", dbs, 2, 1)
+                        recordset51.Open("select * from whats_msj_group_tipo where grupo = '" & texto_sql_m9(recordset44.Fields("nombre").Value.ToString) & "' and id_sms = '" & texto_sql_m9(recordset48.Fields("id").Value.ToString) & "' and tipo = '" & texto_sql_m9(tipo_m9_8) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If recordset51.EOF = False Then
 
                             recordset45 = New ADODB.Recordset
                             ' The same rule applies to WhatsApp and Telegram: the group row is
                             ' queued only if the tag has at least one whats_msj_tag_gprs_conf row,
                             ' and the first row supplies nombre.
-                            recordset45.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & texto_sql_m9(cuenta_sel_m9_0) & "' and tag = '" & texto_sql_m9(tag_sel_m9_3) & "'", dbs, 2, 1)
+                            recordset45.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & texto_sql_m9(cuenta_sel_m9_0) & "' and tag = '" & texto_sql_m9(tag_sel_m9_3) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If recordset45.EOF = False Then
 
-                                dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & texto_sql_m9(cuenta_sel_m9_0) & "','" & texto_sql_m9(nom_cuenta_sel_m9_2) & "','" & texto_sql_m9(particion_sel_m9_12) & "','" & texto_sql_m9(tipo_m9_8) & "','" & texto_sql_m9(prioridad_sel_m9_9) & "','" & texto_sql_m9(codigo_sel_m9_10) & "','" & texto_sql_m9(descrip_sel_m9_11 & " - (" & recordset45.Fields("nombre").Value.ToString & " - (" & direc_v_m9_13 & ")") & "','" & texto_sql_m9(num_part_sel_m9_1) & "','" & texto_sql_m9(ffff_maps.ToString) & "','" & Format(dia_msj, "dd/MM/yyyy") & "','" & Format(hora_msj, "HH:mm:ss") & "','" & texto_sql_m9(recordset48.Fields("num_sms").Value.ToString) & "','" & service & "')", , 1)
+                                dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & texto_sql_m9(cuenta_sel_m9_0) & "','" & texto_sql_m9(nom_cuenta_sel_m9_2) & "','" & texto_sql_m9(particion_sel_m9_12) & "','" & texto_sql_m9(tipo_m9_8) & "','" & texto_sql_m9(prioridad_sel_m9_9) & "','" & texto_sql_m9(codigo_sel_m9_10) & "','" & texto_sql_m9(descrip_sel_m9_11 & " - (" & recordset45.Fields("nombre").Value.ToString & " - (" & direc_v_m9_13 & ")") & "','" & texto_sql_m9(num_part_sel_m9_1) & "','" & texto_sql_m9(ffff_maps.ToString) & "','" & Format(dia_msj, "dd/MM/yyyy") & "','" & Format(hora_msj, "HH:mm:ss") & "','" & texto_sql_m9(recordset48.Fields("num_sms").Value.ToString) & "','" & service & "')", , ADODB.CommandTypeEnum.adCmdText)
 
                                 carga_db_app(codigo_sel_m9_10, descrip_sel_m9_11, cuenta_sel_m9_0, nom_cuenta_sel_m9_2, num_part_sel_m9_1, particion_sel_m9_12, tipo_m9_8)
 

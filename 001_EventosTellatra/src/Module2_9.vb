@@ -165,7 +165,7 @@ Partial Module Module2_9
             If id_bosh_m9 > 0 Then
                 ' When the user is found, the text reads " - ID: <nombre> - 5 - CRD: 5" for id 5,
                 ' because CRD is added whether or not the lookup finds a row.
-                rset.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m9 & "'", dbs, 2, 1)
+                rset.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m9 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rset.EOF Then
                     mensaje_bosch_rt = mensaje_bosch_rt & " - ID: " & rset.Fields.Item("nombre").Value.ToString() & " - " & id_bosh_m9
                 End If
@@ -236,7 +236,7 @@ Partial Module Module2_9
         Resp = "0"
         Try
             rset = New ADODB.Recordset
-            rset.Open(comando_param_m9(dbs, "select cuenta_mst,direccion_IP,chrome,usuario,password,grabador,area,vlc_player,CAST(zona AS SIGNED) as tmp_zone from camaraip where cuenta_mst = ? and CAST(zona AS SIGNED) = " & us_zn, cuenta_m9), , 2, 1)
+            rset.Open(comando_param_m9(dbs, "select cuenta_mst,direccion_IP,chrome,usuario,password,grabador,area,vlc_player,CAST(zona AS SIGNED) as tmp_zone from camaraip where cuenta_mst = ? and CAST(zona AS SIGNED) = " & us_zn, cuenta_m9), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' If several cameras match the account and zone, only the first row read is used.
             If Not rset.EOF() Then
                 Try
@@ -259,7 +259,7 @@ Partial Module Module2_9
                 ' is returned.
                 Dim rset_3 As New ADODB.Recordset
                 Try
-                    rset_3.Open(comando_param_m9(dbs, "select cuenta_mst,CAST(zona AS SIGNED) as tmp_zone,id from pop_up_cam where cuenta_mst = ? and CAST(zona AS SIGNED) = " & us_zn, cuenta_m9), , 2, 1)
+                    rset_3.Open(comando_param_m9(dbs, "select cuenta_mst,CAST(zona AS SIGNED) as tmp_zone,id from pop_up_cam where cuenta_mst = ? and CAST(zona AS SIGNED) = " & us_zn, cuenta_m9), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If Not rset_3.EOF Then
                         Resp = rset_3.Fields.Item("id").Value.ToString
                         rset_3.Close()

@@ -50,7 +50,7 @@ Partial Public Class modulo_eventos
             rs = New ADODB.Recordset
             ' In the ADODB Open call, 2 and 1 are adOpenDynamic and adLockReadOnly. The cuenta
             ' value is bound as a parameter by comando_sql.
-            rs.Open(comando_sql("Select cuenta,nombre,maps_google from cliente where cuenta = ?", cta_padre), , 2, 1)
+            rs.Open(comando_sql("Select cuenta,nombre,maps_google from cliente where cuenta = ?", cta_padre), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rs.EOF Then
                 If Not IsDBNull(rs.Fields("maps_google").Value) Then
                     If rs.Fields("maps_google").Value.ToString <> "" Then
@@ -117,11 +117,11 @@ Partial Public Class modulo_eventos
                 ' A conf row queues a mail only when correos_tipo has a row for the same id and
                 ' this event's tipo. A conf row yields at most one insert, however many tipo rows
                 ' match.
-                rs_correos_conf.Open(comando_sql("select * from correos_conf where cuenta = ?", cta_padre), , 2, 1)
+                rs_correos_conf.Open(comando_sql("select * from correos_conf where cuenta = ?", cta_padre), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 While rs_correos_conf.EOF = False
                     'Verificacamos TIPO de envio-----------------------------
                     rs_correos_tipo = New ADODB.Recordset
-                    rs_correos_tipo.Open(comando_sql("select * from correos_tipo where cuenta = ? and id_mail = ? and tipo = ?", cta_padre, rs_correos_conf.Fields("id").Value.ToString, tipo), , 2, 1)
+                    rs_correos_tipo.Open(comando_sql("select * from correos_tipo where cuenta = ? and id_mail = ? and tipo = ?", cta_padre, rs_correos_conf.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rs_correos_tipo.EOF = False Then
                         '----Insertando en DB
                         comando_sql("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora,url_cam) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?)", cta_padre, proces, particion, tipo, prioridad, mens_codigo, zona, zona_nombre, url_global_mensa, rs_correos_conf.Fields("mail").Value.ToString, fecha_mon, hora_mon, "/images/" & url_images).Execute()
@@ -153,11 +153,11 @@ Partial Public Class modulo_eventos
             Dim rs_sms_msj_tipo As ADODB.Recordset = Nothing
             Try
                 rs_sms_msj_conf = New ADODB.Recordset
-                rs_sms_msj_conf.Open(comando_sql("select * from sms_msj_conf where cuenta = ?", cta_padre), , 2, 1)
+                rs_sms_msj_conf.Open(comando_sql("select * from sms_msj_conf where cuenta = ?", cta_padre), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 While rs_sms_msj_conf.EOF = False
                     'Verificacamos TIPO de envio-----------------------------
                     rs_sms_msj_tipo = New ADODB.Recordset
-                    rs_sms_msj_tipo.Open(comando_sql("select * from sms_msj_tipo where cuenta = ? and id_sms = ? and tipo = ?", cta_padre, rs_sms_msj_conf.Fields("id").Value.ToString, tipo), , 2, 1)
+                    rs_sms_msj_tipo.Open(comando_sql("select * from sms_msj_tipo where cuenta = ? and id_sms = ? and tipo = ?", cta_padre, rs_sms_msj_conf.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rs_sms_msj_tipo.EOF = False Then
                         ' SMS is handed to sms_msj rather than inserted here. num_sms and puerto
                         ' come from the conf row.
@@ -189,7 +189,7 @@ Partial Public Class modulo_eventos
             Dim rs_whats_msj_conf As ADODB.Recordset
             Try
                 rs_whats_msj_conf = New ADODB.Recordset
-                rs_whats_msj_conf.Open(comando_sql("select * from whats_msj_conf where cuenta = ?", cta_padre), , 2, 1)
+                rs_whats_msj_conf.Open(comando_sql("select * from whats_msj_conf where cuenta = ?", cta_padre), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 While rs_whats_msj_conf.EOF = False
                     'Verificacamos cual tipo de servicio utiliza  para enviar el mensaje
                     Dim tipo_envio As String = "" 'Telegram/Whats
@@ -211,7 +211,7 @@ Partial Public Class modulo_eventos
                     'Verificacamos TIPO de envio de WHATS ---------------------------
                     Try
                         Dim rs_whats_msj_tipo As New ADODB.Recordset
-                        rs_whats_msj_tipo.Open(comando_sql("select * from whats_msj_tipo where cuenta = ? and id_sms = ? and tipo = ?", cta_padre, rs_whats_msj_conf.Fields("id").Value.ToString, tipo), , 2, 1)
+                        rs_whats_msj_tipo.Open(comando_sql("select * from whats_msj_tipo where cuenta = ? and id_sms = ? and tipo = ?", cta_padre, rs_whats_msj_conf.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs_whats_msj_tipo.EOF = False Then
 
                             'Inserta el mensaje a enviar
@@ -255,7 +255,7 @@ Partial Public Class modulo_eventos
             rs_grupo = New ADODB.Recordset
             ' Groups come from grupos1 rows whose cuenta_mst is the account, joined to grupos by
             ' id. The per-group tables below are keyed by the group's nombre, not its id.
-            rs_grupo.Open(comando_sql("select * from grupos, grupos1 where grupos1.cuenta_mst = ? and grupos1.id_grupo =  grupos.id", cta_padre), , 2, 1)
+            rs_grupo.Open(comando_sql("select * from grupos, grupos1 where grupos1.cuenta_mst = ? and grupos1.id_grupo =  grupos.id", cta_padre), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' Nothing checks for a recipient already served. An address listed for both the
             ' account and a group, or in two groups, gets one row for each.
             While rs_grupo.EOF = False
@@ -264,13 +264,13 @@ Partial Public Class modulo_eventos
                 Dim rs_correos_conf2 As ADODB.Recordset
                 Try
                     rs_correos_conf2 = New ADODB.Recordset
-                    rs_correos_conf2.Open(comando_sql("select * from correos_group_conf where grupo = ?", rs_grupo.Fields("nombre").Value.ToString), , 2, 1)
+                    rs_correos_conf2.Open(comando_sql("select * from correos_group_conf where grupo = ?", rs_grupo.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While rs_correos_conf2.EOF = False
                         'Verificacamos TIPO de envio-----------------------------
                         Dim rs_correos_tipo2 As New ADODB.Recordset
                         ' Same rule as the account mail: a group conf row queues a mail only if a
                         ' tipo row matches its id and this tipo.
-                        rs_correos_tipo2.Open(comando_sql("select * from correos_group_tipo where grupo = ? and id_mail = ? and tipo = ?", rs_grupo.Fields("nombre").Value.ToString, rs_correos_conf2.Fields("id").Value.ToString, tipo), , 2, 1)
+                        rs_correos_tipo2.Open(comando_sql("select * from correos_group_tipo where grupo = ? and id_mail = ? and tipo = ?", rs_grupo.Fields("nombre").Value.ToString, rs_correos_conf2.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs_correos_tipo2.EOF = False Then
                             '----Insertando en DB
                             comando_sql("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora,url_cam) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?)", cta_padre, proces, particion, tipo, prioridad, mens_codigo, zona, zona_nombre, url_global_mensa, rs_correos_conf2.Fields("mail").Value.ToString, fecha_mon, hora_mon, "/images/" & url_images).Execute()
@@ -295,12 +295,12 @@ Partial Public Class modulo_eventos
                 Dim rs_sms_msj_conf2 As ADODB.Recordset
                 Try
                     rs_sms_msj_conf2 = New ADODB.Recordset
-                    rs_sms_msj_conf2.Open(comando_sql("select * from sms_msj_group_conf where grupo = ?", rs_grupo.Fields("nombre").Value.ToString), , 2, 1)
+                    rs_sms_msj_conf2.Open(comando_sql("select * from sms_msj_group_conf where grupo = ?", rs_grupo.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While rs_sms_msj_conf2.EOF = False
 
                         'Verificacamos TIPO de envio-----------------------------
                         Dim rs_sms_msj_tipo2 As New ADODB.Recordset
-                        rs_sms_msj_tipo2.Open(comando_sql("select * from sms_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", rs_grupo.Fields("nombre").Value.ToString, rs_sms_msj_conf2.Fields("id").Value.ToString, tipo), , 2, 1)
+                        rs_sms_msj_tipo2.Open(comando_sql("select * from sms_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", rs_grupo.Fields("nombre").Value.ToString, rs_sms_msj_conf2.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs_sms_msj_tipo2.EOF = False Then
                             sms_msj(cta_padre, proces, particion, tipo, prioridad, mens_codigo, zona, zona_nombre, rs_sms_msj_conf2.Fields("num_sms").Value.ToString, rs_sms_msj_conf2.Fields("puerto").Value.ToString, url_global_mensa)
                         End If
@@ -327,7 +327,7 @@ Partial Public Class modulo_eventos
                 Dim rs_whats_msj_conf2 As ADODB.Recordset
                 Try
                     rs_whats_msj_conf2 = New ADODB.Recordset
-                    rs_whats_msj_conf2.Open(comando_sql("select * from whats_msj_group_conf where grupo = ?", rs_grupo.Fields("nombre").Value.ToString), , 2, 1)
+                    rs_whats_msj_conf2.Open(comando_sql("select * from whats_msj_group_conf where grupo = ?", rs_grupo.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While rs_whats_msj_conf2.EOF = False
                         'Verificacamos cual tipo de servicio utiliza  para enviar el mensaje
                         Dim tipo_envio2 As String = "" 'Telegram/Whats
@@ -352,7 +352,7 @@ Partial Public Class modulo_eventos
                         ' it is logged and carga_db_app still runs.
                         Try
                             rs_whats_msj_tipo2 = New ADODB.Recordset
-                            rs_whats_msj_tipo2.Open(comando_sql("select * from whats_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", rs_grupo.Fields("nombre").Value.ToString, rs_whats_msj_conf2.Fields("id").Value.ToString, tipo), , 2, 1)
+                            rs_whats_msj_tipo2.Open(comando_sql("select * from whats_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", rs_grupo.Fields("nombre").Value.ToString, rs_whats_msj_conf2.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If rs_whats_msj_tipo2.EOF = False Then
 
                                 'Inserta el mensaje a enviar

@@ -30,7 +30,7 @@ Public Class Tellatra_Eventos
         Try
             eventlog_control.WriteEntry("In OnStart")
             While True
-                If valida_service() = True AndAlso server_rst.State = 0 Then
+                If valida_service() = True AndAlso server_rst.State = ADODB.ObjectStateEnum.adStateClosed Then
                     base_dat()
                     base_datver()
                     dbs = New ADODB.Connection

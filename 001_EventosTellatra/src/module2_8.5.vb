@@ -56,12 +56,12 @@ Partial Module Module2_8
         ' dynamic, read-only cursor.
         Try
             recordsets5_ = New ADODB.Recordset
-            recordsets5_.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_texto_m8(_id_particion) & "' and tag = '" & sql_texto_m8(tag) & "'", dbs, 2, 1)
+            recordsets5_.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_texto_m8(_id_particion) & "' and tag = '" & sql_texto_m8(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not recordsets5_.EOF
                 recordsets4_ = New ADODB.Recordset
                 ' Matching on tag, recipient id and tipo together means a recipient gets only the
                 ' event types ticked for it; a recipient with no type rows receives nothing.
-                recordsets4_.Open("select * from correos_tag_gprs_tipo where tag = '" & sql_texto_m8(tag) & "' and id_mail = '" & sql_texto_m8(recordsets5_.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m8(tipo) & "'", dbs, 2, 1)
+                recordsets4_.Open("select * from correos_tag_gprs_tipo where tag = '" & sql_texto_m8(tag) & "' and id_mail = '" & sql_texto_m8(recordsets5_.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m8(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not recordsets4_.EOF Then
                     ' The description is stored as "descrip - nom_user - (nom_device)". Text
                     ' values go through sql_texto_m8 so embedded apostrophes cannot break the
@@ -80,7 +80,7 @@ Partial Module Module2_8
                                     url.ToString & "','" &
                                     sql_texto_m8(recordsets5_.Fields("mail").Value.ToString) & "','" &
                                     Format(fecha, "dd/MM/yyyy") & "','" &
-                                    Format(hora, "HH:mm:ss") & "')", , 1)
+                                    Format(hora, "HH:mm:ss") & "')", , ADODB.CommandTypeEnum.adCmdText)
                 End If
                 ' The inner recordset is closed on every iteration before the outer one advances,
                 ' because it is recreated for the next recipient.
@@ -102,10 +102,10 @@ Partial Module Module2_8
         ' unescaped values are passed.
         Try
             recordset2_ = New ADODB.Recordset
-            recordset2_.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_texto_m8(_id_particion) & "' and tag = '" & sql_texto_m8(tag) & "'", dbs, 2, 1)
+            recordset2_.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_texto_m8(_id_particion) & "' and tag = '" & sql_texto_m8(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not recordset2_.EOF
                 recordset1 = New ADODB.Recordset
-                recordset1.Open("select * from sms_msj_tag_gprs_tipo where tag = '" & sql_texto_m8(tag) & "' and id_sms = '" & sql_texto_m8(recordset2_.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m8(tipo) & "'", dbs, 2, 1)
+                recordset1.Open("select * from sms_msj_tag_gprs_tipo where tag = '" & sql_texto_m8(tag) & "' and id_sms = '" & sql_texto_m8(recordset2_.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m8(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not recordset1.EOF Then
                     ' The description passed here has the shape "descrip - (nom_user -
                     ' (nom_device)", which differs from the e-mail text.
@@ -124,7 +124,7 @@ Partial Module Module2_8
 
         Try
             recordset3_ = New ADODB.Recordset
-            recordset3_.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_texto_m8(_id_particion) & "' and tag = '" & sql_texto_m8(tag) & "'", dbs, 2, 1)
+            recordset3_.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_texto_m8(_id_particion) & "' and tag = '" & sql_texto_m8(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not recordset3_.EOF
                 ' service is reset for each recipient row. send_telegram is checked first and
                 ' send_whatsapp second, so a row with both set to True ends up as "Whatsapp". A
@@ -151,7 +151,7 @@ Partial Module Module2_8
                 recordsets6_ = New ADODB.Recordset
                 ' Type matching for this channel uses the id_sms column of
                 ' whats_msj_tag_gprs_tipo, keyed by the recipient row's id.
-                recordsets6_.Open("select * from whats_msj_tag_gprs_tipo where tag = '" & sql_texto_m8(tag) & "' and id_sms = '" & sql_texto_m8(recordset3_.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m8(tipo) & "'", dbs, 2, 1)
+                recordsets6_.Open("select * from whats_msj_tag_gprs_tipo where tag = '" & sql_texto_m8(tag) & "' and id_sms = '" & sql_texto_m8(recordset3_.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m8(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not recordsets6_.EOF Then
                     ' The recipient's number goes into num_sms1, and the service chosen above is
                     ' stored alongside it.
@@ -168,7 +168,7 @@ Partial Module Module2_8
                                         Format(fecha, "dd/MM/yyyy") & "','" &
                                         Format(hora, "HH:mm:ss") & "','" &
                                         sql_texto_m8(recordset3_.Fields("num_sms").Value.ToString) & "','" &
-                                        service & "')", , 1)
+                                        service & "')", , ADODB.CommandTypeEnum.adCmdText)
                     ' carga_db_app runs once per queued WhatsApp/Telegram row with the same event
                     ' arguments, so two matching recipients cause two calls.
                     carga_db_app(codigo, descrip, _id_particion, nom_part, _num_part, particion, tipo)
@@ -189,25 +189,25 @@ Partial Module Module2_8
         ' by. A failure in the group query itself ends all group passes.
         Try
             recordset = New ADODB.Recordset
-            recordset.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_texto_m8(_id_particion) & "' and grupos1.id_grupo =  grupos.id", dbs, 2, 1)
+            recordset.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_texto_m8(_id_particion) & "' and grupos1.id_grupo =  grupos.id", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not recordset.EOF
                 ' Each channel inside a group has its own Try, so one failing channel does not
                 ' skip the other channels or the later groups.
                 Try
                     recordsets5_ = New ADODB.Recordset
-                    recordsets5_.Open("select * from correos_group_conf where grupo = '" & sql_texto_m8(recordset.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    recordsets5_.Open("select * from correos_group_conf where grupo = '" & sql_texto_m8(recordset.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While Not recordsets5_.EOF
                         recordsets4_ = New ADODB.Recordset
                         ' A group recipient is considered only if correos_group_tipo links it to
                         ' this event's tipo for the same group.
-                        recordsets4_.Open("select * from correos_group_tipo where grupo = '" & sql_texto_m8(recordset.Fields("nombre").Value.ToString) & "' and id_mail = '" & sql_texto_m8(recordsets5_.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m8(tipo) & "'", dbs, 2, 1)
+                        recordsets4_.Open("select * from correos_group_tipo where grupo = '" & sql_texto_m8(recordset.Fields("nombre").Value.ToString) & "' and id_mail = '" & sql_texto_m8(recordsets5_.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m8(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not recordsets4_.EOF Then
                             recordset4 = New ADODB.Recordset
                             ' A group mail is queued only if the account and tag also have at
                             ' least one row in correos_tag_gprs_conf. The first such row's nombre
                             ' replaces nom_user in the description, while the address still comes
                             ' from the group recipient.
-                            recordset4.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_texto_m8(_id_particion) & "' and tag = '" & sql_texto_m8(tag) & "'", dbs, 2, 1)
+                            recordset4.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_texto_m8(_id_particion) & "' and tag = '" & sql_texto_m8(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If Not recordset4.EOF Then
                                 ' The description here has the shape "descrip - nombre -
                                 ' (nom_device)", with nombre taken from the tag configuration row
@@ -226,7 +226,7 @@ Partial Module Module2_8
                                                 url.ToString & "','" &
                                                 sql_texto_m8(recordsets5_.Fields("mail").Value.ToString) & "','" &
                                                 Format(fecha, "dd/MM/yyyy") & "','" &
-                                                Format(hora, "HH:mm:ss") & "')", , 1)
+                                                Format(hora, "HH:mm:ss") & "')", , ADODB.CommandTypeEnum.adCmdText)
                             End If
                             ' recordset4 is opened and closed once for each matching group
                             ' recipient, so the tag configuration is read again for every one of
@@ -249,16 +249,16 @@ Partial Module Module2_8
                     recordset2_ = New ADODB.Recordset
                     ' Group SMS pass: recipients come from sms_msj_group_conf for the group's
                     ' nombre, with type matching in sms_msj_group_tipo.
-                    recordset2_.Open("select * from sms_msj_group_conf where grupo = '" & sql_texto_m8(recordset.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    recordset2_.Open("select * from sms_msj_group_conf where grupo = '" & sql_texto_m8(recordset.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While Not recordset2_.EOF
                         recordset1 = New ADODB.Recordset
-                        recordset1.Open("select * from sms_msj_group_tipo where grupo = '" & sql_texto_m8(recordset.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_texto_m8(recordset2_.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m8(tipo) & "'", dbs, 2, 1)
+                        recordset1.Open("select * from sms_msj_group_tipo where grupo = '" & sql_texto_m8(recordset.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_texto_m8(recordset2_.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m8(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not recordset1.EOF Then
                             recordset4 = New ADODB.Recordset
                             ' Same gate as the group e-mail pass, here against
                             ' sms_msj_tag_gprs_conf. Without a tag SMS row for this account, no
                             ' group SMS is sent, and its nombre fills the description.
-                            recordset4.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_texto_m8(_id_particion) & "' and tag = '" & sql_texto_m8(tag) & "'", dbs, 2, 1)
+                            recordset4.Open("select * from sms_msj_tag_gprs_conf where cuenta = '" & sql_texto_m8(_id_particion) & "' and tag = '" & sql_texto_m8(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If Not recordset4.EOF Then
                                 sms_msj(_id_particion, nom_part, particion, tipo, prioridad, codigo, descrip & " - (" &
                                                 recordset4.Fields("nombre").Value.ToString & " - (" &
@@ -282,7 +282,7 @@ Partial Module Module2_8
                     recordset3_ = New ADODB.Recordset
                     ' Group WhatsApp/Telegram pass: recipients come from whats_msj_group_conf, and
                     ' the service is chosen per row with the same rule as the tag pass.
-                    recordset3_.Open("select * from whats_msj_group_conf where grupo = '" & sql_texto_m8(recordset.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                    recordset3_.Open("select * from whats_msj_group_conf where grupo = '" & sql_texto_m8(recordset.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do While Not recordset3_.EOF
                         Dim service As String = ""
 
@@ -301,12 +301,12 @@ Partial Module Module2_8
                         End If
 
                         recordsets6_ = New ADODB.Recordset
-                        recordsets6_.Open("select * from whats_msj_group_tipo where grupo = '" & sql_texto_m8(recordset.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_texto_m8(recordset3_.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m8(tipo) & "'", dbs, 2, 1)
+                        recordsets6_.Open("select * from whats_msj_group_tipo where grupo = '" & sql_texto_m8(recordset.Fields("nombre").Value.ToString) & "' and id_sms = '" & sql_texto_m8(recordset3_.Fields("id").Value.ToString) & "' and tipo = '" & sql_texto_m8(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not recordsets6_.EOF Then
                             recordset4 = New ADODB.Recordset
                             ' Gated by whats_msj_tag_gprs_conf for the account and tag. The first
                             ' row's nombre is written into the description.
-                            recordset4.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_texto_m8(_id_particion) & "' and tag = '" & sql_texto_m8(tag) & "'", dbs, 2, 1)
+                            recordset4.Open("select * from whats_msj_tag_gprs_conf where cuenta = '" & sql_texto_m8(_id_particion) & "' and tag = '" & sql_texto_m8(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If Not recordset4.EOF Then
                                 dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES (" &
                                         "'" & sql_texto_m8(_id_particion) & "','" &
@@ -323,7 +323,7 @@ Partial Module Module2_8
                                         Format(fecha, "dd/MM/yyyy") & "','" &
                                         Format(hora, "HH:mm:ss") & "','" &
                                         sql_texto_m8(recordset3_.Fields("num_sms").Value.ToString) & "','" &
-                                        service & "')", , 1)
+                                        service & "')", , ADODB.CommandTypeEnum.adCmdText)
                                 ' As in the tag pass, carga_db_app runs once for each group row
                                 ' actually queued.
                                 carga_db_app(codigo, descrip, _id_particion, nom_part, _num_part, particion, tipo)

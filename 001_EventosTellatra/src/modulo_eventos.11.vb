@@ -48,7 +48,7 @@ Partial Public Class modulo_eventos
             rs_usr = New ADODB.Recordset
             ' Quotes are doubled so the values stay inside the SQL string literals. Cursor type 2
             ' and lock type 1 are adOpenDynamic and adLockReadOnly.
-            rs_usr.Open("select * from usuarios where cuenta_mst = '" & Replace(CStr(numero_cuenta), "'", "''") & "' and num_part = '" & Replace(CStr(numero_particion), "'", "''") & "'", dbs, 2, 1)
+            rs_usr.Open("select * from usuarios where cuenta_mst = '" & Replace(CStr(numero_cuenta), "'", "''") & "' and num_part = '" & Replace(CStr(numero_particion), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try
                 ' Only genera_reporte values shorter than three characters go through the per-user
@@ -74,7 +74,7 @@ Partial Public Class modulo_eventos
                                         ' event to history through hist_dat_id instead of the
                                         ' pending list. Either way the notification thread below
                                         ' still starts.
-                                        rs_ev.Open("select * from deshabilita_est where numero = '" & Replace(CStr(id_evento), "'", "''") & "'", dbs, 2, 1)
+                                        rs_ev.Open("select * from deshabilita_est where numero = '" & Replace(CStr(id_evento), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                         If rs_ev.EOF Then
                                             If idioma = "English" Then
                                                 ' The label joins name and zone, so name nombre with
@@ -139,7 +139,7 @@ Partial Public Class modulo_eventos
                                     ' handler after the loop, which logs it and, unless the event
                                     ' was already recorded, continues to the account-level checks.
                                     rs_ev = New ADODB.Recordset
-                                    rs_ev.Open("select * from deshabilita_est where numero = '" & Replace(CStr(id_evento), "'", "''") & "'", dbs, 2, 1)
+                                    rs_ev.Open("select * from deshabilita_est where numero = '" & Replace(CStr(id_evento), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                     If rs_ev.EOF Then
 
 
@@ -178,7 +178,7 @@ Partial Public Class modulo_eventos
 
                                     Try
                                         rs_ev = New ADODB.Recordset
-                                        rs_ev.Open("select * from deshabilita_est where numero = '" & Replace(CStr(id_evento), "'", "''") & "'", dbs, 2, 1)
+                                        rs_ev.Open("select * from deshabilita_est where numero = '" & Replace(CStr(id_evento), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                         If rs_ev.EOF Then
                                             ' Openings within schedule keep the panel's own
                                             ' tipo_evento and tipodesc, and they are still
@@ -243,7 +243,7 @@ Partial Public Class modulo_eventos
                 Try
                     Try
                         rs_ev = New ADODB.Recordset
-                        rs_ev.Open("select * from deshabilita_est where numero = '" & Replace(CStr(id_evento), "'", "''") & "'", dbs, 2, 1)
+                        rs_ev.Open("select * from deshabilita_est where numero = '" & Replace(CStr(id_evento), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs_ev.EOF Then
                             If idioma = "English" Then
                                 temp_dat_id_m2(New String() {numero_cuenta, hora, fecha, "OPENING AFTER HOURS", "2", codigo & " - (" & protocolo & ")", descrip & " - (" & sector_zona & ")", numero_particion, id_evento, "O", texto, extra, desborde, "", Nothing})
@@ -296,7 +296,7 @@ Partial Public Class modulo_eventos
 
                     Try
                         rs_ev = New ADODB.Recordset
-                        rs_ev.Open("select * from deshabilita_est where numero = '" & Replace(CStr(id_evento), "'", "''") & "'", dbs, 2, 1)
+                        rs_ev.Open("select * from deshabilita_est where numero = '" & Replace(CStr(id_evento), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs_ev.EOF Then
 
                             If idioma = "English" Then
@@ -337,7 +337,7 @@ Partial Public Class modulo_eventos
 
                     Try
                         rs_ev = New ADODB.Recordset
-                        rs_ev.Open("select * from deshabilita_est where numero = '" & Replace(CStr(id_evento), "'", "''") & "'", dbs, 2, 1)
+                        rs_ev.Open("select * from deshabilita_est where numero = '" & Replace(CStr(id_evento), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs_ev.EOF Then
                             temp_dat_id_m2(New String() {numero_cuenta, hora, fecha, tipo_evento, tipodesc, codigo & " - (" & protocolo & ")", descrip & " - (" & sector_zona & ")", numero_particion, id_evento, "O", texto, extra, desborde, "", Nothing})
                             If varios_apertura(numero_cuenta, numero_particion, hora, fecha) Then

@@ -24,7 +24,7 @@ Partial Public Class modulo_eventos
                 rs_m2 = New ADODB.Recordset
                 ' Cursor 2 and lock 1 are dynamic and read-only. The recordset only tests whether
                 ' the row exists.
-                rs_m2.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, 2, 1)
+                rs_m2.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs_m2.EOF = False Then
                     ' An existing row is updated and a missing one is inserted, keeping one cierre
                     ' row per account and partition.
@@ -53,7 +53,7 @@ Partial Public Class modulo_eventos
             Try
                 rs2_m2 = New ADODB.Recordset
                 ' Apertura is only cleared when a row exists. No row is created here.
-                rs2_m2.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, 2, 1)
+                rs2_m2.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs2_m2.EOF = False Then
                     dbs.Execute("update apertura set apertura = '0' where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'")
                 End If
@@ -78,7 +78,7 @@ Partial Public Class modulo_eventos
                 rs5_m2 = New ADODB.Recordset
                 ' Horario is also only updated when a row exists, setting it to closed and not
                 ' open.
-                rs5_m2.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, 2, 1)
+                rs5_m2.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs5_m2.EOF = False Then
                     dbs.Execute("update horario set apertura = '0', cierre = '1' where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'")
                 End If
@@ -105,7 +105,7 @@ Partial Public Class modulo_eventos
 
             Try
                 rs_auto = New ADODB.Recordset()
-                rs_auto.Open("select * from autotest where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, 2, 1)
+                rs_auto.Open("select * from autotest where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs_auto.EOF = False Then
                     ' When sincronico is null, the autotest row is left untouched.
                     If Not IsDBNull(rs_auto.Fields("sincronico").Value) Then

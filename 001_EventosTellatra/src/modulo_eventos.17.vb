@@ -46,7 +46,7 @@ Partial Public Class modulo_eventos
             ' appending "" turns Nothing into an empty string. Cursor type 2 is dynamic and lock
             ' type 1 is read-only. If Open fails, the outer Catch runs and no history, follow-up
             ' or alert is produced at all.
-            rs.Open("select * from usuarios where cuenta_mst = '" & Replace(codigo_SIA_CI_NT_m2 & "", "'", "''") & "' and num_part = '" & Replace(num_part_CI_NT_m2 & "", "'", "''") & "'", dbs, 2, 1)
+            rs.Open("select * from usuarios where cuenta_mst = '" & Replace(codigo_SIA_CI_NT_m2 & "", "'", "''") & "' and num_part = '" & Replace(num_part_CI_NT_m2 & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try
                 ' Len of Nothing is 0, so a missing dispatch value also takes the user search

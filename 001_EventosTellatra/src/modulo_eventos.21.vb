@@ -157,7 +157,7 @@ Partial Public Class modulo_eventos
                 cmd_cc.CommandText = "select cuenta,cent_cost from cliente where cuenta = ?"
                 Dim cuenta_txt As String = cuenta & ""
                 cmd_cc.Parameters.Append(cmd_cc.CreateParameter("", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Math.Max(1, cuenta_txt.Length), cuenta_txt))
-                rs_fechas.Open(cmd_cc, , 2, 1)
+                rs_fechas.Open(cmd_cc, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs_fechas.EOF Then
                     centro_costos = rs_fechas.Fields("cent_cost").Value.ToString()
                 End If
@@ -180,7 +180,7 @@ Partial Public Class modulo_eventos
                     Dim texto As String = valor & ""
                     cmd_hist.Parameters.Append(cmd_hist.CreateParameter("", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Math.Max(1, texto.Length), If(TypeOf valor Is DBNull, valor, texto)))
                 Next
-                cmd_hist.Execute(, , 1)
+                cmd_hist.Execute(, , ADODB.CommandTypeEnum.adCmdText)
             Catch ex As Exception
                 Err.Clear()
                 errors_log(ex.Message, "Servicio Eventos - Module2.2 - Hist_dat_id - Graba Registro Hst -  " & cuenta & " - " & nombre & " num_part: " & num_part & " codigo: " & codigo & " particion:" & comentario & " descrip: " & descriopcion)

@@ -76,7 +76,7 @@ Partial Public Class modulo_eventos
 
             rs1 = New ADODB.RecordsetClass
             ' ADO cursor type 2 is dynamic and lock type 1 is read-only. Rows are only read here.
-            rs1.Open("select * from zonas where cuenta_mst = '" & texto_sql(cuenta_mst) & "' and num_part = '" & texto_sql(num_part) & "'", dbs, 2, 1)
+            rs1.Open("select * from zonas where cuenta_mst = '" & texto_sql(cuenta_mst) & "' and num_part = '" & texto_sql(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' The zone scan runs only when port is shorter than 3 characters, the event qualifies
             ' and hora_crea is False. Otherwise processing falls through to the idev branch below.
@@ -110,7 +110,7 @@ Partial Public Class modulo_eventos
                             ' A row in deshabilita_est for tipo_act means the device is disabled.
                             ' The event then goes to history instead of the pending queue with
                             ' status "A".
-                            rs_devshab.Open("select * from deshabilita_est where numero = '" & texto_sql(tipo_act) & "'", dbs, 2, 1)
+                            rs_devshab.Open("select * from deshabilita_est where numero = '" & texto_sql(tipo_act) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                             If rs_devshab.EOF Then
                                 temp_dat_id_m2(New String(14) {cuenta_mst, particion, add, tipo, nom_cta, codigo & " - (" & cel_pan & ")", rs1.Fields("descripcion").Value.ToString & aux11 & " - (" & zona & ")", num_part, tipo_act, "A", pwd, cod_admin, tiempo_serv, camara_ip_m2, Nothing})
@@ -205,7 +205,7 @@ Partial Public Class modulo_eventos
                     Dim rs999 As New ADODB.RecordsetClass
                     ' With no matching zone, the incoming descripcion is used in place of the zone
                     ' description.
-                    rs999.Open("select * from deshabilita_est where numero = '" & texto_sql(tipo_act) & "'", dbs, 2, 1)
+                    rs999.Open("select * from deshabilita_est where numero = '" & texto_sql(tipo_act) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     If rs999.EOF Then
                         temp_dat_id_m2(New String(14) {cuenta_mst, particion, add, tipo, nom_cta, codigo & " - (" & cel_pan & ")", descripcion & aux11 & " - (" & zona & ")", num_part, tipo_act, "A", pwd, cod_admin, tiempo_serv, camara_ip_m2, Nothing})
@@ -258,10 +258,10 @@ fin_envio:
                     ' account. The update below uses the same key as this lookup.
                     If ID_DISP <> "" Then
 
-                        rsg_ps_r.Open("select id_disp from gps_reg where id_disp = '" & texto_sql(ID_DISP) & "'", dbs, 2, 1)
+                        rsg_ps_r.Open("select id_disp from gps_reg where id_disp = '" & texto_sql(ID_DISP) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Else
 
-                        rsg_ps_r.Open("select cuenta_mst from gps_reg where cuenta_mst = '" & texto_sql(cuenta_mst) & "'", dbs, 2, 1)
+                        rsg_ps_r.Open("select cuenta_mst from gps_reg where cuenta_mst = '" & texto_sql(cuenta_mst) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     End If
 
                     If rsg_ps_r.EOF Then
@@ -296,7 +296,7 @@ fue_gprs:
 
             Try
 
-                rs_autotest.Open("select * from autotest where cuenta_mst = '" & texto_sql(cuenta_mst) & "' and num_part = '" & texto_sql(num_part) & "'", dbs, 2, 1)
+                rs_autotest.Open("select * from autotest where cuenta_mst = '" & texto_sql(cuenta_mst) & "' and num_part = '" & texto_sql(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If rs_autotest.EOF = False Then
 

@@ -15,7 +15,7 @@ Partial Public Class modulo_eventos
         ' tag is raised to 1, and Nothing is sent as an empty string.
         comando_gps.Parameters.Append(comando_gps.CreateParameter("tag_gprs", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(tag_gprs_m2)), If(tag_gprs_m2, "")))
         ' The cursor type is 2 (adOpenDynamic) and the lock type is 1 (adLockReadOnly).
-        conexion_gps.Open(comando_gps, , 2, 1)
+        conexion_gps.Open(comando_gps, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
         If conexion_gps.EOF = False Then
 
           ' And evaluates both sides, but a null name does not throw because DBNull ToString gives
@@ -28,7 +28,7 @@ Partial Public Class modulo_eventos
             comando_est.ActiveConnection = dbs
             comando_est.CommandText = "select * from deshabilita_est where numero = ?"
             comando_est.Parameters.Append(comando_est.CreateParameter("numero", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(num_est_bt_gprs_m2)), If(num_est_bt_gprs_m2, "")))
-            conexion.Open(comando_est, , 2, 1)
+            conexion.Open(comando_est, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' No row means the station is not disabled, so the alarm goes to operators and alerts
             ' are sent.
             If conexion.EOF = True Then

@@ -88,7 +88,7 @@ Partial Public Class modulo_eventos
         Try
             ' Opens as a dynamic cursor (2) with read-only locking (1). Only the first row of
             ' sms_conf is consulted. An empty table queues nothing for ports 1 to 6.
-            sms_enviar_c1.Open("select * from sms_conf", dbs, 2, 1)
+            sms_enviar_c1.Open("select * from sms_conf", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not sms_enviar_c1.EOF Then
                 ' puerto is a string compared with a number, so it is converted first. A
                 ' non-numeric value throws, and the exception is caught and logged below with

@@ -24,7 +24,7 @@ Partial Public Class Telegram
             ' This only checks whether any company rows exist. An empty empresas table skips every
             ' lookup and returns "$@*". The arguments 2 and 1 are the ADO dynamic cursor and
             ' read-only lock.
-            rst_empresas.Open("select * from empresas", dbs, 2, 1)
+            rst_empresas.Open("select * from empresas", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rst_empresas.EOF = True Then
                 rst_empresas.Close()
                 rst_empresas = Nothing
@@ -34,15 +34,15 @@ Partial Public Class Telegram
                 rst_tmp = New ADODB.Recordset
                 ' Apostrophes are doubled so the account stays inside the SQL literal, e.g. O'Neil
                 ' becomes 'O''Neil'.
-                rst_tmp.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_m_emp, "'", "''") & "'", dbs, 2, 1)
+                rst_tmp.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_m_emp, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rst_tmp.EOF = False Then
                     rst_tmp_est_emp = New ADODB.Recordset
                     ' Only the first est_empresas row for the station is read. Any further
                     ' companies linked to the same station are ignored.
-                    rst_tmp_est_emp.Open("select id_empresa,num_est from est_empresas where num_est = " & rst_tmp.Fields("estacion").Value.ToString, dbs, 2, 1)
+                    rst_tmp_est_emp.Open("select id_empresa,num_est from est_empresas where num_est = " & rst_tmp.Fields("estacion").Value.ToString, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rst_tmp_est_emp.EOF = False Then
                         rs_emp = New ADODB.Recordset
-                        rs_emp.Open("select id,whats_emp,nm_emp_mail_emp from empresas where id = " & rst_tmp_est_emp.Fields("id_empresa").Value.ToString, dbs, 2, 1)
+                        rs_emp.Open("select id,whats_emp,nm_emp_mail_emp from empresas where id = " & rst_tmp_est_emp.Fields("id_empresa").Value.ToString, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs_emp.EOF = False Then
                             ' A NULL and an empty whats_emp are both treated as no contact and
                             ' fall through to "$@*".
@@ -136,7 +136,7 @@ termina:
         Try
             Dim rst_empresas As ADODB.Recordset
             rst_empresas = New ADODB.Recordset
-            rst_empresas.Open("select * from empresas", dbs, 2, 1)
+            rst_empresas.Open("select * from empresas", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rst_empresas.EOF = True Then
                 rst_empresas.Close()
                 rst_empresas = Nothing
@@ -144,13 +144,13 @@ termina:
                 rst_empresas.Close()
                 rst_empresas = Nothing
                 rst_tmp = New ADODB.Recordset
-                rst_tmp.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_m_emp, "'", "''") & "'", dbs, 2, 1)
+                rst_tmp.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_m_emp, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rst_tmp.EOF = False Then
                     rst_tmp_est_emp = New ADODB.Recordset
-                    rst_tmp_est_emp.Open("select id_empresa,num_est from est_empresas where num_est = " & rst_tmp.Fields("estacion").Value.ToString, dbs, 2, 1)
+                    rst_tmp_est_emp.Open("select id_empresa,num_est from est_empresas where num_est = " & rst_tmp.Fields("estacion").Value.ToString, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rst_tmp_est_emp.EOF = False Then
                         rs_emp = New ADODB.Recordset
-                        rs_emp.Open("select id,tk_telegram_emp,nm_emp_mail_emp from empresas where id = " & rst_tmp_est_emp.Fields("id_empresa").Value.ToString, dbs, 2, 1)
+                        rs_emp.Open("select id,tk_telegram_emp,nm_emp_mail_emp from empresas where id = " & rst_tmp_est_emp.Fields("id_empresa").Value.ToString, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs_emp.EOF = False Then
                             If Not IsDBNull(rs_emp.Fields("tk_telegram_emp").Value) Then
                                 If Not rs_emp.Fields("tk_telegram_emp").Value.ToString = "" Then

@@ -29,7 +29,7 @@ Partial Public Class Telegram
                     ' The configuration is read only while server_rst is closed. Once base_dat
                     ' opens it, a later pass would skip loading, and every path inside this branch
                     ' leaves the loop anyway.
-                    If server_rst.State = 0 Then
+                    If server_rst.State = ObjectStateEnum.adStateClosed Then
 
                         base_dat()
                         eventlog_siss.WriteEntry("Base Previa Cargada")

@@ -83,7 +83,7 @@ Partial Public Class Telegram
 
                     ' State 0 is a closed recordset; base_dat opens server_rst, so this branch
                     ' runs only while it is not yet open.
-                    If server_rst.State = 0 Then
+                    If server_rst.State = ADODB.ObjectStateEnum.adStateClosed Then
 
                         ' Must run before any status write, because it fills idioma from serv_com,
                         ' which picks the language of every mensaje below.
@@ -100,7 +100,7 @@ Partial Public Class Telegram
                             rst_what_cfg = New ADODB.Recordset
                             ' Cursor type 2 is dynamic and lock type 1 is read-only; only the
                             ' first row of whats_cfg is read below.
-                            rst_what_cfg.Open("select * from whats_cfg;", dbs, 2, 1)
+                            rst_what_cfg.Open("select * from whats_cfg;", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                             If Not rst_what_cfg.EOF Then
                                 rst_what_cfg.MoveFirst()
@@ -474,7 +474,7 @@ Partial Public Class Telegram
 
             ' Cursor type 2 is dynamic and lock type 3 is optimistic; server_rst stays open, which
             ' is what OnStart's State check relies on.
-            server_rst.Open("select * from serv_com", serv_cn, 2, 3)
+            server_rst.Open("select * from serv_com", serv_cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
 
             If Not server_rst.EOF Then

@@ -34,7 +34,7 @@ Partial Public Class Telegram
                         db_rec_whats = New ADODB.Recordset
                         ' "limit 1" means one message per pass. The pacing delay below therefore
                         ' sets the throughput rate.
-                        db_rec_whats.Open("select * from whats_msj where service = 'Whatsapp' limit 1", dbs, 2, 1)
+                        db_rec_whats.Open("select * from whats_msj where service = 'Whatsapp' limit 1", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If (db_rec_whats.EOF = False) Then
                             Dim id_wh As Double
                             id_wh = CStr(db_rec_whats.Fields("id").Value.ToString)
@@ -313,7 +313,7 @@ Partial Public Class Telegram
                 ' only when the table is empty.
                 Recordset_what_srv = New ADODB.Recordset
                 Try
-                    Recordset_what_srv.Open("select whats_init from control_servicios", Dbs, 2, 1)
+                    Recordset_what_srv.Open("select whats_init from control_servicios", Dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
 
                     If Recordset_what_srv.EOF = False Then

@@ -47,7 +47,7 @@ Partial Public Class Telegram
                         ' Cursor type 2 and lock type 1 are ADODB's adOpenDynamic and
                         ' adLockReadOnly. With no order by, the database decides which queued row
                         ' comes first.
-                        rs.Open("select * from whats_msj where service = 'Telegram' limit 1", dbs, 2, 1)
+                        rs.Open("select * from whats_msj where service = 'Telegram' limit 1", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If rs.EOF = False Then
 
@@ -296,7 +296,7 @@ Partial Public Class Telegram
                 ' inserted otherwise.
                 Try 'Estado de Control Servicios para Tray Icon
 
-                    rstado_whats.Open("select whats_init from control_servicios", dbs, 2, 1)
+                    rstado_whats.Open("select whats_init from control_servicios", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     If rstado_whats.EOF = False Then
                         dbs.Execute("update control_servicios set whats_init ='True'")

@@ -19,7 +19,7 @@ Partial Public Class Telegram
                         rs = New ADODB.Recordset
                         ' Only one queued row is taken per cycle. With the 500 ms pause, the
                         ' queue drains at about two rows per second at most.
-                        rs.Open("select * from whats_msj where service = 'Whatsapp' limit 1", dbs, 2, 1)
+                        rs.Open("select * from whats_msj where service = 'Whatsapp' limit 1", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs.EOF = False Then
                             Dim id As Double
                             Try
@@ -140,7 +140,7 @@ Partial Public Class Telegram
                 ' not the network is available.
                 Dim rs_control As New ADODB.Recordset
                 Try
-                    rs_control.Open("select whats_init from control_servicios", dbs, 2, 1)
+                    rs_control.Open("select whats_init from control_servicios", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rs_control.EOF = False Then
                         dbs.Execute("update control_servicios set mensaje_whats_api ='True'")
                     Else

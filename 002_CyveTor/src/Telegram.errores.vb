@@ -19,7 +19,7 @@ Partial Public Class Telegram
                 particion = "RECEIVER"
                 falla = "FAILURE WHATSAPP SERVER"
             End If
-            rs_parti.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, 2, 1)
+            rs_parti.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rs_parti.EOF Then
                 nom_cuenta = rs_parti.Fields("nom_cuenta").Value.ToString
                 particion = rs_parti.Fields("particion").Value.ToString

@@ -55,7 +55,7 @@ Partial Public Class Telegram
 
             ' Used only as an emptiness check: with no companies at all, the lookups are skipped
             ' and the marker is returned.
-            rst_empresas.Open("select * from empresas", dbs, 2, 1)
+            rst_empresas.Open("select * from empresas", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If rst_empresas.EOF = True Then
                 rst_empresas.Close()
@@ -66,15 +66,15 @@ Partial Public Class Telegram
 
                 rs_est = New ADODB.Recordset
                 ' Doubling quotes keeps an account such as a'b inside the literal as a''b.
-                rs_est.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_m_emp, "'", "''") & "'", dbs, 2, 1)
+                rs_est.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_m_emp, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs_est.EOF = False Then
                     rs_est_emp = New ADODB.Recordset
                     ' Estacion is appended unquoted, so it is compared as a number. Only the first
                     ' matching row at each step is used when several match.
-                    rs_est_emp.Open("select id_empresa,num_est from est_empresas where num_est = " & rs_est.Fields("estacion").Value.ToString, dbs, 2, 1)
+                    rs_est_emp.Open("select id_empresa,num_est from est_empresas where num_est = " & rs_est.Fields("estacion").Value.ToString, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rs_est_emp.EOF = False Then
                         rs_tk_emp = New ADODB.Recordset
-                        rs_tk_emp.Open("select id,whats_emp,nm_emp_mail_emp from empresas where id = " & rs_est_emp.Fields("id_empresa").Value.ToString, dbs, 2, 1)
+                        rs_tk_emp.Open("select id,whats_emp,nm_emp_mail_emp from empresas where id = " & rs_est_emp.Fields("id_empresa").Value.ToString, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If rs_tk_emp.EOF = False Then
                             ' Null and empty tokens both count as no token and produce the marker.
@@ -180,7 +180,7 @@ salta:
         Try
             Dim rst_empresas As New ADODB.Recordset
 
-            rst_empresas.Open("select * from empresas", dbs, 2, 1)
+            rst_empresas.Open("select * from empresas", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If rst_empresas.EOF = True Then
                 rst_empresas.Close()
@@ -191,17 +191,17 @@ salta:
                 rst_empresas = Nothing
 
                 rs_est = New ADODB.Recordset
-                rs_est.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_m_emp, "'", "''") & "'", dbs, 2, 1)
+                rs_est.Open("select cuenta,estacion from cliente where cuenta = '" & Replace(cuenta_m_emp, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If rs_est.EOF = False Then
 
                     rs_est_emp = New ADODB.Recordset
-                    rs_est_emp.Open("select id_empresa,num_est from est_empresas where num_est = " & rs_est.Fields("estacion").Value.ToString, dbs, 2, 1)
+                    rs_est_emp.Open("select id_empresa,num_est from est_empresas where num_est = " & rs_est.Fields("estacion").Value.ToString, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rs_est_emp.EOF = False Then
                         rs_tk_emp = New ADODB.Recordset
                         ' Open arguments 2 and 1 are adOpenDynamic and adLockReadOnly; the rows
                         ' are only read.
-                        rs_tk_emp.Open("select id,tk_telegram_emp,nm_emp_mail_emp from empresas where id = " & rs_est_emp.Fields("id_empresa").Value.ToString, dbs, 2, 1)
+                        rs_tk_emp.Open("select id,tk_telegram_emp,nm_emp_mail_emp from empresas where id = " & rs_est_emp.Fields("id_empresa").Value.ToString, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If rs_tk_emp.EOF = False Then
 

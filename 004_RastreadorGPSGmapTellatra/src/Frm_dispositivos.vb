@@ -38,7 +38,7 @@ Public Class Frm_dispositivos
             ComboBox1.Items.Clear()
             Dim rst As New ADODB.Recordset
             ' 2 and 1 are adOpenDynamic and adLockReadOnly.
-            rst.Open("select id, nombre from rutas", dbs, 2, 1)
+            rst.Open("select id, nombre from rutas", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do Until rst.EOF
                 ComboBox1.Items.Add(rst.Fields("id").Value.ToString & " - " & rst.Fields("nombre").Value.ToString)
                 rst.MoveNext()
@@ -54,7 +54,7 @@ Public Class Frm_dispositivos
         Try
             ListView1.Items.Clear()
             Dim rst As New ADODB.Recordset
-            rst.Open("select id, id_disp, name, phone, nm_ruta from disp_gps", dbs, 2, 1)
+            rst.Open("select id, id_disp, name, phone, nm_ruta from disp_gps", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do Until rst.EOF
                 Dim lvi1 As ListViewItem = ListView1.Items.Add(rst.Fields("id").Value.ToString)
                 lvi1.SubItems.Add(rst.Fields("id_disp").Value.ToString)
@@ -84,7 +84,7 @@ Public Class Frm_dispositivos
                     nm_ruta = ruta(1)
                 End If
                 Dim dato As New ADODB.Recordset
-                dato.Open(consulta("select id_disp from disp_gps where id_disp = ?", TextBox1.Text), , 2, 1)
+                dato.Open(consulta("select id_disp from disp_gps where id_disp = ?", TextBox1.Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If dato.EOF Then
                     consulta("insert into disp_gps (id_disp,name,phone,id_ruta,nm_ruta) values (?,?,?,?,?)", TextBox1.Text, TextBox2.Text, TextBox3.Text, id_ruta, nm_ruta).Execute()
                 Else

@@ -43,12 +43,12 @@ Public Class frm_aplicar_horarios
             If rst_part IsNot Nothing AndAlso rst_part.State = ADODB.ObjectStateEnum.adStateOpen Then rst_part.Close()
             rst_part = New ADODB.Recordset
             ' 2 and 1 are adOpenDynamic and adLockReadOnly.
-            rst_part.Open("select num_part, particion, cuenta_mst, nom_cuenta from particiones", dbs, 2, 1)
+            rst_part.Open("select num_part, particion, cuenta_mst, nom_cuenta from particiones", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do Until rst_part.EOF
                 Dim dato As New ADODB.Recordset
                 ' One lookup per partition decides its initial check state; Label1 holds the route
                 ' id used as id_ruta.
-                dato.Open(consulta("select cuenta_mst,num_part,id_ruta from rutas_asigned where id_ruta = ? and cuenta_mst = ? and num_part = ?", Label1.Text, (rst_part.Fields("cuenta_mst").Value).ToString, (rst_part.Fields("num_part").Value).ToString), , 2, 1)
+                dato.Open(consulta("select cuenta_mst,num_part,id_ruta from rutas_asigned where id_ruta = ? and cuenta_mst = ? and num_part = ?", Label1.Text, (rst_part.Fields("cuenta_mst").Value).ToString, (rst_part.Fields("num_part").Value).ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not dato.EOF Then
                     Dim cuenta As ListViewItem
                     cuenta = ListView1.Items.Add((rst_part.Fields("cuenta_mst").Value).ToString)
@@ -85,7 +85,7 @@ Public Class frm_aplicar_horarios
                     ' checked: insert the assignment. True means it is being unchecked: delete it.
                     If ListView1.Items(e.Index).Checked = False Then
                         Dim dato As New ADODB.Recordset
-                        dato.Open(consulta("select cuenta_mst,num_part,id_ruta from rutas_asigned where cuenta_mst = ? and num_part = ? and id_ruta = ?", ListView1.Items(e.Index).Text, ListView1.Items(e.Index).SubItems(2).Text, Label1.Text), , 2, 1)
+                        dato.Open(consulta("select cuenta_mst,num_part,id_ruta from rutas_asigned where cuenta_mst = ? and num_part = ? and id_ruta = ?", ListView1.Items(e.Index).Text, ListView1.Items(e.Index).SubItems(2).Text, Label1.Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         ' Insert only when no row exists for this account, partition and route, so
                         ' checking the same box twice adds no duplicate.
                         If dato.EOF Then

@@ -23,14 +23,14 @@ Public Class frm_gps_hst
             ComboBox1.Items.Clear()
             Dim rst As New ADODB.Recordset
             ' 2 and 1 are adOpenDynamic and adLockReadOnly.
-            rst.Open("select id_disp, name from disp_gps", dbs, 2, 1)
+            rst.Open("select id_disp, name from disp_gps", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do Until rst.EOF
                 ComboBox1.Items.Add(rst.Fields("id_disp").Value.ToString & " - " & rst.Fields("name").Value.ToString)
                 rst.MoveNext()
             Loop
             rst.Close()
             If dbs1 Is Nothing Then dbs1 = New ADODB.Connection
-            If dbs1.State = 0 Then carga_db(dbs1, "hst_gps")
+            If dbs1.State = ADODB.ObjectStateEnum.adStateClosed Then carga_db(dbs1, "hst_gps")
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
@@ -41,7 +41,7 @@ Public Class frm_gps_hst
             ListView1.Items.Clear()
             If ComboBox1.Text = "" Then Exit Sub
             Dim rst As New ADODB.Recordset
-            rst.Open(consulta("select fecha, hora, latitud, longitud, descripcion from historia where id_disp = ? and fecha = ? order by id", Split(ComboBox1.Text, " - ", 2)(0), Format(DateTimePicker1.Value, "dd/MM/yyyy")), , 2, 1)
+            rst.Open(consulta("select fecha, hora, latitud, longitud, descripcion from historia where id_disp = ? and fecha = ? order by id", Split(ComboBox1.Text, " - ", 2)(0), Format(DateTimePicker1.Value, "dd/MM/yyyy")), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do Until rst.EOF
                 Dim lvi1 As ListViewItem = ListView1.Items.Add(rst.Fields("fecha").Value.ToString)
                 lvi1.SubItems.Add(If(IsDBNull(rst.Fields("hora").Value), "", Format(rst.Fields("hora").Value, "HH:mm:ss")))

@@ -52,7 +52,7 @@ End Sub
                     If base_dat() = True Then
                         If carga_db(dbs, "tellatra") = True Then
                             Dim rst_app_web As New ADODB.Recordset
-                            rst_app_web.Open("select * from app_ext_web", dbs, 2, 1)
+                            rst_app_web.Open("select * from app_ext_web", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If rst_app_web.EOF = False Then
                                 If IsDBNull(rst_app_web.Fields("address").Value) = False AndAlso IsDBNull(rst_app_web.Fields("enable").Value) = False Then
                                     ' app_ext_bol is only ever set to True here. An empty address
@@ -67,7 +67,7 @@ End Sub
                             rst_rec_ip_ebs = New ADODB.Recordset
                             ' carga_ip calls Requery on this recordset, so it must be open before
                             ' that thread starts.
-                            rst_rec_ip_ebs.Open("select * from puerto_ip_gps", dbs, 2, 3)
+                            rst_rec_ip_ebs.Open("select * from puerto_ip_gps", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                             ' Starts both listeners before carga_ip runs, because carga_ip may
                             ' call their restart methods.
                             inicia_comm()
@@ -182,7 +182,7 @@ End Sub
                 Thread.Sleep(1000)
                 Dim rst_control As New ADODB.Recordset
                 Try
-                    rst_control.Open("select carga_ip_gps from control_servicios", dbs, 2, 1)
+                    rst_control.Open("select carga_ip_gps from control_servicios", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rst_control.EOF = False Then
                         ' Sets the carga_ip_gps flag to 'True' on every pass, so the flag tracks
                         ' this loop. Errors here are swallowed and the loop carries on.
@@ -277,7 +277,7 @@ End Sub
 
             serv_cn = New ADODB.Connection
             serv_cn.Open("Provider = Microsoft.Jet.OLEDB.4.0; data source=" & temp & ";Jet OLEDB:Database Password=YOUR_DB_PASSWORD")
-            server_rst.Open("select * from serv_com", serv_cn, 2, 3)
+            server_rst.Open("select * from serv_com", serv_cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
             If server_rst.EOF = False Then
                 If IsDBNull(server_rst.Fields("lenguaje").Value) = False Then
@@ -325,7 +325,7 @@ End Sub
         Dim rst_titu As New ADODB.Recordset
         Try
             ' ahora grabo por particiones
-            rst_titu.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, 2, 1)
+            rst_titu.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' When account 0000 partition 001 exists, its name, partition and num_part fill the
             ' event. Otherwise fixed system texts and num_part 001 are used.
             If rst_titu.EOF = False Then

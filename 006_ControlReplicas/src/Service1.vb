@@ -130,7 +130,7 @@ Public Class Service1
 
                 ' The 2 and 3 arguments are the ADO values for a dynamic cursor and optimistic
                 ' locking.
-                server_rst.Open("select * from serv_com", serv_cn, 2, 3)
+                server_rst.Open("select * from serv_com", serv_cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
                 If server_rst.EOF = False Then
                     Return True
@@ -187,7 +187,7 @@ Public Class Service1
 
                 ' Opened with a dynamic cursor and optimistic locking, the same as in base_dat.
                 ' The recordset is released at the end of each pass.
-                rst.Open("select reinicia,estado from replicador", dbs, 2, 3)
+                rst.Open("select reinicia,estado from replicador", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
                 If rst.EOF = False Then
                     If rst.Fields("reinicia").Value.ToString = "True" And rst.Fields("estado").Value.ToString = "0" Then

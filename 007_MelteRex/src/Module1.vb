@@ -57,7 +57,7 @@ Module Module1
             rst = New ADODB.Recordset
             ' Cursor type 2 and lock type 1 open a dynamic, read-only recordset. The same pair is
             ' used for the lookups throughout this module.
-            rst.Open("select * from deshabilitada where cuenta_mst = '" & sql_txt(cuenta) & "'", dbs, 2, 1)
+            rst.Open("select * from deshabilitada where cuenta_mst = '" & sql_txt(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rst.EOF Then
                 cuenta_desh(cuenta, num_part, codigo, us_zn, canal, receptor, linea)
 
@@ -90,7 +90,7 @@ Module Module1
         Dim rst As New ADODB.Recordset
 
         Try
-            rst.Open("select * from particiones where cuenta_mst = '" & sql_txt(cuenta) & "' and num_part = '" & sql_txt(num_part) & "'", dbs, 2, 1)
+            rst.Open("select * from particiones where cuenta_mst = '" & sql_txt(cuenta) & "' and num_part = '" & sql_txt(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rst.EOF Then
                 If idioma = "English" Then
                     If hist_dat(cuenta, num_part, codigo, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", rst.Fields("nom_cuenta").Value.ToString, rst.Fields("particion").Value.ToString, FormatDateTime((Now.ToUniversalTime).ToLocalTime, vbLongTime), FormatDateTime((Now.ToUniversalTime).ToLocalTime, vbShortDate), "Automatic Dispatch System", receptor, linea) Then
@@ -139,7 +139,7 @@ Module Module1
 
             ' Lock type 3 is optimistic. Only the first serv_com row is read here and by the
             ' connection builders.
-            server_rst.Open("select * from serv_com", serv_cn, 2, 3)
+            server_rst.Open("select * from serv_com", serv_cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             ' idioma changes only when lenguaje holds text. Otherwise it keeps its previous value.
             If Not IsDBNull(server_rst.Fields("lenguaje").Value) Then
                 If Not server_rst.Fields("lenguaje").Value.ToString = "" Then
@@ -486,7 +486,7 @@ Module Module1
         Dim rst As New ADODB.Recordset
 
         ' Only the first sms_conf row is consulted.
-        rst.Open("select * from sms_conf", dbs, 2, 1)
+        rst.Open("select * from sms_conf", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
         If Not rst.EOF Then
             ' puerto is compared as a number. Non-numeric text throws. Values outside 1 to 4 queue
             ' nothing.
@@ -673,14 +673,14 @@ Module Module1
 
             Dim conex_s As New ADODB.Connection
             If carga_db(conex_s, "tellatra") Then
-                conex_s.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(host_fecha, "dd/MM/yyyy") & "','" & Format(host_hora, "HH:mm:ss") & "','" & sql_txt(cuenta) & "','" & sql_txt(nom_cuenta) & "','" & sql_txt(particion) & "','" & sql_txt(tipo) & "','" & prioridad & "','" & sql_txt(codigo) & "','" & sql_txt(descripcion) & "','" & sql_txt(num_part) & "','" & sql_txt(num_est) & "','" & sql_txt(estado) & "','" & sql_txt(procedimiento) & "','" & sql_txt(receptor) & "','" & sql_txt(linea) & "')", , 1)
+                conex_s.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(host_fecha, "dd/MM/yyyy") & "','" & Format(host_hora, "HH:mm:ss") & "','" & sql_txt(cuenta) & "','" & sql_txt(nom_cuenta) & "','" & sql_txt(particion) & "','" & sql_txt(tipo) & "','" & prioridad & "','" & sql_txt(codigo) & "','" & sql_txt(descripcion) & "','" & sql_txt(num_part) & "','" & sql_txt(num_est) & "','" & sql_txt(estado) & "','" & sql_txt(procedimiento) & "','" & sql_txt(receptor) & "','" & sql_txt(linea) & "')", , ADODB.CommandTypeEnum.adCmdText)
 
                 Try
                     Dim rst_temp As New ADODB.Recordset
                     ' LAST_INSERT_ID is kept per MySQL connection, so it must be read on conex_s,
                     ' the connection that ran the insert, and before conex_s is closed below. If
                     ' no row comes back, the forwarded indice is 0.
-                    rst_temp.Open("SELECT LAST_INSERT_ID() AS UltimoID", conex_s, 3, 1)
+                    rst_temp.Open("SELECT LAST_INSERT_ID() AS UltimoID", conex_s, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockReadOnly)
                     Dim ultimoIdAgregado As Integer = 0
                     If Not rst_temp.EOF Then
                         ultimoIdAgregado = Convert.ToInt32(rst_temp.Fields(0).Value)
@@ -760,7 +760,7 @@ Module Module1
         Try
             Try
                 Dim rst_valida As New ADODB.Recordset
-                rst_valida.Open("select * from app_ext_web_tipo where cuenta = '" & sql_txt(cuenta) & "' and tipo = '" & sql_txt(tipo) & "'", dbs, 2, 1)
+                rst_valida.Open("select * from app_ext_web_tipo where cuenta = '" & sql_txt(cuenta) & "' and tipo = '" & sql_txt(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rst_valida.EOF Then
                     registro_notify_m2(New String() {cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descripcion, num_part, Nothing})
                     Try
@@ -793,7 +793,7 @@ Module Module1
                             postData.Add("indice", indice)
 
                             rst_config = New ADODB.Recordset
-                            rst_config.Open("select * from app_ext_web", dbs, 2, 1)
+                            rst_config.Open("select * from app_ext_web", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                             ' Only the first app_ext_web row is used. A post happens only when
                             ' address is non-empty and enable converts to True.
@@ -1101,7 +1101,7 @@ Module Module1
             Dim centro_costo As String = ""
 
             ' centro_costo stays empty when cliente has no row for the account.
-            rst_historia.Open("select cuenta,cent_cost from cliente where cuenta = '" & sql_txt(cuenta) & "'", dbs, 2, 1)
+            rst_historia.Open("select cuenta,cent_cost from cliente where cuenta = '" & sql_txt(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rst_historia.EOF Then
                 centro_costo = rst_historia.Fields("cent_cost").Value.ToString
             End If
@@ -1112,7 +1112,7 @@ Module Module1
             ' and their hora columns get the event time. fecha_d, hora_d and the despacho pair
             ' come from the module-wide fecha_mon and hora_mon, written as they stand. opr and
             ' clacificar both get the language-dependent system text.
-            baseDat.Execute("insert into " & tabla & " (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,comentario,opr,receptor,linea,clacificar,fecha_organizacion,hora_organizacion,fecha_recepcion,hora_recepcion,fecha_despacho,hora_despacho,centro_costos) VALUES ('" & sql_txt(cuenta) & "','" & hist_fecha & "','" & prioridad & "','" & hist_hora & "','" & sql_txt(nom_cuenta) & "','" & sql_txt(particion) & "','" & sql_txt(tipo) & "','" & sql_txt(codigo) & "','" & sql_txt(descripcion) & "','" & sql_txt(num_part) & "','" & hora_mon & "','" & fecha_mon & "','" & sql_txt(comentario) & "','" & hist_comen & "','" & sql_txt(receptor) & "','" & sql_txt(linea) & "','" & cla_his & "','" & hist_fecha & "','" & hist_hora & "','" & hist_fecha & "','" & hist_hora & "','" & fecha_mon & "','" & hora_mon & "','" & sql_txt(centro_costo) & "')", , 1)
+            baseDat.Execute("insert into " & tabla & " (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,comentario,opr,receptor,linea,clacificar,fecha_organizacion,hora_organizacion,fecha_recepcion,hora_recepcion,fecha_despacho,hora_despacho,centro_costos) VALUES ('" & sql_txt(cuenta) & "','" & hist_fecha & "','" & prioridad & "','" & hist_hora & "','" & sql_txt(nom_cuenta) & "','" & sql_txt(particion) & "','" & sql_txt(tipo) & "','" & sql_txt(codigo) & "','" & sql_txt(descripcion) & "','" & sql_txt(num_part) & "','" & hora_mon & "','" & fecha_mon & "','" & sql_txt(comentario) & "','" & hist_comen & "','" & sql_txt(receptor) & "','" & sql_txt(linea) & "','" & cla_his & "','" & hist_fecha & "','" & hist_hora & "','" & hist_fecha & "','" & hist_hora & "','" & fecha_mon & "','" & hora_mon & "','" & sql_txt(centro_costo) & "')", , ADODB.CommandTypeEnum.adCmdText)
 
             baseDat.Close()
             baseDat = Nothing
@@ -1149,7 +1149,7 @@ Module Module1
             Dim host_url As String = ""
             Dim rst_cliente As New ADODB.Recordset
             ' host_url stays empty when the account has no maps_google text.
-            rst_cliente.Open("select cuenta,nombre,maps_google from cliente where cuenta = '" & sql_txt(cuenta) & "'", dbs, 2, 1)
+            rst_cliente.Open("select cuenta,nombre,maps_google from cliente where cuenta = '" & sql_txt(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rst_cliente.EOF Then
                 If Not IsDBNull(rst_cliente.Fields("maps_google").Value) Then
                     If Not rst_cliente.Fields("maps_google").Value.ToString = "" Then
@@ -1164,15 +1164,15 @@ Module Module1
             rst_cliente = Nothing
 
             Dim rst_mail_conf As New ADODB.Recordset
-            rst_mail_conf.Open("select * from correos_conf where cuenta = '" & sql_txt(cuenta) & "'", dbs, 2, 1)
+            rst_mail_conf.Open("select * from correos_conf where cuenta = '" & sql_txt(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While Not rst_mail_conf.EOF
                 Dim rst_mail_tipo As New ADODB.Recordset
                 ' A destination gets a row only when its tipo table lists this event type for the
                 ' same id.
-                rst_mail_tipo.Open("select * from correos_tipo where cuenta = '" & sql_txt(cuenta) & "' and id_mail = '" & rst_mail_conf.Fields("id").Value.ToString & "' and tipo = '" & sql_txt(tipo) & "'", dbs, 2, 1)
+                rst_mail_tipo.Open("select * from correos_tipo where cuenta = '" & sql_txt(cuenta) & "' and id_mail = '" & rst_mail_conf.Fields("id").Value.ToString & "' and tipo = '" & sql_txt(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rst_mail_tipo.EOF Then
                     ' turno is stored in the descripcion column of the queue.
-                    dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES ('" & sql_txt(cuenta) & "','" & sql_txt(nom_cuenta) & "','" & sql_txt(particion) & "','" & sql_txt(tipo) & "','" & sql_txt(prioridad) & "','" & sql_txt(codigo) & "','" & sql_txt(turno) & "','" & sql_txt(num_part) & "','" & sql_txt(host_url) & "','" & sql_txt(rst_mail_conf.Fields("mail").Value.ToString) & "','" & Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy") & "','" & Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss") & "')", , 1)
+                    dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES ('" & sql_txt(cuenta) & "','" & sql_txt(nom_cuenta) & "','" & sql_txt(particion) & "','" & sql_txt(tipo) & "','" & sql_txt(prioridad) & "','" & sql_txt(codigo) & "','" & sql_txt(turno) & "','" & sql_txt(num_part) & "','" & sql_txt(host_url) & "','" & sql_txt(rst_mail_conf.Fields("mail").Value.ToString) & "','" & Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy") & "','" & Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss") & "')", , ADODB.CommandTypeEnum.adCmdText)
                 End If
 
                 rst_mail_tipo.Close()
@@ -1183,10 +1183,10 @@ Module Module1
             rst_mail_conf = Nothing
 
             Dim rst_sms_msj_conf As New ADODB.Recordset
-            rst_sms_msj_conf.Open("select * from sms_msj_conf where cuenta = '" & sql_txt(cuenta) & "'", dbs, 2, 1)
+            rst_sms_msj_conf.Open("select * from sms_msj_conf where cuenta = '" & sql_txt(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While Not rst_sms_msj_conf.EOF
                 Dim rst_sms_msj_tipo As New ADODB.Recordset
-                rst_sms_msj_tipo.Open("select * from sms_msj_tipo where cuenta = '" & sql_txt(cuenta) & "' and id_sms = '" & rst_sms_msj_conf.Fields("id").Value.ToString & "' and tipo = '" & sql_txt(tipo) & "'", dbs, 2, 1)
+                rst_sms_msj_tipo.Open("select * from sms_msj_tipo where cuenta = '" & sql_txt(cuenta) & "' and id_sms = '" & rst_sms_msj_conf.Fields("id").Value.ToString & "' and tipo = '" & sql_txt(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rst_sms_msj_tipo.EOF Then
                     ' Any exception from sms_msj aborts the rest of this method, including all
                     ' group notifications.
@@ -1201,7 +1201,7 @@ Module Module1
             rst_sms_msj_conf = Nothing
 
             Dim rst_sms_whatsap_conf As New ADODB.Recordset
-            rst_sms_whatsap_conf.Open("select * from whats_msj_conf where cuenta = '" & sql_txt(cuenta) & "'", dbs, 2, 1)
+            rst_sms_whatsap_conf.Open("select * from whats_msj_conf where cuenta = '" & sql_txt(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While Not rst_sms_whatsap_conf.EOF
                 Dim service As String = ""
                 If Not IsDBNull(rst_sms_whatsap_conf.Fields("send_telegram").Value) Then
@@ -1224,9 +1224,9 @@ Module Module1
                 End If
 
                 Dim rst_sms_whatsap_tipo As New ADODB.Recordset
-                rst_sms_whatsap_tipo.Open("select * from whats_msj_tipo where cuenta = '" & sql_txt(cuenta) & "' and id_sms = '" & rst_sms_whatsap_conf.Fields("id").Value.ToString & "' and tipo = '" & sql_txt(tipo) & "'", dbs, 2, 1)
+                rst_sms_whatsap_tipo.Open("select * from whats_msj_tipo where cuenta = '" & sql_txt(cuenta) & "' and id_sms = '" & rst_sms_whatsap_conf.Fields("id").Value.ToString & "' and tipo = '" & sql_txt(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rst_sms_whatsap_tipo.EOF Then
-                    dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & sql_txt(cuenta) & "','" & sql_txt(nom_cuenta) & "','" & sql_txt(particion) & "','" & sql_txt(tipo) & "','" & sql_txt(prioridad) & "','" & sql_txt(codigo) & "','" & sql_txt(turno) & "','" & sql_txt(num_part) & "','" & sql_txt(host_url) & "','" & Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy") & "','" & Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss") & "','" & sql_txt(rst_sms_whatsap_conf.Fields("num_sms").Value.ToString) & "','" & service & "')", , 1)
+                    dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & sql_txt(cuenta) & "','" & sql_txt(nom_cuenta) & "','" & sql_txt(particion) & "','" & sql_txt(tipo) & "','" & sql_txt(prioridad) & "','" & sql_txt(codigo) & "','" & sql_txt(turno) & "','" & sql_txt(num_part) & "','" & sql_txt(host_url) & "','" & Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy") & "','" & Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss") & "','" & sql_txt(rst_sms_whatsap_conf.Fields("num_sms").Value.ToString) & "','" & service & "')", , ADODB.CommandTypeEnum.adCmdText)
                 End If
 
                 rst_sms_whatsap_tipo.Close()
@@ -1239,17 +1239,17 @@ Module Module1
             Dim rst_group_notify As New ADODB.Recordset
             ' An account in several groups, or listed twice in grupos1, queues one row per match.
             ' There is no deduplication.
-            rst_group_notify.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_txt(cuenta) & "' and grupos1.id_grupo =  grupos.id", dbs, 2, 1)
+            rst_group_notify.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_txt(cuenta) & "' and grupos1.id_grupo =  grupos.id", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While Not rst_group_notify.EOF
                 Dim rst_group_notify_mail As New ADODB.Recordset
                 ' Group settings are keyed by the group name, not by its id, so groups sharing a
                 ' name share destinations.
-                rst_group_notify_mail.Open("select * from correos_group_conf where grupo = '" & sql_txt(rst_group_notify.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                rst_group_notify_mail.Open("select * from correos_group_conf where grupo = '" & sql_txt(rst_group_notify.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 While Not rst_group_notify_mail.EOF
                     Dim rst_group_notify_mail_tipo As New ADODB.Recordset
-                    rst_group_notify_mail_tipo.Open("select * from correos_group_tipo where grupo = '" & sql_txt(rst_group_notify.Fields("nombre").Value.ToString) & "' and id_mail = '" & rst_group_notify_mail.Fields("id").Value.ToString & "' and tipo = '" & sql_txt(tipo) & "'", dbs, 2, 1)
+                    rst_group_notify_mail_tipo.Open("select * from correos_group_tipo where grupo = '" & sql_txt(rst_group_notify.Fields("nombre").Value.ToString) & "' and id_mail = '" & rst_group_notify_mail.Fields("id").Value.ToString & "' and tipo = '" & sql_txt(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If Not rst_group_notify_mail_tipo.EOF Then
-                        dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES ('" & sql_txt(cuenta) & "','" & sql_txt(nom_cuenta) & "','" & sql_txt(particion) & "','" & sql_txt(tipo) & "','" & sql_txt(prioridad) & "','" & sql_txt(codigo) & "','" & sql_txt(turno) & "','" & sql_txt(num_part) & "','" & sql_txt(host_url) & "','" & sql_txt(rst_group_notify_mail.Fields("mail").Value.ToString) & "','" & Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy") & "','" & Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss") & "')", , 1)
+                        dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES ('" & sql_txt(cuenta) & "','" & sql_txt(nom_cuenta) & "','" & sql_txt(particion) & "','" & sql_txt(tipo) & "','" & sql_txt(prioridad) & "','" & sql_txt(codigo) & "','" & sql_txt(turno) & "','" & sql_txt(num_part) & "','" & sql_txt(host_url) & "','" & sql_txt(rst_group_notify_mail.Fields("mail").Value.ToString) & "','" & Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy") & "','" & Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss") & "')", , ADODB.CommandTypeEnum.adCmdText)
                     End If
 
                     rst_group_notify_mail_tipo.Close()
@@ -1259,10 +1259,10 @@ Module Module1
                 rst_group_notify_mail = Nothing
 
                 Dim rst_group_sms_msj As New ADODB.Recordset
-                rst_group_sms_msj.Open("select * from sms_msj_group_conf where grupo = '" & sql_txt(rst_group_notify.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                rst_group_sms_msj.Open("select * from sms_msj_group_conf where grupo = '" & sql_txt(rst_group_notify.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 While Not rst_group_sms_msj.EOF
                     Dim rst_group_sms_msj_tipo As New ADODB.Recordset
-                    rst_group_sms_msj_tipo.Open("select * from sms_msj_group_tipo where grupo = '" & sql_txt(rst_group_notify.Fields("nombre").Value.ToString) & "' and id_sms = '" & rst_group_sms_msj.Fields("id").Value.ToString & "' and tipo = '" & sql_txt(tipo) & "'", dbs, 2, 1)
+                    rst_group_sms_msj_tipo.Open("select * from sms_msj_group_tipo where grupo = '" & sql_txt(rst_group_notify.Fields("nombre").Value.ToString) & "' and id_sms = '" & rst_group_sms_msj.Fields("id").Value.ToString & "' and tipo = '" & sql_txt(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If Not rst_group_sms_msj_tipo.EOF Then
                         sms_msj(cuenta, nom_cuenta, particion, tipo, prioridad, codigo, turno, num_part, rst_group_sms_msj.Fields("num_sms").Value.ToString, rst_group_sms_msj.Fields("puerto").Value.ToString, host_url)
                     End If
@@ -1274,7 +1274,7 @@ Module Module1
                 rst_group_sms_msj = Nothing
 
                 Dim rst_group_sms_whatsap As New ADODB.Recordset
-                rst_group_sms_whatsap.Open("select * from whats_msj_group_conf where grupo = '" & sql_txt(rst_group_notify.Fields("nombre").Value.ToString) & "'", dbs, 2, 1)
+                rst_group_sms_whatsap.Open("select * from whats_msj_group_conf where grupo = '" & sql_txt(rst_group_notify.Fields("nombre").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 While Not rst_group_sms_whatsap.EOF
                     Dim service As String = ""
                     If Not IsDBNull(rst_group_sms_whatsap.Fields("send_telegram").Value) Then
@@ -1294,9 +1294,9 @@ Module Module1
                     End If
 
                     Dim rst_group_sms_whatsap_tipo As New ADODB.Recordset
-                    rst_group_sms_whatsap_tipo.Open("select * from whats_msj_group_tipo where grupo = '" & sql_txt(rst_group_notify.Fields("nombre").Value.ToString) & "' and id_sms = '" & rst_group_sms_whatsap.Fields("id").Value.ToString & "' and tipo = '" & sql_txt(tipo) & "'", dbs, 2, 1)
+                    rst_group_sms_whatsap_tipo.Open("select * from whats_msj_group_tipo where grupo = '" & sql_txt(rst_group_notify.Fields("nombre").Value.ToString) & "' and id_sms = '" & rst_group_sms_whatsap.Fields("id").Value.ToString & "' and tipo = '" & sql_txt(tipo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If Not rst_group_sms_whatsap_tipo.EOF Then
-                        dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & sql_txt(cuenta) & "','" & sql_txt(nom_cuenta) & "','" & sql_txt(particion) & "','" & sql_txt(tipo) & "','" & sql_txt(prioridad) & "','" & sql_txt(codigo) & "','" & sql_txt(turno) & "','" & sql_txt(num_part) & "','" & sql_txt(host_url) & "','" & Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy") & "','" & Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss") & "','" & sql_txt(rst_group_sms_whatsap.Fields("num_sms").Value.ToString) & "','" & service & "')", , 1)
+                        dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & sql_txt(cuenta) & "','" & sql_txt(nom_cuenta) & "','" & sql_txt(particion) & "','" & sql_txt(tipo) & "','" & sql_txt(prioridad) & "','" & sql_txt(codigo) & "','" & sql_txt(turno) & "','" & sql_txt(num_part) & "','" & sql_txt(host_url) & "','" & Format((Now.ToUniversalTime).ToLocalTime, "dd/MM/yyyy") & "','" & Format((Now.ToUniversalTime).ToLocalTime, "HH:mm:ss") & "','" & sql_txt(rst_group_sms_whatsap.Fields("num_sms").Value.ToString) & "','" & service & "')", , ADODB.CommandTypeEnum.adCmdText)
                     End If
 
                     rst_group_sms_whatsap_tipo.Close()

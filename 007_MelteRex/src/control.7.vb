@@ -21,7 +21,7 @@ Partial Module control
                     rs_fer = New ADODB.Recordset
                     ' In ADO, cursor type 2 is a dynamic cursor and lock type 1 is read-only. The
                     ' same pair is used for every query in this routine.
-                    rs_fer.Open("select * from feriado", dbs, 2, 1)
+                    rs_fer.Open("select * from feriado", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     ' Every holiday row is compared. There is no early exit on a match, so the
                     ' cost grows with the size of the feriado table.
                     While rs_fer.EOF = False
@@ -84,7 +84,7 @@ Partial Module control
                 rs2 = New ADODB.Recordset
                 ' This Open is not inside the per-row Try. If the query fails, the outer Catch
                 ' ends the whole polling loop, not just this pass.
-                rs2.Open("select * from horario", dbs, 2, 1)
+                rs2.Open("select * from horario", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' These are declared once per pass but reset at the top of every row, so one
                 ' account's times never leak into the next account's call.
                 Dim hora_cierre As Date, Hora_ciere_desdoble As Date, hora_apertura As Date, Hora_aper_desdoble As Date, hora_apertura_num = 0
@@ -1116,7 +1116,7 @@ siguiente2:
                 Try
                     ' The status column is set to 'True' after every completed pass. A row is
                     ' inserted only when the table is empty.
-                    rs.Open("select crt_aper_cie from control_servicios", dbs, 2, 1)
+                    rs.Open("select crt_aper_cie from control_servicios", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rs.EOF = False Then
                         ' The update has no WHERE clause, so every row in control_servicios gets
                         ' the flag.

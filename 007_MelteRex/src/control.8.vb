@@ -49,11 +49,11 @@ Partial Module control
                         Dim rsestacion As New Recordset
                         ' Quotes are doubled so the account value stays inside its SQL string
                         ' literal.
-                        rsestacion.Open("select * from cliente where cuenta = '" & Replace(cuenta, "'", "''") & "'", dbs, 2, 1)
+                        rsestacion.Open("select * from cliente where cuenta = '" & Replace(cuenta, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rsestacion.EOF = False Then
                             If IsDBNull(rsestacion.Fields("estacion").Value) = False And rsestacion.Fields("estacion").Value.ToString <> "" Then
                                 Dim rsestacion_sql As New Recordset
-                                rsestacion_sql.Open("select * from estaciones where numero = '" & Replace(rsestacion.Fields("estacion").Value.ToString, "'", "''") & "'", dbs, 2, 1)
+                                rsestacion_sql.Open("select * from estaciones where numero = '" & Replace(rsestacion.Fields("estacion").Value.ToString, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                 If rsestacion_sql.EOF = True Then
                                     deshabilita_est = "0"
                                 Else
@@ -76,7 +76,7 @@ Partial Module control
                         ' With no station on the account, or a station missing from estaciones,
                         ' the lookup runs with "0", so a deshabilita_est row numbered 0 governs
                         ' those accounts.
-                        depar_disable.Open("select * from deshabilita_est where numero = '" & deshabilita_est & "'", dbs, 2, 1)
+                        depar_disable.Open("select * from deshabilita_est where numero = '" & deshabilita_est & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         ' No disable row for the station means the alarm and notifications are
                         ' raised; a matching row files only an automatic history record, with no
@@ -156,11 +156,11 @@ Partial Module control
                     dbs.Execute("update autotest set hor_ini = '" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "', fecha = '" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "' where cuenta_mst = '" & Replace(cuenta, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'")
                     If cuenta_deshabilita(cuenta, num_part, "ATNR", "0", "0", "0", "0") = False Then
                         Dim rsestacion As New Recordset
-                        rsestacion.Open("select * from cliente where cuenta = '" & Replace(cuenta, "'", "''") & "'", dbs, 2, 1)
+                        rsestacion.Open("select * from cliente where cuenta = '" & Replace(cuenta, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rsestacion.EOF = False Then
                             If IsDBNull(rsestacion.Fields("estacion").Value) = False And rsestacion.Fields("estacion").Value.ToString <> "" Then
                                 Dim rsestacion_sql As New Recordset
-                                rsestacion_sql.Open("select * from estaciones where numero = '" & Replace(rsestacion.Fields("estacion").Value.ToString, "'", "''") & "'", dbs, 2, 1)
+                                rsestacion_sql.Open("select * from estaciones where numero = '" & Replace(rsestacion.Fields("estacion").Value.ToString, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                 If rsestacion_sql.EOF = True Then
                                     deshabilita_est = "0"
                                 Else
@@ -177,7 +177,7 @@ Partial Module control
                         rsestacion.Close()
                         rsestacion = Nothing
                         Dim depar_disable As New Recordset
-                        depar_disable.Open("select * from deshabilita_est where numero = '" & deshabilita_est & "'", dbs, 2, 1)
+                        depar_disable.Open("select * from deshabilita_est where numero = '" & deshabilita_est & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If depar_disable.EOF = True Then
                             If idioma = "English" Then

@@ -57,7 +57,7 @@ Public Class correo
             While 1
                 If valida_service() = True Then
                     ' Setup runs only while server_rst is closed; base_dat is what opens it.
-                    If server_rst.State = 0 Then
+                    If server_rst.State = ADODB.ObjectStateEnum.adStateClosed Then
 
                         base_dat()
                         If carga_db(dbs, "tellatra") Then

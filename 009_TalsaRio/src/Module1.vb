@@ -272,7 +272,7 @@ Module Module1
                 reqparm.Add("indice", id_temporal)
 
                 Dim rs As New ADODB.Recordset()
-                rs.Open("select * from app_ext_web", dbs, 2, 1)
+                rs.Open("select * from app_ext_web", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs.EOF Then
                     ' Only the first row of app_ext_web is used and it is re-read on every event.
                     ' Nothing is posted when address is empty or enable is false.
@@ -333,7 +333,7 @@ Module Module1
         Try
 
             rs_desh = New ADODB.Recordset
-            rs_desh.Open("select * from deshabilitada where cuenta_mst = '" & sql_texto(cuenta) & "'", dbs, 2, 1)
+            rs_desh.Open("select * from deshabilitada where cuenta_mst = '" & sql_texto(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rs_desh.EOF Then
                 cuenta_desh(cuenta, num_part, codigo, us_zn, canal, receptor, linea)
                 rs_desh.Close()
@@ -366,7 +366,7 @@ Module Module1
         Dim rs_parti As New ADODB.Recordset()
         Try
 
-            rs_parti.Open("select * from particiones where cuenta_mst = '" & sql_texto(cuenta) & "' and num_part = '" & sql_texto(num_part) & "'", dbs, 2, 1)
+            rs_parti.Open("select * from particiones where cuenta_mst = '" & sql_texto(cuenta) & "' and num_part = '" & sql_texto(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rs_parti.EOF Then
                 If idioma = "English" Then
                     If (hist_dat(cuenta, num_part, codigo, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", rs_parti.Fields("nom_cuenta").Value.ToString(), rs_parti.Fields("particion").Value.ToString(), Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy"), Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy"), "Automatic Dispatch System", receptor, linea) = True) Then
@@ -570,7 +570,7 @@ Module Module1
             Dim centro_costos As String = ""
 
             ' centro_costos stays empty when the account has no cliente row.
-            rs_clie.Open("select cuenta,cent_cost from cliente where cuenta = '" & sql_texto(cuenta) & "'", dbs, 2, 1)
+            rs_clie.Open("select cuenta,cent_cost from cliente where cuenta = '" & sql_texto(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rs_clie.EOF Then
                 centro_costos = rs_clie.Fields("cent_cost").Value.ToString()
             End If
@@ -580,7 +580,7 @@ Module Module1
             ' observa is written to both opr and clacificar. The organizacion and recepcion pairs
             ' repeat the event date and time, and the date is stored as yyyy-MM-dd text. The
             ' trailing 1 is adCmdText.
-            db_int.Execute("insert into " & tabla_hist & " (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,comentario,opr,receptor,linea,clacificar,fecha_organizacion,hora_organizacion,fecha_recepcion,hora_recepcion,fecha_despacho,hora_despacho,centro_costos) VALUES ('" & sql_texto(cuenta) & "','" & fecha_mysql & "','" & prioridad & "','" & hora & "','" & sql_texto(nom_cuenta) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(codigo) & "','" & sql_texto(descripcion) & "','" & sql_texto(num_part) & "','" & Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy") & "','" & sql_texto(comentario) & "','" & observa & "','" & sql_texto(receptor) & "','" & sql_texto(linea) & "','" & observa & "','" & fecha_mysql & "','" & hora & "','" & fecha_mysql & "','" & hora & "','" & Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy") & "','" & sql_texto(centro_costos) & "')", , 1)
+            db_int.Execute("insert into " & tabla_hist & " (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,comentario,opr,receptor,linea,clacificar,fecha_organizacion,hora_organizacion,fecha_recepcion,hora_recepcion,fecha_despacho,hora_despacho,centro_costos) VALUES ('" & sql_texto(cuenta) & "','" & fecha_mysql & "','" & prioridad & "','" & hora & "','" & sql_texto(nom_cuenta) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(codigo) & "','" & sql_texto(descripcion) & "','" & sql_texto(num_part) & "','" & Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy") & "','" & sql_texto(comentario) & "','" & observa & "','" & sql_texto(receptor) & "','" & sql_texto(linea) & "','" & observa & "','" & fecha_mysql & "','" & hora & "','" & fecha_mysql & "','" & hora & "','" & Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy") & "','" & sql_texto(centro_costos) & "')", , ADODB.CommandTypeEnum.adCmdText)
             db_int.Close()
             db_int = Nothing
 
@@ -613,7 +613,7 @@ Module Module1
             ubica_db = System.Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\tellatra\server.dll"
             serv_cn = New ADODB.Connection
             serv_cn.Open("Provider = Microsoft.Jet.OLEDB.4.0; data source=" & ubica_db & ";Jet OLEDB:Database Password=YOUR_DB_PASSWORD")
-            server_rst.Open("select * from serv_com", serv_cn, 2, 3)
+            server_rst.Open("select * from serv_com", serv_cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
             If Not server_rst.EOF Then
                 If Not IsDBNull(server_rst.Fields("lenguaje").Value) Then

@@ -34,13 +34,13 @@ Module Receiber_SIA_Bosch
                 ' The first pass only notes where the table ends; later passes read the rows added since.
                 rst_sia_bosch = New ADODB.Recordset
                 If procesa_SIA = 0 Then
-                    rst_sia_bosch.Open("select coalesce(max(id), 0) as id, '' as canal from receiber_serial", dbs, 2, 1)
+                    rst_sia_bosch.Open("select coalesce(max(id), 0) as id, '' as canal from receiber_serial", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 Else
                     Dim cmd As New ADODB.Command
                     cmd.ActiveConnection = dbs
                     cmd.CommandText = "select id, canal from receiber_serial where canal like 'SIA BOSCH%' and id > ? order by id"
                     cmd.Parameters.Append(cmd.CreateParameter("", ADODB.DataTypeEnum.adInteger, ADODB.ParameterDirectionEnum.adParamInput, 4, procesa_SIA))
-                    rst_sia_bosch.Open(cmd, , 2, 1)
+                    rst_sia_bosch.Open(cmd, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 End If
                 Do While Not rst_sia_bosch.EOF
                     If rst_sia_bosch.Fields("canal").Value.ToString = "SIA BOSCH 1" Then contador_SIA_bosch_1 = 0

@@ -28,13 +28,13 @@ Partial Public Class Receiber_Tellatra
                                 "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000','" & _
                                 Replace(rs_eventos.Fields("nom_cuenta").Value.ToString, "'", "''") & "','" & _
                                 Replace(rs_eventos.Fields("particion").Value.ToString, "'", "''") & "','FAILURE RECEPTION RISCO PORT','1','FPRI','FAILURE RISCO RECEPTION PORT','" & _
-                                Replace(rs_eventos.Fields("num_part").Value.ToString, "'", "''") & "','0','','','01','000')", , 1)
+                                Replace(rs_eventos.Fields("num_part").Value.ToString, "'", "''") & "','0','','','01','000')", , ADODB.CommandTypeEnum.adCmdText)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                                 "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000','" & _
                                 Replace(rs_eventos.Fields("nom_cuenta").Value.ToString, "'", "''") & "','" & _
                                 Replace(rs_eventos.Fields("particion").Value.ToString, "'", "''") & "','FALLA DE PUERTO DE RECEPCION RISCO','1','FPRI','FALLA DE PUERTO DE RECEPCION RISCO','" & _
-                                Replace(rs_eventos.Fields("num_part").Value.ToString, "'", "''") & "','0','','','01','000')", , 1)
+                                Replace(rs_eventos.Fields("num_part").Value.ToString, "'", "''") & "','0','','','01','000')", , ADODB.CommandTypeEnum.adCmdText)
                 End If
             Else
                 ' The fallback names are literals with no quotes inside, so no escaping is needed
@@ -42,11 +42,11 @@ Partial Public Class Receiber_Tellatra
                 If idioma = "English" Then
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                                 "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000" & _
-                                "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION RISCO PORT','1','FPRI','FAILURE RISCO RECEPTION PORT','001','0','','','01','000')", , 1)
+                                "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION RISCO PORT','1','FPRI','FAILURE RISCO RECEPTION PORT','001','0','','','01','000')", , ADODB.CommandTypeEnum.adCmdText)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                             "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000" & _
-                            "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION RISCO','1','FPRI','FALLA DE PUERTO DE RECEPCION RISCO','001','0','','','01','000')", , 1)
+                            "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION RISCO','1','FPRI','FALLA DE PUERTO DE RECEPCION RISCO','001','0','','','01','000')", , ADODB.CommandTypeEnum.adCmdText)
                 End If
             End If
 
@@ -81,23 +81,23 @@ Partial Public Class Receiber_Tellatra
                                 "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000','" & _
                                 Replace(rs_eventos.Fields("nom_cuenta").Value.ToString, "'", "''") & "','" & _
                                 Replace(rs_eventos.Fields("particion").Value.ToString, "'", "''") & "','FAILURE RECEPTION NETIO PORT','1','FPRI','FAILURE NETIO RECEPTION PORT','" & _
-                                Replace(rs_eventos.Fields("num_part").Value.ToString, "'", "''") & "','0','','','01','000')", , 1)
+                                Replace(rs_eventos.Fields("num_part").Value.ToString, "'", "''") & "','0','','','01','000')", , ADODB.CommandTypeEnum.adCmdText)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                                 "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000','" & _
                                 Replace(rs_eventos.Fields("nom_cuenta").Value.ToString, "'", "''") & "','" & _
                                 Replace(rs_eventos.Fields("particion").Value.ToString, "'", "''") & "','FALLA DE PUERTO DE RECEPCION NETIO','1','FPRI','FALLA DE PUERTO DE RECEPCION NETIO','" & _
-                                Replace(rs_eventos.Fields("num_part").Value.ToString, "'", "''") & "','0','','','01','000')", , 1)
+                                Replace(rs_eventos.Fields("num_part").Value.ToString, "'", "''") & "','0','','','01','000')", , ADODB.CommandTypeEnum.adCmdText)
                 End If
             Else
                 If idioma = "English" Then
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                                 "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000" & _
-                                "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION NETIO PORT','1','FPRI','FAILURE NETIO RECEPTION PORT','001','0','','','01','000')", , 1)
+                                "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION NETIO PORT','1','FPRI','FAILURE NETIO RECEPTION PORT','001','0','','','01','000')", , ADODB.CommandTypeEnum.adCmdText)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                             "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000" & _
-                            "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION NETIO','1','FPRI','FALLA DE PUERTO DE RECEPCION NETIO','001','0','','','01','000')", , 1)
+                            "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION NETIO','1','FPRI','FALLA DE PUERTO DE RECEPCION NETIO','001','0','','','01','000')", , ADODB.CommandTypeEnum.adCmdText)
                 End If
             End If
 
@@ -127,23 +127,23 @@ Partial Public Class Receiber_Tellatra
                                 "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000','" & _
                                 Replace(rs_eventos.Fields("nom_cuenta").Value.ToString, "'", "''") & "','" & _
                                 Replace(rs_eventos.Fields("particion").Value.ToString, "'", "''") & "','FAILURE RECEPTION SIA PORT','1','FPRI','FAILURE SIA RECEPTION PORT','" & _
-                                Replace(rs_eventos.Fields("num_part").Value.ToString, "'", "''") & "','0','','','01','000')", , 1)
+                                Replace(rs_eventos.Fields("num_part").Value.ToString, "'", "''") & "','0','','','01','000')", , ADODB.CommandTypeEnum.adCmdText)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                                 "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000','" & _
                                 Replace(rs_eventos.Fields("nom_cuenta").Value.ToString, "'", "''") & "','" & _
                                 Replace(rs_eventos.Fields("particion").Value.ToString, "'", "''") & "','FALLA DE PUERTO DE RECEPCION SIA','1','FPRI','FALLA DE PUERTO DE RECEPCION SIA','" & _
-                                Replace(rs_eventos.Fields("num_part").Value.ToString, "'", "''") & "','0','','','01','000')", , 1)
+                                Replace(rs_eventos.Fields("num_part").Value.ToString, "'", "''") & "','0','','','01','000')", , ADODB.CommandTypeEnum.adCmdText)
                 End If
             Else
                 If idioma = "English" Then
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                                 "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000" & _
-                                "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION SIA PORT','1','FPRI','FAILURE SIA RECEPTION PORT','001','0','','','01','000')", , 1)
+                                "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION SIA PORT','1','FPRI','FAILURE SIA RECEPTION PORT','001','0','','','01','000')", , ADODB.CommandTypeEnum.adCmdText)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                             "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000" & _
-                            "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION SIA','1','FPRI','FALLA DE PUERTO DE RECEPCION SIA','001','0','','','01','000')", , 1)
+                            "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION SIA','1','FPRI','FALLA DE PUERTO DE RECEPCION SIA','001','0','','','01','000')", , ADODB.CommandTypeEnum.adCmdText)
                 End If
             End If
 
@@ -173,23 +173,23 @@ Partial Public Class Receiber_Tellatra
                                 "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000','" & _
                                 Replace(rs_eventos.Fields("nom_cuenta").Value.ToString, "'", "''") & "','" & _
                                 Replace(rs_eventos.Fields("particion").Value.ToString, "'", "''") & "','FAILURE RECEPTION SIA AJAX PORT','1','FPRI','FAILURE SIA AJAX RECEPTION PORT','" & _
-                                Replace(rs_eventos.Fields("num_part").Value.ToString, "'", "''") & "','0','','','01','000')", , 1)
+                                Replace(rs_eventos.Fields("num_part").Value.ToString, "'", "''") & "','0','','','01','000')", , ADODB.CommandTypeEnum.adCmdText)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                                "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000','" & _
                                Replace(rs_eventos.Fields("nom_cuenta").Value.ToString, "'", "''") & "','" & _
                                Replace(rs_eventos.Fields("particion").Value.ToString, "'", "''") & "','FALLA DE PUERTO DE RECEPCION SIA AJAX','1','FPRI','FALLA DE PUERTO DE RECEPCION SIA AJAX','" & _
-                               Replace(rs_eventos.Fields("num_part").Value.ToString, "'", "''") & "','0','','','01','000')", , 1)
+                               Replace(rs_eventos.Fields("num_part").Value.ToString, "'", "''") & "','0','','','01','000')", , ADODB.CommandTypeEnum.adCmdText)
                 End If
             Else
                 If idioma = "English" Then
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                                 "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000" & _
-                                "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION SIA AJAX PORT','1','FPRI','FAILURE SIA AJAX RECEPTION PORT','001','0','','','01','000')", , 1)
+                                "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION SIA AJAX PORT','1','FPRI','FAILURE SIA AJAX RECEPTION PORT','001','0','','','01','000')", , ADODB.CommandTypeEnum.adCmdText)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) " & _
                             "VALUES('" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "','0000" & _
-                            "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION SIA AJAX','1','FPRI','FALLA DE PUERTO DE RECEPCION SIA AJAX','001','0','','','01','000')", , 1)
+                            "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION SIA AJAX','1','FPRI','FALLA DE PUERTO DE RECEPCION SIA AJAX','001','0','','','01','000')", , ADODB.CommandTypeEnum.adCmdText)
                 End If
             End If
 

@@ -10,7 +10,7 @@ Partial Module receiber_serial
                 serialport7 = Nothing
             End If
             rs = New ADODB.Recordset
-            rs.Open("select * from puerto", dbs, 2, 3)
+            rs.Open("select * from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             ' Settings come from the first row of puerto only. An empty table leaves port 7
             ' unconfigured and writes no status.
             If rs.EOF <> True Then
@@ -63,7 +63,7 @@ Partial Module receiber_serial
         Dim rs As ADODB.Recordset
         Try
             rs = New ADODB.Recordset
-            rs.Open("select * from puerto", dbs, 2, 3)
+            rs.Open("select * from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             ' This recordset only checks that puerto has a row. Each conf_puertoN runs its own
             ' query.
             If rs.EOF <> True Then
@@ -100,7 +100,7 @@ Partial Module receiber_serial
                 serialport8 = Nothing
             End If
             rs = New ADODB.Recordset
-            rs.Open("select * from puerto", dbs, 2, 3)
+            rs.Open("select * from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs.EOF <> True Then
                 If IsDBNull(rs.Fields("puerto8").Value) <> True Then
                     If rs.Fields("puerto8").Value.ToString <> "" Then

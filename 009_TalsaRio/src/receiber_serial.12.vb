@@ -29,7 +29,7 @@ Partial Module receiber_serial
                 Exit Sub
             End If
             rs = New ADODB.Recordset
-            rs.Open("select surgard" & num_puerto & ",fbi" & num_puerto & ",d6500" & num_puerto & ",sia" & num_puerto & ",ademco" & num_puerto & ",Silent" & num_puerto & " from puerto", dbs, 2, 1)
+            rs.Open("select surgard" & num_puerto & ",fbi" & num_puerto & ",d6500" & num_puerto & ",sia" & num_puerto & ",ademco" & num_puerto & ",Silent" & num_puerto & " from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rs.EOF = False AndAlso puerto.BytesToRead > 0 Then
                 For f As Integer = 0 To 5
                     If rs.Fields(formatos(f) & num_puerto).Value.ToString = "True" Then

@@ -30,7 +30,7 @@ Partial Module receiber_serial
             Reg_Cli = New Recordset
             ' Only the first row of puerto is read. The flags are tested in this order, and the
             ' first one equal to the text "True" picks the only protocol handled for this event.
-            Reg_Cli.Open("select surgard3,fbi3,d65003,sia3,ademco3,Silent3 from puerto", dbs, 2, 1)
+            Reg_Cli.Open("select surgard3,fbi3,d65003,sia3,ademco3,Silent3 from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not Reg_Cli.EOF Then
                 ' And evaluates all three operands, which is harmless here because DBNull's
                 ' ToString gives an empty string, so a null flag just fails the test.

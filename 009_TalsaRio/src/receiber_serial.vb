@@ -37,7 +37,7 @@ Partial Module receiber_serial
             rs = New ADODB.Recordset
             ' Cursor type 2 is adOpenDynamic and lock type 3 is adLockOptimistic. Only the first
             ' row is read.
-            rs.Open("select * from puerto", dbs, 2, 3)
+            rs.Open("select * from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs.EOF = False Then
                 ' A null or empty port name means the port is not in use. Nothing is opened and no
                 ' status is written.
@@ -120,7 +120,7 @@ Partial Module receiber_serial
             End If
 
             rs = New ADODB.Recordset
-            rs.Open("select * from puerto", dbs, 2, 3)
+            rs.Open("select * from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs.EOF = False Then
                 If IsDBNull(rs.Fields("puerto2").Value) = False Then
                     If rs.Fields("puerto2").Value.ToString <> "" Then
@@ -179,7 +179,7 @@ Partial Module receiber_serial
             End If
 
             rs = New ADODB.Recordset
-            rs.Open("select * from puerto", dbs, 2, 3)
+            rs.Open("select * from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs.EOF = False Then
                 If IsDBNull(rs.Fields("puerto3").Value) = False Then
                     If rs.Fields("puerto3").Value.ToString <> "" Then
@@ -238,7 +238,7 @@ Partial Module receiber_serial
             End If
 
             rs = New ADODB.Recordset
-            rs.Open("select * from puerto", dbs, 2, 3)
+            rs.Open("select * from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs.EOF = False Then
                 If IsDBNull(rs.Fields("puerto4").Value) = False Then
                     If rs.Fields("puerto4").Value.ToString <> "" Then
@@ -297,7 +297,7 @@ Partial Module receiber_serial
             End If
 
             rs = New ADODB.Recordset
-            rs.Open("select * from puerto", dbs, 2, 3)
+            rs.Open("select * from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs.EOF = False Then
                 If IsDBNull(rs.Fields("puerto5").Value) = False Then
                     If rs.Fields("puerto5").Value.ToString <> "" Then
@@ -355,7 +355,7 @@ Partial Module receiber_serial
             End If
 
             rs = New ADODB.Recordset
-            rs.Open("select * from puerto", dbs, 2, 3)
+            rs.Open("select * from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs.EOF = False Then
                 If IsDBNull(rs.Fields("puerto6").Value) = False Then
                     If rs.Fields("puerto6").Value.ToString <> "" Then

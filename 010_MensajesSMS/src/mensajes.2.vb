@@ -34,7 +34,7 @@ Partial Public Class mensajes
 
                         rst_web = New ADODB.Recordset
 
-                        rst_web.Open("select * from sms_msj_5", dbs, 2, 1)
+                        rst_web.Open("select * from sms_msj_5", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If rst_web.EOF = True Then
                             ' An empty queue gets one '@' marker row. The next pass finds it first
@@ -123,7 +123,7 @@ Partial Public Class mensajes
             rst_verifica = New ADODB.Recordset
 
             Try
-                rst_verifica.Open("select puerto_5 from control_servicios", dbs, 2, 1)
+                rst_verifica.Open("select puerto_5 from control_servicios", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If rst_verifica.EOF = False Then
                     ' There is no where clause, so every row of control_servicios gets puerto_5 =
@@ -183,7 +183,7 @@ Partial Public Class mensajes
 
                         rst_web = New ADODB.Recordset
 
-                        rst_web.Open("select * from sms_msj_6", dbs, 2, 1)
+                        rst_web.Open("select * from sms_msj_6", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If rst_web.EOF = True Then
                             ' An empty queue gets one '@' marker row, which the next pass deletes
@@ -265,7 +265,7 @@ Partial Public Class mensajes
             rst_verifica = New ADODB.Recordset
 
             Try
-                rst_verifica.Open("select puerto_6 from control_servicios", dbs, 2, 1)
+                rst_verifica.Open("select puerto_6 from control_servicios", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If rst_verifica.EOF = False Then
                     ' There is no where clause, so every row of control_servicios gets puerto_6 =
@@ -396,7 +396,7 @@ Partial Public Class mensajes
 
                             rst_web = New ADODB.Recordset
 
-                            rst_web.Open("select * from sms_msj_7", dbs, 2, 1)
+                            rst_web.Open("select * from sms_msj_7", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                             If rst_web.EOF = True Then
                                 ' An empty queue gets one '@' marker row, which the next pass
@@ -495,7 +495,7 @@ Partial Public Class mensajes
                 rst_verifica = New ADODB.Recordset
 
                 Try
-                    rst_verifica.Open("select puerto_7 from control_servicios", dbs, 2, 1)
+                    rst_verifica.Open("select puerto_7 from control_servicios", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     If rst_verifica.EOF = False Then
                         dbs.Execute("update control_servicios set puerto_7 =" & Chr(39) & "True" & Chr(39))

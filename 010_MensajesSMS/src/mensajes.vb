@@ -59,7 +59,7 @@ Partial Public Class mensajes
             ' retries every 10 seconds, so the service stays in the starting state meanwhile.
             Do
                 If valida_service() = True Then
-                    If server_rst.State = 0 Then
+                    If server_rst.State = ADODB.ObjectStateEnum.adStateClosed Then
                         base_dat()
                         eventlog_sms.WriteEntry("Base Previa Cargada")
 

@@ -23,7 +23,7 @@ Partial Public Class Form1
             ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly, so this read
             ' cannot change the row. dbs must already be an open connection. If it is not, Open
             ' throws and the Catch hides it.
-            recordx.Open("select * from puerto_ip", dbs, 2, 1)
+            recordx.Open("select * from puerto_ip", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' Only the current, first row is used. Any further rows of puerto_ip are ignored.
             If Not recordx.EOF Then
@@ -72,7 +72,7 @@ Partial Public Class Form1
         Try
 
 
-            recordx.Open("select * from puerto_ip", dbs, 2, 1)
+            recordx.Open("select * from puerto_ip", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not recordx.EOF Then
 
@@ -114,7 +114,7 @@ Partial Public Class Form1
         Try
 
 
-            recordx.Open("select * from puerto_ip", dbs, 2, 1)
+            recordx.Open("select * from puerto_ip", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not recordx.EOF Then
 
@@ -171,7 +171,7 @@ Partial Public Class Form1
 
 
             ' Same read-only, first-row read as the IP handlers.
-            recordx.Open("select * from puerto", dbs, 2, 1)
+            recordx.Open("select * from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not recordx.EOF Then
 
@@ -213,7 +213,7 @@ Partial Public Class Form1
         Try
 
 
-            recordx.Open("select * from puerto", dbs, 2, 1)
+            recordx.Open("select * from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not recordx.EOF Then
 
@@ -254,7 +254,7 @@ Partial Public Class Form1
         Try
 
 
-            recordx.Open("select * from puerto", dbs, 2, 1)
+            recordx.Open("select * from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not recordx.EOF Then
 
@@ -296,7 +296,7 @@ Partial Public Class Form1
         Try
 
 
-            recordx.Open("select * from puerto", dbs, 2, 1)
+            recordx.Open("select * from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not recordx.EOF Then
 
@@ -336,7 +336,7 @@ Partial Public Class Form1
         Try
 
 
-            recordx.Open("select * from puerto", dbs, 2, 1)
+            recordx.Open("select * from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not recordx.EOF Then
 
@@ -379,7 +379,7 @@ Partial Public Class Form1
         Try
 
 
-            recordx.Open("select * from puerto", dbs, 2, 1)
+            recordx.Open("select * from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not recordx.EOF Then
 
@@ -423,7 +423,7 @@ Partial Public Class Form1
         Try
 
 
-            recordx.Open("select * from puerto", dbs, 2, 1)
+            recordx.Open("select * from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not recordx.EOF Then
 
@@ -465,7 +465,7 @@ Partial Public Class Form1
         Try
 
 
-            recordx.Open("select * from puerto", dbs, 2, 1)
+            recordx.Open("select * from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not recordx.EOF Then
 
@@ -508,7 +508,7 @@ Partial Public Class Form1
         Try
 
 
-            recordx.Open("select * from puerto_ip", dbs, 2, 1)
+            recordx.Open("select * from puerto_ip", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not recordx.EOF Then
 
@@ -551,7 +551,7 @@ Partial Public Class Form1
         Try
 
 
-            recordx.Open("select * from puerto_ip", dbs, 2, 1)
+            recordx.Open("select * from puerto_ip", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not recordx.EOF Then
 
@@ -593,7 +593,7 @@ Partial Public Class Form1
         Try
 
 
-            recordx.Open("select * from puerto_ip", dbs, 2, 1)
+            recordx.Open("select * from puerto_ip", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not recordx.EOF Then
 
@@ -634,7 +634,7 @@ Partial Public Class Form1
         Dim recordx As New ADODB.Recordset
         Try
 
-            recordx.Open("select * from puerto_ip", dbs, 2, 1)
+            recordx.Open("select * from puerto_ip", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not recordx.EOF Then
 
@@ -675,7 +675,7 @@ Partial Public Class Form1
         Try
 
 
-            recordx.Open("select * from puerto_ip", dbs, 2, 1)
+            recordx.Open("select * from puerto_ip", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not recordx.EOF Then
 
@@ -716,7 +716,7 @@ Partial Public Class Form1
         Try
 
 
-            recordx.Open("select * from puerto_ip", dbs, 2, 1)
+            recordx.Open("select * from puerto_ip", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not recordx.EOF Then
 
@@ -760,7 +760,7 @@ Partial Public Class Form1
 
             ' Opened only to check that puerto_ip has at least one row. None of its fields are
             ' read.
-            recordx.Open("select * from puerto_ip", dbs, 2, 1)
+            recordx.Open("select * from puerto_ip", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' On an empty table no update is issued and the click does nothing.
             If Not recordx.EOF Then
@@ -796,7 +796,7 @@ Partial Public Class Form1
         Try
 
 
-            recordx.Open("select * from puerto_ip", dbs, 2, 1)
+            recordx.Open("select * from puerto_ip", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not recordx.EOF Then
 
@@ -827,7 +827,7 @@ Partial Public Class Form1
         Try
 
 
-            recordx.Open("select * from puerto_ip", dbs, 2, 1)
+            recordx.Open("select * from puerto_ip", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not recordx.EOF Then
 
@@ -857,7 +857,7 @@ Partial Public Class Form1
         Dim recordx As New ADODB.Recordset
         Try
 
-            recordx.Open("select * from puerto_ip", dbs, 2, 1)
+            recordx.Open("select * from puerto_ip", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If Not recordx.EOF Then
 

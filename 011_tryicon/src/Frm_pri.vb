@@ -28,7 +28,7 @@ Public Class Frm_pri
         Try
             ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly. Rows are deleted
             ' through dbs while this cursor is still open.
-            rat.Open("select * from accesso_php", dbs, 2, 1)
+            rat.Open("select * from accesso_php", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While rat.EOF = False
                 idr = rat("id").Value
                 If rat("cuenta").Value.ToString = "@" Then

@@ -107,13 +107,13 @@ Public Class Frm_averia
                 agen = Microsoft.VisualBasic.Right(ComboBox1.Text, 4)
                 rst6 = New ADODB.Recordset
                 ' Cursor 2 is adOpenDynamic and lock 1 is adLockReadOnly.
-                rst6.Open("select * from tecnicos where id = " & Val(Microsoft.VisualBasic.Right(ComboBox2.Text, Len(ComboBox2.Text) - ci_ag_tec)) & "", dbs, 2, 1)
+                rst6.Open("select * from tecnicos where id = " & Val(Microsoft.VisualBasic.Right(ComboBox2.Text, Len(ComboBox2.Text) - ci_ag_tec)) & "", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' The pizarra row is already inserted at this point; notifications are queued only
                 ' when the technician id resolves to a row.
                 If Not rst6.EOF Then
                     Dim maps_ag As String = ""
                     rst5 = New ADODB.Recordset
-                    rst5.Open("select cuenta,nombre,maps_google from cliente " & "where cuenta = '" & sql_txt(Microsoft.VisualBasic.Right(ComboBox1.Text, 4)) & "'", dbs, 2, 1)
+                    rst5.Open("select cuenta,nombre,maps_google from cliente " & "where cuenta = '" & sql_txt(Microsoft.VisualBasic.Right(ComboBox1.Text, 4)) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If Not rst5.EOF Then
                         If Not IsDBNull(rst5.Fields("maps_google").Value) Then
                             If Not rst5.Fields("maps_google").Value.ToString = "" Then
@@ -133,7 +133,7 @@ Public Class Frm_averia
                             ' Each channel reads partition '001' of the client account for its
                             ' name and partition; with no such row that channel is skipped even
                             ' when the technician has a contact.
-                            rst.Open("select * from particiones where cuenta_mst = '" & sql_txt(agen) & "' and num_part = '001'", dbs, 2, 1)
+                            rst.Open("select * from particiones where cuenta_mst = '" & sql_txt(agen) & "' and num_part = '001'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If Not rst.EOF Then
                                 If idioma = "English" Then
                                     ' Only tipo depends on idioma; prioridad "1" and codigo "RT00"
@@ -150,7 +150,7 @@ Public Class Frm_averia
                     If Not IsDBNull(rst6.Fields("telefono").Value) Then
                         If Not rst6.Fields("telefono").Value.ToString = "" Then
                             rst2 = New ADODB.Recordset
-                            rst2.Open("select * from particiones where cuenta_mst = '" & sql_txt(agen) & "' and num_part = '001'", dbs, 2, 1)
+                            rst2.Open("select * from particiones where cuenta_mst = '" & sql_txt(agen) & "' and num_part = '001'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If Not rst2.EOF Then
                                 If idioma = "English" Then
                                     ' The Boolean result of sms_msj does not change the flow; the
@@ -169,7 +169,7 @@ Public Class Frm_averia
                     If Not IsDBNull(rst6.Fields("telegram").Value) Then
                         If Not rst6.Fields("telegram").Value.ToString = "" Then
                             rst = New ADODB.Recordset
-                            rst.Open("select * from particiones where cuenta_mst = '" & sql_txt(agen) & "' and num_part = '001'", dbs, 2, 1)
+                            rst.Open("select * from particiones where cuenta_mst = '" & sql_txt(agen) & "' and num_part = '001'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If Not rst.EOF Then
                                 If idioma = "English" Then
                                     ' Telegram and WhatsApp share whats_msj; the contact goes in
@@ -186,7 +186,7 @@ Public Class Frm_averia
                     If Not IsDBNull(rst6.Fields("whatsapp").Value) Then
                         If Not rst6.Fields("whatsapp").Value.ToString = "" Then
                             rst = New ADODB.Recordset
-                            rst.Open("select * from particiones where cuenta_mst = '" & sql_txt(agen) & "' and num_part = '001'", dbs, 2, 1)
+                            rst.Open("select * from particiones where cuenta_mst = '" & sql_txt(agen) & "' and num_part = '001'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If Not rst.EOF Then
                                 If idioma = "English" Then
                                     dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & sql_txt(rst.Fields("cuenta_mst").Value.ToString) & "','" & sql_txt(rst.Fields("nom_cuenta").Value.ToString) & "','" & sql_txt(rst.Fields("particion").Value.ToString) & "','" & "TECHNICAL REQUIREMENT" & "','" & "1" & "','" & "RT00" & "','" & sql_txt(TextBox1.Text) & "','" & sql_txt(rst.Fields("num_part").Value.ToString) & "','" & maps_ag & "','" & fecha_mon & "','" & hora_mon & "','" & sql_txt(rst6.Fields("whatsapp").Value.ToString) & "','" & "Whatsapp" & "')", ADODB.RecordTypeEnum.adSimpleRecord, ADODB.CommandTypeEnum.adCmdText)

@@ -44,7 +44,7 @@ Public Class Frm_ctr_aper_cie
             ComboBox1.Items.Add("")
             ' The arguments 2 and 1 are the ADODB cursor type adOpenDynamic and the lock type
             ' adLockReadOnly. The same pair is used for every query in this form.
-            rst.Open("Select * from grupos", dbs, 2, 1)
+            rst.Open("Select * from grupos", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not rst.EOF
                 ComboBox1.Items.Add(rst.Fields("nombre").Value.ToString)
                 rst.MoveNext()
@@ -71,7 +71,7 @@ Public Class Frm_ctr_aper_cie
                 If ComboBox1.Text = "" Then
                     ListView1.Items.Clear()
                     rst = New ADODB.Recordset
-                    rst.Open("select * from apertura where apertura = '1'", dbs, 2, 1)
+                    rst.Open("select * from apertura where apertura = '1'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While Not rst.EOF
                         With ListView1.Items.Add(rst.Fields("cuenta_mst").Value.ToString)
                             .SubItems.Add(1).Text = rst.Fields("nom_cuenta").Value.ToString
@@ -88,13 +88,13 @@ Public Class Frm_ctr_aper_cie
                     rst1 = New ADODB.Recordset
                     ' The group filter is read only when an option is chosen. A name picked in the
                     ' combo afterwards takes effect on the next option change.
-                    rst1.Open("select grupos1.cuenta_mst,grupos1.id_grupo,grupos.id, grupos.nombre  from grupos1, grupos  where grupos.nombre = '" & sql_texto(ComboBox1.Text) & "' and grupos.id = grupos1.id_grupo", dbs, 2, 1)
+                    rst1.Open("select grupos1.cuenta_mst,grupos1.id_grupo,grupos.id, grupos.nombre  from grupos1, grupos  where grupos.nombre = '" & sql_texto(ComboBox1.Text) & "' and grupos.id = grupos1.id_grupo", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     ' Only the first open row of each account in the group is listed. An account
                     ' that appears twice in the group is listed twice.
                     Do While Not rst1.EOF
                         rst = New ADODB.Recordset
-                        rst.Open("select * from apertura where apertura = '1' and cuenta_mst = '" & sql_texto(rst1.Fields("cuenta_mst").Value.ToString) & "'", dbs, 2, 1)
+                        rst.Open("select * from apertura where apertura = '1' and cuenta_mst = '" & sql_texto(rst1.Fields("cuenta_mst").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rst.EOF Then
                             With ListView1.Items.Add(rst.Fields("cuenta_mst").Value.ToString)
                                 .SubItems.Add(1).Text = rst.Fields("nom_cuenta").Value.ToString
@@ -127,7 +127,7 @@ Public Class Frm_ctr_aper_cie
                 If ComboBox1.Text = "" Then
                     ListView1.Items.Clear()
                     rst = New ADODB.Recordset
-                    rst.Open("select * from cierre where cierre = '1'", dbs, 2, 1)
+                    rst.Open("select * from cierre where cierre = '1'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     While Not rst.EOF
                         With ListView1.Items.Add(rst.Fields("cuenta_mst").Value.ToString)
                             .SubItems.Add(1).Text = rst.Fields("nom_cuenta").Value.ToString
@@ -142,11 +142,11 @@ Public Class Frm_ctr_aper_cie
                 Else
                     ListView1.Items.Clear()
                     Dim rst1 As New ADODB.Recordset
-                    rst1.Open("select grupos1.cuenta_mst,grupos1.id_grupo,grupos.id, grupos.nombre  from grupos1, grupos  where grupos.nombre = '" & sql_texto(ComboBox1.Text) & "' and grupos.id = grupos1.id_grupo", dbs, 2, 1)
+                    rst1.Open("select grupos1.cuenta_mst,grupos1.id_grupo,grupos.id, grupos.nombre  from grupos1, grupos  where grupos.nombre = '" & sql_texto(ComboBox1.Text) & "' and grupos.id = grupos1.id_grupo", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     Do While Not rst1.EOF
                         rst = New ADODB.Recordset
-                        rst.Open("select * from cierre where cierre = '1' and cuenta_mst = '" & sql_texto(rst1.Fields("cuenta_mst").Value.ToString) & "'", dbs, 2, 1)
+                        rst.Open("select * from cierre where cierre = '1' and cuenta_mst = '" & sql_texto(rst1.Fields("cuenta_mst").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rst.EOF Then
                             With ListView1.Items.Add(rst.Fields("cuenta_mst").Value.ToString)
                                 .SubItems.Add(1).Text = rst.Fields("nom_cuenta").Value.ToString
@@ -191,14 +191,14 @@ Public Class Frm_ctr_aper_cie
                 ' rst_part is a form-level field shared with the option for partitions never
                 ' closed. It is released when the form closes.
                 rst_part = New ADODB.Recordset
-                rst_part.Open("select * from particiones", dbs, 2, 1)
+                rst_part.Open("select * from particiones", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 While Not rst_part.EOF
                     ' Partitions with a null or empty account are skipped, because the lookup
                     ' below needs an account to match on.
                     If Not IsDBNull(rst_part.Fields("cuenta_mst").Value) Then
                         If Not rst_part.Fields("cuenta_mst").Value.ToString = "" Then
                             rst_ap = New ADODB.Recordset
-                            rst_ap.Open("select * from apertura where cuenta_mst = '" & sql_texto(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_texto(rst_part.Fields("num_part").Value.ToString) & "' and apertura = '1'", dbs, 2, 1)
+                            rst_ap.Open("select * from apertura where cuenta_mst = '" & sql_texto(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_texto(rst_part.Fields("num_part").Value.ToString) & "' and apertura = '1'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             ' A partition is listed here when it has no row in apertura with
                             ' apertura = '1' for the same account and partition number. The group
                             ' filter is not applied to this option.
@@ -238,12 +238,12 @@ Public Class Frm_ctr_aper_cie
             If RadioButton4.Checked = True Then
                 ListView1.Items.Clear()
                 rst_part = New ADODB.Recordset
-                rst_part.Open("select * from particiones", dbs, 2, 1)
+                rst_part.Open("select * from particiones", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 While Not rst_part.EOF
                     If Not IsDBNull(rst_part.Fields("cuenta_mst").Value) Then
                         If Not rst_part.Fields("cuenta_mst").Value.ToString = "" Then
                             rst_ci = New ADODB.Recordset
-                            rst_ci.Open("select * from cierre where cuenta_mst = '" & sql_texto(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_texto(rst_part.Fields("num_part").Value.ToString) & "' and cierre = '1'", dbs, 2, 1)
+                            rst_ci.Open("select * from cierre where cuenta_mst = '" & sql_texto(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_texto(rst_part.Fields("num_part").Value.ToString) & "' and cierre = '1'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             ' This mirrors the check for partitions never opened, using cierre
                             ' with cierre = '1'. It also ignores the group filter.
                             If rst_ci.EOF Then
@@ -379,7 +379,7 @@ Public Class Frm_ctr_aper_cie
                 ' The row is looked up again by account and partition number to get the stored
                 ' account and partition names. If no partition matches, placeholder text is passed
                 ' to the history form instead of the names.
-                rst_detalle.Open("select cuenta_mst,num_part,nom_cuenta,particion from particiones where cuenta_mst = '" & sql_texto(ListView1.FocusedItem.Text) & "' and num_part = '" & sql_texto(ListView1.FocusedItem.SubItems(2).Text) & "'", dbs, 2, 1)
+                rst_detalle.Open("select cuenta_mst,num_part,nom_cuenta,particion from particiones where cuenta_mst = '" & sql_texto(ListView1.FocusedItem.Text) & "' and num_part = '" & sql_texto(ListView1.FocusedItem.SubItems(2).Text) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rst_detalle.EOF Then
                     If idioma = "English" Then
                         frm_dat_ev.historia(ListView1.FocusedItem.Text, ListView1.FocusedItem.SubItems(2).Text, "NO FOUND", "NO FOUND")

@@ -36,7 +36,7 @@ Public Class Frm_estacion
         Try
             ListView1.Items.Clear()
             rec = New ADODB.Recordset
-            rec.Open(crea_comando("select * from estaciones_cli where cuenta_mst = ? order by numero desc", Label10.Text), , 2, 1)
+            rec.Open(crea_comando("select * from estaciones_cli where cuenta_mst = ? order by numero desc", Label10.Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While rec.EOF = False
                 ' The id must stay in the item's own Text, because Button2 deletes by it.
                 Dim agregar As ListViewItem = ListView1.Items.Add(rec.Fields("id").Value.ToString)
@@ -62,7 +62,7 @@ Public Class Frm_estacion
         Try
             If ComboBox2.Text <> "" Then
                 rec = New ADODB.Recordset
-                rec.Open(crea_comando("select * from estaciones_cli where cuenta_mst = ? and numero = ?", Label10.Text, ComboBox2.Text), , 2, 1)
+                rec.Open(crea_comando("select * from estaciones_cli where cuenta_mst = ? and numero = ?", Label10.Text, ComboBox2.Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' Any row here means the account already has this number, so nothing is inserted.
                 If Not rec.EOF Then
                     If idioma = "English" Then

@@ -23,7 +23,7 @@ Public Class Frm_mantenimiento_list
             Dim rst As New ADODB.Recordset
             ' busqueda is pasted in verbatim, so callers pass either "" or a full "where ..."
             ' clause. Only the newest 100 records by id are shown.
-            rst.Open("select * from registros " & busqueda & " order by id desc limit 100", dbs_mantenimiento, 2, 1)
+            rst.Open("select * from registros " & busqueda & " order by id desc limit 100", dbs_mantenimiento, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do Until rst.EOF
                 With ListView1
                     With .Items.Add(rst.Fields("cuenta").Value.ToString)
@@ -86,7 +86,7 @@ Public Class Frm_mantenimiento_list
             ' create a record while it is selected.
             ComboBox2.Items.Add("")
             Dim rst As New ADODB.Recordset
-            rst.Open("select cuenta,nombre from cliente order by nombre asc", dbs, 2, 1)
+            rst.Open("select cuenta,nombre from cliente order by nombre asc", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do Until rst.EOF
                 ComboBox2.Items.Add(rst.Fields("nombre").Value.ToString & " - " & rst.Fields("cuenta").Value.ToString)
                 rst.MoveNext()
@@ -138,7 +138,7 @@ Public Class Frm_mantenimiento_list
                 cmd.ActiveConnection = dbs_mantenimiento
                 cmd.CommandText = "select id from registros where cuenta = ? order by id desc limit 1"
                 cmd.Parameters.Append(cmd.CreateParameter(, ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(cuenta)), cuenta))
-                rst.Open(cmd, , 2, 1)
+                rst.Open(cmd, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rst.EOF = False Then
                     rst.MoveLast()
                     Frm_mantenimiento.cargar_estado(Val(rst.Fields("id").Value.ToString))
@@ -146,7 +146,7 @@ Public Class Frm_mantenimiento_list
                     ' Zones are read from the client database (dbs) and written into the
                     ' maintenance database, one row per zone of this account. id_cli links each
                     ' copied zone to the new record.
-                    rst2.Open("select * from zonas where cuenta_mst = '" & texto_sql(cuenta) & "'", dbs, 2, 1)
+                    rst2.Open("select * from zonas where cuenta_mst = '" & texto_sql(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     Do Until rst2.EOF
                         ejecuta_sql("insert into zonas (zona,cuenta_mst,num_part,descripcion,id_cli) values (?,?,?,?,?)", rst2.Fields("zona").Value.ToString, rst2.Fields("cuenta_mst").Value.ToString, rst2.Fields("num_part").Value.ToString, rst2.Fields("descripcion").Value.ToString, rst.Fields("id").Value.ToString)
                         rst2.MoveNext()

@@ -15,7 +15,7 @@ Public Class Frm_rep_vig
             ComboBox1.Items.Add("")
             Dim rs1 As New ADODB.Recordset
             ' 2 and 1 are the ADODB values for a dynamic cursor and a read-only lock.
-            rs1.Open("select cuenta, nombre from cliente order by nombre asc", dbs, 2, 1)
+            rs1.Open("select cuenta, nombre from cliente order by nombre asc", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' EOF is a Boolean, and False compares equal to 0, so this loops until the last record
             ' is passed.
             While rs1.EOF = 0
@@ -103,7 +103,7 @@ Public Class Frm_rep_vig
                         ' Norte - 1234" gives "1234". This depends on carga_cb building entries as
                         ' nombre & " - " & cuenta with four-character accounts. Quotes are doubled
                         ' before the value goes into the SQL text.
-                        rs.Open("select * from registros where fecha between '" & fech_i & "' and '" & fech_f & "' and cuenta_mst = '" & Replace(Strings.Right(ComboBox1.Text, 4), "'", "''") & "'", dbs_vigilancia, 2, 1)
+                        rs.Open("select * from registros where fecha between '" & fech_i & "' and '" & fech_f & "' and cuenta_mst = '" & Replace(Strings.Right(ComboBox1.Text, 4), "'", "''") & "'", dbs_vigilancia, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         Try
                         If rs.EOF = 0 Then
                             ' The export path hands the recordset straight to reporte_excel and
@@ -155,7 +155,7 @@ Public Class Frm_rep_vig
                         End Try
                     Else
                         rs = New ADODB.Recordset
-                        rs.Open("select * from registros where fecha between '" & fech_i & "' and '" & fech_f & "'", dbs_vigilancia, 2, 1)
+                        rs.Open("select * from registros where fecha between '" & fech_i & "' and '" & fech_f & "'", dbs_vigilancia, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs.EOF = 0 Then
                             Dim cli As String = ComboBox1.Text
                             If CheckBox1.Checked = True Then
@@ -219,7 +219,7 @@ Public Class Frm_rep_vig
                     If ComboBox1.Text <> "" Then
                         rs = New ADODB.Recordset
                         ' Same four-character account rule as the check-in query.
-                        rs.Open("select * from registros_repo where fecha between '" & fech_i & "' and '" & fech_f & "' and cuenta_mst = '" & Replace(Strings.Right(ComboBox1.Text, 4), "'", "''") & "'", dbs_vigilancia, 2, 1)
+                        rs.Open("select * from registros_repo where fecha between '" & fech_i & "' and '" & fech_f & "' and cuenta_mst = '" & Replace(Strings.Right(ComboBox1.Text, 4), "'", "''") & "'", dbs_vigilancia, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs.EOF = 0 Then
                             If CheckBox1.Checked = True Then
                                 If idioma = "English" Then
@@ -259,7 +259,7 @@ Public Class Frm_rep_vig
                         rs = Nothing
                     Else
                         rs = New ADODB.Recordset
-                        rs.Open("select * from registros_repo where fecha between '" & fech_i & "' and '" & fech_f & "'", dbs_vigilancia, 2, 1)
+                        rs.Open("select * from registros_repo where fecha between '" & fech_i & "' and '" & fech_f & "'", dbs_vigilancia, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs.EOF = 0 Then
                             Dim cli As String = ComboBox1.Text
                             If CheckBox1.Checked = True Then
@@ -315,7 +315,7 @@ Public Class Frm_rep_vig
                         ' Incident notes are matched on the whole combo text against cliente, not
                         ' on the account. Date and hour are joined so the same full-timestamp
                         ' bounds apply.
-                        rs.Open("select * from novedades where concat(fecha,' ',hora) between '" & fech_i & "' and '" & fech_f & "' and cliente = '" & Replace(ComboBox1.Text, "'", "''") & "'", dbs_vigilancia, 2, 1)
+                        rs.Open("select * from novedades where concat(fecha,' ',hora) between '" & fech_i & "' and '" & fech_f & "' and cliente = '" & Replace(ComboBox1.Text, "'", "''") & "'", dbs_vigilancia, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs.EOF = 0 Then
                             If CheckBox1.Checked = True Then
                                 If idioma = "English" Then
@@ -354,7 +354,7 @@ Public Class Frm_rep_vig
                         rs = Nothing
                     Else
                         rs = New ADODB.Recordset
-                        rs.Open("select * from novedades where concat(fecha,' ',hora) between '" & fech_i & "' and '" & fech_f & "'", dbs_vigilancia, 2, 1)
+                        rs.Open("select * from novedades where concat(fecha,' ',hora) between '" & fech_i & "' and '" & fech_f & "'", dbs_vigilancia, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If rs.EOF = 0 Then
                             Dim cli As String = ComboBox1.Text
                             If CheckBox1.Checked = True Then

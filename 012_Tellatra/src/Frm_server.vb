@@ -14,7 +14,7 @@ Public Class Frm_server
             TextBox3.Text = ""
             TextBox4.Text = ""
             ComboBox1.Text = idioma
-            If server_rst.State = 0 Then
+            If server_rst.State = ADODB.ObjectStateEnum.adStateClosed Then
                 server_rst.Open("select * from serv_com", serv_cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             End If
             If server_rst.EOF = False Then

@@ -34,7 +34,7 @@ Public Class Frm_state
             Dim rst_grupos As New ADODB.Recordset
             ' Cursor type 2 and lock type 1 are the ADO values adOpenDynamic and adLockReadOnly;
             ' every query in this form opens with this same pair.
-            rst_grupos.Open("Select * from grupos", dbs, 2, 1)
+            rst_grupos.Open("Select * from grupos", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Do Until rst_grupos.EOF
 
@@ -103,7 +103,7 @@ Public Class Frm_state
                 rst_part = New ADODB.Recordset
                 ' There is no ORDER BY. Tile order comes from the list's ascending Sorting on the
                 ' item text, which is the id compared as text, so "10" sorts before "9".
-                rst_part.Open("select cuenta_mst, nom_cuenta, num_part, particion,id from particiones", dbs, 2, 1)
+                rst_part.Open("select cuenta_mst, nom_cuenta, num_part, particion,id from particiones", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 Do While rst_part.EOF = False
 
@@ -118,7 +118,7 @@ Public Class Frm_state
                             rst_apertura = New ADODB.Recordset
                             ' Account and partition number are matched as quoted text, so both
                             ' pass through sql_txt.
-                            rst_apertura.Open("select cuenta_mst, num_part, apertura from apertura where cuenta_mst = '" & sql_txt(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_txt(rst_part.Fields("num_part").Value.ToString) & "' and apertura > 0", dbs, 2, 1)
+                            rst_apertura.Open("select cuenta_mst, num_part, apertura from apertura where cuenta_mst = '" & sql_txt(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_txt(rst_part.Fields("num_part").Value.ToString) & "' and apertura > 0", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                             ' Only whether a row exists matters; its values are not read.
                             If rst_apertura.EOF = False Then
@@ -148,7 +148,7 @@ Public Class Frm_state
                             rst_horario_p = New ADODB.Recordset
                             ' One horario row per account and partition number is expected; only
                             ' the first row returned is read.
-                            rst_horario_p.Open("select cuenta_mst,num_part,ret_cie_activo,ret_cie_lun,apertura,cierre,nom_cuenta,particion,ret_cie_mar,ret_cie_mie,ret_cie_jue,ret_cie_vie,ret_cie_sab,ret_cie_dom from horario where cuenta_mst = '" & sql_txt(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_txt(rst_part.Fields("num_part").Value.ToString) & "'", dbs, 2, 1)
+                            rst_horario_p.Open("select cuenta_mst,num_part,ret_cie_activo,ret_cie_lun,apertura,cierre,nom_cuenta,particion,ret_cie_mar,ret_cie_mie,ret_cie_jue,ret_cie_vie,ret_cie_sab,ret_cie_dom from horario where cuenta_mst = '" & sql_txt(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_txt(rst_part.Fields("num_part").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                             ' No horario row, or ret_cie_activo not True, adds no schedule tile
                             ' for this partition.
@@ -507,7 +507,7 @@ Public Class Frm_state
                         ' more than one tile.
                         If CheckBox2.Checked = True Then
                             rst_cierre = New ADODB.Recordset
-                            rst_cierre.Open("select cuenta_mst, num_part, cierre from cierre where cuenta_mst = '" & sql_txt(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_txt(rst_part.Fields("num_part").Value.ToString) & "' and cierre > 0", dbs, 2, 1)
+                            rst_cierre.Open("select cuenta_mst, num_part, cierre from cierre where cuenta_mst = '" & sql_txt(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_txt(rst_part.Fields("num_part").Value.ToString) & "' and cierre > 0", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                             If rst_cierre.EOF = False Then
 
@@ -530,7 +530,7 @@ Public Class Frm_state
                         If CheckBox3.Checked = True Then
 
                             rst_horario_p = New ADODB.Recordset
-                            rst_horario_p.Open("select cuenta_mst,num_part,ret_cie_activo,ret_cie_lun,apertura,cierre,nom_cuenta,particion,ret_cie_mar,ret_cie_mie,ret_cie_jue,ret_cie_vie,ret_cie_sab,ret_cie_dom from horario where cuenta_mst = '" & sql_txt(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_txt(rst_part.Fields("num_part").Value.ToString) & "'", dbs, 2, 1)
+                            rst_horario_p.Open("select cuenta_mst,num_part,ret_cie_activo,ret_cie_lun,apertura,cierre,nom_cuenta,particion,ret_cie_mar,ret_cie_mie,ret_cie_jue,ret_cie_vie,ret_cie_sab,ret_cie_dom from horario where cuenta_mst = '" & sql_txt(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_txt(rst_part.Fields("num_part").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                             If Not (rst_horario_p.EOF) Then
 
@@ -864,14 +864,14 @@ Public Class Frm_state
                 ' Accounts are found by group name through grupos1. An account listed more than
                 ' once for the group, or under two groups that share the name, is walked more than
                 ' once and its tiles repeat.
-                rst_grp.Open("select grupos1.cuenta_mst,grupos1.id_grupo,grupos.id, grupos.nombre  from grupos1, grupos  where grupos.nombre = '" & sql_txt(ComboBox1.Text) & "' and grupos.id = grupos1.id_grupo", dbs, 2, 1)
+                rst_grp.Open("select grupos1.cuenta_mst,grupos1.id_grupo,grupos.id, grupos.nombre  from grupos1, grupos  where grupos.nombre = '" & sql_txt(ComboBox1.Text) & "' and grupos.id = grupos1.id_grupo", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 Do While (rst_grp.EOF = False)
 
                     rst_part = New ADODB.Recordset
                     ' Partitions of one account at a time; the per-partition checks below match
                     ' the all-partitions branch.
-                    rst_part.Open("select cuenta_mst, nom_cuenta, num_part, particion,id from particiones where cuenta_mst = '" & sql_txt(rst_grp.Fields("cuenta_mst").Value.ToString) & "'", dbs, 2, 1)
+                    rst_part.Open("select cuenta_mst, nom_cuenta, num_part, particion,id from particiones where cuenta_mst = '" & sql_txt(rst_grp.Fields("cuenta_mst").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                     Do While rst_part.EOF = False
 
@@ -880,7 +880,7 @@ Public Class Frm_state
                             ' Same open tile and schedule check as in the all-partitions branch.
                             If CheckBox1.Checked = True Then
                                 rst_apertura = New ADODB.Recordset
-                                rst_apertura.Open("select cuenta_mst, num_part, apertura from apertura where cuenta_mst = '" & sql_txt(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_txt(rst_part.Fields("num_part").Value.ToString) & "' and apertura > 0", dbs, 2, 1)
+                                rst_apertura.Open("select cuenta_mst, num_part, apertura from apertura where cuenta_mst = '" & sql_txt(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_txt(rst_part.Fields("num_part").Value.ToString) & "' and apertura > 0", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                 If rst_apertura.EOF = False Then
 
@@ -896,7 +896,7 @@ Public Class Frm_state
                                 rst_apertura = Nothing
 
                                 rst_horario_p = New ADODB.Recordset
-                                rst_horario_p.Open("select cuenta_mst,num_part,ret_cie_activo,ret_cie_lun,apertura,cierre,nom_cuenta,particion,ret_cie_mar,ret_cie_mie,ret_cie_jue,ret_cie_vie,ret_cie_sab,ret_cie_dom from horario where cuenta_mst = '" & sql_txt(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_txt(rst_part.Fields("num_part").Value.ToString) & "'", dbs, 2, 1)
+                                rst_horario_p.Open("select cuenta_mst,num_part,ret_cie_activo,ret_cie_lun,apertura,cierre,nom_cuenta,particion,ret_cie_mar,ret_cie_mie,ret_cie_jue,ret_cie_vie,ret_cie_sab,ret_cie_dom from horario where cuenta_mst = '" & sql_txt(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_txt(rst_part.Fields("num_part").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                 If Not (rst_horario_p.EOF) Then
 
@@ -1212,7 +1212,7 @@ Public Class Frm_state
                             ' Same closed-tile check as in the all-partitions branch.
                             If CheckBox2.Checked = True Then
                                 rst_cierre = New ADODB.Recordset
-                                rst_cierre.Open("select cuenta_mst, num_part, cierre from cierre where cuenta_mst = '" & sql_txt(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_txt(rst_part.Fields("num_part").Value.ToString) & "' and cierre > 0", dbs, 2, 1)
+                                rst_cierre.Open("select cuenta_mst, num_part, cierre from cierre where cuenta_mst = '" & sql_txt(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_txt(rst_part.Fields("num_part").Value.ToString) & "' and cierre > 0", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                 If rst_cierre.EOF = False Then
 
@@ -1232,7 +1232,7 @@ Public Class Frm_state
                             If CheckBox3.Checked = True Then
 
                                 rst_horario_p = New ADODB.Recordset
-                                rst_horario_p.Open("select cuenta_mst,num_part,ret_cie_activo,ret_cie_lun,apertura,cierre,nom_cuenta,particion,ret_cie_mar,ret_cie_mie,ret_cie_jue,ret_cie_vie,ret_cie_sab,ret_cie_dom from horario where cuenta_mst = '" & sql_txt(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_txt(rst_part.Fields("num_part").Value.ToString) & "'", dbs, 2, 1)
+                                rst_horario_p.Open("select cuenta_mst,num_part,ret_cie_activo,ret_cie_lun,apertura,cierre,nom_cuenta,particion,ret_cie_mar,ret_cie_mie,ret_cie_jue,ret_cie_vie,ret_cie_sab,ret_cie_dom from horario where cuenta_mst = '" & sql_txt(rst_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & sql_txt(rst_part.Fields("num_part").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                 If Not (rst_horario_p.EOF) Then
 
@@ -1648,7 +1648,7 @@ Public Class Frm_state
                     ' This query asks for apertura = '1', while the open tile in act_lv1 asks for
                     ' apertura > 0, so the two can disagree about the same row. With several
                     ' matching rows the first one returned is used; the query has no ORDER BY.
-                    rst.Open("select * from apertura where cuenta_mst = '" & sql_txt(cuenta) & "' and num_part = '" & sql_txt(num_part) & "' and apertura = '1'", dbs, 2, 1)
+                    rst.Open("select * from apertura where cuenta_mst = '" & sql_txt(cuenta) & "' and num_part = '" & sql_txt(num_part) & "' and apertura = '1'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rst.EOF = False Then
                         hora_ap = CDate(FormatDateTime(CDate(rst.Fields("fecha").Value.ToString), DateFormat.ShortDate))
                         ' hora is cut to hours and minutes like the current time, so the
@@ -1658,7 +1658,7 @@ Public Class Frm_state
                         rst_c = New ADODB.Recordset
                         ' A closing row with cierre = '1' wins over the opening row: the partition
                         ' counts as closed and is never reported late, whatever the times are.
-                        rst_c.Open("select * from cierre WHERE cuenta_mst = '" & sql_txt(cuenta) & "' and num_part = '" & sql_txt(num_part) & "' and cierre = '1'", dbs, 2, 1)
+                        rst_c.Open("select * from cierre WHERE cuenta_mst = '" & sql_txt(cuenta) & "' and num_part = '" & sql_txt(num_part) & "' and cierre = '1'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rst_c.EOF = True Then
                             ' Both recordsets are closed before this early return.
                             rst.Close()
@@ -1754,7 +1754,7 @@ Public Class Frm_state
 
                 ' SubItems(1) is the account and SubItems(3) the partition number, in the order
                 ' act_lv1 builds them.
-                rstx.Open("select cuenta_mst,num_part,nom_cuenta,particion from particiones where cuenta_mst = '" & sql_txt(ListView1.FocusedItem.SubItems(1).Text) & "' and num_part = '" & sql_txt(ListView1.FocusedItem.SubItems(3).Text) & "'", dbs, 2, 1)
+                rstx.Open("select cuenta_mst,num_part,nom_cuenta,particion from particiones where cuenta_mst = '" & sql_txt(ListView1.FocusedItem.SubItems(1).Text) & "' and num_part = '" & sql_txt(ListView1.FocusedItem.SubItems(3).Text) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If rstx.EOF = True Then
 
@@ -1810,7 +1810,7 @@ Public Class Frm_state
                         ' The id goes into the SQL as a number without quotes. Val reads the
                         ' leading digits of the tile text ("12" gives 12) and gives 0 when there
                         ' are none, so no quote character can reach the query from it.
-                        rst_part.Open("select nom_cuenta, cuenta_mst, num_part, particion, id from particiones where id = " & Val(ListView1.FocusedItem.Text), dbs, 2, 1)
+                        rst_part.Open("select nom_cuenta, cuenta_mst, num_part, particion, id from particiones where id = " & Val(ListView1.FocusedItem.Text), dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         ' If the id has no row, no menu is shown.
                         If rst_part.EOF = False Then

@@ -507,7 +507,7 @@ Partial Public Class Frmmon
                 Dim rst19 As New ADODB.Recordset
                 ' Single quotes are doubled so the account and partition stay inside their SQL
                 ' string literals. In ADO, 2 and 1 are a dynamic cursor and a read-only lock.
-                rst19.Open("select * from usuarios where cuenta_mst = '" + Replace(rst104.Fields("cuenta_mst").Value.ToString, "'", "''") + "' and num_part = '" + Replace(rst104.Fields("num_part").Value.ToString, "'", "''") + "'", dbs, 2, 1)
+                rst19.Open("select * from usuarios where cuenta_mst = '" + Replace(rst104.Fields("cuenta_mst").Value.ToString, "'", "''") + "' and num_part = '" + Replace(rst104.Fields("num_part").Value.ToString, "'", "''") + "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 Do Until rst19.EOF
 
                     Dim valor_us As Integer

@@ -392,7 +392,7 @@ Partial Public Class Frmmon
                 ' SubItems(9) holds the temporales indice. Cursor type 2 is a dynamic cursor and
                 ' lock type 3 is optimistic locking. If there is no focused item, this throws and
                 ' the Catch block runs.
-                rst.Open(comando_sql("select * from temporales where indice = ?", ListView1.FocusedItem.SubItems(9).Text), , 2, 3)
+                rst.Open(comando_sql("select * from temporales where indice = ?", ListView1.FocusedItem.SubItems(9).Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
                 ' No row means the event is no longer in temporales. The user is told that another
                 ' operator handled it.
@@ -481,7 +481,7 @@ Partial Public Class Frmmon
         Try
             ' Label4 holds the operator indice and Label3 holds the name. A new row is inserted
             ' only when no row matches both.
-            rst.Open(comando_sql("select * from operador where indice = ? and nombre = ?", Label4.Text, Label3.Text), , 2, 3)
+            rst.Open(comando_sql("select * from operador where indice = ? and nombre = ?", Label4.Text, Label3.Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If rst.EOF Then
                 comando_sql("insert into operador (indice,nombre) values (?,?)", Label4.Text, Label3.Text).Execute()
             Else

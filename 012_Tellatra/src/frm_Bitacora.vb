@@ -32,7 +32,7 @@ Public Class frm_Bitacora
         nuevo = False
         For i As Integer = 0 To 6
             Dim caja As TextBox = Me.Controls("TextBox" & (i + 1))
-            caja.Text = If(rst_bit.State = 0 OrElse rst_bit.EOF OrElse rst_bit.BOF, "", rst_bit.Fields(columnas(i)).Value.ToString)
+            caja.Text = If(rst_bit.State = ADODB.ObjectStateEnum.adStateClosed OrElse rst_bit.EOF OrElse rst_bit.BOF, "", rst_bit.Fields(columnas(i)).Value.ToString)
             caja.ReadOnly = True
         Next
     End Sub
@@ -85,7 +85,7 @@ Public Class frm_Bitacora
 
     ' Modify
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
-        If rst_bit.State = 0 OrElse rst_bit.EOF OrElse rst_bit.BOF Then Exit Sub
+        If rst_bit.State = ADODB.ObjectStateEnum.adStateClosed OrElse rst_bit.EOF OrElse rst_bit.BOF Then Exit Sub
         edita(False)
         nuevo = False
     End Sub
@@ -93,7 +93,7 @@ Public Class frm_Bitacora
     ' Delete the entry shown.
     Private Sub Button4_Click(sender As Object, e As EventArgs) Handles Button4.Click
         Try
-            If rst_bit.State = 0 OrElse rst_bit.EOF OrElse rst_bit.BOF Then Exit Sub
+            If rst_bit.State = ADODB.ObjectStateEnum.adStateClosed OrElse rst_bit.EOF OrElse rst_bit.BOF Then Exit Sub
             If MsgBox(If(idioma = "English", "Want to Delete the Record?", "Desea Eliminar el Registro?"), vbYesNo, If(idioma = "English", "Remove", "Eliminar")) = vbYes Then
                 rst_bit.Delete(ADODB.AffectEnum.adAffectCurrent)
                 rst_bit.Requery()

@@ -96,7 +96,7 @@ Public Class frm_aplicar_horarios
                         ' The existing contact is matched on account and number only, not
                         ' partition. One account with several partitions in the list is therefore
                         ' written once per ticked row.
-                        rst.Open("select * from emergentes where cuenta_mst = '" & texto_sql(ListView1.Items(i).Text) & "' and numero = '" & texto_sql(frm_emergentes.ListView1.FocusedItem.SubItems(1).Text) & "'", dbs, 2, 1)
+                        rst.Open("select * from emergentes where cuenta_mst = '" & texto_sql(ListView1.Items(i).Text) & "' and numero = '" & texto_sql(frm_emergentes.ListView1.FocusedItem.SubItems(1).Text) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If Not rst.EOF Then
                             ' Column sources in frm_emergentes' focused row: SubItems(1) numero,
                             ' (2) nombre, (3) relacion, (4) prioridad, (5) observacion. That row
@@ -143,7 +143,7 @@ Public Class frm_aplicar_horarios
                         Dim rst As New ADODB.Recordset
                         ' A user is keyed by account, partition number and usr. The recordset only
                         ' serves to test existence; changes go through dbs.Execute.
-                        rst.Open("select * from usuarios where cuenta_mst = '" & texto_sql(ListView1.Items(i).Text) & "' and num_part = '" & texto_sql(ListView1.Items(i).SubItems(2).Text) & "' and usr = '" & texto_sql(frm_usr.ComboBox1.Text) & "'", dbs, 2, 3)
+                        rst.Open("select * from usuarios where cuenta_mst = '" & texto_sql(ListView1.Items(i).Text) & "' and num_part = '" & texto_sql(ListView1.Items(i).SubItems(2).Text) & "' and usr = '" & texto_sql(frm_usr.ComboBox1.Text) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                         If Not rst.EOF Then
                             ' The TextBox order is not the column order: TextBox5 goes to
                             ' telefono2 and TextBox4 to titulo1. Keep the insert below in step.
@@ -195,7 +195,7 @@ Public Class frm_aplicar_horarios
                         Dim rst As New ADODB.Recordset
                         ' A zone is keyed by account, partition number and zone. inactiva is
                         ' stored as the text of CheckBox1.Checked, "True" or "False".
-                        rst.Open("select * from zonas where cuenta_mst = '" & texto_sql(ListView1.Items(i).Text) & "' and num_part = '" & texto_sql(ListView1.Items(i).SubItems(2).Text) & "' and zona = '" & texto_sql(frm_zonas.ComboBox1.Text) & "'", dbs, 2, 3)
+                        rst.Open("select * from zonas where cuenta_mst = '" & texto_sql(ListView1.Items(i).Text) & "' and num_part = '" & texto_sql(ListView1.Items(i).SubItems(2).Text) & "' and zona = '" & texto_sql(frm_zonas.ComboBox1.Text) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                         If Not rst.EOF Then
                             dbs.Execute("update zonas set descripcion = '" & texto_sql(frm_zonas.TextBox1.Text) & "', inactiva = '" & frm_zonas.CheckBox1.Checked.ToString & "', url_cam = '" & texto_sql(frm_zonas.TextBox2.Text) & "' where cuenta_mst = '" & texto_sql(ListView1.Items(i).Text) & "' and num_part = '" & texto_sql(ListView1.Items(i).SubItems(2).Text) & "' and zona = '" & texto_sql(frm_zonas.ComboBox1.Text) & "'")
                             If idioma = "English" Then
@@ -370,7 +370,7 @@ Public Class frm_aplicar_horarios
             rst_part = New Recordset
             ' rst_part stays open while the form is open and is closed in FormClosed. Cursor type
             ' 2 and lock type 1 are the ADO values adOpenDynamic and adLockReadOnly.
-            rst_part.Open("select num_part, particion, cuenta_mst, nom_cuenta from particiones", dbs, 2, 1)
+            rst_part.Open("select num_part, particion, cuenta_mst, nom_cuenta from particiones", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not rst_part.EOF
                 ' Column layout that every other method reads by index: Text is cuenta_mst,
                 ' SubItems(1) nom_cuenta, SubItems(2) num_part, SubItems(3) particion. Because
@@ -435,7 +435,7 @@ Public Class frm_aplicar_horarios
                     ' taken from.
                     For i = 0 To ListView1.Items.Count - 1
                         rst = New Recordset
-                        rst.Open("select * from tag_gprs where cuenta_mst = '" & texto_sql(ListView1.Items(i).Text) & "' and num_part = '" & texto_sql(ListView1.Items(i).SubItems(2).Text) & "' and tag = '" & texto_sql(frm_batones.ListView1.FocusedItem.SubItems(1).Text) & "'", dbs, 2, 3)
+                        rst.Open("select * from tag_gprs where cuenta_mst = '" & texto_sql(ListView1.Items(i).Text) & "' and num_part = '" & texto_sql(ListView1.Items(i).SubItems(2).Text) & "' and tag = '" & texto_sql(frm_batones.ListView1.FocusedItem.SubItems(1).Text) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                         If Not rst.EOF Then
                             dbs.Execute("update tag_gprs set cuenta_mst = '',num_part = '' where tag = '" & texto_sql(frm_batones.ListView1.FocusedItem.SubItems(1).Text) & "' and cuenta_mst = '" & texto_sql(ListView1.Items(i).Text) & "' and num_part = '" & texto_sql(ListView1.Items(i).SubItems(2).Text) & "'")
                             If idioma = "English" Then
@@ -454,7 +454,7 @@ Public Class frm_aplicar_horarios
                     ' open.
                     If ListView1.Items(e.Index).Checked = False Then
                         rst = New Recordset
-                        rst.Open("select * from tag_gprs where cuenta_mst = '" & texto_sql(ListView1.Items(e.Index).Text) & "' and num_part = '" & texto_sql(ListView1.Items(e.Index).SubItems(2).Text) & "' and tag = '" & texto_sql(frm_batones.ListView1.FocusedItem.SubItems(1).Text) & "'", dbs, 2, 3)
+                        rst.Open("select * from tag_gprs where cuenta_mst = '" & texto_sql(ListView1.Items(e.Index).Text) & "' and num_part = '" & texto_sql(ListView1.Items(e.Index).SubItems(2).Text) & "' and tag = '" & texto_sql(frm_batones.ListView1.FocusedItem.SubItems(1).Text) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                         ' After the clearing loop this normally finds nothing. The update below
                         ' matches on tag alone, so every tag_gprs row with this tag gets the new
                         ' account and partition.

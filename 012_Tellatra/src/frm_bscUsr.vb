@@ -40,7 +40,7 @@ Public Class frm_bscUsr
     End Sub
 
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
-        If rst_usr Is Nothing OrElse rst_usr.State = 0 OrElse rst_usr.EOF Then Exit Sub
+        If rst_usr Is Nothing OrElse rst_usr.State = ADODB.ObjectStateEnum.adStateClosed OrElse rst_usr.EOF Then Exit Sub
         rst_usr.MoveNext()
         muestra()
     End Sub

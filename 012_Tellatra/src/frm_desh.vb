@@ -123,7 +123,7 @@ Public Class frm_desh
                 Dim rst94 As New ADODB.Recordset
                 ' Cursor 2 with lock type 1 (adLockReadOnly). Only the first administracion row is
                 ' read; each non-empty channel field (correo, sms, telegram) queues one notice.
-                rst94.Open("select * from administracion", dbs, 2, 1)
+                rst94.Open("select * from administracion", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rst94.EOF Then
                     If rst94.Fields("correo").Value.ToString <> "" Then
                         If idioma = "English" Then
@@ -220,7 +220,7 @@ Public Class frm_desh
                             dbs.Execute("DELETE from deshabilitada where cuenta_mst = '" & sql_txt(ListView1.FocusedItem.SubItems(2).Text) & "'")
 
                             Dim rst94 As New ADODB.Recordset
-                            rst94.Open("select * from administracion", dbs, 2, 1)
+                            rst94.Open("select * from administracion", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If Not rst94.EOF Then
                                 If rst94.Fields("correo").Value.ToString <> "" Then
                                     If idioma = "English" Then
@@ -328,8 +328,8 @@ Public Class frm_desh
         rst80 = New ADODB.Recordset
         ' Cursor type 2 is adOpenDynamic and lock type 3 is adLockOptimistic. Both recordsets must
         ' be open before actualiza_lv1, which requeries rst80.
-        rst93.Open("select * from particiones", dbs, 2, 3)
-        rst80.Open("select * from deshabilitada", dbs, 2, 3)
+        rst93.Open("select * from particiones", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+        rst80.Open("select * from deshabilitada", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
         actualiza_lv1()
     End Sub

@@ -63,8 +63,8 @@ Public Class frm_hist
             rst_hst_clientes = New ADODB.Recordset
 
             ' Cursor type 2 and lock type 3 are adOpenDynamic and adLockOptimistic.
-            rst_hst_particiones.Open("select * from particiones", dbs, 2, 3)
-            rst_hst_clientes.Open("select * from cliente", dbs, 2, 3)
+            rst_hst_particiones.Open("select * from particiones", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+            rst_hst_clientes.Open("select * from cliente", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             ' Clients with a null or empty name are left out of the list, though the account
             ' search can still reach them.
             While rst_hst_clientes.EOF = False

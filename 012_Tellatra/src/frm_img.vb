@@ -116,7 +116,7 @@ Public Class frm_img
                 ' Cursor type 2 is adOpenDynamic and lock type 3 is adLockOptimistic. rst_img
                 ' stays open after loading because PictureBox4_Click reads ubicacion3 and nombre3
                 ' from it later, and FormClosed closes it. Only the first matching row is shown.
-                rst_img.Open(cmd_img, , 2, 3)
+                rst_img.Open(cmd_img, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Not rst_img.EOF Then
                     ' A NULL slot is skipped and its thumbnail stays empty. Slot N always goes to
                     ' PictureBox N+1.
@@ -501,7 +501,7 @@ Public Class frm_img
             ' Same size rule as in carga_img. cuenta_img is Nothing until carga_img has run, so
             ' before that it is sent as "".
             cmd_gmap.Parameters.Append(cmd_gmap.CreateParameter("cuenta", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(cuenta_img)), If(cuenta_img, "")))
-            rst_gmap.Open(cmd_gmap, , 2, 1)
+            rst_gmap.Open(cmd_gmap, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rst_gmap.EOF Then
                 If Not IsDBNull(rst_gmap.Fields("maps_google").Value) Then
                     If rst_gmap.Fields("maps_google").Value.ToString <> "" Then

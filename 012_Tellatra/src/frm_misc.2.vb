@@ -126,7 +126,7 @@ Partial Public Class frm_misc
                 ' Cursor type 2 and lock type 1 open a dynamic, read-only recordset. Only cliente
                 ' is checked, so rows in other tables that already carry the new number are not
                 ' detected.
-                rsmst1cons.Open("select cuenta from cliente where cuenta = '" & cuentanueva & "'", dbs, 2, 1)
+                rsmst1cons.Open("select cuenta from cliente where cuenta = '" & cuentanueva & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' EOF means no client has the new number, so the move can go ahead.
                 If rsmst1cons.EOF Then
                     ' All statements run in one transaction; if one fails, control jumps to the Catch

@@ -18,7 +18,7 @@ Partial Public Class frm_opclient
 
             ' Doubling single quotes keeps each value inside its SQL string literal. The options 2
             ' and 3 are a dynamic cursor with optimistic locking.
-            rst_horario.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_mst, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'", dbs, 2, 3)
+            rst_horario.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_mst, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If Not rst_horario.EOF Then
                 With rst_horario_rep
                     ' The opening rows are the only ones that carry "activo". They take it from
@@ -105,7 +105,7 @@ Partial Public Class frm_opclient
     Private Sub agrega_usuario_xls(cuenta_mst As String, num_part As String, rst_user_rep As ADODB.Recordset, nom_cuenta As String, particion As String)
         Dim rst_user As ADODB.Recordset = New ADODB.Recordset
 
-        rst_user.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_mst, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'", dbs, 2, 3)
+        rst_user.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_mst, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         Do While Not rst_user.EOF
             With rst_user_rep
                 .AddNew()
@@ -143,7 +143,7 @@ Partial Public Class frm_opclient
         Try
             Dim rst_zone As ADODB.Recordset = New ADODB.Recordset
 
-            rst_zone.Open("select * from zonas where cuenta_mst = '" & Replace(cuenta_mst, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'", dbs, 2, 3)
+            rst_zone.Open("select * from zonas where cuenta_mst = '" & Replace(cuenta_mst, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
             Do While Not rst_zone.EOF
                 rst_zone_rep.AddNew()

@@ -267,7 +267,7 @@ Public Class frm_sms_tag_gprs
             ListView2.Items.Clear()
             rst_tipos = New ADODB.Recordset
             ' CursorType 2 and LockType 1 open a dynamic, read-only recordset.
-            rst_tipos.Open("select * from tipos order by nombre asc", dbs, 2, 1)
+            rst_tipos.Open("select * from tipos order by nombre asc", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While rst_tipos.EOF <> True
                 ListView2.Items.Add(rst_tipos.Fields("nombre").Value.ToString())
                 ' Rewinds the linked types for every event type, so each name is compared against
@@ -353,6 +353,6 @@ Public Class frm_sms_tag_gprs
 
     Private Sub abrir_sql(ByVal rst As ADODB.Recordset, ByVal sql As String, ByVal ParamArray valores() As Object)
         ' Opens with the same dynamic, read-only cursor settings used elsewhere in this form.
-        rst.Open(crear_comando(sql, valores), , 2, 1)
+        rst.Open(crear_comando(sql, valores), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
     End Sub
 End Class

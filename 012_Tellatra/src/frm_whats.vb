@@ -50,7 +50,7 @@ Public Class frm_whats
 
         ' Cursor type 2 (adOpenDynamic) with lock type 1 (adLockReadOnly). The command already
         ' carries the connection, so that argument is left empty.
-        rst_sms.Open(comando_sql("select * from whats_msj_conf where cuenta = ?", cuenta), , 2, 1)
+        rst_sms.Open(comando_sql("select * from whats_msj_conf where cuenta = ?", cuenta), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
         Do Until rst_sms.EOF
 
             Dim lbl As ListViewItem = ListView1.Items.Add(rst_sms.Fields("id").Value.ToString)
@@ -243,7 +243,7 @@ Public Class frm_whats
                             If ListView2.Items(e.Index).Checked = False Then
 
                                 rst_tipos_whats = New ADODB.Recordset
-                                rst_tipos_whats.Open(comando_sql("select * from whats_msj_tipo where id_sms = ? and cuenta = ? and tipo = ?", ListView1.FocusedItem.Text, Label1.Text, ListView2.Items(e.Index).Text), , 2, 1)
+                                rst_tipos_whats.Open(comando_sql("select * from whats_msj_tipo where id_sms = ? and cuenta = ? and tipo = ?", ListView1.FocusedItem.Text, Label1.Text, ListView2.Items(e.Index).Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                 If rst_tipos_whats.EOF Then
 
                                     comando_sql("insert into whats_msj_tipo(cuenta,id_sms,tipo) values (?,?,?)", Label1.Text, ListView1.FocusedItem.Text, ListView2.Items(e.Index).Text).Execute()
@@ -281,7 +281,7 @@ Public Class frm_whats
             Dim rs As New ADODB.Recordset
 
             ' A null or empty service column leaves that radio button as it was.
-            rs.Open(comando_sql("select * from whats_msj_conf where id = ? and cuenta = ?", ListView1.FocusedItem.Text, Label1.Text), , 2, 1)
+            rs.Open(comando_sql("select * from whats_msj_conf where id = ? and cuenta = ?", ListView1.FocusedItem.Text, Label1.Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rs.EOF Then
 
                 If Not IsDBNull(rs.Fields("send_telegram").Value) Then
@@ -325,12 +325,12 @@ Public Class frm_whats
             rst_tipos_whats = New ADODB.Recordset
             ' Loads this number's linked types once. Each entry in tipos is then matched against
             ' them by name.
-            rst_tipos_whats.Open(comando_sql("select * from whats_msj_tipo where id_sms = ? and cuenta = ?", ListView1.FocusedItem.Text, Label1.Text), , 2, 1)
+            rst_tipos_whats.Open(comando_sql("select * from whats_msj_tipo where id_sms = ? and cuenta = ?", ListView1.FocusedItem.Text, Label1.Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ListView2.Items.Clear()
 
             rst_tipos = New ADODB.Recordset
-            rst_tipos.Open("select * from tipos order by nombre asc", dbs, 2, 1)
+            rst_tipos.Open("select * from tipos order by nombre asc", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do Until rst_tipos.EOF
 
                 ListView2.Items.Add(rst_tipos.Fields("nombre").Value.ToString)

@@ -29,7 +29,7 @@ Public Class frm_whats_group
 
         ' Cursor type 2 and lock type 1 are the ADODB dynamic cursor and read-only lock; this
         ' recordset is only read.
-        rst_sms.Open("select * from whats_msj_group_conf where grupo = '" & sql_texto(grupo) & "'", dbs, 2, 1)
+        rst_sms.Open("select * from whats_msj_group_conf where grupo = '" & sql_texto(grupo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
         Do While Not rst_sms.EOF
             With Me.ListView1.Items.Add(rst_sms.Fields("id").Value.ToString)
                 ' SubItems(1) holds the number and is what the duplicate check in Button1_Click
@@ -222,7 +222,7 @@ Public Class frm_whats_group
 
             ' Errors in this handler, including a missing focused item, are swallowed without a
             ' message.
-            tb_sms.Open("select * from whats_msj_group_conf where id = '" & sql_texto(ListView1.FocusedItem.Text) & "' and grupo = '" & sql_texto(Me.Label1.Text) & "'", dbs, 2, 1)
+            tb_sms.Open("select * from whats_msj_group_conf where id = '" & sql_texto(ListView1.FocusedItem.Text) & "' and grupo = '" & sql_texto(Me.Label1.Text) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If tb_sms.EOF = False Then
                 ' The radio buttons are set only when the stored value is present; otherwise they
                 ' keep their previous state.
@@ -260,7 +260,7 @@ Public Class frm_whats_group
                                  dbs, 2, 1)
             Me.ListView2.Items.Clear()
             rst_tipos = New ADODB.Recordset
-            rst_tipos.Open("select * from tipos order by nombre asc", dbs, 2, 1)
+            rst_tipos.Open("select * from tipos order by nombre asc", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While rst_tipos.EOF = False
                 Me.ListView2.Items.Add(rst_tipos.Fields("nombre").Value.ToString)
                 ' Requery rewinds the inner recordset so each type is compared against all stored

@@ -34,7 +34,7 @@ Public Class frm_whats_tag_gprs
         rst_sms = New ADODB.Recordset
         ListView1.Items.Clear()
         ' Cursor type 2 is dynamic and lock type 1 is read-only; rows are only read here.
-        rst_sms.Open(consulta("select * from whats_msj_tag_gprs_conf where  tag = ?", tag_gprs), , 2, 1)
+        rst_sms.Open(consulta("select * from whats_msj_tag_gprs_conf where  tag = ?", tag_gprs), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
         While Not rst_sms.EOF
             lst = ListView1.Items.Add(rst_sms.Fields("id").Value.ToString)
             lst.SubItems.Add(1).Text = rst_sms.Fields("num_sms").Value.ToString
@@ -178,7 +178,7 @@ Public Class frm_whats_tag_gprs
                             ' (insert), checked means unticking it (delete).
                             If Not ListView2.Items(e.Index).Checked Then
                                 rst_tipos_whats = New ADODB.Recordset
-                                rst_tipos_whats.Open(consulta("select * from whats_msj_tag_gprs_tipo where id_sms = ? and tag = ? and tipo = ?", ListView1.FocusedItem.Text, Label1.Text, ListView2.Items(e.Index).Text), , 2, 1)
+                                rst_tipos_whats.Open(consulta("select * from whats_msj_tag_gprs_tipo where id_sms = ? and tag = ? and tipo = ?", ListView1.FocusedItem.Text, Label1.Text, ListView2.Items(e.Index).Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                 ' Inserts only when no row exists yet, so ticking the same type
                                 ' again adds no duplicate.
                                 If rst_tipos_whats.EOF Then
@@ -205,7 +205,7 @@ Public Class frm_whats_tag_gprs
     Private Sub ListView1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ListView1.SelectedIndexChanged
         Try
             Dim con As New ADODB.Recordset
-            con.Open(consulta("select * from whats_msj_tag_gprs_conf where id = ? and tag = ?", ListView1.FocusedItem.Text, Label1.Text), , 2, 1)
+            con.Open(consulta("select * from whats_msj_tag_gprs_conf where id = ? and tag = ?", ListView1.FocusedItem.Text, Label1.Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not con.EOF Then
                 If Not IsDBNull(con.Fields("send_telegram").Value) Then
                     If Not con.Fields("send_telegram").Value.ToString = "" Then
@@ -237,12 +237,12 @@ Public Class frm_whats_tag_gprs
     Private Sub actualiza_lv2(id_sms As Long)
         Try
             rst_tipos_whats = New ADODB.Recordset
-            rst_tipos_whats.Open(consulta("select * from whats_msj_tag_gprs_tipo where id_sms = ? and tag = ?", ListView1.FocusedItem.Text, Label1.Text), , 2, 1)
+            rst_tipos_whats.Open(consulta("select * from whats_msj_tag_gprs_tipo where id_sms = ? and tag = ?", ListView1.FocusedItem.Text, Label1.Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ListView2.Items.Clear()
             rst_tipos = New ADODB.Recordset
             ' Ordering by nombre matches ListView2's ascending sort, so each added item lands
             ' last, which the Count - 1 index below relies on.
-            rst_tipos.Open("select * from tipos order by nombre asc", dbs, 2, 1)
+            rst_tipos.Open("select * from tipos order by nombre asc", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While Not rst_tipos.EOF
                 ListView2.Items.Add(rst_tipos.Fields("nombre").Value.ToString)
 

@@ -30,7 +30,7 @@ Public Class frm_zonas
             TextBox1.Text = ""
             ' Lists only the zones of this account and partition. 2 and 3 open a dynamic cursor
             ' with optimistic locking.
-            rst67.Open("select zona,num_part from zonas where cuenta_mst = '" & sql_txt(cuenta_zn) & "' and num_part = '" & sql_txt(num_part_zn) & "'", dbs, 2, 3)
+            rst67.Open("select zona,num_part from zonas where cuenta_mst = '" & sql_txt(cuenta_zn) & "' and num_part = '" & sql_txt(num_part_zn) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             Do While Not rst67.EOF
                 ' And evaluates both sides even for a Null value. DBNull.ToString gives an empty
                 ' string, so the second test does not throw and Null zones are skipped like empty
@@ -89,7 +89,7 @@ Public Class frm_zonas
 
     Private Sub ComboBox1_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBox1.SelectedIndexChanged
         Try
-            rst67.Open("select * from zonas where cuenta_mst = '" & sql_txt(cuenta_zn) & "' and num_part = '" & sql_txt(num_part_zn) & "' and zona = '" & sql_txt(ComboBox1.Text) & "'", dbs, 2, 3)
+            rst67.Open("select * from zonas where cuenta_mst = '" & sql_txt(cuenta_zn) & "' and num_part = '" & sql_txt(num_part_zn) & "' and zona = '" & sql_txt(ComboBox1.Text) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If Not rst67.EOF Then
                 TextBox1.Text = rst67.Fields("descripcion").Value.ToString
                 If Not IsDBNull(rst67.Fields("inactiva").Value) Then
@@ -310,7 +310,7 @@ Public Class frm_zonas
             Else
                 ' Whether this finds a row decides between update and insert. rst67 stays open
                 ' through the write and is closed afterwards.
-                rst67.Open("select * from zonas where cuenta_mst = '" & sql_txt(cuenta_zn) & "' and num_part = '" & sql_txt(num_part_zn) & "' and zona = '" & sql_txt(ComboBox1.Text) & "'", dbs, 2, 3)
+                rst67.Open("select * from zonas where cuenta_mst = '" & sql_txt(cuenta_zn) & "' and num_part = '" & sql_txt(num_part_zn) & "' and zona = '" & sql_txt(ComboBox1.Text) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Not rst67.EOF Then
                     ' inactiva is written as "True" or "False", the same text that
                     ' ComboBox1_SelectedIndexChanged reads back.
@@ -360,7 +360,7 @@ Public Class frm_zonas
             ' The operator is looked up by the text of Frmmon.Label4. Only a column h of "True"
             ' enables the disable checkbox. If no row matches, the checkbox keeps the enabled
             ' state set by the designer.
-            rst37.Open("select indice,h from operador where indice = '" & sql_txt(Frmmon.Label4.Text) & "'", dbs, 2, 3)
+            rst37.Open("select indice,h from operador where indice = '" & sql_txt(Frmmon.Label4.Text) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If Not rst37.EOF Then
                 If rst37.Fields("h").Value.ToString = "True" Then
                     CheckBox1.Enabled = True
@@ -394,7 +394,7 @@ Public Class frm_zonas
         Try
             ' Copying is allowed only into a partition with no zones yet. Lock type 1 opens this
             ' check read-only.
-            rst54.Open("select * from zonas where cuenta_mst = '" & sql_txt(cuenta_zn) & "' and num_part = '" & sql_txt(num_part_zn) & "'", dbs, 2, 1)
+            rst54.Open("select * from zonas where cuenta_mst = '" & sql_txt(cuenta_zn) & "' and num_part = '" & sql_txt(num_part_zn) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rst54.EOF Then
                 If idioma = "English" Then
                     MsgBox("Already Exists Records", MsgBoxStyle.Critical, "Error")
@@ -452,7 +452,7 @@ Public Class frm_zonas
                             ' Source rows are read from the account and partition that were typed
                             ' in. Each copy takes this form's account and partition, plus the
                             ' partition and account names currently in frm_client.
-                            rst55.Open("select * from zonas where cuenta_mst = '" & sql_txt(cuenta_cp) & "' and num_part = '" & sql_txt(particion_cp) & "'", dbs, 2, 1)
+                            rst55.Open("select * from zonas where cuenta_mst = '" & sql_txt(cuenta_cp) & "' and num_part = '" & sql_txt(particion_cp) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             copia_inicio = True
                             Do While Not rst55.EOF
                                 Dim inactiva_usr_cp As String = "False"

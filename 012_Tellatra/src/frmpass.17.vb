@@ -124,7 +124,7 @@ Partial Public Class frmpass
 
         ' base_dat runs only while server_rst is closed, so activating or reloading the window
         ' doesn't reopen it.
-        If server_rst.State = 0 Then
+        If server_rst.State = ADODB.ObjectStateEnum.adStateClosed Then
             base_dat()
         End If
 

@@ -34,7 +34,7 @@ Public Module Container
             End If
             cmd.CommandText &= " order by disp_gps.name"
             Dim rst As New ADODB.Recordset
-            rst.Open(cmd, , 2, 1)
+            rst.Open(cmd, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Dim capa As GMapOverlay = Nothing
             For Each o As GMapOverlay In mapa.Overlays

@@ -270,7 +270,7 @@ Module Container_est
         Next
         Dim resultado As New ADODB.Recordset
         ' The arguments 2 and 1 are adOpenDynamic and adLockReadOnly.
-        resultado.Open(comando, , 2, 1)
+        resultado.Open(comando, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
         Return resultado
     End Function
     ''' <summary>

@@ -38,12 +38,12 @@ Public Module agrega_lv
                             ' Cursor 2 and lock 1 are adOpenDynamic and adLockReadOnly, since the
                             ' rows are only read. Rows arrive in ascending prioridad, so 0 comes
                             ' before 1 and 1 before 9.
-                            RST_TMP.Open(comando_param(cn, "select * from temporales where tipo = ? ORDER BY prioridad ASC, fecha,hora desc limit 300", "tipo", filtrar_evento), , 2, 1)
+                            RST_TMP.Open(comando_param(cn, "select * from temporales where tipo = ? ORDER BY prioridad ASC, fecha,hora desc limit 300", "tipo", filtrar_evento), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         Else
                             If omitir_evento <> "" Then
-                                RST_TMP.Open(comando_param(cn, "select * from temporales where tipo != ? ORDER BY prioridad ASC, fecha,hora desc limit 300", "tipo", omitir_evento), , 2, 1)
+                                RST_TMP.Open(comando_param(cn, "select * from temporales where tipo != ? ORDER BY prioridad ASC, fecha,hora desc limit 300", "tipo", omitir_evento), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             Else
-                                RST_TMP.Open("select * from temporales ORDER BY prioridad ASC, fecha,hora desc limit 300", cn, 2, 1)
+                                RST_TMP.Open("select * from temporales ORDER BY prioridad ASC, fecha,hora desc limit 300", cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             End If
 
                         End If

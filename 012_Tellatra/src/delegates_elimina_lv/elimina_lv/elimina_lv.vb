@@ -35,7 +35,7 @@ Public Module elimina_lv
                             End If
                             RST_99 = New ADODB.Recordset
                             ' EOF means no row with this indice remains in temporales.
-                            RST_99.Open(comando_param(cn, "select indice from temporales where indice = ?", "indice", lv1.Items.Item(i).SubItems.Item(9).Text), , 2, 1)
+                            RST_99.Open(comando_param(cn, "select indice from temporales where indice = ?", "indice", lv1.Items.Item(i).SubItems.Item(9).Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If RST_99.EOF = True Then
                                 lv1.Items.Item(i).Remove()
                                 ' After Remove, the following item moves into index i. Stepping
