@@ -39,8 +39,7 @@ Partial Module Module2
             ' string literal instead of ending it.
             sql_horario = "select * from horario where cuenta_mst = '" & Replace(cuenta_m0, "'", "''") & "' and num_part = '" & Replace(num_part_m0, "'", "''") & "'"
 
-            ' In ADODB, cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly. The row
-            ' is only read here, never written.
+            ' The row is only read here, never written.
             rs_horario.Open(sql_horario, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' When no schedule row matches, both schedules are skipped and the function returns

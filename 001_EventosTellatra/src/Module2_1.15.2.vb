@@ -35,9 +35,8 @@ Partial Module Module2_1
             End If
             '-
             Datos_usr = New ADODB.Recordset
-            ' Single quotes are doubled so each value stays inside its SQL string literal. Options
-            ' 2 and 1 are ADODB adOpenDynamic and adLockReadOnly. Note that cuenta_mst is matched
-            ' to num_part and num_part to cta_msr.
+            ' Single quotes are doubled so each value stays inside its SQL string literal. Note
+            ' that cuenta_mst is matched to num_part and num_part to cta_msr.
             Datos_usr.Open("select * from usuarios where cuenta_mst = '" & Replace(CStr(num_part), "'", "''") & "' and num_part = '" & Replace(CStr(cta_msr), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             'if error
             Try

@@ -22,8 +22,7 @@ Partial Module Module2_1
 
         Try
             Try
-                ' Doubling single quotes keeps the value inside the SQL literal. Cursor type 2 is
-                ' adOpenDynamic and lock type 1 is adLockReadOnly.
+                ' Doubling single quotes keeps the value inside the SQL literal.
                 rec_m1.Open("select * from particiones where cuenta_mst = '" & Replace(cuenta_m1, "'", "''") & "' and num_part = '" & Replace(num_part_m1, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 ' The event is logged even when the partition row is missing, with placeholder

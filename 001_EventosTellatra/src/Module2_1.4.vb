@@ -44,8 +44,8 @@ Partial Module Module2_1
             Dim rec011 As New Recordset
 
 
-            ' Cursor type 2 (adOpenDynamic) and lock type 1 (adLockReadOnly) are used for every
-            ' query in this method; only the first matching client row is read.
+            ' The same dynamic, read-only cursor is used for every query in this method; only the
+            ' first matching client row is read.
             rec011.Open(crea_comando_param("Select cuenta,nombre,maps_google from cliente where cuenta = ?", cuenta_tsk), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rec011.EOF Then
                 ' The link is built only from a non-null, non-empty maps_google value, passed

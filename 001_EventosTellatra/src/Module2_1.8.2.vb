@@ -26,8 +26,7 @@ Partial Module Module2_1
 
             rs = New ADODB.Recordset
             ' Single quotes in the key values are doubled so they stay inside the SQL string
-            ' literals. Cursor type 2 and lock type 1 are ADO's adOpenDynamic and adLockReadOnly,
-            ' and the row is only read.
+            ' literals. The row is only read.
             rs.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_m1, "'", "''") & "' and num_part = '" & Replace(num_part_m1, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' No row means no schedule, so the function falls through and returns False. Only the

@@ -22,9 +22,8 @@ Partial Module Module2_2
         Try
             Try
                 rs = New ADODB.Recordset()
-                ' Cursor type 2 and lock type 1 are the ADO dynamic cursor and read-only lock. The
-                ' recordset is only used to check whether the row exists, to choose between update
-                ' and insert.
+                ' The recordset is only used to check whether the row exists, to choose between
+                ' update and insert.
                 rs.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & texto_sql(cuenta_m2) & "' and num_part = '" & texto_sql(num_part_m2) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs.EOF <> True Then
                     Try

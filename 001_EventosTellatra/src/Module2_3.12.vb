@@ -54,8 +54,7 @@ Partial Module Module2_3
             ' and an empty account still gets size 1.
             cmd_us_apert_m3.Parameters.Append(cmd_us_apert_m3.CreateParameter("cuenta_mst", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(cuenta_us_apert_m3)), cuenta_us_apert_m3))
             cmd_us_apert_m3.Parameters.Append(cmd_us_apert_m3.CreateParameter("num_part", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(part_us_apert_m3)), part_us_apert_m3))
-            ' ADODB cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly; the rows are
-            ' only read, never edited.
+            ' The rows are only read, never edited.
             rs_us_apert_m3_nt_m3.Open(cmd_us_apert_m3, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Try
                 ' When either test fails, the loop is skipped entirely and control falls through

@@ -19,8 +19,7 @@ Partial Module Module2_3
             Try
                 'iniica tabla cierre
                 rs_cierre = New ADODB.Recordset
-                ' The arguments 2 and 1 are ADODB's adOpenDynamic cursor and adLockReadOnly lock;
-                ' the recordset is only read to test whether a row exists, and all writes go
+                ' The recordset is only read to test whether a row exists, and all writes go
                 ' through dbs.Execute.
                 rs_cierre.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' EOF is False when at least one row matches this account and partition; the row

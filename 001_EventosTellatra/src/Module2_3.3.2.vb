@@ -70,8 +70,7 @@ Partial Module Module2_3
             End Try
 
             rs_d = New ADODB.RecordsetClass
-            ' Cursor type 2 and lock type 1 open a dynamic, read-only recordset. Every later query
-            ' uses the same pair.
+            ' Every later query uses the same dynamic, read-only cursor.
             rs_d.Open("select * from zonas where cuenta_mst = '" & sql_texto_cid(cliente_CID) & "' and num_part = '" & sql_texto_cid(num_part_CID) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             '_________________________________________________________________________________________________________________
             If Len(origen_gps) < 3 Then

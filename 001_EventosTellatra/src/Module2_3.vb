@@ -228,8 +228,7 @@ Partial Module Module2_3
             ' - SDI:7".
             If id_bosh_m3 > 0 Then
 
-                ' Cursor type 2 and lock type 1 are the ADODB dynamic cursor and read-only lock;
-                ' the card id is looked up as a user number in usuarios.
+                ' The card id is looked up as a user number in usuarios.
                 usr_bosh.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m3 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If usr_bosh.EOF = False Then

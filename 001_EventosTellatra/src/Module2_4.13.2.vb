@@ -43,8 +43,7 @@ Partial Module Module2_4
                 usuario_m4_m4 = adc_id_fa_ap_nt_m4
             End If
             ' Doubling each apostrophe keeps the value inside the SQL literal: O'Brien becomes
-            ' O''Brien. Both the account and the partition are compared as quoted text. The 2 and
-            ' 1 are the ADODB values adOpenDynamic and adLockReadOnly.
+            ' O''Brien. Both the account and the partition are compared as quoted text.
             rs_asig_ap_nt_m4.Open("select * from usuarios where cuenta_mst = '" & Replace(CStr(codigo_SIA_ap_nt_m4), "'", "''") & "' and num_part = '" & Replace(CStr(numero_particion_ap_nt_m4), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Try
                 ' The user lookup only runs when the value at index 13 is shorter than 3

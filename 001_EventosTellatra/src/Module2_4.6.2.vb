@@ -50,8 +50,7 @@ Partial Module Module2_4
         ' closes the channel's recordsets.
         Try
             rs_evento = New ADODB.Recordset
-            ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly. The connection
-            ' comes from the Command, so no connection argument is passed.
+            ' The connection comes from the Command, so no connection argument is passed.
             rs_evento.Open(sql_cmd_gps("select * from correos_tag_gprs_conf where cuenta = ? and tag = ?", cuenta_gps_send_sms_msj_whats, tag_gps_send_sms_msj_whats), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While rs_evento.EOF = False
                 rs2_gps = New ADODB.Recordset

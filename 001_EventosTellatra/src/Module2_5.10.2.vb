@@ -45,9 +45,8 @@ Partial Module Module2_5
             ' two ? placeholders, so cuenta_mst must be appended before num_part.
             cmd_horario.Parameters.Append(cmd_horario.CreateParameter("cuenta_mst", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Len(cuenta_m5) + 1, cuenta_m5 & ""))
             cmd_horario.Parameters.Append(cmd_horario.CreateParameter("num_part", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Len(num_part_m5) + 1, num_part_m5 & ""))
-            ' 2 and 1 are the ADO values for a dynamic cursor and read-only locking. Only the
-            ' first matching row is read. Any further rows for the same account and partition play
-            ' no part.
+            ' Only the first matching row is read. Any further rows for the same account and
+            ' partition play no part.
             rs2.Open(cmd_horario, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ''objeto activo?

@@ -50,8 +50,7 @@ Partial Module Module2_5
                 tipo_ap_nt_m5 = cod_eve_ap_nt_m5
             End If
             ' Single quotes in both values are doubled so they stay inside the SQL string
-            ' literals; 2 and 1 are the ADODB dynamic cursor and read-only lock, opened on the
-            ' shared dbs connection.
+            ' literals. The recordset is opened on the shared dbs connection.
             rs_ap_nt_m5.Open("select * from usuarios where cuenta_mst = '" & Replace(codigo_SIA_ap_nt_m5 & "", "'", "''") & "' and num_part = '" & Replace(numero_particion_ap_nt_m5 & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Try
                 ' Len of Nothing is 0, so a missing raw zone also enters the user scan; a zone of

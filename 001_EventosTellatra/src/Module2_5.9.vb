@@ -38,9 +38,8 @@ Partial Module Module2_5
             hora_pasada = Format(Date.Now.ToUniversalTime.ToLocalTime, "HH:mm:ss")
 
             ' Fetches the schedule row for this account and partition, doubling single quotes so
-            ' both values stay inside their SQL string literals. Cursor type 2 and lock type 1 are
-            ' ADO's adOpenDynamic and adLockReadOnly. Only the current, first row is read, so any
-            ' further matching rows are ignored.
+            ' both values stay inside their SQL string literals. Only the current, first row is
+            ' read, so any further matching rows are ignored.
             Sql.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_m5, "'", "''") & "' and num_part = '" & Replace(num_part_m5, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' With no schedule row, nothing below applies, and execution goes straight to the

@@ -19,8 +19,7 @@ Partial Module Module2_6
         Try
             Try
                 rec_apertura = New ADODB.Recordset
-                ' The 2 and 1 are the ADODB cursor and lock types, a dynamic read-only cursor. The
-                ' recordset is only used to test whether a row exists; all writes go through
+                ' The recordset is only used to test whether a row exists; all writes go through
                 ' dbs.Execute.
                 rec_apertura.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & sql_txt_m6(cuenta_m6) & "' and num_part = '" & sql_txt_m6(num_part_m6) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' Update when the account and partition already have a row, insert otherwise, so

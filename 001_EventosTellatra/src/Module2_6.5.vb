@@ -68,8 +68,8 @@ Partial Module Module2_6
 
             'correos
             recset_part_cam = New ADODB.Recordset
-            ' Options 2 and 1 are adOpenDynamic and adLockReadOnly. The connection comes from the
-            ' Command built by comando_sql_m6, so none is passed here.
+            ' The connection comes from the Command built by comando_sql_m6, so none is passed
+            ' here.
             recset_part_cam.Open(comando_sql_m6("select * from correos_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             While recset_part_cam.EOF = False

@@ -46,8 +46,7 @@ Partial Module Module2_7
             ' empty string, so a Nothing argument is sent as empty text with size 1.
             cmd_m7.Parameters.Append(cmd_m7.CreateParameter("cuenta_mst", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Len(cuenta_m7) + 1, If(cuenta_m7, "")))
             cmd_m7.Parameters.Append(cmd_m7.CreateParameter("num_part", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Len(num_part_m7) + 1, If(num_part_m7, "")))
-            ' CursorType 2 is adOpenDynamic and LockType 1 is adLockReadOnly. The row is only
-            ' read, never written.
+            ' The row is only read, never written.
             rs_m7.Open(cmd_m7, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' No schedule row for this account and partition skips straight to the end, giving

@@ -67,8 +67,7 @@ Partial Module Module2_7
                 tx_usuario = tx_block
             End If
 
-            ' Quotes are doubled so the values stay inside the SQL literals. Cursor type 2 and
-            ' lock type 1 are ADODB's dynamic cursor and read-only lock.
+            ' Quotes are doubled so the values stay inside the SQL literals.
             Call rs_cierre_usr.Open("select * from usuarios where cuenta_mst = '" & Replace(tx_cod_usuario & "", "'", "''") & "' and num_part = '" & Replace(tx_num_part & "", "'", "''") & "'", Module1.dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try

@@ -196,7 +196,6 @@ Partial Module Module2_7
                     Dim texto As String = valor & ""
                     cmd_ins.Parameters.Append(cmd_ins.CreateParameter(, ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, texto.Length), If(TypeOf valor Is DBNull, valor, texto)))
                 Next
-                ' 1 is adCmdText, so the command is sent as plain SQL text.
                 cmd_ins.Execute(, , ADODB.CommandTypeEnum.adCmdText)
 
             Catch ex As Exception

@@ -43,8 +43,7 @@ Partial Module Module2_8
             End If
 
             ' Quotes are doubled so names containing an apostrophe still form valid SQL, and & ""
-            ' turns Nothing into an empty string. Cursor type 2 is adOpenDynamic and lock type 1
-            ' is adLockReadOnly, so the rows are only read.
+            ' turns Nothing into an empty string. The rows are only read.
             rs2.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_pas & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Try
                 ' The user path runs only for a filter code shorter than 3 characters; Len of

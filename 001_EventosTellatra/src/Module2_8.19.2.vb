@@ -31,8 +31,7 @@ Partial Module Module2_8
             If val_cuenta_rpt(codigo_hst_cta0) = True Then
                 Return True
             End If
-            ' Arguments 2 and 1 are adOpenDynamic and adLockReadOnly. The recordset is only used
-            ' to test whether the row exists.
+            ' The recordset is only used to test whether the row exists.
             query_hst_cta.Open(comando_param_m8(dbs, "select cuenta_mst, num_part from hist_cuentas where cuenta_mst = ? and num_part = ?", cuenta_mst_hst_cta0, num_part_hst_cta0), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If query_hst_cta.EOF = False Then
                 ' The update keeps the key columns in the WHERE clause, so its parameter order

@@ -184,8 +184,7 @@ Partial Module Module2_8
 
                 ' Each ? takes the argument at the same position after the SQL text, so the column
                 ' list and the argument list have to be changed together. fecha_mon and hora_mon
-                ' are module values and are not read from the array. The option value 1 is
-                ' adCmdText.
+                ' are module values and are not read from the array.
                 comando_m8(cn_historia, "insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) " & "VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)",
                            cuenta_mst_x, fecha_mon, lon_x, hora_mon, num_part_x, codigo_x, linea_x, receptor_x, lat_x, descrip_x, type_x, infor_x, "Registro Automático del Sistema", speed_x, head_x, part_x, opr_x, alti_x).Execute(, , ADODB.CommandTypeEnum.adCmdText)
 

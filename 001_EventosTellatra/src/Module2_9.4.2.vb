@@ -13,8 +13,7 @@ Partial Module Module2_9
         Dim rss_dis As ADODB.Recordset
         Dim rs_dispositivos As New ADODB.Recordset
         Try
-            ' Doubling apostrophes keeps a tag containing one inside the SQL literal. Open
-            ' arguments 2 and 1 are the ADO dynamic cursor and read-only lock.
+            ' Doubling apostrophes keeps a tag containing one inside the SQL literal.
             rs_dispositivos.Open("select * from tag_gprs where  tag_gprs = '" & Replace(tag_gprs_m9, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rs_dispositivos.EOF Then
                 ' A tag row whose name is null or empty is queued without a name, as an unknown

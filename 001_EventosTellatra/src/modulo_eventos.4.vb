@@ -14,7 +14,6 @@ Partial Public Class modulo_eventos
         ' ADO rejects a zero Size for a variable-length parameter, so Len of an empty or Nothing
         ' tag is raised to 1, and Nothing is sent as an empty string.
         comando_gps.Parameters.Append(comando_gps.CreateParameter("tag_gprs", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(tag_gprs_m2)), If(tag_gprs_m2, "")))
-        ' The cursor type is 2 (adOpenDynamic) and the lock type is 1 (adLockReadOnly).
         conexion_gps.Open(comando_gps, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
         If conexion_gps.EOF = False Then
 
