@@ -44,9 +44,7 @@ Partial Public Class Telegram
                     Try
 
                         rs = New Recordset
-                        ' Cursor type 2 and lock type 1 are ADODB's adOpenDynamic and
-                        ' adLockReadOnly. With no order by, the database decides which queued row
-                        ' comes first.
+                        ' With no order by, the database decides which queued row comes first.
                         rs.Open("select * from whats_msj where service = 'Telegram' limit 1", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If rs.EOF = False Then
