@@ -42,7 +42,6 @@ Public Class frm_aplicar_horarios
             ListView1.Items.Clear()
             If rst_part IsNot Nothing AndAlso rst_part.State = ADODB.ObjectStateEnum.adStateOpen Then rst_part.Close()
             rst_part = New ADODB.Recordset
-            ' 2 and 1 are adOpenDynamic and adLockReadOnly.
             rst_part.Open("select num_part, particion, cuenta_mst, nom_cuenta from particiones", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do Until rst_part.EOF
                 Dim dato As New ADODB.Recordset
