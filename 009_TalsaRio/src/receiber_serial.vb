@@ -35,8 +35,7 @@ Partial Module receiber_serial
             End If
 
             rs = New ADODB.Recordset
-            ' Cursor type 2 is adOpenDynamic and lock type 3 is adLockOptimistic. Only the first
-            ' row is read.
+            ' Only the first row is read.
             rs.Open("select * from puerto", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs.EOF = False Then
                 ' A null or empty port name means the port is not in use. Nothing is opened and no
