@@ -368,8 +368,7 @@ Public Class frm_aplicar_horarios
             End If
             ListView1.Items.Clear()
             rst_part = New Recordset
-            ' rst_part stays open while the form is open and is closed in FormClosed. Cursor type
-            ' 2 and lock type 1 are the ADO values adOpenDynamic and adLockReadOnly.
+            ' rst_part stays open while the form is open and is closed in FormClosed.
             rst_part.Open("select num_part, particion, cuenta_mst, nom_cuenta from particiones", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not rst_part.EOF
                 ' Column layout that every other method reads by index: Text is cuenta_mst,

@@ -113,9 +113,9 @@ Public Class frm_img
                 ' at least 1 and a Nothing account is sent as "". For account "A123" the size is
                 ' 4.
                 cmd_img.Parameters.Append(cmd_img.CreateParameter("cuenta_mst", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(cuenta)), If(cuenta, "")))
-                ' Cursor type 2 is adOpenDynamic and lock type 3 is adLockOptimistic. rst_img
-                ' stays open after loading because PictureBox4_Click reads ubicacion3 and nombre3
-                ' from it later, and FormClosed closes it. Only the first matching row is shown.
+                ' rst_img stays open after loading because PictureBox4_Click reads ubicacion3 and
+                ' nombre3 from it later, and FormClosed closes it. Only the first matching row
+                ' is shown.
                 rst_img.Open(cmd_img, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Not rst_img.EOF Then
                     ' A NULL slot is skipped and its thumbnail stays empty. Slot N always goes to

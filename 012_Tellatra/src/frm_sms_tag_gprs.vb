@@ -266,7 +266,6 @@ Public Class frm_sms_tag_gprs
             abrir_sql(rst_tipos_sms, "select * from sms_msj_tag_gprs_tipo where id_sms = ? and tag = ?", ListView1.FocusedItem.Text, Label1.Text)
             ListView2.Items.Clear()
             rst_tipos = New ADODB.Recordset
-            ' CursorType 2 and LockType 1 open a dynamic, read-only recordset.
             rst_tipos.Open("select * from tipos order by nombre asc", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While rst_tipos.EOF <> True
                 ListView2.Items.Add(rst_tipos.Fields("nombre").Value.ToString())

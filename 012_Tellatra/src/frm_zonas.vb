@@ -28,8 +28,7 @@ Public Class frm_zonas
             zona_mrz = ComboBox1.Text
             ComboBox1.Items.Clear()
             TextBox1.Text = ""
-            ' Lists only the zones of this account and partition. 2 and 3 open a dynamic cursor
-            ' with optimistic locking.
+            ' Lists only the zones of this account and partition.
             rst67.Open("select zona,num_part from zonas where cuenta_mst = '" & sql_txt(cuenta_zn) & "' and num_part = '" & sql_txt(num_part_zn) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             Do While Not rst67.EOF
                 ' And evaluates both sides even for a Null value. DBNull.ToString gives an empty
@@ -392,8 +391,7 @@ Public Class frm_zonas
         Dim rst55 As New ADODB.Recordset
         Dim copia_inicio As Boolean = False
         Try
-            ' Copying is allowed only into a partition with no zones yet. Lock type 1 opens this
-            ' check read-only.
+            ' Copying is allowed only into a partition with no zones yet.
             rst54.Open("select * from zonas where cuenta_mst = '" & sql_txt(cuenta_zn) & "' and num_part = '" & sql_txt(num_part_zn) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rst54.EOF Then
                 If idioma = "English" Then
