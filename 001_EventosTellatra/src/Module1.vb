@@ -464,8 +464,7 @@ Module Module1
             rst_cent_cost.Close()
             rst_cent_cost = Nothing
             ' The 24 placeholders bind by position to the 24 listed columns, so the values must
-            ' stay in the same order. Every value is sent as text, prioridad included. The last
-            ' argument 1 is adCmdText.
+            ' stay in the same order. Every value is sent as text, prioridad included.
             comando_sql(hist_cn, "insert into t_" + cuenta + "historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,comentario,opr,receptor,linea,clacificar,fecha_organizacion,hora_organizacion,fecha_recepcion,hora_recepcion,fecha_despacho,hora_despacho,centro_costos) VALUES (" + "?,?,?,?," + "?,?,?,?," + "?,?,?,?," + "?,?,?,?," + "?,?,?,?," + "?,?,?,?" + ")", cuenta, fecha, prioridad, hora, nom_cuenta, particion, tipo, codigo, descripcion, num_part, hora_mon, fecha_mon, comentario, operador, receptor, linea, operador, fecha, hora, fecha, hora, fecha_mon, hora_mon, centro_cost).Execute(afectados, , ADODB.CommandTypeEnum.adCmdText)
 
             hist_cn.Close()

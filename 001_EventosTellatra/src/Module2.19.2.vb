@@ -226,7 +226,6 @@ Partial Module Module2
                     Dim texto_hist As String = valor_hist & ""
                     cmd_hist.Parameters.Append(cmd_hist.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, texto_hist.Length), If(TypeOf valor_hist Is DBNull, CObj(DBNull.Value), CObj(texto_hist))))
                 Next
-                ' Option 1 is adCmdText.
                 cmd_hist.Execute(, , ADODB.CommandTypeEnum.adCmdText)
             Catch ex As Exception
                 Err.Clear()

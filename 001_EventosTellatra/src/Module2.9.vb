@@ -34,8 +34,7 @@ Partial Module Module2
             ' For example, 17:45:12 on any date becomes just 17:45:12.
             horario_c_inicio = Format(CDate(TiempoUniversal.ToLocalTime), "HH:mm:ss")
             ' Single quotes in both keys are doubled so the values stay inside their SQL literals.
-            ' Cursor type 2 and lock type 1 are the ADODB dynamic and read-only settings. Only the
-            ' first returned row is ever examined.
+            ' Only the first returned row is ever examined.
             rspassdm0.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_m0, "'", "''") & "' and num_part = '" & Replace(num_part_m0, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' With no schedule row for this account and partition, both schedules are skipped and
             ' the function ends False.

@@ -28,9 +28,8 @@ Partial Module Module2_1
         Try
             Try
                 ADOLk = New ADODB.Recordset
-                ' Cursor type 2 is dynamic and lock type 1 is read-only. The recordset is only
-                ' used to test whether a row exists for this account and partition, so it decides
-                ' between an update and an insert.
+                ' The recordset is only used to test whether a row exists for this account and
+                ' partition, so it decides between an update and an insert.
                 ADOLk.Open(comando_sql("select cuenta_mst,num_part from cierre where cuenta_mst = ? and num_part = ?", cuenta_m1, num_part_m1), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not ADOLk.EOF Then
                     ' An existing row gets its closing flag set to '1' and its date and time

@@ -28,8 +28,7 @@ Partial Module Module2_1
             Dim url_google As String = ""
             Dim maps_google As String = ""
             rs1 = New ADODB.Recordset
-            ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly. Every query here
-            ' only reads.
+            ' Every query here only reads.
             rs1.Open("Select cuenta,nombre,maps_google from cliente where cuenta = '" & sql_texto(cta_sms1) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rs1.EOF Then
                 If Not IsDBNull(rs1.Fields("maps_google").Value) Then

@@ -44,8 +44,7 @@ Partial Module Module2_1
             ' day. For example, 14:05:30 on any date becomes 14:05:30 on the base date, so every
             ' comparison below is by time of day alone.
             Dim time As DateTime = Format(fecha.ToLocalTime(), "HH:mm:ss")
-            ' Single quotes in both keys are doubled before they go into the SQL text. The values
-            ' 2 and 1 are the ADO settings for a dynamic cursor and read-only locking. dbs is an
+            ' Single quotes in both keys are doubled before they go into the SQL text. dbs is an
             ' open connection defined outside this function.
             rs.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_m1, "'", "''") & "' and num_part = '" & Replace(num_part_m1, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 

@@ -36,8 +36,7 @@ Partial Module Module2_2
 
         Try
 
-            ' The recordset only checks whether a row exists for this account and partition; ADO
-            ' cursor type 2 is dynamic and lock type 1 is read-only.
+            ' The recordset only checks whether a row exists for this account and partition.
             rs_test.Open("select * from autotest where cuenta_mst = '" & texto_sql(cuenta_mst) & "' and num_part = '" & texto_sql(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             If rs_test.EOF = False Then

@@ -187,9 +187,8 @@ Partial Module Module2_2
             Try
                 ' fecha/hora and the organizacion/recepcion pairs take the event's date and time;
                 ' an empty hora_hist goes to the TIME column hora as NULL, since it refuses ''.
-                ' fecha_d/hora_d and the despacho pair take fecha_mon/hora_mon. Option 1 runs the
-                ' string as command text. An insert failure is only logged, and only errors that
-                ' reach the outer Catch queue a retry.
+                ' fecha_d/hora_d and the despacho pair take fecha_mon/hora_mon. An insert failure is
+                ' only logged, and only errors that reach the outer Catch queue a retry.
                 cn_hist.Execute("insert into " & hist_tabla(ID) & " " &
                                 "(cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,comentario,opr,receptor,linea,clacificar," &
                                 "fecha_organizacion,hora_organizacion,fecha_recepcion,hora_recepcion,fecha_despacho,hora_despacho,centro_costos) VALUES ('" &

@@ -36,8 +36,7 @@ Partial Module Module2_2
             ' the parameter size is then 1.
             cmd.Parameters.Append(cmd.CreateParameter("cuenta_mst", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Len(cuenta_m2) + 1, cuenta_m2 & ""))
             cmd.Parameters.Append(cmd.CreateParameter("num_part", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Len(num_part_m2) + 1, num_part_m2 & ""))
-            ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly. Only the first
-            ' matching row is ever read.
+            ' Only the first matching row is ever read.
             lista_user.Open(cmd, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             'en caso de que lista_user no tenga información a mostrar, no se hará ningún bloque y se sale el procedimiento
             If lista_user.EOF = False Then

@@ -43,8 +43,8 @@ Partial Module Module2_3
             If Val(usuario_historia) = 0 And n_usuario > 0 Then usuario_historia = n_usuario
 
             ' Single quotes are doubled before being concatenated into the SQL, so a value like
-            ' O'Neil stays inside its literal. Cursor type 2 is dynamic and lock type 1 is
-            ' read-only, which is enough for reading the user rows.
+            ' O'Neil stays inside its literal. A read-only cursor is enough for reading the user
+            ' rows.
             usuarios.Open("select * from usuarios where cuenta_mst = '" & Replace(codigo_SIA_CI_NT_m3 & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try

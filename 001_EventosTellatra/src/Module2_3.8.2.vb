@@ -24,8 +24,7 @@ Module Module2_3
             sdate_eval = Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss")
             rsHor = New ADODB.Recordset
             ' Single quotes in both values are doubled so each value stays inside its SQL
-            ' string literal. Cursor type 2 and lock type 1 are the ADODB dynamic cursor and
-            ' read-only lock, and the row is only read.
+            ' string literal. The row is only read.
             rsHor.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_m3, "'", "''") & "' and num_part = '" & Replace(num_part_m3, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' When the account and partition have no schedule row, the result stays False.
             If Not rsHor.EOF Then

@@ -42,8 +42,7 @@ Partial Module Module2_4
 
             rec_user = New ADODB.Recordset
             ' Single quotes are doubled so the values stay inside the SQL string literals, and
-            ' appending "" turns a Nothing value into an empty string. Cursor type 2 and lock type
-            ' 1 are the ADO dynamic cursor and read-only lock.
+            ' appending "" turns a Nothing value into an empty string.
             rec_user.Open("select * from usuarios where cuenta_mst = '" & Replace(cta & "", "'", "''") & "' and num_part = '" & Replace(particion & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Dim usuario_encontrado As Boolean = False

@@ -23,8 +23,7 @@ Partial Module Module2_4
         Try
             Try
                 ' The account code has single quotes doubled, but the partition is concatenated as
-                ' is, so it must already be the three-digit string from event_call. Cursor type
-                ' 2 and lock type 1 are ADO's dynamic cursor and read-only lock.
+                ' is, so it must already be the three-digit string from event_call.
                 rs_particiones_desh_m4.Open("select * from particiones where cuenta_mst = '" & Replace(CStr(codigo_desh_m4), "'", "''") & "' and num_part = '" & num_part_desh_m4 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 ' Only the first matching partition row is read; its nom_cuenta and particion fill

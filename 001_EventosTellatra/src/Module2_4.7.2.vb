@@ -88,8 +88,7 @@ Module Module2_4
         Dim tb_sms_msj_58_m4 As String = "sms_msj_" + puerto_sms_msj_m4
         Dim tableX1_sms_msj_m4 As New Recordset
         Try
-            ' Only the first sms_conf row is read. Cursor type 2 is dynamic and lock type 1 is
-            ' read-only.
+            ' Only the first sms_conf row is read.
             tableX1_sms_msj_m4.Open("select * from sms_conf", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If tableX1_sms_msj_m4.EOF = False Then
                 ' The port string is compared as a number. A non-numeric port throws here and

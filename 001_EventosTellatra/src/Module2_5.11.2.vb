@@ -40,8 +40,7 @@ Partial Module Module2_5
             End If
             res_users_notify = New ADODB.Recordset
             ' Single quotes are doubled so the values stay inside the SQL string literals, e.g.
-            ' ab'c becomes ab''c. The cursor arguments are adOpenDynamic (2) and adLockReadOnly
-            ' (1).
+            ' ab'c becomes ab''c.
             res_users_notify.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_master & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Try
                 ' The per-user search runs only when una_zona is shorter than 3 characters and

@@ -17,8 +17,7 @@ Partial Module Module2_5
         Dim rs_des_est_baston_gprs_m5 As ADODB.Recordset = Nothing
         Try
 
-            ' Looks up the device tag, with single quotes doubled. Mode 2 and lock 1 are the ADODB
-            ' dynamic cursor and read-only lock.
+            ' Looks up the device tag, with single quotes doubled.
             rs_tag_gprs_baston_gprs_m5.Open("select * from tag_gprs where  tag = '" & Replace(tag_gprs_m5, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rs_tag_gprs_baston_gprs_m5.EOF Then
                 ' A tag row with an empty or null name is queued without a name, as an unknown tag

@@ -159,7 +159,6 @@ Partial Module Module2_5
                 ' take the event's own converted date and time. The priority element goes into
                 ' prioridad, and opr always gets the fixed system text. Element values pass
                 ' through texto_sql_m5, but the date and time strings are concatenated directly.
-                ' The final argument 1 runs the string as SQL text.
                 conem.Execute("insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES ('" & texto_sql_m5(cuenta_mst_m5) & "','" & fecha_mon & "','" & texto_sql_m5(opr_m5) & "','" & hora_mon & "','" & texto_sql_m5(id_m5) & "','" & texto_sql_m5(particion_m5) & "','" & texto_sql_m5(tipo_m5) & "','" & texto_sql_m5(code_m5) & "','" & texto_sql_m5(descripcion_m5) & "','" & texto_sql_m5(num_part_m5) & "','" & hora_format_m5 & "','" & fecha_format_m5 & "','" & "Registro Automático del Sistema" & "','" & texto_sql_m5(receptor_m5) & "','" & texto_sql_m5(linea_m5) & "','" & texto_sql_m5(latitud_m5) & "','" & texto_sql_m5(longitud_m5) & "','" & texto_sql_m5(id_disp_m5) & "')", , ADODB.CommandTypeEnum.adCmdText)
 
                 hist_dat_gps = True

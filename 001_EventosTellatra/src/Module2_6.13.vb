@@ -26,7 +26,7 @@ Partial Module Module2_6
         puls_auto_sms(2) = ""
         Try
             ' The read is only used to decide between update and insert for this account and
-            ' partition. Cursor type 2 is dynamic and lock type 1 is read-only.
+            ' partition.
             grupo_sms.Open(comando_autotest("select * from autotest where cuenta_mst = ? and num_part = ?", cuentamst, num_part), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not grupo_sms.EOF Then
                 Try

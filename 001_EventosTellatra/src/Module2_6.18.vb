@@ -44,9 +44,8 @@ Partial Module Module2_6
 
             Else
 
-                ' A read-only lookup (cursor type 2, lock type 1) only decides whether the pair
-                ' already has a row. The update and insert below run as separate commands, not
-                ' through this recordset.
+                ' A read-only lookup only decides whether the pair already has a row. The update
+                ' and insert below run as separate commands, not through this recordset.
                 rs_hist_cta.Open(comando_sql(dbs, "select cuenta_mst, num_part from hist_cuentas where cuenta_mst = ? and num_part = ?", cuenta_mst_hst_cta0, num_part_hst_cta0), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' A row already exists for this account and partition number, so it is overwritten
                 ' in place. This keeps exactly one row per pair instead of adding a new one.

@@ -41,9 +41,8 @@ Partial Module Module2_6
             ' num_part_m6 is bound the same way as the second placeholder, with Nothing also
             ' becoming an empty string.
             cmd.Parameters.Append(cmd.CreateParameter("num_part", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 255, If(num_part_m6, "")))
-            ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly. Only the current
-            ' row is ever read; there is no MoveNext, so when several rows match, only the first
-            ' decides the result.
+            ' Only the current row is ever read; there is no MoveNext, so when several rows
+            ' match, only the first decides the result.
             rst.Open(cmd, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' With no matching row every schedule check is skipped, and the method falls through
             ' to the cleanup and returns False.

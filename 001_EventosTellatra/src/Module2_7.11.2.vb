@@ -51,8 +51,7 @@ Partial Module Module2_7
 
             rs_cta = New ADODB.Recordset
             ' Single quotes are doubled so a value such as ab'c stays inside the SQL literal.
-            ' Appending "" turns Nothing into empty text before Replace. CursorType 2 and LockType
-            ' 1 are ADO's dynamic cursor and read-only lock.
+            ' Appending "" turns Nothing into empty text before Replace.
             rs_cta.Open("select * from usuarios where cuenta_mst = '" & Replace(cta_central & "", "'", "''") & "' and num_part = '" & Replace(numero_cuenta & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try

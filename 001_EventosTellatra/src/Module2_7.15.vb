@@ -25,8 +25,8 @@ Module Module2_7
         Try
             Try
                 RCierre_m7 = New ADODB.Recordset
-                ' Opens a dynamic, read-only cursor (CursorType 2, LockType 1). The recordset only
-                ' tests whether a row exists, and every write goes through dbs.Execute.
+                ' Opens a dynamic, read-only cursor. The recordset only tests whether a row exists,
+                ' and every write goes through dbs.Execute.
                 RCierre_m7.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & sql_txt(cuenta_m7) & "' and num_part = '" & sql_txt(num_part_m7) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If RCierre_m7.EOF <> True Then
                     ' When a row exists, cierre is set to '1' and stamped with fecha_mon and

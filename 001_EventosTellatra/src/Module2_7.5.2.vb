@@ -17,8 +17,7 @@ Partial Module Module2_7
         Try
             Dim lat_user = "", maps_mon = ""
             rs = New ADODB.Recordset
-            ' With ADODB, 2 and 1 are adOpenDynamic and adLockReadOnly. The same arguments are
-            ' used for every query below.
+            ' The same arguments are used for every query below.
             rs.Open("Select cuenta,nombre,maps_google from cliente where cuenta = '" & sql_txt_m7(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rs.EOF = False Then
                 If IsDBNull(rs.Fields("maps_google").Value) = False Then

@@ -159,8 +159,7 @@ Partial Module Module2_7
                 ' prioridad, c_n to receptor, c_r to linea, tip_zp_1 to latitud, prio to longitud
                 ' and lat to id_disp. The opr column always gets the fixed automatic-record text.
                 ' Every value taken from the array passes through sql_texto_m7, while fecha_mon,
-                ' hora_mon and the two converted values are inserted as they stand. The trailing 1
-                ' is adCmdText, which tells ADO the string is SQL text.
+                ' hora_mon and the two converted values are inserted as they stand.
                 new_connection_bd.Execute("insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES ('" &
                                       sql_texto_m7(cuenta_mst_1) & "','" &
                                       fecha_mon & "','" &
@@ -235,8 +234,7 @@ Partial Module Module2_7
             ' SKED when they are positive. For id 12, ti 5 and no matching user the text is " -
             ' CRD: 12 - TIME:5".
             If id_bosh_m7 > 0 Then
-                ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly; the query only
-                ' reads.
+                ' The query only reads.
                 rs_id_bob.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m7 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs_id_bob.EOF Then
                     msg_evt = msg_evt & " - ID: " & rs_id_bob.Fields("nombre").Value.ToString & " - " & id_bosh_m7

@@ -44,8 +44,7 @@ Partial Module Module2_8
             End If
 
             ' Single quotes are doubled and Nothing becomes "" before the values go into the SQL
-            ' text; for example a'b becomes a''b. Cursor type 2 is dynamic and lock type 1 is
-            ' read-only.
+            ' text; for example a'b becomes a''b.
             Un_recordset_m8.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_mst_m8 & "", "'", "''") & "' and num_part = '" & Replace(num_part_m8 & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try

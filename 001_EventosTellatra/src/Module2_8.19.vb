@@ -189,7 +189,6 @@ Partial Module Module2_8
                 ' Math.Max keeps the declared parameter size at least 1, so an empty account still
                 ' gets a usable size.
                 consulta.Parameters.Append(consulta.CreateParameter(, ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(Len(cuenta_txt), 1), cuenta_txt))
-                ' 2 and 1 are adOpenDynamic and adLockReadOnly.
                 recordset.Open(consulta, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not recordset.EOF Then
                     ' When no cliente row matches, centro_costos stays empty. A DBNull value also
@@ -221,8 +220,7 @@ Partial Module Module2_8
                     Dim texto As String = valor & ""
                     comando.Parameters.Append(comando.CreateParameter(, ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(Len(texto), 1), If(TypeOf valor Is DBNull, valor, texto)))
                 Next
-                ' 1 is adCmdText. A failed insert is logged inside its own Catch and does not
-                ' reach the retry path.
+                ' A failed insert is logged inside its own Catch and does not reach the retry path.
                 comando.Execute(, , ADODB.CommandTypeEnum.adCmdText)
             Catch ex As Exception
                 Err.Clear()

@@ -18,8 +18,7 @@ Partial Module Module2_9
         Try
             Try
                 rts = New ADODB.Recordset
-                ' Cursor type 2 and lock type 1 are adOpenDynamic and adLockReadOnly. The
-                ' recordset only checks whether the row exists; writes go through dbs.Execute.
+                ' The recordset only checks whether the row exists; writes go through dbs.Execute.
                 rts.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" + cuenta_sql + "' and num_part = '" + num_part_sql + "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' An existing row keeps its stored nom_cuenta and particion. Only a newly inserted
                 ' row records them.

@@ -72,9 +72,8 @@ Partial Module Module2_9
         Try
 
             recordset46 = New ADODB.Recordset
-            ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly. Each configured
-            ' e-mail recipient for this account and tag is notified only if a tipo row links its
-            ' id to this event type.
+            ' Each configured e-mail recipient for this account and tag is notified only if a
+            ' tipo row links its id to this event type.
             recordset46.Open("select * from correos_tag_gprs_conf where cuenta = '" & texto_sql_m9(cuenta_sel_m9_0) & "' and tag = '" & texto_sql_m9(tag_sel_m9_3) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While recordset46.EOF = False
 
@@ -83,8 +82,8 @@ Partial Module Module2_9
                 ' Any number of matching tipo rows still gives a single insert per recipient.
                 If recordset47.EOF = False Then
 
-                    ' Builds the description as "descrip - nombre - (direc)", e.g. "Panic - Truck
-                    ' 7 - (Main St)". Option 1 is adCmdText.
+                    ' Builds the description as "descrip - nombre - (direc)", for example
+                    ' "Panic - Truck 7 - (Main St)".
                     dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES ('" & texto_sql_m9(cuenta_sel_m9_0) & "','" & texto_sql_m9(nom_cuenta_sel_m9_2) & "','" & texto_sql_m9(particion_sel_m9_12) & "','" & texto_sql_m9(tipo_m9_8) & "','" & texto_sql_m9(prioridad_sel_m9_9) & "','" & texto_sql_m9(codigo_sel_m9_10) & "','" & texto_sql_m9(descrip_sel_m9_11 & " - " & nombre_m9_14 & " - (" & direc_v_m9_13 & ")") & "','" & texto_sql_m9(num_part_sel_m9_1) & "','" & texto_sql_m9(ffff_maps.ToString) & "','" & texto_sql_m9(recordset46.Fields("mail").Value.ToString) & "','" & Format(dia_msj, "dd/MM/yyyy") & "','" & Format(hora_msj, "HH:mm:ss") & "')", , ADODB.CommandTypeEnum.adCmdText)
 
                 End If

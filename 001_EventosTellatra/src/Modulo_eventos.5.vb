@@ -48,8 +48,7 @@ Partial Public Class modulo_eventos
             Dim url_global_mensa As String = ""
             Dim rs As ADODB.Recordset
             rs = New ADODB.Recordset
-            ' In the ADODB Open call, 2 and 1 are adOpenDynamic and adLockReadOnly. The cuenta
-            ' value is bound as a parameter by comando_sql.
+            ' The cuenta value is bound as a parameter by comando_sql.
             rs.Open(comando_sql("Select cuenta,nombre,maps_google from cliente where cuenta = ?", cta_padre), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rs.EOF Then
                 If Not IsDBNull(rs.Fields("maps_google").Value) Then

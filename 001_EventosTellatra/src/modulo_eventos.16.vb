@@ -22,8 +22,7 @@ Partial Public Class modulo_eventos
 
             Try
                 rs_m2 = New ADODB.Recordset
-                ' Cursor 2 and lock 1 are dynamic and read-only. The recordset only tests whether
-                ' the row exists.
+                ' The recordset only tests whether the row exists.
                 rs_m2.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs_m2.EOF = False Then
                     ' An existing row is updated and a missing one is inserted, keeping one cierre
