@@ -22,8 +22,7 @@ Partial Public Class Telegram
             Dim rst_empresas As ADODB.Recordset
             rst_empresas = New ADODB.Recordset
             ' This only checks whether any company rows exist. An empty empresas table skips every
-            ' lookup and returns "$@*". The arguments 2 and 1 are the ADO dynamic cursor and
-            ' read-only lock.
+            ' lookup and returns "$@*".
             rst_empresas.Open("select * from empresas", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rst_empresas.EOF = True Then
                 rst_empresas.Close()
