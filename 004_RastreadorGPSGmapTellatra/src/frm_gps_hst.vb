@@ -22,7 +22,6 @@ Public Class frm_gps_hst
             ListView1.Items.Clear()
             ComboBox1.Items.Clear()
             Dim rst As New ADODB.Recordset
-            ' 2 and 1 are adOpenDynamic and adLockReadOnly.
             rst.Open("select id_disp, name from disp_gps", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do Until rst.EOF
                 ComboBox1.Items.Add(rst.Fields("id_disp").Value.ToString & " - " & rst.Fields("name").Value.ToString)
