@@ -26,8 +26,7 @@ Public Class Frm_pri
         Dim idr As Long
         ListView1.Items.Clear()
         Try
-            ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly. Rows are deleted
-            ' through dbs while this cursor is still open.
+            ' Rows are deleted through dbs while this cursor is still open.
             rat.Open("select * from accesso_php", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While rat.EOF = False
                 idr = rat("id").Value
