@@ -506,7 +506,7 @@ Partial Public Class Frmmon
             If estado_alarma = "O" Or estado_alarma = "C" Then
                 Dim rst19 As New ADODB.Recordset
                 ' Single quotes are doubled so the account and partition stay inside their SQL
-                ' string literals. In ADO, 2 and 1 are a dynamic cursor and a read-only lock.
+                ' string literals.
                 rst19.Open("select * from usuarios where cuenta_mst = '" + Replace(rst104.Fields("cuenta_mst").Value.ToString, "'", "''") + "' and num_part = '" + Replace(rst104.Fields("num_part").Value.ToString, "'", "''") + "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 Do Until rst19.EOF
 

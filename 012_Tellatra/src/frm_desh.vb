@@ -121,8 +121,8 @@ Public Class frm_desh
                             sql_txt(rst93.Fields("nom_cuenta").Value.ToString) & "','" & sql_txt(Frmmon.Label4.Text) & "')")
 
                 Dim rst94 As New ADODB.Recordset
-                ' Cursor 2 with lock type 1 (adLockReadOnly). Only the first administracion row is
-                ' read; each non-empty channel field (correo, sms, telegram) queues one notice.
+                ' Only the first administracion row is read; each non-empty channel field (correo,
+                ' sms, telegram) queues one notice.
                 rst94.Open("select * from administracion", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rst94.EOF Then
                     If rst94.Fields("correo").Value.ToString <> "" Then
@@ -326,8 +326,7 @@ Public Class frm_desh
         ListView1.Items.Clear()
         rst93 = New ADODB.Recordset
         rst80 = New ADODB.Recordset
-        ' Cursor type 2 is adOpenDynamic and lock type 3 is adLockOptimistic. Both recordsets must
-        ' be open before actualiza_lv1, which requeries rst80.
+        ' Both recordsets must be open before actualiza_lv1, which requeries rst80.
         rst93.Open("select * from particiones", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         rst80.Open("select * from deshabilitada", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 

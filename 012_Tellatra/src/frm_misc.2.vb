@@ -123,9 +123,8 @@ Partial Public Class frm_misc
                 ' The current account is taken as the last four characters of the selected combo
                 ' text, so entries must end with the account number.
                 cuentavieja = Replace(Microsoft.VisualBasic.Right(ComboBox3.Text, 4), "'", "''")
-                ' Cursor type 2 and lock type 1 open a dynamic, read-only recordset. Only cliente
-                ' is checked, so rows in other tables that already carry the new number are not
-                ' detected.
+                ' Only cliente is checked, so rows in other tables that already carry the new number
+                ' are not detected.
                 rsmst1cons.Open("select cuenta from cliente where cuenta = '" & cuentanueva & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' EOF means no client has the new number, so the move can go ahead.
                 If rsmst1cons.EOF Then

@@ -48,8 +48,7 @@ Public Class frm_whats
 
         ListView1.Items.Clear()
 
-        ' Cursor type 2 (adOpenDynamic) with lock type 1 (adLockReadOnly). The command already
-        ' carries the connection, so that argument is left empty.
+        ' The command already carries the connection, so that argument is left empty.
         rst_sms.Open(comando_sql("select * from whats_msj_conf where cuenta = ?", cuenta), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
         Do Until rst_sms.EOF
 
