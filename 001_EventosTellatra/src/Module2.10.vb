@@ -56,9 +56,9 @@ Partial Module Module2
 
 
             rs_apertura_us = New ADODB.Recordset
-            ' Loads every user of this account and partition, read-only (cursor type 2, lock type
-            ' 1). Appending "" turns a Nothing value into an empty string, and doubling single
-            ' quotes keeps a value such as O'Brien inside the SQL literal.
+            ' Loads every user of this account and partition, read-only. Appending "" turns a
+            ' Nothing value into an empty string, and doubling single quotes keeps a value such
+            ' as O'Brien inside the SQL literal.
             rs_apertura_us.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_m0 & "", "'", "''") & "' and num_part = '" & Replace(num_part_m0 & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' Errors in the user pass are logged here, and execution then continues into the

@@ -50,9 +50,8 @@ Partial Module Module2
 
             Try
                 adoRecordset0 = New ADODB.Recordset
-                ' The recordset takes its connection from the command. ADO cursor type 2 (dynamic)
-                ' and lock type 1 (read-only) are used here only to test whether a matching row
-                ' exists.
+                ' The recordset takes its connection from the command and is used here only to
+                ' test whether a matching row exists.
                 adoRecordset0.Open(sql_cmd("select cuenta_mst,num_part from cierre where cuenta_mst = ? and num_part = ?", cuenta_m0, num_part_m0), System.Type.Missing, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' This is an upsert keyed on cuenta_mst and num_part. An existing row is marked
                 ' closed and stamped with fecha_mon and hora_mon; otherwise a new row also stores

@@ -35,8 +35,7 @@ Partial Module Module2
         Dim tag_rs_gprs As ADODB.Recordset = Nothing
         Try
             tag_rs_gprs = New ADODB.Recordset
-            ' Single quotes are doubled so the tag can sit inside the SQL literal. Cursor type 2
-            ' and lock type 1 are adOpenDynamic and adLockReadOnly.
+            ' Single quotes are doubled so the tag can sit inside the SQL literal.
             tag_rs_gprs.Open("select * from tag_gprs where  tag = '" + Replace(tag_gprs_m0, "'", "''") + "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If tag_rs_gprs.EOF = False Then
 

@@ -138,8 +138,8 @@ Partial Module Module2
                 param_sql(cmd_hist, latitud)
                 param_sql(cmd_hist, longitud)
                 param_sql(cmd_hist, id_disp_mysql)
-                ' Option 1 is adCmdText, so ADO sends the text as a plain SQL statement and does
-                ' not try to resolve it as a table or procedure name.
+                ' ADO sends the text as a plain SQL statement and does not try to resolve it as
+                ' a table or procedure name.
                 cmd_hist.Execute(, , ADODB.CommandTypeEnum.adCmdText)
                 hist_dat_gps = True
             Catch ez As Exception

@@ -74,8 +74,7 @@ Partial Module Module2_1
                 Err.Clear()
             End Try
             rs_zn = New ADODB.Recordset
-            ' Cursor type 2 and lock type 1 are the ADODB dynamic, read-only settings. The query
-            ' loads every zone row for this account and partition.
+            ' The query loads every zone row for this account and partition.
             rs_zn.Open("select * from zonas where cuenta_mst = '" & txt_sql(cuenta_mst) & "' and num_part = '" & txt_sql(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' The zone check runs only when all three conditions hold. The first needs
             ' id_dispcrea_gps shorter than three characters, so "" or "12" passes but "123" skips

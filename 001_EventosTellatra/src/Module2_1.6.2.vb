@@ -69,8 +69,7 @@ Partial Module Module2_1
         'CORREOS
         Try
             rs_correo_g = New ADODB.RecordsetClass
-            ' Open arguments 2 and 1 are the ADODB dynamic cursor and read-only lock. Any
-            ' exception skips the rest of the tag e-mail recipients.
+            ' Any exception skips the rest of the tag e-mail recipients.
             rs_correo_g.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_txt_gps(cuenta) & "' and tag = '" & sql_txt_gps(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not rs_correo_g.EOF
                 rs_correo_tipo = New ADODB.RecordsetClass

@@ -20,9 +20,7 @@ Partial Module Module2_2
             Try
                 rs_apt_ = New ADODB.Recordset
                 ' Existence check keyed on cuenta_mst plus num_part. It decides between update and
-                ' insert, so there is at most one apertura row per account and partition. The
-                ' arguments 2 and 1 are ADODB's dynamic cursor and read-only lock, and are used
-                ' the same way in every Open here.
+                ' insert, so there is at most one apertura row per account and partition.
                 rs_apt_.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & Replace(cuenta_m2, "'", "''") & "' and num_part = '" & Replace(num_part_m2, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' Existing row: only the open flag and the module-level fecha_mon and hora_mon
                 ' change. nom_cuenta and particion keep the values written when the row was first

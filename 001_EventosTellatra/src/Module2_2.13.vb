@@ -53,9 +53,8 @@ Partial Module Module2_2
 
             End If
 
-            ' comando_cierre binds the account and partition number to the two placeholders;
-            ' cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly, and no connection
-            ' is passed because the command already carries dbs.
+            ' comando_cierre binds the account and partition number to the two placeholders; no
+            ' connection is passed because the command already carries dbs.
             tabla_usr.Open(comando_cierre("select * from usuarios where cuenta_mst = ? and num_part = ?", New Object() {cuenta_sr, num_part_sr}), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' An exception anywhere in this block is logged below and then execution continues

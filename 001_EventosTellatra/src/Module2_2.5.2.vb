@@ -42,8 +42,6 @@ Partial Module Module2_2
             coor_link = ""
 
             Dim rs_cli As New Recordset
-            ' Cursor type 2 and lock type 1 are the ADODB dynamic cursor and read-only lock. The
-            ' same pair is used for every lookup here.
             rs_cli.Open("Select cuenta,nombre,maps_google from cliente where cuenta = '" & sql_txt(cue) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rs_cli.EOF Then
                 If Not IsDBNull(rs_cli.Fields("maps_google").Value) Then

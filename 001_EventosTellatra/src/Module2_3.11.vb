@@ -33,9 +33,8 @@ Partial Module Module2_3
 
             Try
                 cierre_rec = New ADODB.Recordset
-                ' Cursor type 2 and lock type 1 are ADO's dynamic cursor and read-only lock. The
-                ' recordset is only used to test, through EOF, whether the account and partition
-                ' already have a row.
+                ' The recordset is only used to test, through EOF, whether the account and
+                ' partition already have a row.
                 cierre_rec.Open(comando_sql("select cuenta_mst,num_part from apertura where cuenta_mst = ? and num_part = ?", cuenta_m3, num_part_m3), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' When a row exists it is updated in place, so a repeated opening for the same
                 ' partition refreshes its date and time instead of inserting again.

@@ -55,8 +55,7 @@ Partial Module Module2_3
             cmd_cliente.CommandText = "select * from usuarios where cuenta_mst = ? and num_part = ?"
             cmd_cliente.Parameters.Append(cmd_cliente.CreateParameter("cuenta_mst", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 255, Convert.ToString(cuenta)))
             cmd_cliente.Parameters.Append(cmd_cliente.CreateParameter("num_part", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 255, Convert.ToString(num_part)))
-            ' CursorType 2 and LockType 1 are adOpenDynamic and adLockReadOnly, so the user rows
-            ' are only read while the loop walks them.
+            ' The user rows are only read while the loop walks them.
             rs_cliente_esta.Open(cmd_cliente, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try

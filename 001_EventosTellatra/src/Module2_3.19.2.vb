@@ -12,8 +12,7 @@ Partial Module Module2_3
             ' nothing is stored and the function still returns True.
             If val_cuenta_rpt(codigo_hst_cta0) = False Then
                 ' hist_cuentas keeps one row per cuenta_mst and num_part, so the latest event
-                ' replaces the previous one and a new pair is inserted. Cursor 2 is adOpenDynamic
-                ' and lock 1 is adLockReadOnly.
+                ' replaces the previous one and a new pair is inserted.
                 rs.Open("select cuenta_mst, num_part from hist_cuentas where cuenta_mst = '" & texto_sql(cuenta_mst_hst_cta0) & "' and num_part = '" & texto_sql(num_part_hst_cta0) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs.EOF = False Then
                     dbs.Execute("update hist_cuentas set fecha = '" & texto_sql(fecha_hst_cta0) & "', hora = '" & texto_sql(hora_hst_cta0) & "', nom_cuenta = '" & texto_sql(nom_cuenta_hst_cta0) & "', particion = '" & texto_sql(particion_hst_cta0) & "', codigo = '" & texto_sql(codigo_hst_cta0) & "', tipo = '" & texto_sql(tipo_hst_cta0) & "', descripcion = '" & texto_sql(descripcion_hst_cta) & "' where cuenta_mst = '" & texto_sql(cuenta_mst_hst_cta0) & "' and num_part = '" & texto_sql(num_part_hst_cta0) & "'")

@@ -51,8 +51,7 @@ Partial Module Module2_3
 
 
             ' Single quotes in the account and partition are doubled so the values stay inside
-            ' their SQL string literals. Cursor type 2 and lock type 1 are ADO's dynamic cursor
-            ' and read-only lock, and only the first matching row is ever read.
+            ' their SQL string literals. Only the first matching row is ever read.
             rs_mst3.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_m3, "'", "''") & "' and num_part = '" & Replace(num_part_m3, "'", "''") & "'", Module1.dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' With no schedule row, all checks are skipped and the function closes the recordset
             ' and returns False.

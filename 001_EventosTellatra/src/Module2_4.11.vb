@@ -57,8 +57,7 @@ Partial Module Module2_4
             ' partition still yields a usable variable-length parameter.
             cmd.Parameters.Append(cmd.CreateParameter("cuenta_mst", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(cuenta_param)), cuenta_param))
             cmd.Parameters.Append(cmd.CreateParameter("num_part", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(num_part_param)), num_part_param))
-            ' CursorType 2 and LockType 1 are adOpenDynamic and adLockReadOnly; the rows are only
-            ' read here.
+            ' The rows are only read here.
             rs1.Open(cmd, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Try
                 ' Only events whose reference is shorter than three characters go through the user

@@ -221,7 +221,7 @@ Partial Module Module2_4
                     Dim texto As String = If(IsDBNull(valor), "", CStr(valor))
                     cmd.Parameters.Append(cmd.CreateParameter(, DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Math.Max(texto.Length, 1), If(IsDBNull(valor), valor, texto)))
                 Next
-                ' Option 1 is adCmdText, so the command text is run as a plain SQL statement.
+                ' The command text is run as a plain SQL statement.
                 cmd.Execute(, , CommandTypeEnum.adCmdText)
             Catch ex As Exception
                 Err.Clear()

@@ -38,7 +38,6 @@ Partial Module Module2_5
 
             Try
 
-                ' ADODB arguments 2 and 1 open a dynamic cursor with read-only locking.
                 temp_part_m5.Open("select * from particiones where cuenta_mst = '" & txt_sql_m5(cuenta_desh_m5) & "' and num_part = '" & txt_sql_m5(num_part_desh_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If temp_part_m5.EOF = False Then

@@ -49,8 +49,6 @@ Partial Module Module2_5
             link_pos_gps = ""
 
             Dim rs_maps_google As New Recordset
-            ' Cursor type 2 and lock type 1 are the ADO values for a dynamic, read-only cursor;
-            ' every query in this method opens with them.
             rs_maps_google.Open("Select cuenta,nombre,maps_google from cliente where cuenta = '" & texto_sql(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rs_maps_google.EOF = False Then
                 If IsDBNull(rs_maps_google.Fields("maps_google").Value) = False Then

@@ -13,8 +13,7 @@ Partial Module Module2_5
     ''' </summary>
     Private Function pasada_apert(ByVal cuenta_m5 As String, ByVal num_part_m5 As String) As Boolean
         ' Filled by the horario query below. Single quotes in both arguments are doubled so they
-        ' stay inside the SQL literals. It is opened with cursor type 2 (dynamic) and lock type 1
-        ' (read-only), and only the current row is ever read, with no MoveNext.
+        ' stay inside the SQL literals. Only the current row is ever read, with no MoveNext.
         Dim rsretorno4_5 As New ADODB.Recordset
         ' Effective opening time for the shift being evaluated: either the stored opening or the
         ' opening plus the day's tolerance. Until it is assigned it holds the DateTime default,

@@ -38,8 +38,7 @@ Partial Module Module2_6
             ' as every schedule value below. All comparisons are therefore on time of day only.
             Hora_Actual = Format(Hora_Utc.ToLocalTime, "HH:mm:ss")
             ' Single quotes are doubled so an account or partition containing a quote stays inside
-            ' its SQL literal. The ADO arguments 2 and 1 open a dynamic, read-only cursor. Only
-            ' the first matching row is ever read.
+            ' its SQL literal. Only the first matching row is ever read.
             rsHorario.Open("select * from horario where cuenta_mst = '" & Strings.Replace(cuenta_m6, "'", "''") & "' and num_part = '" & Strings.Replace(num_part_m6, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' No schedule row for this account and partition skips straight to the final False.
             If rsHorario.EOF = False Then

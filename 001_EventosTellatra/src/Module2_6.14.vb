@@ -44,9 +44,8 @@ Partial Module Module2_6
                 usuario = usuario_alt
             End If
 
-            ' Quotes are doubled so each value stays inside its SQL literal. Cursor type 2 is
-            ' dynamic and lock type 1 is read-only. The recordset stays open until the
-            ' cerrar_usuarios label or the outer Catch closes it.
+            ' Quotes are doubled so each value stays inside its SQL literal. The recordset
+            ' stays open until the cerrar_usuarios label or the outer Catch closes it.
             rs_us.Open("select * from usuarios where cuenta_mst = '" & Replace(Convert.ToString(cuenta), "'", "''") & "' and num_part = '" & Replace(Convert.ToString(num_part), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try

@@ -47,8 +47,7 @@ Partial Module Module2_7
             End If
             ' Account and partition are embedded as quoted literals. Appending "" turns Nothing
             ' into an empty string, and Replace doubles any single quote, so O'Neil becomes
-            ' O''Neil inside the SQL. Cursor type 2 is adOpenDynamic and lock type 1 is
-            ' adLockReadOnly, so rows are only read.
+            ' O''Neil inside the SQL. Rows are only read.
             dataset_ap_nt_m7.Open("select * from usuarios where cuenta_mst = '" & Replace(str_cta_central & "", "'", "''") & "' and num_part = '" & Replace(str_num_part & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Try
                 ' The per-user lookup runs only when the installer comment is shorter than three

@@ -59,8 +59,7 @@ Partial Module Module2_7
             cmd_usuarios_m7.CommandText = "select * from usuarios where cuenta_mst = ? and num_part = ?"
             cmd_usuarios_m7.Parameters.Append(cmd_usuarios_m7.CreateParameter("cuenta_mst", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 255, CStr(codigo_SIA_CI_NT_m7)))
             cmd_usuarios_m7.Parameters.Append(cmd_usuarios_m7.CreateParameter("num_part", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 255, CStr(num_part)))
-            ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly; the rows are only
-            ' read and walked forward.
+            ' The rows are only read and walked forward.
             rs_aux_NT_m7.Open(cmd_usuarios_m7, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try

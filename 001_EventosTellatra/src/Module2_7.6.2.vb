@@ -66,9 +66,8 @@ Partial Module Module2_7
             'buscamos el tag donde se hizo el evento y mandamos el correo
             Rst_correos_tag_gps_conf_m7 = New ADODB.Recordset
             ' Each channel runs in its own Try, so a failure while queuing email does not stop SMS
-            ' or WhatsApp. Rows inserted before a failure stay queued. The 2 and 1 are ADODB
-            ' adOpenDynamic and adLockReadOnly; the recordsets are only read, and inserts here go
-            ' through dbs.Execute.
+            ' or WhatsApp. Rows inserted before a failure stay queued. The recordsets are only
+            ' read, and inserts here go through dbs.Execute.
             Rst_correos_tag_gps_conf_m7.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_texto_m7(cuenta_m7) & "' and tag = '" & sql_texto_m7(tag_m7) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not Rst_correos_tag_gps_conf_m7.EOF
 

@@ -38,9 +38,8 @@ Partial Module Module2_8
                 usuario = particiones_array
             End If
             ' Loads every usuarios row for this account and partition, with single quotes doubled
-            ' so the values stay inside the SQL literals. CursorType 2 and LockType 1 are ADODB's
-            ' dynamic cursor and read-only lock. If the open fails, control goes to the outer
-            ' Catch, so nothing is recorded or notified.
+            ' so the values stay inside the SQL literals. If the open fails, control goes to the
+            ' outer Catch, so nothing is recorded or notified.
             Tabla4.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_SIA & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Try
                 ' The per-user lookup only runs when zn1 has fewer than three characters. A zn1 of

@@ -158,7 +158,6 @@ tags5:
         Dim rcd96 As New ADODB.Recordset
         Try
             If id_bosh_m8 > 0 Then
-                ' Cursor type 2 and lock type 1 open a dynamic, read-only recordset.
                 rcd96.Open("select usr,nombre from usuarios where usr = '" & id_bosh_m8 & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rcd96.EOF Then
                     mesage = mesage & " - ID: " & rcd96.Fields("nombre").Value.ToString & " - " & id_bosh_m8

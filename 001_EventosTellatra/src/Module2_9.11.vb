@@ -23,8 +23,7 @@ Partial Module Module2_9
             Dim RegAffected As Object
             Try
                 dbs_m9Error = New ADODB.Recordset
-                ' Cursor type 2 and lock type 1 are ADODB's dynamic cursor and read-only lock. The
-                ' recordset is used only to test whether a row exists for this account and
+                ' The recordset is used only to test whether a row exists for this account and
                 ' partition.
                 dbs_m9Error.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & sql_m9(cuenta_m9) & "' and num_part = '" & sql_m9(num_part_m9) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' An existing row is updated in place and a missing one is inserted, so apertura

@@ -52,8 +52,7 @@ Partial Module Module2_8
         End If
 
         ' Tag e-mail pass: each recipient row for this account and tag is queued only if
-        ' correos_tag_gprs_tipo links that row's id to the event's tipo. Open with 2 and 1 uses a
-        ' dynamic, read-only cursor.
+        ' correos_tag_gprs_tipo links that row's id to the event's tipo.
         Try
             recordsets5_ = New ADODB.Recordset
             recordsets5_.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_texto_m8(_id_particion) & "' and tag = '" & sql_texto_m8(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
@@ -65,7 +64,7 @@ Partial Module Module2_8
                 If Not recordsets4_.EOF Then
                     ' The description is stored as "descrip - nom_user - (nom_device)". Text
                     ' values go through sql_texto_m8 so embedded apostrophes cannot break the
-                    ' literal. The trailing 1 runs the statement as plain command text.
+                    ' literal.
                     dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES (" &
                         "'" & sql_texto_m8(_id_particion) & "','" &
                                     sql_texto_m8(nom_part) & "','" &

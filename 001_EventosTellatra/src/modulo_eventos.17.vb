@@ -43,9 +43,8 @@ Partial Public Class modulo_eventos
 
             rs = New ADODB.Recordset
             ' Single quotes are doubled because the values sit inside quoted SQL literals, and
-            ' appending "" turns Nothing into an empty string. Cursor type 2 is dynamic and lock
-            ' type 1 is read-only. If Open fails, the outer Catch runs and no history, follow-up
-            ' or alert is produced at all.
+            ' appending "" turns Nothing into an empty string. If Open fails, the outer Catch
+            ' runs and no history, follow-up or alert is produced at all.
             rs.Open("select * from usuarios where cuenta_mst = '" & Replace(codigo_SIA_CI_NT_m2 & "", "'", "''") & "' and num_part = '" & Replace(num_part_CI_NT_m2 & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try
