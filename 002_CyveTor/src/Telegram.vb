@@ -199,8 +199,7 @@ salta:
                     rs_est_emp.Open("select id_empresa,num_est from est_empresas where num_est = " & rs_est.Fields("estacion").Value.ToString, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rs_est_emp.EOF = False Then
                         rs_tk_emp = New ADODB.Recordset
-                        ' Open arguments 2 and 1 are adOpenDynamic and adLockReadOnly; the rows
-                        ' are only read.
+                        ' The rows are only read.
                         rs_tk_emp.Open("select id,tk_telegram_emp,nm_emp_mail_emp from empresas where id = " & rs_est_emp.Fields("id_empresa").Value.ToString, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         If rs_tk_emp.EOF = False Then
