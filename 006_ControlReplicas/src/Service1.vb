@@ -128,8 +128,6 @@ Public Class Service1
                                   "data source=" & path_serv & ";Jet OLEDB:Database Password=<DB_PASSWORD>")
             If Existe(serv_cn, "serv_com") = True Then
 
-                ' The 2 and 3 arguments are the ADO values for a dynamic cursor and optimistic
-                ' locking.
                 server_rst.Open("select * from serv_com", serv_cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
                 If server_rst.EOF = False Then
