@@ -19,8 +19,6 @@ Partial Module control
                     ' changes.
                     feriado = False
                     rs_fer = New ADODB.Recordset
-                    ' In ADO, cursor type 2 is a dynamic cursor and lock type 1 is read-only. The
-                    ' same pair is used for every query in this routine.
                     rs_fer.Open("select * from feriado", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     ' Every holiday row is compared. There is no early exit on a match, so the
                     ' cost grows with the size of the feriado table.
