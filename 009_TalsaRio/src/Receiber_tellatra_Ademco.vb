@@ -9,8 +9,7 @@ Partial Public Class Receiber_Tellatra
 
                 If My.Computer.Network.IsAvailable Then
                     rs = New ADODB.Recordset
-                    ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly; the
-                    ' settings are only read, never written back.
+                    ' The settings are only read, never written back.
                     rs.Open("select * from puerto_ip", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     ' Only the first row is read. An empty table starts no network receiver, but
                     ' Bosch SIA, DSC and serial still start below.
