@@ -106,7 +106,6 @@ Public Class Frm_averia
                 ' as the account, so an account of any other length is not matched.
                 agen = Microsoft.VisualBasic.Right(ComboBox1.Text, 4)
                 rst6 = New ADODB.Recordset
-                ' Cursor 2 is adOpenDynamic and lock 1 is adLockReadOnly.
                 rst6.Open("select * from tecnicos where id = " & Val(Microsoft.VisualBasic.Right(ComboBox2.Text, Len(ComboBox2.Text) - ci_ag_tec)) & "", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' The pizarra row is already inserted at this point; notifications are queued only
                 ' when the technician id resolves to a row.

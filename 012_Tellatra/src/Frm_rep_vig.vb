@@ -14,7 +14,6 @@ Public Class Frm_rep_vig
             ' unfiltered query in each report branch. With Sorted on, "" stays at the top.
             ComboBox1.Items.Add("")
             Dim rs1 As New ADODB.Recordset
-            ' 2 and 1 are the ADODB values for a dynamic cursor and a read-only lock.
             rs1.Open("select cuenta, nombre from cliente order by nombre asc", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' EOF is a Boolean, and False compares equal to 0, so this loops until the last record
             ' is passed.

@@ -389,9 +389,8 @@ Partial Public Class Frmmon
 
                 ListView1.Enabled = False
 
-                ' SubItems(9) holds the temporales indice. Cursor type 2 is a dynamic cursor and
-                ' lock type 3 is optimistic locking. If there is no focused item, this throws and
-                ' the Catch block runs.
+                ' SubItems(9) holds the temporales indice. If there is no focused item, this
+                ' throws and the Catch block runs.
                 rst.Open(comando_sql("select * from temporales where indice = ?", ListView1.FocusedItem.SubItems(9).Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
                 ' No row means the event is no longer in temporales. The user is told that another

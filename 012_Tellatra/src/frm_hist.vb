@@ -62,7 +62,6 @@ Public Class frm_hist
             rst_hst_particiones = New ADODB.Recordset
             rst_hst_clientes = New ADODB.Recordset
 
-            ' Cursor type 2 and lock type 3 are adOpenDynamic and adLockOptimistic.
             rst_hst_particiones.Open("select * from particiones", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             rst_hst_clientes.Open("select * from cliente", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             ' Clients with a null or empty name are left out of the list, though the account

@@ -27,8 +27,7 @@ Public Class frm_whats_group
         rst_sms = New ADODB.Recordset
         Me.ListView1.Items.Clear()
 
-        ' Cursor type 2 and lock type 1 are the ADODB dynamic cursor and read-only lock; this
-        ' recordset is only read.
+        ' This recordset is only read.
         rst_sms.Open("select * from whats_msj_group_conf where grupo = '" & sql_texto(grupo) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
         Do While Not rst_sms.EOF
             With Me.ListView1.Items.Add(rst_sms.Fields("id").Value.ToString)
