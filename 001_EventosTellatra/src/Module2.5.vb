@@ -197,8 +197,7 @@ Partial Module Module2
             Dim rd_gs As Recordset
             rd_g = New Recordset
             ' Groups this account belongs to: grupos1 links the account to grupos through
-            ' id_grupo, and each group's nombre keys the three group channels below. The numbers 2
-            ' and 1 are the ADODB values of adOpenDynamic and adLockReadOnly used elsewhere.
+            ' id_grupo, and each group's nombre keys the three group channels below.
             rd_g.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_gps(cuenta_m) & "' and grupos1.id_grupo =  grupos.id", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             While rd_g.EOF = False
 

@@ -43,8 +43,7 @@ Partial Module Module2_1
                 cod_evento = usuarios_cic
             End If
             ' Single quotes are doubled so the values cannot break the SQL literal, and "& """
-            ' turns Nothing into an empty string. 2 and 1 are the ADODB values for a dynamic
-            ' cursor and read-only locking.
+            ' turns Nothing into an empty string.
             RecordsetPtrc.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta_mst & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Try
 

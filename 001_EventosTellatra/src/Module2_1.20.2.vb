@@ -235,7 +235,6 @@ Partial Module Module2_1
                     ' column hora refuses empty text.
                     cmd_hst.Parameters.Append(cmd_hst.CreateParameter("", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Math.Max(1, texto_hst.Length), If(TypeOf valor_hst Is DBNull, valor_hst, texto_hst)))
                 Next
-                ' Option 1 is adCmdText.
                 cmd_hst.Execute(, , CommandTypeEnum.adCmdText)
             Catch ex As Exception
                 Err.Clear()

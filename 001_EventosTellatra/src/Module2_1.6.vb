@@ -108,9 +108,8 @@ Partial Module Module2_1
         Try
 
 
-            ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly. Only the first row
-            ' of sms_conf is ever inspected, and an empty table means nothing is queued for ports
-            ' 1 to 6.
+            ' Only the first row of sms_conf is ever inspected, and an empty table means nothing is
+            ' queued for ports 1 to 6.
             ds_msj_sms_1.Open("select * from sms_conf", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not ds_msj_sms_1.EOF Then
                 ' puerto_sms_msj_m1 is a String compared with a number, so VB converts it first:

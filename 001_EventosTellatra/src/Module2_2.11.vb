@@ -47,9 +47,8 @@ Partial Module Module2_2
 
 
             ' Single quotes in the account and partition are doubled so each value stays inside
-            ' its literal, e.g. O'Hara becomes O''Hara. CursorType 2 and LockType 1 are
-            ' adOpenDynamic and adLockReadOnly. Both blocks below share this recordset, and it is
-            ' closed at cierre_rs.
+            ' its literal, e.g. O'Hara becomes O''Hara. Both blocks below share this recordset, and
+            ' it is closed at cierre_rs.
             rs_nt.Open("select * from usuarios where cuenta_mst = '" & Replace(cuenta & "", "'", "''") & "' and num_part = '" & Replace(num_part & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
 

@@ -63,7 +63,6 @@ Partial Module Module2_2
             ' that row's id as id_mail, and this event's tipo. Only EOF is tested, so several
             ' matching tipo rows still give one insert.
             rs4_m = New ADODB.Recordset
-            ' Cursor type 2 and lock type 1 are the ADODB values for a dynamic, read-only cursor.
             ' Every recordset in this routine is only read and walked forward.
             rs4_m.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_texto(id_cuenta) & "' and tag = '" & sql_texto(tag) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While (Not rs4_m.EOF)

@@ -37,8 +37,7 @@ Partial Module Module2_3
                 zona = particion
             End If
 
-            ' Single quotes are doubled so the values stay inside the SQL literals. Open uses
-            ' cursor type 2 (adOpenDynamic) and lock type 1 (adLockReadOnly).
+            ' Single quotes are doubled so the values stay inside the SQL literals.
             dato.Open("select * from usuarios where cuenta_mst = '" & Replace(CStr(cuenta), "'", "''") & "' and num_part = '" & Replace(CStr(num_part), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try

@@ -127,7 +127,7 @@ intento_0103:
 
             Try
                 ' fecha and hora take the module-level fecha_mon and hora_mon, while fecha_d and
-                ' hora_d hold the date and time from the GPS report. The value 1 is adCmdText.
+                ' hora_d hold the date and time from the GPS report.
                 dbs_nom.Execute("insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES ('" & escapa_sql_m3(cont_vehi) & "','" & fecha_mon & "','" & escapa_sql_m3(prioridad_gps) & "','" & hora_mon & "','" & escapa_sql_m3(nombre_gps) & "','" & escapa_sql_m3(particion_gps) & "','" & escapa_sql_m3(tipo_gps) & "','" & escapa_sql_m3(codigo_gps) & "','" & escapa_sql_m3(descripcion_gps) & "','" & escapa_sql_m3(num_part_gps) & "','" & registra_timex & "','" & registra_datex & "','" & "Registro Automático del Sistema" & "','" & escapa_sql_m3(receptor_gps) & "','" & escapa_sql_m3(linea_gps) & "','" & escapa_sql_m3(latitud_gps) & "','" & escapa_sql_m3(longitud_gps) & "','" & escapa_sql_m3(id_disp_gps) & "')", , CommandTypeEnum.adCmdText)
                 hist_dat_gps = True
             Catch ex As Exception

@@ -150,7 +150,7 @@ Partial Module Module2_4
 
             Try
                 ' fecha and hora take the module's fecha_mon and hora_mon, while fecha_d and
-                ' hora_d take the event's own date and time. Option 1 is adCmdText.
+                ' hora_d take the event's own date and time.
                 dbc_log_m4.Execute("insert into historia (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,opr,receptor,linea,latitud, longitud,id_disp) VALUES ('" & sql_txt_m4(cuenta_mst) & "','" & fecha_mon & "','" & sql_txt_m4(tipo_us) & "','" & hora_mon & "','" & sql_txt_m4(nombre) & "','" & sql_txt_m4(particion) & "','" & sql_txt_m4(tipo_evento) & "','" & sql_txt_m4(cod_evento) & "','" & sql_txt_m4(descrip_evento) & "','" & sql_txt_m4(num_part) & "','" & horapr & "','" & fechpr & "','" & "Registro Automático del Sistema" & "','" & sql_txt_m4(receptor) & "','" & sql_txt_m4(linea) & "','" & sql_txt_m4(latitud) & "','" & sql_txt_m4(longitud) & "','" & sql_txt_m4(id_disp) & "')", , ADODB.CommandTypeEnum.adCmdText)
                 hist_dat_gps = True
             Catch ex As Exception

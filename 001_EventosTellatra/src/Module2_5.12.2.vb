@@ -19,8 +19,7 @@ Partial Module Module2_5
             Try
 
                 rec_apertura_hmi = New ADODB.Recordset
-                ' 2 and 1 are the ADO values for a dynamic cursor and a read-only lock; the
-                ' recordset is only used to test whether the row exists.
+                ' The recordset is only used to test whether the row exists.
                 rec_apertura_hmi.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & sql_texto_m5(cuenta_m5) & "' and num_part = '" & sql_texto_m5(num_part_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 ' If a row exists for this account and partition it is updated; otherwise a new

@@ -173,8 +173,7 @@ Partial Module Module2_5
             Try
                 Dim cur As New ADODB.Recordset
                 ' Backslashes are doubled and quotes doubled before the account is quoted, so
-                ' O'Neil\ becomes O''Neil\\. Concatenating with "" turns Nothing into an empty
-                ' string. In ADO, cursor type 2 is dynamic and lock type 1 is read-only.
+                ' O'Neil\ becomes O''Neil\\. Concatenating with "" turns Nothing into an empty string.
                 cur.Open("select cuenta,cent_cost from cliente where cuenta = '" & Replace(Replace("" & cuenta_mst, "\", "\\"), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If cur.EOF = False Then
                     ' Only the first matching row is read.
@@ -203,8 +202,7 @@ Partial Module Module2_5
                     cmd_hst.Parameters.Append(cmd_hst.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 4000, If(TypeOf valor Is DBNull, valor, "" & valor)))
                 Next
                 Dim afectados As Object = Nothing
-                ' Option 1 is adCmdText. afectados receives the affected-row count, which is not
-                ' used.
+                ' afectados receives the affected-row count, which is not used.
                 cmd_hst.Execute(afectados, , ADODB.CommandTypeEnum.adCmdText)
             Catch cn2_hist As Exception
                 ' A failed insert is only logged here; it does not reach the retry below.

@@ -50,7 +50,6 @@ Partial Module Module2_5
         'coneccion planes de accion correo
         Try
             rs2_c = New ADODB.Recordset
-            ' Cursor type 2 and lock type 1 are the ADODB dynamic cursor and read-only lock.
             rs2_c.Open("select * from correos_tag_gprs_conf where cuenta = '" & sql_txt_m5(cuenta_m5) & "' and tag = '" & sql_txt_m5(tag_m5) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While rs2_c.EOF = False
                 rs1_c = New ADODB.Recordset

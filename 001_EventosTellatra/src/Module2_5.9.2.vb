@@ -27,8 +27,7 @@ Partial Module Module2_5
             hora_actual = Format(hora_utc.ToLocalTime, "HH:mm:ss")
 
             ' Quotes are doubled so the account and partition values stay inside their SQL string
-            ' literals. The arguments 2 and 1 are adOpenDynamic and adLockReadOnly. Only the first
-            ' matching row is ever read.
+            ' literals. Only the first matching row is ever read.
             rst4.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_m5, "'", "''") & "' and num_part = '" & Replace(num_part_m5, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             'Obetenemos horarios
             If rst4.EOF = False Then

@@ -47,8 +47,7 @@ Partial Module Module2_6
                 tipo_ev = part
             End If
 
-            ' Cursor 2 and lock 1 are adOpenDynamic and adLockReadOnly. Single quotes are doubled
-            ' so each value stays inside its SQL literal.
+            ' Single quotes are doubled so each value stays inside its SQL literal.
             rs_usuarios.Open("select * from usuarios where cuenta_mst = '" & Replace(cid, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try

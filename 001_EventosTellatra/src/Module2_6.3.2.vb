@@ -65,8 +65,7 @@ Partial Module Module2_6
                 Err.Clear()
             End Try
             sql_param = New ADODB.Recordset
-            ' Cursor type 2 is a dynamic cursor and lock type 1 is read-only. All zones of the
-            ' account and partition are scanned below.
+            ' All zones of the account and partition are scanned below.
             sql_param.Open("select * from zonas where cuenta_mst = '" & sql_valor(num) & "' and num_part = '" & sql_valor(part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' Zone matching runs only when codigo_cliente is under 3 characters. An empty value
             ' has length 0, so it still matches zones.

@@ -60,7 +60,6 @@ Partial Module Module2_6
             ' The partition number follows the same sizing rule. This Append must stay second
             ' because it fills the second placeholder, num_part.
             cmd_m6.Parameters.Append(cmd_m6.CreateParameter("num_part", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(num_part_m6)), num_part_m6 & ""))
-            ' The values 2 and 1 are the ADO CursorType adOpenDynamic and LockType adLockReadOnly.
             ' The recordset is only read in this function.
             result_filtro_m6.Open(cmd_m6, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' Only the first returned row is used. With no row, all schedule logic is skipped and

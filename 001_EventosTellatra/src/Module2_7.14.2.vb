@@ -21,8 +21,7 @@ Partial Module Module2_7
 
 
             ' Each account and partition keeps one autotest row: it is updated if found and
-            ' inserted if not. Open uses cursor type 2 (dynamic) and lock type 1 (read-only),
-            ' because the recordset is only checked for EOF.
+            ' inserted if not. Open is read-only because the recordset is only checked for EOF.
             rs_autotest.Open("select * from autotest where cuenta_mst = '" & numcta_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rs_autotest.EOF = False Then
                 ' An update or insert failure is only logged, so the history write and

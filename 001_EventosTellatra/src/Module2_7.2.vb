@@ -71,8 +71,7 @@ Partial Module Module2_7
                 Err.Clear()
             End Try
             rst2 = New ADODB.Recordset
-            ' The command already carries the connection, so the connection argument is
-            ' Type.Missing; 2 and 1 are adOpenDynamic and adLockReadOnly.
+            ' The command already carries the connection, so the connection argument is Type.Missing.
             rst2.Open(comando_sql("select * from zonas where cuenta_mst = ? and num_part = ?", cuenta_mst, num_part), Type.Missing, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' Zone matching runs only when all three tests pass: semaforo is shorter than three
             ' characters, verifica_evento accepts the code and type, and evento_a_guardar is

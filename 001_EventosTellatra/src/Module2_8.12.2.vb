@@ -19,8 +19,8 @@ Partial Module Module2_8
             Try
                 '* Abriendo recordset apertura
                 recordset_apertura = New ADODB.Recordset
-                ' The recordset only checks whether the row exists. Cursor type 2 is adOpenDynamic
-                ' and lock type 1 is adLockReadOnly, so all changes go through dbs.Execute.
+                ' The recordset only checks whether the row exists. It is read-only, so all changes go
+                ' through dbs.Execute.
                 recordset_apertura.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & sql_txt_m8(cuenta_m8) & "' and num_part = '" & sql_txt_m8(num_part_m8) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 ' This is an upsert on cuenta_mst and num_part: an existing row is reopened with

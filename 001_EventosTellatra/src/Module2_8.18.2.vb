@@ -24,8 +24,7 @@ Partial Module Module2_8
 
             Try
 
-                ' Cursor 2 with lock 1 is a dynamic, read-only ADODB cursor. Single quotes are
-                ' doubled so the values stay inside the SQL literals.
+                ' Single quotes are doubled so the values stay inside the SQL literals.
                 rs_dat_desh_m8.Open("select * from particiones where cuenta_mst = '" & Replace(cuenta_get_desh_m8, "'", "''") & "' and num_part = '" & Replace(particion_get_desh_m8, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                 If rs_dat_desh_m8.EOF = False Then

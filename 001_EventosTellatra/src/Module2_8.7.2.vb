@@ -100,8 +100,7 @@ Module Module2_8
 
         Try
 
-            ' Cursor type 2 and lock type 1 are ADO's dynamic cursor and read-only lock. Only the
-            ' current (first) row of sms_conf is read.
+            ' Only the current (first) row of sms_conf is read.
             rs_sms_conf_sms_msj.Open("select * from sms_conf", Module1.dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' An empty sms_conf queues nothing for ports 1 to 6.

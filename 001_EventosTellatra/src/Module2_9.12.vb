@@ -55,8 +55,7 @@ Partial Module Module2_9
                 usuario_m9 = global_usr_m9
             End If
             ' Single quotes in the account and partition are doubled before they enter the SQL
-            ' text, so A'B is sent as 'A''B'. Cursor type 2 and lock type 1 are ADODB's dynamic
-            ' cursor and read-only lock.
+            ' text, so A'B is sent as 'A''B'.
             rs.Open("select * from usuarios where cuenta_mst = '" & Replace(codigo_SIA_ap_nt_m9 & "", "'", "''") & "' and num_part = '" & Replace(num_part_ap_nt_m9 & "", "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Try
                 ' The user list is searched only when item 13 is shorter than three characters.

@@ -231,7 +231,6 @@ Partial Module Module2_9
                     Dim texto_hst As String = "" & valor_hst
                     cmd_hst.Parameters.Append(cmd_hst.CreateParameter("", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Math.Max(Len(texto_hst), 1), If(TypeOf valor_hst Is DBNull, valor_hst, texto_hst)))
                 Next
-                ' 1 is adCmdText.
                 cmd_hst.Execute(, , CommandTypeEnum.adCmdText)
             Catch ex As Exception
                 Err.Clear()

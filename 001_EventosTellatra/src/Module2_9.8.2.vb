@@ -30,8 +30,7 @@ Partial Module Module2_9
             ' into an empty string before it is bound.
             cmd9.Parameters.Append(cmd9.CreateParameter("cuenta_mst", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(cuenta_m9)), cuenta_m9 & ""))
             cmd9.Parameters.Append(cmd9.CreateParameter("num_part", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(num_part_m9)), num_part_m9 & ""))
-            ' 2 and 1 are adOpenDynamic and adLockReadOnly. Only the first matching row is read,
-            ' so if several rows match, the others are ignored.
+            ' Only the first matching row is read, so if several rows match, the others are ignored.
             rs9.Open(cmd9, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' With no schedule row, nothing is checked and the call falls through to the final
             ' False.

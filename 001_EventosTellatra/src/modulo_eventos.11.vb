@@ -46,8 +46,7 @@ Partial Public Class modulo_eventos
             If Val(sector_zona) = 0 And id_usr > 0 Then sector_zona = id_usr
 
             rs_usr = New ADODB.Recordset
-            ' Quotes are doubled so the values stay inside the SQL string literals. Cursor type 2
-            ' and lock type 1 are adOpenDynamic and adLockReadOnly.
+            ' Quotes are doubled so the values stay inside the SQL string literals.
             rs_usr.Open("select * from usuarios where cuenta_mst = '" & Replace(CStr(numero_cuenta), "'", "''") & "' and num_part = '" & Replace(CStr(numero_particion), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Try

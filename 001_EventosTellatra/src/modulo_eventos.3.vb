@@ -75,7 +75,7 @@ Partial Public Class modulo_eventos
 
 
             rs1 = New ADODB.RecordsetClass
-            ' ADO cursor type 2 is dynamic and lock type 1 is read-only. Rows are only read here.
+            ' Rows are only read here.
             rs1.Open("select * from zonas where cuenta_mst = '" & texto_sql(cuenta_mst) & "' and num_part = '" & texto_sql(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' The zone scan runs only when port is shorter than 3 characters, the event qualifies
