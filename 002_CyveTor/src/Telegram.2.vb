@@ -81,8 +81,7 @@ Partial Public Class Telegram
 
                 If valida_service() Then
 
-                    ' State 0 is a closed recordset; base_dat opens server_rst, so this branch
-                    ' runs only while it is not yet open.
+                    ' base_dat opens server_rst, so this branch runs only while it is not yet open.
                     If server_rst.State = ADODB.ObjectStateEnum.adStateClosed Then
 
                         ' Must run before any status write, because it fills idioma from serv_com,
@@ -98,8 +97,7 @@ Partial Public Class Telegram
                             eventlog_siss.WriteEntry("Base Datos Tellatra Cargada")
 
                             rst_what_cfg = New ADODB.Recordset
-                            ' Cursor type 2 is dynamic and lock type 1 is read-only; only the
-                            ' first row of whats_cfg is read below.
+                            ' Only the first row of whats_cfg is read below.
                             rst_what_cfg.Open("select * from whats_cfg;", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                             If Not rst_what_cfg.EOF Then
@@ -472,8 +470,7 @@ Partial Public Class Telegram
 
             serv_cn.Open("Provider = Microsoft.Jet.OLEDB.4.0; data source=" & serv_cn_dir & ";Jet OLEDB:Database Password=YOUR_DB_PASSWORD")
 
-            ' Cursor type 2 is dynamic and lock type 3 is optimistic; server_rst stays open, which
-            ' is what OnStart's State check relies on.
+            ' server_rst stays open, which is what OnStart's State check relies on.
             server_rst.Open("select * from serv_com", serv_cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
 
