@@ -37,7 +37,6 @@ Public Class Frm_dispositivos
         Try
             ComboBox1.Items.Clear()
             Dim rst As New ADODB.Recordset
-            ' 2 and 1 are adOpenDynamic and adLockReadOnly.
             rst.Open("select id, nombre from rutas", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do Until rst.EOF
                 ComboBox1.Items.Add(rst.Fields("id").Value.ToString & " - " & rst.Fields("nombre").Value.ToString)
