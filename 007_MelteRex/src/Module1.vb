@@ -55,8 +55,7 @@ Module Module1
         Dim rst As ADODB.Recordset
         Try
             rst = New ADODB.Recordset
-            ' Cursor type 2 and lock type 1 open a dynamic, read-only recordset. The same pair is
-            ' used for the lookups throughout this module.
+            ' The same cursor and lock types are used for the lookups throughout this module.
             rst.Open("select * from deshabilitada where cuenta_mst = '" & sql_txt(cuenta) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not rst.EOF Then
                 cuenta_desh(cuenta, num_part, codigo, us_zn, canal, receptor, linea)
@@ -137,8 +136,7 @@ Module Module1
             serv_cn = New ADODB.Connection
             serv_cn.Open("Provider = Microsoft.Jet.OLEDB.4.0; data source=" & path_access & ";Jet OLEDB:Database Password=DB_PASSWORD_HERE")
 
-            ' Lock type 3 is optimistic. Only the first serv_com row is read here and by the
-            ' connection builders.
+            ' Only the first serv_com row is read here and by the connection builders.
             server_rst.Open("select * from serv_com", serv_cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             ' idioma changes only when lenguaje holds text. Otherwise it keeps its previous value.
             If Not IsDBNull(server_rst.Fields("lenguaje").Value) Then
