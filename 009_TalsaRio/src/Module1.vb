@@ -578,8 +578,7 @@ Module Module1
             rs_clie = Nothing
 
             ' observa is written to both opr and clacificar. The organizacion and recepcion pairs
-            ' repeat the event date and time, and the date is stored as yyyy-MM-dd text. The
-            ' trailing 1 is adCmdText.
+            ' repeat the event date and time, and the date is stored as yyyy-MM-dd text.
             db_int.Execute("insert into " & tabla_hist & " (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,comentario,opr,receptor,linea,clacificar,fecha_organizacion,hora_organizacion,fecha_recepcion,hora_recepcion,fecha_despacho,hora_despacho,centro_costos) VALUES ('" & sql_texto(cuenta) & "','" & fecha_mysql & "','" & prioridad & "','" & hora & "','" & sql_texto(nom_cuenta) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(codigo) & "','" & sql_texto(descripcion) & "','" & sql_texto(num_part) & "','" & Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy") & "','" & sql_texto(comentario) & "','" & observa & "','" & sql_texto(receptor) & "','" & sql_texto(linea) & "','" & observa & "','" & fecha_mysql & "','" & hora & "','" & fecha_mysql & "','" & hora & "','" & Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy") & "','" & Format(Now.ToUniversalTime().ToLocalTime(), "dd/MM/yyyy") & "','" & sql_texto(centro_costos) & "')", , ADODB.CommandTypeEnum.adCmdText)
             db_int.Close()
             db_int = Nothing
