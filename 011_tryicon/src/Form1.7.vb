@@ -20,9 +20,8 @@ Partial Public Class Form1
         Try
 
 
-            ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly, so this read
-            ' cannot change the row. dbs must already be an open connection. If it is not, Open
-            ' throws and the Catch hides it.
+            ' This read cannot change the row. dbs must already be an open connection. If it is not,
+            ' Open throws and the Catch hides it.
             recordx.Open("select * from puerto_ip", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             ' Only the current, first row is used. Any further rows of puerto_ip are ignored.
