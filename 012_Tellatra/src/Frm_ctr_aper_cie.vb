@@ -42,8 +42,7 @@ Public Class Frm_ctr_aper_cie
             ' The blank first entry means no group filter. The option handlers test for an empty
             ' ComboBox1.Text to choose the unfiltered query.
             ComboBox1.Items.Add("")
-            ' The arguments 2 and 1 are the ADODB cursor type adOpenDynamic and the lock type
-            ' adLockReadOnly. The same pair is used for every query in this form.
+            ' The same cursor and lock types are used for every query in this form.
             rst.Open("Select * from grupos", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not rst.EOF
                 ComboBox1.Items.Add(rst.Fields("nombre").Value.ToString)

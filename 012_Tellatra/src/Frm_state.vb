@@ -32,8 +32,7 @@ Public Class Frm_state
             ComboBox1.Items.Add("")
 
             Dim rst_grupos As New ADODB.Recordset
-            ' Cursor type 2 and lock type 1 are the ADO values adOpenDynamic and adLockReadOnly;
-            ' every query in this form opens with this same pair.
+            ' Every query in this form opens with this same cursor and lock type.
             rst_grupos.Open("Select * from grupos", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
             Do Until rst_grupos.EOF

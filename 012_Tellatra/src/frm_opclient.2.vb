@@ -16,8 +16,7 @@ Partial Public Class frm_opclient
         Try
             Dim rst_horario As ADODB.Recordset = New ADODB.Recordset
 
-            ' Doubling single quotes keeps each value inside its SQL string literal. The options 2
-            ' and 3 are a dynamic cursor with optimistic locking.
+            ' Doubling single quotes keeps each value inside its SQL string literal.
             rst_horario.Open("select * from horario where cuenta_mst = '" & Replace(cuenta_mst, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If Not rst_horario.EOF Then
                 With rst_horario_rep

@@ -33,7 +33,7 @@ Public Class frm_whats_tag_gprs
         Dim lst As ListViewItem
         rst_sms = New ADODB.Recordset
         ListView1.Items.Clear()
-        ' Cursor type 2 is dynamic and lock type 1 is read-only; rows are only read here.
+        ' Rows are only read here.
         rst_sms.Open(consulta("select * from whats_msj_tag_gprs_conf where  tag = ?", tag_gprs), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
         While Not rst_sms.EOF
             lst = ListView1.Items.Add(rst_sms.Fields("id").Value.ToString)

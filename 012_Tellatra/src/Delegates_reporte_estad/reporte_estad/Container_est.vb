@@ -269,7 +269,6 @@ Module Container_est
             comando.Parameters.Append(comando.CreateParameter("", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Math.Max(1, texto.Length), texto))
         Next
         Dim resultado As New ADODB.Recordset
-        ' The arguments 2 and 1 are adOpenDynamic and adLockReadOnly.
         resultado.Open(comando, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
         Return resultado
     End Function

@@ -35,9 +35,8 @@ Public Module agrega_lv
                         ' filtrar_evento takes precedence over omitir_evento: when both are set,
                         ' only the equality filter applies. Empty strings mean no filter.
                         If filtrar_evento <> "" Then
-                            ' Cursor 2 and lock 1 are adOpenDynamic and adLockReadOnly, since the
-                            ' rows are only read. Rows arrive in ascending prioridad, so 0 comes
-                            ' before 1 and 1 before 9.
+                            ' The recordset is read-only, since the rows are only read. Rows arrive in
+                            ' ascending prioridad, so 0 comes before 1 and 1 before 9.
                             RST_TMP.Open(comando_param(cn, "select * from temporales where tipo = ? ORDER BY prioridad ASC, fecha,hora desc limit 300", "tipo", filtrar_evento), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         Else
                             If omitir_evento <> "" Then
