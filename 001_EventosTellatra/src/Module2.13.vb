@@ -40,7 +40,7 @@ Partial Module Module2
         Dim num_part_sql As String = Replace(Convert.ToString(num_part), "'", "''")
         Try
             ''IDENTIFICACION DE EQUIPOS - AUTOTEST CID
-            POINTER.Open("select * from autotest where cuenta_mst = '" & cuentamst_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, -1)
+            POINTER.Open("select * from autotest where cuenta_mst = '" & cuentamst_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CommandTypeEnum.adCmdUnspecified)
             With POINTER
                 ' If a row already exists for this account and partition it is updated in place;
                 ' otherwise a new row is inserted.

@@ -12,10 +12,9 @@ Partial Module Module2_2
             ' still run.
             Try
                 rec_c = New ADODB.Recordset
-                ' 2 and 1 are the ADO dynamic cursor and read-only lock; the query only checks
-                ' whether a row exists.
+                ' The query only checks whether a row exists.
                 rec_c.Open("select cuenta_mst,num_part from cierre " & _
-                           "where cuenta_mst = '" & cuenta_q & "' and num_part = '" & num_part_q & "'", dbs, 2, 1)
+                           "where cuenta_mst = '" & cuenta_q & "' and num_part = '" & num_part_q & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rec_c.EOF = False Then
                     ' The closing takes the event's fecha_mon and hora_mon, not the service clock.
                     dbs.Execute("update cierre set cierre = '1', " & _
@@ -50,7 +49,7 @@ Partial Module Module2_2
             Try
                 rec_a = New ADODB.Recordset
                 rec_a.Open("select cuenta_mst,num_part from apertura " & _
-                           "where cuenta_mst = '" & cuenta_q & "' and num_part = '" & num_part_q & "'", dbs, 2, 1)
+                           "where cuenta_mst = '" & cuenta_q & "' and num_part = '" & num_part_q & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' No apertura row is created here; a partition without one is left as is.
                 If rec_a.EOF = False Then
                     dbs.Execute("update apertura set apertura = '0' " & _
@@ -75,7 +74,7 @@ Partial Module Module2_2
             Try
                 rec_ho = New ADODB.Recordset
                 rec_ho.Open("select cuenta_mst,num_part from horario " & _
-                            "where cuenta_mst = '" & cuenta_q & "' and num_part = '" & num_part_q & "'", dbs, 2, 1)
+                            "where cuenta_mst = '" & cuenta_q & "' and num_part = '" & num_part_q & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rec_ho.EOF = False Then
                     ' The schedule row gets both flags, so it reads as closed and not open.
                     dbs.Execute("update horario set apertura = '0', cierre = '1' " & _
@@ -103,7 +102,7 @@ Partial Module Module2_2
             Try
                 rec_au = New ADODB.Recordset
                 rec_au.Open("select * from autotest " & _
-                         "where cuenta_mst = '" & cuenta_q & "' and num_part = '" & num_part_q & "'", dbs, 2, 1)
+                         "where cuenta_mst = '" & cuenta_q & "' and num_part = '" & num_part_q & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rec_au.EOF = False Then
                     ' A null sincronico, or any value other than False, leaves the self-test timer
                     ' untouched.

@@ -207,7 +207,7 @@ Partial Module Module2_2
             ' contact listed for both the account and a group is queued twice.
             rs_grupo1 = New Recordset
             rs_grupo1.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_txt(cue) & "' and grupos1.id_grupo =  grupos.id",
-                               dbs, 2, 1)
+                               dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Do While Not rs_grupo1.EOF
                 ' Each channel has its own Try per group. A failure skips the rest of that channel
                 ' for that group only.

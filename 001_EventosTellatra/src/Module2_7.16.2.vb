@@ -28,9 +28,9 @@ Partial Module Module2_7
                 ' insert, so the closing row is created on first use.
                 rs5_m.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs5_m.EOF Then
-                    dbs.Execute("update cierre set cierre = '1', fecha = '" & fecha_mon & "', hora = '" & hora_mon & "' where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", , -1)
+                    dbs.Execute("update cierre set cierre = '1', fecha = '" & fecha_mon & "', hora = '" & hora_mon & "' where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", , ADODB.CommandTypeEnum.adCmdUnspecified)
                 Else
-                    dbs.Execute("insert into cierre (cuenta_mst,num_part,cierre,nom_cuenta,particion,fecha,hora) values ('" & cuenta_sql & "','" & num_part_sql & "','1','" & nom_cuenta_sql & "','" & particion_sql & "','" & fecha_mon & "','" & hora_mon & "')", , -1)
+                    dbs.Execute("insert into cierre (cuenta_mst,num_part,cierre,nom_cuenta,particion,fecha,hora) values ('" & cuenta_sql & "','" & num_part_sql & "','1','" & nom_cuenta_sql & "','" & particion_sql & "','" & fecha_mon & "','" & hora_mon & "')", , ADODB.CommandTypeEnum.adCmdUnspecified)
                 End If
                 If Not rs5_m Is Nothing Then
                     ' State above zero means the recordset is still open; closing one that is not
@@ -56,7 +56,7 @@ Partial Module Module2_7
                 ' partition with no row there is left without one.
                 rs6_m.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs6_m.EOF Then
-                    dbs.Execute("update apertura set apertura = '0' where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", , -1)
+                    dbs.Execute("update apertura set apertura = '0' where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", , ADODB.CommandTypeEnum.adCmdUnspecified)
                 End If
                 If Not rs6_m Is Nothing Then
                     If rs6_m.State > 0 Then rs6_m.Close()
@@ -77,7 +77,7 @@ Partial Module Module2_7
                 rs7_m = New ADODB.Recordset
                 rs7_m.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not rs7_m.EOF Then
-                    dbs.Execute("update horario set apertura = '0', cierre = '1' where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", , -1)
+                    dbs.Execute("update horario set apertura = '0', cierre = '1' where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", , ADODB.CommandTypeEnum.adCmdUnspecified)
                 End If
                 If Not rs7_m Is Nothing Then
                     If rs7_m.State > 0 Then rs7_m.Close()
@@ -108,7 +108,7 @@ Partial Module Module2_7
                         If rs8_m.Fields("sincronico").Value.ToString = "False" Then
                             ' Resets temp1 and stamps the restart with the local time and a
                             ' day-first date.
-                            dbs.Execute("update autotest set temp1 = '0', hor_ini = '" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "', fecha = '" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "' where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", , -1)
+                            dbs.Execute("update autotest set temp1 = '0', hor_ini = '" & Format(Now.ToUniversalTime.ToLocalTime, "HH:mm:ss") & "', fecha = '" & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & "' where cuenta_mst = '" & cuenta_sql & "' and num_part = '" & num_part_sql & "'", , ADODB.CommandTypeEnum.adCmdUnspecified)
                         End If
 
                     End If

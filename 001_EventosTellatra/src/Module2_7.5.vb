@@ -53,10 +53,10 @@ Partial Module Module2_7
         ' recipient's id, and that second query serves only as an existence test.
         Try
             rate1 = New ADODB.Recordset
-            rate1.Open(comando_m7("select * from correos_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, evt_tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, -1)
+            rate1.Open(comando_m7("select * from correos_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, evt_tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CommandTypeEnum.adCmdUnspecified)
             While rate1.EOF = False
                 rate2 = New ADODB.Recordset
-                rate2.Open(comando_m7("select * from correos_tag_gprs_tipo where tag = ? and id_mail = ? and tipo = ?", evt_tag, rate1.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, -1)
+                rate2.Open(comando_m7("select * from correos_tag_gprs_tipo where tag = ? and id_mail = ? and tipo = ?", evt_tag, rate1.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CommandTypeEnum.adCmdUnspecified)
                 If rate2.EOF = False Then
                     mail_message = "insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES (?,?,?,?,?,?,?,?,?,?,?,?)"
                     ' The description joins alarm, zone and responsible: alarma "Panic", zona "Z1"
@@ -79,10 +79,10 @@ Partial Module Module2_7
         ' recipient's num_sms and puerto instead of being inserted here.
         Try
             rate = New ADODB.Recordset
-            rate.Open(comando_m7("select * from sms_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, evt_tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, -1)
+            rate.Open(comando_m7("select * from sms_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, evt_tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CommandTypeEnum.adCmdUnspecified)
             While rate.EOF = False
                 auxrec1 = New ADODB.Recordset
-                auxrec1.Open(comando_m7("select * from sms_msj_tag_gprs_tipo where tag = ? and id_sms = ? and tipo = ?", evt_tag, rate.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, -1)
+                auxrec1.Open(comando_m7("select * from sms_msj_tag_gprs_tipo where tag = ? and id_sms = ? and tipo = ?", evt_tag, rate.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CommandTypeEnum.adCmdUnspecified)
                 If auxrec1.EOF = False Then
                     ' This description wraps differently from the e-mail one: the same values give
                     ' "Panic - (Z1 - (R1)".
@@ -105,7 +105,7 @@ Partial Module Module2_7
         ' the recipient's num_sms.
         Try
             rate3 = New ADODB.Recordset
-            rate3.Open(comando_m7("select * from whats_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, evt_tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, -1)
+            rate3.Open(comando_m7("select * from whats_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, evt_tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CommandTypeEnum.adCmdUnspecified)
             While rate3.EOF = False
                 ' A NULL, empty or non-"True" flag is ignored. send_whatsapp is checked last, so a
                 ' row with both flags True is queued as "Whatsapp", and a row with neither is
@@ -126,7 +126,7 @@ Partial Module Module2_7
                     End If
                 End If
                 auxrec2 = New ADODB.Recordset
-                auxrec2.Open(comando_m7("select * from whats_msj_tag_gprs_tipo where tag = ? and id_sms = ? and tipo = ?", evt_tag, rate3.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, -1)
+                auxrec2.Open(comando_m7("select * from whats_msj_tag_gprs_tipo where tag = ? and id_sms = ? and tipo = ?", evt_tag, rate3.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CommandTypeEnum.adCmdUnspecified)
                 If auxrec2.EOF = False Then
                     mail_message = "insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?)"
                     comando_m7(mail_message, cuenta, nom_cuenta, particion, tipo, prioridad, codigo, alarma & " - (" & zona & " - (" & nom_responsable & ")", num_part, url_gps.ToString, Format(fecha, "dd/MM/yyyy"), Format(hora, "HH:mm:ss"), rate3.Fields("num_sms").Value.ToString, mycelwhats_service).Execute()
@@ -153,7 +153,7 @@ Partial Module Module2_7
             ' and the group's nombre keys every group table below. This outer Try covers only the
             ' group query and its iteration; an error there abandons the remaining groups.
             auxrec = New ADODB.Recordset
-            auxrec.Open(comando_m7("select * from grupos, grupos1 where grupos1.cuenta_mst = ? and grupos1.id_grupo =  grupos.id", cuenta), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, -1)
+            auxrec.Open(comando_m7("select * from grupos, grupos1 where grupos1.cuenta_mst = ? and grupos1.id_grupo =  grupos.id", cuenta), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CommandTypeEnum.adCmdUnspecified)
             While auxrec.EOF = False
                 ' Each channel has its own Try inside the loop. A failing e-mail lookup for one
                 ' group still lets that group's SMS and WhatsApp stages, and all later groups,
@@ -162,10 +162,10 @@ Partial Module Module2_7
                     rate1 = New ADODB.Recordset
                     ' Recipients come from the group's conf table and tipo filter, keyed by group
                     ' name and recipient id rather than by account and tag.
-                    rate1.Open(comando_m7("select * from correos_group_conf where grupo = ?", auxrec.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, -1)
+                    rate1.Open(comando_m7("select * from correos_group_conf where grupo = ?", auxrec.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CommandTypeEnum.adCmdUnspecified)
                     While rate1.EOF = False
                         rate2 = New ADODB.Recordset
-                        rate2.Open(comando_m7("select * from correos_group_tipo where grupo = ? and id_mail = ? and tipo = ?", auxrec.Fields("nombre").Value.ToString, rate1.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, -1)
+                        rate2.Open(comando_m7("select * from correos_group_tipo where grupo = ? and id_mail = ? and tipo = ?", auxrec.Fields("nombre").Value.ToString, rate1.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CommandTypeEnum.adCmdUnspecified)
                         If rate2.EOF = False Then
                             ' A group recipient is queued only if the account also has at least
                             ' one account-level conf row for this tag in the same channel. The
@@ -173,7 +173,7 @@ Partial Module Module2_7
                             ' and only one row is queued per group recipient however many tag rows
                             ' exist.
                             auxrec3 = New ADODB.Recordset
-                            auxrec3.Open(comando_m7("select * from correos_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, evt_tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, -1)
+                            auxrec3.Open(comando_m7("select * from correos_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, evt_tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CommandTypeEnum.adCmdUnspecified)
                             If auxrec3.EOF = False Then
                                 mail_message = "insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES (?,?,?,?,?,?,?,?,?,?,?,?)"
                                 comando_m7(mail_message, cuenta, nom_cuenta, particion, tipo, prioridad, codigo, alarma & " - " & auxrec3.Fields("nombre").Value.ToString & " - (" & nom_responsable & ")", num_part, url_gps.ToString, rate1.Fields("mail").Value.ToString, Format(fecha, "dd/MM/yyyy"), Format(hora, "HH:mm:ss")).Execute()
@@ -193,16 +193,16 @@ Partial Module Module2_7
                 End Try
                 Try
                     rate = New ADODB.Recordset
-                    rate.Open(comando_m7("select * from sms_msj_group_conf where grupo = ?", auxrec.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, -1)
+                    rate.Open(comando_m7("select * from sms_msj_group_conf where grupo = ?", auxrec.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CommandTypeEnum.adCmdUnspecified)
                     While rate.EOF = False
                         auxrec1 = New ADODB.Recordset
-                        auxrec1.Open(comando_m7("select * from sms_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", auxrec.Fields("nombre").Value.ToString, rate.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, -1)
+                        auxrec1.Open(comando_m7("select * from sms_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", auxrec.Fields("nombre").Value.ToString, rate.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CommandTypeEnum.adCmdUnspecified)
                         If auxrec1.EOF = False Then
                             ' This is the same gate as for group e-mails, checked against
                             ' sms_msj_tag_gprs_conf. The phone number and port still come from the
                             ' group row in rate.
                             auxrec3 = New ADODB.Recordset
-                            auxrec3.Open(comando_m7("select * from sms_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, evt_tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, -1)
+                            auxrec3.Open(comando_m7("select * from sms_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, evt_tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CommandTypeEnum.adCmdUnspecified)
                             If auxrec3.EOF = False Then
                                 sms_msj(cuenta, nom_cuenta, particion, tipo, prioridad, codigo, alarma & " - (" & auxrec3.Fields("nombre").Value.ToString & " - (" & nom_responsable & ")", num_part, rate.Fields("num_sms").Value.ToString, rate.Fields("puerto").Value.ToString, url_gps.ToString)
                             End If
@@ -221,7 +221,7 @@ Partial Module Module2_7
                 End Try
                 Try
                     rate3 = New ADODB.Recordset
-                    rate3.Open(comando_m7("select * from whats_msj_group_conf where grupo = ?", auxrec.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, -1)
+                    rate3.Open(comando_m7("select * from whats_msj_group_conf where grupo = ?", auxrec.Fields("nombre").Value.ToString), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CommandTypeEnum.adCmdUnspecified)
                     While rate3.EOF = False
                         ' Flags resolve as in the account stage: WhatsApp wins over Telegram, and
                         ' neither flag leaves the service empty.
@@ -241,13 +241,13 @@ Partial Module Module2_7
                             End If
                         End If
                         auxrec2 = New ADODB.Recordset
-                        auxrec2.Open(comando_m7("select * from whats_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", auxrec.Fields("nombre").Value.ToString, rate3.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, -1)
+                        auxrec2.Open(comando_m7("select * from whats_msj_group_tipo where grupo = ? and id_sms = ? and tipo = ?", auxrec.Fields("nombre").Value.ToString, rate3.Fields("id").Value.ToString, tipo), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CommandTypeEnum.adCmdUnspecified)
                         If auxrec2.EOF = False Then
                             ' As with the other group channels, this checks the account's
                             ' whats_msj_tag_gprs_conf rows for this tag. num_sms and service still
                             ' come from the group row.
                             auxrec3 = New ADODB.Recordset
-                            auxrec3.Open(comando_m7("select * from whats_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, evt_tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, -1)
+                            auxrec3.Open(comando_m7("select * from whats_msj_tag_gprs_conf where cuenta = ? and tag = ?", cuenta, evt_tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CommandTypeEnum.adCmdUnspecified)
                             If auxrec3.EOF = False Then
                                 mail_message = "insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?)"
                                 comando_m7(mail_message, cuenta, nom_cuenta, particion, tipo, prioridad, codigo, alarma & " - (" & auxrec3.Fields("nombre").Value.ToString & " - (" & nom_responsable & ")", num_part, url_gps.ToString, Format(fecha, "dd/MM/yyyy"), Format(hora, "HH:mm:ss"), rate3.Fields("num_sms").Value.ToString, mycelwhats_service).Execute()

@@ -380,7 +380,7 @@ Partial Module Module2_7
                     ' this account and zone also yields its id. The first matching row's id is
                     ' returned directly.
                     rs_cam_ip.Open("select cuenta_mst,CAST(zona AS SIGNED) as tmp_zone,id from pop_up_cam where cuenta_mst = '" & sql_texto_m7(cuenta_m7) &
-                                   "' and CAST(zona AS SIGNED) = " & zona, dbs, 2, 1)
+                                   "' and CAST(zona AS SIGNED) = " & zona, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If Not rs_cam_ip.EOF Then
                         cam_id = rs_cam_ip.Fields("id").Value.ToString
                         rs_cam_ip.Close()

@@ -40,7 +40,7 @@ Partial Module Module2_9
             cmd_usr_assc.Parameters.Append(cmd_usr_assc.CreateParameter("num_part", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 255, no_part & ""))
             ' If building or opening this query fails, the outer Catch takes over. Neither block
             ' runs, and the event reaches only the error log, not the history.
-            ADO_usr_assc.Open(cmd_usr_assc, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, -1)
+            ADO_usr_assc.Open(cmd_usr_assc, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CommandTypeEnum.adCmdUnspecified)
             Try
                 ' Users are searched only when num_ofi is shorter than 3 characters and
                 ' verifica_evento accepts the event. Len of Nothing is 0, so a missing num_ofi

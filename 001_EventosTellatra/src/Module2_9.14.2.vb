@@ -34,7 +34,7 @@ Partial Module Module2_9
         Try
             ' Only used to test whether a row already exists, which decides between update and
             ' insert.
-            recordset_CID.Open("select * from autotest where cuenta_mst = '" & autotest_sql_text(account_CID) & "' and num_part = '" & autotest_sql_text(part_CID) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly, -1)
+            recordset_CID.Open("select * from autotest where cuenta_mst = '" & autotest_sql_text(account_CID) & "' and num_part = '" & autotest_sql_text(part_CID) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly, CommandTypeEnum.adCmdUnspecified)
             If recordset_CID.EOF = False Then
                 Try
                     ' Resets temp1 to '0' and stamps the local time and date as text in "HH:mm:ss"

@@ -33,10 +33,9 @@ Partial Module Module2_9
         Try
             Try
                 ' Single quotes are doubled so that an account or partition containing an
-                ' apostrophe stays inside the SQL literal. Cursor type 2 and lock type 1 are ADO's
-                ' dynamic cursor and read-only lock.
+                ' apostrophe stays inside the SQL literal.
                 rs_cuentadesh_m9.Open("select * from particiones where cuenta_mst = '" & Replace(CStr(nombre_cuenta_m9), "'", "''") _
-                    & "' and num_part = '" & Replace(CStr(particion_cuenta_m9), "'", "''") & "'", dbs, 2, 1)
+                    & "' and num_part = '" & Replace(CStr(particion_cuenta_m9), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' If the partition row exists, its account and partition names go into the history
                 ' record. Otherwise a fixed not-found text fills both name slots.
                 If rs_cuentadesh_m9.EOF = False Then
@@ -70,7 +69,7 @@ Partial Module Module2_9
             Try
                 ' Looks up the periodic test row for the same account and partition.
                 rs_partcuentadesh_m9.Open("select * from autotest where cuenta_mst = '" & Replace(CStr(nombre_cuenta_m9), "'", "''") _
-                  & "' and num_part = '" & Replace(CStr(particion_cuenta_m9), "'", "''") & "'", dbs, 2, 1)
+                  & "' and num_part = '" & Replace(CStr(particion_cuenta_m9), "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If rs_partcuentadesh_m9.EOF = False Then
                     ' The timer is reset only when sincronico is not null and renders as "False",
                     ' which is how a false boolean column prints through ToString. A null, a
@@ -197,7 +196,7 @@ Partial Module Module2_9
                     ' current time and an automatic-dispatch label instead. The fallback "0" is
                     ' looked up like any other station.
                     rs_call_desha.Open("select * from deshabilita_est" & _
-                                        " where numero = '" & cuenta_est & "'", dbs, 2, 1)
+                                        " where numero = '" & cuenta_est & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rs_call_desha.EOF Then
                         If idioma = "English" Then
                             ' Example: code "E130" on channel "2" gives the text "E130 - (2)" and
@@ -227,7 +226,7 @@ Partial Module Module2_9
                     ' found partition.
                     rs_estcallid = New ADODB.RecordsetClass
                     rs_estcallid.Open("select * from deshabilita_est" & _
-                                     " where numero = '" & cuenta_est & "'", dbs, 2, 1)
+                                     " where numero = '" & cuenta_est & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If rs_estcallid.EOF Then
                         If idioma = "English" Then
                             ' The account and partition names come from the particiones row that

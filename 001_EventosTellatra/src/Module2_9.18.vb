@@ -342,8 +342,7 @@ Partial Module Module2_9
         Try
 
             sSQL_reg_noty_m9 = "select schema_name from schemata WHERE schema_name = 'noty_tellatra'"
-            ' The unqualified schemata table is read through base_ver. The -1 arguments leave
-            ' cursor type and lock type unspecified.
+            ' The unqualified schemata table is read through base_ver.
             reg_reg_noty_m9.Open(sSQL_reg_noty_m9, base_ver, CursorTypeEnum.adOpenUnspecified, LockTypeEnum.adLockUnspecified)
 
             If reg_reg_noty_m9.EOF = False Then

@@ -40,7 +40,7 @@ Partial Public Class modulo_eventos
                 ' Dynamic, read-only cursor used only to see whether a row exists for this account
                 ' and partition number.
                 tmp_registros.Open("select * from autotest where cuenta_mst = '" & texto_sql(cuenta_tes) &
-                                   "' and num_part = '" & texto_sql(num_part_tes) & "'", dbs, 2, 1)
+                                   "' and num_part = '" & texto_sql(num_part_tes) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 ' Existing row is updated, otherwise one is inserted, so each account and
                 ' partition keeps a single test record with temp1 reset to '0'.
                 If tmp_registros.EOF <> True Then

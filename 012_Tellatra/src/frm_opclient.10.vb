@@ -42,7 +42,7 @@ Partial Public Class frm_opclient
                         ' the server returns them.
                         rs_grupos.Open("select grupos1.cuenta_mst,grupos1.id_grupo,grupos.id, grupos.nombre " & _
                                 " from grupos1, grupos " & _
-                                " where grupos.nombre = '" & Replace(ComboBox1.Text, "'", "''") & "' and grupos.id = grupos1.id_grupo", dbs, CursorType:=2, Locktype:=1, Options:=-1)
+                                " where grupos.nombre = '" & Replace(ComboBox1.Text, "'", "''") & "' and grupos.id = grupos1.id_grupo", dbs, CursorType:=ADODB.CursorTypeEnum.adOpenDynamic, Locktype:=ADODB.LockTypeEnum.adLockReadOnly, Options:=ADODB.CommandTypeEnum.adCmdUnspecified)
 
 
                         Do While Not rs_grupos.EOF
@@ -58,10 +58,9 @@ Partial Public Class frm_opclient
 
 
                                 Dim rst_panel As New ADODB.Recordset
-                                ' CursorType 2 is adOpenDynamic and LockType 1 is adLockReadOnly,
-                                ' so panel rows are only read. The query runs once per client and
+                                ' Panel rows are only read. The query runs once per client and
                                 ' is closed before the next client.
-                                rst_panel.Open("select * from panel where cuenta_mst = '" & rst_clientes.Fields("cuenta").Value.ToString & "'", dbs, CursorType:=2, Locktype:=1, Options:=-1)
+                                rst_panel.Open("select * from panel where cuenta_mst = '" & rst_clientes.Fields("cuenta").Value.ToString & "'", dbs, CursorType:=ADODB.CursorTypeEnum.adOpenDynamic, Locktype:=ADODB.LockTypeEnum.adLockReadOnly, Options:=ADODB.CommandTypeEnum.adCmdUnspecified)
 
                                 Do While rst_panel.EOF = False
                                     ' Each panel record becomes one report row. The column names
@@ -137,7 +136,7 @@ Partial Public Class frm_opclient
                         Do While Not rst_clientes.EOF
 
                             Dim rst_panel As New ADODB.Recordset
-                            rst_panel.Open("select * from panel where cuenta_mst = '" & rst_clientes.Fields("cuenta").Value.ToString & "'", dbs, CursorType:=2, Locktype:=1, Options:=-1)
+                            rst_panel.Open("select * from panel where cuenta_mst = '" & rst_clientes.Fields("cuenta").Value.ToString & "'", dbs, CursorType:=ADODB.CursorTypeEnum.adOpenDynamic, Locktype:=ADODB.LockTypeEnum.adLockReadOnly, Options:=ADODB.CommandTypeEnum.adCmdUnspecified)
 
                             Do While rst_panel.EOF = False
                                 ln_datarow_panel = tabla_panel.NewRow()
@@ -203,7 +202,7 @@ Partial Public Class frm_opclient
 
 
                             Dim rst_panel As New ADODB.Recordset
-                            rst_panel.Open("select * from panel where cuenta_mst = '" & rst_clientes.Fields("cuenta").Value.ToString & "'", dbs, CursorType:=2, Locktype:=1, Options:=-1)
+                            rst_panel.Open("select * from panel where cuenta_mst = '" & rst_clientes.Fields("cuenta").Value.ToString & "'", dbs, CursorType:=ADODB.CursorTypeEnum.adOpenDynamic, Locktype:=ADODB.LockTypeEnum.adLockReadOnly, Options:=ADODB.CommandTypeEnum.adCmdUnspecified)
 
                             Do While rst_panel.EOF = False
                                 ln_datarow_panel = tabla_panel.NewRow()
@@ -308,7 +307,7 @@ Partial Public Class frm_opclient
 
                         rs_grupos.Open("select grupos1.cuenta_mst,grupos1.id_grupo,grupos.id, grupos.nombre " & _
                                 " from grupos1, grupos " & _
-                                " where grupos.nombre = '" & Replace(ComboBox1.Text, "'", "''") & "' and grupos.id = grupos1.id_grupo", dbs, CursorType:=2, Locktype:=1, Options:=-1)
+                                " where grupos.nombre = '" & Replace(ComboBox1.Text, "'", "''") & "' and grupos.id = grupos1.id_grupo", dbs, CursorType:=ADODB.CursorTypeEnum.adOpenDynamic, Locktype:=ADODB.LockTypeEnum.adLockReadOnly, Options:=ADODB.CommandTypeEnum.adCmdUnspecified)
 
 
                         Do While Not rs_grupos.EOF
@@ -320,7 +319,7 @@ Partial Public Class frm_opclient
 
 
                                 Dim rst_panel As New ADODB.Recordset
-                                rst_panel.Open("select * from panel where cuenta_mst = '" & rst_clientes.Fields("cuenta").Value.ToString & "'", dbs, CursorType:=2, Locktype:=1, Options:=-1)
+                                rst_panel.Open("select * from panel where cuenta_mst = '" & rst_clientes.Fields("cuenta").Value.ToString & "'", dbs, CursorType:=ADODB.CursorTypeEnum.adOpenDynamic, Locktype:=ADODB.LockTypeEnum.adLockReadOnly, Options:=ADODB.CommandTypeEnum.adCmdUnspecified)
 
                                 Do While rst_panel.EOF = False
                                     With m_rst_exel_panel
@@ -389,7 +388,7 @@ Partial Public Class frm_opclient
                         Do While Not rst_clientes.EOF
 
                             Dim rst_panel As New ADODB.Recordset
-                            rst_panel.Open("select * from panel where cuenta_mst = '" & rst_clientes.Fields("cuenta").Value.ToString & "'", dbs, CursorType:=2, Locktype:=1, Options:=-1)
+                            rst_panel.Open("select * from panel where cuenta_mst = '" & rst_clientes.Fields("cuenta").Value.ToString & "'", dbs, CursorType:=ADODB.CursorTypeEnum.adOpenDynamic, Locktype:=ADODB.LockTypeEnum.adLockReadOnly, Options:=ADODB.CommandTypeEnum.adCmdUnspecified)
 
                             Do While rst_panel.EOF = False
                                 With m_rst_exel_panel
@@ -454,7 +453,7 @@ Partial Public Class frm_opclient
                         While rst_clientes.EOF = False
 
                             Dim rst_panel As New ADODB.Recordset
-                            rst_panel.Open("select * from panel where cuenta_mst = '" & rst_clientes.Fields("cuenta").Value.ToString & "'", dbs, CursorType:=2, Locktype:=1, Options:=-1)
+                            rst_panel.Open("select * from panel where cuenta_mst = '" & rst_clientes.Fields("cuenta").Value.ToString & "'", dbs, CursorType:=ADODB.CursorTypeEnum.adOpenDynamic, Locktype:=ADODB.LockTypeEnum.adLockReadOnly, Options:=ADODB.CommandTypeEnum.adCmdUnspecified)
 
                             Do While rst_panel.EOF = False
                                 With m_rst_exel_panel

@@ -23,12 +23,11 @@ Partial Public Class frm_opclient
                     Case ComboBox2.Text = "" And ComboBox1.Text <> ""
                         Dim rst_grupo As New ADODB.Recordset
                         ' Quotes in the group name are doubled so the name stays inside the SQL
-                        ' literal, e.g. O'Neil becomes O''Neil. The arguments 2, 1 open a dynamic,
-                        ' read-only cursor.
+                        ' literal, e.g. O'Neil becomes O''Neil.
                         rst_grupo.Open("select grupos1.cuenta_mst,grupos1.id_grupo,grupos.id, grupos.nombre" _
                                        & "  from grupos1, grupos " _
                                        & " where grupos.nombre = '" & Replace(ComboBox1.Text, "'", "''") & "'" _
-                                       & " and grupos.id = grupos1.id_grupo", dbs, 2, 1)
+                                       & " and grupos.id = grupos1.id_grupo", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         While Not rst_grupo.EOF
                             ' Requery reloads the accounts and puts the cursor on the first record
                             ' before each group member is filtered. An account listed twice for
@@ -40,7 +39,7 @@ Partial Public Class frm_opclient
                                 ' Each correos_conf row becomes one output row, so an account with
                                 ' no configured e-mail adds nothing to the list.
                                 rst_carta2.Open("select * from correos_conf " _
-                                              & " where cuenta = '" & Replace(rst_clientes.Fields("cuenta").Value.ToString, "'", "''") & "'", dbs, 2, 1)
+                                              & " where cuenta = '" & Replace(rst_clientes.Fields("cuenta").Value.ToString, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                 While Not rst_carta2.EOF
 
                                     new_row = dt.NewRow()
@@ -76,7 +75,7 @@ Partial Public Class frm_opclient
                         While Not rst_clientes.EOF
                             Dim rst_carta2 As New ADODB.Recordset
                             rst_carta2.Open("select * from correos_conf " _
-                                                & " where cuenta = '" & Replace(rst_clientes.Fields("cuenta").Value.ToString, "'", "''") & "'", dbs, 2, 1)
+                                                & " where cuenta = '" & Replace(rst_clientes.Fields("cuenta").Value.ToString, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             While Not rst_carta2.EOF
 
                                 new_row = dt.NewRow()
@@ -110,7 +109,7 @@ Partial Public Class frm_opclient
                         While Not rst_clientes.EOF
                             Dim rst_carta2 As New ADODB.Recordset
                             rst_carta2.Open("select * from correos_conf " _
-                                                & " where cuenta = '" & Replace(rst_clientes.Fields("cuenta").Value.ToString, "'", "''") & "'", dbs, 2, 1)
+                                                & " where cuenta = '" & Replace(rst_clientes.Fields("cuenta").Value.ToString, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             While Not rst_carta2.EOF
 
                                 new_row = dt.NewRow()
@@ -165,14 +164,14 @@ Partial Public Class frm_opclient
                         rst_grupo.Open("select grupos1.cuenta_mst,grupos1.id_grupo,grupos.id, grupos.nombre" _
                                        & "  from grupos1, grupos " _
                                        & " where grupos.nombre = '" & Replace(ComboBox1.Text, "'", "''") & "'" _
-                                       & " and grupos.id = grupos1.id_grupo", dbs, 2, 1)
+                                       & " and grupos.id = grupos1.id_grupo", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         While Not rst_grupo.EOF
                             rst_clientes.Requery()
                             rst_clientes.Filter = "cuenta = '" & rst_grupo.Fields("cuenta_mst").Value.ToString & "'"
                             While Not rst_clientes.EOF
                                 Dim rst_carta2 As New ADODB.Recordset
                                 rst_carta2.Open("select * from correos_conf " _
-                                              & " where cuenta = '" & Replace(rst_clientes.Fields("cuenta").Value.ToString, "'", "''") & "'", dbs, 2, 1)
+                                              & " where cuenta = '" & Replace(rst_clientes.Fields("cuenta").Value.ToString, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                 While Not rst_carta2.EOF
                                     With rst_carta_excel
                                         .AddNew()
@@ -208,7 +207,7 @@ Partial Public Class frm_opclient
                         While Not rst_clientes.EOF
                             Dim rst_carta2 As New ADODB.Recordset
                             rst_carta2.Open("select * from correos_conf " _
-                                                & " where cuenta = '" & Replace(rst_clientes.Fields("cuenta").Value.ToString, "'", "''") & "'", dbs, 2, 1)
+                                                & " where cuenta = '" & Replace(rst_clientes.Fields("cuenta").Value.ToString, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             While Not rst_carta2.EOF
 
                                 With rst_carta_excel
@@ -242,7 +241,7 @@ Partial Public Class frm_opclient
                         While Not rst_clientes.EOF
                             Dim rst_carta2 As New ADODB.Recordset
                             rst_carta2.Open("select * from correos_conf " _
-                                                & " where cuenta = '" & Replace(rst_clientes.Fields("cuenta").Value.ToString, "'", "''") & "'", dbs, 2, 1)
+                                                & " where cuenta = '" & Replace(rst_clientes.Fields("cuenta").Value.ToString, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             While Not rst_carta2.EOF
                                 With rst_carta_excel
                                     .AddNew()

@@ -16,11 +16,10 @@ Partial Public Class frm_opclient
         Dim rstUser As New ADODB.Recordset
 
         ' Account and partition go into the query as SQL string literals. Doubling each single
-        ' quote keeps a value containing an apostrophe inside its literal. The 2 and 3 are the
-        ' ADODB values for a dynamic cursor and optimistic locking.
+        ' quote keeps a value containing an apostrophe inside its literal.
         rstUser.Open("select * from usuarios where " &
                      "cuenta_mst = '" & Replace(cuenta_mst, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'",
-                     dbs, 2, 3)
+                     dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
         ' An empty result skips the loop and leaves the table unchanged.
         Do While rstUser.EOF = False
@@ -80,7 +79,7 @@ Partial Public Class frm_opclient
 
             rstZone.Open("select * from zonas where " &
                          "cuenta_mst = '" & Replace(cuenta_mst, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'",
-                         dbs, 2, 3)
+                         dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
             Do While rstZone.EOF = False
                 Dim row As DataRow = rst_zone_rep.NewRow()
@@ -112,7 +111,7 @@ Partial Public Class frm_opclient
 
             rstHor.Open("select * from horario where " &
                          "cuenta_mst = '" & Replace(cuenta_mst, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'",
-                         dbs, 2, 3)
+                         dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             ' Only the first matching schedule row is read. Further rows for the same partition
             ' are ignored, and an empty result adds nothing.
             If rstHor.EOF = False Then

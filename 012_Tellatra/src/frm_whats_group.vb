@@ -187,7 +187,7 @@ Public Class frm_whats_group
 
                                 rst_tipos_whats = New ADODB.Recordset
                                 rst_tipos_whats.Open("select * from whats_msj_group_tipo where id_sms = '" & sql_texto(Me.ListView1.FocusedItem.Text) & "' and grupo = '" & sql_texto(Me.Label1.Text) & "' and tipo = '" & sql_texto(Me.ListView2.Items(e.Index).Text) & "'",
-                                                     dbs, 2, 1)
+                                                     dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                                 ' Inserts only when no row exists yet, so ticking twice does not
                                 ' create duplicates.
@@ -256,7 +256,7 @@ Public Class frm_whats_group
             rst_tipos_whats = New ADODB.Recordset
             ' Holds every type already ticked for this number in this group.
             rst_tipos_whats.Open("select * from whats_msj_group_tipo where id_sms = '" & sql_texto(Me.ListView1.FocusedItem.Text) & "' and grupo = '" & sql_texto(Me.Label1.Text) & "'",
-                                 dbs, 2, 1)
+                                 dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             Me.ListView2.Items.Clear()
             rst_tipos = New ADODB.Recordset
             rst_tipos.Open("select * from tipos order by nombre asc", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
