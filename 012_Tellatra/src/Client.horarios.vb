@@ -73,10 +73,9 @@ Partial Public Class frm_horarios
 
 
 
-        ' Assigning 0 relies on implicit conversion to False.
-        CheckBox1.Checked = 0
-        CheckBox2.Checked = 0
-        CheckBox3.Checked = 0
+        CheckBox1.Checked = False
+        CheckBox2.Checked = False
+        CheckBox3.Checked = False
 
 
     End Sub

@@ -16,9 +16,8 @@ Public Class Frm_ctr_aper_cie
     End Sub
 
     Private Sub Frm_ctr_aper_cie_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
-        ' 27 is the key code of Escape, so Escape closes the form. This matters because the form
-        ' has no control box.
-        If e.KeyValue = 27 Then
+        ' Escape closes the form. This matters because the form has no control box.
+        If e.KeyValue = Keys.Escape Then
             Me.Close()
         End If
     End Sub

@@ -185,8 +185,7 @@ Public Class Frm_mantenimiento_list
                 ElseIf idioma = "Español" Then
                     msgbx = MsgBox("Desea Eliminar el Registro?", MsgBoxStyle.YesNo, "Eliminar")
                 End If
-                ' 6 is the Yes answer of MsgBox.
-                If msgbx = 6 Then
+                If msgbx = MsgBoxResult.Yes Then
                     Dim cuenta As String = ListView1.FocusedItem.Text
                     ejecuta_sql("delete from registros where id = ?", ListView1.FocusedItem.SubItems.Item(5).Text)
                     actualiza_lv("")

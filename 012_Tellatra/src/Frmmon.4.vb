@@ -166,8 +166,7 @@ Partial Public Class Frmmon
                 rst_iguales.Close()
                 rst_iguales = Nothing
             End If
-            ' Style 64 shows the message with the information icon.
-            MsgBox(ex.Message, 64)
+            MsgBox(ex.Message, MsgBoxStyle.Information)
             Err.Clear()
         End Try
     End Sub
@@ -318,7 +317,7 @@ Partial Public Class Frmmon
             End If
 
         Catch ex As Exception
-            MsgBox(ex.Message, 0)
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly)
             Err.Clear()
         End Try
     End Sub

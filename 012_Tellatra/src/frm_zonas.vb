@@ -74,9 +74,9 @@ Public Class frm_zonas
         ' and the lookup below does not run.
         If Len(ComboBox1.Text) < 3 Then
             If idioma = "English" Then
-                MsgBox("Enter Minimum 3 Digits for Users", 48)
+                MsgBox("Enter Minimum 3 Digits for Users", MsgBoxStyle.Exclamation)
             Else
-                MsgBox("Ingrese 3 Dígitos mínimo para los Usuarios", 48)
+                MsgBox("Ingrese 3 Dígitos mínimo para los Usuarios", MsgBoxStyle.Exclamation)
             End If
             ComboBox1.Focus()
             Exit Sub
