@@ -110,7 +110,7 @@ Partial Module Module2_7
                 Dim valor_temp_t_m7 As Long = 0
 
                 Try
-                    cta_t_m7.CursorLocation = 3
+                    cta_t_m7.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                     ' MySQL keeps LAST_INSERT_ID per connection, so this must run on dbs straight
                     ' after the temporales insert, with no other insert on dbs in between. If it
                     ' returns no row, the index stays 0 and the event is posted with indice 0. If
