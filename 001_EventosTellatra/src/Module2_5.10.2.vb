@@ -34,7 +34,7 @@ Partial Module Module2_5
             ' fractions of a second, the same reduction every schedule time gets below. For
             ' example, 14:30:27.812 on any day becomes 14:30:27. dia_semana, from Weekday with
             ' vbMonday, runs from Monday = 1 to Sunday = 7, matching the lun to dom blocks.
-            fecha_actual = CType(Now, Date).ToUniversalTime
+            fecha_actual = Now.ToUniversalTime
             fecha_actual = CDate(Format(fecha_actual.ToLocalTime, "HH:mm:ss"))
 
             ' ''cuales dias tiene el objeto que merecer la pena buscar novedades

@@ -40,7 +40,7 @@ Public Class DSC_Listen_Socket
         Try
             Dim resultado_trama As String = ""
             For i As Integer = 1 To trama.Length
-                If Char.IsLetterOrDigit(CStr(Mid(trama, i, 1))) Then
+                If Char.IsLetterOrDigit(Mid(trama, i, 1)) Then
                     resultado_trama = resultado_trama & Mid(trama, i, 1)
                 ElseIf Mid(trama, i, 1) = Chr(34) Then
                     resultado_trama = resultado_trama & Mid(trama, i, 1)
