@@ -126,7 +126,7 @@ Partial Module Module2_7
                         ' When no snapshot was started, nom_archivo_cam is "", so url_cam is
                         ' stored as "/images/" alone. The same holds for every insert below.
                         sql_ins = "insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora,url_cam) VALUES ('" & texto_sql(cuenta) & "','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descrip) & "','" & texto_sql(num_part) & "','" & texto_sql(maps_google_) & "','" & texto_sql(rs_.Fields("mail").Value.ToString) & "','" & texto_sql(fecha_mon) & "','" & texto_sql(hora_mon) & "','" & texto_sql("/images/" & nom_archivo_cam) & "')"
-                        dbs.Execute(sql_ins, CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockReadOnly)
+                        dbs.Execute(sql_ins, 0, CommandTypeEnum.adCmdText)
                     End If
                     ' The per-contact recordset is closed before moving on, because rs1_ is
                     ' reassigned on the next pass.
@@ -204,7 +204,7 @@ Partial Module Module2_7
                             Try
                                 Dim sql_ins As String
                                 sql_ins = "insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & texto_sql(cuenta) & "','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descrip) & "','" & texto_sql(num_part) & "','" & texto_sql(maps_google_) & "','" & texto_sql(fecha_mon) & "','" & texto_sql(hora_mon) & "','" & texto_sql(rs3_.Fields("num_sms").Value.ToString) & "','" & texto_sql(type_send_msg) & "','" & texto_sql("/images/" & nom_archivo_cam) & "')"
-                                dbs.Execute(sql_ins, CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockReadOnly)
+                                dbs.Execute(sql_ins, 0, CommandTypeEnum.adCmdText)
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servidor - Module2.7 - verifica_group_sms_mail_notify Whats - Envia Mensaje" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
@@ -253,7 +253,7 @@ Partial Module Module2_7
                             ' Group e-mail rows still carry the event's own account and name, so
                             ' the notice reads as coming from the triggering account.
                             sql_ins = "insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora,url_cam) VALUES ('" & texto_sql(cuenta) & "','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descrip) & "','" & texto_sql(num_part) & "','" & texto_sql(maps_google_) & "','" & texto_sql(rs_.Fields("mail").Value.ToString) & "','" & texto_sql(fecha_mon) & "','" & texto_sql(hora_mon) & "','" & texto_sql("/images/" & nom_archivo_cam) & "')"
-                            dbs.Execute(sql_ins, CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockReadOnly)
+                            dbs.Execute(sql_ins, 0, CommandTypeEnum.adCmdText)
                         End If
                         rs1_.Close()
                         rs_.MoveNext()
@@ -325,7 +325,7 @@ Partial Module Module2_7
                             Try
                                 Dim sql_ins As String
                                 sql_ins = "insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service,url_cam) VALUES ('" & texto_sql(cuenta) & "','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descrip) & "','" & texto_sql(num_part) & "','" & texto_sql(maps_google_) & "','" & texto_sql(fecha_mon) & "','" & texto_sql(hora_mon) & "','" & texto_sql(rs3_.Fields("num_sms").Value.ToString) & "','" & texto_sql(type_send_msg) & "','" & texto_sql("/images/" & nom_archivo_cam) & "')"
-                                dbs.Execute(sql_ins, CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockReadOnly)
+                                dbs.Execute(sql_ins, 0, CommandTypeEnum.adCmdText)
                             Catch ex As Exception
                                 Err.Clear()
                                 errors_log(ex.Message, "Servicio Eventos - Module2.7 - verifica_group_sms_mail_notify - grupo whats - Envia Mensaje" & cuenta & " - " & nom_cuenta & " num_part: " & num_part & " codigo: " & codigo & " particion:" & particion & " descrip: " & descrip)
