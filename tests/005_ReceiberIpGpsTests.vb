@@ -7,17 +7,23 @@ Public Class ReceiberIpGpsTests
     Private Const PuertoEbs As Integer = 39051, PuertoSky As Integer = 39052
     Private Shared ReadOnly latin1 As Text.Encoding = Text.Encoding.GetEncoding(28591)
 
-    ' Starts the service, runs the body, stops it and removes the rows the run made.
-    Private Shared Sub ConServicio(cuerpo As Action)
+    ' Starts the service (with the replica setting on when asked), runs the body, stops it and removes the rows the run made.
+    Private Shared Sub ConServicio(cuerpo As Action, Optional replica As Boolean = False)
         Dim desde As String = Db.Scalar("select coalesce(max(id), 0) from receiber_serial")
         Dim desde_temporal As String = Db.Scalar("select coalesce(max(indice), 0) from temporales")
         Db.Exec("delete from puerto_ip_gps")
         Db.Exec("insert into puerto_ip_gps (puerto_ebs, puerto_sky) values ('" & PuertoEbs & "', '" & PuertoSky & "')")
+        Dim settings As New ADODB.Connection
+        settings.Open("Provider=Microsoft.Jet.OLEDB.4.0; data source=/usr/share/tellatra/server.dll")
+        Dim replica_antes As String = settings.Execute("select replica from serv_com").Fields(0).Value.ToString
+        If replica Then settings.Execute("update serv_com set replica = 'True'")
         Dim servicio As New ServiceController("Tellatra Receiber IP GPS")
         servicio.Start()
         Try
             cuerpo()
         Finally
+            settings.Execute("update serv_com set replica = '" & replica_antes & "'")
+            settings.Close()
             servicio.Stop()
             Db.WaitFor(Function()
                            servicio.Refresh()
@@ -56,7 +62,8 @@ Public Class ReceiberIpGpsTests
     End Function
 
     ' An EBS tracker: a text frame is stored as it is and acknowledged with ACK (6); an XML packet is turned into an S011
-    ' frame and committed by its sq; a packet whose msg can't be read is committed and not stored.
+    ' frame and committed by its sq; a packet whose msg can't be read is committed and not stored. With the replica
+    ' setting on, both stored frames are marked as replicas.
     <Fact>
     Public Sub EbsFramesAndPacketsAreStoredAndAcknowledged()
         Dim sn As String = New Random().Next(1000, 9999).ToString()
@@ -71,7 +78,8 @@ Public Class ReceiberIpGpsTests
                         Assert.Equal("S011[#" & sn & "|NBA001]" & Chr(20) & "S011[#" & sn & "|Nda06-05-24ti10:20:301205(10.4806 -66.9036 45 060524)/pi001]" & Chr(20), tramas)
                         Assert.Equal("0", Db.Scalar("select count(*) from receiber_serial where trama like '%#X" & Left(sn, 3) & "%'"))
                         Assert.Equal("True", Db.Scalar("select estado_ebs from puerto_ip_gps"))
-                    End Sub)
+                        Assert.Equal("True,True", Db.Scalar("select group_concat(replica order by id) from receiber_serial where tipo = '9' and canal = 'EBS' and trama like '%#" & sn & "|%'"))
+                    End Sub, replica:=True)
     End Sub
 
     ' A SkyPatrol position report (two bytes of length, API 5, command 2, message 1, header 4, mask with bits 0 binary,
@@ -99,7 +107,8 @@ Public Class ReceiberIpGpsTests
                             Dim trama As String = Db.Scalar("select trama from receiber_serial where tipo = '9' and canal = 'SKY' and trama like 'S011[#" & cuenta & "|%'")
                             Assert.Matches("^S011\[#" & cuenta & "\|Nda\d\d-\d\d-\d\dti\d\d:\d\d:\d\d\(20240506 \d\d:\d\d:\d\d 10\.480600 -66\.903600\)/pi001\]\x14$", trama)
                             Assert.Equal("True", Db.Scalar("select estado_sky from puerto_ip_gps"))
-                        End Sub)
+                            Assert.Equal("True", Db.Scalar("select replica from receiber_serial where tipo = '9' and canal = 'SKY' and trama like 'S011[#" & cuenta & "|%'"))
+                        End Sub, replica:=True)
         Finally
             Db.Exec("delete from tag_gprs where tag = '" & tag & "'")
         End Try

@@ -26,7 +26,7 @@ Module receiber_ebs
                 If InStr(Data, Chr(20)) > 0 Then
                     Dim replica_interna As String = "False"
                     If replica Then
-                        replica_interna = "False"
+                        replica_interna = "True"
                     End If
                     Dim inicio As Integer = 1
                     Dim final As Integer = InStr(Data, Chr(20))
@@ -197,7 +197,7 @@ Module receiber_ebs
                 trama_nueva = trama_nueva & "/pi001]" & Chr(20)
                 Dim replica_interna As String = "False"
                 If replica Then
-                    replica_interna = "False"
+                    replica_interna = "True"
                 End If
 
                 inserta_trama(trama_nueva, replica_interna)

@@ -133,7 +133,7 @@ Module receiber_sky
 
                         If replica Then
 
-                            rpl = "False"
+                            rpl = "True"
 
                         End If
 
