@@ -341,10 +341,12 @@ Public Class Control_Tellatra
     Private Sub inicia_thread_poll()
         Try
             polling_tread = New Thread(AddressOf polling)
+            polling_tread.IsBackground = True
             polling_tread.Start()
         Catch ex As Exception
             Err.Clear()
             polling_tread = New Thread(AddressOf polling)
+            polling_tread.IsBackground = True
             polling_tread.Start()
         End Try
     End Sub
@@ -396,38 +398,44 @@ Public Class Control_Tellatra
                     hora_mon = Format(Now().ToUniversalTime().ToLocalTime(), "HH:mm:ss")
 
                     tiempo_th = New Thread(AddressOf tiempo)
+                    tiempo_th.IsBackground = True
                     tiempo_th.Start()
 
                     registro_th = New Thread(AddressOf registro)
+                    registro_th.IsBackground = True
                     registro_th.Start()
 
                     eventlog_control.WriteEntry("Inicia Thread autotest")
                     thread_autotest = New Thread(AddressOf autotest)
+                    thread_autotest.IsBackground = True
                     thread_autotest.Start()
 
                     eventlog_control.WriteEntry("Inicia Thread crt_aper_cie")
                     thread_aper_cie = New Thread(AddressOf crt_aper_cie)
+                    thread_aper_cie.IsBackground = True
                     thread_aper_cie.Start()
 
                     eventlog_control.WriteEntry("Inicia Thread busca_falla_retardo_cierres")
                     thread_busca_falla = New Thread(AddressOf busca_falla_retardo_cierres)
+                    thread_busca_falla.IsBackground = True
                     thread_busca_falla.Start()
 
                     eventlog_control.WriteEntry("Inicia Thread inactividad")
                     thread_inactividad = New Thread(AddressOf inactividad)
+                    thread_inactividad.IsBackground = True
                     thread_inactividad.Start()
 
                     eventlog_control.WriteEntry("Inicia Thread elimina_ape_cie")
                     thread_elim_ap_cie = New Thread(AddressOf elimina_ape_cie)
+                    thread_elim_ap_cie.IsBackground = True
                     thread_elim_ap_cie.Start()
 
                     eventlog_control.WriteEntry("Inicia Thread Backup")
                     backup_thread = New Thread(AddressOf backup_thread_pro)
+                    backup_thread.IsBackground = True
                     backup_thread.Start()
 
                     eventlog_control.WriteEntry("Inicia Thread retorno_tmp")
-                    ' retorno_tmp is the only worker started here as a background thread; the
-                    ' others are foreground threads.
                     thread_temporales = New Thread(AddressOf retorno_tmp)
                     thread_temporales.IsBackground = True
                     thread_temporales.Start()
@@ -435,11 +443,13 @@ Public Class Control_Tellatra
                     eventlog_control.WriteEntry("Inicia Thread Polling")
 
                     polling_tread = New Thread(AddressOf polling)
+                    polling_tread.IsBackground = True
                     polling_tread.Start()
 
                     eventlog_control.WriteEntry("Inicia Thread limpiar_recordatorios")
 
                     thread_limp_recordatorio = New Thread(AddressOf limpiar_recordatorios)
+                    thread_limp_recordatorio.IsBackground = True
                     thread_limp_recordatorio.Start()
 
                     eventlog_control.WriteEntry("Inicia Thread vigilancia")
@@ -448,9 +458,11 @@ Public Class Control_Tellatra
                     ' leaves the other workers running.
                     If carga_db(dbs_vigilancia, "vigilancia") = True Then
                         thread_vigi_crt = New Thread(AddressOf vig_ctr_ing)
+                        thread_vigi_crt.IsBackground = True
                         thread_vigi_crt.Start()
 
                         thread_vig_reports = New Thread(AddressOf vig_report)
+                        thread_vig_reports.IsBackground = True
                         thread_vig_reports.Start()
                     End If
 
@@ -611,11 +623,13 @@ Public Class Control_Tellatra
         Try
             eventlog_control.WriteEntry("Inicia Thread Backup")
             backup_thread = New Thread(AddressOf backup_thread_pro)
+            backup_thread.IsBackground = True
             backup_thread.Start()
         Catch ex As Exception
             Err.Clear()
             eventlog_control.WriteEntry("Inicia Thread Backup" & ex.Message)
             backup_thread = New Thread(AddressOf backup_thread_pro)
+            backup_thread.IsBackground = True
             backup_thread.Start()
         End Try
     End Sub

@@ -11,12 +11,14 @@ Partial Module control
     Private Function inicia_crt_apt_cie() As Boolean
         Try
             thread_aper_cie = New Thread(AddressOf crt_aper_cie)
+            thread_aper_cie.IsBackground = True
             thread_aper_cie.Start()
         Catch ex As Exception
             Err.Clear()
             ' If Start throws, a fresh thread is tried once more; a second failure goes to the
             ' caller.
             thread_aper_cie = New Thread(AddressOf crt_aper_cie)
+            thread_aper_cie.IsBackground = True
             thread_aper_cie.Start()
         End Try
     End Function
@@ -24,10 +26,12 @@ Partial Module control
     Private Function inicia_autotest() As Boolean
         Try
             thread_autotest = New Thread(AddressOf autotest)
+            thread_autotest.IsBackground = True
             thread_autotest.Start()
         Catch ex As Exception
             Err.Clear()
             thread_autotest = New Thread(AddressOf autotest)
+            thread_autotest.IsBackground = True
             thread_autotest.Start()
         End Try
     End Function
@@ -238,10 +242,12 @@ Inatividad:
     Private Function inicia_inactividad() As Boolean
         Try
             thread_inactividad = New Thread(AddressOf inactividad)
+            thread_inactividad.IsBackground = True
             thread_inactividad.Start()
         Catch ex As Exception
             Err.Clear()
             thread_inactividad = New Thread(AddressOf inactividad)
+            thread_inactividad.IsBackground = True
             thread_inactividad.Start()
         End Try
     End Function

@@ -16,11 +16,13 @@ Partial Module control
     Private Function inicia_busca_falla_retardo_cierres() As Boolean
         Try
             thread_busca_falla = New Threading.Thread(AddressOf busca_falla_retardo_cierres)
+            thread_busca_falla.IsBackground = True
             thread_busca_falla.Start()
         Catch ex As Exception
             Err.Clear()
             ' One retry if the thread fails to start. A second failure propagates to the caller.
             thread_busca_falla = New Threading.Thread(AddressOf busca_falla_retardo_cierres)
+            thread_busca_falla.IsBackground = True
             thread_busca_falla.Start()
         End Try
     End Function
@@ -31,11 +33,13 @@ Partial Module control
     Private Function inicia_elimina_aper_cie() As Boolean
         Try
             thread_elim_ap_cie = New Threading.Thread(AddressOf elimina_ape_cie)
+            thread_elim_ap_cie.IsBackground = True
             thread_elim_ap_cie.Start()
 
         Catch ex As Exception
             Err.Clear()
             thread_elim_ap_cie = New Threading.Thread(AddressOf elimina_ape_cie)
+            thread_elim_ap_cie.IsBackground = True
             thread_elim_ap_cie.Start()
 
 
@@ -46,10 +50,12 @@ Partial Module control
     Private Function inicia_vig_ctr_repo() As Boolean
         Try
             thread_vig_reports = New Threading.Thread(AddressOf vig_report)
+            thread_vig_reports.IsBackground = True
             thread_vig_reports.Start()
         Catch ex As Exception
             Err.Clear()
             thread_vig_reports = New Threading.Thread(AddressOf vig_report)
+            thread_vig_reports.IsBackground = True
             thread_vig_reports.Start()
 
         End Try
@@ -168,10 +174,12 @@ Partial Module control
     Private Sub inicia_clean_record()
         Try
             thread_limp_recordatorio = New Threading.Thread(AddressOf limpiar_recordatorios)
+            thread_limp_recordatorio.IsBackground = True
             thread_limp_recordatorio.Start()
         Catch ex As Exception
             Err.Clear()
             thread_limp_recordatorio = New Threading.Thread(AddressOf limpiar_recordatorios)
+            thread_limp_recordatorio.IsBackground = True
             thread_limp_recordatorio.Start()
         End Try
     End Sub
@@ -364,10 +372,12 @@ Partial Module control
     Private Function inicia_vig_ctr_ing() As Boolean
         Try
             thread_vigi_crt = New Threading.Thread(AddressOf vig_ctr_ing)
+            thread_vigi_crt.IsBackground = True
             thread_vigi_crt.Start()
         Catch ex As Exception
             Err.Clear()
             thread_vigi_crt = New Threading.Thread(AddressOf vig_ctr_ing)
+            thread_vigi_crt.IsBackground = True
             thread_vigi_crt.Start()
         End Try
     End Function
