@@ -582,8 +582,8 @@ Partial Public Class mensajes
             ' An Abort (reset_modem, the end of the process) ends this loop instead of restarting it.
         Catch ex As Exception
             ' Any other exception ends the pass. The recordset is closed and the error logged,
-            ' then after 1 second the loop restarts by calling puerto_2 again from inside the
-            ' Catch. The failed call never returns, so each restart nests one level deeper.
+            ' then after 1 second the loop restarts on a new thread, as puerto_5 to puerto_7 do,
+            ' and this one ends.
             If Not rst_msgs_2 Is Nothing Then
                 If rst_msgs_2.State > 0 Then
                     rst_msgs_2.Close()
@@ -594,7 +594,7 @@ Partial Public Class mensajes
             errors_log(ex.Message, "Servicio Mensajes_SMS - mensajes - puerto_2")
             Err.Clear()
             Thread.Sleep(1000)
-            puerto_2()
+            inicialize_2()
         End Try
 
 

@@ -89,7 +89,7 @@ Partial Public Class mensajes
             errors_log(ex.Message, "Servicio Mensajes_SMS - mensajes - puerto_3")
             Err.Clear()
             Thread.Sleep(1000)
-            puerto_3()
+            inicialize_3()
         End Try
     End Sub
 
@@ -179,7 +179,7 @@ Partial Public Class mensajes
             errors_log(ex.Message, "Servicio Mensajes_SMS - mensajes - puerto_4")
             Err.Clear()
             Thread.Sleep(1000)
-            puerto_4()
+            inicialize_4()
         End Try
     End Sub
 

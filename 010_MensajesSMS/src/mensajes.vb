@@ -531,9 +531,9 @@ Partial Public Class mensajes
             errors_log(ex.Message, "Servicio Mensajes_SMS - mensajes - puerto_1")
             Err.Clear()
             Thread.Sleep(1000)
-            ' After an error the loop restarts through a new call one second later. Any
+            ' After an error the loop restarts on a new thread one second later. Any
             ' recordset left open is closed first.
-            puerto_1()
+            inicialize_1()
         End Try
     End Sub
 End Class
