@@ -85,13 +85,16 @@ Public Class TryiconTests
     <Fact>
     Public Sub ReceiverStateShowsItsLastMessage()
         Db.Exec("delete from puerto_ip")
-        Db.Exec("insert into puerto_ip (estado_ip3, mensaje_ip3) values ('False', 'sin enlace t011')")
+        Db.Exec("insert into puerto_ip (estado_ip3, mensaje_ip3, estado_ademco_ip1) values ('False', 'sin enlace t011', 'False')")
         Try
             Menu("menu_receiber_ip3_opnened")
             Assert.Equal("Receiber IP 3 - sin enlace t011", Bandeja.NotifyIcon1.BalloonTipText)
             Bandeja.NotifyIcon1.BalloonTipText = ""
             Menu("mensaje_receiber_ip3_click")
             Assert.Equal("Receiber IP 3 - sin enlace t011", Bandeja.NotifyIcon1.BalloonTipText)
+            ' Each receiver's submenu shows its own state.
+            Menu("menu_receiber_ademco_ip_opnened")
+            Assert.NotNull(Item("menu_receiber_ademco_ip_status").Image)
         Finally
             Db.Exec("delete from puerto_ip")
         End Try

@@ -134,19 +134,19 @@ Partial Public Class Form1
                 If rs_1.Fields("estado_ademco_ip1").Value.ToString() = "True" Then
 
 
-                    menu_receiber_ip1_start.Image = My.Resources.Resources.start
-                    menu_receiber_ip1_status.Image = My.Resources.Resources.service_on
+                    menu_receiber_ademco_ip_start.Image = My.Resources.Resources.start
+                    menu_receiber_ademco_ip_status.Image = My.Resources.Resources.service_on
 
 
                 ElseIf rs_1.Fields("estado_ademco_ip1").Value.ToString() = "False" Then
 
-                    menu_receiber_ip1_start.Image = My.Resources.Resources.start
-                    menu_receiber_ip1_status.Image = My.Resources.Resources.service_off
+                    menu_receiber_ademco_ip_start.Image = My.Resources.Resources.start
+                    menu_receiber_ademco_ip_status.Image = My.Resources.Resources.service_off
                     If Not IsDBNull(rs_1.Fields("mensaje_ademco_ip1").Value) Then
 
                         If rs_1.Fields("mensaje_ademco_ip1").Value.ToString() <> "" Then
 
-                            mensaje_tmp = menu_receiber_ip1_status.Text
+                            mensaje_tmp = menu_receiber_ademco_ip_status.Text
 
                             NotifyIcon1.BalloonTipText = "Receiber ADEMCO IP 1" & " - " & rs_1.Fields("mensaje_ademco_ip1").Value.ToString()
 
@@ -157,7 +157,7 @@ Partial Public Class Form1
                 End If
             Else
 
-                menu_receiber_ip1_status.Image = My.Resources.Resources.service_off
+                menu_receiber_ademco_ip_status.Image = My.Resources.Resources.service_off
 
             End If
             rs_1.Close()
@@ -182,18 +182,18 @@ Partial Public Class Form1
                 If rs_1.Fields("estado_pm").Value.ToString() = "True" Then
 
 
-                    menu_receiber_ip1_start.Image = My.Resources.Resources.start
-                    menu_receiber_ip1_status.Image = My.Resources.Resources.service_on
+                    menu_receiber_pm_start.Image = My.Resources.Resources.start
+                    menu_receiber_pm_status.Image = My.Resources.Resources.service_on
 
 
                 ElseIf rs_1.Fields("estado_pm").Value.ToString() = "False" Then
 
-                    menu_receiber_ip1_start.Image = My.Resources.Resources.start
-                    menu_receiber_ip1_status.Image = My.Resources.Resources.service_off
+                    menu_receiber_pm_start.Image = My.Resources.Resources.start
+                    menu_receiber_pm_status.Image = My.Resources.Resources.service_off
                     If Not IsDBNull(rs_1.Fields("mensaje_pm").Value) Then
 
                         If rs_1.Fields("mensaje_pm").Value.ToString() <> "" Then
-                            mensaje_tmp = menu_receiber_ip1_status.Text
+                            mensaje_tmp = menu_receiber_pm_status.Text
 
                             NotifyIcon1.BalloonTipText = "Receiber POWER MANAGE" & " - " & rs_1.Fields("mensaje_pm").Value.ToString()
 
@@ -205,7 +205,7 @@ Partial Public Class Form1
                 End If
             Else
 
-                menu_receiber_ip1_status.Image = My.Resources.Resources.service_off
+                menu_receiber_pm_status.Image = My.Resources.Resources.service_off
 
             End If
             rs_1.Close()
@@ -230,17 +230,17 @@ Partial Public Class Form1
                 ' mensaje_ademco_listen.
                 If rs_1.Fields("estado_ademco_listen").Value.ToString() = "True" Then
 
-                    menu_receiber_ip1_start.Image = My.Resources.Resources.start
-                    menu_receiber_ip1_status.Image = My.Resources.Resources.service_on
+                    menu_receiber_ademco_listen_start.Image = My.Resources.Resources.start
+                    menu_receiber_ademco_listen_status.Image = My.Resources.Resources.service_on
 
                 ElseIf rs_1.Fields("estado_ademco_listen").Value.ToString() = "False" Then
 
-                    menu_receiber_ip1_start.Image = My.Resources.Resources.start
-                    menu_receiber_ip1_status.Image = My.Resources.Resources.service_off
+                    menu_receiber_ademco_listen_start.Image = My.Resources.Resources.start
+                    menu_receiber_ademco_listen_status.Image = My.Resources.Resources.service_off
                     If Not IsDBNull(rs_1.Fields("mensaje_ademco_listen").Value) Then
 
                         If rs_1.Fields("mensaje_ademco_listen").Value.ToString() <> "" Then
-                            mensaje_tmp = menu_receiber_ip1_status.Text
+                            mensaje_tmp = menu_receiber_ademco_listen_status.Text
 
                             NotifyIcon1.BalloonTipText = "Receiber ADEMCO LISTEN" & " - " & rs_1.Fields("mensaje_ademco_listen").Value.ToString()
 
@@ -252,7 +252,7 @@ Partial Public Class Form1
                 End If
             Else
 
-                menu_receiber_ip1_status.Image = My.Resources.Resources.service_off
+                menu_receiber_ademco_listen_status.Image = My.Resources.Resources.service_off
 
             End If
             rs_1.Close()
