@@ -166,10 +166,16 @@ Public Class AlarmScreensTests
                Llama(seguimiento, "Button1_Click", seguimiento.Button1, EventArgs.Empty)
                seguimiento.SaveFileDialog1.FileName = archivo
                Llama(seguimiento, "ExportarAExcelToolStripMenuItem_Click", seguimiento, EventArgs.Empty)
+               ' A later export whose save dialog is cancelled writes nothing.
+               IO.File.Move(archivo, archivo & ".1")
+               AceptaArchivos = False
+               Llama(seguimiento, "ExportarAExcelToolStripMenuItem_Click", seguimiento, EventArgs.Empty)
+               AceptaArchivos = True
                seguimiento.Close()
            End Sub)
+        Assert.False(IO.File.Exists(archivo))
         Assert.Equal(Tellatra.Module1.operador_trn, Db.Scalar("select operador from seguimiento where cuenta_mst = 'T18B' and detalle = 'T18 LLAMAR AL GERENTE'"))
-        Dim hoja = XDocument.Load(archivo)
+        Dim hoja = XDocument.Load(archivo & ".1")
         Dim ss As XNamespace = "urn:schemas-microsoft-com:office:spreadsheet"
         Dim filas = hoja.Descendants(ss + "Row").Select(Function(x) x.Elements(ss + "Cell").Select(Function(c) c.Value).ToList()).ToList()
         Assert.Equal(2, filas.Count)

@@ -5,11 +5,12 @@ Imports System.Windows.Forms
 ' Shared by the 012 test classes: 012 runs behind its licence check (Mono has no WMI, so the check never passes here);
 ' the tests run what frmpass_Load does after it (base_dat) and drive the screens through their own handlers, all on
 ' one thread with a message loop, where the program's default form instances live. Message boxes are answered OK
-' (and counted); forms named in Cierra are closed when they show. 004's tests use this UI thread too, 011's Llama.
+' (and counted); forms named in Cierra are closed when they show, file dialogs accepted. 004's tests use this UI thread too, 011's Llama.
 Public Module TellatraUi
     Public ReadOnly Ui As Form = IniciaUi()
     Public Avisos As Integer
     Public ReadOnly Cierra As New List(Of String)
+    Public AceptaArchivos As Boolean = True
 
     Private Function IniciaUi() As Form
         Dim listo As New ManualResetEvent(False)
@@ -36,7 +37,8 @@ Public Module TellatraUi
                 Avisos += 1
                 f.Close()
             ElseIf f.Visible AndAlso Cierra.Contains(f.Name) AndAlso Leido(f) Then
-                f.Close()
+                ' A file or folder dialog (no name) is accepted with the path the screen put in it, unless AceptaArchivos is off.
+                If f.Name = "" AndAlso AceptaArchivos Then f.AcceptButton.PerformClick() Else f.Close()
             End If
         Next
     End Sub

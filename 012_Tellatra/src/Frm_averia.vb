@@ -543,7 +543,7 @@ salida:
             If Not rstp.EOF Then
                 SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                 SaveFileDialog1.Title = "Guardar Como"
-                SaveFileDialog1.ShowDialog()
+                If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                 If Not SaveFileDialog1.FileName = "" Then
                     reporte_excel(rstp, SaveFileDialog1.FileName)
                 Else

@@ -337,7 +337,7 @@ Public Class Frm_ctr_aper_cie
                 If rst.EOF = False Then
                     SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                     SaveFileDialog1.Title = "Guardar Como"
-                    SaveFileDialog1.ShowDialog()
+                    If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                     ' An empty file name shows the no-file message and nothing is written.
                     If Not SaveFileDialog1.FileName = "" Then
                         Call reporte_excel(rst, SaveFileDialog1.FileName)

@@ -615,7 +615,7 @@ Partial Public Class frm_opclient
                     SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                     SaveFileDialog1.Title = "Guardar Como"
                 End If
-                SaveFileDialog1.ShowDialog()
+                If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                 ' An empty file name means nothing is written. The warning is shown, and the
                 ' recordsets are still closed below.
                 If SaveFileDialog1.FileName <> "" Then

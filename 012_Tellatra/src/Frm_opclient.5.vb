@@ -850,9 +850,9 @@ Partial Public Class frm_opclient
                         SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                         SaveFileDialog1.Title = "Guardar Como"
                     End If
-                    ' The dialog result is not read; an empty FileName is taken to mean no file
-                    ' was chosen.
-                    SaveFileDialog1.ShowDialog()
+                    ' A cancelled dialog clears FileName; an empty FileName is taken to mean no
+                    ' file was chosen.
+                    If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                     If SaveFileDialog1.FileName <> "" Then
 
                         ' All four recordsets are passed, even ones that are empty or were not

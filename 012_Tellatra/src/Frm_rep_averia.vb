@@ -58,7 +58,7 @@ Public Class Frm_rep_averia
             ElseIf CheckBox1.Checked Then
                 SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                 SaveFileDialog1.Title = "Guardar Como"
-                SaveFileDialog1.ShowDialog()
+                If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                 If Not SaveFileDialog1.FileName = "" Then
                     reporte_excel(rst, SaveFileDialog1.FileName)
                 ElseIf idioma = "English" Then

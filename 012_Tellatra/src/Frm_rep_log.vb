@@ -106,7 +106,7 @@ Public Class Frm_rep_log
                             SaveFileDialog1.Title = "Guardar Como"
                         End If
                         ' An empty FileName is treated as no file chosen.
-                        SaveFileDialog1.ShowDialog()
+                        If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                         If SaveFileDialog1.FileName <> "" Then
                             reporte_excel(rst_ado, SaveFileDialog1.FileName)
                         Else
@@ -140,7 +140,7 @@ Public Class Frm_rep_log
                             SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                             SaveFileDialog1.Title = "Guardar Como"
                         End If
-                        SaveFileDialog1.ShowDialog()
+                        If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                         If SaveFileDialog1.FileName <> "" Then
                             reporte_excel(rst_ado, SaveFileDialog1.FileName)
                         Else
@@ -176,7 +176,7 @@ Public Class Frm_rep_log
                             SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                             SaveFileDialog1.Title = "Guardar Como"
                         End If
-                        SaveFileDialog1.ShowDialog()
+                        If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                         If SaveFileDialog1.FileName <> "" Then
                             reporte_excel(rst_ado, SaveFileDialog1.FileName)
                         Else
@@ -210,7 +210,7 @@ Public Class Frm_rep_log
                             SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                             SaveFileDialog1.Title = "Guardar Como"
                         End If
-                        SaveFileDialog1.ShowDialog()
+                        If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                         If SaveFileDialog1.FileName <> "" Then
                             reporte_excel(rst_ado, SaveFileDialog1.FileName)
                         Else

@@ -115,9 +115,9 @@ Public Class Frm_rep_vig
                                     SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                                     SaveFileDialog1.Title = "Guardar Como"
                                 End If
-                                ' An empty FileName is taken as no file chosen. The dialog result
-                                ' itself is not checked.
-                                SaveFileDialog1.ShowDialog()
+                                ' An empty FileName, as a cancelled dialog leaves it, is taken as
+                                ' no file chosen.
+                                If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                                 If SaveFileDialog1.FileName <> "" Then
                                     reporte_excel(rs, SaveFileDialog1.FileName)
                                 Else
@@ -165,7 +165,7 @@ Public Class Frm_rep_vig
                                     SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                                     SaveFileDialog1.Title = "Guardar Como"
                                 End If
-                                SaveFileDialog1.ShowDialog()
+                                If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                                 If SaveFileDialog1.FileName <> "" Then
                                     reporte_excel(rs, SaveFileDialog1.FileName)
                                 Else
@@ -228,7 +228,7 @@ Public Class Frm_rep_vig
                                     SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                                     SaveFileDialog1.Title = "Guardar Como"
                                 End If
-                                SaveFileDialog1.ShowDialog()
+                                If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                                 If SaveFileDialog1.FileName <> "" Then
                                     reporte_excel(rs, SaveFileDialog1.FileName)
                                 Else
@@ -269,7 +269,7 @@ Public Class Frm_rep_vig
                                     SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                                     SaveFileDialog1.Title = "Guardar Como"
                                 End If
-                                SaveFileDialog1.ShowDialog()
+                                If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                                 If SaveFileDialog1.FileName <> "" Then
                                     reporte_excel(rs, SaveFileDialog1.FileName)
                                 Else
@@ -324,7 +324,7 @@ Public Class Frm_rep_vig
                                     SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                                     SaveFileDialog1.Title = "Guardar Como"
                                 End If
-                                SaveFileDialog1.ShowDialog()
+                                If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                                 If SaveFileDialog1.FileName <> "" Then
                                     reporte_excel(rs, SaveFileDialog1.FileName)
                                 Else
@@ -364,7 +364,7 @@ Public Class Frm_rep_vig
                                     SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                                     SaveFileDialog1.Title = "Guardar Como"
                                 End If
-                                SaveFileDialog1.ShowDialog()
+                                If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                                 If SaveFileDialog1.FileName <> "" Then
                                     reporte_excel(rs, SaveFileDialog1.FileName)
                                 Else

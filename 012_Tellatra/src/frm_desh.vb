@@ -372,9 +372,9 @@ Public Class frm_desh
                 SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                 SaveFileDialog1.Title = "Guardar Como"
             End If
-            ' Only FileName is checked, not the dialog result. The dialog keeps the last chosen
-            ' name between openings.
-            SaveFileDialog1.ShowDialog()
+            ' A cancelled dialog clears FileName, which the dialog would otherwise keep from the
+            ' last chosen name.
+            If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
 
             If SaveFileDialog1.FileName <> "" Then
                 ' Requery so the export includes changes made since the last list refresh.

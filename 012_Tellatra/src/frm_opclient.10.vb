@@ -519,7 +519,7 @@ Partial Public Class frm_opclient
                         SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                         SaveFileDialog1.Title = "Guardar Como"
                     End If
-                    SaveFileDialog1.ShowDialog()
+                    If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
 
                     ''el archivo a guardar para el usuario
                     If SaveFileDialog1.FileName <> "" Then

@@ -197,7 +197,7 @@ Partial Public Class frm_opclient
                 End If
 
 
-                SaveFileDialog1.ShowDialog()
+                If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
 
                 ' An empty file name is treated as no selection. A warning is shown and nothing is
                 ' written.

@@ -965,9 +965,8 @@ Partial Public Class frm_opclient
                     SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                     SaveFileDialog1.Title = "Guardar Como"
                 End If
-                SaveFileDialog1.ShowDialog()
-                ' Only an empty FileName is treated as no choice. The dialog's result is not read,
-                ' so a name left on SaveFileDialog1 from an earlier save also passes.
+                If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
+                ' An empty FileName, as a cancelled dialog leaves it, is treated as no choice.
                 If SaveFileDialog1.FileName <> "" Then
                     ' All four recordsets go to the file together, including any that received no
                     ' rows.

@@ -184,7 +184,7 @@ Partial Public Class frm_opclient
                     SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                     SaveFileDialog1.Title = "Guardar Como"
                 End If
-                SaveFileDialog1.ShowDialog()
+                If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                 ' An empty FileName is taken as no file chosen, so nothing is written.
                 If SaveFileDialog1.FileName <> "" Then
                     Call reporte_excel(rst_exel, SaveFileDialog1.FileName)

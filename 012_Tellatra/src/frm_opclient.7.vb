@@ -280,7 +280,7 @@ Partial Public Class frm_opclient
                         SaveFileDialog1.Title = "Guardar Como"
                     End If
 
-                    SaveFileDialog1.ShowDialog()
+                    If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                     ' An empty FileName is taken to mean no file was chosen.
                     If SaveFileDialog1.FileName <> "" Then
                         reporte_excel(rst_carta_excel, SaveFileDialog1.FileName)

@@ -254,7 +254,7 @@ Partial Public Class frm_opclient
                         SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                         SaveFileDialog1.Title = "Guardar Como"
                     End If
-                    SaveFileDialog1.ShowDialog()
+                    If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                     ' An empty file name is treated as no file selected, and nothing is written.
                     If SaveFileDialog1.FileName <> "" Then
                         Call reporte_excel(rs, SaveFileDialog1.FileName)

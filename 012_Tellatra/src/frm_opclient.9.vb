@@ -313,10 +313,10 @@ Partial Public Class frm_opclient
                         SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                         SaveFileDialog1.Title = "Guardar Como"
                     End If
-                    SaveFileDialog1.ShowDialog()
+                    If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
 
-                    ' An empty FileName is treated as no file chosen. The dialog result itself is
-                    ' not read.
+                    ' An empty FileName, as a cancelled dialog leaves it, is treated as no file
+                    ' chosen.
                     If SaveFileDialog1.FileName <> "" Then
                         reporte_excel(rst_info_excel, SaveFileDialog1.FileName)
                     Else

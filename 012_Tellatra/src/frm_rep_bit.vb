@@ -49,7 +49,7 @@ Public Class frm_rep_bit
                         SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                         SaveFileDialog1.Title = "Guardar Como"
                     End If
-                    SaveFileDialog1.ShowDialog()
+                    If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                     If SaveFileDialog1.FileName <> "" Then
                         reporte_excel(rst_bit, SaveFileDialog1.FileName)
                     End If

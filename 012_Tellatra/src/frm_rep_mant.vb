@@ -58,7 +58,7 @@ Public Class frm_rep_mant
                                 SaveFileDialog1.Title = "Guardar Como"
                             End If
 
-                            SaveFileDialog1.ShowDialog()
+                            If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                             If SaveFileDialog1.FileName <> "" Then
 
                                 Dim sw = New StreamWriter(SaveFileDialog1.FileName, False)
@@ -369,7 +369,7 @@ Public Class frm_rep_mant
                                 SaveFileDialog1.Title = "Guardar Como"
                             End If
 
-                            SaveFileDialog1.ShowDialog()
+                            If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                             If SaveFileDialog1.FileName <> "" Then
 
                                 Dim sw = New StreamWriter(SaveFileDialog1.FileName, False)

@@ -117,7 +117,7 @@ Public Class frm_report_eq
                                 SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                                 SaveFileDialog1.Title = "Guardar Como"
                             End If
-                            SaveFileDialog1.ShowDialog()
+                            If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                             ' An empty FileName means no file was chosen, so nothing is exported.
                             If SaveFileDialog1.FileName <> "" Then
                                 reporte_excel(rstADO, SaveFileDialog1.FileName)
@@ -151,7 +151,7 @@ Public Class frm_report_eq
                                 SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                                 SaveFileDialog1.Title = "Guardar Como"
                             End If
-                            SaveFileDialog1.ShowDialog()
+                            If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                             If SaveFileDialog1.FileName <> "" Then
                                 reporte_excel(rstADO, SaveFileDialog1.FileName)
                             Else
@@ -186,7 +186,7 @@ Public Class frm_report_eq
                             SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                             SaveFileDialog1.Title = "Guardar Como"
                         End If
-                        SaveFileDialog1.ShowDialog()
+                        If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                         If SaveFileDialog1.FileName <> "" Then
                             reporte_excel(rstADO, SaveFileDialog1.FileName)
                         Else

@@ -244,7 +244,7 @@ Public Class frm_seguimiento
             If rst_auxiliar.EOF = False Then
                 SaveFileDialog1.Filter = "Archivo de Exel xls|*.xls"
                 SaveFileDialog1.Title = "Guardar Como"
-                SaveFileDialog1.ShowDialog()
+                If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                 ' An empty file name is treated as no file chosen.
                 If SaveFileDialog1.FileName <> "" Then
                     reporte_excel(rst_auxiliar, SaveFileDialog1.FileName)

@@ -437,9 +437,8 @@ Public Module Container_hst
                                     SaveFileDialog1.Title = "Guardar Como"
                                 End If
 
-                                ' The dialog result is not checked. Cancel is detected only
-                                ' through an empty FileName.
-                                SaveFileDialog1.ShowDialog()
+                                ' Cancel clears FileName, and an empty FileName exports nothing.
+                                If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then SaveFileDialog1.FileName = ""
                                 If SaveFileDialog1.FileName <> "" Then
                                     Call reporte_excel(rs2, SaveFileDialog1.FileName)
                                 Else
