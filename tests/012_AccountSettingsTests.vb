@@ -173,9 +173,9 @@ Public Class AccountSettingsTests
         Dim carpeta As String = "/tmp/t15b_xml"
         If IO.Directory.Exists(carpeta) Then IO.Directory.Delete(carpeta, True)
         IO.Directory.CreateDirectory(carpeta)
-        Db.Exec("insert into cliente (cuenta, nombre, direccion) values ('T15B', 'CLIENTE T15B', 'CALLE 15')")
+        Db.Exec("insert into cliente (cuenta, nombre, direccion) values ('T15B', 'CLIENTE T15B', 'CALLE 15 & 16')")
         Db.Exec("insert into zonas (cuenta_mst, zona, num_part, descripcion) values ('T15B', '001', '001', 'PUERTA')")
-        ' The folder and file dialogs are closed as soon as they show: the path set before stays chosen.
+        ' The folder and file dialogs are accepted as soon as they show, with the path set before.
         Cierra.Add("")
         Misc(6, Sub(f)
                  Modal(Of Tellatra.Frm_export)(f, "Button27_Click", Sub(x)
@@ -192,7 +192,7 @@ Public Class AccountSettingsTests
                  f.OpenFileDialog1.FileName = archivo
                  Llama(f, "Button28_Click", f, EventArgs.Empty)
              End Sub)
-        Assert.Equal("CALLE 15 PUERTA", Db.Scalar("select concat(c.direccion, ' ', z.descripcion) from cliente c, zonas z where c.cuenta = 'T15B' and z.cuenta_mst = 'T15B'"))
+        Assert.Equal("CALLE 15 & 16 PUERTA", Db.Scalar("select concat(c.direccion, ' ', z.descripcion) from cliente c, zonas z where c.cuenta = 'T15B' and z.cuenta_mst = 'T15B'"))
     End Sub
 
     <Fact>
