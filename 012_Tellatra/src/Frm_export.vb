@@ -799,9 +799,8 @@ Public Class Frm_export
                 ' This replaces the CommonDocuments root set at design time, so the picker opens
                 ' at My Computer.
                 FolderBrowserDialog1.RootFolder = System.Environment.SpecialFolder.MyComputer
-                ' The dialog result is not read. A cancelled dialog is detected only by the empty
-                ' SelectedPath check below.
-                FolderBrowserDialog1.ShowDialog()
+                ' A cancelled dialog clears SelectedPath, which the empty check below detects.
+                If FolderBrowserDialog1.ShowDialog() <> DialogResult.OK Then FolderBrowserDialog1.SelectedPath = ""
 
                 ' An empty path means no folder was chosen, and nothing is written.
                 If (FolderBrowserDialog1.SelectedPath <> "") Then
