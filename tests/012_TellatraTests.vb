@@ -210,8 +210,9 @@ Public Class TellatraTests
     Public Sub CameraPopUpOpensForItsEventAndOrphanRequestsAreDropped()
         EnMonitor()
         Evento("T13E", "T13 ROBO", "2", "E130", "913")
-        Db.Exec("delete from pop_up_cam where id in (913, 914)")
-        Db.Exec("insert into pop_up_cam (id, cuenta_mst, direccion_ip, chrome, vlc_player, usuario, password, grabador, area, zona) values (913, 'T13E', 'rtsp://127.0.0.1/cam', 'False', 'True', '', '', 'True', 'PATIO', ''), (914, 'T13F', 'rtsp://127.0.0.1/cam', 'False', 'True', '', '', 'True', 'PATIO', '')")
+        Evento("T13G", "T13 ROBO", "2", "E130", "915")
+        Db.Exec("delete from pop_up_cam where id in (913, 914, 915)")
+        Db.Exec("insert into pop_up_cam (id, cuenta_mst, direccion_ip, chrome, vlc_player, usuario, password, grabador, area, zona) values (913, 'T13E', 'rtsp://127.0.0.1/cam', 'False', 'True', '', '', 'True', 'PATIO', ''), (914, 'T13F', 'rtsp://127.0.0.1/cam', 'False', 'True', '', '', 'True', 'PATIO', ''), (915, 'T13G', 'http://127.0.0.1:8081/', 'True', 'False', '', '', 'True', 'PATIO', '')")
         Try
             ' The pop-up thread Frmmon_Load starts; it works while the Cámaras box is ticked.
             En(Sub()
@@ -225,6 +226,8 @@ Public Class TellatraTests
             Dim indice_vt As String = Db.Scalar("select indice_vt from vt_pop_up where id_pop_up_vt = '913'")
             Assert.NotNull(indice_vt)
             Assert.True(Db.WaitFor(Function() Lee(Function() Application.OpenForms.Cast(Of Form).Any(Function(f) f.Name = indice_vt & "_pop_up_frm" AndAlso f.Visible AndAlso Not f.InvokeRequired)), 10))
+            ' A camera marked for Chrome opens in the browser window.
+            Assert.True(Db.WaitFor(Function() Lee(Function() Application.OpenForms.OfType(Of Tellatra.Frm_web1).Any(Function(f) f.Name = Db.Scalar("select indice_vt from vt_pop_up where id_pop_up_vt = '915'") & "_pop_up_frm")), 10))
         Finally
             En(Sub()
                    Monitor.CheckBox2.Checked = False
@@ -232,9 +235,9 @@ Public Class TellatraTests
                        f.Close()
                    Next
                End Sub)
-            Db.Exec("delete from vt_pop_up where id_pop_up_vt in ('913', '914')")
-            Db.Exec("delete from pop_up_cam where id in (913, 914)")
-            Db.Exec("delete from temporales where cuenta_mst = 'T13E'")
+            Db.Exec("delete from vt_pop_up where id_pop_up_vt in ('913', '914', '915')")
+            Db.Exec("delete from pop_up_cam where id in (913, 914, 915)")
+            Db.Exec("delete from temporales where cuenta_mst in ('T13E', 'T13G')")
         End Try
     End Sub
     ' The settings dialog writes the server row back into the settings file (the Jet stand-in) through server_rst.

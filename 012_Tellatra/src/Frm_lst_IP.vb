@@ -74,7 +74,7 @@ Public Class Frm_lst_IP
                                         rst_cam = Nothing
                                         Exit Sub
 
-                                    Case "iexplorer"
+                                    Case "iexplorer", "chome"
                                         If Not IsDBNull(rst_cam.Fields("usuario").Value) Then
                                             If rst_cam.Fields("usuario").Value.ToString <> "" Then
                                                 If Not IsDBNull(rst_cam.Fields("password").Value) Then
@@ -124,7 +124,7 @@ Public Class Frm_lst_IP
                                         rst_cam = Nothing
                                         Exit Sub
 
-                                    Case "iexplorer"
+                                    Case "iexplorer", "chome"
                                         If Not IsDBNull(rst_cam.Fields("usuario").Value) Then
                                             If rst_cam.Fields("usuario").Value.ToString <> "" Then
                                                 If Not IsDBNull(rst_cam.Fields("password").Value) Then
@@ -229,7 +229,7 @@ Public Class Frm_lst_IP
                                 form_web2.cargar_web(direc_ip, Label2.Text, Label4.Text, rst_aux.Fields("area").Value.ToString)
                                 form_web2.Show()
 
-                            Case "iexplorer"
+                            Case "iexplorer", "chome"
                                 ' mostrado covers the cases the nested checks leave unhandled:
                                 ' usuario is null, or usuario is set and password is null. In
                                 ' those cases the bare address is opened below.

@@ -255,7 +255,7 @@ Partial Public Class Frmmon
                     If True = (nav = "vlc_player") Then
                         Delegates_pop_up_cam.pop_up_cam_frm2.Container_pop_up.appendtext(Me, var)
                         abre_formulario = True
-                    ElseIf True = (nav = "iexplorer") Then
+                    ElseIf True = (nav = "iexplorer" Or nav = "chome") Then
                         ' Credentials go into the URL only when both user and password are
                         ' non-empty. Otherwise the plain address is sent.
                         If Not px6 = "" Then
@@ -285,7 +285,7 @@ Partial Public Class Frmmon
                     If True = (nav = "vlc_player") Then
                         Delegates_pop_up_cam.pop_up_cam_frm2.Container_pop_up.appendtext(Me, var)
                         abre_formulario = True
-                    ElseIf True = (nav = "iexplorer") Then
+                    ElseIf True = (nav = "iexplorer" Or nav = "chome") Then
                         If Not px6 = "" Then
                             If Not px7 = "" Then
                                 Dim var1(5) As String
@@ -320,7 +320,7 @@ Partial Public Class Frmmon
             ' Only forms whose names contain "pop_up_frm" count as camera pop-ups.
             For Each frm In Application.OpenForms
                 If InStr(frm.Name, "pop_up_frm") > 0 Then
-                    If Val(Strings.Right(frm.Name, 4)) = Val(NmbFormulario) Then
+                    If Val(Strings.Left(frm.Name, 4)) = Val(NmbFormulario) Then
                         Return True
                     Else
                         Dim rst1 As ADODB.Recordset
