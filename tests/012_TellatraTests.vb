@@ -64,6 +64,25 @@ Public Class TellatraTests
         End Try
     End Sub
 
+    ' A new database's receiver maintenance codes (table 40), in either language, each stand once.
+    <Fact>
+    Public Sub MaintenanceCodesOfANewDatabaseAreUnique()
+        Db.Exec("drop database if exists t13_codigos")
+        Db.Exec("create database t13_codigos")
+        Db.Exec("create table t13_codigos.tabla like tabla")
+        Try
+            En(Sub()
+                   Dim cn As ADODB.Connection = Db.Open("t13_codigos")
+                   Llama(Tellatra.My.MyProject.Forms.frmpass, "insert_codigos_man", cn)
+                   Llama(Tellatra.My.MyProject.Forms.frmpass, "insert_codigos_man_eng", cn)
+                   cn.Close()
+               End Sub)
+            Assert.Equal("0", Db.Scalar("select count(*) from (select codigo from tabla group by nombre, codigo having count(*) > 1) d", "t13_codigos"))
+        Finally
+            Db.Exec("drop database t13_codigos")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub LoginRefusesAWrongPasswordAndAppliesTheOperatorsRights()
         En(Sub() If Monitor.Visible Then Monitor.Hide())
