@@ -261,7 +261,7 @@ Partial Public Class frm_client
             ' 6 is the Yes result of the confirmation box.
             If borra = 6 Then
                 ' All deletes share one handler. If one fails, the ones after it are skipped, the
-                ' earlier ones stay done, and no message is shown.
+                ' earlier ones stay done, and the error goes on to the message below.
                 Try
                     borra_part_sql("delete from usuarios where cuenta_mst = ? and num_part = ?")
                     borra_part_sql("delete from zonas  where cuenta_mst = ? and num_part = ?")
@@ -273,11 +273,10 @@ Partial Public Class frm_client
                     borra_part_sql("delete from cierre where  cuenta_mst = ? and num_part = ?")
 
                 Catch ex As Exception
-                    Err.Clear()
+                    Throw
                 End Try
 
-                ' The audit entry is written whenever the user confirmed, whether or not the
-                ' deletes succeeded.
+                ' The audit entry is written once the deletes succeeded.
                 If idioma = "English" Then
                     hist_aud(Label1.Text, ComboBox3.Text, "CONFIGURATION CHANGE", "DELETE PARTITION", hora_mon + " - " + operador_trn + " -  Automatic Registration System", Frmmon.Label3.Text + " - " + Frmmon.Label4.Text)
                 Else
