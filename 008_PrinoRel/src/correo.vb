@@ -313,8 +313,8 @@ Public Class correo
 
     ''' <summary>
     ''' Mail worker loop. Each pass handles at most the first row of correos, then writes the
-    ''' heartbeat. Any exception that escapes is logged, the query is closed, and correo is called
-    ''' again to resume.
+    ''' heartbeat. Any exception that escapes is logged, the query is closed, and correo starts
+    ''' again on a new thread to resume.
     ''' </summary>
     Private Sub correo()
         Dim correos_query As ADODB.Recordset
@@ -606,7 +606,9 @@ siguiente_ciclo:
             End If
             errors_log(ex.Message, "Servicio Correo - correo - correo")
             Err.Clear()
-            correo()
+            ' The loop starts again on a new thread, and this one ends.
+            thread_correo = New Thread(AddressOf correo)
+            thread_correo.Start()
         End Try
     End Sub
 
