@@ -211,6 +211,12 @@ Public Class TalsaRioTests
             panel.Send(Encoding.UTF8.GetBytes("DSCSGIP000100009008181130010030"), 31, destino)
             Assert.Equal("1:S01001[#9007|Nr001/CL]" & Chr(20), Tramas("DSC", "9007"))
             Assert.Equal("1:50000009008E13001003" & Chr(20), Tramas("DSC", "9008"))
+            ' Unanswered upstream, the relay stops waiting and logs it.
+            Dim errores As String = "select count(*) from errors_hst where evento = 'Receiber - Envia_DSC'"
+            Dim antes As Integer = CInt(Db.Scalar(errores, "errors_log"))
+            Threading.Thread.Sleep(1000)
+            panel.Send(Encoding.UTF8.GetBytes("SIN RESPUESTA"), 13, destino)
+            Assert.True(Db.WaitFor(Function() CInt(Db.Scalar(errores, "errors_log")) > antes, 10))
         End Using
     End Sub
 
@@ -265,10 +271,10 @@ Public Class TalsaRioTests
         Assert.Equal("5011 189101E13001003" & Chr(20), Db.Scalar("select mensaje1 from puerto"))
     End Sub
 
-    ' FBI frames end in CR and get no ACK.
+    ' FBI frames end in CR and get the ACK.
     <Fact>
-    Public Sub SerialFbiFrameIsStoredWithoutAcknowledge()
-        Assert.Equal("", Linea(2, "9102 18 E13001003" & vbCr))
+    Public Sub SerialFbiFrameIsStoredAndAcknowledged()
+        Assert.Equal(Chr(6), Linea(2, "9102 18 E13001003" & vbCr))
         Assert.Equal("3:9102 18 E13001003" & vbCr, Tramas("S2", "9102"))
     End Sub
 
@@ -304,7 +310,7 @@ Public Class TalsaRioTests
     ' Port 7 reads FBI frames with a 20 ms pause per character.
     <Fact>
     Public Sub SerialPort7ReadsFbiFrames()
-        Linea(7, "9107 18 E13001003" & vbCr)
+        Assert.Equal(Chr(6), Linea(7, "9107 18 E13001003" & vbCr))
         Assert.Equal("3:9107 18 E13001003" & vbCr, Tramas("S7", "9107"))
     End Sub
 

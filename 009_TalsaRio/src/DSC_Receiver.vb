@@ -288,7 +288,8 @@ Module DSC_Receiver
 
     ''' <summary>
     ''' Forwards the panel's bytes unchanged and relays the first reply back to the panel's
-    ''' endpoint. Receive has no timeout, so this thread waits until a reply arrives.
+    ''' endpoint. The reply is awaited for 500 ms, the time ReceiveMessages keeps the panel's client
+    ''' open; after that the relay client is closed and the error logged.
     ''' </summary>
     Private Sub enviaDSC_evt(ByVal data As Object)
 
@@ -301,11 +302,13 @@ Module DSC_Receiver
 
         Dim s_envia As String
         Dim r_envia As String
+        Dim hosta As UdpClient = Nothing
 
         Try
 
-            Dim hosta As New UdpClient()
+            hosta = New UdpClient()
             hosta.Connect(ep_tmp)
+            hosta.Client.ReceiveTimeout = 500
 
             hosta.Send(data_envia, data_envia.Length)
             s_envia = System.Text.Encoding.UTF8.GetString(data_envia)
@@ -326,6 +329,7 @@ Module DSC_Receiver
 
         Catch ex As Exception
             Err.Clear()
+            If hosta IsNot Nothing Then hosta.Close()
 
             eventlog_receiber.WriteEntry("Error Envia DSC - " & ex.Message)
 

@@ -112,6 +112,7 @@ Partial Module receiber_serial
 
                             texto = Input
                             dbs.Execute("update puerto set estado4 = 'True', mensaje4 = '" & Replace(texto, "'", "''") & "'")
+                            serialport4.Write(Chr(6))
                             contador_serial4 = 0
 
                         End If
@@ -173,7 +174,7 @@ Partial Module receiber_serial
                                     dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('@','" & 7 & "','S4','" & replica & "')")
                                     contador_local_s4 = 0
                                 End If
-                                Exit Sub
+                                GoTo salir
                             End If
 
                             Input = valida_code_s4(Input)
@@ -263,7 +264,7 @@ Partial Module receiber_serial
                                     contador_local_s4 = 0
                                 End If
 
-                                Exit Sub
+                                GoTo salir
                             End If
 
                             Input = valida_code_s4(Input)
@@ -286,7 +287,7 @@ Partial Module receiber_serial
 
             End If
 
-
+salir:
             If Not rs Is Nothing Then
                 If rs.State > 0 Then rs.Close()
                 rs = Nothing

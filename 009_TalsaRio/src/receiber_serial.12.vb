@@ -58,10 +58,10 @@ Partial Module receiber_serial
                         threaf_reg_arch.Start(New String() {"Rcb-Serial" & num_puerto & " - " & Format(Now, "yyyy-MM-dd") & " - " & Format(Now, "dd/MM/yyyy") & " - " & trama, num_puerto})
                         ejecuta_con_trama("update puerto set estado" & num_puerto & " = 'True', mensaje" & num_puerto & " = ?", trama)
                         contador_serial = 0
-                        ' FBI gets no ACK, as on ports 1 to 4; SIA gets its reply frame.
+                        ' SIA gets its reply frame; every other format gets the ACK byte.
                         If f = 3 Then
                             puerto.Write(trama_sia1(trama))
-                        ElseIf f <> 1 Then
+                        Else
                             puerto.Write(Chr(6))
                         End If
                         Exit For

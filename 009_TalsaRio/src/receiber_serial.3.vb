@@ -165,8 +165,8 @@ Partial Module receiber_serial
                             threaf_reg_arch.Start(New String() {"Rcb-Serial1 - " & Format(Now.ToUniversalTime.ToLocalTime, "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & " - " & trama, "1"})
 
 
-                            ' This branch writes no acknowledgement to the port.
                             ejecuta_sql_param("update puerto set estado1 = 'True', mensaje1 = ?", trama)
+                            serialport1.Write(Chr(6))
 
                             contador_serial1 = 0
                         End If
@@ -291,7 +291,7 @@ Partial Module receiber_serial
 
                                 End If
 
-                                Exit Sub
+                                GoTo salir
 
                             End If
                             '---------------------------------------------------------
@@ -453,7 +453,7 @@ sigue_sia1:
 
                                 serialport1.Write(Chr(6))
 
-                                Exit Sub
+                                GoTo salir
                             End If
 
 sigue_silent1:
@@ -488,6 +488,7 @@ sigue_silent1:
 
             End If
 
+salir:
             If Not rs Is Nothing Then
                 ' State 0 means closed, so only an open recordset is closed.
                 If rs.State > 0 Then

@@ -138,6 +138,7 @@ Partial Module receiber_serial
                             threaf_reg_arch = New Thread(AddressOf registra_fich)
                             threaf_reg_arch.Start({"Rcb-Serial2 - " & Format(Now.ToUniversalTime.ToLocalTime(), "yyyy-MM-dd") & " - " & Format(Now.ToUniversalTime.ToLocalTime, "dd/MM/yyyy") & " - " & trama, "2"})
                             ejecuta_con_trama("update puerto set estado2 = 'True', mensaje2 = ?", trama)
+                            serialport2.Write(Chr(6))
                             contador_serial2 = 0
                         End If
                     Catch ex As Exception
@@ -196,7 +197,7 @@ Partial Module receiber_serial
                                     dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('@','" & 7 & "','S2','" & replica & "')")
                                     contador_local_s2 = 0
                                 End If
-                                Exit Sub
+                                GoTo salir
                             End If
 registra_sia:
                             trama = valida_code_s2(trama)
@@ -275,7 +276,7 @@ registra_sia:
                                     dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('@','" & 4 & "','S2','" & replica & "')")
                                     contador_local_s2 = 0
                                 End If
-                                Exit Sub
+                                GoTo salir
                             End If
 
 registra_silent:
@@ -297,6 +298,7 @@ registra_silent:
 
             End If
 
+salir:
             ' The recordset is closed on both the normal path and the error path, so the
             ' connection is not left with an open cursor.
             If Not rst Is Nothing Then

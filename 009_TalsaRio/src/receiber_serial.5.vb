@@ -110,6 +110,7 @@ Partial Module receiber_serial
                             threaf_reg_arch.Start(datos)
                             aa = tramardx3
                             dbs.Execute("update puerto set estado3 = 'True', mensaje3 = '" & Replace(aa, "'", "''") & "'")
+                            serialport3.Write(Chr(6))
 
                         End If
                         ' Unlike the other branches, this reset sits outside the BytesToRead test,
@@ -179,7 +180,7 @@ Partial Module receiber_serial
                                     dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('" & "@" & "','" & 7 & "','" & "S3" & "','" & replic & "')")
                                     contador_local_s3 = 0
                                 End If
-                                Exit Sub
+                                GoTo salir
                             End If
                             tramardx3 = valida_code_s3(tramardx3)
                             dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('" & Replace(tramardx3, "'", "''") & "','" & 7 & "','" & "S3" & "','" & replic & "')")
@@ -260,7 +261,7 @@ Partial Module receiber_serial
                                     dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('" & "@" & "','" & 4 & "','" & "S3" & "','" & replic & "')")
                                     contador_local_s3 = 0
                                 End If
-                                Exit Sub
+                                GoTo salir
                             End If
                             tramardx3 = valida_code_s3(tramardx3)
                             dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('" & Replace(tramardx3, "'", "''") & "','" & 4 & "','" & "S3" & "','" & replic & "')")
@@ -280,6 +281,7 @@ Partial Module receiber_serial
                     End Try
                 End If
             End If
+salir:
             If Not Reg_Cli Is Nothing Then
                 ' The recordset is closed only if it is open, because it may be unopened when the
                 ' earlier steps end early.

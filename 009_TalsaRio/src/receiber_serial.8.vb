@@ -159,6 +159,7 @@ FinRa:
 
                             Msg = trama
                             dbs.Execute("update puerto set estado7 = 'True', mensaje7 = '" & Replace(CStr(Msg), "'", "''") & "'")
+                            serialport7.Write(Chr(6))
 
                             contador_serial7 = 0
 
@@ -251,9 +252,9 @@ DacR10:
                                     contador_local_s7 = 0
                                 End If
 
-                                ' This leaves the handler directly, so the status update and reply
+                                ' This goes straight to cierra_rs, so the status update and reply
                                 ' further down never run for this frame.
-                                Exit Sub
+                                GoTo cierra_rs
                             End If
 FinR10:
                             trama = valida_code_s7(trama)
@@ -379,7 +380,7 @@ DacR5:
                                     contador_local_s7 = 0
                                 End If
 
-                                Exit Sub
+                                GoTo cierra_rs
                             End If
 FinR5:
                             trama = valida_code_s7(trama)

@@ -178,7 +178,7 @@ Partial Module receiber_serial
                                     dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('@','" & 7 & "','S8','" & rep & "')")
                                     contador_local_s8 = 0
                                 End If
-                                Exit Sub
+                                GoTo salir
                             End If
 registra_sia:
                             trama = valida_code_s8(trama)
@@ -265,7 +265,7 @@ registra_sia:
                                     dbs.Execute("insert into receiber_serial (trama,tipo,canal,replica) values ('@','" & 4 & "','S8','" & rep & "')")
                                     contador_local_s8 = 0
                                 End If
-                                Exit Sub
+                                GoTo salir
                             End If
 registra_silent:
                             trama = valida_code_s8(trama)
