@@ -77,6 +77,8 @@ Public Class Frm_mantenimiento
     End Sub
     Private Sub carga_ctr()
         Try
+            ' Nothing is saved while the record loads.
+            cargar = True
             Dim rs As New Recordset
             rs.Open(crear_comando(db_mantenimiento, "select * from registros where id = ?", estado), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If rs.EOF = False Then
@@ -88,8 +90,7 @@ Public Class Frm_mantenimiento
                 DateTimePicker1.Text = rs.Fields("fecha_ini").Value.ToString
                 DateTimePicker2.Text = rs.Fields("fecha_fin").Value.ToString
                 TextBox2.Text = rs.Fields("observaciones").Value.ToString
-                ' A null flag shows as unchecked. Each assignment here can fire a CheckedChanged
-                ' save of the form while the later flags still hold their previous state.
+                ' A null flag shows as unchecked.
                 If IsDBNull(rs.Fields("falla_ac_r").Value) = False Then CheckBox3.Checked = CBool(rs.Fields("falla_ac_r").Value) Else CheckBox3.Checked = False
                 If IsDBNull(rs.Fields("falla_ac_v").Value) = False Then CheckBox4.Checked = CBool(rs.Fields("falla_ac_v").Value) Else CheckBox4.Checked = False
                 If IsDBNull(rs.Fields("falla_bateria_r").Value) = False Then CheckBox5.Checked = CBool(rs.Fields("falla_bateria_r").Value) Else CheckBox5.Checked = False
@@ -117,6 +118,7 @@ Public Class Frm_mantenimiento
             Err.Clear()
             MsgBox(ex.Message)
         End Try
+        cargar = False
     End Sub
     ''' <summary>
     ''' Panel details come from the master connection dbs, looked up by account. On an error the
