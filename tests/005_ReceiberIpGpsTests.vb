@@ -62,23 +62,29 @@ Public Class ReceiberIpGpsTests
     End Function
 
     ' An EBS tracker: a text frame is stored as it is and acknowledged with ACK (6); an XML packet is turned into an S011
-    ' frame and committed by its sq; a packet whose msg can't be read is committed and not stored. With the replica
-    ' setting on, both stored frames are marked as replicas.
+    ' frame and committed by its sq; a packet whose msg can't be read is committed and not stored. A packet that comes
+    ' in parts is kept apart from another tracker's packets in between. With the replica setting on, the stored frames
+    ' are marked as replicas.
     <Fact>
     Public Sub EbsFramesAndPacketsAreStoredAndAcknowledged()
         Dim sn As String = New Random().Next(1000, 9999).ToString()
         ConServicio(Sub()
-                        Using tracker As TcpClient = Conecta(PuertoEbs)
+                        Using tracker As TcpClient = Conecta(PuertoEbs), otro As TcpClient = Conecta(PuertoEbs)
+                            Dim parte As Byte() = latin1.GetBytes("<packet sq=""40""><msg sn=""" & sn & """ dts=""2024-05-06 10:20:30"" evt=""13""")
+                            otro.GetStream().Write(parte, 0, parte.Length)
+                            Threading.Thread.Sleep(500)
                             Assert.Equal(Chr(6), Pide(tracker, "S011[#" & sn & "|NBA001]" & Chr(20)))
                             Assert.Equal("<?xml version=""1.0"" encoding=""UTF-8""?><xml_al><msg command=""commit"" sq=""41""/></xml_al>",
                                          Pide(tracker, "<packet sq=""41""><msg sn=""" & sn & """ dts=""2024-05-06 10:20:30"" evt=""12"" evtData=""0x05"" gps="" 10.4806 -66.9036 060524,45 ""/></packet>"))
                             Assert.Contains("sq=""42""", Pide(tracker, "<packet sq=""42""><msg sn=""X" & sn & """ dts=""garbage"" evt=""??""/></packet>"))
+                            Assert.Contains("sq=""40""", Pide(otro, " evtData=""0x06""/></packet>"))
                         End Using
                         Dim tramas As String = Db.Scalar("select group_concat(trama order by id separator '') from receiber_serial where tipo = '9' and canal = 'EBS' and trama like '%#" & sn & "|%'")
-                        Assert.Equal("S011[#" & sn & "|NBA001]" & Chr(20) & "S011[#" & sn & "|Nda06-05-24ti10:20:301205(10.4806 -66.9036 45 060524)/pi001]" & Chr(20), tramas)
+                        Assert.Equal("S011[#" & sn & "|NBA001]" & Chr(20) & "S011[#" & sn & "|Nda06-05-24ti10:20:301205(10.4806 -66.9036 45 060524)/pi001]" & Chr(20) &
+                                     "S011[#" & sn & "|Nda06-05-24ti10:20:301306/pi001]" & Chr(20), tramas)
                         Assert.Equal("0", Db.Scalar("select count(*) from receiber_serial where trama like '%#X" & Left(sn, 3) & "%'"))
                         Assert.Equal("True", Db.Scalar("select estado_ebs from puerto_ip_gps"))
-                        Assert.Equal("True,True", Db.Scalar("select group_concat(replica order by id) from receiber_serial where tipo = '9' and canal = 'EBS' and trama like '%#" & sn & "|%'"))
+                        Assert.Equal("True,True,True", Db.Scalar("select group_concat(replica order by id) from receiber_serial where tipo = '9' and canal = 'EBS' and trama like '%#" & sn & "|%'"))
                     End Sub, replica:=True)
     End Sub
 

@@ -18,7 +18,7 @@ Module receiber_ebs
 #Region "EBS"
 
     Private Const tram_blank = "@    " & Chr(20)
-    Private trama_xml As String = ""
+    Private trama_xml(63) As String
 
     Private Sub handleServerIncomingData(ByVal Sock As Integer, ByRef Data As String)
         Try
@@ -58,28 +58,28 @@ Module receiber_ebs
 
 
                 Else
-                    trama_xml = trama_xml & Data
-                    If InStr(trama_xml, "</packet") > 0 Then
-                        graba_file(trama_xml)
+                    trama_xml(Sock) = trama_xml(Sock) & Data
+                    If InStr(trama_xml(Sock), "</packet") > 0 Then
+                        graba_file(trama_xml(Sock))
                         Dim sq As String = ""
-                        Dim posicion_inicio_sq As Integer = InStr(trama_xml, "sq=")
+                        Dim posicion_inicio_sq As Integer = InStr(trama_xml(Sock), "sq=")
                         If posicion_inicio_sq > 0 Then
-                            Dim posicion_Secuencia As Integer = InStr(posicion_inicio_sq + 4, trama_xml, Chr(34))
-                            sq = Mid(trama_xml, posicion_inicio_sq + 4, posicion_Secuencia - (posicion_inicio_sq + 4))
+                            Dim posicion_Secuencia As Integer = InStr(posicion_inicio_sq + 4, trama_xml(Sock), Chr(34))
+                            sq = Mid(trama_xml(Sock), posicion_inicio_sq + 4, posicion_Secuencia - (posicion_inicio_sq + 4))
                         End If
                         Dim posicion_Inicio As Integer
                         Dim posicion_Fin As Integer
 
-                        If InStr(trama_xml, "<msg") > 0 Then
-                            posicion_Inicio = InStr(trama_xml, "<msg")
-                            posicion_Fin = InStr(posicion_Inicio + 4, trama_xml, "/>")
-                            procesa_mensaje(Mid(trama_xml, posicion_Inicio + 4, posicion_Fin - (posicion_Inicio + 4)))
+                        If InStr(trama_xml(Sock), "<msg") > 0 Then
+                            posicion_Inicio = InStr(trama_xml(Sock), "<msg")
+                            posicion_Fin = InStr(posicion_Inicio + 4, trama_xml(Sock), "/>")
+                            procesa_mensaje(Mid(trama_xml(Sock), posicion_Inicio + 4, posicion_Fin - (posicion_Inicio + 4)))
                         End If
 
-                        While InStr(posicion_Fin + 2, trama_xml, "<msg") > 0
-                            posicion_Inicio = InStr(posicion_Fin + 2, trama_xml, "<msg")
-                            posicion_Fin = InStr(posicion_Inicio + 4, trama_xml, "/>")
-                            procesa_mensaje(Mid(trama_xml, posicion_Inicio + 4, posicion_Fin - (posicion_Inicio + 4)))
+                        While InStr(posicion_Fin + 2, trama_xml(Sock), "<msg") > 0
+                            posicion_Inicio = InStr(posicion_Fin + 2, trama_xml(Sock), "<msg")
+                            posicion_Fin = InStr(posicion_Inicio + 4, trama_xml(Sock), "/>")
+                            procesa_mensaje(Mid(trama_xml(Sock), posicion_Inicio + 4, posicion_Fin - (posicion_Inicio + 4)))
                         End While
 
 
@@ -89,7 +89,7 @@ Module receiber_ebs
                                 Server_ebs.Send(Sock, clave)
                             End If
                         End If
-                        trama_xml = ""
+                        trama_xml(Sock) = ""
                     End If
 
 
@@ -267,6 +267,7 @@ Module receiber_ebs
     Friend Sub handleServerDisconnected(ByVal Sock As Integer)
         eventlog_Ip_Gps.WriteEntry("Servicios ReceiberIPGps - handleServerDisconnected - Socket " & Sock & ":  Disconnected.")
         InUse_ebs(Sock) = False
+        trama_xml(Sock) = ""
     End Sub
 
     Private Sub handleServerConnectionError(ByVal Sock As Integer, ByVal Message As String)
