@@ -3,7 +3,7 @@ Imports System.ServiceProcess
 
 Public Class ControlReplicasTests
     ' The job: replicador.reinicia = 'True' (estado '0') makes the running service stop the Tellatra services and MySQL,
-    ' start them again and reset the row.
+    ' start them again and reset the row; stopping the service ends its process.
     <Fact>
     Public Sub RestartRequestRestartsMysqlAndResetsTheRow()
         Db.Exec("delete from replicador")
@@ -24,6 +24,10 @@ Public Class ControlReplicasTests
             mail.Refresh()
             Assert.Equal(ServiceControllerStatus.Running, mail.Status)
             Assert.NotEqual(mailPid, IO.File.ReadAllText("/tmp/PrinoRel.lock"))
+            ' Its polling thread ends with it: the process is gone before the service manager would end it (10 s).
+            Dim asked_stop As Date = Now
+            service.Stop()
+            Assert.True((Now - asked_stop).TotalSeconds < 9, "the process outlived OnStop")
         Finally
             service.Stop()
             ' The job starts every Tellatra service again: stop them, so that the other tests find them stopped.

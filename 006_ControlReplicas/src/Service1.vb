@@ -55,6 +55,7 @@ Public Class Service1
                     ' Started only once here, because verificacion_replica loops forever and only
                     ' restarts itself after an exception.
                     thread_verificacion = New System.Threading.Thread(AddressOf verificacion_replica)
+                    thread_verificacion.IsBackground = True
                     thread_verificacion.Start()
                     eventlog_replica.WriteEntry("Inicia Thread")
                     Exit While
@@ -158,10 +159,12 @@ Public Class Service1
     Private Sub verificacion_replica_inicia()
         Try
             thread_verificacion = New System.Threading.Thread(AddressOf verificacion_replica)
+            thread_verificacion.IsBackground = True
             thread_verificacion.Start()
         Catch ex As Exception
             Err.Clear()
             thread_verificacion = New System.Threading.Thread(AddressOf verificacion_replica)
+            thread_verificacion.IsBackground = True
             thread_verificacion.Start()
         End Try
 
