@@ -199,14 +199,24 @@ Public Class AlarmScreensTests
                                                                                                   f.TextBox1.Text = "T18 REVISAR SIRENA"
                                                                                                   Llama(f, "TextBox1_KeyDown", f.TextBox1, New KeyEventArgs(Keys.F7))
                                                                                                   Llama(f, "Button1_Click", f.Button1, EventArgs.Empty)
+                                                                                                  f.DateTimePicker1.Value = Today
+                                                                                                  f.DateTimePicker2.Value = Today.AddDays(1)
+                                                                                                  f.TextBox1.Text = "T18 CAMBIAR BATERIA"
+                                                                                                  Llama(f, "Button1_Click", f.Button1, EventArgs.Empty)
+                                                                                                  ' Editing the second reminder leaves the first, of the same dates, as it was.
+                                                                                                  f.ListView1.FocusedItem = f.ListView1.Items(1)
+                                                                                                  f.ListView1.Items(1).Selected = True
+                                                                                                  f.TextBox1.Text = "T18 CAMBIAR BATERIA Y FUENTE"
+                                                                                                  Llama(f, "Button1_Click", f.Button1, EventArgs.Empty)
                                                                                               End Sub)
         Finally
             ' The client screen's default instance was only borrowed as the opener: it goes, so the account screens start afresh.
             En(Sub() Tellatra.My.MyProject.Forms.frm_client = Nothing)
         End Try
         Assert.Equal(avisos_antes, Avisos)
-        Assert.Equal(Today.ToString("dd/MM/yyyy") & " T18 REVISAR SIRENA", Db.Scalar("select concat(fecha_ini, ' ', mensaje) from recordatorio where cuenta_mst = 'T18B'"))
-        Assert.Equal("1", Db.Scalar("select count(*) from historia where cuenta_mst = 'T18B' and descripcion = 'AGREGA / MODIFICA RECORDATORIO'", "aud_Tellatra"))
+        Assert.Equal(Today.ToString("dd/MM/yyyy") & " T18 REVISAR SIRENA," & Today.ToString("dd/MM/yyyy") & " T18 CAMBIAR BATERIA Y FUENTE",
+                     Db.Scalar("select group_concat(concat(fecha_ini, ' ', mensaje) order by indice) from recordatorio where cuenta_mst = 'T18B'"))
+        Assert.Equal("2", Db.Scalar("select count(*) from historia where cuenta_mst = 'T18B' and descripcion = 'AGREGA / MODIFICA RECORDATORIO'", "aud_Tellatra"))
         Dim indice As String = Evento("E330")
         Dim aviso = Muestra(Of Tellatra.Frm_Recordatorios1)(Sub() DobleClic(indice))
         Dim texto As String = Lee(Function() aviso.Text & " | " & aviso.TextBox1.Text)

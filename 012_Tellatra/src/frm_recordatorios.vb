@@ -37,7 +37,7 @@ Public Class Frm_Recordatorios
                 If ListView1.Items.Count > 0 Then
                     If ListView1.SelectedItems.Count > 0 Then
                         If ListView1.FocusedItem.SubItems(1).Text = fini And ListView1.FocusedItem.SubItems(2).Text = ffin Then
-                            ejecuta_sql("update recordatorio set mensaje = ? where cuenta_mst = ? and fecha_ini = ? and fecha_fin = ?", TextBox1.Text, Label5.Text, fini, ffin)
+                            ejecuta_sql("update recordatorio set mensaje = ? where cuenta_mst = ? and indice = ?", TextBox1.Text, Label5.Text, CInt(ListView1.FocusedItem.Text))
                             Call actualiza_lv1()
                             DateTimePicker1.Value = FormatDateTime(fecha_mon, DateFormat.ShortDate)
                             DateTimePicker2.Value = FormatDateTime(fecha_mon, DateFormat.ShortDate)
